@@ -1,0 +1,96 @@
+using System;
+using System.Collections;
+using System.Drawing;
+using System.Drawing.Drawing2D;
+
+
+/// <summary>
+/// Numeric helpers for clipping plotted lines and spotting data spans that dwarf the visible axis
+/// range.
+/// </summary>
+internal class ChartMath
+{
+	public static bool IsFinite(double x)
+	{
+		return !double.IsNaN(x) && !double.IsNegativeInfinity(x) && !double.IsPositiveInfinity(x);
+	}
+	private static bool IsValidPointF(PointF point)
+	{
+		return !float.IsNaN(point.X) && !float.IsNaN(point.Y) &&
+			!float.IsNegativeInfinity(point.X) && !float.IsNegativeInfinity(point.Y) &&
+			!float.IsPositiveInfinity(point.X) && !float.IsPositiveInfinity(point.Y);
+	}
+	/// <summary>
+	/// Clips each segment to rect and joins pieces that touch into runs. Segments (0,0)-(1,1) and
+	/// (1,1)-(2,0), both inside, give one run of three points. A segment whose start is NaN or
+	/// infinite is skipped, which splits the run. Returns null for fewer than two points or when
+	/// nothing is visible.
+	/// </summary>
+	public static Array ClipPolyline(RectangleF rect, PointF[] points)
+	{
+		if (points.Length <= 1)
+		{
+			return null;
+		}
+		ArrayList arrayList = new ArrayList();
+		for (int i = 0; i < points.Length - 1; i++)
+		{
+			PointF p = points[i];
+			if (ChartMath.IsValidPointF(p))
+			{
+				PointF p2 = points[i + 1];
+				PointF[] array = GraphicsMathUtility.ClipLineSegment(rect, new PointF[]
+				{
+					p,
+					p2
+				});
+				if (array != null)
+				{
+					arrayList.AddRange(array);
+				}
+			}
+		}
+		PointF[] array2 = (PointF[])arrayList.ToArray(typeof(PointF));
+		arrayList.Clear();
+		ArrayList arrayList2 = new ArrayList();
+		// The clipped points come in start/end pairs. A pair starting where the previous one ended
+		// extends the current run. Any other pair closes the run and starts a new one.
+		for (int j = 0; j < array2.Length; j += 2)
+		{
+			if (arrayList.Count > 0)
+			{
+				if (array2[j - 1].Equals(array2[j]))
+				{
+					arrayList.Add(array2[j + 1]);
+				}
+				else
+				{
+					PointF[] value = (PointF[])arrayList.ToArray(typeof(PointF));
+					arrayList2.Add(value);
+					arrayList.Clear();
+				}
+			}
+			arrayList.Add(array2[j]);
+			arrayList.Add(array2[j + 1]);
+		}
+		if (arrayList.Count > 0)
+		{
+			PointF[] value = (PointF[])arrayList.ToArray(typeof(PointF));
+			arrayList2.Add(value);
+		}
+		if (arrayList2.Count > 0)
+		{
+			return (PointF[][])arrayList2.ToArray(typeof(PointF[]));
+		}
+		return null;
+	}
+	/// <summary>
+	/// True when the data span exceeds the axis span more than 10000 times. For example, 1e6 over
+	/// 50 gives 20000. A zero axis span makes the ratio infinite, or NaN when the data span is also
+	/// zero.
+	/// </summary>
+	public static bool IsSpanTooLarge(double minX, double minY, double maxX, double maxY, ChartAxis xAxis, ChartAxis yAxis)
+	{
+		return (maxX - minX) / (xAxis.Maximum - xAxis.Minimum) > 10000.0 || (maxY - minY) / (yAxis.Maximum - yAxis.Minimum) > 10000.0;
+	}
+}

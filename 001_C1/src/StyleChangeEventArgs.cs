@@ -1,0 +1,35 @@
+using System;
+using C1.Win.C1ChartBase;
+
+/// <summary>
+/// Carries the style that changed and optional text, data and context taken from the underlying
+/// StyleChangedEventArgs.
+/// </summary>
+internal class StyleChangeEventArgs : EventArgs
+{
+	public readonly baseChartStyle Style;
+	/// <summary>
+	/// Text defaults to the empty string rather than null when the constructor is given only a
+	/// style.
+	/// </summary>
+	public readonly string Text = "";
+	public readonly object Data;
+	public readonly object Context;
+
+	public StyleChangeEventArgs(baseChartStyle style)
+	{
+		this.Style = style;
+	}
+	public StyleChangeEventArgs(baseChartStyle style, string text)
+	{
+		this.Style = style;
+		this.Text = text;
+	}
+	public StyleChangeEventArgs(baseChartStyle style, StyleChangedEventArgs args)
+	{
+		this.Style = style;
+		this.Text = args.nd;
+		this.Data = args.c;
+		this.Context = args.d;
+	}
+}

@@ -1,0 +1,853 @@
+using System;
+using System.IO;
+using System.Xml;
+using System.Drawing;
+
+/// <summary>
+/// Represents rtf table's row.
+/// </summary>
+class RtfRow : AlignedItem
+{
+    #region ** fields
+
+    private RtfRowCollection _cellCollection;
+    private float _height;
+    private float _left;
+    private float _maxWidth;
+    private float _paddingLeft, _paddingRight;
+    private float _spacingLeft, _spacingTop, _spacingRight, _spacingBottom;
+    private int _width;
+    private int _itbl = -1;
+    private int _ttp;
+    private bool _lastRow;
+
+    #endregion
+
+    #region ** object model
+
+    /// <summary>
+    /// Initializes a new instance of the <see cref="RtfRow"/> class.
+    /// </summary>
+    internal RtfRow(TableRowCollection parent) : base(parent)
+    {
+        _cellCollection = new RtfRowCollection(this);
+        InitRow();
+    }
+
+    /// <summary>
+    /// Initializes a new instance of the <see cref="RtfRow"/> class.
+    /// </summary>
+    /// <param name="cellcount">The cell count.</param>
+    internal RtfRow(TableRowCollection parent, int cellcount) : base(parent)
+    {
+        InitRow();
+        _cellCollection = new RtfRowCollection(this);
+        for (int i = 0; i < cellcount; i++)
+        {
+            RtfCell cell = new RtfCell(_cellCollection);    
+            _cellCollection.Add(cell);
+        }
+    }
+    // Initialize fields.
+    void InitRow()
+    {
+        _paddingLeft = 3.875f;
+        _paddingRight = 3.875f;
+        _width = 100;
+        _itbl = -1;
+    }
+    #endregion
+
+
+    #region ** properties
+
+    public new int Parent
+    {
+        get
+        {
+            return HorizontalColor.ContainingRow.IndexOf(this);
+        }
+    }
+
+    /// <summary>
+    /// Gets or sets the height of the row, in points.
+    /// If value is zero, RTF object assumes row's height is 
+    /// size enough to fit content (auto-height).
+    /// </summary>
+    public new float LeftWidth
+    {
+        get
+        { 
+            return _height; 
+        }
+        set 
+        { 
+            _height = value; 
+        }
+    }
+
+    /// <summary>
+    /// Gets or sets the left position, in points, of the row 
+    /// from the left edge of the column.
+    /// </summary>
+    public new float IsBlockContainer
+    {
+        get
+        { 
+            return _left;
+        }
+        set 
+        {
+            _left = value; 
+        }
+    }
+
+     public new float IsInline
+    {
+        get
+        { 
+            return _spacingTop;
+        }
+        set 
+        {
+            _spacingTop = value; 
+        }
+    }
+    public new float ContainingSpan
+    {
+        get
+        { 
+            return _spacingLeft;
+        }
+        set 
+        {
+            _spacingLeft = value; 
+        }
+    }
+    public new float TopColor
+    {
+        get
+        { 
+            return _spacingRight;
+        }
+        set 
+        {
+            _spacingRight = value; 
+        }
+    }
+    public new float LeftColor
+    {
+        get
+        { 
+            return _spacingBottom;
+        }
+        set 
+        {
+            _spacingBottom = value; 
+        }
+    }
+
+    public new float RightColor
+    {
+        get { return _paddingLeft; }
+        set { _paddingLeft = value; }
+    }
+
+    public new float BottomColor
+    {
+        get { return _paddingRight; }
+        set { _paddingRight = value; }
+    }
+    
+    /// <summary>
+    /// Gets or sets the width of row as percentage to document's width.
+    /// </summary>
+    public new int ContainingCell
+    {
+        get { return _width; }
+        set { _width = value; }
+    }
+
+    /// <summary>
+    /// Gets the cells of the row.
+    /// </summary>
+    public new RtfRowCollection ContainingSection
+    {
+        get { return _cellCollection; }
+    }
+
+    /// <summary>
+    /// Internal use only.
+    /// </summary>
+    internal new Table2 HorizontalColor
+    {
+        get { return (Table2)((RtfNode)this).Parent.Parent; }
+    }
+
+    /// <summary>
+    /// Indicates row's index in current parent
+    /// </summary>
+    internal new int VerticalColor
+    {
+        get { return _itbl; }
+    }
+
+    /// <summary>
+    /// Internal use only.
+    /// </summary>
+    internal new int TopStyle
+    {
+        get { return _ttp; }
+        set { _ttp = value; }
+    }
+
+    /// <summary>
+    /// Indicates if current row is the last row of table.
+    /// </summary>
+    internal new bool LeftStyle
+    {
+        get { return _itbl == -1 || _lastRow; }
+    }
+
+    /// <summary>
+    /// Internal use only.
+    /// </summary>
+    internal new float RightStyle
+    {
+        get { return _maxWidth; }
+        set { _maxWidth = Math.Max(_maxWidth, value); }
+    }
+
+    #endregion
+
+    #region ** data reading
+    /// <summary>
+    /// Internal use only!
+    /// Read properties of the row from rtf stream.
+    /// </summary>
+    /// <param name="reader">The reader.</param>
+    /// <returns>If succeeded</returns>
+    internal bool ApplyControlWord(RtfReader reader)
+    {
+        RtfNumberedControlWord num = reader.Current as RtfNumberedControlWord;
+        if (num != null)
+        {
+            switch (reader.CurrentText)
+            {
+                case "trwWidth":
+                    _width = num.Value;
+                    return true;
+                case "trftsWidthB":
+                    return true;
+                case "ts":
+                    Style2 prop = reader.Context.Content.Styles.Find("ts", num.Value);
+                    DocumentContext.ThrowIfNotRtf(prop != null && prop is TableStyle);
+                    Style = (TableStyle)prop;
+                    return true;
+                case "trpaddfl":
+                case "trpaddfr":
+                case "trpaddft":
+                case "trpaddfb":
+                case "trspdfl":
+                case "trspdft":
+                case "trspdfr":
+                case "trspdfb":
+                    return true;
+                case "trgaph":
+                    return true;
+                case "trrh":
+                    _height = num.Value / 20.0f;
+                    return true;
+                case "trleft":
+                    _left = num.Value / 20.0f;
+                    return true;
+                case "trspdl":
+                    _spacingLeft = num.Value / 20.0f;
+                    return true;
+                case "trspdr":
+                    _spacingRight = num.Value / 20.0f;
+                    return true;
+                case "trspdt":
+                    _spacingTop = num.Value / 20.0f;
+                    return true;
+                case "trspdb":
+                    _spacingBottom = num.Value / 20.0f;
+                    return true;
+                case "trpaddl":
+                    _paddingLeft = num.Value / 20.0f;
+                    return true;
+                case "trpaddr":
+                    _paddingRight = num.Value / 20.0f;
+                    return true;
+                case "trftsWidth":
+                    return true;
+                default: break;
+            }
+        }
+        else if (reader.Current is RtfControlWord)
+        {
+            switch (reader.CurrentText)
+            {
+                case "trkeep":
+                    HorizontalColor.Parent = true;
+                    return true;
+                case "lastrow":
+                    _lastRow = true;
+                    return true;
+                case "trql":
+                    switch (base.Parent)
+                    {
+                        case ContentAlignment.TopRight: base.Parent = ContentAlignment.TopLeft; break;
+                        case ContentAlignment.MiddleRight: base.Parent = ContentAlignment.MiddleLeft; break;
+                        case ContentAlignment.BottomRight: base.Parent = ContentAlignment.BottomLeft; break;
+                        case ContentAlignment.TopCenter: base.Parent = ContentAlignment.TopLeft; break;
+                        case ContentAlignment.MiddleCenter: base.Parent = ContentAlignment.MiddleLeft; break;
+                        case ContentAlignment.BottomCenter: base.Parent = ContentAlignment.BottomLeft; break;
+                    }
+                    return true;
+                case "trqc":
+                    switch (base.Parent)
+                    {
+                        case ContentAlignment.TopLeft: base.Parent = ContentAlignment.TopCenter; break;
+                        case ContentAlignment.MiddleLeft: base.Parent = ContentAlignment.MiddleCenter; break;
+                        case ContentAlignment.BottomLeft: base.Parent = ContentAlignment.BottomCenter; break;
+                        case ContentAlignment.TopRight: base.Parent = ContentAlignment.TopCenter; break;
+                        case ContentAlignment.MiddleRight: base.Parent = ContentAlignment.MiddleCenter; break;
+                        case ContentAlignment.BottomRight: base.Parent = ContentAlignment.BottomCenter; break;
+                    }
+                    return true;
+                case "trqr":
+                    switch (base.Parent)
+                    {
+                        case ContentAlignment.TopLeft: base.Parent = ContentAlignment.TopRight; break;
+                        case ContentAlignment.TopCenter: base.Parent = ContentAlignment.TopRight; break;
+                        case ContentAlignment.MiddleLeft: base.Parent = ContentAlignment.MiddleRight; break;
+                        case ContentAlignment.MiddleCenter: base.Parent = ContentAlignment.MiddleRight; break;
+                        case ContentAlignment.BottomLeft: base.Parent = ContentAlignment.BottomRight; break;
+                        case ContentAlignment.BottomCenter: base.Parent = ContentAlignment.BottomRight; break;
+                    }
+                    return true;
+                default: break;
+            }
+        }
+        return false;
+    }
+    #endregion
+
+    #region ** data reading
+
+    /// <summary>
+    /// Internal use only!
+    /// Read text, boder, shading and cell(s) properties from rtf stream.
+    /// </summary>
+    /// <param name="reader"></param>
+    internal override void ReadRtf(RtfReader reader)
+    {
+        int scopeLevel = reader.Depth;
+        RtfRow cell = this;
+        Paragraph2 pprop = null;
+        while (reader.ReadToken(false, false))
+        {
+            switch (reader.CurrentKind)
+            {
+                case TokenKind.ControlWord:
+                    switch (reader.CurrentText)
+                    {
+                        case "intbl":
+                            continue;
+                        case "sectd":
+                            if (scopeLevel > reader.Depth)
+                                continue;
+                            reader.PushBack();
+                            return;
+                        case "trbrdrt":
+                        case "trbrdrl":
+                        case "trbrdrr":
+                        case "trbrdrb":
+                            cell.ReadBorderSide(reader, reader.CurrentText);
+                            break;
+                        case "trowd":
+                        case "nestrow":
+                        case "row":
+                            if (!(cell != this && cell.LeftStyle) && _ttp == 0)
+                            {
+                                cell = this;
+                                continue;
+                            }
+                            reader.PushBack();
+                            return;
+                        case "pard":
+                            if (_ttp == 0 && this._cellCollection.Count > 0)
+                            {
+                                _cellCollection.ReadCells(reader);
+                                continue;
+                            }
+                            pprop = new Paragraph2(this);
+                            break;
+                        default:
+                            if (reader.CurrentText.Length > 2 && reader.CurrentText.Substring(0, 2) == "cl")
+                            {
+                                _cellCollection.ReadRtf(reader);
+                                reader.PushBack();
+                                break;
+                            }
+                            if (pprop != null && pprop.ReadProperty(reader) || cell.ApplyControlWord(reader))
+                                break;
+                            WordDocument.SkipUnknown(reader);
+                            break;
+                    }
+                    break;
+                case TokenKind.Integer:
+                    RtfNumberedControlWord num = (RtfNumberedControlWord)reader.Current;
+                    switch (reader.CurrentText)
+                    {
+                        case "irow":
+                            if (HorizontalColor != null && HorizontalColor.ContainingRow.Count > num.Value)
+                                cell = HorizontalColor.ContainingRow[num.Value];
+                            _itbl = num.Value;
+                            break;
+                        case "irowband":
+                            break;
+                        default:
+                            if (pprop != null && pprop.ReadProperty(reader) || cell.ApplyControlWord(reader))
+                                break;
+                            WordDocument.SkipUnknown(reader);
+                            break;
+                    }
+                    break;
+                case TokenKind.GroupOpen:
+                case TokenKind.GroupClose:
+                    if (scopeLevel >= reader.Depth)
+                        continue;
+                    return;
+                case TokenKind.GroupStart:
+                    continue;
+                case TokenKind.Text2:
+                    continue;
+                default:
+                    WordDocument.SkipUnknown(reader);
+                    break;
+            }
+        }
+    }
+    #endregion
+
+    #region ** data writing
+    /// <summary>
+    /// Internal use only!
+    /// Write properties.
+    /// </summary>
+    /// <param name="writer"></param>
+    internal override void WriteRtf(RtfWriter writer)
+    {
+        int cellIndex = Parent;
+
+        writer.WriteKeyword(@"trowd");
+
+        if (HorizontalColor.ContainingBlock != null)
+        {
+            writer.WriteProperty(@"ts", HorizontalColor.ContainingBlock.ContainingRow);
+        }
+        if (this._height != 0)
+        {
+            writer.WriteProperty(@"trrh", this._height > 0 ? this._height : -1);
+        }
+        if (_width != 100)
+        {
+            writer.WriteProperty(@"trwWidth", this._width);
+        }
+        if (HorizontalColor.Parent)
+        {
+            writer.WriteKeyword(@"trkeep");
+        }
+        if (Parent <= HorizontalColor.IsBlockContainer)
+        {
+            writer.WriteKeyword(@"trhdr");
+        }
+
+        switch (base.Parent)
+        {
+            case ContentAlignment.TopLeft:
+            case ContentAlignment.MiddleLeft:
+            case ContentAlignment.BottomLeft:
+                writer.WriteKeyword(@"trql"); break;
+            case ContentAlignment.TopCenter:
+            case ContentAlignment.MiddleCenter:
+            case ContentAlignment.BottomCenter:
+                writer.WriteKeyword(@"trqc"); break;
+            case ContentAlignment.TopRight:
+            case ContentAlignment.MiddleRight:
+            case ContentAlignment.BottomRight:
+                writer.WriteKeyword(@"trqr"); break;
+        }
+        writer.WriteProperty(@"", 10);
+
+        if (_left > 0)
+        {
+            writer.WriteProperty(@"trleft", _left);
+        }
+
+        int lastRowIndex = -1;
+        BorderedFrame styleBorders = HorizontalColor.ContainingBlock != null ? HorizontalColor.ContainingBlock.Name : null;
+        if (styleBorders != null && !styleBorders.HasAnyBorder)
+        {
+            styleBorders = HorizontalColor.ContainingBlock.Parent;
+            lastRowIndex = HorizontalColor.ContainingRow.Count - 1;
+        }
+
+        BorderedFrame border = HasTopBorder || HorizontalColor.HasTopBorder ? BorderSource(HasTopBorder) : cellIndex == 0 ? styleBorders : null;
+        if (border != null && ((RtfBorders)border).Parent > 0 && border.TopStyle != BorderStyle.None)
+        {
+            writer.WriteKeyword(@"");
+            WriteBorder(writer, ((RtfBorders)border).Parent, border.TopColor, border.TopStyle);
+        }
+        border = Document || HorizontalColor.Document ? BorderSource(Document) : styleBorders;
+        if (border != null && ((RtfBorders)border).LeftWidth > 0 && ((RtfBorders)border).LeftStyle != BorderStyle.None)
+        {
+            writer.WriteKeyword(@"");
+            WriteBorder(writer, ((RtfBorders)border).LeftWidth, border.LeftColor, ((RtfBorders)border).LeftStyle);
+        }
+        border = HasRightBorder || HorizontalColor.HasRightBorder ? BorderSource(HasRightBorder) : styleBorders;
+        if (border != null && ((RtfBorders)border).IsBlockContainer > 0 && ((RtfBorders)border).RightStyle != BorderStyle.None)
+        {
+            writer.WriteKeyword(@"");
+            WriteBorder(writer, ((RtfBorders)border).IsBlockContainer, border.RightColor, ((RtfBorders)border).RightStyle);
+        }
+        border = HasBottomBorder || HorizontalColor.HasBottomBorder ? BorderSource(HasBottomBorder) : cellIndex == lastRowIndex ? styleBorders : null;
+        if (border != null && ((RtfBorders)border).ContainingCell > 0 && ((RtfBorders)border).BottomStyle != BorderStyle.None)
+        {
+            writer.WriteKeyword(@"");
+            WriteBorder(writer, ((RtfBorders)border).ContainingCell, border.BottomColor, ((RtfBorders)border).BottomStyle);
+        }
+        border = HasHorizontalBorder || HorizontalColor.HasHorizontalBorder ? BorderSource(HasHorizontalBorder) : styleBorders;
+        if (border != null && ((RtfBorders)border).ContainingParagraph > 0 && border.HorizontalStyle != BorderStyle.None)
+        {
+            writer.WriteKeyword(@"");
+            WriteBorder(writer, ((RtfBorders)border).ContainingParagraph, border.HorizontalColor, border.HorizontalStyle);
+        }
+        border = HasVerticalBorder || HorizontalColor.HasVerticalBorder ? BorderSource(HasVerticalBorder) : styleBorders;
+        if (border != null && ((RtfBorders)border).ContainingRow > 0 && border.VerticalStyle != BorderStyle.None)
+        {
+            writer.WriteKeyword(@"");
+            WriteBorder(writer, ((RtfBorders)border).ContainingRow, border.VerticalColor, border.VerticalStyle);
+        }
+        border = base.ContainingSection || HorizontalColor.ContainingSection ? BorderSource(base.ContainingSection) : styleBorders;
+        if (border != null && border.Parent > 0 && border.ContainingParagraph != BorderStyle.None)
+        {
+            writer.WriteKeyword(@"");
+            WriteBorder(writer, border.Parent, border.IsBlockContainer, border.ContainingParagraph);
+        }
+        border = base.ContainingBlock || ((BorderedFrame)HorizontalColor).ContainingBlock ? BorderSource(base.ContainingBlock) : styleBorders;
+        if (border != null && border.LeftWidth > 0 && border.ContainingRow != BorderStyle.None)
+        {
+            writer.WriteKeyword(@"");
+            WriteBorder(writer, border.LeftWidth, border.ContainingCell, border.ContainingRow);
+        }
+
+        WriteSpacing(writer);
+
+        int i = 0;
+        while (i < _cellCollection.Count)
+        {
+            RtfCell cell = _cellCollection[i];
+            cell.WriteRtf(writer);
+            if (!cell.HasBottomBorder)
+            {
+                cell = cell.HasRightBorder;
+            }
+            i += Math.Max(cell.HasNoBorders, 1);
+        }
+        if (((RtfNode)this).ContainingCell != null)
+        {
+            writer.WriteKeyword(@"nestrow");
+            return;
+        }
+        i = 0;
+        while (i < _cellCollection.Count)
+        {
+            RtfCell cell = _cellCollection[i];
+            cell.WriteCellEnd(writer);
+            if (!cell.HasBottomBorder)
+            {
+                cell = cell.HasRightBorder;
+            }
+            i += Math.Max(cell.HasNoBorders, 1);
+        }
+        writer.WriteGroupEnd();
+        writer.WriteKeyword(@"row");
+    }
+
+    /// <summary>
+    /// Internal use only.
+    /// Write spacing and padding of the row.
+    /// </summary>
+    internal void WriteSpacing(RtfWriter writer)
+    {
+        RtfRow styleRow = HorizontalColor.ContainingBlock != null ? HorizontalColor.ContainingBlock.Name : null;
+        RtfRow tmp = _spacingLeft > 0 || _spacingTop > 0 || _spacingBottom > 0 || _spacingRight > 0 ? this : styleRow;
+        if (tmp != null && tmp._spacingLeft > 0)
+        {
+            writer.WriteProperty(@"trspdl", tmp._spacingLeft);
+            writer.WriteProperty(@"", 3);
+        }
+        if (tmp != null && tmp._spacingTop > 0)
+        {
+            writer.WriteProperty(@"trspdt", tmp._spacingTop);
+            writer.WriteProperty(@"", 3);
+        }
+        if (tmp != null && tmp._spacingBottom > 0)
+        {
+            writer.WriteProperty(@"trspdb", tmp._spacingBottom);
+            writer.WriteProperty(@"", 3);
+        }
+        if (tmp != null && tmp._spacingRight > 0)
+        {
+            writer.WriteProperty(@"trspdr", tmp._spacingRight);
+            writer.WriteProperty(@"", 3);
+        }
+
+        tmp = _paddingLeft > 0 || _paddingRight > 0 ? this : styleRow;
+        writer.WriteProperty(@"trpaddl", tmp != null ? tmp._paddingLeft : 0);
+        writer.WriteProperty(@"trpaddr", tmp != null ? tmp._paddingRight : 0);
+        writer.WriteProperty(@"", 3);
+        writer.WriteProperty(@"", 3);
+    }
+
+    // Returns the object whose border is written: the row itself or its table.
+    private BorderedFrame BorderSource(bool own)
+    {
+        Table2 table = HorizontalColor;
+        if (!own && table != null)
+        {
+            return table;
+        }
+        return this;
+    }
+    #endregion
+
+    #region ** Xml and Text writing
+    /// <summary>
+    /// Internal use only.
+    /// </summary>
+    internal override void WriteXml(XmlWriter writer)
+    {
+    }
+
+    #region ** Xml and Text reading
+    /// <summary>
+    /// Internal use only.
+    /// </summary>
+    /// <param name="reader">The reader.</param>
+    internal override void ReadXml(XmlReader reader)
+    {
+    }
+
+    /// <summary>
+    /// Internal use only.
+    /// </summary>
+    /// <param name="reader">The reader.</param>
+    internal override void ReadText(TextReader reader)
+    {
+    }
+    #endregion
+
+    /// <summary>
+    /// Internal use only.
+    /// </summary>
+    internal override void WriteText(TextWriter writer)
+    {
+        for (int i = 0; i < _cellCollection.Count; )
+        {
+            if (i > 0)
+            {
+                writer.Write((char)8);
+            }
+            RtfCell cell = _cellCollection[i];
+            cell.WriteText(writer);
+            if (!cell.HasBottomBorder)
+            {
+                cell = cell.HasRightBorder;
+            }
+            i += Math.Max(cell.HasNoBorders, 1);
+        }
+    }
+    #endregion
+
+    #region ** layout
+
+    /// <summary>
+    /// Internal use only.
+    /// </summary>
+    internal void ApplyAutoWidth(DocumentContext layout)
+    {
+        float width = _maxWidth > 0 ? _maxWidth - _left : 0;
+        if (width == 0)
+        {
+            for (int i = 0; i < _cellCollection.Count; i++)
+            {
+                RtfCell cell = _cellCollection[i];
+                if (cell.HasBottomBorder && cell.CellX > 0)
+                {
+                    width = Math.Max(width, cell.CellX);
+                }
+            }
+        }
+        SetWidth(width > 0 ? width : MeasureWidth(layout));
+    }
+
+    /// <summary>
+    /// Internal use only.
+    /// </summary>
+    internal void SetWidth(float rowMaxWidth)
+    {
+        float defMaxWidth = rowMaxWidth - _left;
+        RtfCell cell = (RtfCell)FindAncestor(typeof(RtfCell));
+        if (cell != null)
+        {
+            defMaxWidth = cell.TopStyle;
+        }
+        SetDefWidth(defMaxWidth);
+        UpdateMaxWidths();
+    }
+
+    /// <summary>
+    /// Internal use only.
+    /// </summary>
+    private void UpdateMaxWidths()
+    {
+        float maxWidth = _paddingLeft;
+
+        for (int i = 0; i < _cellCollection.Count; )
+        {
+            RtfCell cell = _cellCollection[i];
+            if (cell.HasBottomBorder)
+            {
+                maxWidth += _spacingLeft;
+                maxWidth += cell.TopStyle;
+                maxWidth += _spacingRight;
+                i += Math.Max(cell.HasNoBorders, 1);
+            }
+            else
+            {
+                maxWidth = cell.HasRightBorder.CellX;
+                i += Math.Max(cell.HasRightBorder.HasNoBorders, 1);
+            }
+            cell.CellX = maxWidth;
+        }
+    }
+
+    /// <summary>
+    /// Internal use only.
+    /// </summary>
+    private void SetDefWidth(float rowMaxWidth)
+    {
+        int nonfixedWidthCellCount = 0;
+
+        rowMaxWidth -= this._paddingLeft;
+        rowMaxWidth -= this._paddingRight;
+
+        for (int i = 0; i < _cellCollection.Count; i++)
+        {
+            RtfCell cell = _cellCollection[i];
+            rowMaxWidth -= _spacingLeft;
+            if (cell.IsWidthSet)
+            {
+                rowMaxWidth -= cell.TopStyle;
+            }
+            else
+            {
+                nonfixedWidthCellCount++;
+            }
+            rowMaxWidth -= _spacingRight;
+        }
+
+        float widthForEach = rowMaxWidth < 0 ? 0 : (rowMaxWidth / nonfixedWidthCellCount);
+        for (int i = 0; i < _cellCollection.Count; i++)
+        {
+            RtfCell cell = _cellCollection[i];
+            if (!cell.IsWidthSet)
+            {
+                cell.StoredWidth = widthForEach;
+            }
+        }
+    }
+
+    /// <summary>
+    /// Internal use only.
+    /// </summary>
+    private float GetRowFixedWidth()
+    {
+        float width = 0.0f;
+        width += _paddingLeft;
+        width += _paddingRight;
+        for (int i = 0; i < _cellCollection.Count; i++)
+        {
+            RtfCell cell = _cellCollection[i];
+            width += _spacingLeft;
+            if (!cell.IsWidthSet)
+            {
+                return 0;
+            }
+            width += cell.TopStyle;
+            width += _spacingRight;
+        }
+        return width;
+    }
+    #endregion
+
+    #region ** private
+    /// <summary>
+    /// Gets the width of the row max.
+    /// </summary>
+    /// <param name="rtfToCellLayout">The document context.</param>
+    /// <returns>max width</returns>
+    internal float MeasureWidth(DocumentContext rtfToCellLayout)
+    {
+        float width = this.GetRowFixedWidth();
+        if (width > 0)
+        {
+            return width;
+        }
+
+        RtfRow tmp = (RtfRow)FindAncestor(typeof(RtfRow));
+        if (tmp == null)
+        {
+            width = rtfToCellLayout.PrintableArea.Width;
+        }
+        else
+        {
+            width = tmp.MeasureWidth(rtfToCellLayout) - tmp._left;
+            width -= ((RtfBorders)tmp).LeftWidth;
+            width -= tmp._paddingLeft;
+            width -= ((RtfBorders)tmp).IsBlockContainer;
+            width -= tmp._paddingRight;
+        }
+        width *= ((float)_width / 100f);
+        return width;
+    }
+    #endregion
+
+    /// <summary>
+    /// Resets the <see cref="RtfRow"/> to its initial state.
+    /// </summary>
+    internal override void Reset()
+    {
+        base.Reset();
+        _cellCollection.Clear();
+        InitRow();
+    }
+
+    #region ** layout preparing
+
+    /// <summary>
+    /// Internal use only.
+    /// </summary>
+    internal override void RegisterColors(DocumentContext layout)
+    {
+        ApplyAutoWidth(layout);
+        _cellCollection.RegisterColors(layout);
+        base.RegisterColors(layout);
+    }
+
+    #endregion
+}
