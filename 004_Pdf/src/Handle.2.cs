@@ -2,11 +2,15 @@ using System.Collections.Generic;
 
 internal partial class Handle {
 	/// <summary>
-	/// Shared by all instances and never assigned in the code shown, so FindTable throws if it is
-	/// still null when called.
+	/// One table shared by all instances, mapping each text key to its Handle.
+	/// Maps each of the fourteen standard PDF font names to its Handle; keys are case-sensitive
+	/// exact names as written in the static constructor.
 	/// </summary>
 	private static Dictionary<string, Handle> handles;
 
+	/// <summary>
+	/// This instance's own key.
+	/// </summary>
 	private string key;
 
 	private Dictionary<string, Handle.Member> members = new System.Collections.Generic.Dictionary<string, Handle.Member>();

@@ -4,12 +4,6 @@ using System.Security.Cryptography;
 internal partial class Handle
 {
     /// <summary>
-    /// Maps each of the fourteen standard PDF font names to its Handle; keys are case-sensitive
-    /// exact names as written below.
-    /// </summary>
-    private static Dictionary<string, Handle> handles;
-
-    /// <summary>
     /// Runs once per process, so every standard font is built before the first lookup; Add throws
     /// on a duplicate name, failing type initialization.
     /// </summary>
