@@ -16,6 +16,19 @@ internal partial class Handle
         public int Width;
     }
 
+    /// <summary>
+    /// The width of the glyph of a character code, 0 when the font has none.
+    /// </summary>
+    internal int GetWidth(byte code)
+    {
+        foreach (Member member in members.Values)
+        {
+            if (member.Code == code)
+                return member.Width;
+        }
+        return 0;
+    }
+
     // the characters of WinAnsiEncoding's codes 128..159 (codes 32..127 and 160..255 are the same Unicode values)
     private const string WinAnsiHigh = "\u20ac\u0000\u201a\u0192\u201e\u2026\u2020\u2021\u02c6\u2030\u0160\u2039\u0152\u0000\u017d\u0000" +
         "\u0000\u2018\u2019\u201c\u201d\u2022\u2013\u2014\u02dc\u2122\u0161\u203a\u0153\u0000\u017e\u0178";

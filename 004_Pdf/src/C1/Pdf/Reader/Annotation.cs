@@ -1,0 +1,53 @@
+using System.Collections.Generic;
+using System.Text;
+using C1.Win.Interop;
+
+namespace C1.Pdf.Reader
+{
+	/// <summary>
+	/// An annotation (note) of a read page.
+	/// </summary>
+	internal class Annotation
+	{
+		public string Subtype;
+		public Rect Rect;
+		public string Contents;
+		public PdfDictionary Dictionary;
+
+		/// <summary>
+		/// The annotation of an /Annot dictionary with a /Rect; null for anything else.
+		/// </summary>
+		public static Annotation Create(PdfDictionary dictionary)
+		{
+			List<object> rect = dictionary.GetArray("/Rect");
+			if (rect == null || rect.Count < 4 || dictionary.GetName("/Subtype") == null)
+				return null;
+			double x1 = ObjectConverter.ToDouble(rect[0]), y1 = ObjectConverter.ToDouble(rect[1]);
+			double x2 = ObjectConverter.ToDouble(rect[2]), y2 = ObjectConverter.ToDouble(rect[3]);
+			return new Annotation
+			{
+				Subtype = dictionary.GetName("/Subtype").TrimStart('/'),
+				Rect = new Rect(System.Math.Min(x1, x2), System.Math.Min(y1, y2), System.Math.Abs(x2 - x1), System.Math.Abs(y2 - y1)),
+				Contents = Text(dictionary.GetValue("/Contents") as byte[]),
+				Dictionary = dictionary,
+			};
+		}
+
+		// a PDF text string: UTF-16BE after a byte order mark, else one byte a character
+		private static string Text(byte[] bytes)
+		{
+			if (bytes == null)
+				return null;
+			if (bytes.Length >= 2 && bytes[0] == 0xFE && bytes[1] == 0xFF)
+				return Encoding.BigEndianUnicode.GetString(bytes, 2, bytes.Length - 2);
+			var sb = new StringBuilder();
+			foreach (byte b in bytes)
+				sb.Append((char)b);
+			return sb.ToString();
+		}
+	}
+
+	internal class AnnotationList : List<Annotation>
+	{
+	}
+}
