@@ -2,6 +2,8 @@ using System.IO;
 using System.Xml;
 
 internal class CharacterStyle : Style2 {
+	private TextRun formatting;
+
 	public CharacterStyle() {
 		this.formatting = new TextRun(this);
 	}
@@ -32,8 +34,8 @@ internal class CharacterStyle : Style2 {
 				break;
 			case TokenKind.Integer:
 				RtfNumberedControlWord word = (RtfNumberedControlWord)reader.Current;
-				if (this.StyleNumber == -1 && ((RtfControlWord)word).Value == this.StyleKind) {
-					this.StyleNumber = word.Value;
+				if (this.ContainingRow == -1 && ((RtfControlWord)word).Value == this.StyleKind) {
+					this.ContainingRow = word.Value;
 				}
 				break;
 			case TokenKind.GroupOpen:
@@ -63,7 +65,7 @@ internal class CharacterStyle : Style2 {
 
 	internal override void WriteRtf(RtfWriter writer) {
 		writer.OpenIgnorableGroup();
-		writer.WriteControlWord(this.StyleKind, this.StyleNumber);
+		writer.WriteControlWord(this.StyleKind, this.ContainingRow);
 		writer.WriteSeparator();
 		writer.WriteControlWord("additive");
 		writer.WriteControlWord("ssemihidden");

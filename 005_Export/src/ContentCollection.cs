@@ -14,7 +14,7 @@ class ContentCollection: ParagraphCollection
                 RtfNode node = this[index];
                 if (node is TextRun)
                 {
-                    length += (((TextRun)node).a).Length;
+                    length += (((TextRun)node).Parent).Length;
                 }
             }
             return length;
@@ -26,11 +26,11 @@ class ContentCollection: ParagraphCollection
         if (run == null)
         {
             run = new TextRun(this);
-            run.c = reader.f(depth);
+            run.IsBlockContainer = reader.f(depth);
             run.Font = reader.u_;
         }
         run.ReadRtf(reader);
-        if ((run.a).Length > 0)
+        if ((run.Parent).Length > 0)
         {
             this.Add(run);
             return null;
@@ -48,12 +48,12 @@ class ContentCollection: ParagraphCollection
                 TextRun run = node as TextRun;
                 if (run != null)
                 {
-                    if (!lastHadText && (run.a).Length == 0)
+                    if (!lastHadText && (run.Parent).Length == 0)
                     {
                         lastHadText = true;
                         continue;
                     }
-                    lastHadText = (run.a).Length > 0;
+                    lastHadText = (run.Parent).Length > 0;
                 }
                 node.WriteRtf(writer);
             }

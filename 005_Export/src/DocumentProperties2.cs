@@ -60,7 +60,7 @@ internal class DocumentProperties2 : RtfNode, DocumentProperties
 	/// Get/Set the author of the document
 	/// </summary>
 	[DefaultValue("C1Word")]
-	public new string IsBlockContainer
+	public string Author
 	{
 		get
 		{
@@ -75,7 +75,7 @@ internal class DocumentProperties2 : RtfNode, DocumentProperties
 	/// Get/Set last modified author of the document
 	/// </summary>
 	[DefaultValue("C1Word")]
-	public new string ContainingCell
+	public string LastModifiedBy
 	{
 		get
 		{
@@ -89,7 +89,7 @@ internal class DocumentProperties2 : RtfNode, DocumentProperties
 	/// <summary>
 	/// Get/Set time this document was created
 	/// </summary>
-	public new DateTime ContainingRow
+	public DateTime CreationTime
 	{
 		get
 		{
@@ -104,7 +104,7 @@ internal class DocumentProperties2 : RtfNode, DocumentProperties
 	/// Get/Set time this document was last modified
 	/// </summary>
 	[Browsable(false), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)]
-	public new DateTime ContainingSection
+	public DateTime RevisionTime
 	{
 		get
 		{
@@ -119,7 +119,7 @@ internal class DocumentProperties2 : RtfNode, DocumentProperties
 	/// Get/Set the subject of the document
 	/// </summary>
 	[DefaultValue("")]
-	public new string ContainingBlock
+	public string Subject
 	{
 		get
 		{
@@ -133,7 +133,7 @@ internal class DocumentProperties2 : RtfNode, DocumentProperties
 	/// <summary>
 	/// Get/Set keywords associated with this document
 	/// </summary>
-	public new string[] ContainingSpan
+	public string[] Keywords
 	{
 		// Returns a new empty array when nothing is set, so callers never get null. Changes made
 		// to that array are not kept.
@@ -150,7 +150,7 @@ internal class DocumentProperties2 : RtfNode, DocumentProperties
 	/// Get/Set organization this document was created for
 	/// </summary>
 	[DefaultValue("")]
-	public new string IsInline
+	public string Company
 	{
 		get
 		{
@@ -334,18 +334,18 @@ internal class DocumentProperties2 : RtfNode, DocumentProperties
 			writer.WriteText(Title, true, false);
 			writer.End();
 		}
-		if(IsBlockContainer.Length > 0)
+		if(Author.Length > 0)
 		{
 			writer.Begin();
 			writer.WriteControl("author");
-			writer.WriteText(IsBlockContainer, true, false);
+			writer.WriteText(Author, true, false);
 			writer.End();
 		}
-		if(ContainingCell.Length > 0)
+		if(LastModifiedBy.Length > 0)
 		{
 			writer.Begin();
 			writer.WriteControl("operator");
-			writer.WriteText(ContainingCell, true, false);
+			writer.WriteText(LastModifiedBy, true, false);
 			writer.End();
 		}
 		writer.Begin();
@@ -356,14 +356,14 @@ internal class DocumentProperties2 : RtfNode, DocumentProperties
 		writer.WriteControl("revtim");
 		new DateValue(_revisionTime).WriteRtf(writer);
 		writer.End();
-		if(ContainingBlock.Length > 0)
+		if(Subject.Length > 0)
 		{
 			writer.Begin();
 			writer.WriteControl("subject");
-			writer.WriteText(ContainingBlock, true, false);
+			writer.WriteText(Subject, true, false);
 			writer.End();
 		}
-		if(ContainingSpan.Length > 0)
+		if(Keywords.Length > 0)
 		{
 			writer.Begin();
 			writer.WriteControl("keywords");
@@ -371,9 +371,9 @@ internal class DocumentProperties2 : RtfNode, DocumentProperties
 			// Blank or null keywords are skipped, and the rest are trimmed. A comma is added only
 			// when n > 0, so when the first entry is blank the output starts with a comma, for
 			// example {" ", "a"} gives ",a".
-			for(int n = 0; n < ContainingSpan.Length; n++)
+			for(int n = 0; n < Keywords.Length; n++)
 			{
-				string word = ContainingSpan[n];
+				string word = Keywords[n];
 				if(word != null && word.Trim().Length > 0)
 				{
 					if(n > 0)
@@ -391,11 +391,11 @@ internal class DocumentProperties2 : RtfNode, DocumentProperties
 			writer.WriteControl("version", _version);
 			writer.End();
 		}
-		if(IsInline.Length > 0)
+		if(Company.Length > 0)
 		{
 			writer.Begin();
 			writer.WriteControl("company");
-			writer.WriteText(IsInline, true, false);
+			writer.WriteText(Company, true, false);
 			writer.End();
 		}
 		if(Manager.Length > 0)

@@ -364,46 +364,46 @@ internal class DocxLoader
                     {
                         if (inCreator)
                         {
-                            this.doc.ColorPalette.c = reader.Value;
+                            this.doc.ColorPalette.Author = reader.Value;
                             inCreator = false;
                         }
                         else if (inTitle)
                         {
-                            this.doc.ColorPalette.b = reader.Value;
+                            this.doc.ColorPalette.Title = reader.Value;
                             inTitle = false;
                         }
                         else if (inSubject)
                         {
-                            this.doc.ColorPalette.h = reader.Value;
+                            this.doc.ColorPalette.Subject = reader.Value;
                             inSubject = false;
                         }
                         else if (inKeywords)
                         {
                             // Keywords may be separated by commas or semicolons. Empty entries are
                             // kept.
-                            this.doc.ColorPalette.i = reader.Value.Split(new char[] { ',', ';' });
+                            this.doc.ColorPalette.Keywords = reader.Value.Split(new char[] { ',', ';' });
                             inKeywords = false;
                         }
                         else if (inDescription)
                         {
-                            this.doc.ColorPalette.l = reader.Value;
+                            this.doc.ColorPalette.Comments = reader.Value;
                             inDescription = false;
                         }
                         else if (inLastModifiedBy)
                         {
-                            this.doc.ColorPalette.d = reader.Value;
+                            this.doc.ColorPalette.LastModifiedBy = reader.Value;
                             inLastModifiedBy = false;
                         }
                         else if (inCreated)
                         {
                             // Dates are parsed by ParseDate. A value it cannot parse fails the
                             // whole load with a format error.
-                            this.doc.ColorPalette.f = DocxLoader.ParseDate(reader.Value);
+                            this.doc.ColorPalette.CreationTime = DocxLoader.ParseDate(reader.Value);
                             inCreated = false;
                         }
                         else if (inModified)
                         {
-                            this.doc.ColorPalette.g = DocxLoader.ParseDate(reader.Value);
+                            this.doc.ColorPalette.RevisionTime = DocxLoader.ParseDate(reader.Value);
                             inModified = false;
                         }
                         break;
@@ -541,8 +541,8 @@ internal class DocxLoader
         string styleId = string.Empty;
         // Both collections are reset so reloading into the same document does not duplicate
         // styles.
-        this.doc.Content.e.m();
-        this.doc.Content.g.m();
+        this.doc.Content.ContainingParagraph.Clear();
+        this.doc.Content.ContainingSection.Clear();
         while (reader.Read())
         {
             XmlNodeType nodeType = reader.NodeType;
@@ -617,23 +617,23 @@ internal class DocxLoader
                     style = null;
                     if (styleType == "paragraph")
                     {
-                        style = new ParagraphStyle((RtfNode)this.doc.Content.g);
+                        style = new ParagraphStyle((RtfNode)this.doc.Content.ContainingSection);
                     }
                     else if (styleType == "character")
                     {
-                        style = new CharacterStyle((RtfNode)this.doc.Content.g);
+                        style = new CharacterStyle((RtfNode)this.doc.Content.ContainingSection);
                     }
                     else if (styleType == "table")
                     {
-                        style = new TableStyle((RtfNode)this.doc.Content.g);
+                        style = new TableStyle((RtfNode)this.doc.Content.ContainingSection);
                     }
                     else if (styleType == "numbering")
                     {
-                        style = new ListStyle((RtfNode)this.doc.Content.g);
+                        style = new ListStyle((RtfNode)this.doc.Content.ContainingSection);
                     }
                     if (style != null)
                     {
-                        this.doc.Content.g.Add(style);
+                        this.doc.Content.ContainingSection.Add(style);
                         style.Name = styleId;
                     }
                     styleType = string.Empty;
@@ -666,7 +666,7 @@ internal class DocxLoader
                         {
                             // basedOn only finds styles defined earlier in the file. A base
                             // declared later resolves through the collection lookup as it stands.
-                            Style2 baseStyle = this.doc.Content.g[reader.Value];
+                            Style2 baseStyle = this.doc.Content.ContainingSection[reader.Value];
                             style.ContainingSpan = baseStyle;
                         }
                     }
@@ -689,8 +689,8 @@ internal class DocxLoader
                     }
                     else if (style is CharacterStyle)
                     {
-                        this.ReadRunProperties(reader, ((CharacterStyle)style).Parent);
-                        this.doc.DefaultFont = ((CharacterStyle)style).Parent.Font;
+                        this.ReadRunProperties(reader, ((CharacterStyle)style).Formatting);
+                        this.doc.DefaultFont = ((CharacterStyle)style).Formatting.Font;
                     }
                 }
                 else if (name == "tblInd")
@@ -705,21 +705,21 @@ internal class DocxLoader
                     }
                     if (style is TableStyle && indent > 0f)
                     {
-                        ((TableStyle)style).Parent.RightColor = indent;
+                        ((TableStyle)style).Row.IsBlockContainer = indent;
                     }
                 }
                 else if (name == "tblCellMar")
                 {
                     if (style is TableStyle)
                     {
-                        this.ReadCellMargins(reader, ((TableStyle)style).IsBlockContainer);
+                        this.ReadCellMargins(reader, ((TableStyle)style).Cell);
                     }
                 }
                 else if (name == "tblBorders")
                 {
                     if (style is TableStyle)
                     {
-                        this.ReadBorders(reader, ((TableStyle)style).Parent);
+                        this.ReadBorders(reader, ((TableStyle)style).Grid);
                     }
                 }
             }
@@ -749,7 +749,7 @@ internal class DocxLoader
     private void ReadFontTable(XmlReader reader)
     {
         RtfFont rtfFont = null;
-        this.doc.Content.e.m();
+        this.doc.Content.ContainingParagraph.Clear();
         while (reader.Read())
         {
             XmlNodeType nodeType = reader.NodeType;
@@ -774,7 +774,7 @@ internal class DocxLoader
                     {
                         if (DocxLoader.GetLocalName(reader) == "val")
                         {
-                            rtfFont.ContainingBlock = reader.Value;
+                            rtfFont.Panose = reader.Value;
                         }
                     }
                 }
@@ -838,7 +838,7 @@ internal class DocxLoader
         Dictionary<int, ListDefinition> definitions = new Dictionary<int, ListDefinition>();
         // Numbering is cleared first, so a document without a numbering part, or a reload, carries
         // no stale lists.
-        this.doc.Content.d = null;
+        this.doc.Content.ContainingCell = null;
         while (reader.Read())
         {
             XmlNodeType nodeType = reader.NodeType;
@@ -848,7 +848,7 @@ internal class DocxLoader
                 if (name == "numbering")
                 {
                     listTable = new ListTable(this.doc.Content);
-                    this.doc.Content.d = listTable;
+                    this.doc.Content.ContainingCell = listTable;
                 }
                 else if (name == "abstractNum")
                 {
@@ -957,11 +957,11 @@ internal class DocxLoader
                 {
                     DocxLoader.Check(level != null);
                     this.ReadParagraphProperties(reader, level.IsInline, false);
-                    if (level.IsInline.HasBottomBorder > 0f)
+                    if (level.IsInline.Spacing > 0f)
                     {
                         // A positive hanging indent on a list level becomes the document line
                         // spacing value. The last such level wins.
-                        this.doc.LineSpacing = level.IsInline.HasBottomBorder;
+                        this.doc.LineSpacing = level.IsInline.Spacing;
                     }
                 }
                 else if (name == "rPr")
@@ -1141,7 +1141,7 @@ internal class DocxLoader
                 }
                 // Only group nodes reach the block's child list. Other results of ReadElement,
                 // including null, are discarded.
-                block.Parent.Add(node);
+                block.Paragraphs.Add(node);
             }
         }
     }
@@ -1252,11 +1252,11 @@ internal class DocxLoader
                         string attribute = DocxLoader.GetLocalName(reader);
                         if (attribute == "before")
                         {
-                            paragraph.ContainingParagraph = DocxLoader.ParseLength(reader.Value);
+                            paragraph.SpaceBefore = DocxLoader.ParseLength(reader.Value);
                         }
                         else if (attribute == "after")
                         {
-                            paragraph.ContainingRow = DocxLoader.ParseLength(reader.Value);
+                            paragraph.SpaceAfter = DocxLoader.ParseLength(reader.Value);
                         }
                     }
                 }
@@ -1268,15 +1268,15 @@ internal class DocxLoader
                         {
                             continue;
                         }
-                        Style2 style = this.doc.Content.g[reader.Value];
+                        Style2 style = this.doc.Content.ContainingSection[reader.Value];
                         if (!(style is ParagraphStyle))
                         {
                             continue;
                         }
-                        paragraph.TopColor = (ParagraphStyle)style;
+                        paragraph.Style = (ParagraphStyle)style;
                         // Applying a paragraph style also switches the document's current font to
                         // the style's font.
-                        this.doc.SetFont(paragraph.TopColor.ChildStyles.LeftColor, false);
+                        this.doc.SetFont(paragraph.Style.ChildStyles.Font, false);
                     }
                 }
                 else if (name == "jc")
@@ -1291,7 +1291,7 @@ internal class DocxLoader
                 }
                 else if (name == "tabs")
                 {
-                    paragraph.ContainingBlock = this.ReadTabs(reader);
+                    paragraph.TabStops = this.ReadTabs(reader);
                 }
                 else if (name == "ind")
                 {
@@ -1300,19 +1300,19 @@ internal class DocxLoader
                         string attribute = DocxLoader.GetLocalName(reader);
                         if (attribute == "leftChars")
                         {
-                            paragraph.LeftWidth = DocxLoader.ParseInt(reader.Value);
+                            paragraph.Index = DocxLoader.ParseInt(reader.Value);
                         }
                         else if (attribute == "left")
                         {
-                            paragraph.IsBlockContainer = DocxLoader.ParseLength(reader.Value);
+                            paragraph.LeftIndent = DocxLoader.ParseLength(reader.Value);
                         }
                         else if (attribute == "right")
                         {
-                            paragraph.ContainingCell = DocxLoader.ParseLength(reader.Value);
+                            paragraph.RightIndent = DocxLoader.ParseLength(reader.Value);
                         }
                         else if (attribute == "hanging")
                         {
-                            paragraph.HasBottomBorder = DocxLoader.ParseLength(reader.Value);
+                            paragraph.Spacing = DocxLoader.ParseLength(reader.Value);
                         }
                     }
                 }
@@ -1336,13 +1336,13 @@ internal class DocxLoader
                     // colour are copied to the paragraph.
                     TextRun run = new TextRun((RtfNode)paragraph);
                     this.ReadRunProperties(reader, run);
-                    if (!run.Font.Equals(paragraph.LeftColor))
+                    if (!run.Font.Equals(paragraph.Font))
                     {
-                        paragraph.LeftColor = run.Font;
+                        paragraph.Font = run.Font;
                     }
-                    if (!run.ForeColor.Equals(paragraph.RightColor))
+                    if (!run.ForeColor.Equals(paragraph.ForeColor))
                     {
-                        paragraph.RightColor = run.ForeColor;
+                        paragraph.ForeColor = run.ForeColor;
                     }
                 }
             }
@@ -1523,7 +1523,7 @@ internal class DocxLoader
                 // alignment, keeping its vertical part.
                 if (alignment != Alignment.Default2)
                 {
-                    paragraph.BottomColor = alignment;
+                    paragraph.Alignment = alignment;
                     RtfCell cell = ((RtfNode)paragraph).Parent as RtfCell;
                     if (cell != null)
                     {
@@ -1534,7 +1534,7 @@ internal class DocxLoader
                 // text run in the paragraph.
                 if (culture != this.doc.Culture)
                 {
-                    foreach (object item in paragraph.ContainingSpan)
+                    foreach (object item in paragraph.Contents)
                     {
                         if (item is TextRun)
                         {
@@ -1759,7 +1759,7 @@ internal class DocxLoader
         // Fields are tracked on the nearest enclosing field host, so begin, separate and end
         // characters in separate runs act on the same field.
         FieldHost host = (FieldHost)(object)parent.FindAncestor(typeof(FieldHost));
-        FieldBase field = (host != null ? host.r : null);
+        FieldBase field = (host != null ? host.Toc : null);
         bool fieldBegun = false;
         bool inFieldCode = false;
         string symbolFont = string.Empty;
@@ -1963,7 +1963,7 @@ internal class DocxLoader
                                 {
                                     // A table of contents is also recorded on the host, so later
                                     // runs in the same content control can see it.
-                                    host.r = (TocField)field;
+                                    host.Toc = (TocField)field;
                                 }
                             }
                             else
@@ -1975,7 +1975,7 @@ internal class DocxLoader
                                 ArgumentedField argumentedField = field as ArgumentedField;
                                 if (argumentedField != null)
                                 {
-                                    argumentedField.l(parts);
+                                    argumentedField.Read(parts);
                                 }
                                 field.Owner = FieldCharKind.b;
                                 fieldContent = new ContentCollection(parent);
@@ -1989,8 +1989,8 @@ internal class DocxLoader
                                 }
                                 if (field.f != null)
                                 {
-                                    field.f.l = run.Font;
-                                    field.f.m = run.ForeColor;
+                                    field.f.Font = run.Font;
+                                    field.f.ForeColor = run.ForeColor;
                                 }
                                 fieldContent.Add(field);
                                 run = new TextRun(parent);
@@ -2035,7 +2035,7 @@ internal class DocxLoader
                             Paragraph2 paragraph = parent as Paragraph2;
                             if (paragraph != null)
                             {
-                                paragraph.ContainingSpan.Add(new TextWrapBreak(parent));
+                                paragraph.Contents.Add(new TextWrapBreak(parent));
                             }
                         }
                         // While a field is still open, run text is collected into the field
@@ -2068,11 +2068,11 @@ internal class DocxLoader
             string attribute = DocxLoader.GetLocalNameWithoutPrefix(reader, new string[] { "w", "r" });
             if (attribute == "anchor")
             {
-                link.Parent = reader.Value;
+                link.Target = reader.Value;
             }
             else if (attribute == "history")
             {
-                link.ContainingRow = DocxLoader.ParseInt(reader.Value) == 1;
+                link.IsProcessed = DocxLoader.ParseInt(reader.Value) == 1;
             }
             else if (attribute == "id")
             {
@@ -2106,18 +2106,18 @@ internal class DocxLoader
                 }
             }
             // An external relationship target replaces any anchor read above.
-            link.Parent = this.relationshipState[relationshipKey][index];
+            link.Target = this.relationshipState[relationshipKey][index];
         }
         // The hyperlink's children are read as a paragraph, then their colour, highlight and runs
         // are copied onto the link.
         Paragraph2 paragraph = this.ReadParagraph(reader, parent, false) as Paragraph2;
         if (paragraph != null)
         {
-            link.Owner = paragraph.RightColor;
-            link.IsBlockContainer = paragraph.ak;
-            foreach (RtfNode child in paragraph.ContainingSpan)
+            link.ForeColor = paragraph.ForeColor;
+            link.BackColor = paragraph.ak;
+            foreach (RtfNode child in paragraph.Contents)
             {
-                link.ContainingParagraph.Add(child);
+                link.Content.Add(child);
             }
         }
         return link;
@@ -2239,7 +2239,7 @@ internal class DocxLoader
                     {
                         if (DocxLoader.GetLocalName(reader) == "val")
                         {
-                            table.ContainingBlock = this.doc.Content.g[reader.Value] as TableStyle;
+                            table.ContainingBlock = this.doc.Content.ContainingSection[reader.Value] as TableStyle;
                         }
                     }
                 }
@@ -2298,7 +2298,7 @@ internal class DocxLoader
                             // already has a width keeps it.
                             if (cell != null && cell.HasBottomBorder && cell.Document == default && cell.TopStyle == 0f)
                             {
-                                cell.TopStyle = table.LeftColor[j];
+                                cell.Width = table.LeftColor[j];
                                 assigned++;
                             }
                         }
@@ -2453,7 +2453,7 @@ internal class DocxLoader
                         {
                             if (inCellProperties)
                             {
-                                cell.TopStyle = DocxLoader.ParseLength(reader.Value);
+                                cell.Width = DocxLoader.ParseLength(reader.Value);
                             }
                         }
                         else if (attribute == "type" && reader.Value.Equals("auto"))
@@ -2507,7 +2507,7 @@ internal class DocxLoader
                         // current row is not yet in the table's row list.
                         foreach (KeyValuePair<RtfCell, long> mergeEntry in this.verticalMergeState)
                         {
-                            int rowIndex = mergeEntry.Key.HasAnyBorder.a;
+                            int rowIndex = mergeEntry.Key.Row.Parent;
                             long span = mergeEntry.Value;
                             int rowSpan = (int)(span >> 32);
                             // Example: a merge starting at row 2 that spans 2 rows covers rows 2
@@ -2567,7 +2567,7 @@ internal class DocxLoader
                     // Only block content is read into the cell. Other elements are scanned for
                     // properties or ignored.
                     RtfNode node = this.ReadElement(reader, cell);
-                    cell.HorizontalColor.Add(node);
+                    cell.Paragraphs.Add(node);
                 }
             }
             else if (reader.NodeType == XmlNodeType.EndElement && name.Equals(elementName))
@@ -2614,12 +2614,12 @@ internal class DocxLoader
                 string attribute = DocxLoader.GetLocalName(reader);
                 if (attribute == "id")
                 {
-                    bookmarkStart.d = DocxLoader.ParseInt(reader.Value);
+                    bookmarkStart.Id = DocxLoader.ParseInt(reader.Value);
                 }
                 else if (attribute == "name")
                 {
-                    bookmarkStart.b = reader.Value;
-                    this.bookmarkNameState.Push(bookmarkStart.b);
+                    bookmarkStart.Name = reader.Value;
+                    this.bookmarkNameState.Push(bookmarkStart.Name);
                 }
             }
             return bookmarkStart;
@@ -2631,7 +2631,7 @@ internal class DocxLoader
             {
                 if (DocxLoader.GetLocalName(reader) == "id")
                 {
-                    bookmarkEnd.d = DocxLoader.ParseInt(reader.Value);
+                    bookmarkEnd.Id = DocxLoader.ParseInt(reader.Value);
                 }
             }
             BookmarkStart matchingStart = null;
@@ -2639,7 +2639,7 @@ internal class DocxLoader
             {
                 // An end is matched to its start by id, first among the paragraph's runs. If none
                 // is there, the search moves up to the paragraph's parent.
-                matchingStart = this.FindBookmarkStart(((Paragraph2)parent).ContainingSpan, bookmarkEnd.d);
+                matchingStart = this.FindBookmarkStart(((Paragraph2)parent).ContainingSpan, bookmarkEnd.Id);
                 if (matchingStart == null)
                 {
                     parent = ((RtfNode)parent).Parent;
@@ -2650,23 +2650,23 @@ internal class DocxLoader
                 RtfObjectCollection collection = (object)parent as RtfObjectCollection;
                 if (collection != null)
                 {
-                    matchingStart = this.FindBookmarkStart(collection, bookmarkEnd.d);
+                    matchingStart = this.FindBookmarkStart(collection, bookmarkEnd.Id);
                 }
             }
             if (matchingStart == null && parent is SectionProperties)
             {
-                matchingStart = this.FindBookmarkStart(((SectionProperties)parent).IsInline, bookmarkEnd.d);
+                matchingStart = this.FindBookmarkStart(((SectionProperties)parent).IsInline, bookmarkEnd.Id);
             }
             // Every end pops one name, whether or not a start was found. The name is used only
             // when no start matched.
             string bookmarkName = (this.bookmarkNameState.Count > 0 ? this.bookmarkNameState.Pop() : string.Empty);
             if (matchingStart != null)
             {
-                bookmarkEnd.b = matchingStart.b;
+                bookmarkEnd.Name = matchingStart.Name;
             }
             else
             {
-                bookmarkEnd.b = bookmarkName;
+                bookmarkEnd.Name = bookmarkName;
             }
             return bookmarkEnd;
         }
@@ -2685,7 +2685,7 @@ internal class DocxLoader
         foreach (object item in collection)
         {
             BookmarkStart bookmarkStart = item as BookmarkStart;
-            if (bookmarkStart != null && bookmarkStart.d == id)
+            if (bookmarkStart != null && bookmarkStart.Id == id)
             {
                 return bookmarkStart;
             }
@@ -2697,7 +2697,7 @@ internal class DocxLoader
             foreach (object child in content)
             {
                 BookmarkStart childStart = child as BookmarkStart;
-                if (childStart != null && childStart.d == id)
+                if (childStart != null && childStart.Id == id)
                 {
                     return childStart;
                 }
@@ -3129,11 +3129,11 @@ internal class DocxLoader
                 }
                 // A drawing with one shape that holds a picture is returned as that picture,
                 // carrying the shape's width and height.
-                if (drawing.ContainingCell.Count == 1 && drawing.ContainingCell[0].p != null)
+                if (drawing.ContainingCell.Count == 1 && drawing.ContainingCell[0].Picture != null)
                 {
-                    Picture2 picture = drawing.ContainingCell[0].p;
+                    Picture2 picture = drawing.ContainingCell[0].Picture;
                     picture.ContainingParagraph = drawing.ContainingCell[0].IsInline;
-                    picture.ContainingRow = drawing.ContainingCell[0].k;
+                    picture.ContainingRow = drawing.ContainingCell[0].Height;
                     return picture;
                 }
                 return drawing;
@@ -3299,11 +3299,11 @@ internal class DocxLoader
                     kind = ShapeKind.d;
                 }
                 shape = new WordShape((RtfNode)drawing, kind);
-                shape.s = filled;
+                shape.Filled = filled;
                 // An unstroked shape type gets a transparent outline.
                 if (!stroked)
                 {
-                    shape.w = Color.FromArgb(0, 255, 255, 255);
+                    shape.LineColor = Color.FromArgb(0, 255, 255, 255);
                 }
                 drawing.ContainingCell.Add(shape);
                 while (reader.MoveToNextAttribute())
@@ -3343,7 +3343,7 @@ internal class DocxLoader
                     {
                         // The type attribute is read from its tenth character on, after the "#"
                         // and the shapetype id prefix.
-                        shape.av_ = (ShapeKind)DocxLoader.ParseInt(reader.Value.Substring(9));
+                        shape.ShapeType = (ShapeKind)DocxLoader.ParseInt(reader.Value.Substring(9));
                     }
                     else if (attribute == "style")
                     {
@@ -3366,7 +3366,7 @@ internal class DocxLoader
                             }
                             else if (property == "rotation")
                             {
-                                shape.q = (float)(DocxLoader.ParseDouble(pair[1]) * 187746.796875 / 180d * Math.PI);
+                                shape.Rotation = (float)(DocxLoader.ParseDouble(pair[1]) * 187746.796875 / 180d * Math.PI);
                             }
                             else if (property == "width")
                             {
@@ -3374,18 +3374,18 @@ internal class DocxLoader
                             }
                             else if (property == "height")
                             {
-                                shape.k = DocxLoader.ParseLength(pair[1]);
+                                shape.Height = DocxLoader.ParseLength(pair[1]);
                             }
                             else if (property == "flip")
                             {
                                 string flip = pair[1].Trim().ToLower();
                                 if (flip.Contains("x"))
                                 {
-                                    shape.m = true;
+                                    shape.FlipH = true;
                                 }
                                 if (flip.Contains("y"))
                                 {
-                                    shape.n = true;
+                                    shape.FlipV = true;
                                 }
                             }
                             else if (property == "mso-wrap-style")
@@ -3393,22 +3393,22 @@ internal class DocxLoader
                                 string wrapStyle = pair[1].Trim().ToLower();
                                 if (wrapStyle == "none")
                                 {
-                                    shape.ar = false;
+                                    shape.Reversed = false;
                                 }
                                 else if (wrapStyle == "tight")
                                 {
                                     // Tight wrapping is on only when the shape does not fit to its
                                     // text. It uses whatever fit value was set before this point.
-                                    shape.ar = !shape.at;
+                                    shape.Reversed = !shape.FitShapeToText;
                                 }
                                 else
                                 {
-                                    shape.ar = true;
+                                    shape.Reversed = true;
                                 }
                             }
                             else if (property == "visibility")
                             {
-                                shape.@as = pair[1].Trim().ToLower().Equals("hidden");
+                                shape.Hidden = pair[1].Trim().ToLower().Equals("hidden");
                             }
                         }
                     }
@@ -3434,7 +3434,7 @@ internal class DocxLoader
                     {
                         // A path attribute replaces whatever shape kind the type attribute gave,
                         // so it is read as a free-form path.
-                        shape.av_ = ShapeKind.a;
+                        shape.ShapeType = ShapeKind.a;
                         int pointsPerCommand = 0;
                         int lineCount = -1;
                         int curveCount = -1;
@@ -3541,25 +3541,25 @@ internal class DocxLoader
                             }
                         }
                         int count = points.Count;
-                        shape.ay = commands.ToArray();
-                        shape.ax = new int[count, 2];
+                        shape.SegmentInfo = commands.ToArray();
+                        shape.Vertices = new int[count, 2];
                         for (int i = 0; i < count; i++)
                         {
-                            shape.ax[i, 0] = (int)points[i].X;
-                            shape.ax[i, 1] = (int)points[i].Y;
+                            shape.Vertices[i, 0] = (int)points[i].X;
+                            shape.Vertices[i, 1] = (int)points[i].Y;
                         }
                     }
                     else if (attribute == "filled")
                     {
-                        shape.r = reader.Value.ToLower().Equals("t");
+                        shape.FillOk = reader.Value.ToLower().Equals("t");
                     }
                     else if (attribute == "fillcolor")
                     {
-                        shape.aa = DocxLoader.ParseNamedColor(reader.Value);
+                        shape.FillColor = DocxLoader.ParseNamedColor(reader.Value);
                     }
                     else if (attribute == "strokecolor")
                     {
-                        shape.w = DocxLoader.ParseNamedColor(reader.Value);
+                        shape.LineColor = DocxLoader.ParseNamedColor(reader.Value);
                     }
                     else if (attribute == "strokeweight")
                     {
@@ -3598,7 +3598,7 @@ internal class DocxLoader
                 }
                 Picture2 picture = new Picture2(parent, image);
                 picture.IsBlockContainer = title;
-                shape.p = picture;
+                shape.Picture = picture;
             }
             else if (name == "wrap")
             {
@@ -3606,7 +3606,7 @@ internal class DocxLoader
                 {
                     if (DocxLoader.GetLocalName(reader) == "type" && shape != null)
                     {
-                        shape.b.ao = DocxLoader.ParseWrapType(reader.Value);
+                        shape.Element.Fill = DocxLoader.ParseWrapType(reader.Value);
                     }
                 }
             }
@@ -3625,7 +3625,7 @@ internal class DocxLoader
                             if (property == "mso-fit-shape-to-text")
                             {
                                 // A bare mso-fit-shape-to-text with no value counts as true.
-                                shape.at = (pair.Length < 2 ? true : pair[1].Equals("t"));
+                                shape.FitShapeToText = (pair.Length < 2 ? true : pair[1].Equals("t"));
                             }
                             else if (property == "layout-flow")
                             {
@@ -3633,11 +3633,11 @@ internal class DocxLoader
                                 {
                                     if (pair[1].Equals("vertical-ideographic"))
                                     {
-                                        shape.am = RtfTextDirection.b;
+                                        shape.TextFlow = RtfTextDirection.b;
                                     }
                                     else if (pair[1].Contains("vertical"))
                                     {
-                                        shape.am = RtfTextDirection.c;
+                                        shape.TextFlow = RtfTextDirection.c;
                                     }
                                 }
                             }
@@ -3645,14 +3645,14 @@ internal class DocxLoader
                             {
                                 if (pair.Length > 1 && pair[1].Equals("bottom-to-top"))
                                 {
-                                    shape.am = RtfTextDirection.c;
+                                    shape.TextFlow = RtfTextDirection.c;
                                 }
                             }
                         }
                     }
                     else if (attribute == "inset")
                     {
-                        TextElement textElement = shape.b as TextElement;
+                        TextElement textElement = shape.Element as TextElement;
                         if (textElement == null)
                         {
                             continue;
@@ -3697,7 +3697,7 @@ internal class DocxLoader
                 {
                     continue;
                 }
-                TextElement textElement = shape.b as TextElement;
+                TextElement textElement = shape.Element as TextElement;
                 if (textElement == null)
                 {
                     continue;
@@ -3717,7 +3717,7 @@ internal class DocxLoader
                     {
                         double opacity = DocxLoader.ParseDouble(reader.Value);
                         // Opacity is scaled to a 65536 base, so 0.5 gives 32768.
-                        shape.aw_ = (int)Math.Round(65536d * opacity);
+                        shape.FillOpacity = (int)Math.Round(65536d * opacity);
                     }
                 }
             }
@@ -3904,25 +3904,25 @@ internal class DocxLoader
                     currentShape = new WordShape((RtfNode)drawing);
                     // An inline image gets a transparent outline and a wrapper shape that a later
                     // pic element fills.
-                    currentShape.w = Color.FromArgb(0, 255, 255, 255);
+                    currentShape.LineColor = Color.FromArgb(0, 255, 255, 255);
                     while (reader.MoveToNextAttribute())
                     {
                         string attribute = reader.Name;
                         if (attribute == "distT")
                         {
-                            currentShape.ao = DocxLoader.ParseInt(reader.Value);
+                            currentShape.TextTop = DocxLoader.ParseInt(reader.Value);
                         }
                         else if (attribute == "distB")
                         {
-                            currentShape.aq = DocxLoader.ParseInt(reader.Value);
+                            currentShape.TextBottom = DocxLoader.ParseInt(reader.Value);
                         }
                         else if (attribute == "distL")
                         {
-                            currentShape.an = DocxLoader.ParseInt(reader.Value);
+                            currentShape.TextLeft = DocxLoader.ParseInt(reader.Value);
                         }
                         else if (attribute == "distR")
                         {
-                            currentShape.ap = DocxLoader.ParseInt(reader.Value);
+                            currentShape.TextRight = DocxLoader.ParseInt(reader.Value);
                         }
                     }
                     drawing.ContainingCell.Add(currentShape);
@@ -3966,7 +3966,7 @@ internal class DocxLoader
                 {
                     if (currentShape != null)
                     {
-                        currentShape.p = this.ReadPicture(reader, currentShape);
+                        currentShape.Picture = this.ReadPicture(reader, currentShape);
                     }
                 }
                 else if (name == "Fallback")
@@ -4004,7 +4004,7 @@ internal class DocxLoader
     {
         int depth = reader.Depth;
         WordShape shape = new WordShape(parent);
-        shape.w = Color.FromArgb(0, 255, 255, 255);
+        shape.LineColor = Color.FromArgb(0, 255, 255, 255);
         string shapeName = string.Empty;
         bool isTextBox = false;
         bool inConnections = false;
@@ -4023,23 +4023,23 @@ internal class DocxLoader
             {
                 if (shapeName.StartsWith("Line "))
                 {
-                    shape.av_ = ShapeKind.Kind12;
+                    shape.ShapeType = ShapeKind.Kind12;
                 }
                 else if (shapeName.StartsWith("Rectangle "))
                 {
-                    shape.av_ = ShapeKind.b;
+                    shape.ShapeType = ShapeKind.b;
                 }
                 else if (shapeName.StartsWith("Oval "))
                 {
-                    shape.av_ = ShapeKind.d;
+                    shape.ShapeType = ShapeKind.d;
                 }
                 else if (shapeName.StartsWith("Arc "))
                 {
-                    shape.av_ = ShapeKind.Kind11;
+                    shape.ShapeType = ShapeKind.Kind11;
                 }
                 else if (shapeName.StartsWith("Text Box "))
                 {
-                    shape.av_ = ShapeKind.gv;
+                    shape.ShapeType = ShapeKind.gv;
                 }
                 continue;
             }
@@ -4062,9 +4062,9 @@ internal class DocxLoader
                 isTextBox = reader.NodeType == XmlNodeType.Element;
                 // A text box only claims the kind when nothing earlier set one. An explicit kind
                 // from the name takes priority.
-                if (isTextBox && shape.av_ == default(ShapeKind))
+                if (isTextBox && shape.ShapeType == default(ShapeKind))
                 {
-                    shape.av_ = ShapeKind.gv;
+                    shape.ShapeType = ShapeKind.gv;
                 }
                 continue;
             }
@@ -4093,12 +4093,12 @@ internal class DocxLoader
                     {
                         // A line width makes the outline visible and black. A later srgbClr or
                         // schemeClr inside ln overrides the colour.
-                        shape.w = Color.FromArgb(255, 0, 0, 0);
+                        shape.LineColor = Color.FromArgb(255, 0, 0, 0);
                         shape.Document = DocxLoader.ParseInt(reader.Value);
                     }
                     else if (attribute == "cmpd")
                     {
-                        shape.b.al = DocxLoader.ParseCompoundType(reader.Value);
+                        shape.Element.Pattern = DocxLoader.ParseCompoundType(reader.Value);
                     }
                 }
                 continue;
@@ -4235,11 +4235,11 @@ internal class DocxLoader
                         }
                         if (inLine)
                         {
-                            shape.w = DocxLoader.ParseHexColor(reader.Value, 255);
+                            shape.LineColor = DocxLoader.ParseHexColor(reader.Value, 255);
                         }
                         else
                         {
-                            shape.aa = DocxLoader.ParseHexColor(reader.Value, 255);
+                            shape.FillColor = DocxLoader.ParseHexColor(reader.Value, 255);
                         }
                     }
                 }
@@ -4248,11 +4248,11 @@ internal class DocxLoader
                     Color color = this.ReadSchemeColor(reader);
                     if (inLine)
                     {
-                        shape.w = color;
+                        shape.LineColor = color;
                     }
                     else
                     {
-                        shape.aa = color;
+                        shape.FillColor = color;
                     }
                 }
                 else if (name == "hiddenLine")
@@ -4267,49 +4267,49 @@ internal class DocxLoader
                         string attribute = reader.Name;
                         if (attribute == "rot")
                         {
-                            shape.q = (float)DocxLoader.ParseDouble(reader.Value);
+                            shape.Rotation = (float)DocxLoader.ParseDouble(reader.Value);
                         }
                         else if (attribute == "vert")
                         {
                             string direction = reader.Value;
                             if (direction == "horz")
                             {
-                                shape.am = RtfTextDirection.a;
+                                shape.TextFlow = RtfTextDirection.a;
                             }
                             else if (direction == "eaVert")
                             {
-                                shape.am = RtfTextDirection.b;
+                                shape.TextFlow = RtfTextDirection.b;
                             }
                             else if (direction == "vert270")
                             {
-                                shape.am = RtfTextDirection.c;
+                                shape.TextFlow = RtfTextDirection.c;
                             }
                         }
                         else if (attribute == "wrap")
                         {
-                            shape.ar = reader.Value.Equals("square");
+                            shape.Reversed = reader.Value.Equals("square");
                         }
                         else if (attribute == "lIns")
                         {
                             // Insets are divided by 20 in whole-number arithmetic, so remainders
                             // are dropped: 91440 gives 4572.
-                            shape.an = DocxLoader.ParseInt(reader.Value) / 20;
+                            shape.TextLeft = DocxLoader.ParseInt(reader.Value) / 20;
                         }
                         else if (attribute == "tIns")
                         {
-                            shape.ao = DocxLoader.ParseInt(reader.Value) / 20;
+                            shape.TextTop = DocxLoader.ParseInt(reader.Value) / 20;
                         }
                         else if (attribute == "rIns")
                         {
-                            shape.ap = DocxLoader.ParseInt(reader.Value) / 20;
+                            shape.TextRight = DocxLoader.ParseInt(reader.Value) / 20;
                         }
                         else if (attribute == "bIns")
                         {
-                            shape.aq = DocxLoader.ParseInt(reader.Value) / 20;
+                            shape.TextBottom = DocxLoader.ParseInt(reader.Value) / 20;
                         }
                         else if (attribute == "anchor")
                         {
-                            shape.ad = reader.Value.Equals("ctr");
+                            shape.UseShapeAnchor = reader.Value.Equals("ctr");
                         }
                     }
                 }
@@ -4317,14 +4317,14 @@ internal class DocxLoader
                 {
                     if (inBodyProperties)
                     {
-                        shape.at = true;
+                        shape.FitShapeToText = true;
                     }
                 }
                 else if (name == "noAutofit")
                 {
                     if (inBodyProperties)
                     {
-                        shape.at = false;
+                        shape.FitShapeToText = false;
                     }
                 }
                 else if (name == "prstTxWarp")
@@ -4337,7 +4337,7 @@ internal class DocxLoader
                     {
                         if (reader.Name == "prst" && reader.Value.Equals("textNoShape"))
                         {
-                            shape.ar = false;
+                            shape.Reversed = false;
                         }
                     }
                 }
@@ -4347,7 +4347,7 @@ internal class DocxLoader
                     {
                         continue;
                     }
-                    TextElement textElement = shape.b as TextElement;
+                    TextElement textElement = shape.Element as TextElement;
                     if (textElement == null)
                     {
                         continue;
@@ -4361,7 +4361,7 @@ internal class DocxLoader
                 }
                 else if (name == "pic")
                 {
-                    shape.p = this.ReadPicture(reader, shape);
+                    shape.Picture = this.ReadPicture(reader, shape);
                 }
             }
             else if (nodeType == XmlNodeType.EndElement && reader.Depth <= depth)
@@ -4408,12 +4408,12 @@ internal class DocxLoader
                     // segment was a close.
                     commands.Add(32768);
                     int count = points.Count;
-                    shape.ay = commands.ToArray();
-                    shape.ax = new int[count, 2];
+                    shape.SegmentInfo = commands.ToArray();
+                    shape.Vertices = new int[count, 2];
                     for (int i = 0; i < count; i++)
                     {
-                        shape.ax[i, 0] = (int)points[i].X;
-                        shape.ax[i, 1] = (int)points[i].Y;
+                        shape.Vertices[i, 0] = (int)points[i].X;
+                        shape.Vertices[i, 1] = (int)points[i].Y;
                     }
                 }
                 return shape;
@@ -4497,9 +4497,9 @@ internal class DocxLoader
                         else if (attribute == "cy")
                         {
                             height = DocxLoader.ParseDouble(reader.Value) / 12600d;
-                            if (shape.k <= 0f)
+                            if (shape.Height <= 0f)
                             {
-                                shape.k = (float)height;
+                                shape.Height = (float)height;
                             }
                         }
                     }
@@ -4533,11 +4533,11 @@ internal class DocxLoader
                 {
                     if (inLine)
                     {
-                        shape.ax_ = false;
+                        shape.HasLine = false;
                     }
                     else
                     {
-                        shape.s = false;
+                        shape.Filled = false;
                     }
                 }
                 else if (name == "ln")
@@ -4559,7 +4559,7 @@ internal class DocxLoader
                 picture.ContainingRow = (float)height;
                 picture.IsBlockContainer = pictureName;
                 // A shape that received a picture takes the picture kind.
-                shape.av_ = ShapeKind.bx;
+                shape.ShapeType = ShapeKind.bx;
                 return picture;
             }
         }
@@ -4589,18 +4589,18 @@ internal class DocxLoader
                             // overwrite that.
                             if (borders.TopStyle == default(BorderStyle))
                             {
-                                borders.Parent = -1f;
+                                borders.TopWidth = -1f;
                             }
                         }
                         else if (attribute == "sz")
                         {
                             // Border sizes are in eighths of a point, so sz 12 gives 1.5 pt. space
                             // values are divided the same way.
-                            borders.Parent = (float)DocxLoader.ParseDouble(reader.Value) / 8f;
+                            borders.TopWidth = (float)DocxLoader.ParseDouble(reader.Value) / 8f;
                         }
                         else if (attribute == "space")
                         {
-                            borders.ContainingSection = (float)DocxLoader.ParseDouble(reader.Value) / 8f;
+                            borders.TopSpacing = (float)DocxLoader.ParseDouble(reader.Value) / 8f;
                         }
                         else if (attribute == "color")
                         {
@@ -4619,16 +4619,16 @@ internal class DocxLoader
                             borders.BottomStyle = DocxLoader.ParseBorderStyle(reader.Value);
                             if (borders.BottomStyle == default(BorderStyle))
                             {
-                                borders.ContainingCell = -1f;
+                                borders.BottomWidth = -1f;
                             }
                         }
                         else if (attribute == "sz")
                         {
-                            borders.ContainingCell = (float)DocxLoader.ParseDouble(reader.Value) / 8f;
+                            borders.BottomWidth = (float)DocxLoader.ParseDouble(reader.Value) / 8f;
                         }
                         else if (attribute == "space")
                         {
-                            borders.IsInline = (float)DocxLoader.ParseDouble(reader.Value) / 8f;
+                            borders.BottomSpacing = (float)DocxLoader.ParseDouble(reader.Value) / 8f;
                         }
                         else if (attribute == "color")
                         {
@@ -4655,7 +4655,7 @@ internal class DocxLoader
                         }
                         else if (attribute == "space")
                         {
-                            borders.ContainingBlock = (float)DocxLoader.ParseDouble(reader.Value) / 8f;
+                            borders.LeftSpacing = (float)DocxLoader.ParseDouble(reader.Value) / 8f;
                         }
                         else if (attribute == "color")
                         {
@@ -4673,16 +4673,16 @@ internal class DocxLoader
                             borders.RightStyle = DocxLoader.ParseBorderStyle(reader.Value);
                             if (borders.RightStyle == default(BorderStyle))
                             {
-                                borders.IsBlockContainer = -1f;
+                                borders.RightWidth = -1f;
                             }
                         }
                         else if (attribute == "sz")
                         {
-                            borders.IsBlockContainer = (float)DocxLoader.ParseDouble(reader.Value) / 8f;
+                            borders.RightWidth = (float)DocxLoader.ParseDouble(reader.Value) / 8f;
                         }
                         else if (attribute == "space")
                         {
-                            borders.ContainingSpan = (float)DocxLoader.ParseDouble(reader.Value) / 8f;
+                            borders.RightSpacing = (float)DocxLoader.ParseDouble(reader.Value) / 8f;
                         }
                         else if (attribute == "color")
                         {
@@ -4701,7 +4701,7 @@ internal class DocxLoader
                         }
                         else if (attribute == "sz")
                         {
-                            borders.ContainingParagraph = (float)DocxLoader.ParseDouble(reader.Value) / 8f;
+                            borders.HorizontalWidth = (float)DocxLoader.ParseDouble(reader.Value) / 8f;
                         }
                         else if (attribute == "color")
                         {
@@ -4720,7 +4720,7 @@ internal class DocxLoader
                         }
                         else if (attribute == "sz")
                         {
-                            borders.ContainingRow = (float)DocxLoader.ParseDouble(reader.Value) / 8f;
+                            borders.VerticalWidth = (float)DocxLoader.ParseDouble(reader.Value) / 8f;
                         }
                         else if (attribute == "color")
                         {
@@ -4738,15 +4738,15 @@ internal class DocxLoader
                         string attribute = DocxLoader.GetLocalName(reader);
                         if (attribute == "val")
                         {
-                            frame.ContainingParagraph = DocxLoader.ParseBorderStyle(reader.Value);
+                            frame.GrBorderStyle = DocxLoader.ParseBorderStyle(reader.Value);
                         }
                         else if (attribute == "sz")
                         {
-                            frame.Parent = (float)DocxLoader.ParseDouble(reader.Value) / 8f;
+                            frame.GrBorderWidth = (float)DocxLoader.ParseDouble(reader.Value) / 8f;
                         }
                         else if (attribute == "color")
                         {
-                            frame.IsBlockContainer = (reader.Value.Equals("auto") ? Color.FromArgb(255, 0, 0, 0) : DocxLoader.ParseHexColor(reader.Value, 255));
+                            frame.GrBorderColor = (reader.Value.Equals("auto") ? Color.FromArgb(255, 0, 0, 0) : DocxLoader.ParseHexColor(reader.Value, 255));
                         }
                     }
                 }
@@ -4758,15 +4758,15 @@ internal class DocxLoader
                         string attribute = DocxLoader.GetLocalName(reader);
                         if (attribute == "val")
                         {
-                            frame.ContainingRow = DocxLoader.ParseBorderStyle(reader.Value);
+                            frame.GlBorderStyle = DocxLoader.ParseBorderStyle(reader.Value);
                         }
                         else if (attribute == "sz")
                         {
-                            frame.LeftWidth = (float)DocxLoader.ParseDouble(reader.Value) / 8f;
+                            frame.GlBorderWidth = (float)DocxLoader.ParseDouble(reader.Value) / 8f;
                         }
                         else if (attribute == "color")
                         {
-                            frame.ContainingCell = (reader.Value.Equals("auto") ? Color.FromArgb(255, 0, 0, 0) : DocxLoader.ParseHexColor(reader.Value, 255));
+                            frame.GlBorderColor = (reader.Value.Equals("auto") ? Color.FromArgb(255, 0, 0, 0) : DocxLoader.ParseHexColor(reader.Value, 255));
                         }
                     }
                 }
@@ -4795,11 +4795,11 @@ internal class DocxLoader
                         string attribute = DocxLoader.GetLocalName(reader);
                         if (attribute == "w")
                         {
-                            cell.BottomStyle = DocxLoader.ParseLength(reader.Value);
+                            cell.TopPadding = DocxLoader.ParseLength(reader.Value);
                         }
                         else if (attribute == "type" && reader.Value.Equals("auto"))
                         {
-                            cell.BottomStyle = 0f;
+                            cell.TopPadding = 0f;
                         }
                     }
                 }
@@ -4810,11 +4810,11 @@ internal class DocxLoader
                         string attribute = DocxLoader.GetLocalName(reader);
                         if (attribute == "w")
                         {
-                            cell.VerticalStyle = DocxLoader.ParseLength(reader.Value);
+                            cell.BottomPadding = DocxLoader.ParseLength(reader.Value);
                         }
                         else if (attribute == "type" && reader.Value.Equals("auto"))
                         {
-                            cell.VerticalStyle = 0f;
+                            cell.BottomPadding = 0f;
                         }
                     }
                 }
@@ -4825,11 +4825,11 @@ internal class DocxLoader
                         string attribute = DocxLoader.GetLocalName(reader);
                         if (attribute == "w")
                         {
-                            cell.RightStyle = DocxLoader.ParseLength(reader.Value);
+                            cell.LeftPadding = DocxLoader.ParseLength(reader.Value);
                         }
                         else if (attribute == "type" && reader.Value.Equals("auto"))
                         {
-                            cell.RightStyle = 0f;
+                            cell.LeftPadding = 0f;
                         }
                     }
                 }
@@ -4840,11 +4840,11 @@ internal class DocxLoader
                         string attribute = DocxLoader.GetLocalName(reader);
                         if (attribute == "w")
                         {
-                            cell.HorizontalStyle = DocxLoader.ParseLength(reader.Value);
+                            cell.RightPadding = DocxLoader.ParseLength(reader.Value);
                         }
                         else if (attribute == "type" && reader.Value.Equals("auto"))
                         {
-                            cell.HorizontalStyle = 0f;
+                            cell.RightPadding = 0f;
                         }
                     }
                 }

@@ -41,7 +41,7 @@ internal partial class DocxPackageWriter
 				{
 					// A cell without borders is still written if its row or table has any outer
 					// width, since those can supply a side below.
-					if ((cell.Row.TopWidth <= 0 && cell.Row.BottomWidth <= 0 && cell.Row.LeftWidth <= 0 && cell.Row.RightWidth <= 0) && (cell.Table.TopWidth <= 0 && cell.Table.BottomWidth <= 0 && cell.Table.LeftWidth <= 0 && cell.Table.RightWidth <= 0))
+					if ((cell.Row.TopWidth <= 0 && cell.Row.BottomWidth <= 0 && ((RtfBorders)cell.Row).LeftWidth <= 0 && cell.Row.RightWidth <= 0) && (cell.Table.TopWidth <= 0 && cell.Table.BottomWidth <= 0 && ((RtfBorders)cell.Table).LeftWidth <= 0 && cell.Table.RightWidth <= 0))
 					{
 						return;
 					}
@@ -65,7 +65,7 @@ internal partial class DocxPackageWriter
 			}
 			else
 			{
-				borderInstance = (cell.Row.Index == 0) ? cell.Table : borderInstance;
+				borderInstance = (cell.Row.Parent == 0) ? cell.Table : borderInstance;
 			}
 		}
 
@@ -105,7 +105,7 @@ internal partial class DocxPackageWriter
 			else
 			{
 				// The table's bottom border only falls through to cells in the last row.
-				borderInstance = (cell.Row.Index == cell.Table.Rows.Count - 1) ? cell.Table : borderInstance;
+				borderInstance = (cell.Row.Parent == cell.Table.ContainingRow.Count - 1) ? cell.Table : borderInstance;
 			}
 		}
 
@@ -164,7 +164,7 @@ internal partial class DocxPackageWriter
 		// right 
 		borderInstance = item;
 		// Only the last cell of a row inherits a right border from the row or table.
-		if (borderInstance.RightWidth == 0 && cell != null && cell.Index == cell.Row.Cells.Count - 1)
+		if (borderInstance.RightWidth == 0 && cell != null && cell.Index == cell.Row.ContainingSection.Count - 1)
 		{
 			if (cell.Row.RightWidth > 0)
 			{
@@ -259,13 +259,13 @@ internal partial class DocxPackageWriter
 
 			// tr2bl
 			BorderedFrame diagonalInstance = ci;
-			if (diagonalInstance.DiagonalUpWidth <= 0)
+			if (diagonalInstance.GrBorderWidth <= 0)
 			{
 				if (cell == null)
 				{
 					diagonalInstance = ci;
 				}
-				else if (cell.Row.DiagonalUpWidth > 0)
+				else if (cell.Row.GrBorderWidth > 0)
 				{
 					diagonalInstance = cell.Row;
 				}
@@ -274,26 +274,26 @@ internal partial class DocxPackageWriter
 					diagonalInstance = cell.Table;
 				}
 			}
-			if (diagonalInstance.DiagonalUpWidth > 0 || diagonalInstance.DiagonalUpStyle != default(BorderStyle))
+			if (diagonalInstance.GrBorderWidth > 0 || diagonalInstance.GrBorderStyle != default(BorderStyle))
 			{
 				writer.WriteStartElement("tr2bl", openXmlNamespace);
-				w = 8F * diagonalInstance.DiagonalUpWidth;
-				writer.WriteAttributeString("w", "val", openXmlNamespace, BorderStyleToXml(diagonalInstance.DiagonalUpStyle));
+				w = 8F * diagonalInstance.GrBorderWidth;
+				writer.WriteAttributeString("w", "val", openXmlNamespace, BorderStyleToXml(diagonalInstance.GrBorderStyle));
 				writer.WriteAttributeString("w", "sz", openXmlNamespace, w.ToString(CultureInfo.InvariantCulture));
 				writer.WriteAttributeString("w", "space", openXmlNamespace, "0");
-				writer.WriteAttributeString("w", "color", openXmlNamespace, ColorToXml(diagonalInstance.DiagonalUpColor, Color.FromArgb(255, 0, 0, 0)));
+				writer.WriteAttributeString("w", "color", openXmlNamespace, ColorToXml(diagonalInstance.GrBorderColor, Color.FromArgb(255, 0, 0, 0)));
 				writer.WriteEndElement();
 			}
 
 			// tl2br
 			diagonalInstance = ci;
-			if (diagonalInstance.DiagonalDownWidth <= 0)
+			if (diagonalInstance.GlBorderWidth <= 0)
 			{
 				if (cell == null)
 				{
 					diagonalInstance = ci;
 				}
-				else if (cell.Row.DiagonalDownWidth > 0)
+				else if (cell.Row.GlBorderWidth > 0)
 				{
 					diagonalInstance = cell.Row;
 				}
@@ -302,14 +302,14 @@ internal partial class DocxPackageWriter
 					diagonalInstance = cell.Table;
 				}
 			}
-			if (diagonalInstance.DiagonalDownWidth > 0 || diagonalInstance.DiagonalDownStyle != default(BorderStyle))
+			if (diagonalInstance.GlBorderWidth > 0 || diagonalInstance.GlBorderStyle != default(BorderStyle))
 			{
 				writer.WriteStartElement("tl2br", openXmlNamespace);
-				w = 8F * diagonalInstance.DiagonalDownWidth;
-				writer.WriteAttributeString("w", "val", openXmlNamespace, BorderStyleToXml(diagonalInstance.DiagonalDownStyle));
+				w = 8F * diagonalInstance.GlBorderWidth;
+				writer.WriteAttributeString("w", "val", openXmlNamespace, BorderStyleToXml(diagonalInstance.GlBorderStyle));
 				writer.WriteAttributeString("w", "sz", openXmlNamespace, w.ToString(CultureInfo.InvariantCulture));
 				writer.WriteAttributeString("w", "space", openXmlNamespace, "0");
-				writer.WriteAttributeString("w", "color", openXmlNamespace, ColorToXml(diagonalInstance.DiagonalDownColor, Color.FromArgb(255, 0, 0, 0)));
+				writer.WriteAttributeString("w", "color", openXmlNamespace, ColorToXml(diagonalInstance.GlBorderColor, Color.FromArgb(255, 0, 0, 0)));
 				writer.WriteEndElement();
 			}
 		}

@@ -1058,7 +1058,7 @@ internal partial class DocxPackageWriter
         // Counter for generated style ids. Starting at -1 gives the first unnamed style "a", and
         // later ones "a0", "a1", and so on. For example, three unnamed styles get "a", "a0", "a1".
         int num = -1;
-        foreach (Style2 style in this.colorFormatter.Content.g)
+        foreach (Style2 style in this.colorFormatter.Content.ContainingSection)
         {
             string text = string.Empty;
             // The type string chosen here also selects the formatting block in the switch below. A
@@ -1169,21 +1169,19 @@ internal partial class DocxPackageWriter
                     a.WriteStartElement("tblInd", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
                     // With type "dxa" the width is in twentieths of a point, so ToTwips must
                     // return that unit.
-                    a.WriteAttributeString("w", "w", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", this.ToTwips(tableStyle.Parent.m));
+                    a.WriteAttributeString("w", "w", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ToTwips(tableStyle.Row.IsBlockContainer));
                     a.WriteAttributeString("w", "type", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", "dxa");
                     a.WriteEndElement();
-                    // The border block is written only when the ad flag is set on the parent.
-                    if (tableStyle.Parent.ad)
+                    // The border block is written only when the style's table has a border.
+                    if (tableStyle.Grid.HasAnyBorder)
                     {
-                        this.WriteBorders(a, "tblBorders", tableStyle.Parent);
+                        this.WriteBorders(a, "tblBorders", tableStyle.Grid);
                     }
-                    // Read through the TableStyle reference, IsBlockContainer is the margin
-                    // object, not the display-name string set above through Style2. Cell margins
-                    // are written only when at least one of the four values is above zero. When
-                    // all are zero or negative, tblCellMar is left out.
-                    if (tableStyle.IsBlockContainer.s > 0f || tableStyle.IsBlockContainer.t > 0f || tableStyle.IsBlockContainer.u > 0f || tableStyle.IsBlockContainer.v > 0f)
+                    // Cell margins are written only when at least one of the four values is above
+                    // zero. When all are zero or negative, tblCellMar is left out.
+                    if (tableStyle.Cell.LeftPadding > 0f || tableStyle.Cell.TopPadding > 0f || tableStyle.Cell.RightPadding > 0f || tableStyle.Cell.BottomPadding > 0f)
                     {
-                        this.WriteCellMargins(a, "tblCellMar", tableStyle.IsBlockContainer);
+                        this.WriteCellMargins(a, "tblCellMar", tableStyle.Cell);
                     }
                     a.WriteEndElement();
                     break;

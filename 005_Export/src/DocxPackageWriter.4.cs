@@ -182,14 +182,14 @@ internal partial class DocxPackageWriter
 		WriteNamespaceDeclarations(writer, BorderFlags.Option14);
 		// One font element is written per entry in the content's font list. Duplicates in that
 		// list are written again as they are.
-		foreach (RtfFont item in colorFormatter.Content.e)
+		foreach (RtfFont item in colorFormatter.Content.ContainingParagraph)
 		{
 			Font font = item.SourceFont;
 			string name = item.StoredName;
 			writer.WriteStartElement("font", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
 			writer.WriteAttributeString("w", "name", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", name);
 			writer.WriteStartElement("panose1", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
-			writer.WriteAttributeString("w", "val", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", item.ContainingBlock);
+			writer.WriteAttributeString("w", "val", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", item.Panose);
 			writer.WriteEndElement();
 			writer.WriteStartElement("charset", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
 			// The charset is written as two uppercase hex digits. For example, 0 gives "00" and 2
@@ -598,7 +598,7 @@ internal partial class DocxPackageWriter
 		Paragraph2 paragraph = null;
 		// Consecutive inline items are gathered into one synthetic paragraph, because a header or
 		// footer body may only hold block-level content. Empty items are skipped entirely.
-		foreach (RtfNode item in block.Parent)
+		foreach (RtfNode item in block.Paragraphs)
 		{
 			if (!item.IsEmpty)
 			{
@@ -612,7 +612,7 @@ internal partial class DocxPackageWriter
 					{
 						// A picture's LeftWidth is copied onto the paragraph being built. When
 						// several pictures share a paragraph, the last one wins.
-						paragraph.BottomColor = ((Picture2)item).LeftWidth;
+						paragraph.Alignment = ((Picture2)item).LeftWidth;
 					}
 					paragraph.Add(item);
 					continue;

@@ -12,15 +12,15 @@ internal partial class DocxPackageWriter {
     {
         if (!colorFormatter.Wrapped)
         {
-            if ((flags & BorderFlags.Option10) != 0)
+            if ((flags & BorderFlags.Canvas2) != 0)
             {
                 writer.WriteAttributeString("xmlns", "wpc", null, "http://schemas.microsoft.com/office/word/2010/wordprocessingCanvas");
             }
-            if ((flags & BorderFlags.Option11) != 0)
+            if ((flags & BorderFlags.MarkupCompatibility) != 0)
             {
                 writer.WriteAttributeString("xmlns", "mc", null, "http://schemas.openxmlformats.org/markup-compatibility/2006");
             }
-            if ((flags & BorderFlags.Option2) != 0)
+            if ((flags & BorderFlags.ChartEx) != 0)
             {
                 writer.WriteAttributeString("xmlns", "cx", null, "http://schemas.microsoft.com/office/drawing/2014/chartex");
                 writer.WriteAttributeString("xmlns", "cx1", null, "http://schemas.microsoft.com/office/drawing/2015/9/8/chartex");
@@ -34,31 +34,31 @@ internal partial class DocxPackageWriter {
                 writer.WriteAttributeString("xmlns", "aink", null, "http://schemas.microsoft.com/office/drawing/2016/ink");
                 writer.WriteAttributeString("xmlns", "am3d", null, "http://schemas.microsoft.com/office/drawing/2017/model3d");
             }
-            if ((flags & BorderFlags.Option1) != 0)
+            if ((flags & BorderFlags.Office) != 0)
             {
                 writer.WriteAttributeString("xmlns", "o", null, "urn:schemas-microsoft-com:office:office");
             }
-            if ((flags & BorderFlags.Option13) != 0)
+            if ((flags & BorderFlags.Relationships) != 0)
             {
                 writer.WriteAttributeString("xmlns", "r", null, "http://schemas.openxmlformats.org/officeDocument/2006/relationships");
             }
-            if ((flags & BorderFlags.Option3) != 0)
+            if ((flags & BorderFlags.Math2) != 0)
             {
                 writer.WriteAttributeString("xmlns", "m", null, "http://schemas.openxmlformats.org/officeDocument/2006/math");
             }
-            if ((flags & BorderFlags.Option4) != 0)
+            if ((flags & BorderFlags.Vml) != 0)
             {
                 writer.WriteAttributeString("xmlns", "v", null, "urn:schemas-microsoft-com:vml");
             }
-            if ((flags & BorderFlags.Option2) != 0)
+            if ((flags & BorderFlags.ChartEx) != 0)
             {
                 writer.WriteAttributeString("xmlns", "wp14", null, "http://schemas.microsoft.com/office/word/2010/wordprocessingDrawing");
                 writer.WriteAttributeString("xmlns", "wp", null, "http://schemas.openxmlformats.org/drawingml/2006/wordprocessingDrawing");
             }
-            if ((flags & BorderFlags.Option5) != 0)
+            if ((flags & BorderFlags.Word2) != 0)
             {
-                // w10 is declared only when both Option5 and Option1 are set.
-                if ((flags & BorderFlags.Option1) != 0)
+                // w10 is declared only when both Word2 and Office are set.
+                if ((flags & BorderFlags.Office) != 0)
                 {
                     writer.WriteAttributeString("xmlns", "w10", null, "urn:schemas-microsoft-com:office:word");
                 }
@@ -70,79 +70,79 @@ internal partial class DocxPackageWriter {
                 writer.WriteAttributeString("xmlns", "w16", null, "http://schemas.microsoft.com/office/word/2018/wordml");
                 writer.WriteAttributeString("xmlns", "w16se", null, "http://schemas.microsoft.com/office/word/2015/wordml/symex");
             }
-            if ((flags & BorderFlags.Option6) != 0)
+            if ((flags & BorderFlags.WordGroup) != 0)
             {
                 writer.WriteAttributeString("xmlns", "wpg", null, "http://schemas.microsoft.com/office/word/2010/wordprocessingGroup");
             }
-            if ((flags & BorderFlags.Option7) != 0)
+            if ((flags & BorderFlags.WordInk) != 0)
             {
                 writer.WriteAttributeString("xmlns", "wpi", null, "http://schemas.microsoft.com/office/word/2010/wordprocessingInk");
             }
-            if ((flags & BorderFlags.Option8) != 0)
+            if ((flags & BorderFlags.WordWne) != 0)
             {
                 writer.WriteAttributeString("xmlns", "wne", null, "http://schemas.microsoft.com/office/word/2006/wordml");
             }
-            if ((flags & BorderFlags.Option9) != 0)
+            if ((flags & BorderFlags.WordShape) != 0)
             {
                 writer.WriteAttributeString("xmlns", "wps", null, "http://schemas.microsoft.com/office/word/2010/wordprocessingShape");
             }
-            if ((flags & BorderFlags.Option12) != 0)
+            if ((flags & BorderFlags.SchemaLibrary) != 0)
             {
                 writer.WriteAttributeString("xmlns", "sl", null, "http://schemas.openxmlformats.org/schemaLibrary/2006/main");
             }
             // Every prefix listed as Ignorable must be declared on the same element. This list
-            // matches the w14 to w16se declarations made under Option5, and wp14 is appended only
-            // when Option2 declared it. Keep the two in step when adding namespaces.
-            if ((flags & BorderFlags.Option5) != 0)
+            // matches the w14 to w16se declarations made under Word2, and wp14 is appended only
+            // when ChartEx declared it. Keep the two in step when adding namespaces.
+            if ((flags & BorderFlags.Word2) != 0)
             {
                 string ignorable = "w14 w15 w16se w16cid w16 w16cex";
-                if ((flags & BorderFlags.Option2) != 0)
+                if ((flags & BorderFlags.ChartEx) != 0)
                 {
                     ignorable += " wp14";
                 }
-                // This uses the "mc" prefix, which is declared above only when Option11 is set.
+                // This uses the "mc" prefix, which is declared above only when MarkupCompatibility is set.
                 writer.WriteAttributeString("mc", "Ignorable", "http://schemas.openxmlformats.org/markup-compatibility/2006", ignorable);
             }
         }
         else
         {
-            if ((flags & BorderFlags.Option11) != 0)
+            if ((flags & BorderFlags.MarkupCompatibility) != 0)
             {
                 writer.WriteAttributeString("xmlns", "ve", null, "http://schemas.openxmlformats.org/markup-compatibility/2006");
             }
-            if ((flags & BorderFlags.Option1) != 0)
+            if ((flags & BorderFlags.Office) != 0)
             {
                 writer.WriteAttributeString("xmlns", "o", null, "urn:schemas-microsoft-com:office:office");
             }
-            if ((flags & BorderFlags.Option13) != 0)
+            if ((flags & BorderFlags.Relationships) != 0)
             {
                 writer.WriteAttributeString("xmlns", "r", null, "http://schemas.openxmlformats.org/officeDocument/2006/relationships");
             }
-            if ((flags & BorderFlags.Option3) != 0)
+            if ((flags & BorderFlags.Math2) != 0)
             {
                 writer.WriteAttributeString("xmlns", "m", null, "http://schemas.openxmlformats.org/officeDocument/2006/math");
             }
-            if ((flags & BorderFlags.Option4) != 0)
+            if ((flags & BorderFlags.Vml) != 0)
             {
                 writer.WriteAttributeString("xmlns", "v", null, "urn:schemas-microsoft-com:vml");
             }
-            if ((flags & BorderFlags.Option2) != 0)
+            if ((flags & BorderFlags.ChartEx) != 0)
             {
                 writer.WriteAttributeString("xmlns", "wp", null, "http://schemas.openxmlformats.org/drawingml/2006/wordprocessingDrawing");
             }
-            if ((flags & BorderFlags.Option5) != 0)
+            if ((flags & BorderFlags.Word2) != 0)
             {
-                if ((flags & BorderFlags.Option1) != 0)
+                if ((flags & BorderFlags.Office) != 0)
                 {
                     writer.WriteAttributeString("xmlns", "w10", null, "urn:schemas-microsoft-com:office:word");
                 }
                 writer.WriteAttributeString("xmlns", "w", null, "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
             }
-            if ((flags & BorderFlags.Option8) != 0)
+            if ((flags & BorderFlags.WordWne) != 0)
             {
                 writer.WriteAttributeString("xmlns", "wne", null, "http://schemas.microsoft.com/office/word/2006/wordml");
             }
-            if ((flags & BorderFlags.Option12) != 0)
+            if ((flags & BorderFlags.SchemaLibrary) != 0)
             {
                 writer.WriteAttributeString("xmlns", "sl", null, "http://schemas.openxmlformats.org/schemaLibrary/2006/main");
             }
@@ -175,7 +175,7 @@ internal partial class DocxPackageWriter {
         }
         else if (node is PictureShape)
         {
-            this.WritePicture(writer, ((PictureShape)node).Picture, ((PictureShape)node).Shape);
+            this.WritePicture(writer, ((PictureShape)node).Picture, ((PictureShape)node).Element);
         }
         else if (node is Table2)
         {
@@ -250,7 +250,7 @@ internal partial class DocxPackageWriter {
     {
         writer.WriteStartElement("pPr", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
         this.WriteBorders(writer, "bBdr", paragraph);
-        ParagraphStyle style = paragraph.TopColor;
+        ParagraphStyle style = paragraph.Style;
         // A named paragraph style turns off the direct run properties. List paragraphs still write
         // them further down.
         if (style != null && !string.IsNullOrEmpty(((Style2)style).Name))
@@ -281,27 +281,27 @@ internal partial class DocxPackageWriter {
             if (!ThemeColor.IsTransparent(paragraph.BackgroundColor))
             {
                 writer.WriteStartElement("shd", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
-                writer.WriteAttributeString("w", "val", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", this.PatternToXml(paragraph.PatternType));
-                writer.WriteAttributeString("w", "color", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", this.ColorToXml(paragraph.ForegroundColor, Color.FromArgb(255, 0, 0, 0)));
-                writer.WriteAttributeString("w", "fill", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", this.ColorToXml(paragraph.BackgroundColor, Color.FromArgb(0, 255, 255, 255)));
+                writer.WriteAttributeString("w", "val", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", PatternToXml(paragraph.PatternType));
+                writer.WriteAttributeString("w", "color", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ColorToXml(paragraph.ForegroundColor, Color.FromArgb(255, 0, 0, 0)));
+                writer.WriteAttributeString("w", "fill", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ColorToXml(paragraph.BackgroundColor, Color.FromArgb(0, 255, 255, 255)));
                 writer.WriteEndElement();
             }
         }
         float indentBase = 0f;
-        float[] tabs = paragraph.ContainingBlock;
+        float[] tabs = paragraph.TabStops;
         if (((tabs != null) && (tabs.Length != 0)))
         {
             // indentBase is the hanging amount if one is set, otherwise the formatter's
             // LineSpacing. It is added to every tab stop and to the left indent, so both are
             // measured from the same origin.
-            indentBase = ((paragraph.HasBottomBorder != 0f) ? (paragraph.HasBottomBorder) : (this.colorFormatter.LineSpacing));
+            indentBase = ((paragraph.Spacing != 0f) ? (paragraph.Spacing) : (this.colorFormatter.LineSpacing));
             writer.WriteStartElement("tabs", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
             for (int i = 0; i < tabs.Length; i++)
             {
                 writer.WriteStartElement("tab", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
                 // Tab stops in a list level are numbering tabs; all others are left tabs.
                 writer.WriteAttributeString("w", "val", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ((RtfNode)paragraph).Parent is ListLevel ? "num" : "left");
-                writer.WriteAttributeString("w", "pos", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", this.ToTwips((indentBase + tabs[i])));
+                writer.WriteAttributeString("w", "pos", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ToTwips((indentBase + tabs[i])));
                 writer.WriteEndElement();
             }
             writer.WriteEndElement();
@@ -309,28 +309,28 @@ internal partial class DocxPackageWriter {
         // Spacing is written only when it differs from the base style and is not default. A line
         // value of 12 counts as the default. Each attribute is written only if it is non-default
         // and different from the base.
-        if (((((baseParagraph == null) || (baseParagraph.ContainingParagraph != paragraph.ContainingParagraph)) || (baseParagraph.ContainingRow != paragraph.ContainingRow)) || !(baseParagraph.ContainingSection == paragraph.ContainingSection)) && ((paragraph.ContainingRow > 0f) || (paragraph.ContainingParagraph > 0f) || (paragraph.ContainingSection != 12f)))
+        if (((((baseParagraph == null) || (baseParagraph.SpaceBefore != paragraph.SpaceBefore)) || (baseParagraph.SpaceAfter != paragraph.SpaceAfter)) || !(baseParagraph.LineSpacing == paragraph.LineSpacing)) && ((paragraph.SpaceAfter > 0f) || (paragraph.SpaceBefore > 0f) || (paragraph.LineSpacing != 12f)))
         {
             writer.WriteStartElement("spacing", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
-            if (paragraph.ContainingParagraph > 0f)
+            if (paragraph.SpaceBefore > 0f)
             {
-                if ((baseParagraph == null) || (baseParagraph.ContainingParagraph != paragraph.ContainingParagraph))
+                if ((baseParagraph == null) || (baseParagraph.SpaceBefore != paragraph.SpaceBefore))
                 {
-                    writer.WriteAttributeString("w", "before", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", this.ToTwips(paragraph.ContainingParagraph));
+                    writer.WriteAttributeString("w", "before", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ToTwips(paragraph.SpaceBefore));
                 }
             }
-            if (paragraph.ContainingRow > 0f)
+            if (paragraph.SpaceAfter > 0f)
             {
-                if ((baseParagraph == null) || (baseParagraph.ContainingRow != paragraph.ContainingRow))
+                if ((baseParagraph == null) || (baseParagraph.SpaceAfter != paragraph.SpaceAfter))
                 {
-                    writer.WriteAttributeString("w", "after", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", this.ToTwips(System.Math.Max(0f, paragraph.ContainingRow)));
+                    writer.WriteAttributeString("w", "after", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ToTwips(System.Math.Max(0f, paragraph.SpaceAfter)));
                 }
             }
-            if (paragraph.ContainingSection != 12f)
+            if (paragraph.LineSpacing != 12f)
             {
-                if ((baseParagraph == null) || (baseParagraph.ContainingSection != paragraph.ContainingSection))
+                if ((baseParagraph == null) || (baseParagraph.LineSpacing != paragraph.LineSpacing))
                 {
-                    writer.WriteAttributeString("w", "line", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", this.ToTwips(paragraph.ContainingSection));
+                    writer.WriteAttributeString("w", "line", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ToTwips(paragraph.LineSpacing));
                     // The line value is a minimum height, not an exact one.
                     writer.WriteAttributeString("w", "lineRule", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", "atLeast");
                 }
@@ -339,32 +339,32 @@ internal partial class DocxPackageWriter {
         }
         // Indentation follows the same rule as spacing: it must differ from the base and at least
         // one value must be non-zero.
-        if (((((baseParagraph == null) || (baseParagraph.Parent != paragraph.Parent)) || (baseParagraph.IsBlockContainer != paragraph.IsBlockContainer)) || !(baseParagraph.ContainingCell == paragraph.ContainingCell)) && ((paragraph.Parent != 0f) || (paragraph.IsBlockContainer != 0f) || (paragraph.ContainingCell != 0f)))
+        if (((((baseParagraph == null) || (baseParagraph.FirstLineIndent != paragraph.FirstLineIndent)) || (baseParagraph.LeftIndent != paragraph.LeftIndent)) || !(baseParagraph.RightIndent == paragraph.RightIndent)) && ((paragraph.FirstLineIndent != 0f) || (paragraph.LeftIndent != 0f) || (paragraph.RightIndent != 0f)))
         {
             writer.WriteStartElement("ind", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
-            if (paragraph.LeftWidth >= 0)
+            if (paragraph.Index >= 0)
             {
-                writer.WriteAttributeString("w", "leftChars", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", this.FormatFloatTrimmed(paragraph.LeftWidth));
+                writer.WriteAttributeString("w", "leftChars", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", FormatFloatTrimmed(paragraph.Index));
             }
-            if (paragraph.IsBlockContainer != 0f)
+            if (paragraph.LeftIndent != 0f)
             {
-                writer.WriteAttributeString("w", "left", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", this.ToTwips((indentBase + paragraph.IsBlockContainer)));
+                writer.WriteAttributeString("w", "left", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ToTwips((indentBase + paragraph.LeftIndent)));
             }
-            if (paragraph.ContainingCell != 0f)
+            if (paragraph.RightIndent != 0f)
             {
-                writer.WriteAttributeString("w", "right", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", this.ToTwips(paragraph.ContainingCell));
+                writer.WriteAttributeString("w", "right", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ToTwips(paragraph.RightIndent));
             }
-            if (paragraph.Parent != 0f)
+            if (paragraph.FirstLineIndent != 0f)
             {
-                writer.WriteAttributeString("w", "firstLine", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", this.ToTwips(paragraph.Parent));
+                writer.WriteAttributeString("w", "firstLine", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ToTwips(paragraph.FirstLineIndent));
             }
-            if (paragraph.HasBottomBorder != 0f)
+            if (paragraph.Spacing != 0f)
             {
-                writer.WriteAttributeString("w", "hanging", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", this.ToTwips(paragraph.HasBottomBorder));
+                writer.WriteAttributeString("w", "hanging", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ToTwips(paragraph.Spacing));
             }
             else if ((this.colorFormatter.LineSpacing != 0f) && ((RtfNode)paragraph).Parent is ListLevel)
             {
-                writer.WriteAttributeString("w", "hanging", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", this.ToTwips(this.colorFormatter.LineSpacing));
+                writer.WriteAttributeString("w", "hanging", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ToTwips(this.colorFormatter.LineSpacing));
             }
             writer.WriteEndElement();
         }
@@ -372,18 +372,18 @@ internal partial class DocxPackageWriter {
         {
             new TextRun((RtfNode)paragraph) { Font = colorFormatter.DefaultFont };
             TextRun run = new TextRun((RtfNode)paragraph);
-            run.Parent = paragraph.VerticalStyle;
+            run.Parent = paragraph.Text;
             run.Font = paragraph.GetFont();
             run.IsBlockContainer = paragraph.Language;
             run.ForeColor = paragraph.GetShading();
             run.HighlightColor = paragraph.GetHighlight();
             this.WriteRunProperties(writer, run, null, false, false, false);
         }
-        Alignment alignment = paragraph.BottomColor;
+        Alignment alignment = paragraph.Alignment;
         // A default-aligned paragraph whose only child is a picture takes the picture's alignment.
-        if ((paragraph.ContainingSpan.Count == 1) && (alignment == Alignment.Default2))
+        if ((paragraph.Contents.Count == 1) && (alignment == Alignment.Default2))
         {
-            RtfNode onlyChild = paragraph.ContainingSpan[0];
+            RtfNode onlyChild = paragraph.Contents[0];
             if (onlyChild is Picture2)
             {
                 alignment = ((Picture2)onlyChild).LeftWidth;
@@ -392,7 +392,7 @@ internal partial class DocxPackageWriter {
         if (alignment != Alignment.Default2)
         {
             writer.WriteStartElement("jc", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
-            writer.WriteAttributeString("w", "val", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", this.AlignmentToXml(alignment));
+            writer.WriteAttributeString("w", "val", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", AlignmentToXml(alignment));
             writer.WriteEndElement();
         }
         writer.WriteEndElement();
@@ -401,8 +401,8 @@ internal partial class DocxPackageWriter {
     private void WriteParagraph(XmlWriter writer, Paragraph2 paragraph)
     {
         writer.WriteStartElement("p", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
-        WriteParagraphProperties(writer, paragraph, ((paragraph.TopColor != null) ? (paragraph.TopColor.ChildStyles) : (null)), true, false);
-        int count = paragraph.ContainingSpan.Count;
+        WriteParagraphProperties(writer, paragraph, ((paragraph.Style != null) ? (paragraph.Style.ChildStyles) : (null)), true, false);
+        int count = paragraph.Contents.Count;
         Paragraph2 target;
         List<Paragraph2> splitParagraphs;
         // An empty paragraph still gets one run carrying the paragraph's color, so the paragraph
@@ -410,14 +410,14 @@ internal partial class DocxPackageWriter {
         if (count == 0)
         {
             TextRun emptyRun = new TextRun((RtfNode)paragraph);
-            emptyRun.ForeColor = paragraph.RightColor;
+            emptyRun.ForeColor = paragraph.ForeColor;
             WriteItem(writer, emptyRun);
         }
         target = paragraph;
         splitParagraphs = new List<Paragraph2>();
         for (int i = 0; i < count; i++)
         {
-            RtfNode child = paragraph.ContainingSpan[i];
+            RtfNode child = paragraph.Contents[i];
             if (!child.IsEmpty)
             {
                 // In a paragraph with several children, an empty-text run acts as a split point.
@@ -580,7 +580,7 @@ internal partial class DocxPackageWriter {
         if (((run.ContainingCell != UnderlineStyle.None) && ((baseRun == null) || (baseRun.ContainingCell != run.ContainingCell))))
         {
             writer.WriteStartElement("u", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
-            writer.WriteAttributeString("w", "val", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", this.UnderlineToXml(run.ContainingCell));
+            writer.WriteAttributeString("w", "val", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", UnderlineToXml(run.ContainingCell));
             writer.WriteEndElement();
         }
         if (run.IsInline && ((baseRun == null) || (baseRun.IsInline != run.IsInline)))
@@ -671,7 +671,7 @@ internal partial class DocxPackageWriter {
     private void WriteTextRun(XmlWriter writer, TextRun run)
     {
         writer.WriteStartElement("r", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
-        ParagraphStyle style = ((RtfNode)run).ContainingRow != null ? ((RtfNode)run).ContainingRow.TopColor : null;
+        ParagraphStyle style = ((RtfNode)run).ContainingRow != null ? ((RtfNode)run).ContainingRow.Style : null;
         this.WriteRunProperties(writer, run, style != null ? ((style).Formatting) : (null), false, false, false);
         // Text made only of NUL characters is treated as empty, so the run is written with
         // properties and no text.
@@ -737,8 +737,8 @@ internal partial class DocxPackageWriter {
             writer.WriteEndElement();
             writer.WriteEndElement();
         }
-        string target = hyperlink.Parent;
-        ContentCollection content = hyperlink.ContainingParagraph;
+        string target = hyperlink.Target;
+        ContentCollection content = hyperlink.Content;
         writer.WriteStartElement("hyperlink", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
         writer.WriteAttributeString("w", "history", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", "1");
         // With more than one content item the target goes out as an in-document anchor and the
@@ -847,12 +847,12 @@ internal partial class DocxPackageWriter {
         {
             writer.WriteStartElement("r", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
             writer.WriteStartElement("rPr", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
-            this.WriteFontProperties(writer, paragraph.LeftColor, null, false, false, false);
+            this.WriteFontProperties(writer, paragraph.Font, null, false, false, false);
             writer.WriteEndElement();
-            if (!ThemeColor.IsBlack(paragraph.RightColor))
+            if (!ThemeColor.IsBlack(paragraph.ForeColor))
             {
                 writer.WriteStartElement("rPr", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
-                writer.WriteAttributeString("w", "color", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ColorToXml(paragraph.RightColor, Color.FromArgb(255, 0, 0, 0)));
+                writer.WriteAttributeString("w", "color", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ColorToXml(paragraph.ForeColor, Color.FromArgb(255, 0, 0, 0)));
                 writer.WriteEndElement();
             }
         }

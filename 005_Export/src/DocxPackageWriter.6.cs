@@ -57,7 +57,7 @@ internal partial class DocxPackageWriter
     writer.WriteStartElement("rPr", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
     Font font = this.colorFormatter.CurrentFontValue;
     if (field.ContainingRow != null)
-      font = field.ContainingRow.LeftColor;
+      font = field.ContainingRow.Font;
     this.WriteFontProperties(writer, font, null, false, false, false);
     // A language element is written only when the field's culture differs from the current one and
     // has a name. The invariant culture, whose name is empty, never produces one.
@@ -138,7 +138,7 @@ internal partial class DocxPackageWriter
     if (paragraph == null && picture.LeftWidth != Alignment.Default2)
     {
       paragraph = new Paragraph2();
-      paragraph.BottomColor = picture.LeftWidth;
+      paragraph.Alignment = picture.LeftWidth;
       writer.WriteStartElement("p", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
       this.WriteParagraphProperties(writer, paragraph, null, true, false);
       paragraphOpened = true;
@@ -274,7 +274,7 @@ internal partial class DocxPackageWriter
       if (wrap == WrapType2.Square || wrap == WrapType2.Tight)
       {
         writer.WriteStartElement("wrap", "urn:schemas-microsoft-com:office:word");
-        writer.WriteAttributeString("type", this.WrapTypeToXml(element.Fill));
+        writer.WriteAttributeString("type", WrapTypeToXml(element.Fill));
         writer.WriteEndElement();
       }
     }

@@ -141,10 +141,10 @@ internal partial class DocxPackageWriter {
                 shape.ContainingCell = shapeId = shapeId + 1;
                 // WriteShape is told whether this is the first shape of its kind in the drawing.
                 // Kinds are tracked per call, so each drawing starts with an empty list.
-                bool firstOfKind = !writtenKinds.Contains(shape.Kind);
+                bool firstOfKind = !writtenKinds.Contains(shape.ShapeType);
                 this.WriteShape(writer, shape, firstOfKind);
                 if (firstOfKind) {
-                    writtenKinds.Add(shape.Kind);
+                    writtenKinds.Add(shape.ShapeType);
                 }
             }
             writer.WriteEndElement();
@@ -320,10 +320,10 @@ internal partial class DocxPackageWriter {
             List<ShapeKind> writtenKinds = new List<ShapeKind>();
             foreach (WordShape shape in drawing.ContainingCell) {
                 shape.ContainingCell = shapeId = shapeId + 1;
-                bool firstOfKind = !writtenKinds.Contains(shape.Kind);
+                bool firstOfKind = !writtenKinds.Contains(shape.ShapeType);
                 this.WriteShape(writer, shape, firstOfKind);
                 if (firstOfKind) {
-                    writtenKinds.Add(shape.Kind);
+                    writtenKinds.Add(shape.ShapeType);
                 }
             }
             // These ends close the VML group and then the pict element.

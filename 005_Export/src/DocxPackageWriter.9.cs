@@ -90,9 +90,9 @@ internal partial class DocxPackageWriter
                 for (int columnIndex = 0; columnIndex < table.ContainingParagraph; columnIndex++)
                 {
                     RtfCell cell = table[rowIndex, columnIndex];
-                    if (cell != null && cell.HasBottomBorder)
+                    if (cell != null && cell.IsMainMerged)
                     {
-                        float cellWidth = cell.TopStyle;
+                        float cellWidth = cell.Width;
                         if (cellWidth > 0f)
                         {
                             int found = -1;
@@ -219,13 +219,13 @@ internal partial class DocxPackageWriter
             position = this.WriteTableCell(writer, cell, position, rowWidth, gridLines);
             // For a cell that fails this check, the merge count is read from its linked cell
             // rather than from the cell itself.
-            if (!cell.HasBottomBorder)
+            if (!cell.IsMainMerged)
             {
-                cell = cell.HasRightBorder;
+                cell = cell.Merged;
             }
             // Skips the cells covered by a horizontal merge so they are not written twice. The
             // Math.Max guard keeps the loop moving when the count is zero.
-            cellIndex += Math.Max(cell.HasNoBorders, 1);
+            cellIndex += Math.Max(cell.ColSpan, 1);
         }
         writer.WriteEndElement();
     }
@@ -234,19 +234,19 @@ internal partial class DocxPackageWriter
     {
         writer.WriteStartElement("tc", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
         writer.WriteStartElement("tcPr", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
-        float width = cell.TopStyle;
+        float width = cell.Width;
         writer.WriteStartElement("tcW", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
         writer.WriteAttributeString("w", "w", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ToTwips(width));
         writer.WriteAttributeString("w", "type", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", "dxa");
         writer.WriteEndElement();
         // The width used for span measuring comes from the linked cell when there is one, while
         // the tcW written above keeps this cell's own width.
-        if (cell.HasRightBorder != null)
+        if (cell.Merged != null)
         {
-            width = cell.HasRightBorder.TopStyle;
+            width = cell.Merged.Width;
         }
         int span = 0;
-        int gridIndex = cell.Parent;
+        int gridIndex = cell.Index;
         // Walks grid lines from the cell's starting grid index, counting each line that lies right
         // of the left edge (beyond a 2-point tolerance) and stopping at the first line the right
         // edge reaches. Example: left 0, width 100, lines 0,50,100 gives span 2.
@@ -263,9 +263,9 @@ internal partial class DocxPackageWriter
         }
         // A horizontal-merge start takes its span from the merge count instead of the geometric
         // estimate, so merged cells always cover exactly the merged columns.
-        if (cell.Document == CellMergeType.BothStart || cell.Document == CellMergeType.HorizontalStart)
+        if (cell.MergeType == CellMergeType.BothStart || cell.MergeType == CellMergeType.HorizontalStart)
         {
-            span = cell.HasNoBorders;
+            span = cell.ColSpan;
         }
         if (span > 1)
         {
@@ -273,10 +273,10 @@ internal partial class DocxPackageWriter
             writer.WriteAttributeString("w", "val", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", span.ToString());
             writer.WriteEndElement();
         }
-        if (cell.Document == CellMergeType.VerticalStart || cell.Document == CellMergeType.BothStart || cell.Document == CellMergeType.VerticalContinue || cell.Document == CellMergeType.BothContinue)
+        if (cell.MergeType == CellMergeType.VerticalStart || cell.MergeType == CellMergeType.BothStart || cell.MergeType == CellMergeType.VerticalContinue || cell.MergeType == CellMergeType.BothContinue)
         {
             writer.WriteStartElement("vMerge", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
-            if (cell.Document == CellMergeType.VerticalStart || cell.Document == CellMergeType.BothStart)
+            if (cell.MergeType == CellMergeType.VerticalStart || cell.MergeType == CellMergeType.BothStart)
             {
                 writer.WriteAttributeString("w", "val", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", "restart");
             }
@@ -294,9 +294,9 @@ internal partial class DocxPackageWriter
         {
             shadingSource = cell;
         }
-        else if (!ThemeColor.IsTransparent(cell.HasAnyBorder.BackgroundColor))
+        else if (!ThemeColor.IsTransparent(cell.Row.BackgroundColor))
         {
-            shadingSource = cell.HasAnyBorder;
+            shadingSource = cell.Row;
         }
         else
         {
@@ -332,19 +332,19 @@ internal partial class DocxPackageWriter
             writer.WriteEndElement();
         }
         // Zero means the default direction, so the element is left out.
-        if (cell.HasTopBorder != 0)
+        if (cell.TextDirection != 0)
         {
             writer.WriteStartElement("textDirection", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
-            writer.WriteAttributeString("w", "val", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", (cell.HasTopBorder == RtfTextDirection.TopToBottom) ? "tbRl" : "btLr");
+            writer.WriteAttributeString("w", "val", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", (cell.TextDirection == RtfTextDirection.TopToBottom) ? "tbRl" : "btLr");
             writer.WriteEndElement();
         }
         // Every tc must end with a paragraph. Loose text runs are each wrapped in their own
         // paragraph. An empty paragraph is appended when the last item is not a paragraph.
         writer.WriteEndElement();
-        if (cell.HorizontalColor.Count > 0)
+        if (cell.Paragraphs.Count > 0)
         {
             bool endsWithParagraph = false;
-            foreach (RtfNode item in cell.HorizontalColor)
+            foreach (RtfNode item in cell.Paragraphs)
             {
                 if (item is TextRun)
                 {
@@ -406,7 +406,7 @@ internal partial class DocxPackageWriter
             // An empty cell still gets a paragraph carrying the current font and the cell's
             // colour.
             Paragraph2 paragraph = new Paragraph2(cell);
-            paragraph.LeftColor = colorFormatter.CurrentFontValue;
+            paragraph.Font = colorFormatter.CurrentFontValue;
             paragraph.ForegroundColor = cell.ForegroundColor;
             this.WriteItem(writer, paragraph);
         }
@@ -446,7 +446,7 @@ internal partial class DocxPackageWriter
             }
             writer.WriteEndElement();
         }
-        if (section.TopColor.Parent.Count > 0)
+        if (section.TopColor.Paragraphs.Count > 0)
         {
             string headerPart = this.AddStoryPart(section.TopColor);
             // The relationship id is the 1-based position of the story part in the current part's
@@ -457,7 +457,7 @@ internal partial class DocxPackageWriter
             writer.WriteAttributeString("r", "id", "http://schemas.openxmlformats.org/officeDocument/2006/relationships", string.Format("rId{0}", headerId));
             writer.WriteEndElement();
         }
-        if (section.LeftColor.Parent.Count > 0)
+        if (section.LeftColor.Paragraphs.Count > 0)
         {
             string footerPart = this.AddStoryPart(section.LeftColor);
             int footerId = 1 + hyperlinkTargets[currentPartName].IndexOf(footerPart);
@@ -490,7 +490,7 @@ internal partial class DocxPackageWriter
         writer.WriteAttributeString("w", "footer", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ToTwips(section.BottomColor));
         writer.WriteAttributeString("w", "gutter", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", "0");
         writer.WriteEndElement();
-        if (((RtfBorders)section).Parent > 0f || ((RtfBorders)section).ContainingCell > 0f || ((RtfBorders)section).LeftWidth > 0f || ((RtfBorders)section).IsBlockContainer > 0f)
+        if (((RtfBorders)section).TopWidth > 0f || ((RtfBorders)section).BottomWidth > 0f || ((RtfBorders)section).LeftWidth > 0f || ((RtfBorders)section).RightWidth > 0f)
         {
             this.WriteBorders(writer, "pgBorders", section);
         }
@@ -562,7 +562,7 @@ internal partial class DocxPackageWriter
                         }
                         if (item is Picture2)
                         {
-                            paragraph.BottomColor = ((Picture2)item).LeftWidth;
+                            paragraph.Alignment = ((Picture2)item).LeftWidth;
                         }
                         paragraph.Add(item);
                     }
@@ -624,23 +624,23 @@ internal partial class DocxPackageWriter
     private void WriteCellMargins(XmlWriter writer, string elementName, RtfCell cell)
     {
         // The tcMar element is left out when every margin is zero or negative.
-        if (cell.RightStyle > 0f || cell.HorizontalStyle > 0f || cell.BottomStyle > 0f || cell.VerticalStyle > 0f)
+        if (cell.LeftPadding > 0f || cell.RightPadding > 0f || cell.TopPadding > 0f || cell.BottomPadding > 0f)
         {
             writer.WriteStartElement(elementName, "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
             writer.WriteStartElement("top", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
-            writer.WriteAttributeString("w", "w", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ToTwips(cell.BottomStyle));
+            writer.WriteAttributeString("w", "w", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ToTwips(cell.TopPadding));
             writer.WriteAttributeString("w", "type", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", "dxa");
             writer.WriteEndElement();
             writer.WriteStartElement("left", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
-            writer.WriteAttributeString("w", "w", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ToTwips(cell.RightStyle));
+            writer.WriteAttributeString("w", "w", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ToTwips(cell.LeftPadding));
             writer.WriteAttributeString("w", "type", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", "dxa");
             writer.WriteEndElement();
             writer.WriteStartElement("bottom", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
-            writer.WriteAttributeString("w", "w", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ToTwips(cell.VerticalStyle));
+            writer.WriteAttributeString("w", "w", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ToTwips(cell.BottomPadding));
             writer.WriteAttributeString("w", "type", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", "dxa");
             writer.WriteEndElement();
             writer.WriteStartElement("right", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
-            writer.WriteAttributeString("w", "w", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ToTwips(cell.HorizontalStyle));
+            writer.WriteAttributeString("w", "w", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ToTwips(cell.RightPadding));
             writer.WriteAttributeString("w", "type", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", "dxa");
             writer.WriteEndElement();
             writer.WriteEndElement();

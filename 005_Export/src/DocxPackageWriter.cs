@@ -57,6 +57,8 @@ internal partial class DocxPackageWriter
 	private int imageCounter;
 	private int nextId;
 	private Dictionary<ShapeKind, int> partIndexByKey = new Dictionary<ShapeKind, int>();
+	// Bookmark names in the order met; a name's position is its w:id.
+	private List<String> abs = new List<String>();
 	public DocxPackageWriter(DocumentContext context)
 	{
 		hyperlinkTargets = new Dictionary<String, List<String>>();
@@ -133,7 +135,7 @@ internal partial class DocxPackageWriter
 				using (XmlWriter writer = XmlWriter.Create(stream))
 				{
 
-					this.WriteStylesPart(writer);
+					this.WriteStyles(writer);
 					writer.Flush();
 					// Adding the target here, before the document body is written, places
 					// styles.xml first and so gives it rId3 in the document relationships.
@@ -195,7 +197,7 @@ internal partial class DocxPackageWriter
 
 			// The numbering part and its relationship exist only when the content has a list
 			// table.
-			var listTable = colorFormatter.Content.ListTable;
+			var listTable = colorFormatter.Content.ContainingCell;
 			if (listTable != null)
 			{
 				using (MemoryStream stream = new MemoryStream())
@@ -216,7 +218,7 @@ internal partial class DocxPackageWriter
 				using (XmlWriter writer = XmlWriter.Create(stream))
 				{
 
-					WriteThemePart(writer);
+					WriteTheme(writer);
 					writer.Flush();
 					hyperlinkTargets[currentPartName].Add("theme/theme1.xml");
 					CopyStreamToZipEntry(zip, stream, "word/theme/theme1.xml", 3);
@@ -457,7 +459,7 @@ internal partial class DocxPackageWriter
 			writer.WriteEndElement();
 		}
 		writer.WriteStartElement("description", DocxPackageWriter.DublinCoreElementsNamespace);
-		writer.WriteValue(colorFormatter.ColorPalette.Description);
+		writer.WriteValue(colorFormatter.ColorPalette.Comments);
 		writer.WriteEndElement();
 		writer.WriteStartElement("lastModifiedBy", DocxPackageWriter.CorePropertiesNamespace);
 		writer.WriteValue(colorFormatter.ColorPalette.LastModifiedBy);

@@ -9,7 +9,7 @@ using System.Xml;
 
 internal class DrawingNode : FieldBase, GroupNode, IRtfWritable
 {
-	static int _id = 1024;
+	internal static int _id = 1024;
 
 	int lid;
 	string name;
@@ -308,40 +308,40 @@ internal class DrawingNode : FieldBase, GroupNode, IRtfWritable
 			{
 				foreach (WordShape d in txbxContainer)
 				{
-					switch (d.kind)
+					switch (d.ShapeType)
 					{
 						case ShapeKind.Kind12:
-							using (Pen p = new Pen(d.forecolor, (float)d.Document))
+							using (Pen p = new Pen(d.LineColor, (float)d.Document))
 								g.DrawLine(p, d.ContainingRow, d.ContainingSection, d.ContainingBlock, d.ContainingSpan);
 							break;
 
 						case ShapeKind.Rectangle:
-							if (d.isFilled)
+							if (d.Filled)
 							{
-								Color c = d.backcolor;
-								byte alpha = (byte)(d.fillOpacity / 256);
+								Color c = d.FillColor;
+								byte alpha = (byte)(d.FillOpacity / 256);
 								c = Color.FromArgb(alpha, c.R, c.G, c.B);
 								using (Brush b = new SolidBrush(c))
 									g.FillRectangle(b, d.ContainingRow, d.ContainingSection, d.ContainingBlock - d.ContainingRow, d.ContainingSpan - d.ContainingSection);
 							}
-							if (d.isDrawn)
+							if (d.HasLine)
 							{
-								using (Pen p = new Pen(d.forecolor, (float)d.Document))
+								using (Pen p = new Pen(d.LineColor, (float)d.Document))
 									g.DrawRectangle(p, d.ContainingRow, d.ContainingSection, d.ContainingBlock - d.ContainingRow, d.ContainingSpan - d.ContainingSection);
 							}
 							break;
 						case ShapeKind.Ellipse:
-							if (d.isFilled)
+							if (d.Filled)
 							{
-								Color c = d.backcolor;
-								byte alpha = (byte)(d.fillOpacity / 256);
+								Color c = d.FillColor;
+								byte alpha = (byte)(d.FillOpacity / 256);
 								c = Color.FromArgb(alpha, c.R, c.G, c.B);
 								using (Brush b = new SolidBrush(c))
 									g.FillEllipse(b, d.ContainingRow, d.ContainingSection, d.ContainingBlock - d.ContainingRow, d.ContainingSpan - d.ContainingSection);
 							}
-							if (d.isDrawn)
+							if (d.HasLine)
 							{
-								using (Pen p = new Pen(d.forecolor, (float)d.Document))
+								using (Pen p = new Pen(d.LineColor, (float)d.Document))
 									g.DrawEllipse(p, d.ContainingRow, d.ContainingSection, d.ContainingBlock - d.ContainingRow, d.ContainingSpan - d.ContainingSection);
 							}
 							break;
@@ -349,7 +349,7 @@ internal class DrawingNode : FieldBase, GroupNode, IRtfWritable
 						case ShapeKind.RoundRectangle:
 							{
 								#region rounded rect
-								float round = d.roundSize;
+								float round = d.AdjustValue;
 								PointF[] pts = new PointF[]
 						{
 							new PointF(d.ContainingRow + round, d.ContainingSection),
@@ -363,17 +363,17 @@ internal class DrawingNode : FieldBase, GroupNode, IRtfWritable
 						};
 								GraphicsPath p = new GraphicsPath();
 								p.AddClosedCurve(pts);
-								if (d.isFilled)
+								if (d.Filled)
 								{
-									Color c = d.backcolor;
-									byte alpha = (byte)(d.fillOpacity / 256);
+									Color c = d.FillColor;
+									byte alpha = (byte)(d.FillOpacity / 256);
 									c = Color.FromArgb(alpha, c.R, c.G, c.B);
 									using (Brush b = new SolidBrush(c))
 										g.FillPath(b, p);
 								}
-								if (d.isDrawn)
+								if (d.HasLine)
 								{
-									using (Pen pn = new Pen(d.forecolor, (float)d.Document))
+									using (Pen pn = new Pen(d.LineColor, (float)d.Document))
 										g.DrawPath(pn, p);
 								}
 								#endregion
@@ -415,14 +415,14 @@ internal class DrawingNode : FieldBase, GroupNode, IRtfWritable
 				isPatriarch = true,
 				isRoot = true,
 				isContainer = true,
-				isDrawn = false,
+				HasLine = false,
 				isChild = false
 			};
 			this.txbxContainer.Add(root);
 		}
 		// no border for text boxes and pictures
-		if (s.kind == ShapeKind.TextBox || s.kind == ShapeKind.PictureFrame)
-			s.isDrawn = false;
+		if (s.ShapeType == ShapeKind.TextBox || s.ShapeType == ShapeKind.PictureFrame)
+			s.HasLine = false;
 		this.txbxContainer.Add(s);
 		return s;
 	}
@@ -499,7 +499,7 @@ internal class DrawingNode : FieldBase, GroupNode, IRtfWritable
 
 		if (s != null)
 		{
-			if (!s.coordUsed.IsEmpty)
+			if (!s.Bounds.IsEmpty)
 			{
 				left = s.ContainingRow;
 				top = s.ContainingSection;
@@ -520,20 +520,20 @@ internal class DrawingNode : FieldBase, GroupNode, IRtfWritable
 		}
 		for (int j = 0; j < txbxContainer.Count; j++)
 		{
-			if (txbxContainer[j].kind == ShapeKind.NotPrimitive
-					&& txbxContainer[j].geoType == 0
-					&& txbxContainer[j].CoordMatch(left, top, right, bottom))
+			if (txbxContainer[j].ShapeType == ShapeKind.NotPrimitive
+					&& txbxContainer[j].ShapePath == 0
+					&& txbxContainer[j].MatchesBounds(left, top, right, bottom))
 			{
 				if (s != null)
 				{
 					WordShape found = txbxContainer[j];
 					found.Document = Math.Max(found.Document, s.Document);
-					if (s.forecolor.A > 0)
-						found.forecolor = s.forecolor;
-					if (s.backcolor.A > 0)
-						found.backcolor = s.backcolor;
-					if (s.fillObject != null)
-						found.fillObject = s.fillObject;
+					if (s.LineColor.A > 0)
+						found.LineColor = s.LineColor;
+					if (s.FillColor.A > 0)
+						found.FillColor = s.FillColor;
+					if (s.FillImage != null)
+						found.FillImage = s.FillImage;
 					if (s.dashPattern.Length > 0)
 						found.dashPattern = s.dashPattern;
 				}
@@ -548,9 +548,9 @@ internal class DrawingNode : FieldBase, GroupNode, IRtfWritable
 		s.ContainingSection = top;
 		s.ContainingBlock = right;
 		s.ContainingSpan = bottom;
-		s.coordH = bottom - top;
-		s.coordW = right - left;
-		s.fFlags = (short)4;
+		s.GeoBottom = bottom - top;
+		s.GeoRight = right - left;
+		s.ShapePath = (short)4;
 		return s;
 	}
 
@@ -602,8 +602,8 @@ internal class DrawingNode : FieldBase, GroupNode, IRtfWritable
 			vertices[i, 0] = (int)Math.Round((pts[i].X - s.ContainingRow) * 20f);
 			vertices[i, 1] = (int)Math.Round((pts[i].Y - s.ContainingSection) * 20f);
 		}
-		s.vertices = vertices;
-		s.segmentInfo = info;
+		s.Vertices = vertices;
+		s.SegmentInfo = info;
 	}
 
 	private WordShape BuildPath(PointF[] pts, bool closed, bool curved)
@@ -748,13 +748,13 @@ internal class DrawingNode : FieldBase, GroupNode, IRtfWritable
 		for (int i = 0; i < txbxContainer.Count; i++)
 		{
 			d = txbxContainer[i];
-			if (d.kind == ShapeKind.Kind12 && d.BoundsMatch(bounds) && d.flipH == flipX && d.flipV == flipY)
+			if (d.ShapeType == ShapeKind.Kind12 && d.MatchesBounds(bounds) && d.FlipH == flipX && d.FlipV == flipY)
 				return d;
 		}
 		d = CreateElement(ShapeKind.Kind12);
-		d.flipH = flipX;
-		d.flipV = flipY;
-		d.coordUsed = bounds;
+		d.FlipH = flipX;
+		d.FlipV = flipY;
+		d.Bounds = bounds;
 		return d;
 	}
 
@@ -764,11 +764,11 @@ internal class DrawingNode : FieldBase, GroupNode, IRtfWritable
 		for (int i = 0; i < txbxContainer.Count; i++)
 		{
 			d = txbxContainer[i];
-			if (d.kind == ShapeKind.Rectangle && d.BoundsMatch(rect))
+			if (d.ShapeType == ShapeKind.Rectangle && d.MatchesBounds(rect))
 				return d;
 		}
 		d = CreateElement(ShapeKind.Rectangle);
-		d.coordUsed = rect;
+		d.Bounds = rect;
 		return d;
 	}
 
@@ -778,12 +778,12 @@ internal class DrawingNode : FieldBase, GroupNode, IRtfWritable
 		for (int i = 0; i < txbxContainer.Count; i++)
 		{
 			d = txbxContainer[i];
-			if (d.kind == ShapeKind.RoundRectangle && d.BoundsMatch(rect))
+			if (d.ShapeType == ShapeKind.RoundRectangle && d.MatchesBounds(rect))
 				return d;
 		}
 		d = CreateElement(ShapeKind.RoundRectangle);
-		d.coordUsed = rect;
-		d.roundSize = round;
+		d.Bounds = rect;
+		d.AdjustValue = round;
 		return d;
 	}
 
@@ -793,11 +793,11 @@ internal class DrawingNode : FieldBase, GroupNode, IRtfWritable
 		for (int i = 0; i < txbxContainer.Count; i++)
 		{
 			d = txbxContainer[i];
-			if (d.kind == ShapeKind.Ellipse && d.BoundsMatch(rect))
+			if (d.ShapeType == ShapeKind.Ellipse && d.MatchesBounds(rect))
 				return d;
 		}
 		d = CreateElement(ShapeKind.Ellipse);
-		d.coordUsed = rect;
+		d.Bounds = rect;
 		return d;
 	}
 
@@ -807,15 +807,15 @@ internal class DrawingNode : FieldBase, GroupNode, IRtfWritable
 		for (int i = 0; i < txbxContainer.Count; i++)
 		{
 			d = txbxContainer[i];
-			if (d.kind == ShapeKind.TextBox && d.BoundsMatch(rect))
+			if (d.ShapeType == ShapeKind.TextBox && d.MatchesBounds(rect))
 			{
 				if (clear)
-					((RtfShape)d.textBody).Content.Clear();
+					((RtfShape)d.Element).Content.Clear();
 				return d;
 			}
 		}
 		d = CreateElement(ShapeKind.TextBox);
-		d.coordUsed = rect;
+		d.Bounds = rect;
 		return d;
 	}
 
@@ -825,11 +825,11 @@ internal class DrawingNode : FieldBase, GroupNode, IRtfWritable
 		for (int i = 0; i < txbxContainer.Count; i++)
 		{
 			d = txbxContainer[i];
-			if (d.kind == ShapeKind.PictureFrame && d.picture != null && d.BoundsMatch(rect))
+			if (d.ShapeType == ShapeKind.PictureFrame && d.Picture != null && d.MatchesBounds(rect))
 				return d;
 		}
 		d = CreateElement(ShapeKind.PictureFrame);
-		d.coordUsed = rect;
+		d.Bounds = rect;
 		return d;
 	}
 	#endregion

@@ -11,7 +11,7 @@ using System.Drawing.Drawing2D;
 internal class ImageElement : RtfShape
 {
     private Image _image;
-    private Border _format;
+    private FillSettings _format;
     private float _halignRatio;
     private float _valignRatio;
     private float _cropLeft;
@@ -201,7 +201,7 @@ internal class ImageElement : RtfShape
             _image = value;
         }
     }
-    public Border Fill2
+    public FillSettings Fill2
     {
         get
         {
@@ -298,7 +298,7 @@ internal class ImageElement : RtfShape
     {
         get
         {
-            return ShapeKind.Picture;
+            return ShapeKind.bx;
         }
     }
     internal override ElementCategory Category

@@ -27,18 +27,18 @@ internal class ListStyle : Style2 {
 				case "langfenp":
 					break;
 				case "ls":
-					if (this.StyleNumber == -1) {
-						this.StyleNumber = word.Value;
+					if (this.ContainingRow == -1) {
+						this.ContainingRow = word.Value;
 					}
 					break;
 				case "langnp":
 					var culture = DocumentContext.GetCultureByLcid(word.Value);
 					if (culture != this.Document.Culture) {
-						this.Culture = culture;
+						this.ContainingParagraph = culture;
 					}
 					break;
 				case "snext":
-					this.NextStyleNumber = word.Value;
+					this.ContainingBlock = word.Value;
 					break;
 				default:
 					WordDocument.SkipUnknown(reader);
@@ -75,7 +75,7 @@ internal class ListStyle : Style2 {
 
 	internal override void WriteRtf(RtfWriter writer) {
 		writer.OpenIgnorableGroup();
-		writer.WriteControlWord(this.StyleKind, this.StyleNumber);
+		writer.WriteControlWord(this.StyleKind, this.ContainingRow);
 		writer.WriteSeparator();
 		writer.WriteText(this.Name, true, false);
 		writer.WriteDelimiter();

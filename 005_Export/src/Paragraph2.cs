@@ -25,6 +25,12 @@ class Paragraph2: RtfShading, C1.C1Word.Objects.IRtfContent, System.Collections.
     System.Collections.Generic.List<float> tabStops;
     float layoutValue;
     int index = -1;
+    ParagraphStyle du;
+    // Highlight of the paragraph's text, and how a drawn string is laid out in its frame.
+    internal System.Drawing.Color ak { get; set; }
+    internal bool Clipped { get; set; }
+    internal bool NoWrap { get; set; }
+    internal bool WordWrap => !this.NoWrap;
     public Paragraph2()
     {
         this.content = new ContentCollection(this);
@@ -318,7 +324,7 @@ class Paragraph2: RtfShading, C1.C1Word.Objects.IRtfContent, System.Collections.
             {
                 if (item is TextRun)
                 {
-                    text.Append(((TextRun)item).a);
+                    text.Append(((TextRun)item).Parent);
                 }
                 else
                 {
@@ -371,7 +377,7 @@ class Paragraph2: RtfShading, C1.C1Word.Objects.IRtfContent, System.Collections.
             foreach (var item in this.content)
             {
                 TextRun run = ((RtfNode)(object)item) as TextRun;
-                if (run == null || run.a != "")
+                if (run == null || run.Parent != "")
                 {
                     return false;
                 }
@@ -390,11 +396,11 @@ class Paragraph2: RtfShading, C1.C1Word.Objects.IRtfContent, System.Collections.
                 TextRun run = ((RtfNode)(object)item) as TextRun;
                 if (run != null)
                 {
-                    if (culture != documentCulture && culture != run.c)
+                    if (culture != documentCulture && culture != run.IsBlockContainer)
                     {
                         return documentCulture;
                     }
-                    culture = run.c;
+                    culture = run.IsBlockContainer;
                 }
             }
             return culture;
@@ -431,11 +437,11 @@ class Paragraph2: RtfShading, C1.C1Word.Objects.IRtfContent, System.Collections.
         ContentCollection contents;
         if (this.ContainingRow != null)
         {
-            System.Collections.Generic.List<ListItem> items = this.ContainingRow.i.GetParagraphsUntil(this, true);
+            System.Collections.Generic.List<ListItem> items = this.ContainingRow.Contents.GetParagraphsUntil(this, true);
             if (items.Count == 1)
             {
-                level = items[0].b;
-                listId = items[0].a;
+                level = items[0].LeftWidth;
+                listId = items[0].Parent;
                 return true;
             }
         }
@@ -447,23 +453,23 @@ class Paragraph2: RtfShading, C1.C1Word.Objects.IRtfContent, System.Collections.
             {
                 if (listId < 0 && level < 0)
                 {
-                    listId = item.a;
-                    format = item.d;
-                    level = item.b;
+                    listId = item.Parent;
+                    format = item.ContainingCell;
+                    level = item.LeftWidth;
                     found = true;
                 }
-                else if (listId > 0 && item.a <= 0 && item.b <= 0)
+                else if (listId > 0 && item.Parent <= 0 && item.LeftWidth <= 0)
                 {
-                    item.a = listId;
-                    item.b = level;
+                    item.Parent = listId;
+                    item.LeftWidth = level;
                 }
                 else
                 {
-                    if (format < item.d && level == item.b)
+                    if (format < item.ContainingCell && level == item.LeftWidth)
                     {
-                        item.b = level + 1;
+                        item.LeftWidth = level + 1;
                     }
-                    if (listId != item.a || level != item.b)
+                    if (listId != item.Parent || level != item.LeftWidth)
                     {
                         found = false;
                     }
@@ -687,11 +693,11 @@ class Paragraph2: RtfShading, C1.C1Word.Objects.IRtfContent, System.Collections.
             writer.f("");
             if (this.FindListPosition(out int listId, out int level))
             {
-                ListTable lists = this.Document.Content.d;
+                ListTable lists = this.Document.Content.ContainingCell;
                 ListDefinition definition = lists != null && lists.Count > 0 ? lists[0] as ListDefinition : null;
                 if (level >= 0 && level < definition.Count)
                 {
-                    definition[level].j.d(writer);
+                    definition[level].IsInline.WriteFormatting(writer);
                 }
             }
             else
@@ -745,13 +751,13 @@ class Paragraph2: RtfShading, C1.C1Word.Objects.IRtfContent, System.Collections.
         {
             if (cell != null)
             {
-                int count = cell.o.Count;
-                if ((count <= 0 || cell.o[count - 1] != this) && !(this.content.Current is TextRun && ((TextRun)this.content.Current).a == ""))
+                int count = cell.Paragraphs.Count;
+                if ((count <= 0 || cell.Paragraphs[count - 1] != this) && !(this.content.Current is TextRun && ((TextRun)this.content.Current).Parent == ""))
                 {
                     writer.f("par");
                 }
             }
-            else if (!(this.content.Current is TextRun && ((TextRun)this.content.Current).a == ""))
+            else if (!(this.content.Current is TextRun && ((TextRun)this.content.Current).Parent == ""))
             {
                 writer.f("par");
             }
@@ -821,7 +827,7 @@ class Paragraph2: RtfShading, C1.C1Word.Objects.IRtfContent, System.Collections.
         writer.i("langfe", culture.TextInfo.LCID);
         if (this.font != null)
         {
-            int fontIndex = this.Document.Content.e.d(this.font);
+            int fontIndex = this.Document.Content.ContainingParagraph.GetFontIndex(this.font);
             writer.f("loch");
             writer.i("af", fontIndex);
             writer.f("hich");
@@ -876,10 +882,10 @@ class Paragraph2: RtfShading, C1.C1Word.Objects.IRtfContent, System.Collections.
     {
         this.content.RegisterColors(context);
         base.RegisterColors(context);
-        if (this.du != null && !string.IsNullOrEmpty(this.du.Name) && !context.Content.g.b(this.du))
+        if (this.du != null && !string.IsNullOrEmpty(this.du.Name) && !context.Content.ContainingSection.Contains(this.du))
         {
             this.du.RegisterColors(context);
-            context.Content.g.Add(this.du);
+            context.Content.ContainingSection.Add(this.du);
         }
         if (this.font != null)
         {

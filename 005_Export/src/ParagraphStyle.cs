@@ -2,6 +2,8 @@ using System.IO;
 using System.Xml;
 
 internal class ParagraphStyle : Style2 {
+	internal Paragraph2 Paragraph { get; private set; }
+
 	public ParagraphStyle() {
 		this.Initialize();
 	}
@@ -22,7 +24,7 @@ internal class ParagraphStyle : Style2 {
 
 	public virtual Paragraph2 ChildStyles => this.Paragraph;
 
-	public virtual TextRun Formatting => (TextRun)this.Paragraph.Items[0];
+	public virtual TextRun Formatting => (TextRun)this.Paragraph.Contents[0];
 
 	internal override string StyleKind => "s";
 
@@ -43,18 +45,18 @@ internal class ParagraphStyle : Style2 {
 				case "langfenp":
 					break;
 				case "s":
-					if (this.StyleNumber == -1) {
-						this.StyleNumber = word.Value;
+					if (this.ContainingRow == -1) {
+						this.ContainingRow = word.Value;
 					}
 					break;
 				case "langnp":
 					var culture = DocumentContext.GetCultureByLcid(word.Value);
 					if (culture != this.Document.Culture) {
-						this.Culture = culture;
+						this.ContainingParagraph = culture;
 					}
 					break;
 				case "snext":
-					this.NextStyleNumber = word.Value;
+					this.ContainingBlock = word.Value;
 					break;
 				default:
 					if (!this.ChildStyles.ReadProperty(reader) && !this.Formatting.TryApplyProperty(reader)) {
@@ -90,13 +92,13 @@ internal class ParagraphStyle : Style2 {
 
 	internal override void WriteRtf(RtfWriter writer) {
 		writer.OpenGroup();
-		if (this.StyleNumber > 0) {
-			writer.WriteControlWord(this.StyleKind, this.StyleNumber);
+		if (this.ContainingRow > 0) {
+			writer.WriteControlWord(this.StyleKind, this.ContainingRow);
 		}
 
 		this.WriteBody(writer);
 		writer.WriteSeparator();
-		writer.WriteControlWord("snext", this.NextStyleNumber);
+		writer.WriteControlWord("snext", this.ContainingBlock);
 		writer.WriteText(base.Name, true, false);
 		writer.WriteDelimiter();
 		writer.CloseGroup();
@@ -111,8 +113,8 @@ internal class ParagraphStyle : Style2 {
 	}
 
 	internal void WriteCommon(RtfWriter writer) {
-		if (this.StyleNumber > 0) {
-			writer.WriteControlWord(this.StyleKind, this.StyleNumber);
+		if (this.ContainingRow > 0) {
+			writer.WriteControlWord(this.StyleKind, this.ContainingRow);
 		}
 
 		this.WriteBody(writer);

@@ -2,7 +2,7 @@ using System.Drawing;
 using System.Drawing.Drawing2D;
 
 /// <summary>
-/// Element set by two points that reports the Line shape kind; the default constructor passes -1
+/// Element set by two points that reports ShapeKind.bb; the default constructor passes -1
 /// for the second point's coordinates.
 /// </summary>
 internal class PointPairAlpha : RtfShape
@@ -29,7 +29,7 @@ internal class PointPairAlpha : RtfShape
     {
         get
         {
-            return ShapeKind.Line;
+            return ShapeKind.bb;
         }
     }
     internal override ElementCategory Category

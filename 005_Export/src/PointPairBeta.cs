@@ -2,7 +2,7 @@ using System.Drawing;
 using System.Drawing.Drawing2D;
 
 /// <summary>
-/// Element set by two points that reports the Rectangle shape kind; the default constructor passes
+/// Element set by two points that reports ShapeKind.bc; the default constructor passes
 /// -1 for the second point's coordinates.
 /// </summary>
 internal class PointPairBeta : RtfShape
@@ -29,7 +29,7 @@ internal class PointPairBeta : RtfShape
     {
         get
         {
-            return ShapeKind.Rectangle;
+            return ShapeKind.bc;
         }
     }
     internal override ElementCategory Category

@@ -3,7 +3,7 @@ using System.Drawing;
 using System.Drawing.Drawing2D;
 
 /// <summary>
-/// Element set by two points that reports the Arc shape kind; the default constructor passes -1 for
+/// Element set by two points that reports ShapeKind.de; the default constructor passes -1 for
 /// the second point's coordinates.
 /// </summary>
 internal class PointPairDelta : RtfShape
@@ -30,7 +30,7 @@ internal class PointPairDelta : RtfShape
     {
         get
         {
-            return ShapeKind.Arc;
+            return ShapeKind.de;
         }
     }
     internal override ElementCategory Category

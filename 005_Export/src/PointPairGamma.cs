@@ -2,7 +2,7 @@ using System.Drawing;
 using System.Drawing.Drawing2D;
 
 /// <summary>
-/// Element set by two points that reports the Ellipse shape kind; the default constructor passes -1
+/// Element set by two points that reports ShapeKind.dd; the default constructor passes -1
 /// for the second point's coordinates.
 /// </summary>
 internal class PointPairGamma : RtfShape
@@ -29,7 +29,7 @@ internal class PointPairGamma : RtfShape
     {
         get
         {
-            return ShapeKind.Ellipse;
+            return ShapeKind.dd;
         }
     }
     internal override ElementCategory Category

@@ -45,7 +45,7 @@ internal class RtfCell : AlignedItem
 	{
 		get
 		{
-			return Row.Cells.IndexOf(this);
+			return Row.ContainingSection.IndexOf(this);
 		}
 	}
 
@@ -77,17 +77,17 @@ internal class RtfCell : AlignedItem
 			if (this.m_merged != null)
 				return 0;
 
-			float nHeight = this.Row.Height;
+			float nHeight = this.Row.LeftWidth;
 			if (this.RowSpan <= 1)
 				return nHeight;
 
-			int nRowIndex = this.Row.Index;
+			int nRowIndex = this.Row.Parent;
 			Table2 table = this.Table;
 			for (int iRow = 1; iRow < this.RowSpan; ++iRow)
 			{
-				RtfRow nextRow = table.Rows[nRowIndex + iRow];
+				RtfRow nextRow = table.ContainingRow[nRowIndex + iRow];
 				nHeight += nextRow.VerticalSpacing;
-				nHeight += nextRow.Height;
+				nHeight += nextRow.LeftWidth;
 				nHeight += nextRow.VerticalPadding;
 			}
 			return nHeight;
@@ -111,7 +111,7 @@ internal class RtfCell : AlignedItem
 			float nWidth = this.m_nWidth;
 			for (int iCol = 1; iCol < this.ColSpan; ++iCol)
 			{
-				RtfCell nextCell = row.Cells[nColIndex + iCol];
+				RtfCell nextCell = row.ContainingSection[nColIndex + iCol];
 				nWidth += row.HorizontalSpacing;
 				nWidth += nextCell.m_nWidth;
 				nWidth += row.HorizontalPadding;
@@ -286,7 +286,7 @@ internal class RtfCell : AlignedItem
 	{
 		get
 		{
-			return this.Parent.Parent as RtfRow;
+			return ((RtfNode)this).Parent.Parent as RtfRow;
 		}
 	}
 
@@ -296,7 +296,7 @@ internal class RtfCell : AlignedItem
 		{
 			RtfRow nRow = this.Row;
 			if (nRow == null) return null;
-			return nRow.Parent.Parent as Table2;
+			return ((RtfNode)nRow).Parent.Parent as Table2;
 		}
 	}
 
@@ -360,7 +360,7 @@ internal class RtfCell : AlignedItem
 		down = Math.Max(1, down);
 		across = Math.Max(1, across);
 
-		int rowIndex = Row.Index;
+		int rowIndex = Row.Parent;
 		int colIndex = Index;
 
 		if (IsMerged)
@@ -389,14 +389,14 @@ internal class RtfCell : AlignedItem
 					continue;
 				}
 				RtfCell fake = Table[rowIndex + nRow, colIndex + nCol];
-				RtfRow row = Table.Rows[rowIndex + nRow];
+				RtfRow row = Table.ContainingRow[rowIndex + nRow];
 				if (bCreateCells)
 				{
 					if (null == fake || fake.IsMainMerged)
 					{
-						fake = new RtfCell(row.Cells);
+						fake = new RtfCell(row.ContainingSection);
 						fake.StoredWidth = 0;
-						row.Cells.InsertItem(colIndex + nCol, fake);
+						row.ContainingSection.InsertItem(colIndex + nCol, fake);
 					}
 				}
 				MergeCell(fake, 0 != nCol, 0 != nRow);
@@ -458,7 +458,7 @@ internal class RtfCell : AlignedItem
 	{
 		int nColIndex = Index;
 		RtfRow row = Row;
-		float left = nColIndex == 0 ? row.Left : row.Cells[nColIndex - 1].m_nRight;
+		float left = nColIndex == 0 ? row.IsBlockContainer : row.ContainingSection[nColIndex - 1].m_nRight;
 		return m_nRight - left - row.HorizontalSpacing - LeftWidth - RightWidth - row.HorizontalPadding;
 	}
 
@@ -498,7 +498,7 @@ internal class RtfCell : AlignedItem
 								{
 									if (Row != null)
 									{
-										++Row.CellsRead;
+										++Row.TopStyle;
 									}
 									return;
 								}
@@ -518,7 +518,7 @@ internal class RtfCell : AlignedItem
 								}
 							case "field":
 								{
-									FieldBase tmp = FieldBase.ReadField(r, this.Paragraphs.Parent);
+									FieldBase tmp = FieldBase.ReadField(r, this.Paragraphs);
 									if (tmp == null) break;
 									this.Paragraphs.Add(tmp);
 									break;
@@ -564,7 +564,7 @@ internal class RtfCell : AlignedItem
 
 				tmp.ReadRtf(r);
 
-				int nestingLevel = this.Table.NestingLevel;
+				int nestingLevel = this.Table.BottomColor;
 
 				if (tmp.NestingLevel > nestingLevel)
 				{
@@ -583,7 +583,7 @@ internal class RtfCell : AlignedItem
 				else
 				{
 					// dequeue from paragraph
-					foreach (RtfNode c in tmp.Runs)
+					foreach (RtfNode c in tmp.Contents)
 						this.Paragraphs.Add(c);
 				}
 
@@ -602,7 +602,7 @@ internal class RtfCell : AlignedItem
 				w.WriteKeyword("pard");
 				w.WriteKeyword("intbl");
 				w.WriteKeyword("");
-				switch (TextAlignment)
+				switch (Parent)
 				{
 					case ContentAlignment.TopLeft:
 					case ContentAlignment.MiddleLeft:
@@ -687,53 +687,53 @@ internal class RtfCell : AlignedItem
 					m_mergeKind = CellMergeType.VerticalMerged;
 					return true;
 				case "clvertalt":
-					switch (TextAlignment)
+					switch (Parent)
 					{
 						case ContentAlignment.MiddleLeft:
 						case ContentAlignment.BottomLeft:
-							TextAlignment = ContentAlignment.TopLeft;
+							Parent = ContentAlignment.TopLeft;
 							break;
 						case ContentAlignment.MiddleCenter:
 						case ContentAlignment.BottomCenter:
-							TextAlignment = ContentAlignment.TopCenter;
+							Parent = ContentAlignment.TopCenter;
 							break;
 						case ContentAlignment.MiddleRight:
 						case ContentAlignment.BottomRight:
-							TextAlignment = ContentAlignment.TopRight;
+							Parent = ContentAlignment.TopRight;
 							break;
 					}
 					return true;
 				case "clvertalc":
-					switch (TextAlignment)
+					switch (Parent)
 					{
 						case ContentAlignment.TopLeft:
 						case ContentAlignment.BottomLeft:
-							TextAlignment = ContentAlignment.MiddleLeft;
+							Parent = ContentAlignment.MiddleLeft;
 							break;
 						case ContentAlignment.TopCenter:
 						case ContentAlignment.BottomCenter:
-							TextAlignment = ContentAlignment.MiddleCenter;
+							Parent = ContentAlignment.MiddleCenter;
 							break;
 						case ContentAlignment.TopRight:
 						case ContentAlignment.BottomRight:
-							TextAlignment = ContentAlignment.MiddleRight;
+							Parent = ContentAlignment.MiddleRight;
 							break;
 					}
 					return true;
 				case "clvertalb":
-					switch (TextAlignment)
+					switch (Parent)
 					{
 						case ContentAlignment.TopLeft:
 						case ContentAlignment.MiddleLeft:
-							TextAlignment = ContentAlignment.BottomLeft;
+							Parent = ContentAlignment.BottomLeft;
 							break;
 						case ContentAlignment.TopCenter:
 						case ContentAlignment.MiddleCenter:
-							TextAlignment = ContentAlignment.BottomCenter;
+							Parent = ContentAlignment.BottomCenter;
 							break;
 						case ContentAlignment.TopRight:
 						case ContentAlignment.MiddleRight:
-							TextAlignment = ContentAlignment.BottomRight;
+							Parent = ContentAlignment.BottomRight;
 							break;
 					}
 					return true;
@@ -816,10 +816,10 @@ internal class RtfCell : AlignedItem
 
 	internal override void WriteRtf(RtfWriter w)
 	{
-		int iRow = Row.Index;
+		int iRow = Row.Parent;
 		int iCol = Index;
-		int iRowMax = Table.Rows.Count - 1;
-		int iColMax = Row.Cells.Count - 1;
+		int iRowMax = Table.ContainingRow.Count - 1;
+		int iColMax = Row.ContainingSection.Count - 1;
 
 		switch (MergeType)
 		{
@@ -839,7 +839,7 @@ internal class RtfCell : AlignedItem
 				break;
 		}
 
-		switch (TextAlignment)
+		switch (Parent)
 		{
 			case ContentAlignment.TopLeft:
 			case ContentAlignment.TopCenter:
@@ -866,9 +866,9 @@ internal class RtfCell : AlignedItem
 		BorderedFrame borders;
 
 		Table2 table = this.Table;
-		BorderedFrame tableBorder = table.TableStyle != null ? table.TableStyle.CellFrame : null;
+		BorderedFrame tableBorder = table.ContainingBlock != null ? table.ContainingBlock.Cell : null;
 		if (tableBorder != null && !tableBorder.HasAnyBorder)
-			tableBorder = table.TableStyle.TableFrame;
+			tableBorder = table.ContainingBlock.Grid;
 
 		if (TopWidth < 0)
 		{
@@ -1002,34 +1002,34 @@ internal class RtfCell : AlignedItem
 			this.WriteBorder(w, bWidth, bgColor, bStyle);
 		}
 
-		if (HasDiagonalDown)
+		if (HasGlBorder)
 			borders = this;
-		else if (Row.HasDiagonalDown)
+		else if (Row.HasGlBorder)
 			borders = Row;
 		else
-			borders = table.HasDiagonalDown ? table : tableBorder;
+			borders = table.HasGlBorder ? table : tableBorder;
 
-		if (borders != null && borders.DiagonalDownWidth > 0 && borders.DiagonalDownStyle != BorderStyle.Nil)
+		if (borders != null && borders.GlBorderWidth > 0 && borders.GlBorderStyle != BorderStyle.Nil)
 		{
-			bgColor = borders.DiagonalDownColor;
-			bStyle = borders.DiagonalDownStyle;
-			bWidth = borders.DiagonalDownWidth;
+			bgColor = borders.GlBorderColor;
+			bStyle = borders.GlBorderStyle;
+			bWidth = borders.GlBorderWidth;
 			w.WriteKeyword("");
 			this.WriteBorder(w, bWidth, bgColor, bStyle);
 		}
 
-		if (HasDiagonalUp)
+		if (HasGrBorder)
 			borders = this;
-		else if (Row.HasDiagonalUp)
+		else if (Row.HasGrBorder)
 			borders = Row;
 		else
-			borders = table.HasDiagonalUp ? table : tableBorder;
+			borders = table.HasGrBorder ? table : tableBorder;
 
-		if (borders != null && borders.DiagonalUpWidth > 0 && borders.DiagonalUpStyle != BorderStyle.Nil)
+		if (borders != null && borders.GrBorderWidth > 0 && borders.GrBorderStyle != BorderStyle.Nil)
 		{
-			bgColor = borders.DiagonalUpColor;
-			bStyle = borders.DiagonalUpStyle;
-			bWidth = borders.DiagonalUpWidth;
+			bgColor = borders.GrBorderColor;
+			bStyle = borders.GrBorderStyle;
+			bWidth = borders.GrBorderWidth;
 			w.WriteKeyword("");
 			this.WriteBorder(w, bWidth, bgColor, bStyle);
 		}
@@ -1183,7 +1183,7 @@ internal class RtfCell : AlignedItem
 	{
 		if (this.IsMerged)
 		{
-			int rowIndex = Row.Index;
+			int rowIndex = Row.Parent;
 			int colIndex = Index;
 			for (int nRow = 0; nRow < RowSpan; ++nRow)
 			{

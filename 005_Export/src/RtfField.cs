@@ -856,7 +856,7 @@ internal class HyperlinkField : FieldBase, IFieldHost, IRtfContent, IEnumerable,
     {
       TextRun run = (TextRun)node;
       if(_underline != UnderlineStyle.None)
-        run.Underline = _underline;
+        run.ContainingCell = _underline;
       if(!ThemeColor.IsTransparent(_foreColor))
         run.ForeColor = _foreColor;
       if(!ThemeColor.IsTransparent(_backColor))
@@ -865,7 +865,7 @@ internal class HyperlinkField : FieldBase, IFieldHost, IRtfContent, IEnumerable,
     }
     if(node is Paragraph2)
     {
-      foreach(RtfNode c in ((Paragraph2)node).Runs)
+      foreach(RtfNode c in ((Paragraph2)node).Contents)
         ApplyLinkStyle(c);
     }
     if(node is RtfObjectCollection)

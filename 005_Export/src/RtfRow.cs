@@ -218,6 +218,30 @@ class RtfRow : AlignedItem
         set { _maxWidth = Math.Max(_maxWidth, value); }
     }
 
+    /// <summary>
+    /// Space that the row keeps beside and between its cells, left and right or top and bottom
+    /// together; merged cells take it into their size. Rows hold no top or bottom padding.
+    /// </summary>
+    internal float HorizontalSpacing
+    {
+        get { return _spacingLeft + _spacingRight; }
+    }
+
+    internal float VerticalSpacing
+    {
+        get { return _spacingTop + _spacingBottom; }
+    }
+
+    internal float HorizontalPadding
+    {
+        get { return _paddingLeft + _paddingRight; }
+    }
+
+    internal float VerticalPadding
+    {
+        get { return 0f; }
+    }
+
     #endregion
 
     #region ** data reading
@@ -240,9 +264,9 @@ class RtfRow : AlignedItem
                 case "trftsWidthB":
                     return true;
                 case "ts":
-                    Style2 prop = reader.Context.Content.Styles.Find("ts", num.Value);
+                    Style2 prop = reader.Context.Content.ContainingSection.FindStyle("ts", num.Value);
                     DocumentContext.ThrowIfNotRtf(prop != null && prop is TableStyle);
-                    Style = (TableStyle)prop;
+                    HorizontalColor.ContainingBlock = (TableStyle)prop;
                     return true;
                 case "trpaddfl":
                 case "trpaddfr":
@@ -488,60 +512,60 @@ class RtfRow : AlignedItem
         }
 
         int lastRowIndex = -1;
-        BorderedFrame styleBorders = HorizontalColor.ContainingBlock != null ? HorizontalColor.ContainingBlock.Name : null;
+        BorderedFrame styleBorders = HorizontalColor.ContainingBlock != null ? HorizontalColor.ContainingBlock.Cell : null;
         if (styleBorders != null && !styleBorders.HasAnyBorder)
         {
-            styleBorders = HorizontalColor.ContainingBlock.Parent;
+            styleBorders = HorizontalColor.ContainingBlock.Grid;
             lastRowIndex = HorizontalColor.ContainingRow.Count - 1;
         }
 
         BorderedFrame border = HasTopBorder || HorizontalColor.HasTopBorder ? BorderSource(HasTopBorder) : cellIndex == 0 ? styleBorders : null;
-        if (border != null && ((RtfBorders)border).Parent > 0 && border.TopStyle != BorderStyle.None)
+        if (border != null && ((RtfBorders)border).TopWidth > 0 && border.TopStyle != BorderStyle.None)
         {
             writer.WriteKeyword(@"");
-            WriteBorder(writer, ((RtfBorders)border).Parent, border.TopColor, border.TopStyle);
+            WriteBorder(writer, ((RtfBorders)border).TopWidth, border.TopColor, border.TopStyle);
         }
-        border = Document || HorizontalColor.Document ? BorderSource(Document) : styleBorders;
+        border = HasLeftBorder || HorizontalColor.HasLeftBorder ? BorderSource(HasLeftBorder) : styleBorders;
         if (border != null && ((RtfBorders)border).LeftWidth > 0 && ((RtfBorders)border).LeftStyle != BorderStyle.None)
         {
             writer.WriteKeyword(@"");
             WriteBorder(writer, ((RtfBorders)border).LeftWidth, border.LeftColor, ((RtfBorders)border).LeftStyle);
         }
         border = HasRightBorder || HorizontalColor.HasRightBorder ? BorderSource(HasRightBorder) : styleBorders;
-        if (border != null && ((RtfBorders)border).IsBlockContainer > 0 && ((RtfBorders)border).RightStyle != BorderStyle.None)
+        if (border != null && ((RtfBorders)border).RightWidth > 0 && ((RtfBorders)border).RightStyle != BorderStyle.None)
         {
             writer.WriteKeyword(@"");
-            WriteBorder(writer, ((RtfBorders)border).IsBlockContainer, border.RightColor, ((RtfBorders)border).RightStyle);
+            WriteBorder(writer, ((RtfBorders)border).RightWidth, border.RightColor, ((RtfBorders)border).RightStyle);
         }
         border = HasBottomBorder || HorizontalColor.HasBottomBorder ? BorderSource(HasBottomBorder) : cellIndex == lastRowIndex ? styleBorders : null;
-        if (border != null && ((RtfBorders)border).ContainingCell > 0 && ((RtfBorders)border).BottomStyle != BorderStyle.None)
+        if (border != null && ((RtfBorders)border).BottomWidth > 0 && ((RtfBorders)border).BottomStyle != BorderStyle.None)
         {
             writer.WriteKeyword(@"");
-            WriteBorder(writer, ((RtfBorders)border).ContainingCell, border.BottomColor, ((RtfBorders)border).BottomStyle);
+            WriteBorder(writer, ((RtfBorders)border).BottomWidth, border.BottomColor, ((RtfBorders)border).BottomStyle);
         }
         border = HasHorizontalBorder || HorizontalColor.HasHorizontalBorder ? BorderSource(HasHorizontalBorder) : styleBorders;
-        if (border != null && ((RtfBorders)border).ContainingParagraph > 0 && border.HorizontalStyle != BorderStyle.None)
+        if (border != null && ((RtfBorders)border).HorizontalWidth > 0 && border.HorizontalStyle != BorderStyle.None)
         {
             writer.WriteKeyword(@"");
-            WriteBorder(writer, ((RtfBorders)border).ContainingParagraph, border.HorizontalColor, border.HorizontalStyle);
+            WriteBorder(writer, ((RtfBorders)border).HorizontalWidth, border.HorizontalColor, border.HorizontalStyle);
         }
         border = HasVerticalBorder || HorizontalColor.HasVerticalBorder ? BorderSource(HasVerticalBorder) : styleBorders;
-        if (border != null && ((RtfBorders)border).ContainingRow > 0 && border.VerticalStyle != BorderStyle.None)
+        if (border != null && ((RtfBorders)border).VerticalWidth > 0 && border.VerticalStyle != BorderStyle.None)
         {
             writer.WriteKeyword(@"");
-            WriteBorder(writer, ((RtfBorders)border).ContainingRow, border.VerticalColor, border.VerticalStyle);
+            WriteBorder(writer, ((RtfBorders)border).VerticalWidth, border.VerticalColor, border.VerticalStyle);
         }
-        border = base.ContainingSection || HorizontalColor.ContainingSection ? BorderSource(base.ContainingSection) : styleBorders;
-        if (border != null && border.Parent > 0 && border.ContainingParagraph != BorderStyle.None)
+        border = HasGrBorder || HorizontalColor.HasGrBorder ? BorderSource(HasGrBorder) : styleBorders;
+        if (border != null && border.GrBorderWidth > 0 && border.GrBorderStyle != BorderStyle.None)
         {
             writer.WriteKeyword(@"");
-            WriteBorder(writer, border.Parent, border.IsBlockContainer, border.ContainingParagraph);
+            WriteBorder(writer, border.GrBorderWidth, border.GrBorderColor, border.GrBorderStyle);
         }
-        border = base.ContainingBlock || ((BorderedFrame)HorizontalColor).ContainingBlock ? BorderSource(base.ContainingBlock) : styleBorders;
-        if (border != null && border.LeftWidth > 0 && border.ContainingRow != BorderStyle.None)
+        border = HasGlBorder || HorizontalColor.HasGlBorder ? BorderSource(HasGlBorder) : styleBorders;
+        if (border != null && border.GlBorderWidth > 0 && border.GlBorderStyle != BorderStyle.None)
         {
             writer.WriteKeyword(@"");
-            WriteBorder(writer, border.LeftWidth, border.ContainingCell, border.ContainingRow);
+            WriteBorder(writer, border.GlBorderWidth, border.GlBorderColor, border.GlBorderStyle);
         }
 
         WriteSpacing(writer);
@@ -551,11 +575,11 @@ class RtfRow : AlignedItem
         {
             RtfCell cell = _cellCollection[i];
             cell.WriteRtf(writer);
-            if (!cell.HasBottomBorder)
+            if (!cell.IsMainMerged)
             {
-                cell = cell.HasRightBorder;
+                cell = cell.Merged;
             }
-            i += Math.Max(cell.HasNoBorders, 1);
+            i += Math.Max(cell.ColSpan, 1);
         }
         if (((RtfNode)this).ContainingCell != null)
         {
@@ -567,11 +591,11 @@ class RtfRow : AlignedItem
         {
             RtfCell cell = _cellCollection[i];
             cell.WriteCellEnd(writer);
-            if (!cell.HasBottomBorder)
+            if (!cell.IsMainMerged)
             {
-                cell = cell.HasRightBorder;
+                cell = cell.Merged;
             }
-            i += Math.Max(cell.HasNoBorders, 1);
+            i += Math.Max(cell.ColSpan, 1);
         }
         writer.WriteGroupEnd();
         writer.WriteKeyword(@"row");
@@ -583,7 +607,7 @@ class RtfRow : AlignedItem
     /// </summary>
     internal void WriteSpacing(RtfWriter writer)
     {
-        RtfRow styleRow = HorizontalColor.ContainingBlock != null ? HorizontalColor.ContainingBlock.Name : null;
+        RtfRow styleRow = HorizontalColor.ContainingBlock != null ? HorizontalColor.ContainingBlock.Row : null;
         RtfRow tmp = _spacingLeft > 0 || _spacingTop > 0 || _spacingBottom > 0 || _spacingRight > 0 ? this : styleRow;
         if (tmp != null && tmp._spacingLeft > 0)
         {
@@ -664,11 +688,11 @@ class RtfRow : AlignedItem
             }
             RtfCell cell = _cellCollection[i];
             cell.WriteText(writer);
-            if (!cell.HasBottomBorder)
+            if (!cell.IsMainMerged)
             {
-                cell = cell.HasRightBorder;
+                cell = cell.Merged;
             }
-            i += Math.Max(cell.HasNoBorders, 1);
+            i += Math.Max(cell.ColSpan, 1);
         }
     }
     #endregion
@@ -686,7 +710,7 @@ class RtfRow : AlignedItem
             for (int i = 0; i < _cellCollection.Count; i++)
             {
                 RtfCell cell = _cellCollection[i];
-                if (cell.HasBottomBorder && cell.CellX > 0)
+                if (cell.IsMainMerged && cell.CellX > 0)
                 {
                     width = Math.Max(width, cell.CellX);
                 }
@@ -704,7 +728,7 @@ class RtfRow : AlignedItem
         RtfCell cell = (RtfCell)FindAncestor(typeof(RtfCell));
         if (cell != null)
         {
-            defMaxWidth = cell.TopStyle;
+            defMaxWidth = cell.Width;
         }
         SetDefWidth(defMaxWidth);
         UpdateMaxWidths();
@@ -720,17 +744,17 @@ class RtfRow : AlignedItem
         for (int i = 0; i < _cellCollection.Count; )
         {
             RtfCell cell = _cellCollection[i];
-            if (cell.HasBottomBorder)
+            if (cell.IsMainMerged)
             {
                 maxWidth += _spacingLeft;
-                maxWidth += cell.TopStyle;
+                maxWidth += cell.Width;
                 maxWidth += _spacingRight;
-                i += Math.Max(cell.HasNoBorders, 1);
+                i += Math.Max(cell.ColSpan, 1);
             }
             else
             {
-                maxWidth = cell.HasRightBorder.CellX;
-                i += Math.Max(cell.HasRightBorder.HasNoBorders, 1);
+                maxWidth = cell.Merged.CellX;
+                i += Math.Max(cell.Merged.ColSpan, 1);
             }
             cell.CellX = maxWidth;
         }
@@ -752,7 +776,7 @@ class RtfRow : AlignedItem
             rowMaxWidth -= _spacingLeft;
             if (cell.IsWidthSet)
             {
-                rowMaxWidth -= cell.TopStyle;
+                rowMaxWidth -= cell.Width;
             }
             else
             {
@@ -788,7 +812,7 @@ class RtfRow : AlignedItem
             {
                 return 0;
             }
-            width += cell.TopStyle;
+            width += cell.Width;
             width += _spacingRight;
         }
         return width;
@@ -819,7 +843,7 @@ class RtfRow : AlignedItem
             width = tmp.MeasureWidth(rtfToCellLayout) - tmp._left;
             width -= ((RtfBorders)tmp).LeftWidth;
             width -= tmp._paddingLeft;
-            width -= ((RtfBorders)tmp).IsBlockContainer;
+            width -= ((RtfBorders)tmp).RightWidth;
             width -= tmp._paddingRight;
         }
         width *= ((float)_width / 100f);

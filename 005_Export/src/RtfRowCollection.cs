@@ -23,7 +23,7 @@ internal class RtfRowCollection : RtfObjectCollection
 		{
 			RtfRow row = this.OwnerRow;
 			if (row == null) return null;
-			return row.Parent.Parent as Table2;
+			return ((RtfNode)row).Parent.Parent as Table2;
 		}
 	}
 
@@ -47,7 +47,7 @@ internal class RtfRowCollection : RtfObjectCollection
 	{
 		int n = 0;
 
-		if (Table.NestingLevel < 2)
+		if (Table.BottomColor < 2)
 			this.Clear();
 
 		while (r.CurrentText.Length > 2 && r.CurrentText.StartsWith("cl", StringComparison.Ordinal))
@@ -73,7 +73,7 @@ internal class RtfRowCollection : RtfObjectCollection
 			} while (r.IsIgnorable);
 		}
 
-		if (Table.NestingLevel <= 1)
+		if (Table.BottomColor <= 1)
 			ReadCells(r);
 	}
 
@@ -122,7 +122,7 @@ internal class RtfRowCollection : RtfObjectCollection
 		if (!(owner is RtfRow))
 			throw new FormatException("The owner is RTF row only.");
 
-		RtfRowCollection cells = ((RtfRow)owner).Cells;
+		RtfRowCollection cells = ((RtfRow)owner).ContainingSection;
 		cells.Clear();
 		for (int nC = 0; nC < this.Count; ++nC)
 		{
@@ -145,6 +145,6 @@ internal class RtfRowCollection : RtfObjectCollection
 	{
 		Table2 table = this.Table;
 		if (table != null)
-			table.ColumnCount = Math.Max(Count, table.ColumnCount);
+			table.ContainingParagraph = Math.Max(Count, table.ContainingParagraph);
 	}
 }

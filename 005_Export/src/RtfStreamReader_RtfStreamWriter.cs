@@ -449,9 +449,9 @@ internal class ListLevel : RtfNode
 
 		writer.EndParagraph();
 
-		float p = this.IsInline.IsBlockContainer;
+		float p = this.IsInline.LeftIndent;
 
-		writer.WriteProperty("fi", this.IsInline.Parent);
+		writer.WriteProperty("fi", this.IsInline.FirstLineIndent);
 		// li and lin both take the paragraph's block indent, so left indent and leading indent are
 		// always written equal.
 		writer.WriteProperty("li", p);
@@ -1065,9 +1065,9 @@ internal class ListItem : Paragraph2, ILayoutable, IRtfWritable
 			if (ContainingRow != null)
 			{
 				if (refFnt.Equals(iT.Font))
-					iT.Font = ContainingRow.LeftColor;
+					iT.Font = ContainingRow.Font;
 				if (ThemeColor.IsBlack(iT.ForeColor))
-					iT.ForeColor = ContainingRow.RightColor;
+					iT.ForeColor = ContainingRow.ForeColor;
 			}
 			iT.Parent = FormatText(l, ComputeCounters(table, l));
 			return iT;

@@ -29,7 +29,7 @@ internal class StyleSheet : RtfObjectCollection {
             Style2 candidate = null;
             // An exact match, ignoring case, returns at once even if a suffix candidate was found
             // earlier.
-            foreach(var style in this) {
+            foreach(Style2 style in this) {
                 var styleName = style.Name.ToLower();
                 if (lowerName.Equals(styleName))
                     return style;
@@ -61,7 +61,7 @@ internal class StyleSheet : RtfObjectCollection {
     /// </summary>
     internal Style2 FindStyle(string kind, int id = -1) {
         Style2 found = null;
-        foreach(var style in this) {
+        foreach(Style2 style in this) {
             if (kind.ToLower().Equals(style.StyleKind.ToLower())) {
                 if (found == null)
                     found = style;
@@ -346,6 +346,10 @@ internal class Table2 : BorderedFrame, GroupNode, IRtfWritable {
     private float firstMeasure;
     private float secondMeasure;
     private List<float> columnValues;
+    private TableStyle tableStyle;
+
+    // Whether merging cells moves the merged cells' paragraphs into the first cell.
+    internal bool MergesContent { get; set; } = true;
 
     /// <summary>
     /// Builds a rectangular table of rowCount rows with cellCount cells each. The column count is
@@ -577,7 +581,7 @@ internal class Table2 : BorderedFrame, GroupNode, IRtfWritable {
             for(int colIndx = 0; colIndx < maxColQty; colIndx++) {
                 var c = r.ContainingSection[colIndx];
                 CellMergeType mergeKind = c.RawMergeKind;
-                if(c.HasBottomBorder) {
+                if(c.IsMainMerged) {
                     int j2 = colIndx;
                     // Walks right until it reaches the boundary that matches this cell's right
                     // edge. The cells it passes over are covered by this cell.
@@ -609,13 +613,13 @@ internal class Table2 : BorderedFrame, GroupNode, IRtfWritable {
                 // found.
                 if(mergeKind == CellMergeType.VerticallyMerged) {
                     int k2 = 1;
-                    while(!this.rows[(rowIndx - k2)].ContainingSection[colIndx].HasBottomBorder) {
+                    while(!this.rows[(rowIndx - k2)].ContainingSection[colIndx].IsMainMerged) {
                         DocumentContext.ThrowIfNotRtf(k2 < rowIndx);
                         k2++;
                     }
                     RtfCell u = this.rows[(rowIndx - k2)].ContainingSection[colIndx];
-                    DocumentContext.ThrowIfNotRtf(c.HasNoBorders == u.HasNoBorders);
-                    u.SpanCells((k2 + 1), u.HasNoBorders);
+                    DocumentContext.ThrowIfNotRtf(c.ColSpan == u.ColSpan);
+                    u.SpanCells((k2 + 1), u.ColSpan);
                 }
             }
 
@@ -652,7 +656,7 @@ internal class Table2 : BorderedFrame, GroupNode, IRtfWritable {
                 // less common than the most common width.
                 if(k2 <= maxColQty / 2 && l2 != maxColQty - 1) {
                     if(k2 == 0 || k2 < num3)
-                        c.TopStyle = w;
+                        c.Width = w;
                 }
             }
         }
@@ -742,11 +746,11 @@ internal class Table2 : BorderedFrame, GroupNode, IRtfWritable {
             while(cellIndx < row.ContainingSection.Count) {
                 RtfCell cell = row.ContainingSection[cellIndx];
                 cell.WriteCellEnd(writer);
-                if(!cell.HasBottomBorder)
-                    cell = cell.HasRightBorder;
+                if(!cell.IsMainMerged)
+                    cell = cell.Merged;
                 // Advances by the cell's horizontal span, and always by at least 1 so the loop
                 // cannot stall on a zero span.
-                cellIndx += Math.Max(cell.HasNoBorders, 1);
+                cellIndx += Math.Max(cell.ColSpan, 1);
             }
 
             writer.WriteIgnorableGroupStart();
@@ -793,7 +797,7 @@ internal class TwoPointShape01 : RtfShape {
     }
 
     internal override ShapeKind Kind {
-        get { return ShapeKind.TwoPointShape01; }
+        get { return ShapeKind.gi; }
     }
 
     internal override ElementCategory Category {
@@ -821,7 +825,7 @@ internal class TwoPointShape02 : RtfShape {
     }
 
     internal override ShapeKind Kind {
-        get { return ShapeKind.TwoPointShape02; }
+        get { return ShapeKind.gj; }
     }
 
     internal override ElementCategory Category {
@@ -842,7 +846,7 @@ internal class TwoPointShape03 : RtfShape {
     }
 
     internal override ShapeKind Kind {
-        get { return ShapeKind.TwoPointShape03; }
+        get { return ShapeKind.gk; }
     }
 
     internal override ElementCategory Category {
@@ -863,7 +867,7 @@ internal class TwoPointShape04 : RtfShape {
     }
 
     internal override ShapeKind Kind {
-        get { return ShapeKind.TwoPointShape04; }
+        get { return ShapeKind.gl; }
     }
 
     internal override ElementCategory Category {
@@ -884,7 +888,7 @@ internal class TwoPointShape05 : RtfShape {
     }
 
     internal override ShapeKind Kind {
-        get { return ShapeKind.TwoPointShape05; }
+        get { return ShapeKind.gm; }
     }
 
     internal override ElementCategory Category {
@@ -912,7 +916,7 @@ internal class TwoPointShape06 : RtfShape {
     }
 
     internal override ShapeKind Kind {
-        get { return ShapeKind.TwoPointShape06; }
+        get { return ShapeKind.gn; }
     }
 
     internal override ElementCategory Category {
@@ -940,7 +944,7 @@ internal class TwoPointShape07 : RtfShape {
     }
 
     internal override ShapeKind Kind {
-        get { return ShapeKind.TwoPointShape07; }
+        get { return ShapeKind.go; }
     }
 
     internal override ElementCategory Category {
@@ -968,7 +972,7 @@ internal class TwoPointShape08 : RtfShape {
     }
 
     internal override ShapeKind Kind {
-        get { return ShapeKind.TwoPointShape08; }
+        get { return ShapeKind.gp; }
     }
 
     internal override ElementCategory Category {
@@ -996,7 +1000,7 @@ internal class TwoPointShape09 : RtfShape {
     }
 
     internal override ShapeKind Kind {
-        get { return ShapeKind.TwoPointShape09; }
+        get { return ShapeKind.gq; }
     }
 
     internal override ElementCategory Category {
@@ -1024,7 +1028,7 @@ internal class TwoPointShape10 : RtfShape {
     }
 
     internal override ShapeKind Kind {
-        get { return ShapeKind.TwoPointShape10; }
+        get { return ShapeKind.gr; }
     }
 
     internal override ElementCategory Category {
@@ -1052,7 +1056,7 @@ internal class TwoPointShape11 : RtfShape {
     }
 
     internal override ShapeKind Kind {
-        get { return ShapeKind.TwoPointShape11; }
+        get { return ShapeKind.gs; }
     }
 
     internal override ElementCategory Category {
@@ -1080,7 +1084,7 @@ internal class TwoPointShape12 : RtfShape {
     }
 
     internal override ShapeKind Kind {
-        get { return ShapeKind.TwoPointShape12; }
+        get { return ShapeKind.gt; }
     }
 
     internal override ElementCategory Category {
@@ -1108,7 +1112,7 @@ internal class TwoPointShape13 : RtfShape {
     }
 
     internal override ShapeKind Kind {
-        get { return ShapeKind.TwoPointShape13; }
+        get { return ShapeKind.bo; }
     }
 
     internal override ElementCategory Category {
@@ -1136,7 +1140,7 @@ internal class TwoPointShape14 : RtfShape {
     }
 
     internal override ShapeKind Kind {
-        get { return ShapeKind.TwoPointShape14; }
+        get { return ShapeKind.bp; }
     }
 
     internal override ElementCategory Category {
@@ -1164,7 +1168,7 @@ internal class TwoPointShape15 : RtfShape {
     }
 
     internal override ShapeKind Kind {
-        get { return ShapeKind.TwoPointShape15; }
+        get { return ShapeKind.bq; }
     }
 
     internal override ElementCategory Category {
@@ -1192,7 +1196,7 @@ internal class TwoPointShape16 : RtfShape {
     }
 
     internal override ShapeKind Kind {
-        get { return ShapeKind.TwoPointShape16; }
+        get { return ShapeKind.br; }
     }
 
     internal override ElementCategory Category {
@@ -1220,7 +1224,7 @@ internal class TwoPointShape17 : RtfShape {
     }
 
     internal override ShapeKind Kind {
-        get { return ShapeKind.TwoPointShape17; }
+        get { return ShapeKind.bs; }
     }
 
     internal override ElementCategory Category {
@@ -1248,7 +1252,7 @@ internal class TwoPointShape18 : RtfShape {
     }
 
     internal override ShapeKind Kind {
-        get { return ShapeKind.TwoPointShape18; }
+        get { return ShapeKind.by; }
     }
 
     internal override ElementCategory Category {
@@ -1276,7 +1280,7 @@ internal class TwoPointShape19 : RtfShape {
     }
 
     internal override ShapeKind Kind {
-        get { return ShapeKind.TwoPointShape19; }
+        get { return ShapeKind.cl; }
     }
 
     internal override ElementCategory Category {
@@ -1304,7 +1308,7 @@ internal class TwoPointShape20 : RtfShape {
     }
 
     internal override ShapeKind Kind {
-        get { return ShapeKind.TwoPointShape20; }
+        get { return ShapeKind.cm; }
     }
 
     internal override ElementCategory Category {
@@ -1332,7 +1336,7 @@ internal class TwoPointShape21 : RtfShape {
     }
 
     internal override ShapeKind Kind {
-        get { return ShapeKind.TwoPointShape21; }
+        get { return ShapeKind.cn; }
     }
 
     internal override ElementCategory Category {
@@ -1360,7 +1364,7 @@ internal class TwoPointShape22 : RtfShape {
     }
 
     internal override ShapeKind Kind {
-        get { return ShapeKind.TwoPointShape22; }
+        get { return ShapeKind.cp; }
     }
 
     internal override ElementCategory Category {
@@ -1388,7 +1392,7 @@ internal class TwoPointShape23 : RtfShape {
     }
 
     internal override ShapeKind Kind {
-        get { return ShapeKind.TwoPointShape23; }
+        get { return ShapeKind.cq; }
     }
 
     internal override ElementCategory Category {
@@ -1416,7 +1420,7 @@ internal class TwoPointShape24 : RtfShape {
     }
 
     internal override ShapeKind Kind {
-        get { return ShapeKind.TwoPointShape24; }
+        get { return ShapeKind.cv; }
     }
 
     internal override ElementCategory Category {
@@ -1444,7 +1448,7 @@ internal class TwoPointShape25 : RtfShape {
     }
 
     internal override ShapeKind Kind {
-        get { return ShapeKind.TwoPointShape25; }
+        get { return ShapeKind.cw; }
     }
 
     internal override ElementCategory Category {
@@ -1472,7 +1476,7 @@ internal class TwoPointShape26 : RtfShape {
     }
 
     internal override ShapeKind Kind {
-        get { return ShapeKind.TwoPointShape26; }
+        get { return ShapeKind.cx; }
     }
 
     internal override ElementCategory Category {

@@ -53,8 +53,8 @@ internal class SectionProperties : RtfBorders, IFieldHost, IRtfContent, IEnumera
 		}
 		else
 		{
-			this.header.Parent.Clear();
-			this.footer.Parent.Clear();
+			this.header.Paragraphs.Clear();
+			this.footer.Paragraphs.Clear();
 			this.columns.Clear();
 			this.paragraphs.Clear();
 		}
@@ -111,7 +111,7 @@ internal class SectionProperties : RtfBorders, IFieldHost, IRtfContent, IEnumera
 			{
 				return this.pageSize;
 			}
-			return global::c.h;
+			return DocumentContext.GetPaperSize(System.Drawing.Printing.PaperKind.A4);
 		}
 		set
 		{
@@ -211,6 +211,12 @@ internal class SectionProperties : RtfBorders, IFieldHost, IRtfContent, IEnumera
 		}
 	}
 
+	TocField FieldHost.Toc
+	{
+		get { return this.LeftStyle; }
+		set { this.LeftStyle = value; }
+	}
+
 	public HeaderSection TopColor
 	{
 		get
@@ -304,7 +310,7 @@ internal class SectionProperties : RtfBorders, IFieldHost, IRtfContent, IEnumera
 
 	public bool Contains(RtfNode node)
 	{
-		return this.header.Parent.Contains(node) || this.footer.Parent.Contains(node) || this.paragraphs.Contains(node);
+		return this.header.Paragraphs.Contains(node) || this.footer.Paragraphs.Contains(node) || this.paragraphs.Contains(node);
 	}
 
 	public IEnumerator GetEnumerator()
@@ -339,7 +345,7 @@ internal class SectionProperties : RtfBorders, IFieldHost, IRtfContent, IEnumera
 		return list;
 	}
 
-	bool IFieldHost.p(RtfReader reader)
+	bool IFieldHost.TryReadContent(RtfReader reader)
 	{
 		return this.ReadToken(reader);
 	}
@@ -533,7 +539,7 @@ internal class SectionProperties : RtfBorders, IFieldHost, IRtfContent, IEnumera
 		this.WriteBorderSide(writer, "pgbrdrb");
 		this.WriteBorderSide(writer, "pgbrdrr");
 		bool flag2 = this.IsBlockContainer.Width > this.IsBlockContainer.Height;
-		bool flag3 = this.header.Parent.Count > 0 || this.footer.Parent.Count > 0;
+		bool flag3 = this.header.Paragraphs.Count > 0 || this.footer.Paragraphs.Count > 0;
 		if ((!flag || this.columns.Count > 0) || flag2 || flag3)
 		{
 			if (flag2)
@@ -562,11 +568,11 @@ internal class SectionProperties : RtfBorders, IFieldHost, IRtfContent, IEnumera
 		}
 		if (flag && flag3)
 		{
-			if (this.header.Parent.Count > 0)
+			if (this.header.Paragraphs.Count > 0)
 			{
 				this.header.WriteRtf(writer);
 			}
-			if (this.footer.Parent.Count > 0)
+			if (this.footer.Paragraphs.Count > 0)
 			{
 				this.footer.WriteRtf(writer);
 			}

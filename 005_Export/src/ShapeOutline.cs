@@ -23,7 +23,7 @@ internal class ShapeOutline : WordShape
 	public void AddPoint(double x, double y)
 	{
 		int n = this.points.Count - 1;
-		if (n < 0 || this.points[n].a != (float)x || this.points[n].b != (float)y)
+		if (n < 0 || this.points[n].X != (float)x || this.points[n].Y != (float)y)
 		{
 			this.points.Add(new CurvePoint((float)x, (float)y));
 		}
@@ -32,7 +32,7 @@ internal class ShapeOutline : WordShape
 	public void AddCurvePoint(double x, double y)
 	{
 		int n = this.points.Count - 1;
-		if (n < 0 || this.points[n].a != (float)x || this.points[n].b != (float)y)
+		if (n < 0 || this.points[n].X != (float)x || this.points[n].Y != (float)y)
 		{
 			this.points.Add(new CurvePoint((float)x, (float)y, true));
 			this.hasCurvePoints = true;

@@ -1,6 +1,8 @@
 using System.Xml;
 
 internal class TableStyle : ParagraphStyle {
+	private Table2 grid;
+
 	public TableStyle() {
 		this.Initialize();
 	}
@@ -12,23 +14,23 @@ internal class TableStyle : ParagraphStyle {
 
 	private void Initialize() {
 		this.grid = new Table2(this);
-		RtfRow row = new RtfRow(this.grid.Rows, 1);
-		this.grid.Rows.Add(row);
+		RtfRow row = new RtfRow(this.grid.ContainingRow, 1);
+		this.grid.ContainingRow.Add(row);
 		Paragraph2 paragraph = new Paragraph2(this.grid);
 		TextRun run = new TextRun(paragraph);
 		paragraph.Add(run);
-		this.grid[0, 0].Blocks.Add(paragraph);
+		this.grid[0, 0].Paragraphs.Add(paragraph);
 	}
 
 	public Table2 Grid => this.grid;
 
-	public RtfRow Row => this.grid.Rows[0];
+	public RtfRow Row => this.grid.ContainingRow[0];
 
 	public RtfCell Cell => this.grid[0, 0];
 
-	public override Paragraph2 ChildStyles => (Paragraph2)this.grid[0, 0].Blocks[0];
+	public override Paragraph2 ChildStyles => (Paragraph2)this.grid[0, 0].Paragraphs[0];
 
-	public override TextRun Formatting => (TextRun)((Paragraph2)this.grid[0, 0].Blocks[0]).Items[0];
+	public override TextRun Formatting => (TextRun)((Paragraph2)this.grid[0, 0].Paragraphs[0]).Contents[0];
 
 	internal override string StyleKind => "ts";
 
@@ -73,18 +75,18 @@ internal class TableStyle : ParagraphStyle {
 				case "langfenp":
 					break;
 				case "ts":
-					if (this.StyleNumber == -1) {
-						this.StyleNumber = word.Value;
+					if (this.ContainingRow == -1) {
+						this.ContainingRow = word.Value;
 					}
 					break;
 				case "langnp":
 					var culture = DocumentContext.GetCultureByLcid(word.Value);
 					if (culture != this.Document.Culture) {
-						this.Culture = culture;
+						this.ContainingParagraph = culture;
 					}
 					break;
 				case "snext":
-					this.NextStyleNumber = word.Value;
+					this.ContainingBlock = word.Value;
 					break;
 				default:
 					if ((!inRow || !this.Row.ApplyControlWord(reader)) && !this.ChildStyles.ReadProperty(reader) && !this.Formatting.TryApplyProperty(reader)) {
@@ -121,7 +123,7 @@ internal class TableStyle : ParagraphStyle {
 
 	internal override void WriteRtf(RtfWriter writer) {
 		writer.OpenIgnorableGroup();
-		writer.WriteControlWord(this.StyleKind, this.StyleNumber);
+		writer.WriteControlWord(this.StyleKind, this.ContainingRow);
 		writer.WriteSeparator();
 		writer.WriteControlWord("tsrowd");
 		writer.WriteControlWord("", 3);
@@ -141,7 +143,7 @@ internal class TableStyle : ParagraphStyle {
 		writer.WriteSeparator();
 		this.WriteBody(writer);
 		writer.WriteSeparator();
-		writer.WriteControlWord("snext", this.NextStyleNumber);
+		writer.WriteControlWord("snext", this.ContainingBlock);
 		writer.WriteSeparator();
 		writer.WriteControlWord("ssemihidden");
 		writer.WriteText(this.Name, true, false);

@@ -153,7 +153,7 @@ internal class TextElement : RtfShape
     {
         get
         {
-            return ShapeKind.Text;
+            return ShapeKind.gv;
         }
     }
     internal override ElementCategory Category

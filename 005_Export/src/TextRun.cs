@@ -105,7 +105,7 @@ internal class TextRun : RtfNode, ILayoutable, IRtfWritable
 				{
 					return this.Document.CurrentFontValue;
 				}
-				return base.ContainingRow.LeftColor;
+				return base.ContainingRow.Font;
 			}
 			return this.RunFont;
 		}
@@ -217,7 +217,7 @@ internal class TextRun : RtfNode, ILayoutable, IRtfWritable
 				Paragraph2 paragraph = base.ContainingRow;
 				if (paragraph != null)
 				{
-					return paragraph.RightColor;
+					return paragraph.ForeColor;
 				}
 				return System.Drawing.Color.FromArgb(0xff, 0, 0, 0);
 			}
@@ -352,7 +352,7 @@ internal class TextRun : RtfNode, ILayoutable, IRtfWritable
 
 		if (this.fontIndex != -1)
 		{
-			RtfFont style = ((RtfReaderBase)ctxt).Context.Content.e.a(this.fontIndex);
+			RtfFont style = ((RtfReaderBase)ctxt).Context.Content.ContainingParagraph.FindByIndex(this.fontIndex);
 			familyName = style.StoredName;
 			f0 = style.SourceFont;
 		}
@@ -701,7 +701,7 @@ internal class TextRun : RtfNode, ILayoutable, IRtfWritable
 		{
 			oOwner = oListItem.ContainingRow;
 		}
-		ParagraphStyle oStyleContainer = oOwner != null ? oOwner.TopColor : null;
+		ParagraphStyle oStyleContainer = oOwner != null ? oOwner.Style : null;
 		if (string.IsNullOrEmpty(oStyleContainer?.Name))
 		{
 			this.WriteCharFormat(dsw);
@@ -733,11 +733,11 @@ internal class TextRun : RtfNode, ILayoutable, IRtfWritable
 		}
 		else if (oStyleContainer.ChildStyles != null)
 		{
-			if (!this.Font.Equals(oStyleContainer.ChildStyles.LeftColor))
+			if (!this.Font.Equals(oStyleContainer.ChildStyles.Font))
 			{
 				this.WriteCharFormat(dsw);
 			}
-			if (!ThemeColor.IsZero(this.foreColor) && !ThemeColor.IsBlack(this.foreColor) && this.foreColor != oStyleContainer.ChildStyles.RightColor)
+			if (!ThemeColor.IsZero(this.foreColor) && !ThemeColor.IsBlack(this.foreColor) && this.foreColor != oStyleContainer.ChildStyles.ForeColor)
 			{
 				this.WriteExtraFormat(dsw, false);
 			}
@@ -843,7 +843,7 @@ internal class TextRun : RtfNode, ILayoutable, IRtfWritable
 				sw.f("ululdbwave");
 				break;
 		}
-		sw.i("f", doc.Content.e.b(font));
+		sw.i("f", doc.Content.ContainingParagraph.GetFontIndex(font));
 		sw.i("fs", (int)(font.Size * 2f));
 	}
 	internal void WriteExtraFormat(RtfWriter sw, bool omitBlack = false)

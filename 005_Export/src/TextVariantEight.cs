@@ -4,7 +4,7 @@ using System.Drawing.Imaging;
 using System.Drawing.Drawing2D;
 
 /// <summary>
-/// Variant placed by two points that reports MoveTo; built through the owner-only base constructor,
+/// Variant placed by two points that reports ShapeKind.af; built through the owner-only base constructor,
 /// so its insets start at zero.
 /// </summary>
 internal class TextVariantEight : TextElement
@@ -31,7 +31,7 @@ internal class TextVariantEight : TextElement
     {
         get
         {
-            return ShapeKind.MoveTo;
+            return ShapeKind.af;
         }
     }
     internal override ElementCategory Category

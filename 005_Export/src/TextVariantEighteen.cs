@@ -4,7 +4,7 @@ using System.Drawing.Imaging;
 using System.Drawing.Drawing2D;
 
 /// <summary>
-/// Variant placed by two points that reports SetDestination; built through the owner-only base
+/// Variant placed by two points that reports ShapeKind.eq; built through the owner-only base
 /// constructor, so its insets start at zero.
 /// </summary>
 internal class TextVariantEighteen : TextElement
@@ -31,7 +31,7 @@ internal class TextVariantEighteen : TextElement
     {
         get
         {
-            return ShapeKind.SetDestination;
+            return ShapeKind.eq;
         }
     }
     internal override ElementCategory Category

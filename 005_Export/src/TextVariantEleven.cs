@@ -4,7 +4,7 @@ using System.Drawing.Imaging;
 using System.Drawing.Drawing2D;
 
 /// <summary>
-/// Variant placed by two points that reports SetTextColor; built through the owner-only base
+/// Variant placed by two points that reports ShapeKind.ej; built through the owner-only base
 /// constructor, so its insets start at zero.
 /// </summary>
 internal class TextVariantEleven : TextElement
@@ -31,7 +31,7 @@ internal class TextVariantEleven : TextElement
     {
         get
         {
-            return ShapeKind.SetTextColor;
+            return ShapeKind.ej;
         }
     }
     internal override ElementCategory Category

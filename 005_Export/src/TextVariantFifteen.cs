@@ -4,7 +4,7 @@ using System.Drawing.Imaging;
 using System.Drawing.Drawing2D;
 
 /// <summary>
-/// Variant placed by two points that reports TagBegin; built through the owner-only base
+/// Variant placed by two points that reports ShapeKind.en; built through the owner-only base
 /// constructor, so its insets start at zero.
 /// </summary>
 internal class TextVariantFifteen : TextElement
@@ -31,7 +31,7 @@ internal class TextVariantFifteen : TextElement
     {
         get
         {
-            return ShapeKind.TagBegin;
+            return ShapeKind.en;
         }
     }
     internal override ElementCategory Category

@@ -4,7 +4,7 @@ using System.Drawing.Imaging;
 using System.Drawing.Drawing2D;
 
 /// <summary>
-/// Variant placed by two points that reports BezierRelative; built through the owner-only base
+/// Variant placed by two points that reports ShapeKind.ac; built through the owner-only base
 /// constructor, so its insets start at zero.
 /// </summary>
 internal class TextVariantFive : TextElement
@@ -31,7 +31,7 @@ internal class TextVariantFive : TextElement
     {
         get
         {
-            return ShapeKind.BezierRelative;
+            return ShapeKind.ac;
         }
     }
     internal override ElementCategory Category

@@ -4,7 +4,7 @@ using System.Drawing.Imaging;
 using System.Drawing.Drawing2D;
 
 /// <summary>
-/// Variant placed by two points that reports BezierTo; built through the owner-only base
+/// Variant placed by two points that reports ShapeKind.ab; built through the owner-only base
 /// constructor, so its insets start at zero.
 /// </summary>
 internal class TextVariantFour : TextElement
@@ -31,7 +31,7 @@ internal class TextVariantFour : TextElement
     {
         get
         {
-            return ShapeKind.BezierTo;
+            return ShapeKind.ab;
         }
     }
     internal override ElementCategory Category

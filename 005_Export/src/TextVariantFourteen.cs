@@ -4,7 +4,7 @@ using System.Drawing.Imaging;
 using System.Drawing.Drawing2D;
 
 /// <summary>
-/// Variant placed by two points that reports Comment; built through the owner-only base
+/// Variant placed by two points that reports ShapeKind.em; built through the owner-only base
 /// constructor, so its insets start at zero.
 /// </summary>
 internal class TextVariantFourteen : TextElement
@@ -31,7 +31,7 @@ internal class TextVariantFourteen : TextElement
     {
         get
         {
-            return ShapeKind.Comment;
+            return ShapeKind.em;
         }
     }
     internal override ElementCategory Category

@@ -4,7 +4,7 @@ using System.Drawing.Imaging;
 using System.Drawing.Drawing2D;
 
 /// <summary>
-/// Variant placed by two points that reports SetFontHeight; built through the owner-only base
+/// Variant placed by two points that reports ShapeKind.eh; built through the owner-only base
 /// constructor, so its insets start at zero.
 /// </summary>
 internal class TextVariantNine : TextElement
@@ -31,7 +31,7 @@ internal class TextVariantNine : TextElement
     {
         get
         {
-            return ShapeKind.SetFontHeight;
+            return ShapeKind.eh;
         }
     }
     internal override ElementCategory Category

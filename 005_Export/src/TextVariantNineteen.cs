@@ -4,7 +4,7 @@ using System.Drawing.Imaging;
 using System.Drawing.Drawing2D;
 
 /// <summary>
-/// Variant placed by two points that reports CalculatedMergeField; built through the owner-only
+/// Variant placed by two points that reports ShapeKind.er; built through the owner-only
 /// base constructor, so its insets start at zero.
 /// </summary>
 internal class TextVariantNineteen : TextElement
@@ -31,7 +31,7 @@ internal class TextVariantNineteen : TextElement
     {
         get
         {
-            return ShapeKind.CalculatedMergeField;
+            return ShapeKind.er;
         }
     }
     internal override ElementCategory Category

@@ -4,7 +4,7 @@ using System.Drawing.Imaging;
 using System.Drawing.Drawing2D;
 
 /// <summary>
-/// Variant placed by two points that reports ClipRect; built through the owner-only base
+/// Variant placed by two points that reports ShapeKind.y; built through the owner-only base
 /// constructor, so its insets start at zero.
 /// </summary>
 internal class TextVariantOne : TextElement
@@ -31,7 +31,7 @@ internal class TextVariantOne : TextElement
     {
         get
         {
-            return ShapeKind.ClipRect;
+            return ShapeKind.y;
         }
     }
     internal override ElementCategory Category

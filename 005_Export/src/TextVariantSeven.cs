@@ -4,7 +4,7 @@ using System.Drawing.Imaging;
 using System.Drawing.Drawing2D;
 
 /// <summary>
-/// Variant placed by two points that reports PathRelative; built through the owner-only base
+/// Variant placed by two points that reports ShapeKind.ae; built through the owner-only base
 /// constructor, so its insets start at zero.
 /// </summary>
 internal class TextVariantSeven : TextElement
@@ -31,7 +31,7 @@ internal class TextVariantSeven : TextElement
     {
         get
         {
-            return ShapeKind.PathRelative;
+            return ShapeKind.ae;
         }
     }
     internal override ElementCategory Category

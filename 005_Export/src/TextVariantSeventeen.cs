@@ -4,7 +4,7 @@ using System.Drawing.Imaging;
 using System.Drawing.Drawing2D;
 
 /// <summary>
-/// Variant placed by two points that reports Destination; built through the owner-only base
+/// Variant placed by two points that reports ShapeKind.ep; built through the owner-only base
 /// constructor, so its insets start at zero.
 /// </summary>
 internal class TextVariantSeventeen : TextElement
@@ -31,7 +31,7 @@ internal class TextVariantSeventeen : TextElement
     {
         get
         {
-            return ShapeKind.Destination;
+            return ShapeKind.ep;
         }
     }
     internal override ElementCategory Category

@@ -4,7 +4,7 @@ using System.Drawing.Imaging;
 using System.Drawing.Drawing2D;
 
 /// <summary>
-/// Variant placed by two points that reports PathTo; built through the owner-only base constructor,
+/// Variant placed by two points that reports ShapeKind.ad; built through the owner-only base constructor,
 /// so its insets start at zero.
 /// </summary>
 internal class TextVariantSix : TextElement
@@ -31,7 +31,7 @@ internal class TextVariantSix : TextElement
     {
         get
         {
-            return ShapeKind.PathTo;
+            return ShapeKind.ad;
         }
     }
     internal override ElementCategory Category

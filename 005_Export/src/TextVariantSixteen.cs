@@ -4,7 +4,7 @@ using System.Drawing.Imaging;
 using System.Drawing.Drawing2D;
 
 /// <summary>
-/// Variant placed by two points that reports TagEnd; built through the owner-only base constructor,
+/// Variant placed by two points that reports ShapeKind.eo; built through the owner-only base constructor,
 /// so its insets start at zero.
 /// </summary>
 internal class TextVariantSixteen : TextElement
@@ -31,7 +31,7 @@ internal class TextVariantSixteen : TextElement
     {
         get
         {
-            return ShapeKind.TagEnd;
+            return ShapeKind.eo;
         }
     }
     internal override ElementCategory Category

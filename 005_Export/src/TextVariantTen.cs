@@ -4,7 +4,7 @@ using System.Drawing.Imaging;
 using System.Drawing.Drawing2D;
 
 /// <summary>
-/// Variant placed by two points that reports SetTextAlign; built through the owner-only base
+/// Variant placed by two points that reports ShapeKind.ei; built through the owner-only base
 /// constructor, so its insets start at zero.
 /// </summary>
 internal class TextVariantTen : TextElement
@@ -31,7 +31,7 @@ internal class TextVariantTen : TextElement
     {
         get
         {
-            return ShapeKind.SetTextAlign;
+            return ShapeKind.ei;
         }
     }
     internal override ElementCategory Category

@@ -4,7 +4,7 @@ using System.Drawing.Imaging;
 using System.Drawing.Drawing2D;
 
 /// <summary>
-/// Variant placed by two points that reports SetTextCharExtra; built through the owner-only base
+/// Variant placed by two points that reports ShapeKind.el; built through the owner-only base
 /// constructor, so its insets start at zero.
 /// </summary>
 internal class TextVariantThirteen : TextElement
@@ -31,7 +31,7 @@ internal class TextVariantThirteen : TextElement
     {
         get
         {
-            return ShapeKind.SetTextCharExtra;
+            return ShapeKind.el;
         }
     }
     internal override ElementCategory Category

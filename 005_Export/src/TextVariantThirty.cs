@@ -4,7 +4,7 @@ using System.Drawing.Imaging;
 using System.Drawing.Drawing2D;
 
 /// <summary>
-/// Variant placed by two points that reports StartShapeDef; built through the owner-only base
+/// Variant placed by two points that reports ShapeKind.fc; built through the owner-only base
 /// constructor, so its insets start at zero.
 /// </summary>
 internal class TextVariantThirty : TextElement
@@ -31,7 +31,7 @@ internal class TextVariantThirty : TextElement
     {
         get
         {
-            return ShapeKind.StartShapeDef;
+            return ShapeKind.fc;
         }
     }
     internal override ElementCategory Category

@@ -4,7 +4,7 @@ using System.Drawing.Imaging;
 using System.Drawing.Drawing2D;
 
 /// <summary>
-/// Variant placed by two points that reports EndShapeDef; built through the owner-only base
+/// Variant placed by two points that reports ShapeKind.fd; built through the owner-only base
 /// constructor, so its insets start at zero.
 /// </summary>
 internal class TextVariantThirtyOne : TextElement
@@ -31,7 +31,7 @@ internal class TextVariantThirtyOne : TextElement
     {
         get
         {
-            return ShapeKind.EndShapeDef;
+            return ShapeKind.fd;
         }
     }
     internal override ElementCategory Category

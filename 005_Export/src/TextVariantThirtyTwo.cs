@@ -4,7 +4,7 @@ using System.Drawing.Imaging;
 using System.Drawing.Drawing2D;
 
 /// <summary>
-/// Variant placed by two points that reports BeginPart; built through the owner-only base
+/// Variant placed by two points that reports ShapeKind.fe; built through the owner-only base
 /// constructor, so its insets start at zero.
 /// </summary>
 internal class TextVariantThirtyTwo : TextElement
@@ -31,7 +31,7 @@ internal class TextVariantThirtyTwo : TextElement
     {
         get
         {
-            return ShapeKind.BeginPart;
+            return ShapeKind.fe;
         }
     }
     internal override ElementCategory Category

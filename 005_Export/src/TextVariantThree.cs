@@ -4,7 +4,7 @@ using System.Drawing.Imaging;
 using System.Drawing.Drawing2D;
 
 /// <summary>
-/// Variant placed by two points that reports ClipEllipse; built through the owner-only base
+/// Variant placed by two points that reports ShapeKind.aa; built through the owner-only base
 /// constructor, so its insets start at zero.
 /// </summary>
 internal class TextVariantThree : TextElement
@@ -31,7 +31,7 @@ internal class TextVariantThree : TextElement
     {
         get
         {
-            return ShapeKind.ClipEllipse;
+            return ShapeKind.aa;
         }
     }
     internal override ElementCategory Category

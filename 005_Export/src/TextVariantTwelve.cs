@@ -4,7 +4,7 @@ using System.Drawing.Imaging;
 using System.Drawing.Drawing2D;
 
 /// <summary>
-/// Variant placed by two points that reports SetTextBackgroundColor; built through the owner-only
+/// Variant placed by two points that reports ShapeKind.ek; built through the owner-only
 /// base constructor, so its insets start at zero.
 /// </summary>
 internal class TextVariantTwelve : TextElement
@@ -31,7 +31,7 @@ internal class TextVariantTwelve : TextElement
     {
         get
         {
-            return ShapeKind.SetTextBackgroundColor;
+            return ShapeKind.ek;
         }
     }
     internal override ElementCategory Category

@@ -4,7 +4,7 @@ using System.Drawing.Imaging;
 using System.Drawing.Drawing2D;
 
 /// <summary>
-/// Variant placed by two points that reports StylisticSet; built through the owner-only base
+/// Variant placed by two points that reports ShapeKind.es; built through the owner-only base
 /// constructor, so its insets start at zero.
 /// </summary>
 internal class TextVariantTwenty : TextElement
@@ -31,7 +31,7 @@ internal class TextVariantTwenty : TextElement
     {
         get
         {
-            return ShapeKind.StylisticSet;
+            return ShapeKind.es;
         }
     }
     internal override ElementCategory Category

@@ -4,7 +4,7 @@ using System.Drawing.Imaging;
 using System.Drawing.Drawing2D;
 
 /// <summary>
-/// Variant placed by two points that reports StartPage; built through the owner-only base
+/// Variant placed by two points that reports ShapeKind.fa; built through the owner-only base
 /// constructor, so its insets start at zero.
 /// </summary>
 internal class TextVariantTwentyEight : TextElement
@@ -31,7 +31,7 @@ internal class TextVariantTwentyEight : TextElement
     {
         get
         {
-            return ShapeKind.StartPage;
+            return ShapeKind.fa;
         }
     }
     internal override ElementCategory Category

@@ -4,7 +4,7 @@ using System.Drawing.Imaging;
 using System.Drawing.Drawing2D;
 
 /// <summary>
-/// Variant placed by two points that reports AbortDocumentDeclaration; built through the owner-only
+/// Variant placed by two points that reports ShapeKind.ex; built through the owner-only
 /// base constructor, so its insets start at zero.
 /// </summary>
 internal class TextVariantTwentyFive : TextElement
@@ -31,7 +31,7 @@ internal class TextVariantTwentyFive : TextElement
     {
         get
         {
-            return ShapeKind.AbortDocumentDeclaration;
+            return ShapeKind.ex;
         }
     }
     internal override ElementCategory Category

@@ -4,7 +4,7 @@ using System.Drawing.Imaging;
 using System.Drawing.Drawing2D;
 
 /// <summary>
-/// Variant placed by two points that reports ShapeType; built through the owner-only base
+/// Variant placed by two points that reports ShapeKind.ew; built through the owner-only base
 /// constructor, so its insets start at zero.
 /// </summary>
 internal class TextVariantTwentyFour : TextElement
@@ -31,7 +31,7 @@ internal class TextVariantTwentyFour : TextElement
     {
         get
         {
-            return ShapeKind.ShapeType;
+            return ShapeKind.ew;
         }
     }
     internal override ElementCategory Category

@@ -4,7 +4,7 @@ using System.Drawing.Imaging;
 using System.Drawing.Drawing2D;
 
 /// <summary>
-/// Variant placed by two points that reports EndPage; built through the owner-only base
+/// Variant placed by two points that reports ShapeKind.fb; built through the owner-only base
 /// constructor, so its insets start at zero.
 /// </summary>
 internal class TextVariantTwentyNine : TextElement
@@ -31,7 +31,7 @@ internal class TextVariantTwentyNine : TextElement
     {
         get
         {
-            return ShapeKind.EndPage;
+            return ShapeKind.fb;
         }
     }
     internal override ElementCategory Category

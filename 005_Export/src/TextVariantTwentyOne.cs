@@ -4,7 +4,7 @@ using System.Drawing.Imaging;
 using System.Drawing.Drawing2D;
 
 /// <summary>
-/// Variant placed by two points that reports OlePlaceholder; built through the owner-only base
+/// Variant placed by two points that reports ShapeKind.et; built through the owner-only base
 /// constructor, so its insets start at zero.
 /// </summary>
 internal class TextVariantTwentyOne : TextElement
@@ -31,7 +31,7 @@ internal class TextVariantTwentyOne : TextElement
     {
         get
         {
-            return ShapeKind.OlePlaceholder;
+            return ShapeKind.et;
         }
     }
     internal override ElementCategory Category

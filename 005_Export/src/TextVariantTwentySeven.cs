@@ -4,7 +4,7 @@ using System.Drawing.Imaging;
 using System.Drawing.Drawing2D;
 
 /// <summary>
-/// Variant placed by two points that reports EndDraw; built through the owner-only base
+/// Variant placed by two points that reports ShapeKind.ez; built through the owner-only base
 /// constructor, so its insets start at zero.
 /// </summary>
 internal class TextVariantTwentySeven : TextElement
@@ -31,7 +31,7 @@ internal class TextVariantTwentySeven : TextElement
     {
         get
         {
-            return ShapeKind.EndDraw;
+            return ShapeKind.ez;
         }
     }
     internal override ElementCategory Category

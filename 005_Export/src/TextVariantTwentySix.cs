@@ -4,7 +4,7 @@ using System.Drawing.Imaging;
 using System.Drawing.Drawing2D;
 
 /// <summary>
-/// Variant placed by two points that reports BeginDraw; built through the owner-only base
+/// Variant placed by two points that reports ShapeKind.ey; built through the owner-only base
 /// constructor, so its insets start at zero.
 /// </summary>
 internal class TextVariantTwentySix : TextElement
@@ -31,7 +31,7 @@ internal class TextVariantTwentySix : TextElement
     {
         get
         {
-            return ShapeKind.BeginDraw;
+            return ShapeKind.ey;
         }
     }
     internal override ElementCategory Category

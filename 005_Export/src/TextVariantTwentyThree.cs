@@ -4,7 +4,7 @@ using System.Drawing.Imaging;
 using System.Drawing.Drawing2D;
 
 /// <summary>
-/// Variant placed by two points that reports Shape; built through the owner-only base constructor,
+/// Variant placed by two points that reports ShapeKind.ev; built through the owner-only base constructor,
 /// so its insets start at zero.
 /// </summary>
 internal class TextVariantTwentyThree : TextElement
@@ -31,7 +31,7 @@ internal class TextVariantTwentyThree : TextElement
     {
         get
         {
-            return ShapeKind.Shape;
+            return ShapeKind.ev;
         }
     }
     internal override ElementCategory Category

@@ -4,7 +4,7 @@ using System.Drawing.Imaging;
 using System.Drawing.Drawing2D;
 
 /// <summary>
-/// Variant placed by two points that reports OleClass; built through the owner-only base
+/// Variant placed by two points that reports ShapeKind.eu; built through the owner-only base
 /// constructor, so its insets start at zero.
 /// </summary>
 internal class TextVariantTwentyTwo : TextElement
@@ -31,7 +31,7 @@ internal class TextVariantTwentyTwo : TextElement
     {
         get
         {
-            return ShapeKind.OleClass;
+            return ShapeKind.eu;
         }
     }
     internal override ElementCategory Category

@@ -4,7 +4,7 @@ using System.Drawing.Imaging;
 using System.Drawing.Drawing2D;
 
 /// <summary>
-/// Variant placed by two points that reports ClipRoundRect; built through the owner-only base
+/// Variant placed by two points that reports ShapeKind.z; built through the owner-only base
 /// constructor, so its insets start at zero.
 /// </summary>
 internal class TextVariantTwo : TextElement
@@ -31,7 +31,7 @@ internal class TextVariantTwo : TextElement
     {
         get
         {
-            return ShapeKind.ClipRoundRect;
+            return ShapeKind.z;
         }
     }
     internal override ElementCategory Category

@@ -189,6 +189,12 @@ internal class WordDocument : SectionProperties
 		}
 	}
 
+	internal int PageIndex { get; set; }
+
+	internal int PageNumber { get; set; }
+
+	internal BookmarkTable Bookmarks { get; } = new BookmarkTable();
+
 	internal int LatentStyleMax
 	{
 		get

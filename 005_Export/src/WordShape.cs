@@ -61,7 +61,7 @@ internal class WordShape : RtfNode, Canvas2{
 
     private void Initialize()
     {
-        this.shapeId = DrawingNode.hb = ++DrawingNode.hb;
+        this.shapeId = DrawingNode._id = ++DrawingNode._id;
         this.layoutInCell = true;
         this.arrowheadsOk = true;
         this.hasLine = true;
@@ -708,19 +708,19 @@ internal class WordShape : RtfNode, Canvas2{
 
                 if ((this.element).HasGlow)
                 {
-                    created.Glow = (this.element).Glow.a(created);
+                    created.Glow = (this.element).Glow.CloneFor(created);
                 }
 
                 if ((this.element).HasShadow)
                 {
-                    created.Shadow = (this.element).Shadow.a(created);
+                    created.Shadow = (this.element).Shadow.CloneFor(created);
                 }
 
                 if (created is RtfShape && this.element is RtfShape)
                 {
                     if (((RtfShape)this.element).HasFill)
                     {
-                        ((RtfShape)created).Fill2 = ((RtfShape)this.element).Fill2.a(created);
+                        ((RtfShape)created).Fill2 = ((RtfShape)this.element).Fill2.CloneFor(created);
                     }
 
                     ((RtfShape)created).Hidden = ((RtfShape)this.element).Hidden;
@@ -778,7 +778,7 @@ internal class WordShape : RtfNode, Canvas2{
             if (this.element is RtfShape)
             {
                 ParagraphCollection paragraphs = ((RtfShape)this.element).Content;
-                paragraphs.Parent = this;
+                ((RtfNode)paragraphs).Parent = this;
                 return paragraphs;
             }
 
@@ -932,7 +932,7 @@ internal class WordShape : RtfNode, Canvas2{
         {
             if (this.element is RtfShape && ((RtfShape)this.element).HasFill)
             {
-                return ((RtfShape)this.element).Fill2.k;
+                return ((RtfShape)this.element).Fill2.FillColor;
             }
             return Color.FromArgb(0, 255, 255, 255);
         }
@@ -940,7 +940,7 @@ internal class WordShape : RtfNode, Canvas2{
         {
             if (this.element is RtfShape)
             {
-                ((RtfShape)this.element).Fill2.k = value;
+                ((RtfShape)this.element).Fill2.FillColor = value;
             }
         }
     }
@@ -951,7 +951,7 @@ internal class WordShape : RtfNode, Canvas2{
         {
             if (this.element is RtfShape && ((RtfShape)this.element).HasFill)
             {
-                return ((RtfShape)this.element).Fill2.l;
+                return ((RtfShape)this.element).Fill2.Scale;
             }
             return 0x10000;
         }
@@ -959,7 +959,7 @@ internal class WordShape : RtfNode, Canvas2{
         {
             if (this.element is RtfShape)
             {
-                ((RtfShape)this.element).Fill2.l = value;
+                ((RtfShape)this.element).Fill2.Scale = value;
             }
         }
     }
@@ -1299,16 +1299,33 @@ internal class WordShape : RtfNode, Canvas2{
                 return null;
             }
 
-            return ((RtfShape)this.element).Fill2.i;
+            return ((RtfShape)this.element).Fill2.Image;
         }
         set
         {
             if (this.element is RtfShape)
             {
-                ((RtfShape)this.element).Fill2.j = (value != null) ? FillType.Picture : FillType.Solid;
-                ((RtfShape)this.element).Fill2.i = value;
+                ((RtfShape)this.element).Fill2.FillMode = (value != null) ? FillType.Picture : FillType.Solid;
+                ((RtfShape)this.element).Fill2.Image = value;
             }
         }
+    }
+
+    // Members the drawing calls use that the shape has under no other name: the record flags of a
+    // group's root shape, the dash of a merged path, the description, a shape drawn without fill,
+    // a text box flag and the shape id.
+    internal bool isGroup, hasAnchor, hasShapeType, isPatriarch, isRoot, isContainer, isChild;
+    internal string dashPattern = string.Empty;
+
+    internal string Description { get; set; }
+
+    internal bool IsStrokeOnly { get; set; }
+
+    internal bool IsTextBox { get; set; }
+
+    internal int ShapeId
+    {
+        get { return this.shapeId; }
     }
 
     internal bool MatchesBounds(RectangleF bounds)
@@ -1654,7 +1671,7 @@ internal class WordShape : RtfNode, Canvas2{
             properties["fFilled"] = this.Filled;
             if (this.Filled && ((RtfShape)this.element).Fill2 != null)
             {
-                properties["fillType"] = ((byte)((RtfShape)this.element).Fill2.j).ToString();
+                properties["fillType"] = ((byte)((RtfShape)this.element).Fill2.FillMode).ToString();
             }
 
             bool drawLine;

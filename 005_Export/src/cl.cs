@@ -48,7 +48,7 @@ internal abstract class RtfNode : ICloneable
 	{
 		get
 		{
-			return ParentDocument ?? DocumentContext.q_;
+			return ParentDocument ?? DocumentContext.DefaultInstance;
 		}
 	}
 

@@ -329,7 +329,7 @@ internal abstract class RtfContentBlock : RtfObjectCollection, C1.C1Word.Objects
             {
                 case TokenKind.ControlWord:
                 case TokenKind.Integer:
-                    if (host != null && !host.ReadProperty(reader))
+                    if (host != null && !host.TryReadContent(reader))
                     {
                         WordDocument.SkipUnknown(reader);
                         break;
@@ -378,9 +378,9 @@ internal abstract class RtfContentBlock : RtfObjectCollection, C1.C1Word.Objects
             if (customIndicator == null)
             {
                 Paragraph2 p = new Paragraph2(c.Parent);
-                p.BottomColor = ((ListItem)c).BottomColor;
+                p.Alignment = ((ListItem)c).Alignment;
                 content.Add(p);
-                customIndicator = p.ContainingSpan;
+                customIndicator = p.Contents;
             }
             customIndicator.Add(c);
             ((RtfNode)customIndicator).ContainingRow.ReadRtf(r);
@@ -400,7 +400,7 @@ internal abstract class RtfContentBlock : RtfObjectCollection, C1.C1Word.Objects
             Paragraph2 p = c as Paragraph2;
             if (p != null)
             {
-                customIndicator = p.ContainingSpan;
+                customIndicator = p.Contents;
             }
         }
 
@@ -416,14 +416,14 @@ internal abstract class RtfContentBlock : RtfObjectCollection, C1.C1Word.Objects
             Paragraph2 paragraph = content as Paragraph2;
             if (paragraph != null)
             {
-                customIndicator = paragraph.ContainingSpan;
+                customIndicator = paragraph.Contents;
             }
             else
             {
                 HyperlinkField hyperlink = content as HyperlinkField;
                 if (hyperlink != null)
                 {
-                    customIndicator = hyperlink.ContainingParagraph;
+                    customIndicator = hyperlink.Content;
                 }
             }
         }
@@ -433,8 +433,8 @@ internal abstract class RtfContentBlock : RtfObjectCollection, C1.C1Word.Objects
             if (customIndicator == null)
             {
                 Paragraph2 p = new Paragraph2(owner);
-                p.BottomColor = owner.Document.Alignment;
-                customIndicator = p.ContainingSpan;
+                p.Alignment = owner.Document.Alignment;
+                customIndicator = p.Contents;
                 content.Add(p);
             }
             customIndicator.ReadText(r, null);
@@ -476,18 +476,18 @@ internal abstract class RtfContentBlock : RtfObjectCollection, C1.C1Word.Objects
                     if (customIndicator != null && customIndicator.GetParagraphs(false).Count > 0)
                     {
                         Paragraph2 p0 = ((RtfNode)customIndicator).ContainingRow;
-                        int x1 = p0.HasRightBorder;
-                        int y1 = p0.Document;
+                        int x1 = p0.ListLevel;
+                        int y1 = p0.ListId;
                         p0.ReadRtf(r);
                         ListItem listItem = customIndicator.LastParagraph as ListItem;
                         if (listItem != null)
                         {
-                            if (p0.Document != -1)
+                            if (p0.ListId != -1)
                             {
-                                listItem.Parent = p0.Document;
-                                if (p0.HasRightBorder != -1)
+                                listItem.Parent = p0.ListId;
+                                if (p0.ListLevel != -1)
                                 {
-                                    listItem.LeftWidth = p0.HasRightBorder;
+                                    listItem.LeftWidth = p0.ListLevel;
                                 }
                                 else
                                 {
@@ -497,9 +497,9 @@ internal abstract class RtfContentBlock : RtfObjectCollection, C1.C1Word.Objects
                             else if (y1 != -1)
                             {
                                 listItem.Parent = y1;
-                                if (p0.HasRightBorder != -1)
+                                if (p0.ListLevel != -1)
                                 {
-                                    listItem.LeftWidth = p0.HasRightBorder;
+                                    listItem.LeftWidth = p0.ListLevel;
                                 }
                                 else if (x1 != -1)
                                 {
@@ -510,14 +510,14 @@ internal abstract class RtfContentBlock : RtfObjectCollection, C1.C1Word.Objects
                         return null;
                     }
                     Paragraph2 p1 = new Paragraph2(owner);
-                    p1.BottomColor = ((RtfReaderBase)r).Context.Alignment;
+                    p1.Alignment = ((RtfReaderBase)r).Context.Alignment;
                     ((RtfReaderBase)r).Context.ResetFonts();
                     p1.ReadRtf(r);
 
                     if (((RtfReaderBase)r).CurrentText == "tqr")
                     {
                         SectionBreak section = new SectionBreak(owner);
-                        ((SectionBreak)section).ContainingSection = p1.BottomColor;
+                        ((SectionBreak)section).ContainingSection = p1.Alignment;
                         section.ReadRtf(r);
                         return section;
                     }
@@ -527,7 +527,7 @@ internal abstract class RtfContentBlock : RtfObjectCollection, C1.C1Word.Objects
                     if (customIndicator == null)
                     {
                         Paragraph2 p0 = new Paragraph2(owner);
-                        customIndicator = p0.ContainingSpan;
+                        customIndicator = p0.Contents;
                         content.Add(p0);
                     }
                     TextRun text = new TextRun((RtfNode)customIndicator);
@@ -1004,6 +1004,8 @@ internal abstract class FieldBase : RtfNode
     private Int32 m_RevisionId;
     private FieldCharKind m_Owner;
     internal static Int32 NextId = 16128160;
+    // Run properties that the field's result takes from the run that holds it.
+    internal TextRun f;
 
     internal FieldBase()
     {
@@ -1186,8 +1188,8 @@ internal abstract class FieldBase : RtfNode
                                     address = address.Substring(2);
                                     localhyper = true;
                                 }
-                                ((HyperlinkField)field).Parent = address.Trim(' ', '"');
-                                ((HyperlinkField)field).ContainingSection = localhyper;
+                                ((HyperlinkField)field).Target = address.Trim(' ', '"');
+                                ((HyperlinkField)field).IsRelative = localhyper;
                             }
                             else if (text.StartsWith("SHAPE"))
                             {
@@ -1239,7 +1241,7 @@ internal abstract class FieldBase : RtfNode
 
                             if (field is ArgumentedField)
                             {
-                                ((ArgumentedField)field).ParseArguments(text.Trim().Split(' '));
+                                ((ArgumentedField)field).Read(text.Trim().Split(' '));
                             }
                             field.m_DisplayText = format;
                             field.m_HasMergeFormat = hasMergeFormat;

@@ -1,0 +1,183 @@
+using System;
+using System.Globalization;
+using System.IO;
+using System.Text;
+
+/// <summary>
+/// Writes RTF to a stream, straight through, as ASCII. Control words are written as they are
+/// given; a blank word (or one with a blank name and a parameter) writes nothing. Text is
+/// escaped: '\', '{' and '}' get a backslash, characters below 32 are written as \'hh and
+/// characters above 127 as \uN with a '?' fallback (for a symbol font, characters of the private
+/// range F000-F0FF are written as the byte \'hh). A float parameter is a value in points and is
+/// written in twips. Text that follows a control word is set off from it by one space.
+/// </summary>
+internal class RtfWriter : RtfReaderBase
+{
+	private readonly Stream stream;
+	private readonly bool allowLinksToExternalFiles;
+	private bool afterWord;
+	private bool afterText;
+
+	public RtfWriter(DocumentContext context, Stream stream) : this(context, stream, false)
+	{
+	}
+
+	public RtfWriter(DocumentContext context, Stream stream, bool allowLinksToExternalFiles) : base(context)
+	{
+		this.stream = stream;
+		this.allowLinksToExternalFiles = allowLinksToExternalFiles;
+	}
+
+	/// <summary>Flushes the stream; the stream stays open, it belongs to the caller.</summary>
+	public override void Dispose()
+	{
+		stream.Flush();
+	}
+
+	internal bool AllowLinksToExternalFiles
+	{
+		get { return allowLinksToExternalFiles; }
+	}
+
+	private void Put(string s)
+	{
+		byte[] bytes = Encoding.ASCII.GetBytes(s);
+		stream.Write(bytes, 0, bytes.Length);
+	}
+
+	private void Put(string s, bool isWord)
+	{
+		Put(s);
+		afterWord = isWord;
+		afterText = false;
+	}
+
+	#region groups
+	public void a() { Put("{", false); }
+	public void Begin() { a(); }
+	public void BeginGroup() { a(); }
+	public void OpenGroup() { a(); }
+	public void WriteGroupStart() { a(); }
+	public void WriteStartF() { a(); }
+	public void StartScope() { a(); }
+
+	public void b() { Put("{\\*", false); }
+	public void BeginIgnorable() { b(); }
+	public void BeginIgnorableGroup() { b(); }
+	public void OpenIgnorableGroup() { b(); }
+	public void WriteIgnorableGroupStart() { b(); }
+	public void OpenDestination() { b(); }
+
+	public void c() { Put("}", false); }
+	public void End() { c(); }
+	public void EndGroup() { c(); }
+	public void CloseGroup() { c(); }
+	public void WriteGroupEnd() { c(); }
+	public void WriteEndF() { c(); }
+	public void EndScope() { c(); }
+	#endregion
+
+	#region control words
+	public void f(string word)
+	{
+		if (!string.IsNullOrEmpty(word))
+			Put("\\" + word, true);
+	}
+	public void WriteKeyword(string word) { f(word); }
+	public void WriteControl(string word) { f(word); }
+	public void WriteControlWord(string word) { f(word); }
+
+	public void i(string word, int value)
+	{
+		if (!string.IsNullOrEmpty(word))
+			Put("\\" + word + value.ToString(CultureInfo.InvariantCulture), true);
+	}
+	public void WriteControl(string word, int value) { i(word, value); }
+	public void WriteControlWord(string word, int value) { i(word, value); }
+	public void WriteProperty(string word, int value) { i(word, value); }
+	public void WriteKeywordI(string word, int value) { i(word, value); }
+	public void WriteIntParameter(string word, int value) { i(word, value); }
+	public void WriteNumberedControlWord(string word, int value) { i(word, value); }
+	public void WriteParameter(string word, int value) { i(word, value); }
+	public void WriteByteParameter(string word, byte value) { i(word, value); }
+	public void WriteValue(string word, int value) { i(word, value); }
+
+	/// <summary>A value in points, written in twips (twentieths of a point).</summary>
+	public void j(string word, float points)
+	{
+		i(word, (int)Math.Round(points * 20f));
+	}
+	public void WriteControl(string word, float points) { j(word, points); }
+	public void WriteProperty(string word, float points) { j(word, points); }
+	public void WriteKeywordT(string word, float points) { j(word, points); }
+	public void WriteTwips(string word, float points) { j(word, points); }
+	public void WriteFloatParameter(string word, float points) { j(word, points); }
+	#endregion
+
+	#region text
+	public void m(string text, bool escape, bool symbolFont)
+	{
+		if (string.IsNullOrEmpty(text))
+			return;
+		StringBuilder sb = new StringBuilder(text.Length + 8);
+		if (afterWord)
+			sb.Append(' ');
+		foreach (char ch in text)
+		{
+			if (escape && (ch == '\\' || ch == '{' || ch == '}'))
+				sb.Append('\\').Append(ch);
+			else if (symbolFont && ch >= 0xF000 && ch <= 0xF0FF)
+				sb.Append("\\'").Append(((int)ch & 0xFF).ToString("x2"));
+			else if (ch < 32)
+				sb.Append("\\'").Append(((int)ch).ToString("x2"));
+			else if (ch > 127)
+				sb.Append("\\u").Append(((short)ch).ToString(CultureInfo.InvariantCulture)).Append('?');
+			else
+				sb.Append(ch);
+		}
+		Put(sb.ToString());
+		afterWord = false;
+		afterText = true;
+	}
+	public void WriteText(string text, bool escape, bool symbolFont) { m(text, escape, symbolFont); }
+
+	/// <summary>Binary data, written as hex digits.</summary>
+	public void n(byte[] data)
+	{
+		StringBuilder sb = new StringBuilder(data.Length * 2);
+		foreach (byte value in data)
+			sb.Append(value.ToString("x2"));
+		m(sb.ToString(), false, false);
+	}
+	#endregion
+
+	#region delimiters
+	/// <summary>Ends what was written last: a text with ';', a control word with a space.</summary>
+	public void WriteDelimiter()
+	{
+		if (afterText)
+			Put(";", false);
+		else if (afterWord)
+			Put(" ", false);
+	}
+
+	/// <summary>Ends a control word with a space, if one was written last.</summary>
+	public void WriteEnd()
+	{
+		if (afterWord)
+			Put(" ", false);
+	}
+
+	/// <summary>Ends a table entry or a text destination with ';'.</summary>
+	public void EndText() { Put(";", false); }
+	public void WriteSkip() { EndText(); }
+	public void WriteLine() { Put(";\r\n", false); }
+
+	/// <summary>A line break between parts of the RTF; readers skip it.</summary>
+	public void l() { Put("\r\n", false); }
+	public void WriteSeparator() { l(); }
+	public void EndParagraph() { l(); }
+	public void BeginContent() { l(); }
+	public void WriteProperty() { l(); }
+	#endregion
+}
