@@ -181,16 +181,18 @@ Public Class CVSoilUpdater
             .Verb = "runas",
             .WorkingDirectory = InstallDir
         }
-        ' The verb comes first and the options follow. Each ArgumentList entry is passed as one
+        ' The verb comes first and the options follow. Each entry is passed quoted as one
         ' argument.
-        psi.ArgumentList.Add("handoff")
-        psi.ArgumentList.Add("--host-pid" & System.Diagnostics.Process.GetCurrentProcess().Id.ToString())
-        psi.ArgumentList.Add("--product-dir" & InstallDir)
-        psi.ArgumentList.Add("--staging-dir" & stagingDir)
+        Dim argomenti As New List(Of String)
+        argomenti.Add("handoff")
+        argomenti.Add("--host-pid" & System.Diagnostics.Process.GetCurrentProcess().Id.ToString())
+        argomenti.Add("--product-dir" & InstallDir)
+        argomenti.Add("--staging-dir" & stagingDir)
         ' The target is cut to three segments again, so a four-segment value passed in is sent as
         ' "x.y.z".
-        psi.ArgumentList.Add("--target-version" & ThreeSegmentOf(targetVersionThreeSeg))
-        psi.ArgumentList.Add("--host-exe" & hostExePath)
+        argomenti.Add("--target-version" & ThreeSegmentOf(targetVersionThreeSeg))
+        argomenti.Add("--host-exe" & hostExePath)
+        psi.Arguments = String.Join(" ", argomenti.Select(Function(a) """" & a & """"))
         ' The returned Process is not kept, and nothing waits for the updater to exit.
         Process.Start(psi)
     End Sub

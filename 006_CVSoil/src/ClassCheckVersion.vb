@@ -12,7 +12,7 @@ Public Class ClassCheckVersion
 	Private _idSoftware As Integer
 	Private _versioneAttuale As String
 	Private _isAsync As Boolean
-	Private _licenzaGPA_WP As DormetoLicenseWP.Class_WPActivation
+	Private _licenzaGPA_WP As GeostruLicenseWP.Class_WPActivation
 
 	''' <summary>
 	''' Formato delle informazioni sul programma
@@ -43,7 +43,7 @@ Public Class ClassCheckVersion
 	''' After construction IsAsync is False, so CheckUpdates runs on the calling thread until
 	''' CheckAsyncUpdates has been called once.
 	''' </summary>
-	Public Sub New(ByRef LicenzaGPA_WP As DormetoLicenseWP.Class_WPActivation, ByVal versioneAttuale As String)
+	Public Sub New(ByRef LicenzaGPA_WP As GeostruLicenseWP.Class_WPActivation, ByVal versioneAttuale As String)
 		_isAsync = True
 		_errore = ""
 		_idSoftware = 0
@@ -74,7 +74,7 @@ Public Class ClassCheckVersion
 	''' <summary>
 	''' Verifica asincrona
 	''' </summary>
-	Public Sub CheckAsyncUpdates()
+	Public Sub CheckAsyncUpdates() Implements ICheckVersion.CheckAsyncUpdates
 
 		' This flag is never reset, so every later CheckUpdates call also uses a background
 		' worker.
@@ -161,7 +161,7 @@ Public Class ClassCheckVersion
 	''' <summary>
 	''' Ottiene il valore dell'ultima verifica effettuata
 	''' </summary>
-	Public ReadOnly Property IsInizialized() As Boolean
+	Public ReadOnly Property IsInizialized() As Boolean Implements ICheckVersion.IsInizialized
 		Get
 			Return _isInizialized
 		End Get

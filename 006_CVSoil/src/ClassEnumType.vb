@@ -1,4 +1,4 @@
-Imports Dormeto.Translation
+Imports Geostru.Translation
 ''' <summary>
 ''' Maps each parameter, test type and soil category to its display symbol, unit or name. Any value
 ''' without its own case gets an empty string.

@@ -369,7 +369,7 @@ Public Class Class_Aggiornamenti_SenzaClickOnce
             Using client As HttpClient = New HttpClient()
                 client.Timeout = TimeSpan.FromSeconds(8)
 
-                Using response = client.Send(New HttpRequestMessage(HttpMethod.[Get], url), HttpCompletionOption.ResponseHeadersRead)
+                Using response = client.SendAsync(New HttpRequestMessage(HttpMethod.[Get], url), HttpCompletionOption.ResponseHeadersRead).GetAwaiter().GetResult()
                     Return response.IsSuccessStatusCode
                 End Using
             End Using

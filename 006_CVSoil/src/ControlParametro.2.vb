@@ -1,4 +1,4 @@
-Imports Dormeto.Translation
+Imports Geostru.Translation
 Imports C1.Win.FlexGrid
 
 Partial Public Class ControlParametro
@@ -57,7 +57,7 @@ Partial Public Class ControlParametro
         ' Each array holds 1001 zeros, since VB bounds are inclusive. They are drawn only when
         ' there are no data rows.
         Dim vastop(1000), vasbottom(1000) As Double
-        If _ParametroSel.TipoRisultato = ClassParametroGeotecnico.EnumTipoRisultato.EValorePopolazione Then
+        If _ParametroSel.TipoRisultato = ClassParametroGeotecnico.EnumTipoRisultato.EPopolazione Then
             InputRadioButtonValorePopolazione.Checked = True
         ElseIf _ParametroSel.TipoRisultato = ClassParametroGeotecnico.EnumTipoRisultato.EMedia Then
             InputRadioButton1.Checked = True
@@ -108,7 +108,7 @@ Partial Public Class ControlParametro
         Me.BackColor = ColorTranslator.FromHtml(IGEO_COLOR_WINDOWS)
 
         ' Every type other than Percentile5 selects the 95th percentile.
-        If _ParametroSel.TipoPercentile = ClassParametroGeotecnico.EnumTipoPercentile.Percentile5 Then
+        If _ParametroSel.TipoPercentile = ClassParametroGeotecnico.EnumPercentile.Percentile05 Then
             InputRadioButtonPercentile05.Checked = True
             InputRadioButtonPercentile95.Checked = False
         Else

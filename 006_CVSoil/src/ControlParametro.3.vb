@@ -266,7 +266,7 @@ Partial Public Class ControlParametro
 
         ' The row numbers follow the layout written by ReportToGrid, and they highlight the row of
         ' the chosen result type.
-        If _ParametroSel.TipoRisultato = ClassParametroGeotecnico.EnumTipoRisultato.ECaratteristico Then
+        If _ParametroSel.TipoRisultato = ClassParametroGeotecnico.EnumTipoRisultato.EPopolazione Then
             C1FlexGridRisultati.Select(6, 0, 6, 1)
         ElseIf _ParametroSel.TipoRisultato = ClassParametroGeotecnico.EnumTipoRisultato.EMedia Then
             C1FlexGridRisultati.Select(7, 0, 7, 1)

@@ -303,17 +303,17 @@ Partial Public Class ControlParametro
 
   Sub MnuPrintPrev() Handles MnuPrintPreview.Click
     Dim im As System.Drawing.Image = C1Chart1.GetImage().Clone()
-    PrintPreviewImage(im)
+    PreviewBitmap(im)
   End Sub
 
 
   Sub MnuSaveImmg() Handles MnuSaveAs.Click
-    SaveImgMGrafico(C1Chart1.GetImage)
+    SaveBitmap(C1Chart1.GetImage)
   End Sub
 
   Public Sub MnuCopiaImmg() Handles MnuCopiaImmagine.Click
     ' The chart image is copied in JPEG format.
-    CopyImgMGrafico(C1Chart1.GetImage(System.Drawing.Imaging.ImageFormat.Jpeg))
+    AppuntiBitmap(C1Chart1.GetImage(System.Drawing.Imaging.ImageFormat.Jpeg))
   End Sub
 
   Private Sub Grafico_Load(ByVal sender As Object, ByVal e As System.EventArgs)

@@ -238,7 +238,7 @@ Public Class ControlSondaggioDatiGen
                 Try
 
                     'Apertura WebBrowser
-                    If Module_PreClickOnce.PeekExit(mExit, 0) Then
+                    If Module_PreClickOnce.InternetGetConnectedState(mExit, 0) Then
                         ControlWebBrowser1.Navigate(mLat, mLng, True, Nothing, False)
 
                     Else
@@ -483,16 +483,16 @@ Public Class ControlSondaggioDatiGen
     End Sub
 
     Private Sub CmdCopia_Click(a As Object, b As C1.Win.Command.ClickEventArgs) Handles CmdCopia.Click
-        Module_PreClickOnce.CopiaImmagine(ControlWebBrowser1.getImage())
+        Module_PreClickOnce.AppuntiBitmap(ControlWebBrowser1.getImage())
     End Sub
 
 
     Private Sub CmdSalva_Click(a As Object, b As C1.Win.Command.ClickEventArgs) Handles CmdSalva.Click
-        Module_PreClickOnce.SalvaImmagine(ControlWebBrowser1.getImage())
+        Module_PreClickOnce.SaveBitmap(ControlWebBrowser1.getImage())
     End Sub
 
     Private Sub CmdPrintPreview_Click(a As Object, b As C1.Win.Command.ClickEventArgs) Handles CmdPrintPreview.Click
-        Module_PreClickOnce.AnteprimaImmagine(ControlWebBrowser1.getImage())
+        Module_PreClickOnce.PreviewBitmap(ControlWebBrowser1.getImage())
     End Sub
 
     Private Sub LinkLabel1_LinkClicked(a As Object, b As LinkLabelLinkClickedEventArgs) Handles LinkLabel1.LinkClicked

@@ -227,15 +227,15 @@ Public Class ControlZona
     End Sub
 
     Private Sub cmdcopia_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles CmdCopia.Click
-        Module_PreClickOnce.CopiaInClipBoard(ControlWebBrowser1.getImage())
+        Module_PreClickOnce.AppuntiBitmap(ControlWebBrowser1.getImage())
     End Sub
 
     Private Sub cmd_salva_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles CmdSalva.Click
-        Module_PreClickOnce.Save_Jpg(ControlWebBrowser1.getImage())
+        Module_PreClickOnce.SaveBitmap(ControlWebBrowser1.getImage())
     End Sub
 
     Private Sub cmdPreview_click(ByVal sender As Object, ByVal e As System.EventArgs) Handles CmdPreview.Click
-        Module_PreClickOnce.PreviewStampaOld(ControlWebBrowser1.getImage())
+        Module_PreClickOnce.PreviewBitmap(ControlWebBrowser1.getImage())
     End Sub
 
     Private Sub LinkLabel1_LinkClicked(ByVal sender As Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles LinkLabel1.LinkClicked

@@ -1,4 +1,4 @@
-Imports Dormeto.Translation
+Imports Geostru.Translation
 
 Public Class DialogSelezionaStampa
 

@@ -4,8 +4,8 @@ Imports CVSoil.DormetoMaintenance
 Imports C1.Win.FlexGrid
 Imports C1.Win.List
 Imports Dormeto.GeneralTypes
-Imports Dormeto.Translation
-Imports DormetoLicenseWP
+Imports Geostru.Translation
+Imports GeostruLicenseWP
 
 Partial Public Class MDIParent1
     Inherits System.Windows.Forms.Form
@@ -46,7 +46,7 @@ Partial Public Class MDIParent1
         End Try
     End Sub
 
-    Private Sub RibbonTextBox1_KeyPress(ByVal sender As Object, ByVal e As KeyPressEventArgs) Handles RibbonTextBox1.KeyPress
+    Private Sub RibbonTextBox1_KeyPressPromo(ByVal sender As Object, ByVal e As KeyPressEventArgs) Handles RibbonTextBox1.KeyPress
         ' Secret command: resets the AI toolbar flag and shows the toolbar again
         Try
             ' Only Enter runs the command, so typing into the box triggers nothing.
@@ -65,10 +65,10 @@ Partial Public Class MDIParent1
         End Try
     End Sub
 
-    Private Sub MDIParent1_AddMaintenanceIfNeeded(sender As Object, e As EventArgs)
+    Private Sub MDIParent1_AddMaintenanceIfNeeded(sender As Object, e As EventArgs) Handles Me.Load
         AddMaintenanceIfNeeded()
     End Sub
-    Private Sub SetIcon(sender As Object, e As EventArgs)
+    Private Sub SetIcon(sender As Object, e As EventArgs) Handles Me.Load
         Try
             Dim iconPath As String = Path.Combine(Application.StartupPath, PATHSHARERESOURCES & "dormeto.ico")
             ' If the icon file is missing or fails to load, the form keeps its default icon.
@@ -151,7 +151,7 @@ Partial Public Class MDIParent1
 
     End Function
 
-    Private Sub MDIParent1_FormClosing(ByVal sender As Object, ByVal e As FormClosingEventArgs)
+    Private Sub MDIParent1_FormClosing(ByVal sender As Object, ByVal e As FormClosingEventArgs) Handles Me.FormClosing
         Try
 
             SalvaUltimeModifiche(False)
@@ -160,7 +160,7 @@ LabelAA:            '-----Eliminazione oggetto clsProgetto
 
             If Progetto.FileModificato Then
                 Dim lDrSalva As Integer
-                SalvaFile(lDrSalva)
+                VerificaModifiche(lDrSalva)
 
                 ' A positive value left in lDrSalva cancels the close. Exit Try then skips
                 ' disposing the open controls and RegisterUseEnd, so the form stays usable.
@@ -197,7 +197,7 @@ LabelAA:            '-----Eliminazione oggetto clsProgetto
         End Try
     End Sub
 
-    Private Sub MDIParent1_SizeChange(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub MDIParent1_SizeChange(ByVal sender As Object, ByVal e As EventArgs) Handles Me.SizeChanged
         'per modificare le dimensioni al CVSoil.vb
         MDIParent1_Resize(sender, e)
     End Sub

@@ -191,7 +191,7 @@ Partial Public Class MDIParent1
     End Function
 
 
-    Private Sub MDIParent1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub MDIParent1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
 
         ' The form stays hidden until a project is loaded. The import branch shows it once the
         ' tree is filled.
@@ -263,7 +263,7 @@ Partial Public Class MDIParent1
                         MessageBox.Show(ex.Message)
                     End Try
                 ElseIf IO.File.Exists(args(1)) And IO.Path.GetExtension(args(1)).ToLower = "." & ClassProgetto.CVSOIL_EXT Then
-                    Module_PreClickOnce.RicostruisciTreeView(args(1), "")
+                    Module_PreClickOnce.CaricaProgetto(args(1), "")
                     Me.Text = Application.ProductName & " " & Progetto.ZippedName
                     Progetto.ToTreeView(TreeView1)
 
@@ -278,12 +278,12 @@ Partial Public Class MDIParent1
                     Me.Visible = True
                 Else
                     ' aperture
-                    CaricaProgettoDaPath()
+                    InitWith_ClassProgetto()
 
                 End If
             Else
                 'aperture
-                CaricaProgettoDaPath()
+                InitWith_ClassProgetto()
 
 
             End If
@@ -311,14 +311,14 @@ Partial Public Class MDIParent1
 
         AggiornaTextStatus()
 
-        ClassPub.Aggiornamenti.CheckApplicationUpdates(RibbonLabelVersione, RibbonButtonAggiornamento, RibbonButtonVersioneEControllo, ClassTranslate.Translate.CurrentLanguage, Me)
+        ClassPub.Aggiornamenti.Inizializza(RibbonLabelVersione, RibbonButtonAggiornamento, RibbonButtonVersioneEControllo, ClassTranslate.Translate.CurrentLanguage, Me)
 
         UpdaterFlow.CleanupPreviousBackups()
 
-        RibbonTextBox1.Text = ClassTranslate.Translate.Lr(CInt(RibbonTextBox1.Tag), "")
-        RibbonButtonLanguage2.Text = ClassTranslate.Translate.Lr(CInt(RibbonButtonLanguage2.Tag), "") & "" & ClassTranslate.Translate.CurrentLanguage
+        RibbonTextBox1.Text = ClassTranslate.Translate.Lr(CInt(Val(RibbonTextBox1.Tag)), "")
+        RibbonButtonLanguage2.Text = ClassTranslate.Translate.Lr(CInt(Val(RibbonButtonLanguage2.Tag)), "") & "" & ClassTranslate.Translate.CurrentLanguage
         RibbonButtonLanguage3.Text = RibbonButtonLanguage2.Text
-        RibbonButtonOpzioni2.Text = ClassTranslate.Translate.Lr(CInt(RibbonButtonOpzioni2.Tag), "")
+        RibbonButtonOpzioni2.Text = ClassTranslate.Translate.Lr(CInt(Val(RibbonButtonOpzioni2.Tag)), "")
 
         ' My.Application.CommandLineArgs excludes the executable, so the tutorial shows only for
         ' DEMO or TRIAL when no file or import was requested.
@@ -339,7 +339,7 @@ Partial Public Class MDIParent1
             Me.Text = Application.ProductName & "" & Progetto.ZippedName
         End If
 
-        RibbonButtonVersioneEControllo.Text = ClassTranslate.Translate.Lr(CInt(RibbonButtonVersioneEControllo.Tag), "")
+        RibbonButtonVersioneEControllo.Text = ClassTranslate.Translate.Lr(CInt(Val(RibbonButtonVersioneEControllo.Tag)), "")
 
         RibbonLabelVersione.Text = Application.ProductName & "" & Application.ProductVersion
 
@@ -371,14 +371,14 @@ Partial Public Class MDIParent1
     Private Sub ApriCartellaPrincipale_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles RibbonButtonApriCartellaPrincipale.Click
         Dim BlockMultiExe As Integer = 0
         ' VerificaBlockMultiExe sets the flag. A value of 1 cancels opening.
-        Module_PreClickOnce.VerificaBlockMultiExe(BlockMultiExe)
+        Module_PreClickOnce.VerificaModifiche(BlockMultiExe)
         If BlockMultiExe = 1 Then Exit Sub
         Dim templatesPath As String = IO.Path.Combine(Application.StartupPath, "Templates")
         ' If there is no Templates folder, the dialog starts in the application folder.
         If Not IO.Directory.Exists(templatesPath) Then
             templatesPath = Application.StartupPath
         End If
-        Module_PreClickOnce.RicostruisciTreeView("", templatesPath)
+        Module_PreClickOnce.CaricaProgetto("", templatesPath)
         Me.Text = Application.ProductName & "" & Progetto.ZippedName
         RibbonColorPicker1.DefaultColor = Progetto.TableTitleColor
         RibbonColorPickerIntestazioneTabelle.DefaultColor = Progetto.TableFixedColor

@@ -86,7 +86,7 @@ Partial Public Class MDIParent1
 
                     ' The tree is rebuilt from the project, so the new node is found again by its
                     ' Id before it is selected.
-                    TreeView1.SelectedNode = FindNodeByID(TreeView1.Nodes, S.Id)
+                    TreeView1.SelectedNode = FindNode(TreeView1.Nodes, S.Id)
 
                     ' Expands the zone node that contains the new sounding.
                     TreeView1.SelectedNode.Parent.ExpandAll()
@@ -184,8 +184,8 @@ Partial Public Class MDIParent1
 
     End Sub
 
-    Private Sub InizializzaDocumentiRecenti()
-        RecentFileList()
+    Friend Sub InizializzaDocumentiRecenti()
+        RiempiRecentFile()
         ' Selecting a recent file calls ApriDocumentoRecente with that file's path.
         recentDocuments = New RecentDocument(C1Ribbon1.ApplicationMenu.RightPaneItems, RecentFile, AddressOf ApriDocumentoRecente)
     End Sub
@@ -201,7 +201,7 @@ Partial Public Class MDIParent1
             ' The project opens only when BloccoFullDemo is zero or less after CheckLicense.
             If BloccoFullDemo <= 0 Then
 
-                OpenProjectNew(NomeFile, "")
+                CaricaProgetto(NomeFile, "")
                 Me.Text = Application.ProductName & " - " & Progetto.ZippedName
                 recentDocuments.Update(Progetto.FileName)
                 Progetto.ToTreeView(TreeView1)

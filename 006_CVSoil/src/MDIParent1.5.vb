@@ -207,7 +207,7 @@ Partial Public Class MDIParent1
             '********************************************************************************************/
             'L'IMPORTAZIONE DEI SONDAGGI DIPENDE DAI NODI PRESENTI NEL TREEVIEW
             '********************************************************************************************/
-            AttivaRibbonButtonImportaSondaggiXml = CercaNodo(Me.TreeView1.Nodes) IsNot Nothing
+            AttivaRibbonButtonImportaSondaggiXml = NodoTreeViewZonaSelezionata(Me.TreeView1.Nodes) IsNot Nothing
             Me.RibbonButtonImportaSondaggioXML.Enabled = AttivaRibbonButtonImportaSondaggiXml
             Me.RibbonButtonImportaSondaggioXML3.Enabled = AttivaRibbonButtonImportaSondaggiXml
         End Try
@@ -227,7 +227,7 @@ Partial Public Class MDIParent1
     End Sub
 
     Private Sub MnuElimina_Click(sender As Object, e As ClickEventArgs) Handles MnuElimina.Click
-        EliminaNodoSelezionato(sender, e)
+        EliminaElementoSelezionato(sender, e)
     End Sub
 
     ''' <summary>
@@ -235,7 +235,7 @@ Partial Public Class MDIParent1
     ''' the event arguments differs.
     ''' </summary>
     Private Sub ToolElimina_Click(sender As Object, e As EventArgs) Handles ToolElimina.Click
-        EliminaNodoSelezionato(sender, e)
+        EliminaElementoSelezionato(sender, e)
     End Sub
 
     Private Sub RibbonButtonNuovo_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles RibbonButtonNuovo.Click, RibbonButtonNuovoBarra.Click
@@ -250,7 +250,7 @@ Partial Public Class MDIParent1
         SalvaUltimeModifiche(False)
 
         'permesso solo lo yes o il no, non è ammesso il tasto cancel
-        Module_PreClickOnce.ChiediSalvataggio(Risposta)
+        Module_PreClickOnce.VerificaModifiche(Risposta)
 
         ' An answer of 1 keeps the current project and nothing is reset. The drag-drop path treats
         ' 1 the same way.
@@ -287,10 +287,10 @@ Partial Public Class MDIParent1
     Private Sub RibbonButtonOpen_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles RibbonButtonOpen.Click, RibbonButtonApriBarra.Click
         Dim Risposta As Integer = 0
         'permesso solo lo yes o il no, non è ammesso il tasto cancel
-        Module_PreClickOnce.ChiediSalvataggio(Risposta)
+        Module_PreClickOnce.VerificaModifiche(Risposta)
 
         If Risposta <> 1 Then
-            Module_PreClickOnce.ApriProgetto("", "")
+            Module_PreClickOnce.CaricaProgetto("", "")
 
             Me.Text = Application.ProductName & "" & Module_Main.Progetto.ZippedName
             RibbonColorPicker1.DefaultColor = Module_Main.Progetto.TableTitleColor
@@ -363,7 +363,7 @@ Partial Public Class MDIParent1
 
                     Dim f As Integer = 0
                     'permesso solo lo yes o il no, non è ammesso il tasto cancel
-                    Module_PreClickOnce.ChiediSalvataggio(f)
+                    Module_PreClickOnce.VerificaModifiche(f)
 
                     ' An answer of 1 keeps the current project, and the dropped file is not
                     ' opened.
@@ -374,7 +374,7 @@ Partial Public Class MDIParent1
                     ' The steps from here to the error-list reset repeat those in
                     ' RibbonButtonOpen_Click after the open. A change to one should be made in
                     ' both.
-                    Module_PreClickOnce.ApriProgetto(d, "")
+                    Module_PreClickOnce.CaricaProgetto(d, "")
 
                     Me.Text = Application.ProductName & "" & Module_Main.Progetto.ZippedName
                     RibbonColorPicker1.DefaultColor = Module_Main.Progetto.TableTitleColor

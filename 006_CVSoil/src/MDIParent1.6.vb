@@ -10,8 +10,6 @@ Partial Public Class MDIParent1
 
     Private ToolTipStatus As New System.Windows.Forms.ToolTip
 
-    Private Property ToolTip As System.Windows.Forms.ToolTip
-
     '''<summary>
     '''SONDAGGIO
     '''</summary>
@@ -47,7 +45,7 @@ Partial Public Class MDIParent1
             ' The tree is rebuilt from Progetto, so the new zone's node is located again by its
             ' ID.
             Progetto.ToTreeView(TreeView1)
-            TreeView1.SelectedNode = FindNodeByIdInTreeView(TreeView1.Nodes, CInt(tmpZone.ID))
+            TreeView1.SelectedNode = FindNode(TreeView1.Nodes, CInt(tmpZone.ID))
             TreeView1.SelectedNode.ExpandAll()
         End If
     End Sub
@@ -103,7 +101,7 @@ Partial Public Class MDIParent1
             zonaSelezionata.Sondaggi.Add(sondaggioSelezionato)
 
             Progetto.ToTreeView(TreeView1)
-            TreeView1.SelectedNode = FindNodeByIdInTreeView(TreeView1.Nodes, CInt(sondaggioSelezionato.Id))
+            TreeView1.SelectedNode = FindNode(TreeView1.Nodes, CInt(sondaggioSelezionato.Id))
             ' The borehole node sits under its zone, so expanding the parent opens the whole zone
             ' branch.
             TreeView1.SelectedNode.Parent.ExpandAll()

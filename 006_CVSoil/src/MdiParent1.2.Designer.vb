@@ -184,7 +184,7 @@ Partial Class MDIParent1
         TreeView1.Size = New Size(305, 674)
         TreeView1.TabIndex = 0
         C1ThemeController1.SetTheme(TreeView1, "(Office2016)")
-        ImageList1.ImageStream = CType(resources.GetObject(""), ImageListStreamer)
+        ImageList1.Images.AddStrip(CType(resources.GetObject(""), Image))
         ImageList1.TransparentColor = Color.Transparent
         ImageList1.Images.SetKeyName(0, "")
         ImageList1.Images.SetKeyName(1, "")
@@ -624,7 +624,7 @@ Partial Class MDIParent1
         RibbonButtonTicket.Text = ""
         RibbonSeparator13.Name = ""
         RibbonSeparator13.Visible = False
-        RibbonButtonDormeToOnline.LargeImage = My.Resources.Dormeto_online
+        RibbonButtonDormeToOnline.LargeImage = My.Resources.Geostru_online
         RibbonButtonDormeToOnline.Name = ""
         RibbonButtonDormeToOnline.Text = ""
         RibbonButtonDormeToOnline.Visible = False
@@ -780,7 +780,7 @@ Partial Class MDIParent1
     Private WithEvents RibbonButtonReg As C1.Win.Ribbon.RibbonButton
     Private WithEvents RibbonTopToolBar1 As C1.Win.Ribbon.RibbonTopToolBar
     Private WithEvents C1StatusBar1 As C1.Win.Ribbon.C1StatusBar
-    Private WithEvents RibbonStatusDescription As C1.Win.Ribbon.RibbonLabel
+    Friend WithEvents RibbonStatusDescription As C1.Win.Ribbon.RibbonLabel
     Private WithEvents RibbonTextBox1 As C1.Win.Ribbon.RibbonTextBox
     Private WithEvents RibbonMDIProgressBar1 As C1.Win.Ribbon.RibbonProgressBar
     Private WithEvents RibbonSeparator5 As C1.Win.Ribbon.RibbonSeparator

@@ -70,7 +70,7 @@ Module Module_PreClickOnce
         ' Add Length random characters to the password string.
 
         For i = 1 To randFrom
-            sRand = sRand & Mid(chars, RandomNumberGenerator.GetInt32(1, Len(chars) + 1), 1)
+            sRand = sRand & Mid(chars, CInt(Int(Rnd() * Len(chars))) + 1, 1)
         Next i
         ValoreRandom = sRand
     End Function

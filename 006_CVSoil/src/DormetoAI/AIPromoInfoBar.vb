@@ -12,6 +12,13 @@ Namespace DormetoAI
 Public Class AIPromoInfoBar
     Inherits Panel
 
+    ''' <summary>Mono lacks Control.LogicalToDeviceUnits: logical units (96 dpi) to pixels of this screen.</summary>
+    Private Shadows Function LogicalToDeviceUnits(ByVal value As Integer) As Integer
+        Using g As Graphics = Me.CreateGraphics()
+            Return CInt(value * g.DpiX / 96)
+        End Using
+    End Function
+
     ' ---------------------------------------------------------------
     ' AIPromoInfoBar — Friendlier promo box (light blue card with left accent stripe)
     ' Non-modal.

@@ -4,7 +4,7 @@ Option Explicit On
 Imports System.Drawing
 Imports System.Windows.Forms
 Imports Microsoft.Win32
-Imports Dormeto.Translation
+Imports Geostru.Translation
 
 Namespace DormetoAI
 

@@ -16,7 +16,7 @@ Namespace DormetoMaintenance
 
         Public Function CurrentLang() As String
             Try
-                Dim l As String = Dormeto.Translation.ClassTranslate.Translate().CurrentLanguage
+                Dim l As String = Geostru.Translation.ClassTranslate.Translate().CurrentLanguage
                 If Not String.IsNullOrWhiteSpace(l) Then Return l.Trim().ToUpperInvariant()
             Catch
             End Try
@@ -384,6 +384,13 @@ Namespace DormetoMaintenance
 
     Public Class MaintenanceInfoBar
         Inherits Panel
+
+        ''' <summary>Mono lacks Control.LogicalToDeviceUnits: logical units (96 dpi) to pixels of this screen.</summary>
+        Private Shadows Function LogicalToDeviceUnits(ByVal value As Integer) As Integer
+            Using g As Graphics = Me.CreateGraphics()
+                Return CInt(value * g.DpiX / 96)
+            End Using
+        End Function
 
         Private Const BASE_HEIGHT As Integer = 46
         Private Const BASE_STRIPE As Integer = 4

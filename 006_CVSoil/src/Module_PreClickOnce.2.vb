@@ -1,0 +1,55 @@
+Imports Geostru.Translation
+
+Partial Module Module_PreClickOnce
+
+    ''' <summary>
+    ''' Avvio del programma, chiamato dal costruttore della finestra principale: impostazioni,
+    ''' licenza, progetto vuoto e splash.
+    ''' </summary>
+    Public Sub InizializzaClickOnce()
+        ClassPub.Aggiornamenti = New Class_Aggiornamenti_SenzaClickOnce(Application.ProductName, "Settings", 0)
+        ClassRegistrazione.LicenzaGPA_WP = New GeostruLicenseWP.Class_WPActivation()
+        AddHandler Application.ThreadException, AddressOf ClassPub.ErrorHandler
+        Progetto = New ClassProgetto()
+        ClassPub.showSplash()
+    End Sub
+
+    ''' <summary>
+    ''' Legge le impostazioni salvate; a caricamento finito la splash si chiude.
+    ''' </summary>
+    Public Sub CaricaImpostazioni()
+        ClassRegistrazione.LicenzaGPA_WP.Email = GetSetting(ClassPub.Aggiornamenti.KeyReg, ClassPub.Aggiornamenti.KeySectionSettings, "Email", "")
+        ChiudiSplash()
+    End Sub
+
+    Public Sub CaricaDocumentiRecenti()
+        MDIParent1.InizializzaDocumentiRecenti()
+    End Sub
+
+    ''' <summary>
+    ''' Controlli di licenza prima di un lavoro: False (con avviso) se la versione non lo consente.
+    ''' </summary>
+    Public Function VerificaLicenza(ByVal Notifica As NotifyIcon, ByVal NascondiTrial As Boolean, ByVal NascondiDemo As Boolean) As Boolean
+        Return AvvisoVersione(Notifica, NascondiTrial, NascondiDemo)
+    End Function
+
+    Public Function VedoModuloClickOnce(ByVal Notifica As NotifyIcon, ByVal NascondiTrial As Boolean, ByVal NascondiDemo As Boolean) As Boolean
+        Return AvvisoVersione(Notifica, NascondiTrial, NascondiDemo)
+    End Function
+
+    Public Function VerificaVersioneRuntime(ByVal Notifica As NotifyIcon, ByVal NascondiTrial As Boolean, ByVal NascondiDemo As Boolean) As Boolean
+        Return AvvisoVersione(Notifica, NascondiTrial, NascondiDemo)
+    End Function
+
+    Public Function VerificaConnessione(ByVal Notifica As NotifyIcon, ByVal NascondiTrial As Boolean, ByVal NascondiDemo As Boolean) As Boolean
+        Return AvvisoVersione(Notifica, NascondiTrial, NascondiDemo)
+    End Function
+
+    ''' <summary>
+    ''' Blocco &gt; 0 se la versione non consente di aprire il documento.
+    ''' </summary>
+    Public Sub CheckLicense(ByRef Blocco As Integer)
+        Blocco = If(AvvisoVersione(MDIParent1.NotifyIcon1, True, True), 0, 1)
+    End Sub
+
+End Module
