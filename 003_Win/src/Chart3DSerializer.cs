@@ -11,7 +11,7 @@ using C1.Win.C1Chart3D;
 using System.Xml;
 using C1.Win.C1Chart3DBase;
 
-using CompassEnum = C1.Win.C1Chart3DBase.CompassEnum;
+using CompassEnum = C1.Win.C1ChartBase.CompassEnum;
 using StyleAttributesEnum = C1.Util.Styles.StyleAttributesEnum;
 using AlignHorzEnum = C1.Util.Styles.AlignHorzEnum;
 using AlignVertEnum = C1.Util.Styles.AlignVertEnum;
@@ -28,7 +28,7 @@ using RotationEnum = C1.Util.Styles.RotationEnum;
 /// pushes onto the target chart.
 /// </summary>
 [Browsable(false)]
-internal class ChartSerializer : SerializerBase
+internal class ChartSerializer : SerializableChart
 {
 	#region ** fields
 	// complex chart properties
@@ -105,9 +105,9 @@ internal class ChartSerializer : SerializerBase
 
 	#region ** public
 
-	public override void WriteMetadata(SerializeContext host)
+	public override void adjustSerializer(ObjectXmlSerializer host)
 	{
-		host.DesignTimeAssembly = "C1.Win.C1Chart";
+		host.ExcludedPrefixes = "C1.Win.C1Chart";
 	}
 	#endregion ** public
 
@@ -268,7 +268,7 @@ internal class ChartSerializer : SerializerBase
 	/// Gets or sets the collection of <see cref="Chart3DGroup"/>s of the chart.
 	/// </summary>
 	[DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
-	[ElementType(typeof(Chart3DGroup))]
+	[SerializedType(typeof(Chart3DGroup))]
 	public Chart3DGroupsCollectionSerializer ChartGroupsCollection
 	{
 		get
@@ -304,7 +304,7 @@ internal class ChartSerializer : SerializerBase
 	/// Gets or sets the collection of <see cref="Chart3DStyle"/>s of the chart groups.
 	/// </summary>
 	[DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
-	[ElementType(typeof(Chart3DStyle))]
+	[SerializedType(typeof(Chart3DStyle))]
 	public Chart3DStylesCollection ChartStyles
 	{
 		get
@@ -344,7 +344,7 @@ internal class ChartSerializer : SerializerBase
 	/// <summary>
 	/// Gets or sets the <see cref="Chart3DLabel"/> collection of the chart.
 	/// </summary>
-	[ElementType(typeof(Chart3DLabel))]
+	[SerializedType(typeof(Chart3DLabel))]
 	[DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
 	public Chart3DLabelsCollection LabelsCollection
 	{
@@ -363,7 +363,7 @@ internal class ChartSerializer : SerializerBase
 	/// <summary>
 	/// Gets or sets the <see cref="Chart3DDataLabel"/> collection used to label the rows.
 	/// </summary>
-	[ElementType(typeof(Chart3DDataLabel))]
+	[SerializedType(typeof(Chart3DDataLabel))]
 	[DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
 	public Chart3DDataLabelsCollection RowLabels
 	{
@@ -382,7 +382,7 @@ internal class ChartSerializer : SerializerBase
 	/// <summary>
 	/// Gets or sets the <see cref="Chart3DDataLabel"/> collection used to label the columns.
 	/// </summary>
-	[ElementType(typeof(Chart3DDataLabel))]
+	[SerializedType(typeof(Chart3DDataLabel))]
 	[DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
 	public Chart3DDataLabelsCollection ColumnLabels
 	{
@@ -402,7 +402,7 @@ internal class ChartSerializer : SerializerBase
 	/// Gets the style items used by the control.
 	/// </summary>
 	[DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
-	[ElementType(typeof(StyleItem))]
+	[SerializedType(typeof(StyleItem))]
 	public StyleItemCollection StyleCollection
 	{
 		get
@@ -555,7 +555,7 @@ internal class ChartSerializer : SerializerBase
 	/// <summary>
 	/// Called when serialized object is deserialized into a chart.
 	/// </summary>
-	protected override void CopyFrom(SerializerBase c)
+	protected override void initChart(SerializableChart c)
 	{
 		ChartSerializer typedSource = null;
 		if (c is ChartSerializer)
@@ -576,7 +576,7 @@ internal class ChartSerializer : SerializerBase
 		// An empty contour style list in the XML would leave nothing to draw, so the defaults are
 		// restored.
 		if (_chart.ChartGroups.ContourStyles.Styles.Count == 0)
-			_chart.ChartGroups.ContourStyles.Styles.ResetDefault();
+			_chart.ChartGroups.ContourStyles.Styles.ResetDefaults();
 
 		// Clears the existing groups first so loaded groups replace them rather than being
 		// appended.
@@ -608,7 +608,7 @@ internal class ChartSerializer : SerializerBase
 		typedSource._dummyAxisY.AxisType = AxisTypeEnum.AxisY;
 		typedSource._dummyAxisZ.AxisType = AxisTypeEnum.AxisZ;
 
-		_chart.ChartArea.Axes.Initialize(typedSource._dummyAxisX, typedSource._dummyAxisY, typedSource._dummyAxisZ);
+		_chart.ChartArea.Axes.SetAxes(typedSource._dummyAxisX, typedSource._dummyAxisY, typedSource._dummyAxisZ);
 
 
 		_chart.ChartGroups.RowLabels = typedSource._rowLabels;
@@ -659,7 +659,7 @@ internal class ChartSerializer : SerializerBase
 	/// <summary>
 	/// Called when the object has been serialized.
 	/// </summary>
-	protected override void ResetState()
+	protected override void endLoad()
 	{
 		// Clears the chart's deserialization counter once serialization finishes.
 		if (this._chart != null)
@@ -673,7 +673,7 @@ internal class ChartSerializer : SerializerBase
 /// </summary>
 internal class ChartRectData
 {
-	public void ReadFrom(C1.Win.C1Chart3DBase.baseChartRect l)
+	public void ReadFrom(C1.Win.C1ChartBase.baseChartRect l)
 	{
 		TextValue = l.Text;
 		IsVisible = l.Visible;
@@ -681,7 +681,7 @@ internal class ChartRectData
 		LocationDefaultValue = l.LocationDefault;
 		SizeDefaultValue = l.SizeDefault;
 	}
-	public void WriteTo(C1.Win.C1Chart3DBase.baseChartRect l)
+	public void WriteTo(C1.Win.C1ChartBase.baseChartRect l)
 	{
 		l.Text = TextValue;
 		l.Visible = IsVisible;
@@ -1138,14 +1138,14 @@ internal class StyleItem
 internal class StyleItemCollection : CollectionBase
 {
 	C1Chart3D _owner;
-	StyleSet _defaultCollection;
+	StyleSheet _defaultCollection;
 
 	/// <summary>
 	/// Initializes a new instance that is not bound to a chart.
 	/// </summary>
 	public StyleItemCollection()
 	{
-		_defaultCollection = new StyleSet();
+		_defaultCollection = new StyleSheet();
 		// The unbound base style is centered on all three alignments before the loaded styles are
 		// applied.
 		Style2 baseStyle = _defaultCollection.GetBaseStyle();
@@ -1164,7 +1164,7 @@ internal class StyleItemCollection : CollectionBase
 	/// <summary>
 	/// The style set of the owner, or the one owned by this class.
 	/// </summary>
-	private StyleSet DefaultCollection
+	private StyleSheet DefaultCollection
 	{
 		get
 		{
@@ -1180,7 +1180,7 @@ internal class StyleItemCollection : CollectionBase
 	public void LoadFromChart()
 	{
 		this.Clear();
-		foreach (Style2 style in this.DefaultCollection.GetStyles())
+		foreach (Style2 style in this.DefaultCollection.GetStyleValues())
 			List.Add(new StyleItem(style.GetName(), style));
 	}
 
@@ -1202,7 +1202,7 @@ internal class StyleItemCollection : CollectionBase
 	/// <summary>
 	/// Applies the style items to the styles and returns the style set owned by this class.
 	/// </summary>
-	public StyleSet ApplyToStyles()
+	public StyleSheet ApplyToStyles()
 	{
 		// First pass creates or fills every named style. Parents are linked in a second pass so
 		// that a parent listed later still resolves.
@@ -1210,7 +1210,7 @@ internal class StyleItemCollection : CollectionBase
 		{
 			if (r != null && r.Name != null && r.Name.Length > 0)
 			{
-				Style2 style = this.DefaultCollection.AddNamedStyle(r.Name);
+				Style2 style = this.DefaultCollection.AddStyle(r.Name);
 				r.ApplyStyle(style);
 			}
 		}

@@ -330,8 +330,8 @@ namespace C1.Win.C1Chart3D
 					difY =  args.Y - DragOrigin.Y;
 					// The pixel drag is divided by ch_ and ci_ to become a fraction of the
 					// viewport, and it is subtracted so the content follows the pointer.
-					View.ag(new ViewportState(View.ViewportHorizontalShift - difX / Area.ch_,
-						View.ViewportVerticalShift - difY / Area.ci_,
+					View.ag(new ViewportState(View.ViewportHorizontalShift - difX / Area.Width,
+						View.ViewportVerticalShift - difY / Area.Height,
 						View.ViewportScale ));
 
 					DragOrigin.X = args.X;
@@ -360,7 +360,7 @@ namespace C1.Win.C1Chart3D
 					// Scale changes exponentially with vertical drag. Moving up by one ci_ unit
 					// (deltaY = -ci_) multiplies the current scale by 10, and moving down by the
 					// same amount divides it by 10.
-					factor = Math.Pow(10,-deltaY  / Area.ci_ )* View.ViewportScale;
+					factor = Math.Pow(10,-deltaY  / Area.Height )* View.ViewportScale;
 
 					RectangleF originalRect;
 					RectangleF tempRect;
@@ -415,14 +415,14 @@ namespace C1.Win.C1Chart3D
 
 					// Clamps the rubber-band corner to the cb_..cc_-1 and cd_..ce_-1 bounds, so
 					// the drawn rectangle and the zoom computed from it stay inside that area.
-					if (DragPoint.X > Area.cc_ - 1)
-						DragPoint.X = Area.cc_-1;
-					if (DragPoint.X < Area.cb_)
-						DragPoint.X = Area.cb_;
-					if (DragPoint.Y < Area.cd_)
-						DragPoint.Y = Area.cd_;
-					if (DragPoint.Y > Area.ce_-1)
-						DragPoint.Y = Area.ce_-1;
+					if (DragPoint.X > Area.RightEdge - 1)
+						DragPoint.X = Area.RightEdge-1;
+					if (DragPoint.X < Area.LeftEdge)
+						DragPoint.X = Area.LeftEdge;
+					if (DragPoint.Y < Area.TopEdge)
+						DragPoint.Y = Area.TopEdge;
+					if (DragPoint.Y > Area.BottomEdge-1)
+						DragPoint.Y = Area.BottomEdge-1;
 					this.ActiveAction = ActionEnum.ZoomUpdate;
 					this.Area.Invalidate();
 				}

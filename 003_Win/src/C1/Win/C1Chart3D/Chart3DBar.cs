@@ -356,7 +356,7 @@ namespace C1.Win.C1Chart3D {
 		/// <summary>
 		/// Gets collection of <see cref="BarColor"/> objects
 		/// </summary>
-		[LocalizedDescription("Gets bar color collection."), RefreshProperties(RefreshProperties.Repaint), ElementType(typeof(BarColor))]
+		[LocalizedDescription("Gets bar color collection."), RefreshProperties(RefreshProperties.Repaint), SerializedType(typeof(BarColor))]
 		public BarColorCollection Colors
 		{
 			get { return this.m_colors; }

@@ -322,7 +322,7 @@ namespace C1.Win.C1Chart3D
 			{
 				// Any failure along this chain of owner references is treated as no surface
 				// object, so styles are not synchronised.
-				b = (this.contourStyles.OwnerContour != null && this.contourStyles.OwnerContour.chartgrp.ch3d.axisSettings.AutoValues);
+				b = (this.contourStyles.OwnerContour != null && this.contourStyles.OwnerContour.AutoDistribution);
 			}
 			catch
 			{}

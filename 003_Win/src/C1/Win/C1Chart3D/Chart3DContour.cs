@@ -82,7 +82,7 @@ namespace C1.Win.C1Chart3D
                 // Styles come from the owner chart and are shared, so the style collection is
                 // pointed back at this element.
                 _styles = _groupContainer._ownerChart.ContourStyles;
-                _styles.Styles._owner = this;
+                _styles.Styles.OwnerContour = this;
             }
         }
 
@@ -290,7 +290,7 @@ namespace C1.Win.C1Chart3D
             // palette is loaded first.
             if (ContourStyles.Styles.Count == 0 )
             {
-                ContourStyles.Styles.SetDefaultPalette();
+                ContourStyles.Styles.ResetDefaults();
             }
             int i;
             if (autoDistributionFlag)
@@ -323,8 +323,8 @@ namespace C1.Win.C1Chart3D
                 // In manual mode the user's level count wins over NumLevels.
                 _contourNumber = _levels.Count;
             }
-            double min_val = _data.GetMin();
-            double max_val = _data.GetMax();
+            double min_val = _data.GetMinContourValue();
+            double max_val = _data.GetMaxContourValue();
 
             // For 5 levels over data 0..100 the interval is 25, giving 0, 25, 50, 75, 100. With
             // one level this divides by zero; the single value then becomes max_val through the

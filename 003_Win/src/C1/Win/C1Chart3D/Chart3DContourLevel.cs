@@ -1,5 +1,5 @@
 using System;
-using C1.Win.C1Chart3DBase;
+using C1.Win.C1ChartBase;
 using System.Xml.Serialization;
 using System.Xml;
 using System.ComponentModel;

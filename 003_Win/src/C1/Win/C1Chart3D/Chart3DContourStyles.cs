@@ -34,7 +34,7 @@ namespace C1.Win.C1Chart3D
 		/// <summary>
 		/// Special collection for use in Chart3DContourStyles.
 		/// </summary>
-		[LocalizedDescription("Gets colors collection for contour"), RefreshProperties(RefreshProperties.Repaint), ElementType(typeof(System.Drawing.Color))]
+		[LocalizedDescription("Gets colors collection for contour"), RefreshProperties(RefreshProperties.Repaint), SerializedType(typeof(System.Drawing.Color))]
 		public Chart3DColorsCollection Colors
 		{
 			get { return colorsCollection; }
@@ -80,7 +80,7 @@ namespace C1.Win.C1Chart3D
 		/// <summary>
 		/// Returns collection of Chart3DContourStyle components, that holds attributes for each contour level surface.
 		/// </summary>
-		[DesignerSerializationVisibility(DesignerSerializationVisibility.Content), LocalizedDescription("Gets contour style collection"), RefreshProperties(RefreshProperties.Repaint), ElementType(typeof(Chart3DContourStyle))]
+		[DesignerSerializationVisibility(DesignerSerializationVisibility.Content), LocalizedDescription("Gets contour style collection"), RefreshProperties(RefreshProperties.Repaint), SerializedType(typeof(Chart3DContourStyle))]
 		public Chart3DContourStylesCollection Styles
 		{
 			get { return stylesCollection; }

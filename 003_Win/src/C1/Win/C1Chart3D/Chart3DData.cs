@@ -19,7 +19,7 @@ namespace C1.Win.C1Chart3D
 	/// <exclude />
 	/// <include file='Doc/Chart3DData.xml' path='/Class[@name="Chart3DData"]/Class/*' />
     [TypeConverter(typeof(ExpandableObjectConverter))]
-	public class Chart3DData : INotifyChanges, IChartDataOwner
+	public class Chart3DData : INotifyChanges, IFunctionCollection
 	{
 		#region fields
 
@@ -120,7 +120,7 @@ namespace C1.Win.C1Chart3D
 					bool confirm = false;
 					if (Chart.IsDesignerHosted == true)
 					{
-						DialogResult dr = MessageBox.Show(Localizer.GetString("Current data will be lost. Continue?"), Localizer.GetString("Warning"), MessageBoxButtons.YesNo, MessageBoxIcon.Warning);
+						DialogResult dr = MessageBox.Show(LocalizationManager.GetString("Current data will be lost. Continue?"), LocalizationManager.GetString("Warning"), MessageBoxButtons.YesNo, MessageBoxIcon.Warning);
 						if (dr == DialogResult.Yes)
 							confirm = true;
 					}
@@ -1013,8 +1013,8 @@ namespace C1.Win.C1Chart3D
 			sw.Flush();
 			ms.Seek(0, SeekOrigin.Begin);
 
-			SerializeContext cnv = new SerializeContext();
-			Chart3DData obj = (Chart3DData)cnv.ConvertFromXmlString(ms, GetType());
+			ObjectXmlSerializer cnv = new ObjectXmlSerializer();
+			Chart3DData obj = (Chart3DData)cnv.ReadFromStream(ms, GetType());
 					
 			sw.Close();
 			ms.Close();
@@ -1031,12 +1031,12 @@ namespace C1.Win.C1Chart3D
 		private void SaveToFile(string filename)
 		{
 			MemoryStream outStream = new MemoryStream();
-			SerializeContext cnv = new SerializeContext();
-			cnv.Formatting = Formatting.Indented;
-			cnv.IndentationSize = 2;
+			ObjectXmlSerializer cnv = new ObjectXmlSerializer();
+			cnv.OutputFormatting = Formatting.Indented;
+			cnv.Indentation = 2;
 			XmlTextWriter xmlWriter;
 			string res = "";
-			cnv.ConvertToXml(outStream, this, null, out xmlWriter);
+			cnv.WriteToStreamWithWriter(outStream, this, null, out xmlWriter);
 			outStream.Seek(0, SeekOrigin.Begin);
 			StreamReader sr = new StreamReader(outStream);
 			res = sr.ReadToEnd();
@@ -1516,7 +1516,7 @@ namespace C1.Win.C1Chart3D
 
 			static char[] splitChars = new char[] { ' ', '\n', '|', '!', '\t' };
 
-			static string INVALID_MESSAGE = Localizer.GetString("Invalid data file.");
+			static string INVALID_MESSAGE = LocalizationManager.GetString("Invalid data file.");
 			const char c_commentChar = '!';
 			const char c_commentCharA = '#';
 

@@ -109,10 +109,10 @@ namespace C1.Win.C1Chart3D
 							int countColRow = dataArray[i].Length;
 							for (j = 0; j < countCol; j++)
 							{
-								if (j < countColRow && !Chart3DDataSetIrGrid.IsHole(dataArray[i][j]))
+								if (j < countColRow && !IsHole(dataArray[i][j]))
 									zValues[i, j] = dataArray[i][j];
 								else 
-									zValues[i, j] = Chart3DDataSetIrGrid.Hole;
+									zValues[i, j] = Hole;
 							}
 						}
 					}
@@ -132,15 +132,15 @@ namespace C1.Win.C1Chart3D
 		{
 			// String forms of the delta arrays for designer serialization, since the arrays
 			// themselves are hidden from the designer.
-			get {return Chart3DData.PackArray(arrColumnDelta);}
-			set {arrColumnDelta = Chart3DData.UnpackArray(value);}
+			get {return Chart3DData.FormatDoubleArray(arrColumnDelta);}
+			set {arrColumnDelta = Chart3DData.ParseDoubleArray(value);}
 		}
 		///<exclude/>
 		[Browsable(false), EditorBrowsable(EditorBrowsableState.Never)]
 		public string RowDeltaData
 		{
-			get {return Chart3DData.PackArray(arrRowDelta);}
-			set {arrRowDelta = Chart3DData.UnpackArray(value);} 
+			get {return Chart3DData.FormatDoubleArray(arrRowDelta);}
+			set {arrRowDelta = Chart3DData.ParseDoubleArray(value);} 
 		}
 
 		// region of public properties
@@ -178,7 +178,7 @@ namespace C1.Win.C1Chart3D
 				// Element 0 may be zero because it is the offset of the first column, not a gap.
 				// Every later element must be greater than zero.
 				if (!IsPositive(value))
-					throw new ArgumentException(Localizer.GetString("Array members must have positive values"));
+					throw new ArgumentException(LocalizationManager.GetString("Array members must have positive values"));
 				// The length has to stay equal to the column count. The grid size is changed
 				// through CountX, not through this array.
 				if (arrColumnDelta.Length == value.Length)
@@ -191,7 +191,7 @@ namespace C1.Win.C1Chart3D
 					NotifyChanges();
 				}
 				else
-					throw new ArgumentException((Localizer.GetString("Array length must be ") + ColumnCount.ToString()));
+					throw new ArgumentException((LocalizationManager.GetString("Array length must be ") + ColumnCount.ToString()));
 			}
 		}
 		/// <summary>
@@ -207,7 +207,7 @@ namespace C1.Win.C1Chart3D
 			set 
 			{
 				if (!IsPositive(value))
-					throw new ArgumentException(Localizer.GetString("Array members must have positive values"));
+					throw new ArgumentException(LocalizationManager.GetString("Array members must have positive values"));
 				if (arrRowDelta.Length == value.Length)
 				{
 					arrRowDelta = value;
@@ -216,7 +216,7 @@ namespace C1.Win.C1Chart3D
 					NotifyChanges();
 				}
 				else
-					throw new ArgumentException((Localizer.GetString("Array length must be ") + RowCount.ToString()));
+					throw new ArgumentException((LocalizationManager.GetString("Array length must be ") + RowCount.ToString()));
 			}
 		}
 
@@ -312,7 +312,7 @@ namespace C1.Win.C1Chart3D
 			Array.Sort(arr);
 			for (int i = 1; i < arr.Length; i++)
 				if (arr[i - 1] == arr[i])
-					throw new ArgumentException(Localizer.GetString("Array members must be different."));
+					throw new ArgumentException(LocalizationManager.GetString("Array members must be different."));
 			return arr;
 		}
 		/// <summary>

@@ -30,7 +30,7 @@ namespace C1.Win.C1Chart3D
 		[LocalizedDescription("Gets point series collection")]
 		[RefreshProperties(RefreshProperties.Repaint)]
 		[DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
-		[ElementType(typeof(Chart3DPointSeries))]
+		[SerializedType(typeof(Chart3DPointSeries))]
 		public Chart3DPointSeriesCollection SeriesCollection
 		{
 			get {return seriesCollection;}
@@ -364,10 +364,10 @@ namespace C1.Win.C1Chart3D
 					{
 						if(ppcs.ownStyle != null)
 						{
-							Chart3DStylesCollection cs = fParent.chartParent.ChartGroups.ChartStyles;
+							Chart3DStylesCollection cs = fParent.Chart.ChartGroups.ChartStyles;
 							ppcs.styleSlot = cs.IndexOf(ppcs.ownStyle);
 							if(ppcs.styleSlot == -1)
-								ppcs.styleSlot = fParent.chartParent.ChartGroups.ChartStyles.Add(ppcs.ownStyle);
+								ppcs.styleSlot = fParent.Chart.ChartGroups.ChartStyles.Add(ppcs.ownStyle);
 							ppcs.ownStyle = null;							
 						}
 						else

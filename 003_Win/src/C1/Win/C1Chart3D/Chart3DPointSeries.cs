@@ -109,7 +109,7 @@ namespace C1.Win.C1Chart3D
 				EnsureStyleIndex();
 				// This requires an owner attached to a chart. Without one it throws, unlike the
 				// Style property.
-				return owner.fParent.chartParent.ChartGroups.ChartStyles.GetStyle(styleSlot).SymbolStyle;
+				return owner.fParent.Chart.ChartGroups.ChartStyles.GetStyle(styleSlot).SymbolStyle;
 			}
 		}
 		internal Chart3DLineStyle ResolvedLineStyle
@@ -117,7 +117,7 @@ namespace C1.Win.C1Chart3D
 			get
 			{
 				EnsureStyleIndex();
-				return owner.fParent.chartParent.ChartGroups.ChartStyles.GetStyle(styleSlot).LineStyle;
+				return owner.fParent.Chart.ChartGroups.ChartStyles.GetStyle(styleSlot).LineStyle;
 			}
 		}
 		/// <summary>
@@ -135,7 +135,7 @@ namespace C1.Win.C1Chart3D
 				if(owner != null && owner.fParent != null)
 				{
 					EnsureStyleIndex();
-					return owner.fParent.chartParent.ChartGroups.ChartStyles.GetStyle(styleSlot);
+					return owner.fParent.Chart.ChartGroups.ChartStyles.GetStyle(styleSlot);
 				}
 				else
 				{
@@ -238,8 +238,8 @@ namespace C1.Win.C1Chart3D
 			if (styleSlot == -1)
 			{
 				Chart3DStylesCollection cs = null;
-				if (owner != null && owner.fParent != null && owner.fParent.chartParent != null)
-					cs = owner.fParent.chartParent.ChartGroups.ChartStyles;
+				if (owner != null && owner.fParent != null && owner.fParent.Chart != null)
+					cs = owner.fParent.Chart.ChartGroups.ChartStyles;
 				
 				if (cs != null)
 				{
@@ -265,7 +265,7 @@ namespace C1.Win.C1Chart3D
 				// Assigns an index one past the current end of the list, without adding a style
 				// there.
 				if (styleSlot == -1 && cs != null)
-					styleSlot = owner.fParent.chartParent.ChartGroups.ChartStyles.Count;
+					styleSlot = owner.fParent.Chart.ChartGroups.ChartStyles.Count;
 					
 			}
 		}

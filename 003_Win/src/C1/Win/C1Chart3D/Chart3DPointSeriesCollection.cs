@@ -105,7 +105,7 @@ namespace C1.Win.C1Chart3D
 					// existing entry if it is already there.
 					if (ppcs.ownStyle != null && owner.fParent != null)
 					{
-						Chart3DStylesCollection cs = owner.fParent.chartParent.ChartGroups.ChartStyles;
+						Chart3DStylesCollection cs = owner.fParent.Chart.ChartGroups.ChartStyles;
 						ppcs.styleSlot = cs.IndexOf(ppcs.ownStyle);
 						if (ppcs.styleSlot == -1)
 							ppcs.styleSlot = cs.Add(ppcs.ownStyle);
@@ -223,8 +223,8 @@ namespace C1.Win.C1Chart3D
 			base.OnClearComplete ();
 			// Clearing does not rebuild the points. It only refreshes the legend when the chart
 			// has one.
-			if (owner != null && owner.fParent != null && owner.fParent.chartParent != null && owner.fParent.chartParent.fLegend != null)
-				owner.fParent.chartParent.fLegend.Sync();
+			if (owner != null && owner.fParent != null && owner.fParent.Chart != null && owner.fParent.Chart.fLegend != null)
+				owner.fParent.Chart.fLegend.Sync();
 		}
 	}
 }

@@ -35,16 +35,16 @@ internal class Chart3DDesigner : C1.Win.C1ChartBase.baseChartDesigner
         }
 
         OpenFileDialog of_ = new OpenFileDialog();
-        of_.Filter = Localizer.GetString("Chart3D xml files(*.chart3dxml)|*.chart3dxml|All files (*.*)|*.*");
+        of_.Filter = LocalizationManager.GetString("Chart3D xml files(*.chart3dxml)|*.chart3dxml|All files (*.*)|*.*");
         of_.FilterIndex = 1;
         of_.RestoreDirectory = true;
         // The title is passed through the localizer twice. A string that already has a translation
         // is looked up again as a key.
-        of_.Title = Localizer.GetString(Localizer.GetString("Load chart description from file"));
+        of_.Title = LocalizationManager.GetString(LocalizationManager.GetString("Load chart description from file"));
 
         if (of_.ShowDialog() == DialogResult.OK)
         {
-            string s = Localizer.GetString("Load Chart Template... ");
+            string s = LocalizationManager.GetString("Load Chart Template... ");
             // Both the chart and template load verbs share this handler, so the verb's caption
             // picks the mode. It is compared against the same localized string the verb was
             // created with, so the two texts must stay identical or template loads fall through to
@@ -81,14 +81,14 @@ internal class Chart3DDesigner : C1.Win.C1ChartBase.baseChartDesigner
 
         SaveFileDialog sf_ = new SaveFileDialog();
 
-        sf_.Filter = Localizer.GetString("Chart3D xml files(*.chart3dxml)|*.chart3dxml|All files (*.*)|*.*");
+        sf_.Filter = LocalizationManager.GetString("Chart3D xml files(*.chart3dxml)|*.chart3dxml|All files (*.*)|*.*");
         sf_.FilterIndex = 1;
         sf_.RestoreDirectory = true;
-        sf_.Title = Localizer.GetString(Localizer.GetString("Save chart description to file"));
+        sf_.Title = LocalizationManager.GetString(LocalizationManager.GetString("Save chart description to file"));
 
         if (sf_.ShowDialog() == DialogResult.OK)
         {
-            string s = Localizer.GetString("Save Chart Template... ");
+            string s = LocalizationManager.GetString("Save Chart Template... ");
             // The save verbs share this handler too. The caption match decides template versus
             // full chart, so it must use the same localized text as the verb registration in
             // Initialize.
@@ -163,7 +163,7 @@ internal class Chart3DDesigner : C1.Win.C1ChartBase.baseChartDesigner
 
     private bool ShowWarning()
     {
-        return (System.Windows.Forms.MessageBox.Show(Localizer.GetString("Current data will be lost. Continue?"), Localizer.GetString("Warning"), MessageBoxButtons.YesNo, MessageBoxIcon.Warning) == System.Windows.Forms.DialogResult.Yes);
+        return (System.Windows.Forms.MessageBox.Show(LocalizationManager.GetString("Current data will be lost. Continue?"), LocalizationManager.GetString("Warning"), MessageBoxButtons.YesNo, MessageBoxIcon.Warning) == System.Windows.Forms.DialogResult.Yes);
     }
 
     private void OnDesignerResetChart(object sender, EventArgs e, bool isDefaultChart)
@@ -263,15 +263,15 @@ internal class Chart3DDesigner : C1.Win.C1ChartBase.baseChartDesigner
         // The marker text is stripped from the assembly's product name before it goes into the
         // About caption. The smart-tag list repeats this step, so both captions read alike.
         productName = productName.Replace("VelteNor", "").Trim();
-        Verbs.Add(new System.ComponentModel.Design.DesignerVerb(string.Format(Localizer.GetString("About {0}..."), productName), new System.EventHandler(OnDesignerAbout)));
-        Verbs.Add(new DesignerVerb(Localizer.GetString("Chart3D Wizard... "), new System.EventHandler(OnChart3DWizardClick)));
-        Verbs.Add(new DesignerVerb(Localizer.GetString("Load Chart... "), new System.EventHandler(LOC_Load)));
-        Verbs.Add(new DesignerVerb(Localizer.GetString("Load Chart Template... "), new System.EventHandler(LOC_Load)));
-        Verbs.Add(new DesignerVerb(Localizer.GetString("Save Chart... "), new System.EventHandler(LOC_Save)));
-        Verbs.Add(new DesignerVerb(Localizer.GetString("Save Chart Template... "), new System.EventHandler(LOC_Save)));
-        Verbs.Add(new DesignerVerb(Localizer.GetString("Chart Properties... "), new System.EventHandler(OnChartPropertiesClick)));
-        Verbs.Add(new DesignerVerb(Localizer.GetString("Reset Chart..."), new System.EventHandler(OnDesignerResetChartEmpty)));
-        Verbs.Add(new DesignerVerb(Localizer.GetString("Reset To Default Chart..."), new System.EventHandler(OnDesignerResetChartDefault)));
+        Verbs.Add(new System.ComponentModel.Design.DesignerVerb(string.Format(LocalizationManager.GetString("About {0}..."), productName), new System.EventHandler(OnDesignerAbout)));
+        Verbs.Add(new DesignerVerb(LocalizationManager.GetString("Chart3D Wizard... "), new System.EventHandler(OnChart3DWizardClick)));
+        Verbs.Add(new DesignerVerb(LocalizationManager.GetString("Load Chart... "), new System.EventHandler(LOC_Load)));
+        Verbs.Add(new DesignerVerb(LocalizationManager.GetString("Load Chart Template... "), new System.EventHandler(LOC_Load)));
+        Verbs.Add(new DesignerVerb(LocalizationManager.GetString("Save Chart... "), new System.EventHandler(LOC_Save)));
+        Verbs.Add(new DesignerVerb(LocalizationManager.GetString("Save Chart Template... "), new System.EventHandler(LOC_Save)));
+        Verbs.Add(new DesignerVerb(LocalizationManager.GetString("Chart Properties... "), new System.EventHandler(OnChartPropertiesClick)));
+        Verbs.Add(new DesignerVerb(LocalizationManager.GetString("Reset Chart..."), new System.EventHandler(OnDesignerResetChartEmpty)));
+        Verbs.Add(new DesignerVerb(LocalizationManager.GetString("Reset To Default Chart..."), new System.EventHandler(OnDesignerResetChartDefault)));
 
         // Major is at least 8 on the platform this targets, so the ChartChanged subscription
         // always runs. Dispose uses the same test so that the unsubscribe matches it.
@@ -442,7 +442,7 @@ internal class Chart3DDesigner : C1.Win.C1ChartBase.baseChartDesigner
         // therefore appears in the grid and smart tag but is never emitted into the form's code.
         properties["EnableUI"] = TypeDescriptor.CreateProperty(typeof(Chart3DDesigner), "EnableUI",
             typeof(bool),
-            new System.Attribute[] { CategoryAttribute.Design, DesignOnlyAttribute.Yes, new DefaultValueAttribute(true), new DescriptionAttribute(Localizer.GetString("Enables Smart Designer")) });
+            new System.Attribute[] { CategoryAttribute.Design, DesignOnlyAttribute.Yes, new DefaultValueAttribute(true), new DescriptionAttribute(LocalizationManager.GetString("Enables Smart Designer")) });
 
     }
 
@@ -488,14 +488,14 @@ namespace C1.Win.C1Chart3D
             DesignerActionItemCollection dic = new DesignerActionItemCollection();
             // The property and method names given here must match members of this class exactly,
             // because the smart-tag service binds them by name.
-            dic.Add(new DesignerActionPropertyItem("ChartType", Localizer.GetString("ChartType"), "ChartType"));
-            dic.Add(new DesignerActionMethodItem(this, "DesignerWizard", Localizer.GetString("Wizard..."), "Designer"));
-            dic.Add(new DesignerActionMethodItem(this, "DesignerProperties", Localizer.GetString("Properties..."), "Designer"));
-            dic.Add(new DesignerActionPropertyItem("EnableUI", Localizer.GetString("Enable Smart Designer"), "Designer"));
+            dic.Add(new DesignerActionPropertyItem("ChartType", LocalizationManager.GetString("ChartType"), "ChartType"));
+            dic.Add(new DesignerActionMethodItem(this, "DesignerWizard", LocalizationManager.GetString("Wizard..."), "Designer"));
+            dic.Add(new DesignerActionMethodItem(this, "DesignerProperties", LocalizationManager.GetString("Properties..."), "Designer"));
+            dic.Add(new DesignerActionPropertyItem("EnableUI", LocalizationManager.GetString("Enable Smart Designer"), "Designer"));
 
             string productName = ((AssemblyProductAttribute)System.Attribute.GetCustomAttribute(Assembly.GetAssembly(typeof(C1.Util.Licensing.ProviderInfo)), typeof(AssemblyProductAttribute))).Product;
             productName = productName.Replace("VelteNor", "").Trim();
-            dic.Add(new DesignerActionMethodItem(this, "About", string.Format(Localizer.GetString("About {0}..."), productName), "About"));
+            dic.Add(new DesignerActionMethodItem(this, "About", string.Format(LocalizationManager.GetString("About {0}..."), productName), "About"));
             return dic;
         }
 

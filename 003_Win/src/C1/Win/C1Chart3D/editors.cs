@@ -11,7 +11,7 @@ namespace C1.Win.C1Chart3D
     #region GROUPS
     [System.ComponentModel.Browsable(false)]
     [EditorBrowsable(EditorBrowsableState.Never)]
-    public class BarColorCollectionEditor : C1.Win.C1Chart3DBase.c1CollectionEditor
+    public class BarColorCollectionEditor : C1.Win.C1ChartBase.c1CollectionEditor
     {
         public BarColorCollectionEditor(Type type)
             : base(type)
@@ -53,7 +53,7 @@ namespace C1.Win.C1Chart3D
     /// </summary>
     [System.ComponentModel.Browsable(false)]
     [EditorBrowsable(EditorBrowsableState.Never)]
-    public class Chart3DDataLabelsCollectionEditor : C1.Win.C1Chart3DBase.c1CollectionEditor
+    public class Chart3DDataLabelsCollectionEditor : C1.Win.C1ChartBase.c1CollectionEditor
     {
         /// <summary>
         /// Constructor
@@ -74,7 +74,7 @@ namespace C1.Win.C1Chart3D
                 Chart3DGroups groups = dlc.m_owner as Chart3DGroups;
                 if(groups!=null)
                 {
-                    C1.Win.C1Chart3DBase.baseChart chart = groups.m_chart;
+                    C1.Win.C1ChartBase.baseChart chart = groups.m_chart;
                     // Chart-area invalidation is suppressed while the dialog is open, using a
                     // counter so nesting works. The web variant skips this. If the dialog throws,
                     // the counter is not decremented.
@@ -106,7 +106,7 @@ namespace C1.Win.C1Chart3D
     /// </summary>
     [System.ComponentModel.Browsable(false)]
     [EditorBrowsable(EditorBrowsableState.Never)]
-    public class Chart3DAxisLabelsCollectionEditor : C1.Win.C1Chart3DBase.c1CollectionEditor
+    public class Chart3DAxisLabelsCollectionEditor : C1.Win.C1ChartBase.c1CollectionEditor
     {
         /// <summary>
         /// Constructor
@@ -142,7 +142,7 @@ namespace C1.Win.C1Chart3D
     /// </summary>
     [System.ComponentModel.Browsable(false)]
     [EditorBrowsable(EditorBrowsableState.Never)]
-    public class Chart3DGroupsCollectionEditor : C1.Win.C1Chart3DBase.c1PreorderedReadOnlyCollectionEditor
+    public class Chart3DGroupsCollectionEditor : C1.Win.C1ChartBase.c1PreorderedReadOnlyCollectionEditor
     {
         /// <summary>
         /// Constructor
@@ -174,7 +174,7 @@ namespace C1.Win.C1Chart3D
     /// </summary>
     [System.ComponentModel.Browsable(false)]
     [EditorBrowsable(EditorBrowsableState.Never)]
-    public class ActionCollectionEditor : C1.Win.C1Chart3DBase.c1PreorderedReadOnlyCollectionEditor
+    public class ActionCollectionEditor : C1.Win.C1ChartBase.c1PreorderedReadOnlyCollectionEditor
     {
         ActionCollection m_col;
         string m_backupActionsXml;
@@ -222,7 +222,7 @@ namespace C1.Win.C1Chart3D
 
     [System.ComponentModel.EditorBrowsable(EditorBrowsableState.Never)]
     [System.ComponentModel.Browsable(false)]
-    public class Chart3DAxisCollectionEditor : C1.Win.C1Chart3DBase.c1PreorderedReadOnlyCollectionEditor
+    public class Chart3DAxisCollectionEditor : C1.Win.C1ChartBase.c1PreorderedReadOnlyCollectionEditor
     {
         public Chart3DAxisCollectionEditor(Type type)
             : base(type)
@@ -248,7 +248,7 @@ namespace C1.Win.C1Chart3D
     /// </summary>
     [System.ComponentModel.EditorBrowsable(EditorBrowsableState.Never)]
     [System.ComponentModel.Browsable(false)]
-    public class Chart3DLabelsCollectionEditor : C1.Win.C1Chart3DBase.c1CollectionEditor
+    public class Chart3DLabelsCollectionEditor : C1.Win.C1ChartBase.c1CollectionEditor
     {
         /// <summary>
         /// Constructor
@@ -318,7 +318,7 @@ namespace C1.Win.C1Chart3D
     /// </summary>
     [System.ComponentModel.Browsable(false)]
     [EditorBrowsable(EditorBrowsableState.Never)]
-    public class Chart3DPointSeriesCollectionEditor : C1.Win.C1Chart3DBase.c1CollectionEditor
+    public class Chart3DPointSeriesCollectionEditor : C1.Win.C1ChartBase.c1CollectionEditor
     {
         /// <summary>
         /// Constructor
@@ -371,7 +371,7 @@ namespace C1.Win.C1Chart3D
     /// </summary>
     [System.ComponentModel.Browsable(false)]
     [EditorBrowsable(EditorBrowsableState.Never)]
-    public class Chart3DStylesCollectionEditor : C1.Win.C1Chart3DBase.c1CollectionEditor
+    public class Chart3DStylesCollectionEditor : C1.Win.C1ChartBase.c1CollectionEditor
     {
         /// <summary>
         /// Constructor
@@ -408,7 +408,7 @@ namespace C1.Win.C1Chart3D
     #region COLORS
     [System.ComponentModel.Browsable(false)]
     [EditorBrowsable(EditorBrowsableState.Never)]
-    public class Chart3DColorsCollectionEditor : C1.Win.C1Chart3DBase.c1CollectionEditor
+    public class Chart3DColorsCollectionEditor : C1.Win.C1ChartBase.c1CollectionEditor
     {
         public Chart3DColorsCollectionEditor(Type type)
             : base(type)
@@ -420,7 +420,7 @@ namespace C1.Win.C1Chart3D
             if (obj is Chart3DColorsCollection)
             {
                 Chart3DColorsCollection cc = (Chart3DColorsCollection)obj;
-                m_chart = cc.contourStyles.OwnerContour.m_series.m_chartGroups.m_chart;
+                m_chart = cc.contourStyles.OwnerContour.Group.m_chartGroups.m_chart;
             }
             object value = base.EditValue(context, provider, obj);
             Chart3DColorsCollection cols = null;
@@ -438,7 +438,7 @@ namespace C1.Win.C1Chart3D
     #region SURFACEGRID
     [System.ComponentModel.Browsable(false)]
     [EditorBrowsable(EditorBrowsableState.Never)]
-    public class Chart3DContourStylesCollectionEditor : C1.Win.C1Chart3DBase.c1CollectionEditor
+    public class Chart3DContourStylesCollectionEditor : C1.Win.C1ChartBase.c1CollectionEditor
     {
         public Chart3DContourStylesCollectionEditor(Type type)
             : base(type)
@@ -450,7 +450,7 @@ namespace C1.Win.C1Chart3D
             if (obj is Chart3DContourStylesCollection)
             {
                 Chart3DContourStylesCollection sc = (Chart3DContourStylesCollection)obj;
-                m_chart = sc.OwnerContour.m_series.m_chartGroups.m_chart;
+                m_chart = sc.OwnerContour.Group.m_chartGroups.m_chart;
 
             }
 
@@ -461,7 +461,7 @@ namespace C1.Win.C1Chart3D
 
     [System.ComponentModel.Browsable(false)]
     [EditorBrowsable(EditorBrowsableState.Never)]
-    public class Chart3DContourLevelsCollectionEditor : C1.Win.C1Chart3DBase.c1PreorderedReadOnlyCollectionEditor
+    public class Chart3DContourLevelsCollectionEditor : C1.Win.C1ChartBase.c1PreorderedReadOnlyCollectionEditor
     {
         private Chart3DContourLevelsCollection m_cl;
         private Chart3DContourStyle[] m_cs;
@@ -486,7 +486,7 @@ namespace C1.Win.C1Chart3D
                 {
                     // The styles are deep-copied and the levels recorded before the dialog,
                     // because edits apply to the live objects.
-                    m_cs[i] = (Chart3DContourStyle)m_cl[i].Style.Clone();
+                    m_cs[i] = (Chart3DContourStyle)((ICloneable)m_cl[i].Style).Clone();
                     m_dl[i] = m_cl[i].Level;
                 }
             }
@@ -503,7 +503,7 @@ namespace C1.Win.C1Chart3D
                     m_cl[i].Style.LineStyle.Color = m_cs[i].LineStyle.Color;
                     m_cl[i].Style.LineStyle.Pattern = m_cs[i].LineStyle.Pattern;
                     m_cl[i].Style.LineStyle.Thickness = m_cs[i].LineStyle.Thickness;
-                    m_cl[i].m_level = m_dl[i];
+                    m_cl[i].levelValue = m_dl[i];
                 }
             }
             Chart3DContourLevelsCollection cols = null;
@@ -559,7 +559,7 @@ namespace C1.Win.C1Chart3D
                         // is not disposed by this editor.
                         m_service.ShowDialog(Chart3DDesigner.CreateChart3DWizard(ia.m_chartGroups.m_c1C3D, 2));
 
-                        C1.Win.C1Chart3DBase.c1PreorderedReadOnlyCollectionEditor.RefreshPropertyGrid(context);
+                        C1.Win.C1ChartBase.c1PreorderedReadOnlyCollectionEditor.RefreshPropertyGrid(context);
                         ia.m_chartGroups.m_c1C3D.Repaint = repaint;
                     }
 

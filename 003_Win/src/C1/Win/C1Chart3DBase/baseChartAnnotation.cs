@@ -5,6 +5,7 @@ using System.Drawing;
 
 
 using System.Drawing.Text;
+using C1.Win.C1ChartBase;
 
 namespace C1.Win.C1Chart3DBase
 {
@@ -317,7 +318,7 @@ namespace C1.Win.C1Chart3DBase
                     }
                     catch (Exception e)
                     {
-                        str = Localizer.GetString("InvalidDate");
+                        str = LocalizationManager.GetString("InvalidDate");
                     }
                     break;
 

@@ -2,6 +2,7 @@ using System;
 using System.Drawing;
 using System.Windows.Forms;
 using C1.Win.C1Chart3DBase;
+using C1.Win.C1ChartBase;
 using C1.Win.C1Chart3DBase.Designer;
 using System.ComponentModel.Design;
 using System.ComponentModel;
@@ -27,7 +28,7 @@ namespace C1.Win.C1Chart3D.Designer
 			Legend = 3,
 			ChartArea = 4
 		}
-		static string[] types = new string[]{Localizer.GetString("Bar"), Localizer.GetString("Scatter"), Localizer.GetString("Surface")};
+		static string[] types = new string[]{LocalizationManager.GetString("Bar"), LocalizationManager.GetString("Scatter"), LocalizationManager.GetString("Surface")};
 		Chart3DDesigner m_designer;
 		C1Chart3D m_chart = null;
 		ChartElement m_where = ChartElement.None;
@@ -227,14 +228,14 @@ namespace C1.Win.C1Chart3D.Designer
 			MainToolbar = new Toolbar(control);	
 			MainToolbar.Position = new Point(8, 8);
 			ToolbarButton wnd = new ToolbarButton(">");
-			wnd.ToolTipText = Localizer.GetString("Open toolbar");
+			wnd.ToolTipText = LocalizationManager.GetString("Open toolbar");
 			wnd.Images = ChartImages.ToolbarButtonImages;
 			wnd.ImageIndex = 0;
 			wnd.Clicked += new EventHandler(pullback_btn);
 			MainToolbar.Items.Add(wnd);
 
 			wnd = new ToolbarButton(ChartImages.ChartType32x32Images, true);
-			wnd.ToolTipText = Localizer.GetString("Chart type");
+			wnd.ToolTipText = LocalizationManager.GetString("Chart type");
 			wnd.DropDownMenu = shape; 
 			wnd.ImageSize = new Size(32, 32);
 			// Hidden until the open button runs ShowToolbar(true).
@@ -242,7 +243,7 @@ namespace C1.Win.C1Chart3D.Designer
 
 			MainToolbar.Items.Add(wnd);
 			wnd = new ToolbarButton(ChartImages.Bar32x32Images, true);
-			wnd.ToolTipText = Localizer.GetString("Chart sub-type");
+			wnd.ToolTipText = LocalizationManager.GetString("Chart sub-type");
 			wnd.DropDownMenu = get_gallery; 
 			wnd.ImageSize = new Size(32, 32);
 			wnd.Visible = false;
@@ -250,7 +251,7 @@ namespace C1.Win.C1Chart3D.Designer
 			wnd = new ToolbarButton(ChartImages.ToolbarImages, true);
 			wnd.ImageIndex = 5;
 			wnd.ImageSize = new Size(24, 24);
-			wnd.ToolTipText = Localizer.GetString("Layout");
+			wnd.ToolTipText = LocalizationManager.GetString("Layout");
 			wnd.Visible = false;
 			wnd.DropDownMenu = tip;
 			MainToolbar.Items.Add(wnd);
@@ -260,17 +261,17 @@ namespace C1.Win.C1Chart3D.Designer
 			// docking menu. PaintInternalToolStripRect shows and hides them by the same indexes.
 			SecondaryToolbar = new Toolbar(control);	
 			wnd = new ToolbarButton(ChartImages.ToolbarImages, false);
-			wnd.ToolTipText = Localizer.GetString("Font");
+			wnd.ToolTipText = LocalizationManager.GetString("Font");
 			wnd.ImageIndex = 2;
 			wnd.Clicked += new EventHandler(update);
 			SecondaryToolbar.Items.Add(wnd);
 			wnd = new ToolbarButton(ChartImages.ToolbarImages, false);
-			wnd.ToolTipText = Localizer.GetString("Background");
+			wnd.ToolTipText = LocalizationManager.GetString("Background");
 			wnd.ImageIndex = 3;
 			wnd.Clicked += new EventHandler(update);
 			SecondaryToolbar.Items.Add(wnd);
 			wnd = new ToolbarButton(ChartImages.ToolbarImages, false);
-			wnd.ToolTipText = Localizer.GetString("Border");
+			wnd.ToolTipText = LocalizationManager.GetString("Border");
 			wnd.ImageIndex = 4;
 			wnd.Clicked += new EventHandler(update);
 			SecondaryToolbar.Items.Add(wnd);
@@ -368,12 +369,12 @@ namespace C1.Win.C1Chart3D.Designer
 						btn.Text = ">";
 						btn.ImageIndex = 0;
 						ShowToolbar(false);
-						btn.ToolTipText = Localizer.GetString("Open toolbar");
+						btn.ToolTipText = LocalizationManager.GetString("Open toolbar");
 						break;
 					case ">":
 						btn.Text = "<";
 						btn.ImageIndex = 1;
-						btn.ToolTipText = Localizer.GetString("Close toolbar");
+						btn.ToolTipText = LocalizationManager.GetString("Close toolbar");
 						ShowToolbar(true);
 						break;
 				}
@@ -618,9 +619,9 @@ namespace C1.Win.C1Chart3D.Designer
 				{
 					has_tip = new ContextMenuStrip();
 					
-					has_tip.Items.Add(Localizer.GetString("Header"), null, new EventHandler(ChangeChartTip));
-					has_tip.Items.Add(Localizer.GetString("Footer"), null, new EventHandler(ChangeChartTip));
-					has_tip.Items.Add(Localizer.GetString("Legend"), null, new EventHandler(ChangeChartTip));
+					has_tip.Items.Add(LocalizationManager.GetString("Header"), null, new EventHandler(ChangeChartTip));
+					has_tip.Items.Add(LocalizationManager.GetString("Footer"), null, new EventHandler(ChangeChartTip));
+					has_tip.Items.Add(LocalizationManager.GetString("Legend"), null, new EventHandler(ChangeChartTip));
 					has_tip.Opening += new CancelEventHandler(adjust_settem_tip);
 				}
 				return has_tip;
@@ -658,26 +659,26 @@ namespace C1.Win.C1Chart3D.Designer
 
 			if(s != null && control != null)
 			{
-				if(s == Localizer.GetString("Header"))
+				if(s == LocalizationManager.GetString("Header"))
 				{
 					// The check mark holds the state before the click, so visibility is flipped. A
 					// header or footer turned on with empty text gets default text so it has
 					// something to show.
 					control.Header.Visible = !b;
 					if(control.Header.Visible && control.Header.Text.Length == 0)
-						control.Header.Text = Localizer.GetString("Header");
+						control.Header.Text = LocalizationManager.GetString("Header");
 				}
-				else if(s == Localizer.GetString("Footer"))
+				else if(s == LocalizationManager.GetString("Footer"))
 				{
 					control.Footer.Visible = !b;
 					if(control.Footer.Visible && control.Footer.Text.Length == 0)
-						control.Footer.Text = Localizer.GetString("Footer");
+						control.Footer.Text = LocalizationManager.GetString("Footer");
 				}
-				else if(s == Localizer.GetString("Legend"))
+				else if(s == LocalizationManager.GetString("Legend"))
 				{
 					control.Legend.Visible = !b;
 				}
-				else if(s == Localizer.GetString("North"))
+				else if(s == LocalizationManager.GetString("North"))
 				{
 					if(m_rect != null)
 					{
@@ -687,7 +688,7 @@ namespace C1.Win.C1Chart3D.Designer
 						m_btn_visible = false;
 					}
 				}
-				else if(s == Localizer.GetString("South"))
+				else if(s == LocalizationManager.GetString("South"))
 				{
 					if(m_rect != null)
 					{
@@ -695,7 +696,7 @@ namespace C1.Win.C1Chart3D.Designer
 						m_btn_visible = false;
 					}
 				}
-				else if(s == Localizer.GetString("West"))
+				else if(s == LocalizationManager.GetString("West"))
 				{
 					if(m_rect != null)
 					{
@@ -703,7 +704,7 @@ namespace C1.Win.C1Chart3D.Designer
 						m_btn_visible = false;
 					}
 				}
-				else if(s == Localizer.GetString("East"))
+				else if(s == LocalizationManager.GetString("East"))
 				{
 					if(m_rect != null)
 					{
@@ -723,10 +724,10 @@ namespace C1.Win.C1Chart3D.Designer
 				if(has_internal_menu == null)
 				{
 					has_internal_menu = new ContextMenuStrip();
-					has_internal_menu.Items.Add(Localizer.GetString("North"), null, new EventHandler(ChangeChartTip));
-					has_internal_menu.Items.Add(Localizer.GetString("South"), null, new EventHandler(ChangeChartTip));
-					has_internal_menu.Items.Add(Localizer.GetString("West"), null, new EventHandler(ChangeChartTip));
-					has_internal_menu.Items.Add(Localizer.GetString("East"), null, new EventHandler(ChangeChartTip));
+					has_internal_menu.Items.Add(LocalizationManager.GetString("North"), null, new EventHandler(ChangeChartTip));
+					has_internal_menu.Items.Add(LocalizationManager.GetString("South"), null, new EventHandler(ChangeChartTip));
+					has_internal_menu.Items.Add(LocalizationManager.GetString("West"), null, new EventHandler(ChangeChartTip));
+					has_internal_menu.Items.Add(LocalizationManager.GetString("East"), null, new EventHandler(ChangeChartTip));
 					foreach(ToolStripMenuItem item in has_internal_menu.Items)
 						item.CheckOnClick = true;
 					has_internal_menu.Opening += new CancelEventHandler(adjust_settem_internal_menu);
@@ -997,16 +998,16 @@ namespace C1.Win.C1Chart3D.Designer
 				switch (m_where)
 				{
 					case ChartElement.Header:
-						text = Localizer.GetString("Header");
+						text = LocalizationManager.GetString("Header");
 						break;
 					case ChartElement.Footer:
-						text = Localizer.GetString("Footer");
+						text = LocalizationManager.GetString("Footer");
 						break;
 					case ChartElement.Legend:
-						text = Localizer.GetString("Legend");
+						text = LocalizationManager.GetString("Legend");
 						break;
 					case ChartElement.ChartArea:
-						text = Localizer.GetString("ChartArea");
+						text = LocalizationManager.GetString("ChartArea");
 						break;
 				}
 			}
@@ -1015,16 +1016,16 @@ namespace C1.Win.C1Chart3D.Designer
 				switch (m_where)
 				{
 					case ChartElement.Header:
-						text = Localizer.GetString("Header") + ": " + Localizer.GetString("Click to edit text");
+						text = LocalizationManager.GetString("Header") + ": " + LocalizationManager.GetString("Click to edit text");
 						break;
 					case ChartElement.Footer:
-						text = Localizer.GetString("Footer") + ": " + Localizer.GetString("Click to edit text");
+						text = LocalizationManager.GetString("Footer") + ": " + LocalizationManager.GetString("Click to edit text");
 						break;
 					case ChartElement.Legend:
-						text = Localizer.GetString("Legend") + ": " + Localizer.GetString("Click to edit text");
+						text = LocalizationManager.GetString("Legend") + ": " + LocalizationManager.GetString("Click to edit text");
 						break;
 					case ChartElement.ChartArea:
-						text = Localizer.GetString("ChartArea");
+						text = LocalizationManager.GetString("ChartArea");
 						break;
 				}
 			} 

@@ -10,6 +10,7 @@ using System.Drawing.Text;
 using System.Threading;
 using System.Xml.Serialization;
 using System.Xml.Linq;
+using C1.Win.C1ChartBase;
 
 namespace C1.Win.C1Chart3DBase.Designer
 {
