@@ -5,7 +5,7 @@ using System.Xml;
 /// <summary>
 /// Column format description
 /// </summary>
-class RtfColumns : RtfObjectCollection
+public class RtfColumns : RtfObjectCollection
 {
     float _columnSpace = 35.45f;
 
@@ -246,7 +246,7 @@ class RtfColumns : RtfObjectCollection
 /// <summary>
 /// Column description
 /// </summary>
-class RtfColumn : RtfNode
+public class RtfColumn : RtfNode
 {
     #region ** fields
     float _space;

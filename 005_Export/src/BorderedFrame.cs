@@ -1,4 +1,4 @@
-abstract class BorderedFrame: RtfShading
+public abstract class BorderedFrame: RtfShading
 {
     float glWidth;
     float grWidth;

@@ -12,7 +12,7 @@ using System.IO.Compression;
 using System.Text;
 using System.Xml;
 
-internal partial class DocumentContext : C1.C1Word.Objects.IRtfContent, IEnumerable
+public partial class DocumentContext : C1.C1Word.Objects.IRtfContent, IEnumerable
 {
 	internal EmfPlusRecordHandler metafileHandler;
 	private string documentText;
@@ -2281,7 +2281,7 @@ internal partial class DocumentContext : C1.C1Word.Objects.IRtfContent, IEnumera
 		bool noWrap = (format.FormatFlags & StringFormatFlags.NoWrap) != 0;
 		bool vertical = (format.FormatFlags & StringFormatFlags.DirectionVertical) != 0;
 
-		result.RightColor = color;
+		result.ForeColor = color;
 		result.Clipped = clipped;
 		result.NoWrap = noWrap;
 

@@ -36,7 +36,7 @@ namespace C1.C1Word
 namespace C1.C1Word.Objects
 {
 	/// <summary>A node that holds other nodes: paragraphs, runs, cells, shapes.</summary>
-	internal interface IRtfContent : IEnumerable
+	public interface IRtfContent : IEnumerable
 	{
 		RtfNode Current { get; }
 		int Count { get; }

@@ -4,7 +4,7 @@ using C1.C1Word.Objects;
 /// <summary>
 /// Block of paragraphs, the base of header and footer sections.
 /// </summary>
-internal abstract class ContentBlock : RtfNode, IFieldHost, IRtfContent, IEnumerable, GroupNode, IRtfWritable
+public abstract class ContentBlock : RtfNode, IFieldHost, IRtfContent, IEnumerable, GroupNode, IRtfWritable
 {
   private ParagraphCollection _paragraphs;
 
@@ -81,7 +81,7 @@ internal abstract class ContentBlock : RtfNode, IFieldHost, IRtfContent, IEnumer
 /// <summary>
 /// Page header of the document.
 /// </summary>
-internal class HeaderSection : ContentBlock
+public class HeaderSection : ContentBlock
 {
   internal HeaderSection(RtfNode owner)
     : base(owner)
@@ -116,7 +116,7 @@ internal class HeaderSection : ContentBlock
 /// <summary>
 /// Page footer of the document.
 /// </summary>
-internal class FooterSection : ContentBlock
+public class FooterSection : ContentBlock
 {
   internal FooterSection(RtfNode owner)
     : base(owner)

@@ -1,4 +1,4 @@
-class ContentCollection: ParagraphCollection
+public class ContentCollection: ParagraphCollection
 {
     internal ContentCollection(RtfNode parent):
             base(parent)

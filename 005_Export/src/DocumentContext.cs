@@ -2,7 +2,7 @@
 /// The piece of DocumentContext that C1.Win.Document.8.cs uses and does not hold: the drawing
 /// frame that shapes are drawn into, and the change notice of the document.
 /// </summary>
-internal partial class DocumentContext
+public partial class DocumentContext
 {
 	private DrawingNode currentFrame;
 

@@ -2269,7 +2269,7 @@ internal class DocxLoader
                 foreach (RtfCell cell in this.verticalMergeState.Keys)
                 {
                     long span = this.verticalMergeState[cell];
-                    if (!cell.HasHorizontalBorder)
+                    if (!cell.IsMerged)
                     {
                         // The high 32 bits hold the row span and the low 20 bits the column span
                         // (mask 1048575 is 2^20 - 1). A packed value of (2 << 32) + 3 gives 2 rows
@@ -2296,7 +2296,7 @@ internal class DocxLoader
                             RtfCell cell = table[i, j];
                             // Only cells with no width of their own are filled. A cell that
                             // already has a width keeps it.
-                            if (cell != null && cell.HasBottomBorder && cell.Document == default && cell.TopStyle == 0f)
+                            if (cell != null && cell.IsMainMerged && cell.MergeType == default && cell.Width == 0f)
                             {
                                 cell.Width = table.LeftColor[j];
                                 assigned++;
@@ -2458,7 +2458,7 @@ internal class DocxLoader
                         }
                         else if (attribute == "type" && reader.Value.Equals("auto"))
                         {
-                            cell.TopStyle = 0f;
+                            cell.Width = 0f;
                         }
                     }
                 }
@@ -2639,7 +2639,7 @@ internal class DocxLoader
             {
                 // An end is matched to its start by id, first among the paragraph's runs. If none
                 // is there, the search moves up to the paragraph's parent.
-                matchingStart = this.FindBookmarkStart(((Paragraph2)parent).ContainingSpan, bookmarkEnd.Id);
+                matchingStart = this.FindBookmarkStart(((Paragraph2)parent).Contents, bookmarkEnd.Id);
                 if (matchingStart == null)
                 {
                     parent = ((RtfNode)parent).Parent;

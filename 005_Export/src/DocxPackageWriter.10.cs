@@ -133,7 +133,7 @@ internal partial class DocxPackageWriter
 		// when the table's width is zero.
 		if (borderInstance.LeftWidth == 0 && cell != null && cell.Index == 0)
 		{
-			if (cell.Row.LeftWidth > 0)
+			if (((RtfBorders)cell.Row).LeftWidth > 0)
 			{
 				borderInstance = cell.Row;
 			}

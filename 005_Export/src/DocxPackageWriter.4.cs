@@ -576,7 +576,7 @@ internal partial class DocxPackageWriter
 					// Flush before copying so everything the XmlWriter has buffered is in the
 					// memory stream. The copy runs while the writer is still open, so nothing
 					// written after this point would reach the archive.
-					CopyStreamToZipEntry(archive, memoryStream, "word\\" + fileName, 3);
+					CopyStreamToZipEntry(archive, memoryStream, "word/" + fileName, 3);
 				}
 			}
 		}

@@ -455,7 +455,7 @@ internal partial class DocxPackageWriter {
                 }
                 else
                 {
-                    target.ContainingSpan.Add(child);
+                    target.Contents.Add(child);
                 }
             }
         }
@@ -778,7 +778,7 @@ internal partial class DocxPackageWriter {
                 if ((content.Count == 0))
                 {
                     content = new ContentCollection(hyperlink);
-                    content.Add(new TextRun(hyperlink.Parent));
+                    content.Add(new TextRun(hyperlink.Target));
                 }
                 foreach (RtfNode child in content)
                 {

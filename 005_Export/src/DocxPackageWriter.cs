@@ -529,7 +529,7 @@ internal partial class DocxPackageWriter
 			stream.Seek(0, SeekOrigin.Begin);
 			// The entry name uses a backslash separator while other entries use forward slashes;
 			// zip readers treat the two differently.
-			CopyStreamToZipEntry(archive, stream, "word\\" + partName, 0);
+			CopyStreamToZipEntry(archive, stream, "word/" + partName, 0);
 		}
 		return partName;
 	}

@@ -7,7 +7,7 @@ using System.IO;
 using System.Text;
 using System.Xml;
 
-internal class DrawingNode : FieldBase, GroupNode, IRtfWritable
+public class DrawingNode : FieldBase, GroupNode, IRtfWritable
 {
 	internal static int _id = 1024;
 

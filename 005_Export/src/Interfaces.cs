@@ -1,7 +1,7 @@
 using System.Drawing;
 
 /// <summary>What draws elements: the shape an element belongs to.</summary>
-internal interface Canvas2
+public interface Canvas2
 {
 }
 

@@ -19,7 +19,7 @@ internal abstract class BreakNode : RtfNode
 /// One end of a bookmark. RTF writes it as {\*\bkmkstart name} or {\*\bkmkend name}, Word 2003
 /// XML as an annotation; DOCX is written by DocxPackageWriter.
 /// </summary>
-internal abstract class BookmarkMarker : RtfNode, ILayoutable, IRtfWritable
+public abstract class BookmarkMarker : RtfNode, ILayoutable, IRtfWritable
 {
 	private string name;
 	private int id;
@@ -93,7 +93,7 @@ internal abstract class BookmarkMarker : RtfNode, ILayoutable, IRtfWritable
 	}
 }
 
-internal class BookmarkStart : BookmarkMarker
+public class BookmarkStart : BookmarkMarker
 {
 	public BookmarkStart(string name) : base(name)
 	{
@@ -109,7 +109,7 @@ internal class BookmarkStart : BookmarkMarker
 	}
 }
 
-internal class BookmarkEnd : BookmarkMarker
+public class BookmarkEnd : BookmarkMarker
 {
 	public BookmarkEnd(string name) : base(name)
 	{
@@ -142,7 +142,7 @@ internal class BookmarkTable
 }
 
 /// <summary>The shapes of a drawing group (\shpgrp).</summary>
-internal class ShapeCollection : RtfObjectCollection
+public class ShapeCollection : RtfObjectCollection
 {
 	internal ShapeCollection(RtfNode owner) : base(owner)
 	{

@@ -4,7 +4,7 @@ using System.Xml;
 using System.IO;
 using C1.C1Word;
 
-internal class RtfCell : AlignedItem
+public class RtfCell : AlignedItem
 {
 	private CellFlags m_flags;
 	private ParagraphCollection m_paragraphs;

@@ -10,6 +10,7 @@ using System.Text;
 /// number, text, the ';' separator and line breaks. A token carries the group depth it stands
 /// at; a brace carries the depth outside its group. Tokens are kept once read, so the reader can
 /// step back (PushBack: the next read gives the current token again) or seek to a position.
+/// A ';' that ends a text is a separator token of its own.
 /// Text joins plain characters, \'hh bytes (in the current code page), \uN characters (their
 /// fallback characters skipped), escaped symbols and \binN data (as hex digits).
 /// The reader also keeps the character formatting in force, per group: the font, the colour and
@@ -335,6 +336,8 @@ internal class RtfReader : RtfReaderBase
 					Add(close, depth, wasIgnorable);
 					return true;
 				case ';':
+					if (!IsSeparator(offset))
+						goto default;
 					offset++;
 					Add(new RtfSeparator(), depth);
 					return true;
@@ -374,6 +377,16 @@ internal class RtfReader : RtfReaderBase
 			}
 		}
 		return false;
+	}
+
+	// A ';' that ends a text (before a brace, a control word, a line break or the end) separates
+	// entries; one inside running text is text.
+	private bool IsSeparator(int position)
+	{
+		if (position + 1 >= data.Length)
+			return true;
+		byte next = data[position + 1];
+		return next == '{' || next == '}' || next == '\\' || next == '\r' || next == '\n';
 	}
 
 	private static bool IsLetter(byte b)
@@ -445,7 +458,7 @@ internal class RtfReader : RtfReaderBase
 		while (offset < data.Length)
 		{
 			byte b = data[offset];
-			if (b == '{' || b == '}' || b == ';')
+			if (b == '{' || b == '}' || (b == ';' && IsSeparator(offset)))
 				break;
 			if (b == '\r' || b == '\n')
 			{

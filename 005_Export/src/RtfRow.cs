@@ -6,7 +6,7 @@ using System.Drawing;
 /// <summary>
 /// Represents rtf table's row.
 /// </summary>
-class RtfRow : AlignedItem
+public class RtfRow : AlignedItem
 {
     #region ** fields
 
@@ -586,6 +586,7 @@ class RtfRow : AlignedItem
             writer.WriteKeyword(@"nestrow");
             return;
         }
+        writer.WriteGroupStart();
         i = 0;
         while (i < _cellCollection.Count)
         {

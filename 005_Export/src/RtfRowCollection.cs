@@ -2,7 +2,7 @@ using System;
 using System.Xml;
 using System.IO;
 
-internal class RtfRowCollection : RtfObjectCollection
+public class RtfRowCollection : RtfObjectCollection
 {
 	internal RtfRowCollection(RtfRow row)
 		: base(row)

@@ -180,7 +180,7 @@ internal class ListLevel : RtfNode
 	{
 		get
 		{
-			return input.ContainingSpan[0] as TextRun;
+			return input.Contents[0] as TextRun;
 		}
 	}
 	#endregion Internal Properties
@@ -732,7 +732,7 @@ internal class ListOverride : RtfNode
 
 	#endregion Cloning
 }
-internal class ListItem : Paragraph2, ILayoutable, IRtfWritable
+public class ListItem : Paragraph2, ILayoutable, IRtfWritable
 {
 	private string text;
 	private NumberFormat2 list_Format = NumberFormat2.None;
@@ -861,7 +861,7 @@ internal class ListItem : Paragraph2, ILayoutable, IRtfWritable
 					// counters.
 					if (first && items is Paragraph2)
 					{
-						foreach (object item in ((Paragraph2)items).ContainingSpan)
+						foreach (object item in ((Paragraph2)items).Contents)
 						{
 							ListItem tag = item as ListItem;
 							if (tag != null)
@@ -968,19 +968,19 @@ internal class ListItem : Paragraph2, ILayoutable, IRtfWritable
 					{
 						// Replaces any existing label runs with the newly formatted label and its
 						// follow character.
-						ContainingSpan.Clear();
+						Contents.Clear();
 						for (int i = 0; i < starts.Count; ++i)
 							target[i] = starts[i];
 						TextRun run = new TextRun(this);
 						run.Parent = FormatText(lv, target);
-						ContainingSpan.Add(run);
+						Contents.Add(run);
 						switch (lv.ContainingBlock)
 						{
 							case FollowCharacter.Space:
-								ContainingSpan.Add(new TextRun(" "));
+								Contents.Add(new TextRun(" "));
 								break;
 							case FollowCharacter.Tab:
-								ContainingSpan.Add(new TextRun("\t"));
+								Contents.Add(new TextRun("\t"));
 								break;
 						}
 						break;

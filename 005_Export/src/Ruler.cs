@@ -220,7 +220,7 @@ internal class StyleSheet : RtfObjectCollection {
     }
 }
 
-internal abstract class Style2 : RtfNode {
+public abstract class Style2 : RtfNode {
     private System.Globalization.CultureInfo culture;
     private Style2 parentStyle;
     private string displayName;
@@ -309,7 +309,7 @@ internal abstract class Style2 : RtfNode {
 /// Adds a content alignment to a bordered frame. Reset restores the base state, and this class's
 /// Initialize sets nothing itself.
 /// </summary>
-internal abstract class AlignedItem : BorderedFrame {
+public abstract class AlignedItem : BorderedFrame {
     private System.Drawing.ContentAlignment alignment;
     internal AlignedItem(RtfNode owner) : base(owner) {
         Initialize();

@@ -8,7 +8,7 @@ using Drawing = System.Drawing;
 using C1.C1Word.Objects;
 
 // Represents a section element.
-internal class SectionProperties : RtfBorders, IFieldHost, IRtfContent, IEnumerable, GroupNode, IRtfWritable, FieldHost
+public class SectionProperties : RtfBorders, IFieldHost, IRtfContent, IEnumerable, GroupNode, IRtfWritable, FieldHost
 {
 	private SizeF pageSize;
 	private float leftMargin;
@@ -332,7 +332,7 @@ internal class SectionProperties : RtfBorders, IFieldHost, IRtfContent, IEnumera
 			Paragraph2 paragraph = current as Paragraph2;
 			if (paragraph != null)
 			{
-				foreach (RtfNode current2 in paragraph.ContainingSpan)
+				foreach (RtfNode current2 in paragraph.Contents)
 				{
 					ListItem item = current2 as ListItem;
 					if (item != null && item.LeftWidth == value)

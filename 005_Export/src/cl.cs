@@ -9,7 +9,7 @@ using C1.C1Word;
 #nullable disable
 #pragma warning disable 1591
 
-internal abstract class RtfNode : ICloneable
+public abstract class RtfNode : ICloneable
 {
 	private RtfNode parent;
 
@@ -233,7 +233,7 @@ internal class RtfEmptyNode : RtfNode
 	}
 }
 
-internal abstract class RtfBorders : RtfNode
+public abstract class RtfBorders : RtfNode
 {
 	#region Native/binary/text/xml i/o methods
 
@@ -540,7 +540,7 @@ internal abstract class RtfBorders : RtfNode
 	#endregion
 }
 
-internal abstract class RtfShading : RtfBorders
+public abstract class RtfShading : RtfBorders
 {
 	#region Native/binary/text/xml i/o methods
 

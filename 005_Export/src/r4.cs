@@ -190,7 +190,7 @@ internal class ThemeColor : RtfNode
     }
 }
 
-internal abstract class RtfContentBlock : RtfObjectCollection, C1.C1Word.Objects.IRtfContent, IEnumerable
+public abstract class RtfContentBlock : RtfObjectCollection, C1.C1Word.Objects.IRtfContent, IEnumerable
 {
     internal RtfContentBlock(RtfNode owner)
         : base(owner)
@@ -577,7 +577,7 @@ internal abstract class RtfContentBlock : RtfObjectCollection, C1.C1Word.Objects
     }
 }
 
-internal class ParagraphCollection : RtfContentBlock
+public class ParagraphCollection : RtfContentBlock
 {
     internal ParagraphCollection(RtfNode owner)
         : base(owner)
@@ -711,7 +711,7 @@ internal class ParagraphCollection : RtfContentBlock
     }
 }
 
-internal class SectionBreak : ParagraphCollection, GroupNode, IRtfWritable, FieldHost
+public class SectionBreak : ParagraphCollection, GroupNode, IRtfWritable, FieldHost
 {
     private Alignment _alignment;
     private Paragraph2 _headerParagraph;
@@ -754,7 +754,7 @@ internal class SectionBreak : ParagraphCollection, GroupNode, IRtfWritable, Fiel
     {
         get
         {
-            return (TextRun)this._headerParagraph.ContainingSpan[0];
+            return (TextRun)this._headerParagraph.Contents[0];
         }
     }
 
@@ -995,7 +995,7 @@ internal class DateValue : RtfNode
     }
 }
 
-internal abstract class FieldBase : RtfNode
+public abstract class FieldBase : RtfNode
 {
     private string m_DisplayText;
     private bool m_HasMergeFormat;
@@ -1269,7 +1269,7 @@ internal abstract class FieldBase : RtfNode
     }
 }
 
-internal abstract class FieldWithCode : FieldBase, GroupNode, IRtfWritable, ILayoutable
+public abstract class FieldWithCode : FieldBase, GroupNode, IRtfWritable, ILayoutable
 {
     private System.Globalization.CultureInfo _culture;
     private Boolean _proofEnabled;
@@ -1496,7 +1496,7 @@ internal abstract class FieldWithCode : FieldBase, GroupNode, IRtfWritable, ILay
     }
 }
 
-internal abstract class ParagraphFieldBase : FieldWithCode
+public abstract class ParagraphFieldBase : FieldWithCode
 {
     internal ParagraphFieldBase()
         : base()
