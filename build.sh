@@ -5,7 +5,7 @@ cd "$(dirname "$0")"
 export MONO_IOMAP=all
 work=$(mktemp -d)
 trap 'rm -rf "$work"' EXIT
-dotnet new sln -n all -o "$work" >/dev/null
+dotnet new sln --format sln -n all -o "$work" >/dev/null
 git ls-files '*.csproj' '*.vbproj' | xargs dotnet sln "$work/all.sln" add >/dev/null
 dotnet build "$work/all.sln" -c Release -nologo -v q
 packages=$(dotnet nuget locals global-packages -l | sed 's/^global-packages: //')
