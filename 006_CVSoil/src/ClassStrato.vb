@@ -189,7 +189,7 @@ Public Class ClassStrato
                         Application.DoEvents()
                         Dim ele As Xml.XmlNode = el.ChildNodes.Item(k)
                         For Each el2 As Xml.XmlNode In ele.ChildNodes
-                            If el2.Name = "SIMBOLO" Then
+                            If el2.Name = "Symbol" Then
                                 Dim j As Integer
                                 For j = 0 To Parametri.Count - 1
                                     trovato = False
@@ -238,7 +238,7 @@ Public Class ClassStrato
                                 If Not f Is Nothing Then
                                     f.Dispose()
                                 End If
-                                ' Only the first SIMBOLO child of each parameter node is used.
+                                ' Only the first Symbol child of each parameter node is used.
                                 Exit For
                             End If
                         Next

@@ -242,7 +242,7 @@ Partial Public Class MDIParent1
         CreaNuovoProgetto()
     End Sub
 
-    Private Sub CreaNuovoProgetto(Optional ByVal Risposta As Integer = 0)
+    Private Sub CreaNuovoProgetto(Optional ByRef Risposta As Integer = 0)
         Dim gr As ClassZona
 
         ' This call must stay before the save prompt, so that whatever it records is already in
@@ -262,7 +262,14 @@ Partial Public Class MDIParent1
             '/***********************************************************************************************/
             'pulisce pannello centrale con tutti dentro
             SplitContainer1.Panel2.Controls.Clear()
-            CallByName(Module_PreClickOnce.OpenedControl, "", CallType.Method)
+            ' With a blank name the late call goes to the editor's default member: an editor
+            ' without one is left as it is, and the new project goes on.
+            If Module_PreClickOnce.OpenedControl IsNot Nothing Then
+                Try
+                    CallByName(Module_PreClickOnce.OpenedControl, "", CallType.Method)
+                Catch ex As MissingMemberException
+                End Try
+            End If
             Module_PreClickOnce.OpenedControl = Nothing
 
             Module_Main.Progetto = New ClassProgetto
@@ -311,8 +318,8 @@ Partial Public Class MDIParent1
     End Sub
 
     Private Sub MDIParent1_DragEnter(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles TreeView1.DragEnter
-        ' The default effect of None refuses the drop. Only a file list whose first entry ends in
-        ' .prx is accepted, in any letter case (".PRX" is accepted too).
+        ' The default effect of None refuses the drop. Only a file list whose first entry is a
+        ' project file (CVSOIL_EXT) is accepted, in any letter case.
         e.Effect = DragDropEffects.None
 
         '/***********************************************************************************************/
@@ -327,7 +334,7 @@ Partial Public Class MDIParent1
                    c.Length > 0 Then
                     'mi fa puntare sempre al primo file della lista
                     Select Case Path.GetExtension(c(0)).ToLower
-                        Case ".prx"
+                        Case "." & ClassProgetto.CVSOIL_EXT
                             '/***********************************************************************************************/
                             'sta passando sull'area del treeview un file di progetto
                             '/***********************************************************************************************/
@@ -354,9 +361,9 @@ Partial Public Class MDIParent1
             Dim d As String = c(0)
             Select Case Path.GetExtension(d).ToLower
 
-                Case ".prx"
+                Case "." & ClassProgetto.CVSOIL_EXT
                     ' File.Exists is False for a missing path and also for a folder whose name
-                    ' ends in .prx. In both cases the drop is ignored.
+                    ' ends like a project file. In both cases the drop is ignored.
                     If Not File.Exists(d) Then
                         Return
                     End If

@@ -199,6 +199,11 @@ Module Module_PreClickOnce
             Dim CR As System.Windows.Forms.DialogResult = System.Windows.Forms.MessageBox.Show(ClassTranslate.Translate().Lr(5093, "File non salvato, salvare queste modifiche?"), Application.ProductName, MessageBoxButtons.YesNoCancel, MessageBoxIcon.Question)
             Select Case CR
                 Case System.Windows.Forms.DialogResult.Yes
+                    ' The same licence gate as the Save command: refused, the project stays open.
+                    If Not VerificaLicenza(MDIParent1.NotifyIcon1, True, False) Then
+                        Result = 1
+                        Exit Sub
+                    End If
                     SalvaProgetto()
                     recentDocuments.Update(Progetto.FileName)
 

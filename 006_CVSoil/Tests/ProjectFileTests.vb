@@ -1,0 +1,210 @@
+Imports System.Linq
+Imports System.Reflection
+Imports CVSoil
+
+''' <summary>
+''' Project files: new, open (ribbon, recent list, drop, main folder), save and save as, the save
+''' prompt and the close prompt. Unlicensed, saving is refused; the saving itself is called
+''' behind that gate.
+''' </summary>
+Public Class ProjectFileTests
+
+    <Fact>
+    Public Sub NewProjectStartsWithOneZone()
+        Dim f = StartMainForm()
+        Try
+            SampleProject()
+            Progetto.ToTreeView(f.TreeView1)
+            ' An editor is open: the new project closes it.
+            Module_PreClickOnce.OpenedControl = New UserControl
+            f.RibbonButtonNuovo.PerformClick()
+            Assert.Equal(1, Progetto.Zone.Count)
+            Assert.Equal(1, f.TreeView1.Nodes.Count)
+            Assert.Null(Module_PreClickOnce.OpenedControl)
+            Assert.Empty(ClassPub.ElencoErrori)
+        Finally
+            CloseMainForm(f)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' A modified project: Cancel keeps it; Yes is the save, refused unlicensed, so it is kept
+    ''' and nothing is written; No drops it.
+    ''' </summary>
+    <Fact>
+    Public Sub SavePromptBeforeNewProject()
+        Dim f = StartMainForm()
+        Dim file = TempFile(".CVSoil")
+        Try
+            Dim p = SampleProject()
+            p.FileName = file
+            p.FileModificato = True
+            Using answers As New DialogAnswers("Cancel", "Yes", "No")
+                f.RibbonButtonNuovo.PerformClick()
+                Assert.Same(p, Progetto)
+                f.RibbonButtonNuovo.PerformClick()
+                Assert.Same(p, Progetto)
+                Assert.False(IO.File.Exists(file))
+                Assert.Equal("DEMO", f.NotifyIcon1.BalloonTipTitle)
+                f.RibbonButtonNuovo.PerformClick()
+                Assert.NotSame(p, Progetto)
+                Assert.Equal(1, Progetto.Zone.Count)
+                Assert.Equal(3, answers.Messages.Count)
+            End Using
+        Finally
+            CloseMainForm(f)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub SaveAndSaveAsAreRefusedUnlicensed()
+        Dim f = StartMainForm()
+        Dim file = TempFile(".CVSoil")
+        Try
+            SampleProject().FileName = file
+            Using answers As New DialogAnswers("")
+                f.RibbonButtonSave.PerformClick()
+                f.RibbonButtonSaveAs.PerformClick()
+                Assert.Equal(1, answers.Left)
+            End Using
+            Assert.False(IO.File.Exists(file))
+            Assert.Equal("DEMO", f.NotifyIcon1.BalloonTipTitle)
+        Finally
+            CloseMainForm(f)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Behind the gate: saved as a file chosen in the dialog, opened again from the ribbon, the
+    ''' project comes back whole and heads the recent list.
+    ''' </summary>
+    <Fact>
+    Public Sub SavedProjectOpensWhole()
+        Dim f = StartMainForm()
+        Dim file = TempFile(".CVSoil")
+        Try
+            Dim expected = Describe(SampleProject())
+            Using answers As New DialogAnswers(file, file)
+                Module_PreClickOnce.SalvaProgetto(True)
+                Assert.True(IO.File.Exists(file))
+                f.RibbonButtonNuovo.PerformClick()
+                Assert.Equal(1, Progetto.Zone.Count)
+                f.RibbonButtonOpen.PerformClick()
+            End Using
+            Assert.Equal(expected, Describe(Progetto))
+            Assert.Equal(file, Progetto.FileName)
+            Assert.False(Progetto.FileModificato)
+            Assert.Equal(2, f.TreeView1.Nodes.Count)
+            Assert.Equal(2, f.TreeView1.Nodes(0).Nodes.Count)
+            Assert.Equal(file, Module_PreClickOnce.RecentFile(0))
+        Finally
+            CloseMainForm(f)
+            IO.File.Delete(file)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The recent list is kept in the settings and opens its file; a dropped project file opens,
+    ''' another kind of file is not taken.
+    ''' </summary>
+    <Fact>
+    Public Sub RecentListAndDropOpenTheProject()
+        Dim f = StartMainForm()
+        Dim file = TempFile(".CVSoil")
+        Try
+            Dim expected = Describe(SampleProject())
+            Progetto.FileName = file
+            Module_PreClickOnce.SalvaProgetto()
+            Module_PreClickOnce.recentDocuments.Update(file)
+            f.InizializzaDocumentiRecenti()
+            Dim item = f.C1Ribbon1.ApplicationMenu.RightPaneItems.OfType(Of RecentDocumentItem).First()
+            Assert.Equal(file, item.FullFileName)
+
+            f.RibbonButtonNuovo.PerformClick()
+            item.PerformClick()
+            Assert.Equal(expected, Describe(Progetto))
+
+            f.RibbonButtonNuovo.PerformClick()
+            Assert.Equal(DragDropEffects.Copy, Drag(f, "OnDragEnter", file))
+            Assert.Equal(DragDropEffects.None, Drag(f, "OnDragEnter", IO.Path.ChangeExtension(file, ".prx")))
+            Drag(f, "OnDragDrop", file)
+            Assert.Equal(expected, Describe(Progetto))
+            Assert.Equal(2, f.TreeView1.Nodes.Count)
+        Finally
+            CloseMainForm(f)
+            IO.File.Delete(file)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub OpenMainFolderStartsInTheProgramFolder()
+        Dim f = StartMainForm()
+        Dim file = TempFile(".CVSoil")
+        Try
+            Dim expected = Describe(SampleProject())
+            Progetto.FileName = file
+            Module_PreClickOnce.SalvaProgetto()
+            f.RibbonButtonNuovo.PerformClick()
+            Using answers As New DialogAnswers(file)
+                f.RibbonButtonApriCartellaPrincipale.PerformClick()
+                Assert.StartsWith(Application.StartupPath, answers.Folders.Single())
+            End Using
+            Assert.Equal(expected, Describe(Progetto))
+        Finally
+            CloseMainForm(f)
+            IO.File.Delete(file)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' A file that is not a project: the open fails and the project in memory stays; dropped, the
+    ''' error is shown.
+    ''' </summary>
+    <Fact>
+    Public Sub NotAProjectIsRefused()
+        Dim f = StartMainForm()
+        Dim file = TempFile(".CVSoil")
+        Try
+            IO.File.WriteAllText(file, "not a project")
+            Dim p = Progetto
+            Using answers As New DialogAnswers(file, "OK")
+                Assert.Throws(Of Runtime.Serialization.SerializationException)(Sub() f.RibbonButtonOpen.PerformClick())
+                Assert.Same(p, Progetto)
+                Drag(f, "OnDragDrop", file)
+                Assert.Same(p, Progetto)
+                Assert.Single(answers.Messages)
+            End Using
+        Finally
+            CloseMainForm(f)
+            IO.File.Delete(file)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Closing with changes: Cancel keeps the window open, No closes it.
+    ''' </summary>
+    <Fact>
+    Public Sub ClosePromptCanKeepTheWindow()
+        Dim f = StartMainForm()
+        Try
+            Progetto.FileModificato = True
+            Using answers As New DialogAnswers("Cancel", "No")
+                f.Close()
+                Assert.False(f.IsDisposed)
+                Assert.True(f.Visible)
+                f.Close()
+                Assert.True(f.IsDisposed)
+                Assert.Equal(2, answers.Messages.Count)
+            End Using
+        Finally
+            If Not f.IsDisposed Then CloseMainForm(f)
+        End Try
+    End Sub
+
+    Private Shared Function Drag(f As MDIParent1, handler As String, file As String) As DragDropEffects
+        Dim e As New DragEventArgs(New DataObject(DataFormats.FileDrop, New String() {file}), 0, 0, 0, DragDropEffects.All, DragDropEffects.None)
+        GetType(Control).GetMethod(handler, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(f.TreeView1, New Object() {e})
+        Return e.Effect
+    End Function
+
+End Class
