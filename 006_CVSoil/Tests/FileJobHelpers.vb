@@ -89,9 +89,9 @@ Friend Module FileJobHelpers
 
     ''' <summary>
     ''' Two zones: the first with two boreholes, the second with one; each borehole has two layers
-    ''' whose friction angle and NSPT hold measurements, calculated.
+    ''' whose friction angle and NSPT hold measurements (up to four), calculated.
     ''' </summary>
-    Friend Function SampleProject() As ClassProgetto
+    Friend Function SampleProject(Optional measures As Integer = 4) As ClassProgetto
         Progetto = New ClassProgetto
         For z = 1 To 2
             Dim zona As New ClassZona("Zone " & z)
@@ -115,7 +115,7 @@ Friend Module FileJobHelpers
                     For Each i In {0, 8}
                         Dim p = st.Parametri(i)
                         p.Selected = True
-                        p.Misure = New Single() {0, 28 + l, 30.5F, 31 + b, 29.25F + z}
+                        p.Misure = New Single() {0, 28 + l, 30.5F, 31 + b, 29.25F + z}.Take(measures + 1).ToArray()
                         p.Calcola()
                     Next
                     s.AddStrato(st)

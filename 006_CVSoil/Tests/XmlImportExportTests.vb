@@ -1,0 +1,152 @@
+Imports System.IO
+Imports System.Reflection
+Imports CVSoil
+
+''' <summary>
+''' XML import and export of project, zone and borehole. Unlicensed the ribbon commands are
+''' refused; the tests call the code behind that gate, with the files chosen in its dialogs.
+''' A parameter with two or more measurements is imported with its chart picture, drawn by
+''' ControlParametro with the chart control of 001_C1: until that builds, the parameters here
+''' hold one measurement each.
+''' </summary>
+Public Class XmlImportExportTests
+
+    ''' <summary>
+    ''' A project with two zones goes out and comes back equal; the import's new project can be
+    ''' cancelled at the save prompt, and the caller sees it.
+    ''' </summary>
+    <Fact>
+    Public Sub ProjectComesBackEqual()
+        Dim f = StartMainForm()
+        Dim a = TempFile(".xml"), b = TempFile(".xml")
+        Try
+            Dim expected = Describe(SampleProject(1))
+            Dim imported As New ClassProgetto
+            Using answers As New DialogAnswers(a, b, "Cancel")
+                Assert.True(Progetto.XmlExport())
+                Assert.True(imported.XMLImport(a))
+                Assert.True(imported.XmlExport())
+
+                Progetto.FileModificato = True
+                Dim args As Object() = {0}
+                GetType(MDIParent1).GetMethod("CreaNuovoProgetto", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(f, args)
+                Assert.Equal(1, CInt(args(0)))
+            End Using
+            Assert.Equal(expected, Describe(imported))
+            Assert.Equal(File.ReadAllText(a), File.ReadAllText(b))
+        Finally
+            CloseMainForm(f)
+            File.Delete(a) : File.Delete(b)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ZoneComesBackEqual()
+        Dim f = StartMainForm()
+        Dim a = TempFile(".zo"), b = TempFile(".zo")
+        Try
+            Dim zona = SampleProject(1).Zone(0)
+            Dim imported As New ClassZona("")
+            Using answers As New DialogAnswers(a, a, b)
+                Assert.True(zona.XmlExport())
+                Assert.True(imported.XmlImport())
+                Assert.True(imported.XmlExport())
+            End Using
+            Assert.Equal(File.ReadAllText(a), File.ReadAllText(b))
+            Assert.Equal(2, imported.Sondaggi.Count)
+            Assert.Equal(String.Join(";", zona.Sondaggi(1).Stratigrafia(2).Parametri(8).Misure), String.Join(";", imported.Sondaggi(1).Stratigrafia(2).Parametri(8).Misure))
+        Finally
+            CloseMainForm(f)
+            File.Delete(a) : File.Delete(b)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub BoreholeComesBackEqual()
+        Dim f = StartMainForm()
+        Dim a = TempFile(".xml"), b = TempFile(".xml")
+        Try
+            Dim sondaggio = SampleProject(1).Zone(0).Sondaggi(1)
+            Dim imported As New ClassSondaggio
+            Using answers As New DialogAnswers(a, b)
+                Assert.True(sondaggio.XmlExport())
+                Assert.True(imported.XMLImportFile(a))
+                Assert.True(imported.XmlExport())
+            End Using
+            Assert.Equal(File.ReadAllText(a), File.ReadAllText(b))
+            Assert.Equal(sondaggio.Nome, imported.Nome)
+            Assert.Equal(2, UBound(imported.Stratigrafia))
+        Finally
+            CloseMainForm(f)
+            File.Delete(a) : File.Delete(b)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' A borehole file with cumulative depths (Quote): layers 1 + 1 thick up to 2 are merged into
+    ''' one layer with their measurements, the 2 thick layer below makes the second.
+    ''' </summary>
+    <Fact>
+    Public Sub BoreholeLayersAreMergedByDepth()
+        Dim f = StartMainForm()
+        Dim a = TempFile(".xml")
+        Try
+            SampleProject()
+            Dim s As New ClassSondaggio("Q")
+            s.Profondita = 4
+            s.Stratigrafia(0) = New ClassStrato
+            s.Stratigrafia(0).AggiungiTuttiParametri()
+            For l = 1 To 3
+                Dim st As New ClassStrato("L" & l)
+                st.AggiungiTuttiParametri()
+                st.Spessore = If(l = 3, 2, 1)
+                Dim p = st.Parametri(If(l = 2, 8, 0))
+                p.Selected = True
+                p.Misure = New Single() {0, 10 * l}
+                s.AddStrato(st)
+            Next
+            Using answers As New DialogAnswers(a)
+                Assert.True(s.XmlExport())
+            End Using
+            Dim doc As New Xml.XmlDocument
+            doc.Load(a)
+            doc.DocumentElement.AppendChild(doc.CreateElement("Quote")).InnerText = "0,2,4"
+            doc.Save(a)
+
+            Dim imported As New ClassSondaggio
+            Assert.True(imported.XMLImportFile(a))
+            Assert.Equal(2, UBound(imported.Stratigrafia))
+            Assert.Equal(2.0F, imported.Stratigrafia(1).Spessore)
+            Assert.Equal(2.0F, imported.Stratigrafia(2).Spessore)
+            Assert.Equal(New Single() {0, 10}, imported.Stratigrafia(1).Parametri(0).Misure)
+            Assert.Equal(New Single() {0, 20}, imported.Stratigrafia(1).Parametri(8).Misure)
+            Assert.Equal(New Single() {0, 30}, imported.Stratigrafia(2).Parametri(0).Misure)
+        Finally
+            CloseMainForm(f)
+            File.Delete(a)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Each import refuses a file whose root is not its own, with a message.
+    ''' </summary>
+    <Fact>
+    Public Sub WrongRootsAreRefused()
+        Dim f = StartMainForm()
+        Dim projectFile = TempFile(".xml"), zoneFile = TempFile(".zo")
+        Try
+            File.WriteAllText(projectFile, "<PROGETTO></PROGETTO>")
+            File.WriteAllText(zoneFile, "<sounding></sounding>")
+            Using answers As New DialogAnswers("OK", projectFile, "OK", "OK")
+                Assert.False(New ClassProgetto().XMLImport(zoneFile))
+                Assert.False(New ClassZona("").XmlImport())
+                Assert.False(New ClassSondaggio().XMLImportFile(projectFile))
+                Assert.Equal(3, answers.Messages.Count)
+            End Using
+        Finally
+            CloseMainForm(f)
+            File.Delete(projectFile) : File.Delete(zoneFile)
+        End Try
+    End Sub
+
+End Class
