@@ -76,14 +76,17 @@ Public Class ProjectFileTests
 
     ''' <summary>
     ''' Behind the gate: saved as a file chosen in the dialog, opened again from the ribbon, the
-    ''' project comes back whole and heads the recent list.
+    ''' project comes back whole (pictures too) and heads the recent list.
     ''' </summary>
     <Fact>
     Public Sub SavedProjectOpensWhole()
         Dim f = StartMainForm()
         Dim file = TempFile(".CVSoil")
         Try
-            Dim expected = Describe(SampleProject())
+            Dim p = SampleProject()
+            p.Zone(0).Imm = New Drawing.Bitmap(8, 6)
+            p.ImmagineCoperina = New Drawing.Bitmap(5, 4)
+            Dim expected = Describe(p)
             Using answers As New DialogAnswers(file, file)
                 Module_PreClickOnce.SalvaProgetto(True)
                 Assert.True(IO.File.Exists(file))
@@ -92,6 +95,8 @@ Public Class ProjectFileTests
                 f.RibbonButtonOpen.PerformClick()
             End Using
             Assert.Equal(expected, Describe(Progetto))
+            Assert.Equal(New Drawing.Size(8, 6), Progetto.Zone(0).Imm.Size)
+            Assert.Equal(New Drawing.Size(5, 4), Progetto.ImmagineCoperina.Size)
             Assert.Equal(file, Progetto.FileName)
             Assert.False(Progetto.FileModificato)
             Assert.Equal(2, f.TreeView1.Nodes.Count)
