@@ -128,6 +128,36 @@ Public Class XmlImportExportTests
     End Sub
 
     ''' <summary>
+    ''' A borehole file with text left after its last projectdata is read up to there and
+    ''' imported; the user is told to check the data.
+    ''' </summary>
+    <Fact>
+    Public Sub DamagedBoreholeFileIsRecovered()
+        Dim f = StartMainForm()
+        Dim a = TempFile(".xml")
+        Try
+            Dim sondaggio = SampleProject(1).Zone(0).Sondaggi(0)
+            Using answers As New DialogAnswers(a, "OK")
+                Assert.True(sondaggio.XmlExport())
+                Dim doc As New Xml.XmlDocument
+                doc.Load(a)
+                doc.DocumentElement.AppendChild(doc.CreateElement("projectdata")).InnerText = "1"
+                doc.Save(a)
+                File.AppendAllText(a, "<residuo>")
+
+                Dim imported As New ClassSondaggio
+                Assert.True(imported.XMLImportFile(a))
+                Assert.Equal(sondaggio.Nome, imported.Nome)
+                Assert.Equal(2, UBound(imported.Stratigrafia))
+                Assert.Single(answers.Messages)
+            End Using
+        Finally
+            CloseMainForm(f)
+            File.Delete(a)
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' Each import refuses a file whose root is not its own, with a message.
     ''' </summary>
     <Fact>
