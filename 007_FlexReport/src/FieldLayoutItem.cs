@@ -42,16 +42,16 @@ internal abstract class FieldLayoutItem : LayoutItem
 	/// </summary>
 	private FieldLayoutItem CreatePart(FieldSplitResult result, LayoutEngine engine)
 	{
-		FieldLayoutItem part = engine.dl(this, result);
+		FieldLayoutItem part = engine.ApplyFieldSplit(this, result);
 		part.HorizontalSplit = HorizontalSplit;
 		part.VerticalSplit = VerticalSplit;
 		part.Anchor = Anchor;
 		part.StartX = StartX;
 		part.StartY = StartY;
 		part.EdgeFlags = EdgeFlags;
-		engine.dj(this, part, result);
-		engine.dc(part, false);
-		engine.db(this, false);
+		engine.ApplySplitBounds(this, part, result);
+		engine.SetTrailingEdge(part, false);
+		engine.SetLeadingEdge(this, false);
 		return part;
 	}
 
@@ -59,30 +59,30 @@ internal abstract class FieldLayoutItem : LayoutItem
 	{
 		double splitAt;
 		double available;
-		double leadingSpacing = engine.cv(this);
-		double trailingSpacing = engine.cx(this);
-		BordersSplitMode bordersSplitMode = engine.cr(this);
+		double leadingSpacing = engine.GetLeadingSpacing(this);
+		double trailingSpacing = engine.GetTrailingSpacing(this);
+		BordersSplitMode bordersSplitMode = engine.GetBordersSplitMode(this);
 		// engine.cx is read again here instead of reusing trailingSpacing; both calls give the
 		// same argument.
-		if (!TryComputeSplit(request, context, engine.dm(this), bordersSplitMode, engine.ct(this), leadingSpacing, engine.cx(this), out splitAt, out available))
+		if (!TryComputeSplit(request, context, engine.GetSplitBehavior(this), bordersSplitMode, engine.GetFragmentExtent(this), leadingSpacing, engine.GetTrailingSpacing(this), out splitAt, out available))
 		{
 			return null;
 		}
-		FieldSplitResult result = engine.dn(this, available, request, context);
+		FieldSplitResult result = engine.BeginFieldSplit(this, available, request, context);
 		if (result == null)
 		{
 			return null;
 		}
 		// An exact split fails if the field cannot end exactly at the requested extent.
-		if (!DoubleExtensions.IsEqual(result.Extent, available) && request.c != null)
+		if (!DoubleExtensions.IsEqual(result.Extent, available) && request.portion != null)
 		{
 			return null;
 		}
 		// Position is reported from the field's outer start, so leading spacing is added back.
 		// EndPosition also covers a repeated trailing border.
-		result.p = result.Extent + leadingSpacing;
-		result.EndPosition = result.p;
-		if (bordersSplitMode != default(BordersSplitMode) && request.c == null)
+		result.Position = result.Extent + leadingSpacing;
+		result.EndPosition = result.Position;
+		if (bordersSplitMode != default(BordersSplitMode) && request.portion == null)
 		{
 			result.EndPosition += trailingSpacing;
 		}
@@ -101,12 +101,12 @@ internal abstract class FieldLayoutItem : LayoutItem
 
 	protected override LayoutItem CreateLowerPart(BreakPoint breakPoint)
 	{
-		return CreatePart((FieldSplitResult)breakPoint, LayoutEngine.b);
+		return CreatePart((FieldSplitResult)breakPoint, LayoutEngine.Vertical);
 	}
 
 	protected override LayoutItem CreateUpperPart(BreakPoint breakPoint)
 	{
-		return CreatePart((FieldSplitResult)breakPoint, LayoutEngine.a);
+		return CreatePart((FieldSplitResult)breakPoint, LayoutEngine.Horizontal);
 	}
 
 	public override void CopyFrom(LayoutItem source)
@@ -137,12 +137,12 @@ internal abstract class FieldLayoutItem : LayoutItem
 	/// </summary>
 	public override BreakPoint TrySplit(SplitRequest request, MeasureContext context)
 	{
-		return this.ComputeSplit(request, context, LayoutEngine.b);
+		return this.ComputeSplit(request, context, LayoutEngine.Vertical);
 	}
 
 	public override BreakPoint TryMeasure(SplitRequest request, MeasureContext context)
 	{
-		return this.ComputeSplit(request, context, LayoutEngine.a);
+		return this.ComputeSplit(request, context, LayoutEngine.Horizontal);
 	}
 
 	public override bool HasChildren => false;

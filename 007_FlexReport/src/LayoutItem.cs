@@ -59,12 +59,12 @@ internal abstract class LayoutItem
 
     /// <summary>
     /// Shared split test along one axis. On success splitAt is the cut from the item's start, and
-    /// available is the content room before it, after spacing is removed. A null request.c means a
+    /// available is the content room before it, after spacing is removed. A null request.portion means a
     /// free split; non-null means the cut must land exactly as requested.
     /// </summary>
     protected bool TryComputeSplit(SplitRequest request, MeasureContext context, C1.Win.FlexReport.SplitBehavior behavior, C1.Win.Document.BordersSplitMode bordersMode, double size, double leadingSpacing, double trailingSpacing, out double splitAt, out double available)
     {
-        splitAt = request.a;
+        splitAt = request.D;
         available = splitAt;
         // The default behaviour never splits.
         if (behavior == default(C1.Win.FlexReport.SplitBehavior))
@@ -73,9 +73,9 @@ internal abstract class LayoutItem
         }
         // KeepTogether is honoured once: the render is marked through context.d and the split
         // refused. Once context.c reports it, the item may be split on a later try.
-        if (request.c == null && behavior == C1.Win.FlexReport.SplitBehavior.KeepTogether && (!context.c(Render)))
+        if (request.portion == null && behavior == C1.Win.FlexReport.SplitBehavior.KeepTogether && (!context.NotMergedPortion(Render)))
         {
-            context.d(Render);
+            context.MarkNotMergedPortion(Render);
             return false;
         }
         // A cut inside the leading border and padding would leave an empty part.
@@ -85,7 +85,7 @@ internal abstract class LayoutItem
         }
         if (DoubleExtensions.IsGreaterOrEqual(splitAt, size - trailingSpacing))
         {
-            if (request.c != null)
+            if (request.portion != null)
             {
                 return false;
             }
@@ -94,15 +94,15 @@ internal abstract class LayoutItem
             splitAt = size - trailingSpacing - 15;
         }
         // With repeated borders, an exact split needs room for the trailing border within
-        // request.b.
-        if (request.c != null && bordersMode != default(C1.Win.Document.BordersSplitMode) && DoubleExtensions.IsGreater(trailingSpacing, request.b))
+        // request.W.
+        if (request.portion != null && bordersMode != default(C1.Win.Document.BordersSplitMode) && DoubleExtensions.IsGreater(trailingSpacing, request.W))
         {
             return false;
         }
         available = splitAt - leadingSpacing;
         // Borders repeated on a split need the trailing spacing on the upper part too, so it is
         // taken from available. Nothing left means no split.
-        if (bordersMode != default(C1.Win.Document.BordersSplitMode) && request.c == null)
+        if (bordersMode != default(C1.Win.Document.BordersSplitMode) && request.portion == null)
         {
             available -= trailingSpacing;
             if (DoubleExtensions.IsLessOrEqual(available, 0))
@@ -222,11 +222,11 @@ internal abstract class LayoutItem
     {
         get
         {
-            return Render.LayoutBreak;
+            return (C1.Win.FlexReport.ForcePageBreakEnum)Render.LayoutBreak;
         }
         set
         {
-            Render.LayoutBreak = value;
+            Render.LayoutBreak = (int)value;
         }
     }
 

@@ -1,8 +1,9 @@
+using C1.Win.FlexReport;
 using System.Collections.Generic;
 using C1.Win.FlexReport.Rendering;
 
 /// <summary>
-/// Page and column breaks kept sorted by position (field a), so the binary search in FindIndex can
+/// Page and column breaks kept sorted by position (Offset), so the binary search in FindIndex can
 /// locate or insert an entry.
 /// </summary>
 internal class PageBreakList : List<PageBreakEntry>
@@ -23,11 +24,11 @@ internal class PageBreakList : List<PageBreakEntry>
         do
         {
             index = (high - low) / 2 + low;
-            if (DoubleExtensions.IsEqual(base[index].a, position))
+            if (DoubleExtensions.IsEqual(base[index].Offset, position))
             {
                 return true;
             }
-            if (base[index].a < position)
+            if (base[index].Offset < position)
             {
                 low = index + 1;
             }
@@ -53,7 +54,7 @@ internal class PageBreakList : List<PageBreakEntry>
         {
             return;
         }
-        if (DoubleExtensions.IsEqual(base[0].a, 0))
+        if (DoubleExtensions.IsEqual(base[0].Offset, 0))
         {
             this.RemoveAt(0);
         }
@@ -61,7 +62,7 @@ internal class PageBreakList : List<PageBreakEntry>
         {
             return;
         }
-        if (DoubleExtensions.IsEqual(base[this.Count - 1].a, end))
+        if (DoubleExtensions.IsEqual(base[this.Count - 1].Offset, end))
         {
             this.RemoveAt(this.Count - 1);
         }
@@ -123,15 +124,15 @@ internal class PageBreakList : List<PageBreakEntry>
         int index;
         if (this.FindIndex(position, out index))
         {
-            base[index].b = mode;
-            base[index].c = before;
+            base[index].Kind = mode;
+            base[index].IsBefore = before;
             return base[index];
         }
         PageBreakEntry item = new PageBreakEntry()
         {
-            a = position,
-            b = mode,
-            c = before
+            Offset = position,
+            Kind = mode,
+            IsBefore = before
         };
         this.Insert(index, item);
         return item;

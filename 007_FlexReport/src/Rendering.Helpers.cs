@@ -77,7 +77,7 @@ internal class AreaContainer : FieldLayoutItem
 		if (this.Body != null)
 			below = ContentHeight - this.Body.Bottom;
 		else
-			below = ContentHeight - clone_info.p;
+			below = ContentHeight - clone_info.Position;
 
 		double bodyBottom;
 		if (split.Remainder == null)
@@ -107,12 +107,12 @@ internal class AreaContainer : FieldLayoutItem
 		// that is now open.
 		if (this.Render.BordersSplitVertMode != default(BordersSplitMode))
 		{
-			clone.Bounds = new C1.Win.Interop.Rect(Left, Top, Width, clone_info.p + BottomSpacing);
+			clone.Bounds = new C1.Win.Interop.Rect(Left, Top, Width, clone_info.Position + BottomSpacing);
 			this.Bounds = new C1.Win.Interop.Rect(Left, Top, Width, bodyBottom + below + TopSpacing + BottomSpacing);
 		}
 		else
 		{
-			clone.Bounds = new C1.Win.Interop.Rect(Left, Top, Width, clone_info.p);
+			clone.Bounds = new C1.Win.Interop.Rect(Left, Top, Width, clone_info.Position);
 			this.Bounds = new C1.Win.Interop.Rect(Left, Top, Width, bodyBottom + below + BottomSpacing);
 		}
 		// The cut edges lose their border sides: the clone has no bottom edge and this item has no
@@ -145,17 +145,17 @@ internal class AreaContainer : FieldLayoutItem
 			};
 		}
 		SplitRequest bodyRequest = default(SplitRequest);
-		bodyRequest.a = maxchildheight - this.Body.Top;
-		bodyRequest.c = request.c;
-		bodyRequest.b = request.b;
+		bodyRequest.D = maxchildheight - this.Body.Top;
+		bodyRequest.portion = request.portion;
+		bodyRequest.W = request.W;
 		if (this.Render.BordersSplitVertMode != default(BordersSplitMode))
-			bodyRequest.b -= BottomSpacing;
+			bodyRequest.W -= BottomSpacing;
 		BreakPoint part = this.Body.TrySplit(bodyRequest, context);
 		if (part == null)
 			return null;
 		return new AreaSplitResult()
 		{
-			Extent = part.p + this.Body.Top,
+			Extent = part.Position + this.Body.Top,
 			Remainder = part
 		};
 	}
@@ -195,7 +195,7 @@ internal class AreaContainer : FieldLayoutItem
 		if (Body == null)
 			return;
 
-		C1.Win.Interop.Thickness t3 = Field.c();
+		C1.Win.Interop.Thickness t3 = Field.GetInsets();
 		double w = width - t3.Left - t3.Right;
 		this.Body.ResizeChildren(w);
 	}

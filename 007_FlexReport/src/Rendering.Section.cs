@@ -14,7 +14,7 @@ internal class SectionBand : LayoutElement, ILayoutRow
 	private const int SplitHorizontallyFlag = 4;
 	private const int SplitVerticallyFlag = 8;
 	/// <summary>
-	/// Bits 4 and 8 hold the split flags and bit 16 holds the repeat flag, so new flags need other
+	/// Bit 4 holds PrintAtPageBottom, bit 8 Repeat and bit 16 RepeatFlag, so new flags need other
 	/// bits.
 	/// </summary>
 	internal const int RepeatFlag = 16;
@@ -49,7 +49,7 @@ internal class SectionBand : LayoutElement, ILayoutRow
 		}
 	}
 	/// <summary>
-	/// Produces the left part up to data.p. Each row is split with its own measure and reparented
+	/// Produces the left part up to data.Position. Each row is split with its own measure and reparented
 	/// to the new band, and this band keeps what lies to the right.
 	/// </summary>
 	protected override LayoutItem CreateUpperPart(BreakPoint measure_info)
@@ -61,8 +61,8 @@ internal class SectionBand : LayoutElement, ILayoutRow
 		rv.Width = this.Width;
 
 		rv.SectionKind = this.SectionKind;
-		rv.SplitVertically = this.SplitVertically;
-		rv.SplitHorizontally = this.SplitHorizontally;
+		rv.Repeat = this.Repeat;
+		rv.PrintAtPageBottom = this.PrintAtPageBottom;
 		rv.PageBreak = this.PageBreak;
 		rv.Style = this.Style;
 		rv.ContentHeight = this.ContentHeight;
@@ -83,9 +83,9 @@ internal class SectionBand : LayoutElement, ILayoutRow
 
 		// For example, a width of 8000 split at 3000 gives the left part a width of 3000 and
 		// leaves 5000 here.
-		double new_width = this.Width - data.p;
+		double new_width = this.Width - data.Position;
 		C1.Win.Interop.Rect newbounds = this.Bounds;
-		newbounds.Width = data.p;
+		newbounds.Width = data.Position;
 		// With split borders, both sides are widened by the spacing of the edge that has been
 		// opened.
 		if (Area.BordersSplitHorzMode != default(BordersSplitMode))
@@ -108,8 +108,8 @@ internal class SectionBand : LayoutElement, ILayoutRow
 	{
 		SectionBand r = (SectionBand)base.CreateLowerPart(measure_info);
 		r.SectionKind = this.SectionKind;
-		r.SplitVertically = this.SplitVertically;
-		r.SplitHorizontally = this.SplitHorizontally;
+		r.Repeat = this.Repeat;
+		r.PrintAtPageBottom = this.PrintAtPageBottom;
 		r.PageBreak = this.PageBreak;
 		r.Style = this.Style;
 		return r;
@@ -125,12 +125,12 @@ internal class SectionBand : LayoutElement, ILayoutRow
 	{
 		return C1.Win.FlexReport.Rendering.DoubleExtensions.IsGreaterOrEqual(height, this.Bounds.Height);
 	}
-	public bool SplitHorizontally
+	public bool PrintAtPageBottom
 	{
 		get { return base.GetFlag(SplitHorizontallyFlag); }
 		set { this.SetFlag(SplitHorizontallyFlag, value); }
 	}
-	public bool SplitVertically
+	public bool Repeat
 	{
 		get { return base.GetFlag(SplitVerticallyFlag); }
 		set { this.SetFlag(SplitVerticallyFlag, value); }
@@ -147,7 +147,7 @@ internal class SectionBand : LayoutElement, ILayoutRow
 	/// <summary>
 	/// Keeps every row at the band's content width after the band is resized.
 	/// </summary>
-	void ILayoutRow.cn(double newWidth)
+	void ILayoutRow.SetRowWidth(double newWidth)
 	{
 		this.Width = newWidth;
 
@@ -157,7 +157,7 @@ internal class SectionBand : LayoutElement, ILayoutRow
 			child.Width = x;
 		}
 	}
-	void ILayoutRow.ck(BraneLia rpt, PageBreakList breaks, double xLeft, double yTop, double xRight, double yBottom)
+	void ILayoutRow.CollectRowBreaks(BraneLia rpt, PageBreakList breaks, double xLeft, double yTop, double xRight, double yBottom)
 	{
 		this.CollectBreaks(rpt, breaks, xLeft, yTop, xRight, yBottom);
 	}
@@ -176,7 +176,7 @@ internal class SectionBand : LayoutElement, ILayoutRow
 			// yBottom.
 			if (sectFr.IsContinued && C1.Win.FlexReport.Rendering.DoubleExtensions.IsLess(yTop + TopSpacing + sectFr.Bottom, yBottom))
 			{
-				breaks.SetBreak(yTop + TopSpacing + sectFr.Bottom, DrawMode.b, true);
+				breaks.SetBreak(yTop + TopSpacing + sectFr.Bottom, DrawMode.None, true);
 			}
 		}
 	}
@@ -190,11 +190,11 @@ internal class SectionBand : LayoutElement, ILayoutRow
 		if (!this.TryHorizontalSplit(request, context, SplitBehavior.SplitIfNeeded, out calc_width, out maxchildwidth))
 			return null;
 		SplitRequest childRequest = default(SplitRequest);
-		childRequest.a = maxchildwidth;
-		childRequest.c = request.c;
-		childRequest.b = request.b;
+		childRequest.D = maxchildwidth;
+		childRequest.portion = request.portion;
+		childRequest.W = request.W;
 		if (Area.BordersSplitHorzMode != default(BordersSplitMode))
-			childRequest.b -= RightSpacing;
+			childRequest.W -= RightSpacing;
 		SubSectionLayout.SubSectionMeasure[] results = new SubSectionLayout.SubSectionMeasure[this.Rows.Count];
 		// If there are no rows, minExtent stays at double.MaxValue.
 		double minExtent = double.MaxValue;
@@ -203,11 +203,11 @@ internal class SectionBand : LayoutElement, ILayoutRow
 			results[i] = (SubSectionLayout.SubSectionMeasure)this.Rows[i].TryMeasure(childRequest, context);
 			if (results[i] == null)
 				return null;
-			minExtent = Math.Min(minExtent, results[i].p);
+			minExtent = Math.Min(minExtent, results[i].Position);
 		}
 		return new SectionMeasure()
 		{
-			p = minExtent + LeftSpacing,
+			Position = minExtent + LeftSpacing,
 			RowResults = results
 		};
 	}
@@ -253,16 +253,16 @@ internal class SubSectionLayout : ContainerItem
 	private BreakPoint MeasureCore(SplitRequest request, MeasureContext context, LayoutEngine pvc)
 	{
 		double calc_height, maxchildheight;
-		if (!TryComputeSplit(request, context, pvc.dm(this), pvc.cr(this), pvc.ct(this), pvc.cv(this), pvc.cx(this), out calc_height, out maxchildheight))
+		if (!TryComputeSplit(request, context, pvc.GetSplitBehavior(this), pvc.GetBordersSplitMode(this), pvc.GetFragmentExtent(this), pvc.GetLeadingSpacing(this), pvc.GetTrailingSpacing(this), out calc_height, out maxchildheight))
 			return null;
-		double topMargin = pvc.cv(this);
-		double bottomMargin = pvc.cx(this);
-		BordersSplitMode t3 = pvc.cr(this);
+		double topMargin = pvc.GetLeadingSpacing(this);
+		double bottomMargin = pvc.GetTrailingSpacing(this);
+		BordersSplitMode t3 = pvc.GetBordersSplitMode(this);
 		bool have_last_line = false;
 		Dictionary<FieldLayoutItem, FieldLayoutItem.FieldSplitResult> clonesOnNewPage = null;
 		double more_eps = 0;
 		double fittedHeight_twips = maxchildheight;
-		if (this.Area)
+		if (this.HasFields)
 		{
 			bool f3 = false;
 			clonesOnNewPage = new Dictionary<FieldLayoutItem, FieldLayoutItem.FieldSplitResult>();
@@ -271,10 +271,10 @@ internal class SubSectionLayout : ContainerItem
 			double? cutHeight = maxchildheight;
 			have_last_line = false;
 
-			foreach (FieldLayoutItem ff in this.AreaFragment)
+			foreach (FieldLayoutItem ff in this.FieldItems)
 			{
-				double childtop_4 = pvc.cw(ff);
-				double childbottom_5 = pvc.cy(ff);
+				double childtop_4 = pvc.GetFragmentStart(ff);
+				double childbottom_5 = pvc.GetFragmentEnd(ff);
 				// fittedHeight_twips tracks the smallest positive gap between maxchildheight and
 				// any child edge above it. cutHeight is that edge, the nearest clean cut above the
 				// limit.
@@ -299,12 +299,12 @@ internal class SubSectionLayout : ContainerItem
 				{
 					have_last_line = true;
 					SplitRequest childRequest = default(SplitRequest);
-					childRequest.a = maxchildheight - childtop_4;
-					childRequest.c = request.c;
-					childRequest.b = request.b;
+					childRequest.D = maxchildheight - childtop_4;
+					childRequest.portion = request.portion;
+					childRequest.W = request.W;
 					if (base.Area.BordersSplitVertMode != default(BordersSplitMode))
-						childRequest.b -= bottomMargin; //W/o borders width
-					FieldLayoutItem.FieldSplitResult clone_ff_measure = (FieldLayoutItem.FieldSplitResult)pvc.dk(ff, childRequest, context);
+						childRequest.W -= bottomMargin; //W/o borders width
+					FieldLayoutItem.FieldSplitResult clone_ff_measure = (FieldLayoutItem.FieldSplitResult)pvc.Split(ff, childRequest, context);
 					// splitBottom is the lowest end of any child's leading part. Children that
 					// cannot split pull cutHeight up to their top so they move down whole.
 					if (clone_ff_measure != null)
@@ -334,14 +334,14 @@ internal class SubSectionLayout : ContainerItem
 				}
 			}
 			// No child could split, so the cut falls back to the nearest clean edge. When
-			// request.c is set, the requested height is returned unchanged.
+			// request.portion is set, the requested height is returned unchanged.
 			if (0 == clonesOnNewPage.Count && cutHeight.HasValue)
 			{
-				if (request.c != null)
+				if (request.portion != null)
 				{
 					return new SubSectionMeasure()
 					{
-						p = request.a,
+						Position = request.D,
 						ChildMeasures = clonesOnNewPage,
 						HasPending = have_last_line
 					};
@@ -359,7 +359,7 @@ internal class SubSectionLayout : ContainerItem
 			}
 
 			//This section does not fit the page: 
-			if (pvc == LayoutEngine.a && !f3)
+			if (pvc == LayoutEngine.Horizontal && !f3)
 			{
 				return null;
 			}
@@ -367,13 +367,13 @@ internal class SubSectionLayout : ContainerItem
 			if (splitBottom.HasValue &&
 				C1.Win.FlexReport.Rendering.DoubleExtensions.IsLess(splitBottom.Value, maxchildheight))
 			{
-				foreach (FieldLayoutItem ff in this.AreaFragment)
+				foreach (FieldLayoutItem ff in this.FieldItems)
 				{
-					double childbottom_5 = pvc.cy(ff);
+					double childbottom_5 = pvc.GetFragmentEnd(ff);
 					if (C1.Win.FlexReport.Rendering.DoubleExtensions.IsGreaterOrEqual(maxchildheight, childbottom_5)
 						&& C1.Win.FlexReport.Rendering.DoubleExtensions.IsLess(splitBottom.Value, childbottom_5))
 					{
-						if (request.c != null)
+						if (request.portion != null)
 						{
 							return null; //Full report mounting fails 
 						}
@@ -386,13 +386,13 @@ internal class SubSectionLayout : ContainerItem
 
 		if (have_last_line)
 		{
-			foreach (FieldLayoutItem ff in this.AreaFragment)
+			foreach (FieldLayoutItem ff in this.FieldItems)
 			{
-				pvc.cw(ff);
-				double childbottom_6 = pvc.cy(ff);
+				pvc.GetFragmentStart(ff);
+				double childbottom_6 = pvc.GetFragmentEnd(ff);
 				if (C1.Win.FlexReport.Rendering.DoubleExtensions.IsLessOrEqual(maxchildheight, childbottom_6))
 				{
-					if (ff.HorizontalSplit != SplitBehavior.KeepTogether || context.c(ff.Render))
+					if (ff.HorizontalSplit != SplitBehavior.KeepTogether || context.NotMergedPortion(ff.Render))
 						ff.Top += more_eps;
 				}
 			}
@@ -400,7 +400,7 @@ internal class SubSectionLayout : ContainerItem
 		// The extent includes the top margin, and CreatePart subtracts it again.
 		return new SubSectionMeasure()
 		{
-			p = maxchildheight + topMargin,
+			Position = maxchildheight + topMargin,
 			ChildMeasures = clonesOnNewPage,
 			HasPending = have_last_line
 		};
@@ -409,14 +409,14 @@ internal class SubSectionLayout : ContainerItem
 	{
 		foreach (FieldLayoutItem orphanChild in resizedChildrenWithNoSibling)
 		{
-			C1.Win.FlexReport.AnchorEnum anchor = pvc.dp(orphanChild);
+			C1.Win.FlexReport.AnchorEnum anchor = pvc.GetAnchor(orphanChild);
 			if (anchor == C1.Win.FlexReport.AnchorEnum.Bottom)
 			{
-				pvc.dd(orphanChild, pvc.cu(orphanChild.Parent) - pvc.dr(orphanChild) - pvc.ct(orphanChild));
+				pvc.SetStart(orphanChild, pvc.GetContentExtent(orphanChild.Parent) - pvc.GetStartY(orphanChild) - pvc.GetFragmentExtent(orphanChild));
 			}
 			else if (anchor == C1.Win.FlexReport.AnchorEnum.TopAndBottom)
 			{
-				pvc.de(orphanChild, pvc.cu(orphanChild.Parent) - pvc.dr(orphanChild) - pvc.cw(orphanChild));
+				pvc.SetExtent(orphanChild, pvc.GetContentExtent(orphanChild.Parent) - pvc.GetStartY(orphanChild) - pvc.GetFragmentStart(orphanChild));
 			}
 		}
 	}
@@ -435,15 +435,15 @@ internal class SubSectionLayout : ContainerItem
 		rv.SplitMode = SplitMode;
 		rv.IsContinued = this.IsContinued;
 		rv.PageBreak = this.PageBreak;
-		pvc.db(rv, pvc.cz(this));
-		pvc.dc(rv, pvc.da(this));
-		rv.Bounds = pvc.dh(this, measure_info);
+		pvc.SetLeadingEdge(rv, pvc.HasLeadingEdge(this));
+		pvc.SetTrailingEdge(rv, pvc.HasTrailingEdge(this));
+		rv.Bounds = pvc.GetFirstPartBounds(this, measure_info);
 		// Without pending splits, this item's size is set right away. Otherwise it is set from the
 		// recorded shifts further down.
 		if (!clone_info.HasPending)
-			pvc.de(this, pvc.di(this, measure_info));
+			pvc.SetExtent(this, pvc.GetRemainingExtent(this, measure_info));
 
-		if (this.Area) //Resolve bonding
+		if (this.HasFields) //Resolve bonding
 		{
 			List<FieldLayoutItem> orphanObjects = new List<FieldLayoutItem>();
 			Dictionary<FieldLayoutItem, List<PendingShift>> objToAttachedList = null;
@@ -453,25 +453,25 @@ internal class SubSectionLayout : ContainerItem
 			// the children keep their spacing on the new page.
 			if (clone_info.HasPending)
 			{
-				double upper_b = pvc.cu(this);
+				double upper_b = pvc.GetContentExtent(this);
 				objToAttachedList = new Dictionary<FieldLayoutItem, List<PendingShift>>();
 				allBndList = new List<PendingShift>();
-				for (int i = 0; i < this.AreaFragment.Count; i++)
+				for (int i = 0; i < this.FieldItems.Count; i++)
 				{
-					FieldLayoutItem ffrom = this.AreaFragment[i];
+					FieldLayoutItem ffrom = this.FieldItems[i];
 					List<PendingShift> fromBindList = new List<PendingShift>();
 					objToAttachedList.Add(ffrom, fromBindList);
-					for (int ito = 0; ito < this.AreaFragment.Count; ito++)
+					for (int ito = 0; ito < this.FieldItems.Count; ito++)
 					{
-						FieldLayoutItem fto = this.AreaFragment[ito];
+						FieldLayoutItem fto = this.FieldItems[ito];
 						if (ffrom != fto)
 						{
-							double childbottom = pvc.cy(fto);
-							double childtop = pvc.cw(ffrom);
+							double childbottom = pvc.GetFragmentEnd(fto);
+							double childtop = pvc.GetFragmentStart(ffrom);
 							if (!C1.Win.FlexReport.Rendering.DoubleExtensions.IsGreater(childbottom, childtop))
 							{
 								if (GrowShrinkMode != default(GrowShrinkModeEnum)
-										|| pvc.c.df(ffrom, fto))
+										|| pvc.Opposite.Overlaps(ffrom, fto))
 									fromBindList.Add(new PendingShift()
 									{
 										Child = fto,
@@ -481,7 +481,7 @@ internal class SubSectionLayout : ContainerItem
 						}
 					}
 
-					double fromBottom = pvc.cy(ffrom);
+					double fromBottom = pvc.GetFragmentEnd(ffrom);
 					allBndList.Add(new PendingShift()
 					{
 						Child = ffrom,
@@ -490,27 +490,27 @@ internal class SubSectionLayout : ContainerItem
 				}
 			}
 			// compareToSize is the cut in content coordinates, with the top margin removed.
-			double compareToSize = clone_info.p - pvc.cv(this);
+			double compareToSize = clone_info.Position - pvc.GetLeadingSpacing(this);
 			int maxItReached = 0;
 			// The index advances only when a child stays here, because RemoveAt shifts the list.
 			while (maxItReached < fChildren.Count)
 			{
 				FieldLayoutItem ff = fChildren[maxItReached];
-				double childbottom_20 = pvc.cy(ff);
-				double childtop_21 = pvc.cw(ff);
+				double childbottom_20 = pvc.GetFragmentEnd(ff);
+				double childtop_21 = pvc.GetFragmentStart(ff);
 				if (C1.Win.FlexReport.Rendering.DoubleExtensions.IsLessOrEqual(childbottom_20, compareToSize))
 				{
 					//fully fit
 					fChildren.RemoveAt(maxItReached);
 					// The fragment is detached before re-adding it, so it never has two parents.
 					ff.Fragment.ParentFragment.ChildFragments.Remove(ff.Fragment);
-					rv.AreaFragment.Add(ff);
+					rv.FieldItems.Add(ff);
 					ff.Parent = rv;
 					((RenderFragment)((ContainerItem)rv).AreaFragment).ChildFragments.Add(ff.Fragment);
 				}
 				else if (C1.Win.FlexReport.Rendering.DoubleExtensions.IsGreaterOrEqual(childtop_21, compareToSize))
 				{
-					pvc.dd(ff, childtop_21 - compareToSize);
+					pvc.SetStart(ff, childtop_21 - compareToSize);
 					++maxItReached;
 				}
 				else
@@ -519,16 +519,16 @@ internal class SubSectionLayout : ContainerItem
 					if (clone_info.ChildMeasures != null &&
 						clone_info.ChildMeasures.TryGetValue(ff, out part_measure))
 					{
-						FieldLayoutItem ff_ = (FieldLayoutItem)pvc.dg(ff, part_measure);
-						rv.AreaFragment.Add(ff_);
+						FieldLayoutItem ff_ = (FieldLayoutItem)pvc.SplitPart(ff, part_measure);
+						rv.FieldItems.Add(ff_);
 						ff_.Parent = rv;
 						((RenderFragment)((ContainerItem)rv).AreaFragment).ChildFragments.Add(ff_.Fragment);
 						// The leading part keeps the original top on this page, and the rest
 						// starts at 0 on the next page.
-						pvc.dd(ff_, childtop_21);
-						pvc.dd(ff, 0);
+						pvc.SetStart(ff_, childtop_21);
+						pvc.SetStart(ff, 0);
 						// Anchored children are resolved again once the final height is known.
-						if (pvc.dp(ff) != default(C1.Win.FlexReport.AnchorEnum))
+						if (pvc.GetAnchor(ff) != default(C1.Win.FlexReport.AnchorEnum))
 						{
 							orphanObjects.Add(ff);
 							orphanObjects.Add(ff_);
@@ -538,14 +538,14 @@ internal class SubSectionLayout : ContainerItem
 					else
 					{
 						//omitted -> no clone, not fit
-						pvc.dd(ff, 0);
+						pvc.SetStart(ff, 0);
 						++maxItReached;
 					}
 				}
 			}
 			if (clone_info.HasPending)
 			{
-				foreach (FieldLayoutItem item in this.AreaFragment)
+				foreach (FieldLayoutItem item in this.FieldItems)
 				{
 					List<PendingShift> attachedIndexes;
 					if (objToAttachedList.TryGetValue(item, out attachedIndexes))
@@ -556,7 +556,7 @@ internal class SubSectionLayout : ContainerItem
 							// Only gaps to children that stayed in this item count.
 							if (shift.Child.Parent == this)
 							{
-								double newheight = pvc.cy(shift.Child) + shift.Shift;
+								double newheight = pvc.GetFragmentEnd(shift.Child) + shift.Shift;
 								max_ = (max_.HasValue
 											? (System.Math.Max(max_.Value, newheight))
 											: (newheight));
@@ -564,7 +564,7 @@ internal class SubSectionLayout : ContainerItem
 						}
 						if (max_.HasValue)
 						{
-							pvc.dd(item, max_.Value);
+							pvc.SetStart(item, max_.Value);
 						}
 					}
 				}
@@ -573,7 +573,7 @@ internal class SubSectionLayout : ContainerItem
 				{
 					if (b_in.Child.Parent == this)
 					{
-						double v2 = pvc.cy(b_in.Child) + b_in.Shift;
+						double v2 = pvc.GetFragmentEnd(b_in.Child) + b_in.Shift;
 						bondRow = bondRow.HasValue
 											? System.Math.Max(bondRow.Value, v2)
 											: v2;
@@ -581,21 +581,21 @@ internal class SubSectionLayout : ContainerItem
 				}
 				// bondRow is always set here, because allBndList has an entry for every child and
 				// at least one child remains here.
-				pvc.de(this, bondRow.Value);
+				pvc.SetExtent(this, bondRow.Value);
 				ResolveAnchors(orphanObjects, pvc);
 			}
-			pvc.dc(rv, false);
-			pvc.db(this, false);
+			pvc.SetTrailingEdge(rv, false);
+			pvc.SetLeadingEdge(this, false);
 		}
 		return rv;
 	}
 	protected override LayoutItem CreateLowerPart(BreakPoint measure_info)
 	{
-		return CreatePart(measure_info, LayoutEngine.b);
+		return CreatePart(measure_info, LayoutEngine.Vertical);
 	}
 	protected override LayoutItem CreateUpperPart(BreakPoint measure_info)
 	{
-		return CreatePart(measure_info, LayoutEngine.a);
+		return CreatePart(measure_info, LayoutEngine.Horizontal);
 	}
 	public override LayoutItem CloneEmpty()
 	{
@@ -620,32 +620,32 @@ internal class SubSectionLayout : ContainerItem
 	{
 		if (this.PageBreak != C1.Win.FlexReport.ForcePageBreakEnum.None)
 			breaks.AddPageBreaks(this.PageBreak, xLeft, yTop, xRight, yBottom, this.Height);
-		if (this.Area)
-			foreach (FieldLayoutItem rfr in this.AreaFragment)
+		if (this.HasFields)
+			foreach (FieldLayoutItem rfr in this.FieldItems)
 				rfr.CollectBreaks(rpt, breaks, xLeft, yTop + TopSpacing + rfr.Top, xRight + TopSpacing, yBottom - BottomSpacing);
 	}
 	public override BreakPoint TrySplit(SplitRequest request, MeasureContext context)
 	{
-		return MeasureCore(request, context, LayoutEngine.b);
+		return MeasureCore(request, context, LayoutEngine.Vertical);
 	}
 	public override BreakPoint TryMeasure(SplitRequest request, MeasureContext context)
 	{
-		return MeasureCore(request, context, LayoutEngine.a);
+		return MeasureCore(request, context, LayoutEngine.Horizontal);
 	}
 	#endregion
 
 	#region Children
 	/// <summary>
-	/// This hides the base Area. It is true only when there is at least one child.
+	/// HasFields is true only when there is at least one child.
 	/// </summary>
-	public new bool Area
+	public bool HasFields
 	{
 		get { return fChildren != null && fChildren.Count > 0; }
 	}
 	/// <summary>
 	/// Created on first read, so reading it allocates the list.
 	/// </summary>
-	public new LayoutItemList<FieldLayoutItem> AreaFragment
+	public LayoutItemList<FieldLayoutItem> FieldItems
 	{
 		get
 		{
@@ -656,13 +656,13 @@ internal class SubSectionLayout : ContainerItem
 	}
 	public override bool HasChildren
 	{
-		get { return Area; }
+		get { return HasFields; }
 	}
 	public override IList<LayoutItem> Children
 	{
 		get
 		{
-			return AreaFragment;
+			return FieldItems;
 		}
 	}
 	public bool IsContinued

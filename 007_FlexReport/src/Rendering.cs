@@ -146,7 +146,7 @@ internal class RtfLayoutItem : FieldLayoutItem
 			C1.Win.Interop.Rect bounds = new C1.Win.Interop.Rect(0.0, 0.0,
 										C1.Win.Document.Unit.Convert(ContentWidth, C1.Win.Document.UnitTypeEnum.Twips, C1.Win.Document.UnitTypeEnum.Twips),
 										C1.Win.Document.Unit.Convert(calc_height, C1.Win.Document.UnitTypeEnum.Twips, C1.Win.Document.UnitTypeEnum.Twips));
-			C1.Win.Document.Util.C1RichText.MeasureInfo info = richText.DrawOrMeasure(context.fxb.Graphics.Graphics, context.fxb.Graphics.Graphics, bounds,
+			C1.Win.Document.Util.C1RichText.MeasureInfo info = richText.DrawOrMeasure(context.ReportInstance.Graphics.Graphics, context.ReportInstance.Graphics.Graphics, bounds,
 										RtfFragment.FirstCharIndex, RtfFragment.Length, true);
 			// If not even one character fits, there is no leading part to produce.
 			if (info.FittedCharsCount <= 0)
@@ -221,7 +221,7 @@ internal class RtfLayoutItem : FieldLayoutItem
 				double the_box_bottom = yTop + TopSpacing + renderedHeight;
 				if (C1.Win.FlexReport.Rendering.DoubleExtensions.IsLess(the_box_bottom, yBottom))
 				{
-					breaks.SetBreak(the_box_bottom, DrawMode.b, true);
+					breaks.SetBreak(the_box_bottom, DrawMode.None, true);
 				}
 			}
 		}

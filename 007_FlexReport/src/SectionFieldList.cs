@@ -9,16 +9,16 @@ internal class SectionFieldList : FieldCollectionBase
 	}
 
 	/// <summary>
-	/// Stamps the field with this section's type, which Matches later compares against.
+	/// Stamps the field with this section's type, which IsOwnField later compares against.
 	/// </summary>
-	internal override void AddField(FieldBase field)
+	internal override void InsertItem(FieldBase field)
 	{
-		base.AddField(field);
+		base.InsertItem(field);
 		// Set the container type
 		field._section = this.section.Type;
 	}
 
-	internal override bool Matches(FieldBase field)
+	internal override bool IsOwnField(FieldBase field)
 	{
 		return field.Section == this.section.Type;
 	}

@@ -96,12 +96,12 @@ internal class SectionLayoutItem : ContainerItem, ILayoutRow
 		set { }
 	}
 
-	void ILayoutRow.cn(double width)
+	void ILayoutRow.SetRowWidth(double width)
 	{
 		Width = width;
 	}
 
-	void ILayoutRow.ck(C1.Win.FlexReport.BraneLia report, PageBreakList breaks, double end, double position, double top, double bottom)
+	void ILayoutRow.CollectRowBreaks(C1.Win.FlexReport.BraneLia report, PageBreakList breaks, double end, double position, double top, double bottom)
 	{
 	}
 }

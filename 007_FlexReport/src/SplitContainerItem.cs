@@ -165,12 +165,12 @@ internal abstract class SplitContainerItem : ContainerItem
 		}
 		IList<LayoutItem> list = Children;
 		int index = -1;
-		if (!LayoutElement.a(list, ref index))
+		if (!LayoutElement.MoveToNextVisible(list, ref index))
 		{
 			return null;
 		}
 		bool splitInside;
-		if (!LayoutElement.b(list, available, ref index, out splitInside))
+		if (!LayoutElement.FindSplitItem(list, available, ref index, out splitInside))
 		{
 			return null;
 		}
@@ -178,7 +178,7 @@ internal abstract class SplitContainerItem : ContainerItem
 		var keptTogether = new List<LayoutItem>();
 		while (index >= 0)
 		{
-			if (request.c == null)
+			if (request.portion == null)
 			{
 				while (index >= 0)
 				{
@@ -189,7 +189,7 @@ internal abstract class SplitContainerItem : ContainerItem
 						// A row not yet allowed to split whose span reaches index is kept
 						// together: the cut moves above it, and it is recorded so it can be
 						// released later.
-						if (!context.c(list[i].Render) && (i + row.RowSpan - 1 >= index))
+						if (!context.NotMergedPortion(list[i].Render) && (i + row.RowSpan - 1 >= index))
 						{
 							keptTogether.Add(list[i]);
 							break;
@@ -230,17 +230,17 @@ internal abstract class SplitContainerItem : ContainerItem
 					while (splitInside)
 					{
 						SplitRequest innerRequest = default;
-						innerRequest.a = available - item.Top;
-						innerRequest.c = request.c;
-						innerRequest.b = request.b - pendingHeight;
+						innerRequest.D = available - item.Top;
+						innerRequest.portion = request.portion;
+						innerRequest.W = request.W - pendingHeight;
 						if (this.Area.BordersSplitVertMode != default(BordersSplitMode))
 						{
-							innerRequest.b -= BottomSpacing;
+							innerRequest.W -= BottomSpacing;
 						}
 						BreakPoint innerBreak = item.TrySplit(innerRequest, context);
 						if (innerBreak == null)
 						{
-							if (request.c != null)
+							if (request.portion != null)
 							{
 								return null;
 							}
@@ -250,14 +250,14 @@ internal abstract class SplitContainerItem : ContainerItem
 							splitInside = false;
 							continue;
 						}
-						// innerBreak.p is relative to the row, so the row's Top is added.
-						double position = innerBreak.p + item.Top;
+						// innerBreak.Position is relative to the row, so the row's Top is added.
+						double position = innerBreak.Position + item.Top;
 						moved += available - position;
 						if (DoubleExtensions.IsGreaterOrEqual(moved, pendingHeight))
 						{
 							return new ContainerSplitResult
 							{
-								p = position + this.TopSpacing,
+								Position = position + this.TopSpacing,
 								Index = index,
 								Outcome = innerBreak,
 								Pending = pending
@@ -265,7 +265,7 @@ internal abstract class SplitContainerItem : ContainerItem
 						}
 						// Not enough has moved to cover Pending: the row is retried with its limit
 						// shrunk by the shortfall, or the cut goes above it.
-						if (DoubleExtensions.IsGreater(innerBreak.p, pendingHeight - moved))
+						if (DoubleExtensions.IsGreater(innerBreak.Position, pendingHeight - moved))
 						{
 							available -= (pendingHeight - moved);
 						}
@@ -287,19 +287,19 @@ internal abstract class SplitContainerItem : ContainerItem
 						{
 							foreach (LayoutItem item in keptTogether)
 							{
-								context.d(item.Render);
+								context.MarkNotMergedPortion(item.Render);
 							}
 							return null;
 						}
 						return new ContainerSplitResult
 						{
-							p = available,
+							Position = available,
 							Index = index,
 							Outcome = null,
 							Pending = pending
 						};
 					}
-					if (request.c != null)
+					if (request.portion != null)
 					{
 						return null;
 					}
@@ -315,7 +315,7 @@ internal abstract class SplitContainerItem : ContainerItem
 		{
 			foreach (LayoutItem item in keptTogether)
 			{
-				context.d(item.Render);
+				context.MarkNotMergedPortion(item.Render);
 			}
 		}
 		return null;
@@ -332,7 +332,7 @@ internal abstract class SplitContainerItem : ContainerItem
 				ILayoutRow row = (ILayoutRow)item;
 				// Child positions are shifted by the container's top spacing, and the region is
 				// narrowed by its spacing.
-				row.ck(report, breaks, end, position + this.TopSpacing + item.Top, top + this.TopSpacing, bottom - this.BottomSpacing);
+				row.CollectRowBreaks(report, breaks, end, position + this.TopSpacing + item.Top, top + this.TopSpacing, bottom - this.BottomSpacing);
 			}
 		}
 	}
@@ -352,7 +352,7 @@ internal abstract class SplitContainerItem : ContainerItem
 		foreach (LayoutItem item in list)
 		{
 			ILayoutRow row = (ILayoutRow)item;
-			row.cn(contentWidth);
+			row.SetRowWidth(contentWidth);
 		}
 	}
 

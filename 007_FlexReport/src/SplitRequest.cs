@@ -11,7 +11,7 @@ internal struct SplitRequest
     public SplitRequest(PageBreakEntry portion, double value)
     {
         this.portion = portion;
-        this.D = this.portion.a;
+        this.D = this.portion.Offset;
         this.W = value;
     }
 

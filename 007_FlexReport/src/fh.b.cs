@@ -12,18 +12,18 @@ internal class ReportFieldCollection : FieldCollection
 	}
 
 	/// <summary>
-	/// Adds a field and attaches it to this report; unlike c, this also calls m on the field after
+	/// Adds a field and attaches it to this report; unlike InsertItem, this also calls OnInitialize on the field after
 	/// adding it.
 	/// </summary>
-	internal override void b(object fo)
+	internal override void AddUntyped(object fo)
 	{
 		var f = (FieldBase)fo;
 		f.ParentReport = this.report;
 		this.fieldList.Add(f);
-		f.m();
+		f.OnInitialize();
 	}
 
-	internal override void c(FieldBase f)
+	internal override void InsertItem(FieldBase f)
 	{
 		f.ParentReport = Report;
 		this.fieldList.Add(f);
@@ -33,7 +33,7 @@ internal class ReportFieldCollection : FieldCollection
 	/// Detaches the field before removing it so it no longer refers to this report; an index out of
 	/// range throws.
 	/// </summary>
-	internal override void d(int i)
+	internal override void RemoveItemAt(int i)
 	{
 		this.fieldList[i].ParentReport = null;
 		this.fieldList.RemoveAt(i);
@@ -42,7 +42,7 @@ internal class ReportFieldCollection : FieldCollection
 	/// <summary>
 	/// Every field is detached before the list is cleared.
 	/// </summary>
-	internal override void e()
+	internal override void ClearItems()
 	{
 		foreach (var f in this.fieldList)
 		{

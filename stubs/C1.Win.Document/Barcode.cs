@@ -219,6 +219,21 @@ namespace C1.Win.Document
     }
 
     /// <summary>Draws a barcode in a box: ZXing.Net encodes the text, and the modules are scaled into the box.</summary>
+    /// <summary>The size of a barcode symbol in modules (the narrowest bar or cell).</summary>
+    public static class BarCodeMeasure
+    {
+        /// <summary>
+        /// The number of modules across the symbol of <paramref name="text"/>, and whether the code is
+        /// two-dimensional; 0 when the text cannot be encoded.
+        /// </summary>
+        public static int GetModuleCount(BarCodeEnum type, string text, out bool twoD)
+        {
+            BitMatrix m = BarCodePainter.Encode(type, text, null);
+            twoD = m != null && m.Height > 1;
+            return m == null ? 0 : m.Width;
+        }
+    }
+
     internal static class BarCodePainter
     {
         private static BarcodeFormat? ToZXing(BarCodeEnum type)

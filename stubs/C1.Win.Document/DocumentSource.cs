@@ -101,6 +101,12 @@ namespace C1.Win.Document
         public bool Paginated { get; set; }
         public int PageCount { get; protected set; }
         public bool Dirty { get; set; }
+
+        /// <summary>
+        /// True when the pages of this source carry the evaluation (nag) mark: set by a component whose licence
+        /// check failed.
+        /// </summary>
+        public bool AddNagWatermark { get; protected set; }
         public C1DocumentSourceBusyState BusyState { get; private set; }
         public bool IsBusy => BusyState != C1DocumentSourceBusyState.None;
         public List<LogEntry> Log { get; } = new List<LogEntry>();

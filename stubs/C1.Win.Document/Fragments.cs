@@ -138,7 +138,7 @@ namespace C1.Win.Document
         }
 
         /// <summary>Paints this fragment and its children; <paramref name="x"/>, <paramref name="y"/> is the parent's content origin.</summary>
-        internal void Draw(Graphics g, double x, double y)
+        public void Draw(Graphics g, double x, double y)
         {
             var box = new RectangleF((float)(x + Bounds.X), (float)(y + Bounds.Y), (float)Bounds.Width, (float)Bounds.Height);
             Thickness s = Spacing();
@@ -204,6 +204,9 @@ namespace C1.Win.Document
     {
         public RenderAreaFragment(RenderArea area) : base(area) { }
 
+        /// <summary>When set, the children are drawn clipped to this rectangle (relative to the fragment).</summary>
+        public Rect? ClipRectangle { get; set; }
+
         public new RenderArea RenderObject => (RenderArea)base.RenderObject;
     }
 
@@ -256,7 +259,7 @@ namespace C1.Win.Document
             layout.MaxWidth = width.HasValue ? context.ToPixelsX(width.Value, unit) : (double?)null;
             layout.MaxHeight = height.HasValue ? context.ToPixelsY(height.Value, unit) : (double?)null;
             layout.WordWrap = style.WordWrap;
-            layout.LineSpacing = style.LineSpacing > 0 ? style.LineSpacing : 1;
+            layout.LineSpacing = style.LineSpacing > 0 ? style.LineSpacing / 100 : 1;
             layout.TextAlign = style.TextAlignHorz;
             layout.LinesAlign = style.TextAlignVert;
             layout.TextAngle = style.TextAngle;

@@ -32,6 +32,30 @@ namespace C1.Win.Document
         void CheckName(INamedObject item, string oldName, string newName);
     }
 
+    /// <summary>An object that knows its owner and can be copied.</summary>
+    public abstract class OwnedObject : IOwnedObject, ICloneableObject
+    {
+        private object owner;
+
+        [System.ComponentModel.Browsable(false)]
+        public object Owner
+        {
+            get => owner;
+            set => SetOwner(value);
+        }
+
+        protected virtual void SetOwner(object value)
+        {
+            owner = value;
+        }
+
+        public abstract object CreateSame();
+
+        public virtual void AssignFrom(object source)
+        {
+        }
+    }
+
     /// <summary>A collection whose items know it as their owner.</summary>
     public class OwnedCollection<TItem> : Collection<TItem> where TItem : IOwnedObject, ICloneableObject
     {
@@ -188,6 +212,9 @@ namespace C1.Win.Document
         public bool MultiValue { get => multiValue; set { multiValue = value; OnPropertyChanged(); } }
         public bool Nullable { get => nullable; set { nullable = value; OnPropertyChanged(); } }
 
+        /// <summary>The values the parameter may take, with their labels; null when any value is allowed.</summary>
+        public LabeledValues AllowedValues { get; set; }
+
         /// <summary>The document source whose parameter collection holds this parameter.</summary>
         public C1DocumentSource DocumentSource => (Owner as ParameterCollection)?.Owner as C1DocumentSource;
 
@@ -297,6 +324,15 @@ namespace C1.Win.Document
             Message = message;
         }
 
+        public ParameterValidationError(Parameter parameter, object value, string message)
+            : this(parameter, message)
+        {
+            Value = value;
+        }
+
+        /// <summary>The value that failed.</summary>
+        public object Value { get; }
+
         public Parameter Parameter { get; }
         public string Message { get; }
     }
@@ -315,6 +351,14 @@ namespace C1.Win.Document
 
     public class LabeledValues : List<LabeledValue>
     {
+        public LabeledValues()
+        {
+        }
+
+        public LabeledValues(IEnumerable<LabeledValue> values) : base(values)
+        {
+        }
+
         public static readonly LabeledValues Empty = new LabeledValues();
     }
 
@@ -330,11 +374,21 @@ namespace C1.Win.Document
                 types[type.FullName] = type;
         }
 
+        /// <summary>Registers an action type under a short name and a number (used by saved documents).</summary>
+        public static void RegisterType(Type type, string shortName, int id)
+        {
+            lock (types)
+            {
+                types[type.FullName] = type;
+                types[shortName] = type;
+            }
+        }
+
         public class PropsTable<T> : C1PropsTable<T> where T : C1DocumentAction
         {
         }
 
-        protected virtual IC1PropsTable GetPropsTable() => null;
+        public virtual IC1PropsTable GetPropsTable() => null;
     }
 
     public class C1BookmarkPosition

@@ -7,18 +7,21 @@ using C1.Win.Document.Util;
 
 namespace C1.Win.Document
 {
-    public abstract class RenderObject
+    /// <summary>An object of a document that has a style.</summary>
+    public abstract class DocumentObject
     {
-        private RenderObjectCollection childObjects;
-
-        protected RenderObject()
+        protected DocumentObject()
         {
             Style = new Style();
-            BordersSplitVertMode = BordersSplitMode.SplitSmart;
-            BordersSplitHorzMode = BordersSplitMode.SplitSmart;
         }
 
         public Style Style { get; }
+    }
+
+    public abstract class RenderObject : DocumentObject
+    {
+        private RenderObjectCollection childObjects;
+
 
         /// <summary>The object, section or document that holds this object.</summary>
         public object Owner { get; internal set; }
@@ -33,6 +36,12 @@ namespace C1.Win.Document
 
         public string Bookmark { get; set; }
         public object Tag { get; set; }
+        /// <summary>Where the object was placed (a <see cref="C1Position"/>), or null.</summary>
+        public object Position { get; set; }
+        /// <summary>The render object holding this one, or null.</summary>
+        public RenderObject Parent => Owner as RenderObject;
+        /// <summary>Drawing order among siblings; 0 is the bottom.</summary>
+        public int ZOrder { get; set; }
         public C1Hyperlink Hyperlink { get; set; }
         /// <summary>Extra information for the exporters, such as page numbering.</summary>
         public object SpecialInfo { get; set; }
@@ -201,7 +210,21 @@ namespace C1.Win.Document
 
         public Style Style { get; }
         public C1Hyperlink Hyperlink { get; set; }
-        public abstract string Text { get; }
+        /// <summary>The text of the part (setting it is meaningful for plain text parts only).</summary>
+        public string Text
+        {
+            get => GetText();
+            set => SetText(value);
+        }
+
+        protected abstract string GetText();
+
+        public virtual void SetText(string value)
+        {
+        }
+
+        /// <summary>Extra information for the exporters, such as page numbering.</summary>
+        public object SpecialInfo { get; set; }
     }
 
     public class RenderParagraphText : RenderParagraphObject
@@ -215,10 +238,9 @@ namespace C1.Win.Document
             this.text = text;
         }
 
-        public override string Text => text ?? string.Empty;
+        protected override string GetText() => text ?? string.Empty;
 
-        public void SetText(string value) => text = value;
-
+        public override void SetText(string value) => text = value;
     }
 
     public class RenderParagraphValue : RenderParagraphObject
@@ -228,7 +250,6 @@ namespace C1.Win.Document
 
         public object Value { get => value; set { this.value = value; formatted = null; } }
         public string Format { get; set; }
-        public object SpecialInfo { get; set; }
 
         public void SetValue(object value, string formattedText, string format)
         {
@@ -237,7 +258,7 @@ namespace C1.Win.Document
             Format = format;
         }
 
-        public override string Text => formatted ?? Utils.ValueToString(value, System.Globalization.CultureInfo.CurrentCulture);
+        protected override string GetText() => formatted ?? Utils.ValueToString(value, System.Globalization.CultureInfo.CurrentCulture);
     }
 
     public class RenderParagraphContent : List<RenderParagraphObject>
@@ -271,6 +292,23 @@ namespace C1.Win.Document
         }
 
         public Image Image { get; }
+
+        public static implicit operator C1Image(Image image) => image == null ? null : new C1Image(image);
+
+        /// <summary>The image's bytes (its own format, PNG for a bitmap made in memory).</summary>
+        public System.IO.Stream GetData()
+        {
+            var ms = new System.IO.MemoryStream();
+            if (Image == null)
+                return ms;
+            var format = Image.RawFormat;
+            if (format.Equals(System.Drawing.Imaging.ImageFormat.MemoryBmp) || System.Drawing.Imaging.ImageCodecInfo.GetImageEncoders().Length == 0)
+                format = System.Drawing.Imaging.ImageFormat.Png;
+            try { Image.Save(ms, format); }
+            catch (Exception) { ms.SetLength(0); Image.Save(ms, System.Drawing.Imaging.ImageFormat.Png); }
+            ms.Position = 0;
+            return ms;
+        }
     }
 
     public class RenderImage : RenderObject
@@ -299,6 +337,7 @@ namespace C1.Win.Document
     public class RenderShape : RenderObject
     {
         public ShapeBase Shape { get; set; }
+        public ShapeType ShapeType => Shape != null ? Shape.ShapeType : ShapeType.Rectangle;
     }
 
     public class RenderBarCode : RenderObject

@@ -189,6 +189,19 @@ namespace C1.Win.Document
         public override ShapeType ShapeType => ShapeType.Polygon;
 
         public PointF[] Points { get; set; } = { new PointF(0.5f, 0), new PointF(1, 1), new PointF(0, 1) };
+        public float Angle { get; set; }
+        public EditModeEnum EditMode => EditModeEnum.None;
+        /// <summary>The size the points are given in: the unit square, as they are fractions of the box.</summary>
+        public C1.Win.Interop.Size BaseSize => new C1.Win.Interop.Size(1, 1);
+
+        /// <summary>The points in <see cref="BaseSize"/> units for a box (fractions do not depend on it).</summary>
+        public C1.Win.Interop.Point[] GetUpdatedPoints(C1.Win.Interop.Rect box)
+        {
+            var result = new C1.Win.Interop.Point[Points.Length];
+            for (int i = 0; i < result.Length; i++)
+                result[i] = new C1.Win.Interop.Point(Points[i].X, Points[i].Y);
+            return result;
+        }
 
         public override GraphicsPath GetPath(RectangleF b)
         {
@@ -210,13 +223,13 @@ namespace C1.Win.Document
 
     public abstract class TriangleShapeBase : PolygonShape
     {
-        public EditModeEnum EditMode => EditModeEnum.None;
+        public bool FlipHorizontal { get; set; }
+        public bool FlipVertical { get; set; }
     }
 
     public class IsoscelesTriangleShape : TriangleShapeBase
     {
         public override ShapeType ShapeType => ShapeType.IsoscelesTriangle;
-        public float Angle { get; set; }
     }
 
     public class RightTriangleShape : TriangleShapeBase

@@ -43,7 +43,7 @@ namespace C1.Win.Document
     }
 
     /// <summary>One line: width in document units, colour and dash style.</summary>
-    public class Line : VisualPrimitive
+    public class Line : VisualPrimitive, ILine
     {
         public static readonly Line Empty = new Line(0, Color.Transparent, DashStyle.None);
 
@@ -389,7 +389,7 @@ namespace C1.Win.Document
     }
 
     /// <summary>How an image is placed in its box.</summary>
-    public class ImageAlign
+    public class ImageAlign : IImageAlign
     {
         public ImageAlign() : this(ImageAlignHorzEnum.Center, ImageAlignVertEnum.Center) { }
 
@@ -469,7 +469,8 @@ namespace C1.Win.Document
         public AlignHorzEnum TextAlignHorz { get => Get(AlignHorzEnum.Left); set => Set(value); }
         public AlignVertEnum TextAlignVert { get => Get(AlignVertEnum.Top); set => Set(value); }
         public float TextAngle { get => Get(0f); set => Set(value); }
-        public float LineSpacing { get => Get(1f); set => Set(value); }
+        /// <summary>Line spacing in percent of the normal line height.</summary>
+        public float LineSpacing { get => Get(100f); set => Set(value); }
         public bool WordWrap { get => Get(true); set => Set(value); }
         public WritingMode WritingMode { get => Get(WritingMode.Horizontal); set => Set(value); }
         public TextFitMode TextFitMode { get => Get(TextFitMode.None); set => Set(value); }
@@ -480,6 +481,16 @@ namespace C1.Win.Document
         public Line ShapeLine { get => Get(new Line(1, System.Drawing.Color.Black, DashStyle.Solid)); set => Set(value); }
         public Color ShapeFillColor { get => Get(System.Drawing.Color.Transparent); set => Set(value); }
         public C1Brush ShapeFillBrush { get => Get<C1Brush>(null); set => Set(value); }
+        public string BackgroundImageName { get => Get<string>(null); set => Set(value); }
+        public Unit TextIndent { get => Get<Unit>(null); set => Set(value); }
+        /// <summary>Space around the object (outside its borders).</summary>
+        public Thickness Spacing { get => Get(new Thickness(0, 0, 0, 0)); set => Set(value); }
+        /// <summary>Rotation of the object in degrees.</summary>
+        public float Rotation { get => Get(0f); set => Set(value); }
+        public C1HyperlinkAttrs HyperlinkAttrs { get => Get<C1HyperlinkAttrs>(null); set => Set(value); }
+        public C1HyperlinkAttrs ActiveHyperlinkAttrs { get => Get<C1HyperlinkAttrs>(null); set => Set(value); }
+        public C1HyperlinkAttrs HoverHyperlinkAttrs { get => Get<C1HyperlinkAttrs>(null); set => Set(value); }
+        public C1HyperlinkAttrs VisitedHyperlinkAttrs { get => Get<C1HyperlinkAttrs>(null); set => Set(value); }
 
         /// <summary>The border in effect: the set one or an empty border.</summary>
         public Border GetBorder() => Borders ?? new Border();

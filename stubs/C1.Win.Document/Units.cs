@@ -47,6 +47,9 @@ namespace C1.Win.Document
 
         public double ToTwips() => Convert(Value, Units, UnitTypeEnum.Twip);
 
+        /// <summary>This length in <paramref name="to"/> units.</summary>
+        public double Convert(UnitTypeEnum to) => Convert(Value, Units, to);
+
         public override string ToString() => Value.ToString(CultureInfo.InvariantCulture) + Units;
     }
 
@@ -218,22 +221,34 @@ namespace C1.Win.Document
 
         public static double ToTwips(double pixels, double dpi) => pixels * 1440.0 / dpi;
 
-        public static void GetScreenLogicalDpi(out int dpiX, out int dpiY)
+        public static void GetScreenLogicalDpi(out float dpiX, out float dpiY)
         {
             using (var bmp = new Bitmap(1, 1))
             using (var g = Graphics.FromImage(bmp))
             {
-                dpiX = (int)g.DpiX;
-                dpiY = (int)g.DpiY;
+                dpiX = g.DpiX;
+                dpiY = g.DpiY;
             }
         }
 
-        /// <summary>Scale of the screen against 96 dpi.</summary>
-        public static void GetSystemResolutionScaleFactors(out double horzScale, out double vertScale)
+        /// <summary>The screen resolution relative to 96 DPI.</summary>
+        public static void GetSystemResolutionScaleFactors(out float horzScale, out float vertScale)
         {
-            GetScreenLogicalDpi(out int x, out int y);
-            horzScale = x / 96.0;
-            vertScale = y / 96.0;
+            GetScreenLogicalDpi(out float x, out float y);
+            horzScale = x / 96f;
+            vertScale = y / 96f;
+        }
+
+        /// <summary>An image kept as an embedded resource of an assembly (null when missing).</summary>
+        public static Image GetImageEmbeddedResource(System.Reflection.Assembly assembly, string resourceName)
+        {
+            using (var stream = assembly.GetManifestResourceStream(resourceName))
+            {
+                if (stream == null)
+                    return null;
+                using (var image = Image.FromStream(stream))
+                    return new Bitmap(image);
+            }
         }
     }
 

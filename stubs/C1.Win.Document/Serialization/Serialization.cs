@@ -278,6 +278,14 @@ namespace C1.Win.Document.Serialization
 
         public void WriteEnum(string name, Enum value) => WriteValue(name, value.ToString());
 
+        public void WriteEnum<TEnum>(string name, TEnum value) where TEnum : struct => WriteValue(name, value.ToString());
+
+        public void WriteEnum<TEnum>(string name, TEnum value, TEnum defaultValue) where TEnum : struct
+        {
+            if (!value.Equals(defaultValue))
+                WriteEnum(name, value);
+        }
+
         public void WriteEnum(string name, Enum value, Enum defaultValue)
         {
             if (!value.Equals(defaultValue))
@@ -302,6 +310,12 @@ namespace C1.Win.Document.Serialization
         {
             if (value.HasValue)
                 WriteColor(name, value.Value);
+        }
+
+        public void WriteCultureInfo(string name, CultureInfo culture, CultureInfo defaultCulture)
+        {
+            if (culture != null && !Equals(culture, defaultCulture))
+                WriteCultureInfo(name, culture);
         }
 
         public void WriteCultureInfo(string name, CultureInfo culture)

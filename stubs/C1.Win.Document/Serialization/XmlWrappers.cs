@@ -18,6 +18,9 @@ namespace C1.Win.Document.Serialization
         public abstract XmlNodeWrapperBase GetParent();
         public abstract XmlNodeWrapperBase GetFirstChild();
         public abstract IList<XmlNodeWrapperBase> Children { get; }
+
+        /// <summary>The document the node belongs to.</summary>
+        public abstract XmlDocumentWrapperBase GetOwnerDocument();
     }
 
     /// <summary>A node of an <see cref="XmlDocument"/>.</summary>
@@ -48,6 +51,12 @@ namespace C1.Win.Document.Serialization
         }
 
         public override string GetInnerText() => Node.InnerText;
+
+        public override XmlDocumentWrapperBase GetOwnerDocument()
+        {
+            XmlDocument doc = Node as XmlDocument ?? Node.OwnerDocument;
+            return doc == null ? null : XmlDocumentWrapper.FromXmlDocument(doc);
+        }
 
         public override string GetAttr(string name) => (Node as XmlElement)?.GetAttribute(name);
 

@@ -93,59 +93,6 @@ namespace C1.Win.Document.Util
         public static C1DXTextMeasurementContext Twips => twips ?? (twips = new C1DXTextMeasurementContext(1440));
     }
 
-    /// <summary>A graphics object to measure on, taken from a device.</summary>
-    public class GraphicsHolder : IDisposable
-    {
-        private readonly Image image;
-
-        private GraphicsHolder(Graphics graphics, Image image)
-        {
-            Graphics = graphics;
-            this.image = image;
-        }
-
-        public Graphics Graphics { get; }
-
-        /// <summary>
-        /// A printer's graphics when that printer exists, else the screen's; the device and printer actually used
-        /// are returned.
-        /// </summary>
-        public static GraphicsHolder FromDevice(MeasurementDevice device, string printerName, ref MeasurementDevice actualDevice, ref string actualPrinterName)
-        {
-            if (device == MeasurementDevice.Printer)
-            {
-                try
-                {
-                    var settings = new System.Drawing.Printing.PrinterSettings();
-                    if (!string.IsNullOrEmpty(printerName))
-                        settings.PrinterName = printerName;
-                    if (settings.IsValid && System.Drawing.Printing.PrinterSettings.InstalledPrinters.Count > 0)
-                    {
-                        actualDevice = MeasurementDevice.Printer;
-                        actualPrinterName = settings.PrinterName;
-                        return new GraphicsHolder(settings.CreateMeasurementGraphics(), null);
-                    }
-                }
-                catch (Exception)
-                {
-                }
-            }
-            actualDevice = MeasurementDevice.Screen;
-            actualPrinterName = null;
-            return FromImage(new Bitmap(1, 1));
-        }
-
-        public static GraphicsHolder FromImage(Image image)
-        {
-            return new GraphicsHolder(Graphics.FromImage(image), image);
-        }
-
-        public void Dispose()
-        {
-            Graphics.Dispose();
-            image?.Dispose();
-        }
-    }
 
     /// <summary>The graphics a page paints on. The page sets up twips as world units.</summary>
     public class C1GdiGraphics : IDisposable
@@ -516,6 +463,63 @@ namespace C1.Win.Document.Util
 
         public void Dispose()
         {
+        }
+    }
+}
+
+namespace C1.Win.Document
+{
+    /// <summary>A graphics object to measure on, taken from a device.</summary>
+    public class GraphicsHolder : IDisposable
+    {
+        private readonly Image image;
+
+        private GraphicsHolder(Graphics graphics, Image image)
+        {
+            Graphics = graphics;
+            this.image = image;
+        }
+
+        public Graphics Graphics { get; }
+
+        /// <summary>
+        /// A printer's graphics when that printer exists, else the screen's; the device and printer actually used
+        /// are returned.
+        /// </summary>
+        public static GraphicsHolder FromDevice(MeasurementDevice device, string printerName, ref MeasurementDevice actualDevice, ref string actualPrinterName)
+        {
+            if (device == MeasurementDevice.Printer)
+            {
+                try
+                {
+                    var settings = new System.Drawing.Printing.PrinterSettings();
+                    if (!string.IsNullOrEmpty(printerName))
+                        settings.PrinterName = printerName;
+                    if (settings.IsValid && System.Drawing.Printing.PrinterSettings.InstalledPrinters.Count > 0)
+                    {
+                        actualDevice = MeasurementDevice.Printer;
+                        actualPrinterName = settings.PrinterName;
+                        return new GraphicsHolder(settings.CreateMeasurementGraphics(), null);
+                    }
+                }
+                catch (Exception)
+                {
+                }
+            }
+            actualDevice = MeasurementDevice.Screen;
+            actualPrinterName = null;
+            return FromImage(new Bitmap(1, 1));
+        }
+
+        public static GraphicsHolder FromImage(Image image)
+        {
+            return new GraphicsHolder(Graphics.FromImage(image), image);
+        }
+
+        public void Dispose()
+        {
+            Graphics.Dispose();
+            image?.Dispose();
         }
     }
 }

@@ -39,10 +39,10 @@ namespace C1.Win.FlexReport
             // field's PropertyChanged.
             barcodeOptions.Notify = this;
 
-            text = new ScriptStringValue(this);
+            text = new ScriptStringValue { Host = this };
 
             foreColor = DEFAULT_FORECOLOR;
-            font = new FontHolder(null);
+            font = new FontHolder((FontHolder)null);
             // A font change raises PropertyChanged and also drops the cached render style, so the
             // next render rebuilds it.
             font.PropertyChanged += new PropertyChangedEventHandler(Font_PropertyChanged);
@@ -72,10 +72,18 @@ namespace C1.Win.FlexReport
         {
             return _propsBarCodeField;
         }
+
+        /// <summary>
+        /// Creates an empty barcode field (used when copying).
+        /// </summary>
+        protected internal override ReportObject CreateSame()
+        {
+            return new BarCodeField();
+        }
         private void Font_PropertyChanged(object sender, PropertyChangedEventArgs e)
         {
             OnPropertyChanged();
-            ClearCachedText();
+            InvalidateCachedRenderObjects();
         }
         #endregion
 
@@ -84,18 +92,18 @@ namespace C1.Win.FlexReport
         private void CreateRenderStyle()
         {
             BarCodeRenderState state = new BarCodeRenderState();
-            this.InitRenderState(state);
+            this.ApplyStyle(state);
             state.Alignment = Align;
             // The parent report may adjust the font holder for this text before the custom font
             // data and font are read from it, so this call must come first.
             ParentReport?.ApplyFontToHolder(Font, this.text?.ToString());
-            state.ImageData = Font.CustomFont?.Data;
+            state.ImageData = Font.FontData?.Data;
             state.RenderFont = Font.Font;
             state.TextColor = ForeColor;
-            this.styleCache.Register(state);
+            this.StyleCache.SetRelevantStyle(state);
         }
 
-        internal override FieldLayoutItem CreateRenderObjects(SubSectionLayout container)
+        internal override FieldLayoutItem CreateRenderObject(SubSectionLayout container)
         {
             BarCodeLayoutItem item = new BarCodeLayoutItem(this);
             item.BarCode = new Document.RenderBarCode();
@@ -108,10 +116,10 @@ namespace C1.Win.FlexReport
             item.BarCode.Text = this.text.Value;
             // The render style is built once and cached; later render objects reuse the cached
             // style as their parent.
-            if (this.styleCache.Style == null)
+            if (this.StyleCache.Style == null)
                 this.CreateRenderStyle();
-            item.BarCode.Style.Parents = this.styleCache.Style;
-            item.Bounds = this.LayoutBounds;
+            item.BarCode.Style.Parents = this.StyleCache.Style;
+            item.Bounds = this.RenderBounds;
             return item;
         }
 
@@ -119,10 +127,10 @@ namespace C1.Win.FlexReport
         {
             // If the cached style was cleared by a change to font, colour or alignment, it is
             // rebuilt and attached to the existing render object again.
-            if (this.styleCache.Style == null)
+            if (this.StyleCache.Style == null)
             {
                 this.CreateRenderStyle();
-                item.Render.Style.Parents = this.styleCache.Style;
+                item.Render.Style.Parents = this.StyleCache.Style;
             }
             Document.RenderBarCode barcode = (Document.RenderBarCode)item.Render;
             barcode.Text = this.text.Value;
@@ -155,7 +163,7 @@ namespace C1.Win.FlexReport
         /// Calculates the height of the field in Twips for the given width.
         /// </summary>
         /// <param name="width">The width in Twips.</param>
-        internal override double CalculateHeight(double width)
+        internal override double GetHeightForWidth(double width)
         {
             double w;
             double h;
@@ -167,7 +175,7 @@ namespace C1.Win.FlexReport
         /// Calculates the width of the field in Twips for the given height.
         /// </summary>
         /// <param name="height">The height in Twips.</param>
-        internal override double CalculateWidth(double height)
+        internal override double GetWidthForHeight(double height)
         {
             double w;
             double h;
@@ -175,18 +183,18 @@ namespace C1.Win.FlexReport
             return w;
         }
 
-        internal override void CalculateSize(out double width, out double height)
+        internal override void GetAutoSize(out double width, out double height)
         {
             Calc(null, null, out width, out height);
         }
 
         /// <summary>
-        /// A null width or height means that dimension is unconstrained; CalculateSize passes both
+        /// A null width or height means that dimension is unconstrained; GetAutoSize passes both
         /// as null to get the barcode's natural size in twips.
         /// </summary>
         private void Calc(double? width, double? height, out double outWidth, out double outHeight)
         {
-            CalcBarcode(Text.Value, BarCode, GetEffectiveFontHolder(Font), BarcodeOptions, width, height, out outWidth, out outHeight);
+            MeasureBarCodeSize(Text.Value, BarCode, GetTextFormat(Font), BarcodeOptions, width, height, out outWidth, out outHeight);
         }
         #endregion
 
@@ -207,7 +215,7 @@ namespace C1.Win.FlexReport
 
                 // The font holder tracks the parent report's font, and is cleared when the field
                 // is removed from a report.
-                this.font.LayoutFont = (value != null) ? value.Font : null;
+                this.font.ParentFont = (value != null) ? value.Font : null;
             }
         }
 
@@ -266,7 +274,7 @@ namespace C1.Win.FlexReport
                     return;
                 // SetValue reports whether anything actually changed, and PropertyChanged is
                 // raised only in that case.
-                if (this.text.SetValue(value))
+                if (this.text.TryAssign(value))
                 {
                     this.OnPropertyChanged();
                 }
@@ -290,7 +298,7 @@ namespace C1.Win.FlexReport
                 if (this.align == value)
                     return;
                 this.align = value;
-                this.ClearCachedText();
+                this.InvalidateCachedRenderObjects();
                 this.OnPropertyChanged();
             }
         }
@@ -310,10 +318,10 @@ namespace C1.Win.FlexReport
             {
                 // Change notification and cache clearing are skipped when SetValue reports no
                 // change.
-                if (!this.font.SetValue(value))
+                if (!this.font.Assign(value))
                     return;
 
-                this.ClearCachedText();
+                this.InvalidateCachedRenderObjects();
                 this.OnPropertyChanged();
             }
         }
@@ -335,7 +343,7 @@ namespace C1.Win.FlexReport
                 if (this.foreColor == value)
                     return;
                 this.foreColor = value;
-                this.ClearCachedText();
+                this.InvalidateCachedRenderObjects();
                 this.OnPropertyChanged();
             }
         }
@@ -360,9 +368,9 @@ namespace C1.Win.FlexReport
             this.barcode = other.barcode;
             this.foreColor = other.foreColor;
             this.align = other.align;
-            this.font.SetValue(other.font);
+            this.font.Assign(other.font);
             this.barcodeOptions.AssignFrom(other.barcodeOptions);
-            this.text.SetValue(other.text);
+            this.text.AssignFrom(other.text);
         }
         
         #endregion
@@ -478,11 +486,11 @@ namespace C1.Win.FlexReport
                    delegate (C1WriterBase w, BarCodeField o)
                    {
                        if(o.ShouldSerializeFont())
-                            FontSerializer.WriteProps(w, FONT, o.font);
+                            FontSerializer.Write(w, FONT, o.font);
                    },
                    delegate (C1ReaderBase r, BarCodeField o)
                    {
-                       FontSerializer.ReadProps(r, o.font);
+                       FontSerializer.Read(r, o.font);
                    });
                 this.RegisterProp(FORE_COLOR,
                     delegate (C1WriterBase w, BarCodeField o)
@@ -509,9 +517,9 @@ namespace C1.Win.FlexReport
             public Font RenderFont;
             public Color TextColor;
 
-            public override void ApplyStyle(Document.Style style)
+            public override void SetAttributesInto(Document.Style style)
             {
-                base.ApplyStyle(style);
+                base.SetAttributesInto(style);
                 C1.Win.Document.ImageAlignHorzEnum imageAlignHorz;
                 Document.ImageAlignVertEnum imageAlignVert;
                 Utils.PictureAlignToDocAlign(this.Alignment,
@@ -522,7 +530,7 @@ namespace C1.Win.FlexReport
                 style.ForeColor = this.TextColor;
                 // ImageData holds the custom font's data, which is passed on with the font when it
                 // is applied to the style.
-                StyleApplier.ApplyFont(this.RenderFont, style, this.ImageData);
+                SetMainAttributesInto(this.RenderFont, style, this.ImageData);
             }
 
             public override bool Equals(object obj)

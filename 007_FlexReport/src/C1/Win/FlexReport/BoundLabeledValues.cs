@@ -2,6 +2,7 @@ using System;
 using System.Collections.Generic;
 using C1.Win.Document;
 using C1.Win.Document.Serialization;
+using C1.Win.FlexReport.ScriptEngine;
 
 namespace C1.Win.FlexReport
 {
@@ -97,6 +98,15 @@ namespace C1.Win.FlexReport
 				// the data source breaks the link silently and this property returns null.
 				return string.IsNullOrEmpty(_source) || ParentReport == null ? null : ParentReport.DataSources.FindByName(_source);
 			}
+		}
+
+		/// <summary>
+		/// True when the value or label expression mentions the parameter's name.
+		/// </summary>
+		internal bool DependsOn(ReportParameter parameter)
+		{
+			return StringParser.ContainsIdent(ValueExpression, parameter.Name)
+				|| StringParser.ContainsIdent(LabelExpression, parameter.Name);
 		}
 
 		/// <summary>
@@ -215,7 +225,7 @@ namespace C1.Win.FlexReport
 			if (parameter.MultiValue)
 				return true;
 			// An empty value is accepted only when the parameter is nullable.
-			if (Utils.IsEmpty(value))
+			if (C1.Win.Document.Utils.IsEmpty(value))
 				return parameter.Nullable;
             // Check for zero-length string specifically, as this is the only case when IsEmpty returns false,
             // but the value can still not be valid.
@@ -239,14 +249,12 @@ namespace C1.Win.FlexReport
 				{
 					ReportLabeledValue item = Values[i];
 					// update script
-					item.Value.Compile();
-					item.Value.Invoke();
+					item.Value.Evaluate();
 					object value = item.Value.Value;
 					if (!IsValid(p, value))
 						continue;
 
-					item.Label.Compile();
-					item.Label.Invoke();
+					item.Label.Evaluate();
 					coll.Add(new LabeledValue(value, item.Label.Value));
 				}
 				return coll;
@@ -265,7 +273,7 @@ namespace C1.Win.FlexReport
 				if (dh.EOF())
 					return new LabeledValue[] {};
 				// set scope
-				ReportScriptContextBase context = Owner.ParentReport.ScopeStack;
+				ScriptExecutor context = Owner.ParentReport.ScopeStack;
                 context.PushDataScope(new HandlerDataScope(dh, ds, ds.Name));
 				try
 				{

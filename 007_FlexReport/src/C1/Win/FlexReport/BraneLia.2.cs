@@ -8,7 +8,7 @@ using C1.Win.Interop;
 
 namespace C1.Win.FlexReport
 {
-	public partial class BraneLia : C1DocumentSource, IC1Serializable, IReportHost
+	public partial class BraneLia : C1DocumentSource, IC1Serializable, IGroupContext
 	{
 		/// <summary>
 		/// Closes the current page or column and opens the next. When fillFully is set in Down
@@ -115,7 +115,7 @@ namespace C1.Win.FlexReport
 					layout.PageHeader == HdrFtrEnum.AllPages ||
 					layout.PageHeader == HdrFtrEnum.NotWithReportHdr)
 				{
-					sectionCollection.PageHeader.EnableMacroEvaluation(false, true);
+					sectionCollection.PageHeader.CalcSize(false, true);
 					if(sectionCollection.PageHeader.Visible)
 					{
 						double gHeight;
@@ -157,7 +157,7 @@ namespace C1.Win.FlexReport
 			// The footer is evaluated under the report-level scope so its height reflects report
 			// values and not the current group; the previous scope is put back right after.
 			gOldScope = dataScopeManager.SetDataScope(dataScope);
-			gPageFooter.EnableMacroEvaluation(false, true);
+			gPageFooter.CalcSize(false, true);
 			dataScopeManager.SetDataScope(gOldScope);
 
 			if(gPageFooter.Visible)
@@ -237,7 +237,7 @@ namespace C1.Win.FlexReport
 					layout.PageHeader == HdrFtrEnum.AllPages ||
 					layout.PageHeader == HdrFtrEnum.NotWithReportHdr)
 				{
-					sectionCollection.PageHeader.EnableMacroEvaluation(false, true);
+					sectionCollection.PageHeader.CalcSize(false, true);
 					if(sectionCollection.PageHeader.Visible)
 					{
 						double gHeight = sectionCollection.PageHeader.RenderHeight;
@@ -254,18 +254,18 @@ namespace C1.Win.FlexReport
 
 		private SectionBand BuildSectionLayout(Section section)
 		{
-			section.EnableMacroEvaluation(true, true);
+			section.CalcSize(true, true);
 			if(!section.Visible)
 				return null;
 
-			return section.Create();
+			return section.RenderSection();
 		}
 
 		private double GetSectionHeight(SectionBand s)
 		{
 			// A horizontally split band uses its full height; otherwise only rows up to and
 			// including the first continued row count, because the rest may flow onward.
-			if (s.SplitHorizontally)
+			if (s.PrintAtPageBottom)
 				return s.Height;
 
 			double height = 0;
@@ -292,7 +292,7 @@ namespace C1.Win.FlexReport
 
 		private void PlaceSection(SectionBand s, ColumnState2 column, double x1, double y0, double x2, double defaultY1)
 		{
-			if(s.SplitHorizontally)
+			if(s.PrintAtPageBottom)
 			{
 				// A split band is bottom-aligned to defaultY1 and clipped to the space left, e.g.
 				// y0=100, defaultY1=400, Height=500 gives height 300 at y=100.
@@ -356,7 +356,7 @@ namespace C1.Win.FlexReport
 
 			RunPrintSectionScript(s.OwnerSection);
 
-			s.OwnerSection.OnRenderingSection(s);
+			s.OwnerSection.RenderSectionSetBorder(s);
 
 			activeScope = CurrentDataScope;
 
@@ -433,7 +433,7 @@ namespace C1.Win.FlexReport
 						if(gFirstOutputPending)
 						{
 							RunPrintSectionScript(s.OwnerSection);
-							s.OwnerSection.OnRenderingSection(s);
+							s.OwnerSection.RenderSectionSetBorder(s);
 							gFirstOutputPending = false;
 							activeScope = CurrentDataScope;
 							bookmarkIndex = currentData.GetBookmark();
@@ -442,11 +442,11 @@ namespace C1.Win.FlexReport
 						SectionBand gCurSection = (SectionBand) s.InsertPart(gBreak);
 						PlaceSectionAt(gCurSection, currentY, pageLayout.CursorY);
 
-						StartNewPage(fragmentListA[i].Kind == ReportPhase.NewPage);
+						StartNewPage(fragmentListA[i].Kind == DrawMode.Page);
 
 						fragmentListA.Clear();
 						s.CollectBreaks(this, fragmentListA, s.Height, 0, 0, s.Height);
-						fragmentListA.UpdateOffsets(s.Height);
+						fragmentListA.TrimEdges(s.Height);
 
 						continue;
 					}
@@ -460,7 +460,7 @@ namespace C1.Win.FlexReport
 							if(gFirstOutputPending)
 							{
 								RunPrintSectionScript(s.OwnerSection);
-								s.OwnerSection.OnRenderingSection(s);
+								s.OwnerSection.RenderSectionSetBorder(s);
 								gFirstOutputPending = false;
 								activeScope = CurrentDataScope;
 								bookmarkIndex = currentData.GetBookmark();
@@ -480,7 +480,7 @@ namespace C1.Win.FlexReport
 					if(gFirstOutputPending)
 					{
 						RunPrintSectionScript(s.OwnerSection);
-						s.OwnerSection.OnRenderingSection(s);
+						s.OwnerSection.RenderSectionSetBorder(s);
 						gFirstOutputPending = false;
 						activeScope = CurrentDataScope;
 						bookmarkIndex = currentData.GetBookmark();
@@ -495,7 +495,7 @@ namespace C1.Win.FlexReport
 					if(gFirstOutputPending)
 					{
 						RunPrintSectionScript(s.OwnerSection);
-						s.OwnerSection.OnRenderingSection(s);
+						s.OwnerSection.RenderSectionSetBorder(s);
 						gFirstOutputPending = false;
 						activeScope = CurrentDataScope;
 						bookmarkIndex = currentData.GetBookmark();
@@ -508,14 +508,14 @@ namespace C1.Win.FlexReport
 
 					fragmentListA.Clear();
 					s.CollectBreaks(this, fragmentListA, s.Height, 0, 0, s.Height);
-					fragmentListA.UpdateOffsets(s.Height);
+					fragmentListA.TrimEdges(s.Height);
 				}
-				else if(gMeasureContext.HasOverflow())
+				else if(gMeasureContext.HasSomeNotMergedPortion())
 				{
 					// An overflowing item on a page that is still empty is allowed to overflow,
 					// since a new page would not give more room.
 					if(isRendering)
-						gMeasureContext.AllowOverflow();
+						gMeasureContext.ClearMergedPortions();
 					else
 						StartNewPage(true);
 				}
@@ -533,7 +533,7 @@ namespace C1.Win.FlexReport
 			if(gFirstOutputPending)
 			{
 				RunPrintSectionScript(s.OwnerSection);
-				s.OwnerSection.OnRenderingSection(s);
+				s.OwnerSection.RenderSectionSetBorder(s);
 				gFirstOutputPending = false;
 				activeScope = CurrentDataScope;
 				bookmarkIndex = currentData.GetBookmark();
@@ -544,7 +544,7 @@ namespace C1.Win.FlexReport
 
 		private bool ProcessSection(SectionBand report)
 		{
-			outlineTree.AddSection(report);
+			outlineTree.ProcessControlList(report);
 
 			// Changing column mode in mid-layout restarts placement below the tallest column, at
 			// the first column.
@@ -561,9 +561,9 @@ namespace C1.Win.FlexReport
 
 			// A pending NewPage break is skipped on an empty page; a NewColumn break also applies
 			// when a label is already placed in the row.
-			if((reportPhase == ReportPhase.NewPage && !isRendering) ||
-				(reportPhase == ReportPhase.NewColumn && (!isRendering || labelIndex > 1)))
-				StartNewPage(reportPhase == ReportPhase.NewPage);
+			if((reportPhase == DrawMode.Page && !isRendering) ||
+				(reportPhase == DrawMode.Column && (!isRendering || labelIndex > 1)))
+				StartNewPage(reportPhase == DrawMode.Page);
 
 			fragmentListA.Clear();
 			report.CollectBreaks(this, fragmentListA, report.Height, 0, 0, report.Height);
@@ -590,9 +590,9 @@ namespace C1.Win.FlexReport
 
 			if(gLeadingBreak != null)
 			{
-				if((gLeadingBreak.Kind == ReportPhase.NewPage && !isRendering) ||
-					(gLeadingBreak.Kind == ReportPhase.NewColumn && (!isRendering || labelIndex > 1)))
-					StartNewPage(gLeadingBreak.Kind == ReportPhase.NewPage);
+				if((gLeadingBreak.Kind == DrawMode.Page && !isRendering) ||
+					(gLeadingBreak.Kind == DrawMode.Column && (!isRendering || labelIndex > 1)))
+					StartNewPage(gLeadingBreak.Kind == DrawMode.Page);
 			}
 
 			if(columnLayoutMode == ColumnLayoutMode.Across && layout.Columns > 1)
@@ -603,7 +603,7 @@ namespace C1.Win.FlexReport
 			if(gTrailingBreak != null)
 				reportPhase = gTrailingBreak.Kind;
 			else
-				reportPhase = ReportPhase.None;
+				reportPhase = DrawMode.None;
 
 			ArrangeFragment(report);
 			return true;
@@ -707,7 +707,7 @@ namespace C1.Win.FlexReport
 
 			MoveToFirstRecord();
 
-			sectionCollection.Footer.EvaluateMacroExpressions();
+			sectionCollection.Footer.ClearRenderFields();
 
 			if (currentData.Empty)
 				RunNoDataScript();
@@ -728,14 +728,14 @@ namespace C1.Win.FlexReport
 		{
 			// Group contexts form a stack linked through Parent; Pop unlinks the top so that it no
 			// longer refers to the outer context.
-			g.Parent = documentContext;
+			g.Next = documentContext;
 			documentContext = g;
 		}
 
 		private void PopGroupContext()
 		{
-			DocumentContext g = documentContext.Parent;
-			documentContext.Parent = null;
+			DocumentContext g = documentContext.Next;
+			documentContext.Next = null;
 			documentContext = g;
 		}
 
@@ -784,7 +784,7 @@ namespace C1.Win.FlexReport
 			ResetDataSources();
 			scriptEngine.Reset();
 			dataScopeManager.Reset();
-			outlineTree = new PageState() { Owner = this };
+			outlineTree = new PageState() { Report = this };
 			StartReportScripts();
 
 			List<ParameterValidationError> gValidationErrors;
@@ -805,7 +805,7 @@ namespace C1.Win.FlexReport
 
 			foreach(Group group in groupCollection)
 			{
-				group.EnableMacroEvaluation();
+				group.UpdateOutlineLabel();
 			}
 
 			foreach (DataSource ds in dataSourceCollection)
@@ -815,7 +815,7 @@ namespace C1.Win.FlexReport
 
 			foreach(Parameter par in Parameters)
 			{
-				((ReportParameter)par).Prepare();
+				((ReportParameter)par).InvalidateValues();
 			}
 
 			OpenDataSource(null);
@@ -829,7 +829,7 @@ namespace C1.Win.FlexReport
 			scriptEngine.Reset();
 			CloseDataSource();
 
-			outlineTree = new PageState() { Owner = this };
+			outlineTree = new PageState() { Report = this };
 			primaryWatermark.ResetStyleCache();
 			overlayValue.ResetStyleCache();
 			foreach(Section section in sectionCollection)
@@ -839,7 +839,7 @@ namespace C1.Win.FlexReport
 
 			foreach(Group group in groupCollection)
 			{
-				group.ResetMacroEvaluation();
+				group.ReleaseOutlineLabel();
 			}
 
 			foreach (DataSource ds in dataSourceCollection)
@@ -850,7 +850,7 @@ namespace C1.Win.FlexReport
 			foreach(Parameter par in Parameters)
 			{
 				ReportParameter rp = (par as ReportParameter);
-				rp.Reset();
+				rp.Refresh();
 			}
 
 			if(graphicsHolder != null)
@@ -879,13 +879,13 @@ namespace C1.Win.FlexReport
 			documentContext.LastFragment = ((ContainerItem)macroSection).AreaFragment;
 			// Every enclosing group context is extended to this fragment, so outer group ranges
 			// cover nested content.
-			for(DocumentContext g = documentContext.Parent; g != null; g = g.Parent)
+			for(DocumentContext g = documentContext.Next; g != null; g = g.Next)
 				g.LastFragment = ((ContainerItem)macroSection).AreaFragment;
 		}
 
 		private void PlaceSectionInLayout(SectionBand report, double x1, double y1, double xSize)
 		{
-			outlineTree.AddSection(report);
+			outlineTree.ProcessControlList(report);
 			report.Bounds = new Rect(x1, y1, xSize, report.Height);
 
 			double gCurYPos = 0;
@@ -944,20 +944,20 @@ namespace C1.Win.FlexReport
 			return true;
 		}
 
-		private bool PrintSection(Section section)
+		private bool RenderFlowSection(Section section)
 		{
 			SectionBand report = BuildSectionLayout(section);
 			if(report == null)
 				return false;
 
 			RunPrintSectionScript(section);
-			section.OnRenderingSection(report);
+			section.RenderSectionSetBorder(report);
 			return PlaceFlowSection(report);
 		}
 
 		private bool PrintPageHeaderFooter(Section section, HdrFtrEnum sectionType, bool bIsPageHeaderDone, bool bIsPageFooterDone)
 		{
-			section.EnableMacroEvaluation(false, true);
+			section.CalcSize(false, true);
 			if(!section.Visible)
 				return false;
 
@@ -975,11 +975,11 @@ namespace C1.Win.FlexReport
 					return false;
 			}
 
-			SectionBand report = section.Create();
+			SectionBand report = section.RenderSection();
 			if(report == null)
 				return false;
 
-			section.OnRenderingSection(report);
+			section.RenderSectionSetBorder(report);
 			return PlaceFlowSection(report);
 		}
 
@@ -987,20 +987,20 @@ namespace C1.Win.FlexReport
 			bool lastSibling, BookmarkRange layoutingContext)
 		{
 			Group group = groups[index];
-			group.UpdateCurrentRecord();
+			group.RefreshOutlineLabel();
 			layoutingContext.Handler.SetBookmark(node.List.GetFirstRecord());
 			GroupDataScope s = new GroupDataScope(group, group.Name, node, layoutingContext.Handler);
 			dataScopeManager.PushDataScope(s);
 
 			PushGroupContext(new DocumentContext() { Group = group });
 
-			group.SectionFooter.EvaluateMacroExpressions();
+			group.SectionFooter.ClearRenderFields();
 
-			OutlineNode tempTree = OutlineNode.Create(group.OutlineLabel, group.Name, group.OutlineParent);
+			NestedElement tempTree = NestedElement.Create(group.OutlineLabel, group.Name, group.OutlineParent);
 			if(tempTree != null)
-				outlineTree.Enter(tempTree, null);
+				outlineTree.PushElement(tempTree, null);
 
-			PrintSection(group.SectionHeader);
+			RenderFlowSection(group.SectionHeader);
 			if(index < groups.Count - 1)
 			{
 				GroupNodeList gChildren = (GroupNodeList) node.List;
@@ -1028,10 +1028,10 @@ namespace C1.Win.FlexReport
 
 			// The footer is evaluated on the group's last record.
 			s.DataHandler.MoveLast();
-			PrintSection(group.SectionFooter);
+			RenderFlowSection(group.SectionFooter);
 
 			if(tempTree != null)
-				outlineTree.Leave();
+				outlineTree.PopElement();
 			PopGroupContext();
 			dataScopeManager.PopDataScope();
 		}
@@ -1047,7 +1047,7 @@ namespace C1.Win.FlexReport
 			// sections are printed, so detail rows are added past the end of the data.
 			while(!curDataHandler.EOF() || gCount < gRowsPerPage)
 			{
-				PrintSection(gCurSection);
+				RenderFlowSection(gCurSection);
 				++gCount;
 				++layoutingContext.Start;
 				// Progress moves from 0.1 to 0.9 across the records, and is reported only while
@@ -1160,14 +1160,14 @@ namespace C1.Win.FlexReport
 				MoveToFirstRecord();
 
 				bool gIsReportFooterDone = false;
-				bool gIsReportHeaderDone = PrintSection(sectionCollection.Header);
+				bool gIsReportHeaderDone = RenderFlowSection(sectionCollection.Header);
 				context.LongOperationThrowIfCancelled(0.05);
 				PrintPageHeaderFooter(sectionCollection.PageHeader, layout.PageHeader, gIsReportHeaderDone, gIsReportFooterDone);
 				context.LongOperationThrowIfCancelled(0.1);
 				// With no data, the detail section is printed once so the report still shows its
 				// layout.
 				if(currentData == EmptyDataHandler.Instance)
-					PrintSection(sectionCollection.Detail);
+					RenderFlowSection(sectionCollection.Detail);
 				else
 				{
 					BookmarkRange gLayoutingContext = new BookmarkRange() { End = currentData.Count, Handler = currentData };
@@ -1186,15 +1186,15 @@ namespace C1.Win.FlexReport
 				}
 
 				MoveToLastRecord();
-				gIsReportFooterDone = PrintSection(sectionCollection.Footer);
+				gIsReportFooterDone = RenderFlowSection(sectionCollection.Footer);
 				PrintPageHeaderFooter(sectionCollection.PageFooter, layout.PageFooter, gIsReportHeaderDone, gIsReportFooterDone);
 				CommitRenderedPage();
 				OnEndPage(1);
 				foreach(DeferredAction action in deferredRenders)
 				{
-					action.Resolve(this);
+					action.Apply(this);
 				}
-				InternalDocument.DocumentInfo = reportInfo.GetDocumentInfo();
+				InternalDocument.DocumentInfo = reportInfo.ConvertToC1DocumentInfo();
 			}
 			finally
 			{
@@ -1321,7 +1321,7 @@ namespace C1.Win.FlexReport
 				}
 			}
 
-			templateSection.EnableMacroEvaluation(false, true);
+			templateSection.CalcSize(false, true);
 			stickyGroup.Entries.Add(new RenderContext.SectionRenderInfo(this, dataHandler, templateSection, backupFormattingStateList));
 
 			// The entries are replayed in place only when the section that closes the sticky run
@@ -1360,7 +1360,7 @@ namespace C1.Win.FlexReport
 			using(ScopeRestorer gRestorer = new ScopeRestorer(dataScopeManager, scope))
 			{
 				scope.DataHandler.MoveLast();
-				gFooter.EnableMacroEvaluation(false, true);
+				gFooter.CalcSize(false, true);
 				gEntry.Offset = gFooter.RenderHeight;
 			}
 

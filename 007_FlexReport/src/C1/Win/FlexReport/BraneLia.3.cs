@@ -1,3 +1,5 @@
+extern alias export;
+using export::C1.Win.Document.Export;
 using System;
 using System.Collections.Generic;
 using System.ComponentModel;
@@ -12,13 +14,11 @@ using System.Threading.Tasks;
 using System.Xml;
 using System.Xml.Linq;
 using C1.Win.Document;
-using C1.Win.Document.Export;
 using C1.Win.Document.Serialization;
 using C1.Win.FlexReport.ScriptEngine;
-using C1.Win.FlexReport.Serialization;
 namespace C1.Win.FlexReport
 {
-	public partial class BraneLia : C1DocumentSource, IC1Serializable, IReportHost
+	public partial class BraneLia : C1DocumentSource, IC1Serializable, IGroupContext
 	{
 		/// <summary>
 		/// If greater than 0 overrides the offset between the label and control in Labels report types.
@@ -261,7 +261,7 @@ namespace C1.Win.FlexReport
 		public void SortFields()
 		{
 			// After sorting, each field's SortIndex equals its position in the list.
-			this.fields.InnerList.Sort(BraneLia.FieldZOrderComparer.Instance);
+			this.fields.Items.Sort(BraneLia.FieldZOrderComparer.Instance);
 			for (int i = 0; i < this.fields.Count; i++)
 			{
 				this.fields[i].SortIndex = i;
@@ -335,7 +335,7 @@ namespace C1.Win.FlexReport
 			// EmfPlusDual stores both EMF+ and plain EMF records, so the image can also be played
 			// by GDI-only readers.
 			Metafile metafile = new Metafile(hdc, frameRect, MetafileFrameUnit.Pixel, EmfType.EmfPlusDual);
-			using (Graphics graphics = Graphics.FromImage(metafile))
+			using (Graphics graphics = System.Drawing.Graphics.FromImage(metafile))
 			{
 				using (C1.Win.Document.Util.C1GdiGraphics graphics2 = new C1.Win.Document.Util.C1GdiGraphics(graphics))
 				{
@@ -358,7 +358,7 @@ namespace C1.Win.FlexReport
 			// context. The metafile is fully recorded before the bitmap is disposed.
 			using (Bitmap bitmap = new Bitmap(1, 1))
 			{
-				using (Graphics referenceGraphics = Graphics.FromImage(bitmap))
+				using (Graphics referenceGraphics = System.Drawing.Graphics.FromImage(bitmap))
 				{
 					result = this.GetPageImage(pageIndex, referenceGraphics);
 				}
@@ -448,14 +448,14 @@ namespace C1.Win.FlexReport
 				this.headerPageInfo.Reset();
 				this.footerPageInfo.Reset();
 			}
-			this.fields.Clear();
-			this.sectionCollection.Clear();
+			this.fields.ClearItems();
+			this.sectionCollection.ClearItems();
 			this.Parameters.Clear();
-			this.groupCollection.Clear();
-			this.dataSourceCollection.Clear();
+			this.groupCollection.ClearItems();
+			this.dataSourceCollection.ClearItems();
 			// After clearing, the report always has exactly one data source, named "Main", and
 			// dataFilePath is set to the same name.
-			this.dataSourceCollection.InnerList.Add(new DataSource
+			this.dataSourceCollection.Items.Add(new DataSource
 			{
 				ParentReport = this,
 				Name = "Main"
@@ -486,13 +486,13 @@ namespace C1.Win.FlexReport
 			this.exportFileName = null;
 			this.basePath = null;
 			// The section count is derived from the group count, so this must run after
-			// groupCollection.Clear().
-			this.sectionCollection.SetCount(this.groupCollection.Count);
+			// groupCollection.ClearItems().
+			this.sectionCollection.AddGroupSections(this.groupCollection.Count);
 			// PageCount is reset, and its event raised, only when pages existed.
 			if (base.PageCount != 0)
 			{
 				base.PageCount = 0;
-				this.OnPageCountChanged();
+				this.FirePageCountChanged();
 			}
 		}
 
@@ -508,9 +508,9 @@ namespace C1.Win.FlexReport
 			}
 			// The custom field map is emptied so entries from an earlier load are not carried
 			// over. Save with saveAll writes out whatever this map holds.
-			if (this.customFieldMap.Any<KeyValuePair<string, string>>())
+			if (BraneLia.customFieldMap.Any<KeyValuePair<string, string>>())
 			{
-				this.customFieldMap.Clear();
+				BraneLia.customFieldMap.Clear();
 			}
 			XmlDocumentWrapperBase doc = BraneLia.ParseXmlStream(stream);
 			this.LoadReportDefinition(doc, reportName, out converted, true);
@@ -531,9 +531,9 @@ namespace C1.Win.FlexReport
 			{
 				throw new Exception(Strings.Busy);
 			}
-			if (this.customFieldMap.Any<KeyValuePair<string, string>>())
+			if (BraneLia.customFieldMap.Any<KeyValuePair<string, string>>())
 			{
-				this.customFieldMap.Clear();
+				BraneLia.customFieldMap.Clear();
 			}
 			XmlDocumentWrapperBase doc = BraneLia.ParseXmlFile(fileName);
 			this.LoadReportDefinition(doc, reportName, out converted, true);
@@ -596,9 +596,9 @@ namespace C1.Win.FlexReport
 		/// <param name="loadAllReports">This parameter defines if all reports should be loaded before any report from the list to allow them reference each other.</param>
 		public void Load(XmlDocument doc, string reportName, out bool converted, bool loadAllReports)
 		{
-			if (this.customFieldMap.Any<KeyValuePair<string, string>>())
+			if (BraneLia.customFieldMap.Any<KeyValuePair<string, string>>())
 			{
-				this.customFieldMap.Clear();
+				BraneLia.customFieldMap.Clear();
 			}
 			this.LoadReportDefinition(XmlDocumentWrapper.FromXmlDocument(doc), reportName, out converted, loadAllReports);
 		}
@@ -621,9 +621,9 @@ namespace C1.Win.FlexReport
 		/// use the <see cref="P:C1.Win.FlexReport.BraneLia.ReportDefinition" /> property to read the definition again to save.</param>
 		public void Load(XDocument doc, string reportName, out bool converted)
 		{
-			if (this.customFieldMap.Any<KeyValuePair<string, string>>())
+			if (BraneLia.customFieldMap.Any<KeyValuePair<string, string>>())
 			{
-				this.customFieldMap.Clear();
+				BraneLia.customFieldMap.Clear();
 			}
 			this.LoadReportDefinition(XDocumentWrapper.FromXDocument(doc), reportName, out converted, true);
 		}
@@ -667,7 +667,7 @@ namespace C1.Win.FlexReport
 				if (saveAll)
 				{
 					this.CacheReportDefinition();
-					foreach (KeyValuePair<string, string> keyValuePair in this.customFieldMap)
+					foreach (KeyValuePair<string, string> keyValuePair in BraneLia.customFieldMap)
 					{
 						// Each map value is written as raw UTF-8 preceded by CR LF, bypassing the
 						// writer. Nothing is escaped, so every value must already be a complete
@@ -767,10 +767,10 @@ namespace C1.Win.FlexReport
 			this.basePath = source.basePath;
 			this.rightToLeft = source.rightToLeft;
 			this.Parameters.AssignFrom(source.Parameters);
-			this.dataSourceCollection.AssignFrom(source.dataSourceCollection);
-			this.groupCollection.AssignFrom(source.groupCollection);
-			this.sectionCollection.AssignFrom(source.sectionCollection);
-			this.fields.AssignFrom(source.fields);
+			this.dataSourceCollection.CopyItemsFrom(source.dataSourceCollection);
+			this.groupCollection.CopyItemsFrom(source.groupCollection);
+			this.sectionCollection.CopyItemsFrom(source.sectionCollection);
+			this.fields.CopyItemsFrom(source.fields);
 			// The definition is cached after every member has been copied.
 			this.CacheReportDefinition();
 			this.OnReportDefinitionChanged();
@@ -979,7 +979,7 @@ namespace C1.Win.FlexReport
 		/// </remarks>
 		public void RenderToFilter(ExportFilter filter)
 		{
-			base.Export(filter);
+			Export(filter);
 		}
 
 		/// <summary>
@@ -991,7 +991,7 @@ namespace C1.Win.FlexReport
 		/// </remarks>
 		public IAsyncActionWithProgress<double> RenderToFilterAsyncEx(ExportFilter filter)
 		{
-			return base.ExportAsyncEx(filter);
+			return ExportAsyncEx(filter);
 		}
 
 		/// <summary>
@@ -1003,7 +1003,7 @@ namespace C1.Win.FlexReport
 		/// </remarks>
 		public Task RenderToFilterAsync(ExportFilter filter)
 		{
-			return base.ExportAsync(filter);
+			return ExportAsyncEx(filter).Task;
 		}
 
 		/// <summary>
@@ -1035,12 +1035,12 @@ namespace C1.Win.FlexReport
 		{
 			get
 			{
-				return BraneLia.fontsCleared;
+				return BraneLia.defaultRightToLeft;
 			}
 			set
 			{
 				// This is a static value shared by every report in the process.
-				BraneLia.fontsCleared = value;
+				BraneLia.defaultRightToLeft = value;
 			}
 		}
 
@@ -1230,8 +1230,8 @@ namespace C1.Win.FlexReport
 		{
 			// Sections and data sources are cleared first, so deserialized items do not add to the
 			// existing ones.
-			this.sectionCollection.Clear();
-			this.dataSourceCollection.Clear();
+			this.sectionCollection.ClearItems();
+			this.dataSourceCollection.ClearItems();
 			this.CreateSerializer().Deserialize(reader, this);
 		}
 
@@ -1240,7 +1240,7 @@ namespace C1.Win.FlexReport
 			this.ReadProp(reader);
 		}
 
-		Section IReportHost.FooterSection
+		Section IGroupContext.FooterSection
 		{
 			get
 			{
@@ -1248,7 +1248,7 @@ namespace C1.Win.FlexReport
 			}
 		}
 
-		DataScope IReportHost.DataScope2
+		DataScope IGroupContext.DataScope2
 		{
 			get
 			{
@@ -1263,11 +1263,11 @@ namespace C1.Win.FlexReport
 		{
 			Field field = new Field();
 			field.ParentReport = this;
-			field.LoadFromLegacy(node);
+			field.ReadLegacyXml(node);
 			BraneLia.ReportVersion parsedVersion = BraneLia.ReportVersion.Parse(version);
 			// When the version is missing, cannot be parsed, or is lower than assemblyVersion,
 			// LineSpacing is forced to 100.0.
-			if (parsedVersion == null || BraneLia.ReportVersion.Compare2(parsedVersion, this.assemblyVersion) < 0)
+			if (parsedVersion == null || BraneLia.ReportVersion.Compare2(parsedVersion, BraneLia.assemblyVersion) < 0)
 			{
 				field.LineSpacing = 100.0;
 			}
@@ -1279,7 +1279,10 @@ namespace C1.Win.FlexReport
 		/// </summary>
 		private FieldBase CreateChartField(XmlNodeWrapperBase node, string version)
 		{
-			ChartField chartField = new ChartField();
+			// The legacy chart field (C1.Win.FlexReport.Chart) is left out of this build (README,
+			// "Files left out of the build"): an old chart is read as a chart field with the same
+			// name, place and frame, and no series.
+			FlexChart.FlexChartField chartField = new FlexChart.FlexChartField();
 			chartField.ParentReport = this;
 			chartField.ReadLegacyXml(node);
 			return chartField;

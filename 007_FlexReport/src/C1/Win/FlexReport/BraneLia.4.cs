@@ -13,7 +13,7 @@ namespace C1.Win.FlexReport
     /// Represents a control that creates banded reports and provides previewing, 
     /// printing and exporting functionalities.
     /// </summary>
-    public partial class BraneLia : C1DocumentSource, C1.Win.Document.Serialization.IC1Serializable, IReportHost
+    public partial class BraneLia : C1DocumentSource, C1.Win.Document.Serialization.IC1Serializable, IGroupContext
     {
 		#region custom fields support
 
@@ -29,7 +29,7 @@ namespace C1.Win.FlexReport
 				Field f;
 				if (customFieldAssemblies.IndexOf(assemblyName) >= 0)
 				{
-					Assembly asm = GetAssemblyFromName(customFieldTypeName);
+					Assembly asm = GetAssembly(customFieldTypeName);
 					if (className.EndsWith(".SuperLabel"))
 						className = superLabelTypeName;
 					else if (className.EndsWith(".Map"))
@@ -40,12 +40,12 @@ namespace C1.Win.FlexReport
 				}
 				else
 				{
-					Assembly asm = GetAssemblyFromName(assemblyName);
+					Assembly asm = GetAssembly(assemblyName);
 					f = CreateFieldInstance(asm, className);
 				}
 				f.ParentReport = this;
-				f.LoadFromLegacy(pnode);
-				LoadCustomField(f, pcustom);
+				f.ReadLegacyXml(pnode);
+				ReadPropertiesFromXml(f, pcustom);
 				if (pcustom is C1.Win.Document.Serialization.XmlNodeWrapper)
 					f.Load(((C1.Win.Document.Serialization.XmlNodeWrapper)pcustom).Node.ChildNodes);
 				return f;
@@ -79,10 +79,10 @@ namespace C1.Win.FlexReport
 
             C1.Win.Document.Serialization.XmlNodeWrapperBase node = parent.SelectSingleNode("ReportInfo");
 			if (node != null)
-				reportInfo.Load(node);
+				reportInfo.ReadLegacyXml(node);
             node = parent.SelectSingleNode("DataSource");
 			if (node != null)
-				dataSourceCollection[0].Load(node);
+				dataSourceCollection[0].ReadLegacyXml(node);
             node = parent.SelectSingleNode("Layout");
 			if (node != null)
 				layout.ReadLegacyXml(node);
@@ -92,7 +92,7 @@ namespace C1.Win.FlexReport
 			if (nodes != null)
 				for (int i = 0; i < nodes.Count; ++i)
 				{
-					var fd = new FontData(new FontHolder(null), FontEmbedType.None);
+					var fd = new FontData(new FontHolder((FontHolder)null), FontEmbedType.None);
 					fd.Load(nodes[i]);
 					fontDataCollection.Add(fd);
 				}
@@ -115,12 +115,12 @@ namespace C1.Win.FlexReport
 			allowEvents = LegacyUtils.ReadBool(parent, "IgnoreScriptErrors", true);
 			exposeScriptObjects = LegacyUtils.ReadBool(parent, "ExposeScriptObjects", false);
 			currentPageIndex = LegacyUtils.ReadInt(parent, "RecordsPerPage", 0);
-			rightToLeft = (LegacyUtils.ReadNullableBool(node, "RightToLeft"));
+			rightToLeft = (LegacyUtils.ReadNullableBool(parent, "RightToLeft", null));
 			BehaviorOptions.EnableAggregatesOnReportFields = true;
 
 			node = parent.SelectSingleNode("CompatibilityOptions");
 			if (node != null)
-				behaviorOptions.Load(node);
+				behaviorOptions.ReadLegacyXml(node);
 			string ver = parent.GetAttr("version");
 			if (ver == null)
 				ver = string.Empty;
@@ -132,7 +132,7 @@ namespace C1.Win.FlexReport
 				for (int i = 0; i < nodes.Count; ++i)
 				{
 					Group g = new Group { ParentReport = this };
-					g.Load(nodes[i]);
+					g.ReadLegacyXml(nodes[i]);
 					groupCollection.Items.Add(g);
 				}
 			}
@@ -162,7 +162,7 @@ namespace C1.Win.FlexReport
 					{
 						section = sectionCollection[index];
 					}
-					section.LoadLegacyProperties(nodes[i]);
+					section.ReadLegacyXml(nodes[i]);
 				}
 			}
 
@@ -180,14 +180,14 @@ namespace C1.Win.FlexReport
 						string className = pcustom.GetAttr("class");
 						if (className.EndsWith(".Chart"))
 						{
-							fb = ConvertChartField(pnode, className);
+							fb = CreateChartField(pnode, ver);
 						}
 						else if (className.EndsWith(".QRCode"))
 						{
-							fb = ConvertQRCodeField(pnode);
+							fb = CreateBarCodeField(pnode);
 						}
 						else if (className.EndsWith(".Gradient"))
-							fb = ConvertGradientField(pnode);
+							fb = CreateTextField(pnode);
 						else
 						{
 							fb = CreateCustomField(pnode, pcustom, assemblyName, className);
@@ -196,7 +196,7 @@ namespace C1.Win.FlexReport
 					}
 					else
 					{
-						fb = LoadStandardField(pnode, ver);
+						fb = CreateField(pnode, ver);
 					}
 
 					if (setBackColorTransparent)
@@ -211,7 +211,7 @@ namespace C1.Win.FlexReport
 					fields.Items.Add(fb);
 				}
 			}
-			sectionCollection.EnsureNotEmptyArea(groupCollection.Count);
+			sectionCollection.AddGroupSections(groupCollection.Count);
 
 			if (layout.Columns > 1)
 			{
@@ -220,7 +220,7 @@ namespace C1.Win.FlexReport
 				{
 					if (sec.Type >= SectionTypeEnum.GroupHeader1)
 					{
-						sec.SetMask(8, down);
+						sec.SetFlag(8, down);
 					}
 				}
 			}
@@ -235,7 +235,7 @@ namespace C1.Win.FlexReport
 
 		#endregion Load
 
-		internal partial class FlexReportPropsTable<T0> : C1PropsTable<T0> where T0 : BraneLia
+		internal partial class FlexReportPropsTable<T> : C1PropsTable<T> where T : BraneLia
 		{
 			const string NameKey = "Name";
 			const string MaxPagesKey = "MaxPages";

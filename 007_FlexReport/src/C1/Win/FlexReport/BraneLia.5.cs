@@ -3,7 +3,6 @@ using System.Collections.Generic;
 using System.Threading;
 using C1.Win.Document;
 using C1.Win.Document.Serialization;
-using C1.Win.FlexReport.Serialization;
 using C1.Win.Interop;
 
 namespace C1.Win.FlexReport
@@ -688,7 +687,7 @@ namespace C1.Win.FlexReport
 			/// </summary>
 			public static ReportVersion Parse(string text)
 			{
-				string[] parts = text.Split('.', StringSplitOptions.None);
+				string[] parts = text.Split(new[] { '.' }, StringSplitOptions.None);
 				if (parts.Length != 4 || parts[2].Length < 5)
 				{
 					return null;

@@ -104,7 +104,7 @@ namespace C1.Win.FlexReport
 
         private static FlexReportPropsTable<BraneLia> propsTable;
 
-        private static bool fontsCleared;
+        private static bool defaultRightToLeft;
         private static string fontFolderPath;
         private static MeasurementDevice defaultMeasurementDevice;
         private static string defaultScriptName;
@@ -141,7 +141,7 @@ namespace C1.Win.FlexReport
         private bool? rightToLeft;
         private int renderCounter;
         private C1.Win.FlexReport.ScriptEngine.ScriptEngine scriptEngine;
-        private DataScopeManager dataScopeManager;
+        private ScriptExecutor dataScopeManager;
         private string exportFileName;
         private string basePath;
         private GraphicsHolder graphicsHolder;
@@ -184,7 +184,7 @@ namespace C1.Win.FlexReport
         private C1.Win.Document.Style defaultStyle;
         private C1.Win.Document.Style headerStyle;
         private C1.Win.Document.Style errorStyle;
-        private static bool? defaultRightToLeft;
+        private static bool? licensedCache;
 
         private static Dictionary<string, string> customFieldMap;
         private static readonly List<string> customFieldAssemblies;
@@ -205,7 +205,7 @@ namespace C1.Win.FlexReport
         {
             reportFeatures = new();
             defaultSectionNames = new string[] { "Detail", "Header", "Footer", "PageHeader", "PageFooter" };
-            fontsCleared = false;
+            defaultRightToLeft = false;
             defaultMeasurementDevice = MeasurementDevice.Printer;
             customFieldMap = new Dictionary<string, string>();
             // Assembly names are listed in lower case, which suggests lookups compare names
@@ -248,8 +248,8 @@ namespace C1.Win.FlexReport
         protected override void Dispose(bool disposing)
         {
             base.Dispose(disposing);
-            ch();
-            FontHolder.a();
+            ResetDefinition();
+            FontHolder.ReleaseSharedFonts();
             ClearFontCache();
         }
         /// <summary>
@@ -362,7 +362,7 @@ namespace C1.Win.FlexReport
             return txtField;
         }
 
-        internal virtual IC1PropsTable cs()
+        internal virtual IC1PropsTable CreateSerializer()
         {
             return propsTable;
         }
@@ -473,8 +473,8 @@ namespace C1.Win.FlexReport
             Thickness padding = renderObject.Style.Padding;
             double[] rowHeights = new double[table.Rows.Count];
             double[] contentHeights = new double[table.Rows.Count];
-            Size backgroundSize = Utils.ZeroSize;
-            Size contentSize = Utils.ZeroSize;
+            Size backgroundSize = C1.Win.Document.Utils.ZeroSize;
+            Size contentSize = C1.Win.Document.Utils.ZeroSize;
             for (int i = 0; i < table.Rows.Count; i++)
             {
                 var hor = table.Rows[i];
@@ -688,8 +688,8 @@ namespace C1.Win.FlexReport
             DataScope tempDataScope = dataScopeManager.SetDataScope(dataScope);
             RunPrintSectionScript(section);//Fire the OnPrint event for sections and controls
 
-            SectionBand renderSectionRenderFragment = section.f();
-            section.g(renderSectionRenderFragment);
+            SectionBand renderSectionRenderFragment = section.RenderSection();
+            section.RenderSectionSetBorder(renderSectionRenderFragment);
             PlaceSection(renderSectionRenderFragment, currentPage, left, top, right, bottom);
             ArrangeFragment(renderSectionRenderFragment);
             dataScopeManager.SetDataScope(tempDataScope);
@@ -722,13 +722,13 @@ namespace C1.Win.FlexReport
                     {
                         // When FireOnFormatForEachInstanceOfRepeatedGroupSection is set, the
                         // format step runs again for every repeat of the footer.
-                        groupFooter.e(false, true);
+                        groupFooter.CalcSize(false, true);
                     }
                     if (groupFooter.Visible)
                     {
                         RunPrintSectionScript(groupFooter);
-                        SectionBand renderSectionRenderFragment = groupFooter.f();
-                        groupFooter.g(renderSectionRenderFragment);
+                        SectionBand renderSectionRenderFragment = groupFooter.RenderSection();
+                        groupFooter.RenderSectionSetBorder(renderSectionRenderFragment);
 
                         double sectionHeight = groupFooter.RenderHeight;
                         PlaceSection(renderSectionRenderFragment, currentPage, columnLeft, bottom - sectionHeight, columnLeft + pageLayout.Width, bottom);
@@ -753,13 +753,13 @@ namespace C1.Win.FlexReport
 
                     if (behaviorOptions.FireOnFormatForEachInstanceOfRepeatedGroupSection)
                     {
-                        groupFooter.e(false, true);
+                        groupFooter.CalcSize(false, true);
                     }
                     if (groupFooter.Visible)
                     {
                         RunPrintSectionScript(groupFooter);
-                        SectionBand renderSectionRenderFragment = groupFooter.f();
-                        groupFooter.g(renderSectionRenderFragment);
+                        SectionBand renderSectionRenderFragment = groupFooter.RenderSection();
+                        groupFooter.RenderSectionSetBorder(renderSectionRenderFragment);
                         PlaceSection(renderSectionRenderFragment, currentPage, columnLeft, currentY, columnLeft + pageLayout.Width, currentY + groupFooter.RenderHeight);
                         currentY = renderSectionRenderFragment.Bottom;
                         ArrangeFragment(renderSectionRenderFragment);
@@ -804,13 +804,13 @@ namespace C1.Win.FlexReport
 
                 // Shrink all
                 width = currentPage.Width - currentPage.MarginLeft - currentPage.MarginRight;
-                if (fragmentListB.Count > 0 && DoubleExtensions.IsLessOrEqual(fragmentListB[0].a, width))
+                if (fragmentListB.Count > 0 && DoubleExtensions.IsLessOrEqual(fragmentListB[0].Offset, width))
                 {
                     int breakIndex = 0;
                     BreakPoint breakPoint = null;
-                    for (; (breakIndex < fragmentListB.Count && DoubleExtensions.IsLessOrEqual(fragmentListB[breakIndex].a, width)); breakIndex++)
+                    for (; (breakIndex < fragmentListB.Count && DoubleExtensions.IsLessOrEqual(fragmentListB[breakIndex].Offset, width)); breakIndex++)
                     {
-                        breakPoint = band.TryMeasure(new SplitRequest(fragmentListB[breakIndex], width - fragmentListB[breakIndex].a), hSplit);
+                        breakPoint = band.TryMeasure(new SplitRequest(fragmentListB[breakIndex], width - fragmentListB[breakIndex].Offset), hSplit);
                         if (breakPoint != null)
                             break;
                     }
@@ -830,7 +830,7 @@ namespace C1.Win.FlexReport
                     // A break that falls exactly on the page width means the rest fits as it is,
                     // so it is placed between BodyTop and CursorY rather than between top and
                     // bottom.
-                    if (DoubleExtensions.IsEqual(fragmentListB[breakIndex - 1].a, width))
+                    if (DoubleExtensions.IsEqual(fragmentListB[breakIndex - 1].Offset, width))
                     {
                         PlaceSection(band, currentPage, currentPage.MarginLeft, pageLayout.BodyTop, currentPage.Width - currentPage.MarginRight, pageLayout.CursorY);
                         placed = true;
@@ -860,9 +860,9 @@ namespace C1.Win.FlexReport
                 }
 
                 // Nix mehr zum Schrumpfen vorhanden
-                if (!hSplit.a())
+                if (!hSplit.HasSomeNotMergedPortion())
                     break;
-                hSplit.b();
+                hSplit.ClearMergedPortions();
             }
 
             if (!placed)
@@ -888,14 +888,14 @@ namespace C1.Win.FlexReport
                 DataScope scopeBackup = dataScopeManager.SetDataScope(currentFreable.DataScope2);
                 if (behaviorOptions.FireOnFormatForEachInstanceOfRepeatedGroupSection)
                 {
-                    objSection.e(false, true);
+                    objSection.CalcSize(false, true);
                 }
                 if (objSection.Visible)
                 {
                     RunPrintSectionScript(objSection);
-                    objSection.d();
-                    SectionBand sectionBand = objSection.f();
-                    objSection.g(sectionBand);
+                    objSection.ClearFormat();
+                    SectionBand sectionBand = objSection.RenderSection();
+                    objSection.RenderSectionSetBorder(sectionBand);
                     double sectionHeight = objSection.RenderHeight;
                     RenderFragmentPaged(sectionBand, bottom - sectionHeight, bottom);
                     bottom -= sectionHeight;
@@ -911,14 +911,14 @@ namespace C1.Win.FlexReport
                 DataScope scopeBackup = dataScopeManager.SetDataScope(currentFreeable.DataScope2);
                 if (behaviorOptions.FireOnFormatForEachInstanceOfRepeatedGroupSection)
                 {
-                    section.e(false, true);
+                    section.CalcSize(false, true);
                 }
                 if (section.Visible)
                 {
                     RunPrintSectionScript(section);
-                    section.d();
-                    SectionBand renderValue = section.f();
-                    section.g(renderValue);
+                    section.ClearFormat();
+                    SectionBand renderValue = section.RenderSection();
+                    section.RenderSectionSetBorder(renderValue);
                     RenderFragmentPaged(renderValue, top, bottom);
                     top = renderValue.Bottom;
                     ArrangeFragment(renderValue);
@@ -947,7 +947,7 @@ namespace C1.Win.FlexReport
                     currentData.SetBookmark(bookmarkIndex);
                     currentPage = pageLayout.ColumnSets[0];
                     Section section = sectionCollection.PageFooter;
-                    section.e(false, true);
+                    section.CalcSize(false, true);
                     if (section.Visible)
                     {
                         if (BehaviorOptions.AllowHorizontalSplitting)
@@ -993,7 +993,7 @@ namespace C1.Win.FlexReport
                     for (int gi = 1; gi < pageLayout.ColumnSets.Count; gi++)
                     {
                         currentPage = pageLayout.ColumnSets[gi];
-                        sectionCollection.PageFooter.e(false, true);
+                        sectionCollection.PageFooter.CalcSize(false, true);
                         if (sectionCollection.PageFooter.Visible)
                         {
                             RenderSectionAt(sectionCollection.PageFooter,
@@ -1040,7 +1040,7 @@ namespace C1.Win.FlexReport
                     using (ScopeRestorer scope = new ScopeRestorer(dataScopeManager, grpInfo.Scope))
                     {
                         grpInfo.Scope.DataHandler.MoveFirst();
-                        section.e(false, true);
+                        section.CalcSize(false, true);
                         if (section.Visible)
                         {
                             // A column-layout header is printed in the first column only when
@@ -1050,8 +1050,8 @@ namespace C1.Win.FlexReport
                             {
                                 RunPrintSectionScript(section);
                                 double followingColumnsSectionHeight = section.RenderHeight;
-                                SectionBand headerBand = section.f();
-                                section.g(headerBand);
+                                SectionBand headerBand = section.RenderSection();
+                                section.RenderSectionSetBorder(headerBand);
                                 if (pageLayout.Columns > 1 && section.UseColumnLayout)
                                 {
                                     PlaceSection(headerBand, currentPage, columnLeft, currentY, columnLeft + pageLayout.Width, currentY + followingColumnsSectionHeight);

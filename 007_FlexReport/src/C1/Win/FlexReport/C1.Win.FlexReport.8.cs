@@ -60,7 +60,7 @@ namespace C1.Win.FlexReport
                 RegisterProp(WatermarkPropsTable.WordWrapKey, (w, o) => w.WriteBool(WatermarkPropsTable.WordWrapKey, o.wordWrap, true), (r, o) => o.wordWrap = r.ReadBool());
                 // The font is read into the existing holder rather than a new one. This keeps the
                 // PropertyChanged subscription that was attached in the constructor.
-                RegisterProp(WatermarkPropsTable.FontKey, (w, o) => FontSerializer.c(w, WatermarkPropsTable.FontKey, o.font), (r, o) => FontSerializer.d(r, o.font));
+                RegisterProp(WatermarkPropsTable.FontKey, (w, o) => FontSerializer.Write(w, WatermarkPropsTable.FontKey, o.font), (r, o) => FontSerializer.Read(r, o.font));
                 RegisterProp(WatermarkPropsTable.LineSpacingKey, (w, o) => w.WriteDouble(WatermarkPropsTable.LineSpacingKey, o.lineSpacing, DefaultLineSpacing), (r, o) => o.lineSpacing = r.ReadDouble());
                 RegisterProp(WatermarkPropsTable.WritingModeKey, (w, o) => w.WriteEnum<WritingMode>(WatermarkPropsTable.WritingModeKey, o.writingMode, DefaultWritingMode),
                     (r, o) => o.writingMode = r.ReadEnum<WritingMode>());
@@ -98,7 +98,7 @@ namespace C1.Win.FlexReport
         {
             this.report = report;
             this.foreColorValue = DefaultForeColor;
-            this.font = new FontHolder(null);
+            this.font = new FontHolder((FontHolder)null);
             // Changes made directly to the returned FontHolder still invalidate the style and
             // notify the designer through this subscription.
             this.font.PropertyChanged += OnFontPropertyChanged;
@@ -152,7 +152,7 @@ namespace C1.Win.FlexReport
         {
             if (this.styleBinder != null)
             {
-                this.styleBinder.a();
+                this.styleBinder.NullRelevantStyle();
             }
         }
 
@@ -198,12 +198,12 @@ namespace C1.Win.FlexReport
                     // Precondition: InitializeStyleCache must have run first, because styleBinder
                     // is dereferenced here without a null check. After ResetStyleCache, calling
                     // this throws.
-                    if (this.styleBinder.d == null)
+                    if (this.styleBinder.Style == null)
                     {
                         PictureAlignScaleStyle pictureStyle = new PictureAlignScaleStyle();
                         pictureStyle.pictureAlignment = this.PictureAlign;
                         pictureStyle.pictureScale = this.PictureScale;
-                        this.styleBinder.b(pictureStyle);
+                        this.styleBinder.SetRelevantStyle(pictureStyle);
                     }
                     renderObject = renderImage;
                 }
@@ -218,7 +218,7 @@ namespace C1.Win.FlexReport
                 // every page reuses it until InvalidateStyleCache clears it. For that reason every
                 // text setter calls InvalidateStyleCache; a setter that skipped it would leave
                 // later pages with the old style.
-                if (this.styleBinder.d == null)
+                if (this.styleBinder.Style == null)
                 {
                     TextStyleHolder textStyle = new TextStyleHolder();
                     Utils.FieldAlignEnumToDocAlign(this.alignValue, null, out textStyle.textAlignHorz, out textStyle.textAlignVert);
@@ -230,14 +230,14 @@ namespace C1.Win.FlexReport
                     // so the font holder reflects this text before its data is copied into the
                     // style.
                     this.report?.ApplyFontToHolder(this.Font, this.Text);
-                    textStyle.fontData = this.Font.m_?.Data;
+                    textStyle.fontData = this.Font.FontData?.Data;
                     textStyle.fontValue = this.Font.Font;
                     textStyle.angleValue = this.TextAngle;
                     textStyle.lineSpacingFactor = this.LineSpacing;
                     textStyle.wordWrapFlag = this.WordWrap;
                     textStyle.writingModeValue = this.WritingMode;
                     textStyle.textFitModeValue = this.textFitMode;
-                    this.styleBinder.b(textStyle);
+                    this.styleBinder.SetRelevantStyle(textStyle);
                 }
             }
 
@@ -247,7 +247,7 @@ namespace C1.Win.FlexReport
                 // assigned together in each branch. The fragment covers the page area inside the
                 // margins. For example, FullWidth 8.5 with left and right margins of 1 gives a
                 // width of 6.5.
-                renderObject.Style.Parents = this.styleBinder.d;
+                renderObject.Style.Parents = this.styleBinder.Style;
                 fragment.Bounds = new Rect(page.Margins.Left, page.Margins.Top, page.FullWidth - page.Margins.Left - page.Margins.Right, page.FullHeight - page.Margins.Top - page.Margins.Bottom);
             }
             return fragment;
@@ -328,14 +328,14 @@ namespace C1.Win.FlexReport
         public void AssignFrom(Watermark source)
         {
             this.visibilityMode = source.visibilityMode;
-            PictureHolder.f(ref this.pictureHolder, source.pictureHolder);
+            PictureHolder.Assign(ref this.pictureHolder, source.pictureHolder);
             this.pictureAlignValue = source.pictureAlignValue;
             this.pictureScaleValue = source.pictureScaleValue;
             this.text = source.text;
             this.alignValue = source.alignValue;
             this.foreColorValue = source.foreColorValue;
             this.textAngle = source.textAngle;
-            this.font.f(source.font);
+            this.font.Assign(source.font);
             this.lineSpacing = source.lineSpacing;
             this.writingMode = source.writingMode;
             this.textFitMode = source.textFitMode;
@@ -398,7 +398,7 @@ namespace C1.Win.FlexReport
             // dropped so the next render registers the new image.
             set
             {
-                if (PictureHolder.g(this.pictureHolder, value))
+                if (PictureHolder.AreSame(this.pictureHolder, value))
                 {
                     return;
                 }
@@ -589,7 +589,7 @@ namespace C1.Win.FlexReport
             // is raised.
             set
             {
-                if (!this.font.f(value))
+                if (!this.font.Assign(value))
                 {
                     return;
                 }
@@ -671,7 +671,7 @@ namespace C1.Win.FlexReport
         {
             public PictureAlignEnum pictureAlignment;
             public PictureScaleEnum pictureScale;
-            public override void ApplyToStyle(Style style)
+            public override void SetAttributesInto(Style style)
             {
                 ImageAlign imageAlign = Utils.PicturePropsToImageAlign(this.pictureScale, this.pictureAlignment);
                 style.ImageAlign = imageAlign;
@@ -707,7 +707,7 @@ namespace C1.Win.FlexReport
             public bool wordWrapFlag;
             public WritingMode writingModeValue;
             public TextFitMode textFitModeValue;
-            public override void ApplyToStyle(Style style)
+            public override void SetAttributesInto(Style style)
             {
                 style.TextAlignHorz = this.textAlignHorz;
                 style.TextAlignVert = this.textAlignVert;
@@ -717,7 +717,7 @@ namespace C1.Win.FlexReport
                 style.TextAngle = this.angleValue;
                 style.TextFitMode = this.textFitModeValue;
                 style.ForeColor = this.foreColorValue;
-                StyleApplier.a(this.fontValue, style, this.fontData);
+                SetMainAttributesInto(this.fontValue, style, this.fontData);
             }
             public override bool Equals(object obj)
             {

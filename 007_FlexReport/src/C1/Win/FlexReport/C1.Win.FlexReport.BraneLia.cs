@@ -3,15 +3,14 @@ using System.Collections.Generic;
 using System.ComponentModel;
 using C1.Win.FlexReport.Rendering;
 using C1.Win.FlexReport.ScriptEngine;
-using C1.Win.FlexReport.Serialization;
 using C1.Win.Document;
 using C1.Win.Document.Serialization;
 using C1.Win.Document.Util;
-using GrapeCity.Common;
+using C1.Util.Licensing;
 
 namespace C1.Win.FlexReport
 {
-	public partial class BraneLia : C1DocumentSource, IC1Serializable, IReportHost
+	public partial class BraneLia : C1DocumentSource, IC1Serializable, IGroupContext
 	{
 		#region Rendering
 
@@ -23,10 +22,10 @@ namespace C1.Win.FlexReport
 		private bool RenderGroupNodes(IExecutionContext context, GroupCollection groups, int groupIndex, GroupNode nextNode, bool nextNodeLast, RenderContext ri)
 		{
 			Group group = groups[groupIndex];
-			group.FlushAutoOutlineLevel();
+			group.RefreshOutlineLabel();
 			// KeepTogether only adjusts the pending section type while no report-level page phase
 			// is pending and nothing is being kept together yet.
-			if (this.reportPhase == ReportPhase.None)
+			if (this.reportPhase == DrawMode.None)
 			{
 				KeepTogetherEnum keepTogether = group.KeepTogether;
 				if (keepTogether != KeepTogetherEnum.KeepWholeGroup)
@@ -47,14 +46,14 @@ namespace C1.Win.FlexReport
 			// Positions the shared handler at this node's first record before the scope is built,
 			// so the header and nested groups see that record.
 			ri.Handler.SetBookmark(nextNode.List.GetFirstRecord());
-			RecordScope v = new RecordScope(group, group.Name, nextNode, ri.Handler);
+			GroupDataScope v = new GroupDataScope(group, group.Name, nextNode, ri.Handler);
 			this.dataScopeManager.PushDataScope(v);
-			this.PushGroupContext(new SectionContext { Group = group });
-			group.SectionFooter.FlushAutoOutlineLevel();
-			OutlineNode outlineEntry = OutlineNode.Create(group.OutlineLabel, group.Name, group.OutlineParent);
+			this.PushGroupContext(new DocumentContext { Group = group });
+			group.SectionFooter.ClearRenderFields();
+			NestedElement outlineEntry = NestedElement.Create(group.OutlineLabel, group.Name, group.OutlineParent);
 			if (outlineEntry != null)
 			{
-				this.outlineTree.BeginEntry(outlineEntry, null);
+				this.outlineTree.PushElement(outlineEntry, null);
 			}
 			// Measured before any child renders; the entry's Kind and Offset are used after the
 			// children to move the cursor.
@@ -96,7 +95,7 @@ namespace C1.Win.FlexReport
 			{
 				if ((int)item.Section >= num || item.Section == SectionTypeEnum.Detail)
 				{
-					item.ClearValue();
+					item.ResetRunningSum();
 				}
 			}
 			// A footer entry only advances the cursor. A detail entry also lowers the body bottom
@@ -124,7 +123,7 @@ namespace C1.Win.FlexReport
 			this.scopeCollection.Depth--;
 			if (outlineEntry != null)
 			{
-				this.outlineTree.EndEntry();
+				this.outlineTree.PopElement();
 			}
 			this.PopGroupContext();
 			this.dataScopeManager.PopDataScope();
@@ -211,7 +210,7 @@ namespace C1.Win.FlexReport
 			this.columnLeft += this.Layout.Width * (this.labelIndex - 1);
 			// Keep-together state is left on only when no whole row was skipped.
 			this.isRendering = (num <= 0);
-			this.columnLayoutMode = SectionPhase.Columns;
+			this.columnLayoutMode = ColumnLayoutMode.Across;
 		}
 
 		/// <summary>
@@ -222,26 +221,26 @@ namespace C1.Win.FlexReport
 		{
 			try
 			{
-				this.deferredRenders = new List<RenderState>();
+				this.deferredRenders = new List<DeferredAction>();
 				this.BeginRun(context);
-				this.fragmentListA = new RecordTracker();
-				this.fragmentListB = new RecordTracker();
+				this.fragmentListA = new PageBreakList();
+				this.fragmentListB = new PageBreakList();
 				this.scopeCollection = new GroupList();
 				this.isPreparing = true;
 				// The report footer is prepared on the last record so its height is known before
 				// any page is laid out; the data is then rewound for the body.
 				this.MoveToLastRecord();
-				this.sectionCollection.Footer.Prepare(false, true);
+				this.sectionCollection.Footer.CalcSize(false, true);
 				this.MoveToFirstRecord();
 				this.StartNewPage(false);
-				this.columnLayoutMode = SectionPhase.Normal;
+				this.columnLayoutMode = ColumnLayoutMode.None;
 				// The result decides below whether the page header still has to be placed on this
 				// first page.
 				bool flag = this.ProcessSectionLayout(this.sectionCollection.Header);
-				if (this.reportPhase != ReportPhase.None)
+				if (this.reportPhase != DrawMode.None)
 				{
-					this.StartNewPage(this.reportPhase == ReportPhase.NewPage);
-					this.reportPhase = ReportPhase.None;
+					this.StartNewPage(this.reportPhase == DrawMode.Page);
+					this.reportPhase = DrawMode.None;
 				}
 				this.isPreparing = false;
 				bool flag2 = true;
@@ -253,7 +252,7 @@ namespace C1.Win.FlexReport
 					for (int i = 0; i < this.pageLayout.ColumnSets.Count; i++)
 					{
 						this.currentPage = this.pageLayout.ColumnSets[i];
-						this.sectionCollection.PageHeader.Prepare(false, true);
+						this.sectionCollection.PageHeader.CalcSize(false, true);
 						if (this.sectionCollection.PageHeader.Visible)
 						{
 							double renderHeight = this.sectionCollection.PageHeader.RenderHeight;
@@ -334,7 +333,7 @@ namespace C1.Win.FlexReport
 				this.OnEndPage(this.pageLayout.ColumnSets[this.pageLayout.ColumnSets.Count - 1].ColumnCount);
 				// Deferred renders run after all pages exist, including on abort, so the pages
 				// already produced are still completed.
-				foreach (RenderState deferredRender in this.deferredRenders)
+				foreach (DeferredAction deferredRender in this.deferredRenders)
 				{
 					deferredRender.Apply(this);
 				}
@@ -342,7 +341,7 @@ namespace C1.Win.FlexReport
 			}
 			catch (RenderAbortException)
 			{
-				foreach (RenderState deferredRender2 in this.deferredRenders)
+				foreach (DeferredAction deferredRender2 in this.deferredRenders)
 				{
 					deferredRender2.Apply(this);
 				}
@@ -351,7 +350,7 @@ namespace C1.Win.FlexReport
 			{
 				this.EndReportScripts();
 				this.EndRun();
-				this.reportPhase = ReportPhase.None;
+				this.reportPhase = DrawMode.None;
 				this.activeScope = null;
 				this.bookmarkIndex = -1;
 				this.pageLayout = null;
@@ -372,24 +371,24 @@ namespace C1.Win.FlexReport
 		/// render state. Also closes keep-together entries and tracks the first and last fragment
 		/// of the active group. Returns null when the section produced nothing.
 		/// </summary>
-		private RenderedSection CollectSection(Section section, ColumnState state)
+		private SectionBand CollectSection(Section section, ColumnState state)
 		{
-			RenderedSection rendered = this.BuildSectionLayout(section);
+			SectionBand rendered = this.BuildSectionLayout(section);
 			if (rendered != null)
 			{
 				this.RunPrintSectionScript(section);
-				section.SetRendered(rendered);
+				section.RenderSectionSetBorder(rendered);
 				// Column-mode sections are buffered until a full row of Layout.Columns exists,
 				// then emitted as one combined section. Level counts emitted entries, not buffered
 				// ones.
-				if (this.Layout.Columns > 1 && rendered.ColumnMode == SectionPhase.Columns)
+				if (this.Layout.Columns > 1 && rendered.Style == ColumnLayoutMode.Across)
 				{
 					state.Sections2.Add(rendered);
 					if (state.Sections2.Count >= this.Layout.Columns)
 					{
-						this.renderState.AddSection(ColumnBuilder.Build(state.Sections2, this.Layout.Width));
+						this.renderState.AddChildFragment(SectionLayoutItem.CreateFromRows(state.Sections2, this.Layout.Width));
 						state.Level++;
-						state.Sections2 = new ItemList<RenderedSection>();
+						state.Sections2 = new LayoutItemList<SectionBand>();
 					}
 				}
 				else
@@ -398,11 +397,11 @@ namespace C1.Win.FlexReport
 					// never reordered after it.
 					if (state.Sections2.Count > 0)
 					{
-						this.renderState.AddSection(ColumnBuilder.Build(state.Sections2, this.Layout.Width));
+						this.renderState.AddChildFragment(SectionLayoutItem.CreateFromRows(state.Sections2, this.Layout.Width));
 						state.Level++;
-						state.Sections2 = new ItemList<RenderedSection>();
+						state.Sections2 = new LayoutItemList<SectionBand>();
 					}
-					this.renderState.AddSection(rendered);
+					this.renderState.AddChildFragment(rendered);
 					state.Level++;
 				}
 				// Every open group node records the current level as its end, which the repeat
@@ -422,7 +421,7 @@ namespace C1.Win.FlexReport
 				{
 					if (entry.Section != null)
 					{
-						entry.Section.KeepTogetherCount = state.Level - entry.Index;
+						entry.Section.ContentHeight = state.Level - entry.Index;
 					}
 					state.Entries.RemoveAt(i);
 				}
@@ -434,7 +433,7 @@ namespace C1.Win.FlexReport
 			}
 			if (rendered != null)
 			{
-				SectionContext sectionContext = this.ActiveSectionContext;
+				DocumentContext sectionContext = this.ActiveSectionContext;
 				if (sectionContext != null && sectionContext.Group.ParentReport == this)
 				{
 					if (sectionContext.FirstFragment == null)
@@ -454,7 +453,7 @@ namespace C1.Win.FlexReport
 		private void CollectGroup(IExecutionContext context, GroupCollection groups, int groupIndex, GroupNode nextNode, bool nextNodeLast, ColumnState state)
 		{
 			Group group = groups[groupIndex];
-			group.FlushAutoOutlineLevel();
+			group.RefreshOutlineLabel();
 			KeepTogetherEnum keepTogether = group.KeepTogether;
 			if (keepTogether != KeepTogetherEnum.KeepWholeGroup)
 			{
@@ -470,19 +469,19 @@ namespace C1.Win.FlexReport
 				state.Entries.Add(new ColumnState.ForcePageEntry { Type = group.SectionFooter.Type });
 			}
 			state.Handler.SetBookmark(nextNode.List.GetFirstRecord());
-			RecordScope v = new RecordScope(group, group.Name, nextNode, state.Handler);
+			GroupDataScope v = new GroupDataScope(group, group.Name, nextNode, state.Handler);
 			this.dataScopeManager.PushDataScope(v);
-			this.PushGroupContext(new SectionContext { Group = group });
+			this.PushGroupContext(new DocumentContext { Group = group });
 			// Must pair with PopNode below; the popped carrier gives the level span used for
 			// repeat counts.
 			state.PushNode();
-			group.SectionFooter.FlushAutoOutlineLevel();
-			OutlineNode outlineEntry = OutlineNode.Create(group.OutlineLabel, group.Name, group.OutlineParent);
+			group.SectionFooter.ClearRenderFields();
+			NestedElement outlineEntry = NestedElement.Create(group.OutlineLabel, group.Name, group.OutlineParent);
 			if (outlineEntry != null)
 			{
-				this.OutlineWriter.BeginOutline(outlineEntry);
+				this.OutlineWriter.AddNestedElement(outlineEntry);
 			}
-			RenderedSection header = this.CollectSection(group.SectionHeader, state);
+			SectionBand header = this.CollectSection(group.SectionHeader, state);
 			if (groupIndex < groups.Count - 1)
 			{
 				GroupNodeList nodes = (GroupNodeList)nextNode.List;
@@ -502,27 +501,27 @@ namespace C1.Win.FlexReport
 			{
 				if ((int)item.Section >= num || item.Section == SectionTypeEnum.Detail)
 				{
-					item.ClearValue();
+					item.ResetRunningSum();
 				}
 			}
 			v.DataHandler.MoveLast();
-			RenderedSection footer = this.CollectSection(group.SectionFooter, state);
+			SectionBand footer = this.CollectSection(group.SectionFooter, state);
 			ColumnState.ColumnCarrier carrier = state.PopNode();
 			if (header != null && header.Repeat)
 			{
 				// A repeating header repeats over the sections after it in the group. If the group
 				// spans levels 4 through 10, the header repeats 10 - 4 - 1 = 5 times.
-				header.RepeatCount = carrier.Length - carrier.Start - 1;
+				header.ExtraWidth = carrier.Length - carrier.Start - 1;
 			}
 			if (footer != null && footer.Repeat)
 			{
 				// A negative or zero value here comes straight from the carrier levels; the footer
 				// count uses the reverse of the header difference.
-				footer.RepeatCount = carrier.Start - carrier.Length + 1;
+				footer.ExtraWidth = carrier.Start - carrier.Length + 1;
 			}
 			if (outlineEntry != null)
 			{
-				this.OutlineWriter.EndOutline();
+				this.OutlineWriter.ClearChildFragments();
 			}
 			this.PopGroupContext();
 			this.dataScopeManager.PopDataScope();
@@ -539,7 +538,7 @@ namespace C1.Win.FlexReport
 			int recordsPerPage = this.RecordsPerPage;
 			Section detail = this.sectionCollection.Detail;
 			dataHandler.MoveFirst();
-			RenderedSection lastSection = null;
+			SectionBand lastSection = null;
 			while (!dataHandler.EOF())
 			{
 				if (recordsPerPage > 0 && num == recordsPerPage)
@@ -659,13 +658,13 @@ namespace C1.Win.FlexReport
 				}
 				foreach (Group group in this.groupCollection)
 				{
-					group.BeginRendering();
+					group.UpdateOutlineLabel();
 				}
 				this.currentData.MoveFirst();
 				ColumnState state = new ColumnState
 				{
 					Handler = this.currentData,
-					Sections2 = new ItemList<RenderedSection>()
+					Sections2 = new LayoutItemList<SectionBand>()
 				};
 				this.CollectSection(this.sectionCollection.PageHeader, state);
 				this.CollectSection(this.sectionCollection.Header, state);
@@ -690,7 +689,7 @@ namespace C1.Win.FlexReport
 				// Flushes a final partial row of column sections.
 				if (state.Sections2.Count > 0)
 				{
-					this.renderState.AddSection(ColumnBuilder.Build(state.Sections2, this.Layout.Width));
+					this.renderState.AddChildFragment(SectionLayoutItem.CreateFromRows(state.Sections2, this.Layout.Width));
 				}
 			}
 			finally
@@ -706,7 +705,7 @@ namespace C1.Win.FlexReport
 				}
 				foreach (Group group2 in this.groupCollection)
 				{
-					group2.EndRendering();
+					group2.ReleaseOutlineLabel();
 				}
 				this.graphicsHolder = null;
 				this.textMeasurementContext = null;
@@ -716,17 +715,17 @@ namespace C1.Win.FlexReport
 			}
 		}
 
-		internal void AddDeferredRender(RenderState deferredRender)
+		internal void AddDeferredRender(DeferredAction deferredRender)
 		{
 			this.deferredRenders.Add(deferredRender);
 		}
 
-		internal FieldRender CreateErrorElement(FieldBase field, string caption, Exception exception)
+		internal FormattedValueRenderObject CreateErrorElement(FieldBase field, string caption, Exception exception)
 		{
 			return this.CreateErrorParagraph(field, caption, exception.Message);
 		}
 
-		internal FieldRender CreateErrorParagraph(FieldBase field, string caption, string message)
+		internal FormattedValueRenderObject CreateErrorParagraph(FieldBase field, string caption, string message)
 		{
 			// Error styles are created lazily on the root report and shared by subreports, so all
 			// error text looks the same.
@@ -751,9 +750,9 @@ namespace C1.Win.FlexReport
 			text.Text = message;
 			text.Style.Parents = this.errorStyle;
 			paragraph.Content.Add(text);
-			return new FieldRender(field)
+			return new FormattedValueRenderObject(field)
 			{
-				RenderObject = paragraph,
+				Render = paragraph,
 				Fragment = new RenderParagraphFragment(paragraph)
 			};
 		}
@@ -774,7 +773,7 @@ namespace C1.Win.FlexReport
 			}
 		}
 
-		internal SectionContext ActiveSectionContext
+		internal DocumentContext ActiveSectionContext
 		{
 			get
 			{
@@ -846,7 +845,7 @@ namespace C1.Win.FlexReport
 			}
 		}
 
-		internal ReportRenderer OutlineWriter
+		internal IFieldRenderHost OutlineWriter
 		{
 			get
 			{
@@ -883,11 +882,11 @@ namespace C1.Win.FlexReport
 		internal static bool IsLicensed()
 		{
 			// Computed once per process and cached in a static.
-			if (!BraneLia.defaultRightToLeft.HasValue)
+			if (!BraneLia.licensedCache.HasValue)
 			{
-				BraneLia.defaultRightToLeft = new bool?(BraneLia.IsDesignLicensed());
+				BraneLia.licensedCache = new bool?(BraneLia.IsDesignLicensed());
 			}
-			return BraneLia.defaultRightToLeft.Value;
+			return BraneLia.licensedCache.Value;
 		}
 
 		/// <summary>
@@ -909,7 +908,7 @@ namespace C1.Win.FlexReport
 			{
 				FormatVersion = formatVersion,
 				ReportNodes = reportNodes,
-				SubreportResolver = resolver,
+				Resolver = resolver,
 				BasePath = basePath
 			}.Deserialize(content, this);
 		}
@@ -1153,14 +1152,14 @@ namespace C1.Win.FlexReport
 			this.scriptEngine = new C1.Win.FlexReport.ScriptEngine.ScriptEngine();
 			this.dataScopeManager = new ScriptExecutor(this);
 			this.lockObject = new object();
-			this.fields = new FieldCollection2(this);
+			this.fields = new ReportFieldCollection(this);
 			this.sectionCollection = new SectionCollection(this);
 			this.groupCollection = new GroupCollection(this);
 			this.dataSourceCollection = new DataSourceCollection(this);
 			this.dataSourceCollection.Items.Add(new DataSource
 			{
 				ParentReport = this,
-				SourceName = "Main"
+				Name = "Main"
 			});
 			// The report's main data source name must match the entry added above.
 			this.dataFilePath = "Main";
@@ -1177,7 +1176,7 @@ namespace C1.Win.FlexReport
 			this.doEvents = true;
 			this.exposeScriptObjects = false;
 			this.allowEvents = true;
-			this.sectionCollection.UpdateGroupCount(this.groupCollection.Count);
+			this.sectionCollection.AddGroupSections(this.groupCollection.Count);
 		}
 
 		[EditorBrowsable(EditorBrowsableState.Never)]

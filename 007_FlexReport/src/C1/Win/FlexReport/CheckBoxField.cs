@@ -54,7 +54,7 @@ namespace C1.Win.FlexReport {
 		#region PropsTable
 
 		// Serialization table
-		private class PropertyTable : TextFieldPropsTable<CheckBoxField> {
+		private class PropertyTable : TextFieldProps<CheckBoxField> {
 			// properties
 			const string PROP_VALUE = "Value";
 			const string PROP_THREESTATE = "ThreeState";
@@ -129,7 +129,7 @@ namespace C1.Win.FlexReport {
 			public byte[] FontData;
 			public System.Drawing.Font TextFont;
 
-			public override void Apply(C1.Win.Document.Style style) {
+			public override void SetAttributesInto(C1.Win.Document.Style style) {
 				AlignHorzEnum horz;
 				AlignVertEnum vert;
 				Utils.FieldAlignEnumToDocAlign(Align, null, out horz, out vert);
@@ -141,7 +141,7 @@ namespace C1.Win.FlexReport {
 				style.WritingMode = WritingMode;
 				style.TextFitMode = TextFitMode;
 				style.ForeColor = ForeColor;
-				ApplyFont(TextFont, style, FontData);
+				SetMainAttributesInto(TextFont, style, FontData);
 			}
 
 			public override bool Equals(object obj) {
@@ -168,7 +168,7 @@ namespace C1.Win.FlexReport {
 			public byte[] FontData;
 			public System.Drawing.Font TextFont;
 
-			public override void Apply(C1.Win.Document.Style style) {
+			public override void SetAttributesInto(C1.Win.Document.Style style) {
 				// Any alignment not listed below falls back to left and top.
 				AlignHorzEnum horz = AlignHorzEnum.Left;
 				AlignVertEnum vert = AlignVertEnum.Top;
@@ -213,7 +213,7 @@ namespace C1.Win.FlexReport {
 				style.TextAlignHorz = horz;
 				style.TextAlignVert = vert;
 				style.ForeColor = ForeColor;
-				ApplyFont(TextFont, style, FontData);
+				SetMainAttributesInto(TextFont, style, FontData);
 			}
 
 			public override bool Equals(object obj) {
@@ -235,7 +235,7 @@ namespace C1.Win.FlexReport {
 		private class ImageStyleOverride : StyleApplier {
 			public PictureAlignEnum CheckAlign3;
 
-			public override void Apply(C1.Win.Document.Style style) {
+			public override void SetAttributesInto(C1.Win.Document.Style style) {
 				// The image is clipped, never scaled, so the measured size must match the drawn
 				// size.
 				ImageAlign align = Utils.PicturePropsToImageAlign(PictureScaleEnum.Clip, CheckAlign3);
@@ -284,9 +284,9 @@ namespace C1.Win.FlexReport {
 		/// Initializes a new instance of the <see cref="CheckBoxField"/>.
 		/// </summary>
 		public CheckBoxField() {
-			_Value = new ScriptObjectValue() { Owner = this };
+			_Value = new ScriptObjectValue() { Host = this };
 			_ThreeState = c_defThreeState;
-			_Text = new ScriptStringValue() { Owner = this };
+			_Text = new ScriptStringValue() { Host = this };
 			_CheckMark = new CheckMark(this);
 			_CheckAlign = c_defCheckAlign;
 		}
@@ -303,7 +303,7 @@ namespace C1.Win.FlexReport {
 		public ScriptObjectValue Value {
 			get { return _Value; }
 			set {
-				if (_Value.Assign(value))
+				if (_Value.TryAssign(value))
 					OnPropertyChanged();
 			}
 		}
@@ -317,7 +317,7 @@ namespace C1.Win.FlexReport {
 		public ScriptStringValue Text {
 			get { return _Text; }
 			set {
-				if (_Text.Assign(value))
+				if (_Text.TryAssign(value))
 					OnPropertyChanged();
 			}
 		}
@@ -395,7 +395,7 @@ namespace C1.Win.FlexReport {
 			get {
 				int res = Unchecked;
 				double d;
-				if (ParentReport.ValueConverter.TryToDbl(Value.Value, false, out d))
+				if (ParentReport.ScopeStack.TryToDbl(Value.Value, false, out d))
 					res = (d != 0) ? Checked : Unchecked;
 				else
 					res = _ThreeState ? CHECKSTATE_INDETERMINATE : Unchecked;
@@ -500,6 +500,13 @@ namespace C1.Win.FlexReport {
 
 		// Internal Methods (22)
 
+		/// <summary>
+		/// Creates an empty check box field (used when copying).
+		/// </summary>
+		protected internal override ReportObject CreateSame() {
+			return new CheckBoxField();
+		}
+
 		internal override IC1PropsTable GetPropsTable() {
 			return _Props;
 		}
@@ -513,10 +520,10 @@ namespace C1.Win.FlexReport {
 		private void MeasureAuto(double? width, double? height, out double w, out double h) {
 			Size textSize = DocUtils.ZeroSize;
 			Size chmarkSize = DocUtils.ZeroSize;
-			IC1TextMeasurementContext ctx = ParentReport.MeasurementContext;
+			IC1TextMeasurementContext ctx = ParentReport.TextMeasurement;
 			// The size is measured for the current check state, so a custom image or symbol that
 			// differs by state can change the field size.
-			GetCheckMarkSize(ctx, CheckState, width, height, ParentReport.RenderDocument.Dictionary, ref chmarkSize);
+			GetCheckMarkSize(ctx, CheckState, width, height, ParentReport.InternalDocument.Dictionary, ref chmarkSize);
 			MeasureText(ctx, width, height,
 				ref textSize, this.TextAngle, LineSpacing);
 			Size fsize = DocUtils.ZeroSize;
@@ -602,15 +609,16 @@ namespace C1.Win.FlexReport {
 
 		private FormattedValueRenderObject RenderSymbol(AreaLayoutItem rd) {
 			var rvf = new FormattedValueRenderObject(this);
-			rvf.Value = new RenderValue();
-			rvf.ValueFragment = new RenderValueFragment((RenderValue)rvf.Value);
-			rd.Area.ChildObjects.Add(rvf.Value);
-			rd.AreaFragment.ChildFragments.Add(rvf.ValueFragment);
+			RenderValue renderValue = new RenderValue();
+			rvf.RenderTextOrigin = renderValue;
+			rvf.FragmentDefaultMode = new RenderValueFragment(renderValue);
+			rd.Area.ChildObjects.Add(renderValue);
+			rd.AreaFragment.ChildFragments.Add(rvf.FragmentDefaultMode);
 			// The style is built and registered only once per binder. Later renders reuse its
 			// Parents until ResetSymbolStyle or InvalidateLayout releases it. The symbol and image
 			// paths share _CheckMarkStyle, so the binder has to be released when the mark style
 			// changes.
-			if (_CheckMarkStyle.Parents == null)
+			if (_CheckMarkStyle.Style == null)
 			{
 				var s = new SymbolStyleOverride();
 				s.CheckAlign2 = CheckAlign;
@@ -618,43 +626,44 @@ namespace C1.Win.FlexReport {
 				s.TextFont = this.CheckMark.Font.Font;
 				// The font family clone is made before FontData is read, since the clone may
 				// supply that data.
-				ParentReport?.EnsureDesignerFontFamilyClone(this.CheckMark.Font, GetText());
+				ParentReport?.ApplyFontToHolder(this.CheckMark.Font, GetText());
 				s.FontData = this.CheckMark.Font.FontData?.Data;
-				_CheckMarkStyle.Register(s);
+				_CheckMarkStyle.SetRelevantStyle(s);
 			}
-			rvf.Value.Style.Parents = _CheckMarkStyle.Parents;
+			renderValue.Style.Parents = _CheckMarkStyle.Style;
 			rvf.VerticalSplit = SplitBehavior.Never;
 			rvf.HorizontalSplit = SplitBehavior.Never;
 			string text = GetCheckMarkSymbol(CheckState);
-			((RenderValue)rvf.Value).SetValue(null, text, String.Empty);
+			renderValue.SetValue(null, text, String.Empty);
 			return rvf;
 		}
 
 		private FormattedValueRenderObject RenderText(AreaLayoutItem rd) {
 			var rvf = new FormattedValueRenderObject(this);
-			rvf.Value = new RenderValue();
-			rvf.ValueFragment = new RenderValueFragment((RenderValue)rvf.Value);
-			rd.Area.ChildObjects.Add(rvf.Value);
-			rd.AreaFragment.ChildFragments.Add(rvf.ValueFragment);
-			if (_Style.Parents == null)
+			RenderValue renderValue = new RenderValue();
+			rvf.RenderTextOrigin = renderValue;
+			rvf.FragmentDefaultMode = new RenderValueFragment(renderValue);
+			rd.Area.ChildObjects.Add(renderValue);
+			rd.AreaFragment.ChildFragments.Add(rvf.FragmentDefaultMode);
+			if (_Style.Style == null)
 			{
 				var s = new TextStyleOverride();
 				s.Align = Align;
 				s.ForeColor = ForeColor;
 				s.TextFont = Font.Font;
-				ParentReport?.EnsureDesignerFontFamilyClone(Font, GetText());
+				ParentReport?.ApplyFontToHolder(Font, GetText());
 				s.FontData = Font.FontData?.Data;
 				s.TextAngle = TextAngle;
 				s.LineSpacing = LineSpacing;
 				s.WordWrap = WordWrap;
 				s.WritingMode = WritingMode;
 				s.TextFitMode = TextFitMode;
-				_Style.Register(s);
+				_Style.SetRelevantStyle(s);
 			}
-			rvf.Value.Style.Parents = _Style.Parents;
+			renderValue.Style.Parents = _Style.Style;
 			rvf.VerticalSplit = SplitBehavior.Never;
 			rvf.HorizontalSplit = SplitBehavior.Never;
-			((RenderValue)rvf.Value).SetValue(null, Text.Value, String.Empty);
+			renderValue.SetValue(null, Text.Value, String.Empty);
 			return rvf;
 		}
 
@@ -666,25 +675,25 @@ namespace C1.Win.FlexReport {
 			rd.AreaFragment.ChildFragments.Add(raf.ImageFragment);
 			raf.VerticalSplit = SplitBehavior.Never;
 			raf.HorizontalSplit = SplitBehavior.Never;
-			if (_CheckMarkStyle.Parents == null)
+			if (_CheckMarkStyle.Style == null)
 			{
 				var s = new ImageStyleOverride();
 				s.CheckAlign3 = CheckAlign;
-				_CheckMarkStyle.Register(s);
+				_CheckMarkStyle.SetRelevantStyle(s);
 			}
-			raf.Image.Style.Parents = _CheckMarkStyle.Parents;
+			raf.Image.Style.Parents = _CheckMarkStyle.Style;
 			
-			var res = GetCheckMarkImage(CheckState, ParentReport.RenderDocument.Dictionary);
+			var res = GetCheckMarkImage(CheckState, ParentReport.InternalDocument.Dictionary);
 			if (res != null) {
 				// The image may be missing from this dictionary even when it is cached, for
 				// example after a new render document. For that reason it is added here by name,
 				// and only if absent.
-				if (ParentReport.RenderDocument.Dictionary[res.ImageName] == null)
-					ParentReport.RenderDocument.Dictionary.Add(new DictionaryImage(res.ImageName, res.Image));
+				if (ParentReport.InternalDocument.Dictionary[res.ImageName] == null)
+					ParentReport.InternalDocument.Dictionary.Add(new DictionaryImage(res.ImageName, res.Image));
 				raf.Image.ImageName = res.ImageName;
 			}
 			// This is replaced by the caller with the mark rectangle inside the area.
-			raf.Bounds = _FieldRect;
+			raf.Bounds = RenderBounds;
 			return raf;
 		}
 
@@ -715,7 +724,7 @@ namespace C1.Win.FlexReport {
 		public ResImage GetCheckMarkImage(ResImage standardImage, PictureHolder customImagePictureHolder, Document.Dictionary dictionary,
 			ref ResImage image) {
 			// The result is cached in the field passed by reference. Later calls return it until
-			// one of the Reset*Image methods or ClearCaches clears it. If the style is neither
+			// one of the Reset*Image methods or OnEndRun clears it. If the style is neither
 			// Standard nor a CustomImage with a holder, null is returned and nothing is cached.
 			if (image == null) {
 				if (_CheckMark.Style == CheckMarkStyle.Standard) {
@@ -728,7 +737,7 @@ namespace C1.Win.FlexReport {
 				else if (_CheckMark.Style == CheckMarkStyle.CustomImage && customImagePictureHolder != null)
 				{
 					// The custom image has to be loaded before its Image and Name are read.
-					customImagePictureHolder.EnsureImage(ParentReport, dictionary);
+					customImagePictureHolder.Resolve(ParentReport, dictionary);
 					image = new ResImage {
 						ImageName = customImagePictureHolder.Name,
 						Image = new C1Image(customImagePictureHolder.Image),
@@ -752,27 +761,27 @@ namespace C1.Win.FlexReport {
 			return rimg;
 		}
 
-		internal override void InitializeStyles()
+		internal override void OnBeginRun()
 		{
-			base.InitializeStyles();
-			_CheckMarkStyle = new StyleBinder(this.ParentReport.RenderDocument.Style.Children);
-			_Style = new StyleBinder(this.ParentReport.RenderDocument.Style.Children);
+			base.OnBeginRun();
+			_CheckMarkStyle = new StyleBinder(this.ParentReport.InternalDocument.Style.Children);
+			_Style = new StyleBinder(this.ParentReport.InternalDocument.Style.Children);
 		}
 
 		/// <summary>
 		/// The style binders are dropped together with the image caches, so the next render
-		/// rebuilds them against the new document through InitializeStyles.
+		/// rebuilds them against the new document through OnBeginRun.
 		/// </summary>
-		internal override void ClearCaches() {
-			base.ClearCaches();
+		internal override void OnEndRun() {
+			base.OnEndRun();
 			_CheckMarkStyle = null;
 			_Style = null;
 			_CheckMark.LoadImages();
 			_CheckedImage = null;
 			_UncheckedImage = null;
 			_IndeterminateImage = null;
-			_Text.ResetState();
-			_Value.ResetState();
+			_Text.Invalidate();
+			_Value.Invalidate();
 		}
 
 		/// <summary>
@@ -783,7 +792,7 @@ namespace C1.Win.FlexReport {
 			base.InvalidateLayout();
 			ResetSymbolStyle();
 			if (_Style != null)
-				_Style.Release();
+				_Style.NullRelevantStyle();
 		}
 
 		internal void ResetCheckedImage() {
@@ -800,7 +809,7 @@ namespace C1.Win.FlexReport {
 
 		internal void ResetSymbolStyle() {
 			if (_CheckMarkStyle != null)
-				_CheckMarkStyle.Release();
+				_CheckMarkStyle.NullRelevantStyle();
 		}
 
 		/// <summary>
@@ -823,7 +832,7 @@ namespace C1.Win.FlexReport {
 			ssp.MarginRight = MarginRight;
 			ssp.MarginBottom = MarginBottom;
 			ssp.ActualRightToLeft = ActualRightToLeft;
-			_StyStub.Register(ssp);
+			StyleCache.SetRelevantStyle(ssp);
 		}
 
 		/// <summary>
@@ -841,17 +850,17 @@ namespace C1.Win.FlexReport {
 			ard.VerticalSplit = SplitBehavior.Never;
 			ard.HorizontalSplit = SplitBehavior.Never;
 			// set style
-			if (_StyStub.Parents == null)
+			if (StyleCache.Style == null)
 				SetStyleProps();
-			ard.Area.Style.Parents = _StyStub.Parents;
-			ard.Bounds = _FieldRect;
+			ard.Area.Style.Parents = StyleCache.Style;
+			ard.Bounds = RenderBounds;
 
 			Size chmarkSize = DocUtils.ZeroSize;
 			// The mark is measured at natural size here, and GetBounds clips it to the inner area.
-			GetCheckMarkSize(ParentReport.MeasurementContext, CheckState, null, null, ParentReport.RenderDocument.Dictionary, ref chmarkSize);
+			GetCheckMarkSize(ParentReport.TextMeasurement, CheckState, null, null, ParentReport.InternalDocument.Dictionary, ref chmarkSize);
 			Rect chmarkBounds = new Rect();
 			Rect textBounds = new Rect();
-			Rect bounds = _FieldRect;
+			Rect bounds = RenderBounds;
 			bounds.Inflate(-Border.Left.ActualWidth / 2 - MarginLeft, -Border.Top.ActualWidth / 2 - MarginTop,
 				-Border.Right.ActualWidth / 2 - MarginRight, -Border.Bottom.ActualWidth / 2 - MarginBottom);
 			GetBounds(chmarkSize, new Rect(0, 0, bounds.Width, bounds.Height), c_Spacing, ref chmarkBounds, ref textBounds);
@@ -867,20 +876,20 @@ namespace C1.Win.FlexReport {
 
 		internal override void ApplyRenderStyle(FieldLayoutItem rd) {
 			// set style properties
-			if (_StyStub.Parents == null) {
+			if (StyleCache.Style == null) {
 				SetStyleProps();
-				rd.Render.Style.Parents = _StyStub.Parents;
+				rd.Render.Style.Parents = StyleCache.Style;
 			}
 		}
 
 		/// <summary>
-		/// Custom images are unloaded after each render and reloaded by EnsureImage or LoadImages
+		/// Custom images are unloaded after each render and reloaded by Resolve or LoadImages
 		/// when needed.
 		/// </summary>
 		internal override void ResetScriptValues() {
 			base.ResetScriptValues();
-			_Text.ResetRenderState();
-			_Value.ResetRenderState();
+			_Text.MarkStale();
+			_Value.MarkStale();
 			_CheckMark.UnloadImages();
 		}
 
@@ -896,7 +905,7 @@ namespace C1.Win.FlexReport {
 			return w;
 		}
 
-		internal override void GetPreferredSize(out double width, out double height) {
+		internal override void GetAutoSize(out double width, out double height) {
 			MeasureAuto(null, null, out width, out height);
 		}
 		/// <summary>

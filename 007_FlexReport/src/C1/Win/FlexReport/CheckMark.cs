@@ -240,7 +240,7 @@ namespace C1.Win.FlexReport
                 // The early return is taken when the new value matches the current holder, which
                 // avoids rebuilding the holder and raising a change notification for a no-op
                 // assignment.
-                if (PictureHolder.g(this._checkedImage, value))
+                if (PictureHolder.AreSame(this._checkedImage, value))
                     return;
 
                 // The image is resolved against the report's base path, so a relative file name is
@@ -266,7 +266,7 @@ namespace C1.Win.FlexReport
             }
             set
             {
-                if (PictureHolder.g(this._uncheckedImage, value))
+                if (PictureHolder.AreSame(this._uncheckedImage, value))
                     return;
 
                 this._uncheckedImage = PictureHolder.FromObject(value, BraneLia.GetActualBasePath(this._field.ParentReport));
@@ -288,7 +288,7 @@ namespace C1.Win.FlexReport
             }
             set
             {
-                if (PictureHolder.g(this._indeterminateImage, value))
+                if (PictureHolder.AreSame(this._indeterminateImage, value))
                     return;
 
                 this._indeterminateImage = PictureHolder.FromObject(value, BraneLia.GetActualBasePath(this._field.ParentReport));
@@ -314,7 +314,7 @@ namespace C1.Win.FlexReport
                 // replacing it, so the Font getter always returns the same DefaultFontHolder
                 // instance. The early return is taken when the copy reports no change, so no cache
                 // reset or notification happens then.
-                if (!this._font.f(value))
+                if (!this._font.Assign(value))
                     return;
 
                 // A new font changes how the symbols are drawn, so the field's symbol style is
@@ -340,10 +340,10 @@ namespace C1.Win.FlexReport
             this._indeterminateSymbol = source._indeterminateSymbol;
             // Images and the font are copied through their holders' own assignment helpers rather
             // than by assigning references, so this instance keeps its own font holder object.
-            PictureHolder.f(ref this._checkedImage, source._checkedImage);
-            PictureHolder.f(ref this._uncheckedImage, source._uncheckedImage);
-            PictureHolder.f(ref this._indeterminateImage, source._indeterminateImage);
-            this._font.f(source._font);
+            PictureHolder.Assign(ref this._checkedImage, source._checkedImage);
+            PictureHolder.Assign(ref this._uncheckedImage, source._uncheckedImage);
+            PictureHolder.Assign(ref this._indeterminateImage, source._indeterminateImage);
+            this._font.Assign(source._font);
         }
 
         /// <summary>
@@ -352,12 +352,12 @@ namespace C1.Win.FlexReport
         internal void LoadImages()
         {
             if (this._checkedImage != null)
-                this._checkedImage.b();
+                this._checkedImage.LoadImage();
             if (this._uncheckedImage != null)
-                this._uncheckedImage.b();
+                this._uncheckedImage.LoadImage();
             if (this._indeterminateImage == null)
                 return;
-            this._indeterminateImage.b();
+            this._indeterminateImage.LoadImage();
         }
 
         /// <summary>
@@ -366,12 +366,12 @@ namespace C1.Win.FlexReport
         internal void UnloadImages()
         {
             if (this._checkedImage != null)
-                this._checkedImage.c();
+                this._checkedImage.UnloadImage();
             if (this._uncheckedImage != null)
-                this._uncheckedImage.c();
+                this._uncheckedImage.UnloadImage();
             if (this._indeterminateImage == null)
                 return;
-            this._indeterminateImage.c();
+            this._indeterminateImage.UnloadImage();
         }
 
         /// <summary>
@@ -444,8 +444,8 @@ namespace C1.Win.FlexReport
                     // The font is written only when it differs from the default font, which keeps
                     // unchanged definitions small.
                     if (o.ShouldSerializeFont())
-                        FontSerializer.c(w, CheckMark.PropsTable2.FontName, o._font);
-                }), (C1PropsTable<CheckMark>.ReadDelegate)((r, o) => FontSerializer.d(r, o._font)));
+                        FontSerializer.Write(w, CheckMark.PropsTable2.FontName, o._font);
+                }), (C1PropsTable<CheckMark>.ReadDelegate)((r, o) => FontSerializer.Read(r, o._font)));
             }
         }
 
@@ -462,7 +462,7 @@ namespace C1.Win.FlexReport
             {
             }
 
-            internal override Font k()
+            internal override Font GetDefaultFont()
             {
                 return DefaultFontHolder.DefaultFont;
             }

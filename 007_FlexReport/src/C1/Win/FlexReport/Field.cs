@@ -73,7 +73,7 @@ namespace C1.Win.FlexReport
             SetFlag(CalculatedFlag, false);
             SetFlag(RtfFlag, false);
             foreColor = DefaultForeColor;
-            font = new FontHolder(null);
+            font = new FontHolder((FontHolder)null);
             font.PropertyChanged += OnFontPropertyChanged;
         }
 
@@ -113,6 +113,14 @@ namespace C1.Win.FlexReport
             return PropsTable;
         }
 
+        /// <summary>
+        /// Creates an empty field of the same kind (used when copying).
+        /// </summary>
+        protected internal override ReportObject CreateSame()
+        {
+            return (ReportObject)System.Activator.CreateInstance(GetType());
+        }
+
         private void WriteCustomProperties(C1WriterBase writer)
         {
             // Only subclasses write custom properties. A plain Field has nothing extra to save.
@@ -122,7 +130,7 @@ namespace C1.Win.FlexReport
             if (xmlWriter == null)
                 return;
             xmlWriter.XmlWriter.WriteStartElement("CustomProperties");
-            BraneLia.SaveObjectProperties(this, xmlWriter.XmlWriter);
+            BraneLia.WritePropertiesToXml(this, xmlWriter.XmlWriter);
             Save(xmlWriter.XmlWriter);
             xmlWriter.XmlWriter.WriteEndElement();
         }
@@ -137,7 +145,7 @@ namespace C1.Win.FlexReport
             XmlNodeWrapperBase element = xmlReader.CurrentXmlElement;
             if (element == null)
                 return;
-            BraneLia.LoadObjectProperties(this, element);
+            BraneLia.ReadPropertiesFromXml(this, element);
             XmlNodeWrapper wrapper = element as XmlNodeWrapper;
             if (wrapper == null)
                 return;
@@ -181,11 +189,11 @@ namespace C1.Win.FlexReport
         private void CreateBarCodeStyle()
         {
             BarCodeField.BarCodeRenderState style = new BarCodeField.BarCodeRenderState();
-            InitStyle(style);
+            ApplyStyle(style);
             style.Alignment = PictureAlign;
             style.RenderFont = Font.Font;
             style.TextColor = ForeColor;
-            StyleCache.Set(style);
+            StyleCache.SetRelevantStyle(style);
         }
 
         private BarCodeLayoutItem CreateBarCodeItem(SubSectionLayout section)
@@ -195,9 +203,9 @@ namespace C1.Win.FlexReport
             item.BarCodeFragment = new RenderBarCodeFragment(item.BarCode);
             section.Area.ChildObjects.Add(item.BarCode);
             section.AreaFragment.ChildFragments.Add(item.BarCodeFragment);
-            if (StyleCache.Current == null)
+            if (StyleCache.Style == null)
                 CreateBarCodeStyle();
-            item.BarCode.Style.Parents = StyleCache.Current;
+            item.BarCode.Style.Parents = StyleCache.Style;
             item.VerticalSplit = SplitHorzBehavior;
             item.HorizontalSplit = SplitBehavior.Never;
             return item;
@@ -205,10 +213,10 @@ namespace C1.Win.FlexReport
 
         private void UpdateBarCodeItem(BarCodeLayoutItem item)
         {
-            if (StyleCache.Current == null)
+            if (StyleCache.Style == null)
             {
                 CreateBarCodeStyle();
-                item.BarCode.Style.Parents = StyleCache.Current;
+                item.BarCode.Style.Parents = StyleCache.Style;
             }
             item.BarCode.Text = FormatValue(Value);
             item.BarCode.BarCodeType = BarCode;
@@ -218,8 +226,8 @@ namespace C1.Win.FlexReport
         private void CreateValueStyle(ValueLayoutItem item)
         {
             FieldBase.RenderStateBase style = new FieldBase.RenderStateBase();
-            InitStyle(style);
-            StyleCache.Set(style);
+            ApplyStyle(style);
+            StyleCache.SetRelevantStyle(style);
         }
 
         private ValueLayoutItem CreateValueItem(SubSectionLayout section)
@@ -237,10 +245,10 @@ namespace C1.Win.FlexReport
 
         private void UpdateValueItem(ValueLayoutItem item)
         {
-            if (StyleCache.Current == null)
+            if (StyleCache.Style == null)
             {
                 CreateValueStyle(item);
-                item.Value.Style.Parents = StyleCache.Current;
+                item.Value.Style.Parents = StyleCache.Style;
             }
         }
 
@@ -258,9 +266,9 @@ namespace C1.Win.FlexReport
             {
                 lastHorzAlign = horzAlign;
                 lastVertAlign = vertAlign;
-                StyleCache.Reset();
+                StyleCache.NullRelevantStyle();
             }
-            if (StyleCache.Current == null)
+            if (StyleCache.Style == null)
             {
                 System.Drawing.Font sysFont = Font.Font;
                 TextStyleBase style;
@@ -279,7 +287,7 @@ namespace C1.Win.FlexReport
                     extendedStyle.wordWrap = WordWrap;
                     style = extendedStyle;
                 }
-                InitStyle(style);
+                ApplyStyle(style);
                 style.horzAlign = horzAlign;
                 style.vertAlign = vertAlign;
                 style.foreColor = ForeColor;
@@ -288,27 +296,27 @@ namespace C1.Win.FlexReport
                 style.gdiCharSet = sysFont.GdiCharSet;
                 style.textAngle = TextAngle;
                 style.writingMode = WritingMode;
-                StyleCache.Set(style);
+                StyleCache.SetRelevantStyle(style);
                 // A freshly built style is always attached, whatever assignParents says.
-                item.Value.Style.Parents = StyleCache.Current;
+                item.RenderTextOrigin.Style.Parents = StyleCache.Style;
                 return;
             }
             if (assignParents)
-                item.Value.Style.Parents = StyleCache.Current;
+                item.RenderTextOrigin.Style.Parents = StyleCache.Style;
         }
 
         private FormattedValueRenderObject CreateTextItem(SubSectionLayout section, object fieldValue, string displayText, bool isCheckBox)
         {
             FormattedValueRenderObject item = new FormattedValueRenderObject(this);
             RenderValue renderValue = new RenderValue();
-            item.Value = renderValue;
-            item.ValueFragment = new RenderValueFragment(renderValue);
-            section.Area.ChildObjects.Add(item.Value);
-            section.AreaFragment.ChildFragments.Add(item.ValueFragment);
+            item.RenderTextOrigin = renderValue;
+            item.FragmentDefaultMode = new RenderValueFragment(renderValue);
+            section.Area.ChildObjects.Add(renderValue);
+            section.AreaFragment.ChildFragments.Add(item.FragmentDefaultMode);
             item.VerticalSplit = SplitHorzBehavior;
             item.HorizontalSplit = SplitVertBehavior;
-            item.ApplyAutoWidth(Align, ActualAutoWidth, WritingMode);
-            item.ApplyAutoHeight(Align, ActualAutoHeight, WritingMode);
+            item.SetVerticalLines2(Align, ActualAutoWidth, WritingMode);
+            item.SetVerticalLines1(Align, ActualAutoHeight, WritingMode);
             renderValue.SetValue(fieldValue, displayText, Format);
             UpdateTextStyle(item, fieldValue, true, isCheckBox);
             return item;
@@ -318,15 +326,15 @@ namespace C1.Win.FlexReport
         {
             object fieldValue = Value;
             string displayText = FormatValue(fieldValue);
-            ((RenderValue)item.Value).SetValue(fieldValue, displayText, Format);
+            ((RenderValue)item.RenderTextOrigin).SetValue(fieldValue, displayText, Format);
             UpdateTextStyle(item, fieldValue, false, checkBox != CheckBoxEnum.NoCheckBox);
         }
 
         private void CreateRtfStyle()
         {
             FieldBase.RenderStateBase style = new FieldBase.RenderStateBase();
-            InitStyle(style);
-            StyleCache.Set(style);
+            ApplyStyle(style);
+            StyleCache.SetRelevantStyle(style);
         }
 
         private RtfLayoutItem CreateRtfItem(SubSectionLayout section, string rtfText)
@@ -336,9 +344,9 @@ namespace C1.Win.FlexReport
             item.RtfFragment = new RenderRtfFragment(item.Rtf);
             section.Area.ChildObjects.Add(item.Rtf);
             section.AreaFragment.ChildFragments.Add(item.RtfFragment);
-            if (StyleCache.Current == null)
+            if (StyleCache.Style == null)
                 CreateRtfStyle();
-            item.Rtf.Style.Parents = StyleCache.Current;
+            item.Rtf.Style.Parents = StyleCache.Style;
             item.VerticalSplit = SplitHorzBehavior;
             item.HorizontalSplit = SplitVertBehavior;
             item.Rtf.Rtf = RtfField.GetRichTextString(rtfText, Font.Font, ForeColor, Align);
@@ -347,10 +355,10 @@ namespace C1.Win.FlexReport
 
         private void UpdateRtfItem(RtfLayoutItem item)
         {
-            if (StyleCache.Current == null)
+            if (StyleCache.Style == null)
             {
                 CreateRtfStyle();
-                item.Rtf.Style.Parents = StyleCache.Current;
+                item.Rtf.Style.Parents = StyleCache.Style;
             }
         }
 
@@ -359,8 +367,8 @@ namespace C1.Win.FlexReport
             ImageField.ImageStyle style = new ImageField.ImageStyle();
             style.pictureAlign = PictureAlign;
             style.pictureScale = PictureScale;
-            InitStyle(style);
-            StyleCache.Set(style);
+            ApplyStyle(style);
+            StyleCache.SetRelevantStyle(style);
         }
 
         /// <summary>
@@ -374,9 +382,9 @@ namespace C1.Win.FlexReport
             item.ImageFragment = new RenderImageFragment(item.Image);
             section.Area.ChildObjects.Add(item.Image);
             section.AreaFragment.ChildFragments.Add(item.ImageFragment);
-            if (StyleCache.Current == null)
+            if (StyleCache.Style == null)
                 CreateImageStyle();
-            item.Image.Style.Parents = StyleCache.Current;
+            item.Image.Style.Parents = StyleCache.Style;
             item.VerticalSplit = SplitHorzBehavior;
             item.HorizontalSplit = SplitVertBehavior;
             if (image != null)
@@ -390,18 +398,18 @@ namespace C1.Win.FlexReport
 
         private void UpdateImageItem(ImageLayoutItem item)
         {
-            if (StyleCache.Current == null)
+            if (StyleCache.Style == null)
             {
                 CreateImageStyle();
-                item.Image.Style.Parents = StyleCache.Current;
+                item.Image.Style.Parents = StyleCache.Style;
             }
         }
 
         private void CreateSubreportStyle()
         {
             FieldBase.RenderStateBase style = new FieldBase.RenderStateBase();
-            InitStyle(style);
-            StyleCache.Set(style);
+            ApplyStyle(style);
+            StyleCache.SetRelevantStyle(style);
         }
 
         private AreaContainer CreateSubreportItem(SubSectionLayout section)
@@ -410,19 +418,19 @@ namespace C1.Win.FlexReport
             section.AreaFragment.ChildFragments.Add(subreportContainer.Fragment);
             subreportContainer.VerticalSplit = SplitHorzBehavior;
             subreportContainer.HorizontalSplit = SplitVertBehavior;
-            if (StyleCache.Current == null)
+            if (StyleCache.Style == null)
                 CreateSubreportStyle();
-            subreportContainer.Render.Style.Parents = StyleCache.Current;
+            subreportContainer.Render.Style.Parents = StyleCache.Style;
             subreportContainer.AdjustBodyWidth(RenderBounds.Width);
             return subreportContainer;
         }
 
         private void UpdateSubreportItem(AreaContainer item)
         {
-            if (StyleCache.Current == null)
+            if (StyleCache.Style == null)
             {
                 CreateSubreportStyle();
-                item.Render.Style.Parents = StyleCache.Current;
+                item.Render.Style.Parents = StyleCache.Style;
             }
         }
 
@@ -440,7 +448,7 @@ namespace C1.Win.FlexReport
             else
                 style.border = Border.Bottom;
             style.background = Background;
-            StyleCache.Set(style);
+            StyleCache.SetRelevantStyle(style);
         }
 
         private ShapeLayoutItem CreateShapeItem(SubSectionLayout section)
@@ -450,9 +458,9 @@ namespace C1.Win.FlexReport
             item.ShapeFragment = new RenderShapeFragment(item.Shape);
             section.Area.ChildObjects.Add(item.Shape);
             section.AreaFragment.ChildFragments.Add(item.ShapeFragment);
-            if (StyleCache.Current == null)
+            if (StyleCache.Style == null)
                 CreateShapeStyle();
-            item.Shape.Style.Parents = StyleCache.Current;
+            item.Shape.Style.Parents = StyleCache.Style;
             item.VerticalSplit = SplitHorzBehavior;
             item.HorizontalSplit = SplitVertBehavior;
             // The shape is cloned so later edits to the field's shape do not change already
@@ -463,10 +471,10 @@ namespace C1.Win.FlexReport
 
         private void UpdateShapeItem(ShapeLayoutItem item)
         {
-            if (StyleCache.Current == null)
+            if (StyleCache.Style == null)
             {
                 CreateShapeStyle();
-                item.Shape.Style.Parents = StyleCache.Current;
+                item.Shape.Style.Parents = StyleCache.Style;
             }
             item.Shape.Shape.AssignFrom(Shape);
         }
@@ -723,7 +731,7 @@ namespace C1.Win.FlexReport
                 // IFieldRenderHost. It is always restored in the finally block.
                 subreport.OutlineWriter = this;
                 subreport.RunReport(null, value as string, null);
-                base.CalculateBounds();
+                ApplyAutoSize();
                 (subreportContainer.Fragment as RenderAreaFragment).ClipRectangle = RenderBounds;
             }
             finally
@@ -742,19 +750,19 @@ namespace C1.Win.FlexReport
             previousValue = renderValue;
         }
 
-        internal override void ResetRenderState()
+        internal override void OnBeginRun()
         {
-            base.ResetRenderState();
+            base.OnBeginRun();
             previousValue = null;
             renderMode = RenderMode.None;
             isDuplicate = false;
         }
 
-        internal override void ClearRenderState()
+        internal override void OnEndRun()
         {
-            base.ClearRenderState();
+            base.OnEndRun();
             if (picture != null)
-                picture.ResetState();
+                picture.ClearCache();
             subreportContainer = null;
             secondPassExpression = null;
         }
@@ -777,9 +785,9 @@ namespace C1.Win.FlexReport
             base.InvalidateLayout();
         }
 
-        internal override void ClearRenderCache()
+        internal override void ClearLayoutCache()
         {
-            base.ClearRenderCache();
+            base.ClearLayoutCache();
             subreportContainer = null;
             ResetCalculatedValue();
             if (picture != null)
@@ -856,7 +864,7 @@ namespace C1.Win.FlexReport
             // cleared before the item is built.
             if (mode != renderMode)
             {
-                StyleCache.Reset();
+                StyleCache.NullRelevantStyle();
                 renderMode = mode;
             }
             FieldLayoutItem item;
@@ -953,7 +961,7 @@ namespace C1.Win.FlexReport
         /// <summary>
         /// The returned value is the computed height for the given fixed width, not a width.
         /// </summary>
-        internal override double MeasureWidth(double width)
+        internal override double GetHeightForWidth(double width)
         {
             double resultWidth, resultHeight;
             ComputeSize(width, null, out resultWidth, out resultHeight);
@@ -963,14 +971,14 @@ namespace C1.Win.FlexReport
         /// <summary>
         /// The returned value is the computed width for the given fixed height, not a height.
         /// </summary>
-        internal override double MeasureHeight(double height)
+        internal override double GetWidthForHeight(double height)
         {
             double resultWidth, resultHeight;
             ComputeSize(null, height, out resultWidth, out resultHeight);
             return resultWidth;
         }
 
-        internal override void FontSerializationHelper(out double width, out double height)
+        internal override void GetAutoSize(out double width, out double height)
         {
             ComputeSize(null, null, out width, out height);
         }
@@ -1435,7 +1443,7 @@ namespace C1.Win.FlexReport
         {
             get
             {
-                return Border.Color;
+                return Border.Color ?? System.Drawing.Color.Black;
             }
             set
             {
@@ -1454,7 +1462,7 @@ namespace C1.Win.FlexReport
             }
             set
             {
-                if (PictureHolder.IsSame(picture, value))
+                if (PictureHolder.AreSame(picture, value))
                     return;
                 picture = PictureHolder.FromObject(value, BraneLia.GetActualBasePath(ParentReport));
                 OnPropertyChanged();
@@ -1626,7 +1634,7 @@ namespace C1.Win.FlexReport
             AreaBody body = container.Body;
             body.Children2.Add(a);
             a.Parent = body;
-            container.Metrics.AddItem(a);
+            container.Metrics.ProcessControlList(a);
             // A child is placed at the current body height with zero width, so items never
             // overlap.
             a.Bounds = new C1.Win.Interop.Rect(0d, body.Height, 0d, a.Height);
@@ -1638,12 +1646,12 @@ namespace C1.Win.FlexReport
 
         void IFieldRenderHost.AddNestedElement(NestedElement a)
         {
-            subreportContainer.Metrics.AddNestedElement(a, null);
+            subreportContainer.Metrics.PushElement(a, null);
         }
 
         void IFieldRenderHost.ClearChildFragments()
         {
-            subreportContainer.Metrics.Clear();
+            subreportContainer.Metrics.PopElement();
         }
 
         void C1.BarCode.INotify.ChangeValue(object value)
@@ -1786,9 +1794,9 @@ namespace C1.Win.FlexReport
             }
         }
 
-        internal override void LoadFromLegacy(XmlNodeWrapperBase xmlNode)
+        internal override void ReadLegacyXml(XmlNodeWrapperBase xmlNode)
         {
-            base.LoadFromLegacy(xmlNode);
+            base.ReadLegacyXml(xmlNode);
 
             text = LegacyUtils.ReadString(xmlNode, nameof(Text), null);
             LegacyUtils.ReadFlag(ref flags, CalculatedFlag, xmlNode, nameof(Calculated), false);
@@ -1960,9 +1968,9 @@ namespace C1.Win.FlexReport
                     (C1WriterBase w, Field o) =>
                     {
                         if (o.ShouldSerializeFont())
-                            FontSerializer.WriteFont(w, FontKey, o.font);
+                            FontSerializer.Write(w, FontKey, o.font);
                     },
-                    (C1ReaderBase r, Field o) => FontSerializer.ReadFont(r, o.font));
+                    (C1ReaderBase r, Field o) => FontSerializer.Read(r, o.font));
                 RegisterProp(TextAngleKey,
                     (C1WriterBase w, Field o) => w.WriteFloat(TextAngleKey, o.textAngle, 0f),
                     (C1ReaderBase r, Field o) => o.textAngle = r.ReadFloat());
@@ -2044,9 +2052,9 @@ namespace C1.Win.FlexReport
             public float textAngle;
             public C1.Win.Document.WritingMode writingMode;
 
-            public override void ApplyStyle(C1.Win.Document.Style style)
+            public override void SetAttributesInto(C1.Win.Document.Style style)
             {
-                base.ApplyStyle(style);
+                base.SetAttributesInto(style);
                 style.TextAlignHorz = horzAlign;
                 style.TextAlignVert = vertAlign;
                 style.ForeColor = foreColor;
@@ -2094,9 +2102,9 @@ namespace C1.Win.FlexReport
             public double lineSpacing;
             public bool wordWrap;
 
-            public override void ApplyStyle(C1.Win.Document.Style style)
+            public override void SetAttributesInto(C1.Win.Document.Style style)
             {
-                base.ApplyStyle(style);
+                base.SetAttributesInto(style);
                 style.FontName = fontName;
                 style.LineSpacing = (float)lineSpacing;
                 style.WordWrap = wordWrap;
@@ -2124,7 +2132,7 @@ namespace C1.Win.FlexReport
             public C1.Win.Document.Line border;
             public C1Brush background;
 
-            public override void ApplyStyle(C1.Win.Document.Style style)
+            public override void SetAttributesInto(C1.Win.Document.Style style)
             {
                 // Clones are taken on each application so the style never shares mutable line or
                 // brush objects with the field.

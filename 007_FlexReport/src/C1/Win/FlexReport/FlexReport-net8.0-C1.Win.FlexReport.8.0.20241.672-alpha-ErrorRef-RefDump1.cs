@@ -1,3 +1,5 @@
+extern alias export;
+using export::C1.Win.Document.Export;
 using System;
 using System.Collections.Generic;
 using System.ComponentModel;
@@ -8,13 +10,11 @@ using System.Net;
 using System.Text;
 using System.Xml;
 using C1.Win.Document;
-using C1.Win.Document.Export;
 using C1.Win.Document.Serialization;
-using C1.Win.FlexReport.Serialization;
 
 namespace C1.Win.FlexReport
 {
-	public partial class BraneLia : C1DocumentSource, IC1Serializable, IReportHost
+	public partial class BraneLia : C1DocumentSource, IC1Serializable, IGroupContext
 	{
 		[EditorBrowsable(EditorBrowsableState.Never)]
 		public override void InternalValidateParameters(List<ParameterValidationError> errors, IExecutionContext context)
@@ -25,7 +25,7 @@ namespace C1.Win.FlexReport
 			List<ReportParameter> orderedParameters = new List<ReportParameter>();
 			foreach (ReportParameter parameter in Parameters)
 			{
-				foreach (ReportParameter dependency in parameter.d())
+				foreach (ReportParameter dependency in parameter.GetDependents())
 				{
 					if (orderedParameters.IndexOf(dependency) == -1)
 					{
@@ -41,7 +41,7 @@ namespace C1.Win.FlexReport
 					parameter.DisplayText = string.Empty;
 					Array values = parameter.Value as Array;
 					bool dependencyFailed = false;
-					List<ReportParameter> dependencies = parameter.d();
+					List<ReportParameter> dependencies = parameter.GetDependents();
 					if (dependencies.Count > 0)
 					{
 						foreach (ReportParameter dependency in dependencies)
@@ -71,7 +71,7 @@ namespace C1.Win.FlexReport
 					}
 					else
 					{
-						IList<LabeledValue> allowedList = parameter.AllowedValuesDefinition.c();
+						IList<LabeledValue> allowedList = parameter.AllowedValuesDefinition.GetLabeledValues();
 						parameter.AllowedValues = ((allowedList != null) ? new LabeledValues(allowedList) : null);
 					}
 					// The null check comes first. An empty value on a non-nullable parameter is
@@ -231,9 +231,9 @@ namespace C1.Win.FlexReport
 		}
 
 		[EditorBrowsable(EditorBrowsableState.Never)]
-		public override void InternalSetupExporter(ExportFilter exporter)
+		public virtual void InternalSetupExporter(ExportFilter exporter)
 		{
-			base.InternalSetupExporter(exporter);
+			exporter.DocumentInfo = reportInfo.ConvertToC1DocumentInfo();
 			ExportFilter exportFilter = exporter;
 			// The page count is known only after a paginated buffer has been generated. Otherwise
 			// it is left null.
@@ -248,7 +248,7 @@ namespace C1.Win.FlexReport
 		}
 
 		[EditorBrowsable(EditorBrowsableState.Never)]
-		public override void InternalExport(ExportFilter exporter, IExecutionContext context)
+		public virtual void InternalExport(ExportFilter exporter, IExecutionContext context)
 		{
 			ExportFilter exportFilter = exporter;
 			// Progress is split in half: rendering reports 0 to 0.5 and the export itself 0.5 to
@@ -417,14 +417,14 @@ namespace C1.Win.FlexReport
 				// The current report is cached before it is replaced, so switching back later
 				// restores its unsaved state.
 				CacheReportDefinition();
-				ch();
+				ResetDefinition();
 				// Subreports are resolved by name from the same cache. A name missing from the
 				// cache throws KeyNotFoundException.
 				LoadFromXml(ParseXmlString(value).Root.GetFirstChild(), GetActualBasePath(this), FormatVersion, null, (string subreportName) => ParseXmlString(customFieldMap[subreportName]).Root.GetFirstChild());
 			}
 			else
 			{
-				ch();
+				ResetDefinition();
 				ReadReport(ParseXmlString(value).Root.GetFirstChild());
 			}
 			OnReportDefinitionChanged();
@@ -504,9 +504,9 @@ namespace C1.Win.FlexReport
 		[EditorBrowsable(EditorBrowsableState.Never)]
 		public static GraphicsHolder CreateMeasurementGraphics()
 		{
-			MeasurementDevice outDevice;
-			string stateMessage;
-			return GraphicsHolder.FromDevice(defaultMeasurementDevice, defaultScriptName, out outDevice, out stateMessage);
+			MeasurementDevice outDevice = default(MeasurementDevice);
+			string stateMessage = null;
+			return GraphicsHolder.FromDevice(defaultMeasurementDevice, defaultScriptName, ref outDevice, ref stateMessage);
 		}
 
 		[C1Description("BraneLia.RightToLeft", "Indicates whether the fields of the report should use right-to-left rules for rendering text. May be overridden by individual fields.")]
@@ -531,7 +531,7 @@ namespace C1.Win.FlexReport
 		}
 
 		[Browsable(false)]
-		public bool ActualRightToLeft => rightToLeft.GetValueOrDefault(renderState?.b ?? DefaultRightToLeft);
+		public bool ActualRightToLeft => rightToLeft.GetValueOrDefault(renderState?.IsRightToLeft ?? DefaultRightToLeft);
 
 		[Browsable(false)]
 		public double AvailableHeight
@@ -619,7 +619,7 @@ namespace C1.Win.FlexReport
 			}
 		}
 
-		public override ExportProvider[] SupportedExportProviders => new ExportProvider[11]
+		public virtual ExportProvider[] SupportedExportProviders => new ExportProvider[11]
 		{
 			ExportProvider.PdfExportProvider,
 			ExportProvider.HtmlExportProvider,
@@ -787,7 +787,7 @@ namespace C1.Win.FlexReport
 		{
 			// The font data is looked up or created only once per holder. Later calls reuse it and
 			// only pass on the text.
-			if (holder.m_ == null)
+			if (holder.FontData == null)
 			{
 				FontData fontData = fontDataCollection.FindFont(holder.Font, false);
 				if (fontData == null)
@@ -795,9 +795,9 @@ namespace C1.Win.FlexReport
 					fontData = new FontData(holder, FontEmbedType.None);
 					fontDataCollection.Add(fontData);
 				}
-				holder.m_ = fontData;
+				holder.FontData = fontData;
 			}
-			holder.m_.b(text);
+			holder.FontData.AddUsedText(text);
 		}
 
 		[DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)]

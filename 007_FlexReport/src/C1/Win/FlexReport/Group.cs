@@ -4,7 +4,6 @@ using System.ComponentModel;
 using C1.Win.FlexReport.Legacy;
 using C1.Win.FlexReport.ScriptEngine;
 using DD = C1.Win.Document.Serialization;
-using DE = C1.Win.Document.Events;
 using RS = C1.Win.FlexReport.ReportScope;
 using T = System.Type;
 using TC = System.TypeCode;
@@ -37,6 +36,14 @@ namespace C1.Win.FlexReport
       {
         Host = this,
       };
+    }
+
+    /// <summary>
+    /// Creates an empty group of the same kind (used when copying reports).
+    /// </summary>
+    protected internal override ReportObject CreateSame()
+    {
+      return new Group();
     }
 
     #region Serialization
@@ -265,12 +272,12 @@ namespace C1.Win.FlexReport
     /// </summary>
     internal override void ReadLegacyXml(C1.Win.Document.Serialization.XmlNodeWrapperBase a)
     {
-      m_name = Utils.ReadString(a, "Name", null);
-      m_groupBy = Utils.ReadString(a, "GroupBy", null);
-      m_sort = Utils.ReadEnum<SortEnum>(a, "Sort", SortEnum.NoSort);
-      m_keepTogether = Utils.ReadEnum<KeepTogetherEnum>(a, "KeepTogether", KeepTogetherEnum.KeepNothing);
+      _name = Legacy.Utils.ReadString(a, "Name", null);
+      m_groupBy = Legacy.Utils.ReadString(a, "GroupBy", null);
+      m_sort = Legacy.Utils.ReadEnum<SortEnum>(a, "Sort", SortEnum.NoSort);
+      m_keepTogether = Legacy.Utils.ReadEnum<KeepTogetherEnum>(a, "KeepTogether", KeepTogetherEnum.KeepNothing);
       m_outlineLabel.Expression = GroupBy;
-      m_tag = Utils.ReadTag(a, "Tag", null);
+      _tag = Legacy.Utils.ReadTag(a, "Tag", null);
     }
   }
   #endregion

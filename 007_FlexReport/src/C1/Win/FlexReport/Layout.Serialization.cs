@@ -42,18 +42,18 @@ namespace C1.Win.FlexReport
 
             // The older format kept the watermark picture settings inside the layout, so they are
             // copied into the report's watermark here.
-            _report.Watermark._image = Legacy.Utils.ReadPictureHolder(wrapper, "Picture", _report, null);
-            _report.Watermark._align = Legacy.Utils.ReadEnum<PictureAlignEnum>(wrapper, "PictureAlign", PictureAlignEnum.CenterMiddle);
-            _report.Watermark._scale = Legacy.Utils.ReadEnum<PictureScaleEnum>(wrapper, "PictureScale", PictureScaleEnum.Clip);
+            _report.Watermark.pictureHolder = Legacy.Utils.ReadPictureHolder(wrapper, "Picture", _report, null);
+            _report.Watermark.pictureAlignValue = Legacy.Utils.ReadEnum<PictureAlignEnum>(wrapper, "PictureAlign", PictureAlignEnum.CenterMiddle);
+            _report.Watermark.pictureScaleValue = Legacy.Utils.ReadEnum<PictureScaleEnum>(wrapper, "PictureScale", PictureScaleEnum.Clip);
 
             // This maps the older picture-show values onto watermark visibility. Any value not
             // listed, AllPages included, shows the watermark on every page.
             switch (Legacy.Utils.ReadEnum<PictureShowEnum>(wrapper, "PictureShow", PictureShowEnum.AllPages))
             {
-                case PictureShowEnum.NoPages:          _report.Watermark._visibility = WatermarkVisibility.Hidden;         break;
-                case PictureShowEnum.FirstPage:        _report.Watermark._visibility = WatermarkVisibility.FirstPage;      break;
-                case PictureShowEnum.AllButFirstPage:  _report.Watermark._visibility = WatermarkVisibility.AllButFirstPage; break;
-                default:                               _report.Watermark._visibility = WatermarkVisibility.AllPages;       break;
+                case PictureShowEnum.NoPages:          _report.Watermark.visibilityMode = WatermarkVisibility.Hidden;         break;
+                case PictureShowEnum.FirstPage:        _report.Watermark.visibilityMode = WatermarkVisibility.FirstPage;      break;
+                case PictureShowEnum.AllButFirstPage:  _report.Watermark.visibilityMode = WatermarkVisibility.AllButFirstPage; break;
+                default:                               _report.Watermark.visibilityMode = WatermarkVisibility.AllPages;       break;
             }
         }
         #endregion

@@ -111,9 +111,9 @@ namespace C1.Win.FlexReport
             string locale;
             // The same buffer serves both calls. The country lookup only runs when the paper size
             // lookup returns nothing, so it cannot mix with a paper size result.
-            if (Win32.GetLocaleInfoEx(this._report.ActualCulture.Name, LocalePaperSize, sb, 500) > 0)
+            if (C1.Util.Win.Win32.GetLocaleInfoEx(this._report.ActualCulture.Name, LocalePaperSize, sb, 500) > 0)
                 locale = sb.ToString();
-            else if (Win32.GetLocaleInfoEx(this._report.ActualCulture.Name, LocaleAbbrevCountryName, sb, 500) > 0)
+            else if (C1.Util.Win.Win32.GetLocaleInfoEx(this._report.ActualCulture.Name, LocaleAbbrevCountryName, sb, 500) > 0)
                 locale = sb.ToString();
             else
                 locale = String.Empty;
@@ -246,7 +246,7 @@ namespace C1.Win.FlexReport
                             // The printer's paper is turned to portrait here, so the orientation
                             // step below decides the final swap on its own.
                             if (pageattr.Landscape)
-                                Utils.Swap(ref printerWidth, ref printerHeight);
+                                C1.Win.Document.Utils.Swap(ref printerWidth, ref printerHeight);
                             
                             width = printerWidth;
                             height = printerHeight;
@@ -288,7 +288,7 @@ namespace C1.Win.FlexReport
             // Landscape is expressed only by swapping the sides. The rest of the code relies on
             // PageSize already being in landscape order.
             if (landscape)
-                Utils.Swap(ref width, ref height);
+                C1.Win.Document.Utils.Swap(ref width, ref height);
         }
 
         /// <summary>
@@ -361,7 +361,7 @@ namespace C1.Win.FlexReport
                 // The custom size is stored in portrait order because GetPageSize swaps it again
                 // when Orientation is Landscape.
                 if (pageSettings.Landscape)
-                    Utils.Swap(ref _customWidth, ref _customHeight);
+                    C1.Win.Document.Utils.Swap(ref _customWidth, ref _customHeight);
             }
             else
             {

@@ -79,7 +79,7 @@ namespace C1.Win.FlexReport
 		}
 
 
-		internal abstract IC1PropsTable GetPropsTable();
+		internal abstract override IC1PropsTable GetPropsTable();
 
 		internal abstract string GetText();
 
@@ -127,7 +127,7 @@ namespace C1.Win.FlexReport
 		{
 			if(styleChildren != null)
 			{
-				styleChildren.Invalidate();
+				styleChildren.NullRelevantStyle();
 			}
 		}
 
@@ -170,7 +170,7 @@ namespace C1.Win.FlexReport
 				return VisualPrimitive.Compare(Brush, sty.Brush);
 			}
 
-			public override void ApplyToStyle(Document.Style style)
+			public override void SetAttributesInto(Document.Style style)
 			{
 				// The style gets a clone, so later edits to the item's brush do not leak into
 				// styles already applied.
@@ -290,7 +290,7 @@ namespace C1.Win.FlexReport
 
 			using (System.Xml.XmlWriter xw = System.Xml.XmlWriter.Create(sb, null))
 			{
-				var ser = new Serialization.C1ReportSerializer() { BasePath = BraneLia.GetActualBasePath(ParentReport) };
+				var ser = new C1ReportSerializer() { BasePath = BraneLia.GetActualBasePath(ParentReport) };
 				// The item is written under a "PI" element with whatever props table the subclass
 				// returns.
 				ser.Serialize(xw, new ItemSerializer() { Item = this }, "PI");
@@ -304,7 +304,7 @@ namespace C1.Win.FlexReport
 		{
 			var doc = XDocumentWrapper.FromString(data);
 
-			var ser = new Serialization.C1ReportSerializer() { BasePath = BraneLia.GetActualBasePath(ParentReport) };
+			var ser = new C1ReportSerializer() { BasePath = BraneLia.GetActualBasePath(ParentReport) };
 			// Expects the XML from WriteDataToString; the item's data is read from the first child
 			// of the root.
 			ser.Deserialize(doc.Root.GetFirstChild() , new ItemSerializer() { Item = this });
@@ -332,7 +332,7 @@ namespace C1.Win.FlexReport
 			}
 		}
 
-		void IScriptOwner.OnPropertyChanged(object propertyName)
+		void IScriptOwner.NotifyChanged(object propertyName)
 		{
 			OnPropertyChanged();
 			OnDataPropertyChanged();

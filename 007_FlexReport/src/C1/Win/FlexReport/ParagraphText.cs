@@ -21,17 +21,25 @@ namespace C1.Win.FlexReport
 		public ParagraphText()
 		{
 			// _text is built twice; the second assignment below replaces this instance.
-			_text = new ScriptObjectValue {Report = this};
+			_text = new ScriptObjectValue {Host = this};
 
-			_font = new FontHolder(null);
+			_font = new FontHolder((FontHolder)null);
 			_font.PropertyChanged += _Field_PropertyChanged;
 
 			// This replaces the instance from the first line of the constructor.
-			_text = new ScriptObjectValue {Report = this};
+			_text = new ScriptObjectValue {Host = this};
 
 			// Matches the "Black" DefaultValue attribute on ForeColor and the default given to the
 			// ForeColor serializer.
 			_foreColor = _defaultForeColor;
+		}
+
+		/// <summary>
+		/// Creates an empty paragraph text (used when copying).
+		/// </summary>
+		protected internal override ReportObject CreateSame()
+		{
+			return new ParagraphText();
 		}
 
 		static readonly Color _defaultForeColor = C1Colors.Black;
@@ -94,7 +102,7 @@ namespace C1.Win.FlexReport
 			{
 				// Copies values into the existing holder, so the ParentFont link and the change
 				// handler stay in place.
-				if (_font.UpdateFrom(value))
+				if (_font.Assign(value))
 				{
 					InvalidateStyle();
 					OnPropertyChanged();
@@ -124,7 +132,7 @@ namespace C1.Win.FlexReport
 				if(_text == value)
 					return;
 
-				if (_text.UpdateFrom(value))
+				if (_text.TryAssign(value))
 				{
 					OnPropertyChanged();
 					OnDataPropertyChanged();
@@ -186,7 +194,7 @@ namespace C1.Win.FlexReport
 		{
 			obj = _text.Value;
 			// Needs a report for its culture; with no owner ParentReport is null and this throws.
-			formattedText = Utils.FormatValueC1Report(Format, ParentReport.ActualCulture, obj);
+			formattedText = C1.Win.Document.Utils.FormatValueC1Report(Format, ParentReport.ActualCulture, obj);
 		}
 
 		internal void SetForeColorInternal(Color foreColor)
@@ -201,7 +209,7 @@ namespace C1.Win.FlexReport
 		{
 			base.DetachHyperlink();
 			
-			_text.InvalidateDocument();
+			_text.Invalidate();
 		}
 
 		internal override void ResetStyleState()
@@ -235,14 +243,14 @@ namespace C1.Win.FlexReport
 
 			paragraphTextStyle.Color = ForeColor;
 
-			// Done before reading FontSource, since the font applied can depend on the item's
+			// Done before reading FontData, since the font applied can depend on the item's
 			// text.
 			ParentReport?.ApplyFontToHolder(Font, GetText());
 
-			paragraphTextStyle.FontData = Font.FontSource?.Data;
+			paragraphTextStyle.FontData = Font.FontData?.Data;
 			paragraphTextStyle.DisplayFont = Font.Font;
 
-			styleChildren.SetProperties(paragraphTextStyle);
+			styleChildren.SetRelevantStyle(paragraphTextStyle);
 		}
 
 		internal override RenderParagraphObject CreateRenderObject(RenderParagraphFragment fragment)
@@ -251,10 +259,10 @@ namespace C1.Win.FlexReport
 
 			// The style is built once and reused until ResetStyleState or InvalidateStyle clears
 			// it.
-			if (styleChildren._style == null)
+			if (styleChildren.Style == null)
 				CreateStyles();
 
-			textObj.Style.Parents = styleChildren._style;
+			textObj.Style.Parents = styleChildren.Style;
 
 			string formattedText;
 			object obj;
@@ -267,11 +275,11 @@ namespace C1.Win.FlexReport
 			string secondPassFormat;
 			// When the expression needs a second pass, the value set above is only provisional;
 			// the deferred action sets the final value later.
-			if(_text.HasSecondPass && ParentReport.ScopeStack.PrepareForSecondPass(_text._expression, new CalculationContext(fragment, ParentReport.ActiveSectionContext), ParentReport.RootReport.ActiveScriptEngine, out secondPassFormat))
+			if(_text.DependsOnTwoPass && ParentReport.ScopeStack.PrepareForSecondPass(_text.ParsedExpression, new CalculationContext(fragment, ParentReport.ActiveSectionContext), ParentReport.RootReport.ActiveScriptEngine, out secondPassFormat))
 			{
 				ParentReport.RootReport.AddDeferredRender(new ParagraphTextSecondPass()
 				{
-					Expression = _text._expression,
+					Expression = _text.ParsedExpression,
 					Fragment = fragment,
 					Value = textObj,
 					FormatString = secondPassFormat
@@ -285,13 +293,13 @@ namespace C1.Win.FlexReport
 		{
 			RenderParagraphValue textObj = (RenderParagraphValue) obj;
 
-			if (styleChildren._style == null)
+			if (styleChildren.Style == null)
 			{
 				CreateStyles();
 
 				// The parent style is relinked only when it was rebuilt; otherwise the existing
 				// link is kept.
-				textObj.Style.Parents = styleChildren._style;
+				textObj.Style.Parents = styleChildren.Style;
 			}
 
 			string formattedText;
@@ -311,7 +319,7 @@ namespace C1.Win.FlexReport
 				// Fields are copied directly, so no change events fire and cached styles are not
 				// invalidated.
 				_foreColor = text._foreColor;
-				_font.UpdateFrom(text._font);
+				_font.Assign(text._font);
 				_text.AssignFrom(text._text);
 				_format = text._format;
 			}
@@ -369,12 +377,12 @@ namespace C1.Win.FlexReport
 				{
 					if (o.ShouldSerializeFont())
 					{
-						FontSerializer.Serialize(w, PROP_FONT, o._font);
+						FontSerializer.Write(w, PROP_FONT, o._font);
 					}
 				},
 				delegate(C1ReaderBase r, ParagraphText o)
 				{
-					FontSerializer.Deserialize(r, o._font);
+					FontSerializer.Read(r, o._font);
 				});
 
 				RegisterProp(PROP_TEXT, delegate(C1WriterBase w, ParagraphText o)
@@ -405,12 +413,12 @@ namespace C1.Win.FlexReport
 			public Color Color;
 			public byte[] FontData;
 			public System.Drawing.Font DisplayFont;
-			public override void ApplyToStyle(Document.Style style)
+			public override void SetAttributesInto(Document.Style style)
 			{
-				base.ApplyToStyle(style);
+				base.SetAttributesInto(style);
 
 				style.ForeColor = Color;
-				StyleApplier.ApplyFont(DisplayFont, style, FontData);
+				SetMainAttributesInto(DisplayFont, style, FontData);
 			}
 
 			public override bool Equals(object obj)
@@ -436,7 +444,7 @@ namespace C1.Win.FlexReport
 			public RenderParagraphValue Value;
 			public string FormatString;
 
-			public void ApplyToReport(BraneLia report)
+			public void Apply(BraneLia report)
 			{
 				object value;
 				// If evaluation fails, the provisional value from the first pass stays in place.
@@ -445,7 +453,7 @@ namespace C1.Win.FlexReport
 
 				// Uses the format stored in the render value, not this item's Format at this
 				// moment.
-				string text = Utils.FormatValueC1Report(Value.Format, report.ActualCulture, value);
+				string text = C1.Win.Document.Utils.FormatValueC1Report(Value.Format, report.ActualCulture, value);
 
 				Value.SetValue(value, text, Value.Format);
 

@@ -25,7 +25,7 @@ namespace C1.Win.FlexReport
         {
             // Both parts are created here and given this instance as owner, so a change inside
             // either one reaches NotifyOwner through IScriptOwner.Invalidate.
-            _statusText = new ScriptStringValue() { Owner = this };
+            _statusText = new ScriptStringValue() { Host = this };
             _target = new ReportLinkTargetUrl() { Owner = this };
         }
 
@@ -77,7 +77,7 @@ namespace C1.Win.FlexReport
         void NotifyOwner()
         {
             if (_owner != null)
-                _owner.Invalidate(this);
+                _owner.NotifyChanged(this);
         }
 
         /// <summary>
@@ -86,19 +86,19 @@ namespace C1.Win.FlexReport
         /// </summary>
         internal void Deactivate()
         {
-            _statusText.Deactivate();
+            _statusText.Invalidate();
             _target.Deactivate();
         }
 
         internal void Activate()
         {
-            _statusText.Refresh();
+            _statusText.MarkStale();
             _target.Activate();
         }
 
         internal void Refresh()
         {
-            _statusText.Refresh();
+            _statusText.MarkStale();
             _target.Refresh();
         }
 
@@ -142,7 +142,7 @@ namespace C1.Win.FlexReport
                             // The target report is saved into memory with no embedded fonts. The
                             // bytes go into the render action, and the live report object does
                             // not.
-                            b.Report.Save(ms, true, true, false, FontEmbedType.None);
+                            b.Report.Save(ms, true, true, false, C1.Win.Document.FontEmbedType.None);
                             ms.Flush();
                             report = ms.ToArray();
                         }
@@ -214,7 +214,7 @@ namespace C1.Win.FlexReport
             get { return _statusText; }
             set
             {
-                if (_statusText.Assign(value))
+                if (_statusText.TryAssign(value))
                     NotifyOwner();
             }
         }
@@ -260,7 +260,7 @@ namespace C1.Win.FlexReport
             }
         }
 
-        void IScriptOwner.Invalidate(object origin)
+        void IScriptOwner.NotifyChanged(object origin)
         {
             NotifyOwner();
         }

@@ -26,9 +26,9 @@ namespace C1.Win.FlexReport
     		// Both script values are created at once and given this object as owner, so their
     		// changes are routed back through IScriptOwner.OnChanged.
     		_value = new ScriptObjectValue();
-            _value.Owner = this;
+            _value.Host = this;
     		_label = new ScriptStringValue();
-            _label.Owner = this;
+            _label.Host = this;
 		}
 
 		/// <summary>
@@ -106,7 +106,7 @@ namespace C1.Win.FlexReport
 			{
 				// The report is notified only when Update reports a change, so assigning an
 				// unchanged value raises no notification.
-				if (_value.Update(value))
+				if (_value.TryAssign(value))
 					NotifyChanged();
 			}
 		}
@@ -119,7 +119,7 @@ namespace C1.Win.FlexReport
 			get { return _label; }
 			set 
 			{
-				if (_label.Update(value))
+				if (_label.TryAssign(value))
 					NotifyChanged();
 			}
 		}
@@ -165,14 +165,14 @@ namespace C1.Win.FlexReport
 
         #region IScriptOwner Members
 
-        ReportScriptContextBase IScriptOwner.ContextBase
+        ReportScriptContextBase IScriptOwner.ScriptContext
         {
             // Scripts are evaluated in the report's scope stack; without a report there is no
             // context.
             get { return ParentReport != null ? ParentReport.ScopeStack : null; }
         }
 
-        void IScriptOwner.OnChanged(object sender)
+        void IScriptOwner.NotifyChanged(object sender)
         {
             NotifyChanged();
         }

@@ -68,7 +68,7 @@ namespace C1.Win.FlexReport
         internal void NotifyOwner()
         {
             if (_owner != null)
-                _owner.Invalidate(this);
+                _owner.NotifyChanged(this);
         }
 
         internal static void AssignTarget(ref ReportLinkTargetBase target, ReportLinkTargetBase newValue)
@@ -104,7 +104,7 @@ namespace C1.Win.FlexReport
             }
         }
 
-        void IScriptOwner.Invalidate(object origin)
+        void IScriptOwner.NotifyChanged(object origin)
         {
             NotifyOwner();
         }

@@ -17,7 +17,7 @@ namespace C1.Win.FlexReport
         /// </summary>
         public ReportLinkTargetBookmark()
         {
-            _bookmark = new ScriptStringValue() { Owner = this };
+            _bookmark = new ScriptStringValue() { Host = this };
             _parameterValues = new ReportParameterValues() { Owner = this };
         }
 
@@ -61,7 +61,7 @@ namespace C1.Win.FlexReport
 
         internal override void Deactivate()
         {
-            _bookmark.Deactivate();
+            _bookmark.Invalidate();
             _parameterValues.Deactivate();
         }
 
@@ -70,12 +70,12 @@ namespace C1.Win.FlexReport
         /// </summary>
         internal override void Activate()
         {
-            _bookmark.Refresh();
+            _bookmark.MarkStale();
         }
 
         internal override void Refresh()
         {
-            _bookmark.Refresh();
+            _bookmark.MarkStale();
             _parameterValues.Refresh();
         }
 
@@ -160,7 +160,7 @@ namespace C1.Win.FlexReport
             }
             set
             {
-                if (_bookmark.Assign(value))
+                if (_bookmark.TryAssign(value))
                     NotifyOwner();
             }
         }

@@ -14,7 +14,7 @@ namespace C1.Win.FlexReport
         /// </summary>
         public ReportLinkTargetUrl()
         {
-            _url = new ScriptStringValue() { Owner = this };
+            _url = new ScriptStringValue() { Host = this };
         }
 
         /// <summary>
@@ -55,17 +55,17 @@ namespace C1.Win.FlexReport
 
          internal override void Deactivate()
         {
-            _url.Deactivate();
+            _url.Invalidate();
         }
 
         internal override void Activate()
         {
-            _url.Refresh();
+            _url.MarkStale();
         }
 
         internal override void Refresh()
         {
-            _url.Refresh();
+            _url.MarkStale();
         }
 
         internal override ReportLinkTargetBase CreateSame()
@@ -112,7 +112,7 @@ namespace C1.Win.FlexReport
             }
             set
             {
-                if (_url.Assign(value))
+                if (_url.TryAssign(value))
                     NotifyOwner();
             }
         }

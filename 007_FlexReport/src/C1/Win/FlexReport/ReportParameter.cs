@@ -454,7 +454,7 @@ namespace C1.Win.FlexReport
 			}
 		}
 
-		void IScriptOwner.i(object ScriptValue)
+		void IScriptOwner.NotifyChanged(object ScriptValue)
 		{
 			// On ScriptValue change, call:
 			this.OnValueChanged();
@@ -501,7 +501,7 @@ namespace C1.Win.FlexReport
 		/// <summary>
 		/// Full invalidation: the parsed expressions and error flags are also dropped.
 		/// </summary>
-		internal void BeginBatch()
+		internal void Deactivate()
 		{
 			foreach (var p in this)
 				p.Value.Invalidate();
@@ -511,7 +511,7 @@ namespace C1.Win.FlexReport
 		/// Only cached results are cleared. Parsed expressions are kept unless they depend on
 		/// two-pass identifiers.
 		/// </summary>
-		internal void EndBatch()
+		internal void Refresh()
 		{
 			foreach (var v in this)
 				v.Value.MarkStale();

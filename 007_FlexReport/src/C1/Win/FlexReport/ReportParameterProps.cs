@@ -3,7 +3,6 @@ using System.Linq;
 using C1.Win.Document;
 using C1.Win.Document.Serialization;
 using System.ComponentModel;
-using C1.Win.Barcode;
 using System.Globalization;
 using C1.Win.FlexReport.ScriptEngine;
 
@@ -66,7 +65,7 @@ namespace C1.Win.FlexReport
 		{
 			if (this.host != null)
 			{
-				this.host.i(this);
+				this.host.NotifyChanged(this);
 			}
 		}
 

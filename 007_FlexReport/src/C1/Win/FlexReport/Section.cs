@@ -70,7 +70,7 @@ namespace C1.Win.FlexReport
 			// A new section always starts with one subsection so that SubSections[0] and Height
 			// work straight away.
 			var sub = new SubSection() { ParentSection = this };
-			_subsections._items.Add(sub);
+			_subsections.Items.Add(sub);
 		}
 
 		#endregion
@@ -168,23 +168,23 @@ namespace C1.Win.FlexReport
 		/// The legacy format has a single height, split setting and autosize setting. They are
 		/// copied into the first subsection, which is also given a unique name.
 		/// </summary>
-		internal override void LoadLegacyProperties(XmlNodeWrapperBase node)
+		internal override void ReadLegacyXml(XmlNodeWrapperBase node)
 		{
 			_name = Legacy.Utils.ReadString(node, "Name", null);
 			_type = Legacy.Utils.ReadEnum<SectionTypeEnum>(node, "Type", _type);
-			_subsections[0]._height = Legacy.Utils.ReadDouble(node, "Height", 0d);
+			_subsections[0].heightValue = Legacy.Utils.ReadDouble(node, "Height", 0d);
 			_subsections[0].Name = _subsections.GetUniqueName();
 			// A missing KeepTogether attribute counts as true; false maps to SplitIfNeeded.
 			if (Legacy.Utils.ReadBool(node, "KeepTogether", true))
 				_splitBehavior = SplitBehavior.KeepTogether;
 			else
 				_splitBehavior = SplitBehavior.SplitIfNeeded;
-			_subsections[0]._splitBehavior = _splitBehavior;
+			_subsections[0].splitMode = _splitBehavior;
 			Legacy.Utils.ReadFlag(ref _flags, FLAG_PRINTATPGBTM, node, "PrintAtPageBottom", false);
 			Legacy.Utils.ReadFlag(ref _flags, FLAG_VISIBLE, node, "Visible", true);
 			_forcePageBreak = Legacy.Utils.ReadEnum<ForcePageBreakEnum>(node, "ForcePageBreak", ForcePageBreakEnum.None);
 			_autoHeight = Legacy.Utils.ReadAutoHeight(node, AutoSizeBehavior.CanGrow);
-			_subsections[0]._autoHeight = _autoHeight;
+			_subsections[0].autoHeightMode = _autoHeight;
 			((C1SolidBrush)Background).SetColor(Legacy.Utils.ReadColor(node, "BackColor", C1Colors.Transparent));
 			Legacy.Utils.ReadFlag(ref _flags, FLAG_REPEAT, node, "Repeat", false);
 			_tag = Legacy.Utils.ReadTag(node, "Tag", null);
@@ -246,11 +246,11 @@ namespace C1.Win.FlexReport
 
 		internal void ClearFormat()
 		{
-			OutlineLabel.ClearFormat();
-			Bookmark.ClearFormat();
+			OutlineLabel.MarkStale();
+			Bookmark.MarkStale();
 			foreach (SubSection ss in _subsections)
 			{
-				ss.ClearFormat();
+				ss.ResetFields();
 			}
 		}
 
@@ -285,7 +285,7 @@ namespace C1.Win.FlexReport
 			foreach (SubSection ss in _subsections)
 				if (ss.Visible)
 				{
-					ss.CalcSize();
+					ss.LayoutFields();
 					_calculatedHeight = _calculatedHeight + ss.RenderHeight;
 				}
 			// Only half of each horizontal border is added, since the border line is centred on
@@ -303,12 +303,9 @@ namespace C1.Win.FlexReport
 			var res = new SectionBand(this);
 
 			res.SectionKind = Type;
-			res.SplitInMiddle = SplitBehavior;
-			// The band's SplitVertically carries Repeat and SplitHorizontally carries
-			// PrintAtPageBottom; the names do not match the meaning, so keep this mapping when
-			// changing either side.
-			res.SplitVertically = Repeat;
-			res.SplitHorizontally = PrintAtPageBottom;
+			res.SplitMode = SplitBehavior;
+			res.Repeat = Repeat;
+			res.PrintAtPageBottom = PrintAtPageBottom;
 			// Report and page headers and footers always span the full width, ignoring
 			// UseColumnLayout and the report's column layout.
 			if (Type == SectionTypeEnum.Footer || Type == SectionTypeEnum.Header ||
@@ -343,7 +340,7 @@ namespace C1.Win.FlexReport
 			foreach (SubSection ss in _subsections)
 				if (ss.Visible)
 				{
-					SubSectionLayout rs = ss.RenderSubSection(res);
+					SubSectionLayout rs = ss.CreateRenderSubSection(res);
 					res.Rows.Add(rs);
 					// move subsection...
 					Rect ra = rs.Bounds;
@@ -367,7 +364,7 @@ namespace C1.Win.FlexReport
 			res.Bounds = new Rect(0, 0, maxWidth, height + res.TopSpacing + res.BottomSpacing);
 
 			// section's bookmark
-			res.Page = OutlineNode.RenderCalcOutlineLabel(OutlineLabel, Name, OutlineParent);
+			res.Page = NestedElement.Create(OutlineLabel, Name, OutlineParent);
 			res.Area.Bookmark = Bookmark.Value;
 			return res;
 		}
@@ -379,15 +376,15 @@ namespace C1.Win.FlexReport
 			if (styleObserver.Style == null)
 			{
 				var rTyle = new RenderSectionStyle();
-				rTyle.Border = Border;
-				rTyle.Background = Background;
-				styleObserver.SetStyle(rTyle);
+				rTyle.Borders = Border;
+				rTyle.Brush = Background;
+				styleObserver.SetRelevantStyle(rTyle);
 			}
 			((DocumentObject)renderSection.Area).Style.Parents = styleObserver.Style;
 
 			foreach (SubSectionLayout rb in renderSection.Rows)
 			{
-				rb.Source.TreeTableCreateCellsBorders(rb);
+				rb.Source.ApplyRenderStyle(rb);
 			}
 
 			// Clearing OwnerSection ends the band's link to this section once its style and cell
@@ -761,7 +758,7 @@ namespace C1.Win.FlexReport
 
 				// Subsections are copied through their collection so their own layout is assigned
 				// along with this section.
-				_subsections.AssignFrom(s._subsections);
+				_subsections.CopyItemsFrom(s._subsections);
 			}
 		}
 

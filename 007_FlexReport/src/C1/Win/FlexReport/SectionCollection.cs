@@ -89,6 +89,86 @@ namespace C1.Win.FlexReport
 			}
 		}
 
+		/// <summary>
+		/// Inserts the header and footer sections of the group inserted at groupIndex. The
+		/// sections after them move two places down: their types follow their new index, and
+		/// so do the fields they hold.
+		/// </summary>
+		internal void InsertGroupSections(int groupIndex)
+		{
+			int at = 5 + 2 * groupIndex;
+			if (at > this.Items.Count)
+			{
+				AddGroupSections(groupIndex + 1);
+				return;
+			}
+			var moved = CollectFields(at);
+			Section header = new Section(this.report, (SectionTypeEnum)at, NewSectionName(at), false);
+			Section footer = new Section(this.report, (SectionTypeEnum)(at + 1), NewSectionName(at + 1), false);
+			this.Items.Insert(at, footer);
+			this.Items.Insert(at, header);
+			Renumber(at, moved);
+		}
+
+		/// <summary>
+		/// Removes the header and footer sections of the group at groupIndex with their fields;
+		/// the sections after them move two places up.
+		/// </summary>
+		internal void RemoveGroupSections(int groupIndex)
+		{
+			int at = 5 + 2 * groupIndex;
+			if (at + 1 >= this.Items.Count)
+				return;
+			FieldCollection all = this.report.Fields;
+			for (int i = all.Count - 1; i >= 0; i--)
+			{
+				SectionTypeEnum t = all[i].Section;
+				if ((int)t == at || (int)t == at + 1)
+					all.RemoveItemAt(i);
+			}
+			var moved = CollectFields(at + 2);
+			this.Items[at + 1].ParentReport = null;
+			this.Items[at].ParentReport = null;
+			this.Items.RemoveRange(at, 2);
+			Renumber(at, moved);
+		}
+
+		private static string NewSectionName(int index)
+		{
+			return string.Format(CultureInfo.InvariantCulture, "Group{0}{1}", (index - 5) / 2, (index % 2 == 0) ? "Footer" : "Header");
+		}
+
+		/// <summary>
+		/// The fields of the sections from index 'from' on, keyed by their section object (fields
+		/// know their section only by its type, which is about to change).
+		/// </summary>
+		private System.Collections.Generic.Dictionary<Section, System.Collections.Generic.List<FieldBase>> CollectFields(int from)
+		{
+			var result = new System.Collections.Generic.Dictionary<Section, System.Collections.Generic.List<FieldBase>>();
+			for (int i = from; i < this.Items.Count; i++)
+			{
+				var list = new System.Collections.Generic.List<FieldBase>();
+				foreach (FieldBase f in this.report.Fields)
+					if (f.Section == this.Items[i].Type)
+						list.Add(f);
+				result[this.Items[i]] = list;
+			}
+			return result;
+		}
+
+		private void Renumber(int from, System.Collections.Generic.Dictionary<Section, System.Collections.Generic.List<FieldBase>> fields)
+		{
+			for (int i = from; i < this.Items.Count; i++)
+			{
+				Section section = this.Items[i];
+				section.Type = (SectionTypeEnum)i;
+				System.Collections.Generic.List<FieldBase> list;
+				if (fields.TryGetValue(section, out list))
+					foreach (FieldBase f in list)
+						f._section = section.Type;
+			}
+		}
+
 		internal override void CopyItemsFrom(ReportObjectCollection<Section> source)
 		{
 			this.ClearItems();

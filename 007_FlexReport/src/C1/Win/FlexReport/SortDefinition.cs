@@ -28,8 +28,8 @@ namespace C1.Win.FlexReport
 		{
 			// Both values need this object as script owner so that their changes reach
 			// OnPovertyChanged and a script context can be found.
-			_expression = new ScriptStringValue() { ScriptOwner = this };
-			_direction = new ScriptEnumValue<SortDirection>() { ScriptOwner = this, Value = SortDirection.Ascending };
+			_expression = new ScriptStringValue() { Host = this };
+			_direction = new ScriptEnumValue<SortDirection>() { Host = this, Value = SortDirection.Ascending };
 		}
 
 		/// <summary>
@@ -55,8 +55,8 @@ namespace C1.Win.FlexReport
 
 		internal void Refresh()
 		{
-			_expression.OnIsPovertyChanged();
-			_direction.OnIsPovertyChanged();
+			_expression.MarkStale();
+			_direction.MarkStale();
 		}
 
 		/// <summary>
@@ -65,10 +65,10 @@ namespace C1.Win.FlexReport
 		/// </summary>
 		internal void Reset()
 		{
-			_expression.ApplyExpression();
-			_direction.ApplyExpression();
-			_expression.OnIsPovertyChanged();
-			_direction.OnIsPovertyChanged();
+			_expression.Invalidate();
+			_direction.Invalidate();
+			_expression.MarkStale();
+			_direction.MarkStale();
 		}
 
 		/// <summary>
@@ -120,7 +120,7 @@ namespace C1.Win.FlexReport
 			set
 			{
 				// The report is told only when Assign reports that something actually changed.
-				if (_expression.Assign(value))
+				if (_expression.TryAssign(value))
 				{
 					OnPovertyChanged();
 				}
@@ -138,7 +138,7 @@ namespace C1.Win.FlexReport
 			}
 			set
 			{
-				if (_direction.Assign(value))
+				if (_direction.TryAssign(value))
 				{
 					OnPovertyChanged();
 				}
@@ -165,7 +165,7 @@ namespace C1.Win.FlexReport
 				// The expression is written only when ShouldSerialize allows; readers fill the
 				// existing value objects, keeping their script owner.
 				RegisterProp(_expressionProp,
-					delegate(C1WriterBase w, SortDefinition o){if(o._expression.ShouldSerialize()) w.WriteObject(_expressionProp,o._expression);},
+					delegate(C1WriterBase w, SortDefinition o){if(o._expression.ShouldSerialize(null)) w.WriteObject(_expressionProp,o._expression);},
 					delegate(C1ReaderBase r, SortDefinition o){r.ReadObject(o._expression);});
 				RegisterProp(_directionProp,
 					delegate(C1WriterBase w, SortDefinition o){if(o._direction.ShouldSerialize(DefaultDirection)) w.WriteObject(_directionProp,o._direction);},
@@ -196,7 +196,7 @@ namespace C1.Win.FlexReport
 			get { return ParentReport.ScopeStack; }
 		}
 
-		void IScriptOwner.OnIsPovertyChanged(object val)
+		void IScriptOwner.NotifyChanged(object val)
 		{
 			OnPovertyChanged();
 		}

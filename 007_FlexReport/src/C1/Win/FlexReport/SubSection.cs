@@ -207,12 +207,12 @@ namespace C1.Win.FlexReport
 
         private bool GetFlag(int mask)
         {
-            return Utils.GetFlag(flags, mask);
+            return C1.Win.Document.Utils.GetFlag(flags, mask);
         }
 
         private void SetFlag(int mask, bool value)
         {
-            Utils.SetFlag(ref flags, mask, value);
+            C1.Win.Document.Utils.SetFlag(ref flags, mask, value);
         }
 
         #endregion
@@ -264,8 +264,8 @@ namespace C1.Win.FlexReport
 
         internal void ResetFields()
         {
-            OutlineLabel.Clear();
-            Bookmark.Clear();
+            OutlineLabel.MarkStale();
+            Bookmark.MarkStale();
 
             foreach (FieldBase fld in zOrderedFields)
             {
@@ -519,7 +519,7 @@ namespace C1.Win.FlexReport
         /// Requires LayoutFields to have run, since RenderHeight throws otherwise. Children are
         /// added in ascending z-order, and the width is the rightmost visible field's right edge.
         /// </summary>
-        internal SubSectionLayout CreateRenderSubSection(RenderedSection section)
+        internal SubSectionLayout CreateRenderSubSection(SectionBand section)
         {
             SubSectionLayout res = new SubSectionLayout(this);
             res.GrowShrinkMode = ParentReport.GrowShrinkMode;
@@ -552,7 +552,7 @@ namespace C1.Win.FlexReport
             }
             res.Bounds = new Rect(0, 0, max_fld_right, RenderHeight);
 
-            res.Page = OutlineNode.Create(OutlineLabel, Name, OutlineParent);
+            res.Page = NestedElement.Create(OutlineLabel, Name, OutlineParent);
             ((ContainerItem)res).Area.Bookmark = Bookmark.Value;
            
             return res;
@@ -561,16 +561,16 @@ namespace C1.Win.FlexReport
         internal void ApplyRenderStyle(SubSectionLayout info)
         {
             // The style is built once and reused on later calls.
-            if (styleObserver.DocumentElementStyle == null)
+            if (styleObserver.Style == null)
             {
                 RenderSectionStyle sssi = new RenderSectionStyle();
-                sssi.BorderInfos = Border;
-                sssi.Background = Background;
-                styleObserver.CreateStyle(sssi);
+                sssi.Borders = Border;
+                sssi.Brush = Background;
+                styleObserver.SetRelevantStyle(sssi);
             }
-            ((ContainerItem)info).Area.Style.Parents = styleObserver.DocumentElementStyle;
+            ((ContainerItem)info).Area.Style.Parents = styleObserver.Style;
 
-            foreach (FieldLayoutItem fri in info.AreaFragment)
+            foreach (FieldLayoutItem fri in info.FieldItems)
                 fri.Field.IterInit(fri);
 
             info.Source = null; // чтобы не было случайных использований

@@ -1,7 +1,6 @@
 using System;
 using C1.Win.Document.Serialization;
 using C1.Win.FlexReport.Rendering;
-using C1.Win.FlexReport.Design;
 using System.Drawing.Design;
 using System.ComponentModel.Design;
 using C1.Win.Document;
@@ -37,7 +36,7 @@ namespace C1.Win.FlexReport
             Items.Add(item);
         }
 
-        internal override void RemoveItem(int index)
+        private void RemoveRaw(int index)
         {
             Items[index].ParentSection = null;
             Items.RemoveAt(index);
@@ -99,10 +98,10 @@ namespace C1.Win.FlexReport
                 }
             }
 
-            base.RemoveItemAt(index);
+            RemoveRaw(index);
         }
 
-        internal override void RejectClear()
+        internal override void ClearAll()
         {
             // Clearing is refused because the collection may never be empty.
             throw new Exception(Strings.SubSectionCollectionCanNotBeEmpty);

@@ -6,7 +6,6 @@ using System.Drawing.Drawing2D;
 using C1.Win.Document;
 using C1.Win.Document.Util;
 using C1.Win.Document.Serialization;
-using C1.Win.FlexReport.Native;
 using C1.Win.FlexReport.ScriptEngine;
 using C1.Win.Interop;
 using C1.Win.FlexReport.Legacy;
@@ -24,7 +23,7 @@ namespace C1.Win.FlexReport
 	/// </summary>
 	public class TextField : TextFieldBase
 	{
-		private class TextFieldPropsTable : TextFieldBase.PropsTable<TextField>
+		private class TextFieldPropsTable : TextFieldBase.TextFieldProps<TextField>
 		{
 			const string P_Text = "Text";
 			const string P_Format = "Format";
@@ -37,7 +36,7 @@ namespace C1.Win.FlexReport
 						{
 							// Text is written only when the value reports that it needs saving;
 							// Format is written only when it is non-empty.
-							if(o._text.ShouldSerialize())
+							if(o._text.ShouldSerialize(null))
 								w.WriteObject(P_Text, o._text);
 						},
 						(r, o) =>
@@ -59,17 +58,17 @@ namespace C1.Win.FlexReport
 			}
 		}
 
-		internal class TextFieldStyle : TextFieldBase.StyleHelper
+		internal class TextFieldStyle : TextFieldBase.TextStyleData
 		{
 			public Color ForeColor;
 			public byte[] FontBytes;
 			public Font FontValue;
 
-			public override void ApplyStyle(Style style)
+			public override void SetAttributesInto(Style style)
 			{
-				base.ApplyStyle(style);
+				base.SetAttributesInto(style);
 				style.ForeColor = this.ForeColor;
-				StyleApplier.ApplyFont(this.FontValue, style, this.FontBytes);
+				SetMainAttributesInto(this.FontValue, style, this.FontBytes);
 			}
 
 			public override bool Equals(object obj)
@@ -131,7 +130,7 @@ namespace C1.Win.FlexReport
 		public TextField()
 		{
 			// Ties the value to this field, which owns it.
-			_text._ownerRO = this;
+			_text.Host = this;
 		}
 
 		/// <summary>
@@ -176,28 +175,30 @@ namespace C1.Win.FlexReport
 			this.Height = height;
 		}
 
-		internal override IC1PropsTable GetPropTable()
+		internal override IC1PropsTable GetPropsTable()
 		{
 			return _prop;
 		}
 
-		internal override void SaveState()
+		internal override void OnBeginRun()
 		{
-			base.SaveState();
-			_text.UpdateState();
+			base.OnBeginRun();
+			_text.Invalidate();
 		}
 
-		internal override void RestoreState()
+		internal override void OnEndRun()
 		{
-			base.RestoreState();
-			_text.BeforePropertyChanged();
+			base.OnEndRun();
+			_text.Invalidate();
 		}
 
-		internal override void EvaluateIfExpression()
+		internal override void ResetScriptValues()
 		{
-			// The expression object is built only for expressions; plain text needs none.
+			base.ResetScriptValues();
+			// Only an expression has a value to compute again for the current record; plain
+			// text keeps its value.
 			if (_text.IsExpression)
-				_text.EnsureExpressionObject();
+				_text.MarkStale();
 		}
 
 		/// <summary>
@@ -216,7 +217,7 @@ namespace C1.Win.FlexReport
 			formattedText = DocUtils.FormatValueC1Report(Format, ParentReport.ActualCulture, currentValue);
 		}
 
-		private void UpdateRenderObject(FieldRender fieldContext, object currentValue, bool fontChanged)
+		private void UpdateRenderObject(FormattedValueRenderObject fieldContext, object currentValue, bool fontChanged)
 		{
 			AlignHorzEnum alignH;
 			AlignVertEnum alignV;
@@ -228,22 +229,22 @@ namespace C1.Win.FlexReport
 			{
 				_alignHVal = alignH;
 				_alignVVal = alignV;
-				_f.DropStyleCache();
+				StyleCache.NullRelevantStyle();
 			}
 
-			if( _f._styleHandler == null )
+			if( StyleCache.Style == null )
 			{
 				TextFieldStyle styleHelper = new TextFieldStyle();
-				FillStyleHelper(styleHelper);
-				styleHelper._alignH = alignH;
-				styleHelper._alignV = alignV;
+				ApplyStyle(styleHelper);
+				styleHelper.AlignHorz = alignH;
+				styleHelper.AlignVert = alignV;
 				styleHelper.ForeColor = this.ForeColor;
 
-				// Runs before reading Font._r and Font.Font below, which may depend on what it
+				// Runs before reading Font.FontData and Font.Font below, which may depend on what it
 				// sets for this text.
 				ParentReport?.ApplyFontToHolder(this.Font, this.GetText());
 
-				styleHelper.FontBytes = this.Font._r?.Data;
+				styleHelper.FontBytes = this.Font.FontData?.Data;
 				styleHelper.FontValue = this.Font.Font;
 
 				// SB#0036812. Check whether the font can be selected
@@ -253,11 +254,11 @@ namespace C1.Win.FlexReport
 				}
 				catch
 				{
-					// The font cannot be selected; fall back first to the font's _f, then to Arial
+					// The font cannot be selected; fall back first to the font's parent font, then to Arial
 					// at the same size.
-					if (this.Font._f != null)
+					if (this.Font.ParentFont != null)
 					{
-						styleHelper.FontValue = this.Font._f.Font;
+						styleHelper.FontValue = this.Font.ParentFont.Font;
 					}
 					else
 					{
@@ -266,49 +267,51 @@ namespace C1.Win.FlexReport
 
 				}
 
-				_f.PutInStyleCache(styleHelper);
+				StyleCache.SetRelevantStyle(styleHelper);
 
-				fieldContext.FieldRenderObject.Style.Parents = _f._styleHandler;
+				fieldContext.RenderTextOrigin.Style.Parents = StyleCache.Style;
 			}
 			else if( fontChanged )
 			{
-				fieldContext.FieldRenderObject.Style.Parents = _f._styleHandler;
+				fieldContext.RenderTextOrigin.Style.Parents = StyleCache.Style;
 			}
 		}
 
-		internal override FieldLayoutItem CreateRender(SubSectionLayout context)
+		internal override FieldLayoutItem CreateRenderObject(SubSectionLayout context)
 		{
-			FieldRender newContext = new FieldRender(this);
-			newContext.FieldRenderObject = new RenderValue();
-			newContext.FieldRenderValueFragment = new RenderValueFragment(newContext.FieldRenderObject);
-			context.Area.ChildObjects.Add(newContext.FieldRenderObject);
-			context.AreaFragment.ChildFragments.Add(newContext.FieldRenderValueFragment);
+			FormattedValueRenderObject newContext = new FormattedValueRenderObject(this);
+			RenderValue renderValue = new RenderValue();
+			RenderValueFragment valueFragment = new RenderValueFragment(renderValue);
+			newContext.RenderTextOrigin = renderValue;
+			newContext.FragmentDefaultMode = valueFragment;
+			context.Area.ChildObjects.Add(renderValue);
+			context.AreaFragment.ChildFragments.Add(valueFragment);
 			newContext.VerticalSplit = this.SplitHorzBehavior;
 			newContext.HorizontalSplit = this.SplitVertBehavior;
 
-			newContext.SetRenderBehaviour( Align, this._useRenderBehHorz, WritingMode);
-			newContext.SetRenderVBehaviour( Align, this._useRenderBehVert, WritingMode);
+			newContext.SetVerticalLines2( Align, false, WritingMode);
+			newContext.SetVerticalLines1( Align, false, WritingMode);
 
 			string formattedText;
 			object currentValue;
 			GetFormattedValue(out formattedText, out currentValue);
 			// The value is set before the style is resolved, because the alignment in
 			// UpdateRenderObject depends on currentValue.
-			newContext.FieldRenderObject.SetValue(currentValue, formattedText, Format);
+			renderValue.SetValue(currentValue, formattedText, Format);
 		    // Passes true so the new render object is always linked to the style parents, even
 		    // when a cached style is reused.
 		    UpdateRenderObject(newContext, currentValue, true);
-            newContext.Bounds = _style;
+            newContext.Bounds = RenderBounds;
 
 		    string numberFormat;
 			// A deferred update is queued only when the text uses numbering and the scope stack
 			// accepts the expression for a second pass.
-			if (_text.HasNumbering &&
-				ParentReport.ScopeStack.PrepareForSecondPass(_text.ParsedExpression, new CalculationContext(newContext.FieldRenderValueFragment, ParentReport.ActiveSectionContext), ParentReport.RootReport.ActiveScriptEngine, out numberFormat))
+			if (_text.DependsOnTwoPass &&
+				ParentReport.ScopeStack.PrepareForSecondPass(_text.ParsedExpression, new CalculationContext(valueFragment, ParentReport.ActiveSectionContext), ParentReport.RootReport.ActiveScriptEngine, out numberFormat))
 			{
 				DeferredFormatUpdate update = new DeferredFormatUpdate();
 				update.SourceExpression = _text.ParsedExpression;
-				update.Fragment = newContext.FieldRenderValueFragment;
+				update.Fragment = valueFragment;
 
 				update.FormatString = numberFormat;
 
@@ -318,12 +321,12 @@ namespace C1.Win.FlexReport
 			return newContext;
 		}
 
-        internal override void UpdateRender(FieldLayoutItem item)
+        internal override void UpdateRenderObject(FieldLayoutItem item)
 		{
 		    string formattedText;
             object currentValue;
 			GetFormattedValue(out formattedText, out currentValue);
-		    FieldRender context = (FieldRender) item;
+		    FormattedValueRenderObject context = (FormattedValueRenderObject) item;
             ((RenderValue)item.Render).SetValue(currentValue, formattedText, Format);
 			// Passes false: this render object is already linked, so it is relinked only when a
 			// new style has to be built.
@@ -366,7 +369,7 @@ namespace C1.Win.FlexReport
 			textLayout.TextAngle = this.TextAngle;
 			textLayout.TextIndent = 0;
 			textLayout.WritingMode = this.WritingMode;
-			textLayout.AddText(formattedText, (c1.IC1TextFormat) GetBestFormat(this.Font));
+			textLayout.AddText(formattedText, (c1.IC1TextFormat) GetTextFormat(this.Font));
 			textLayout.MeasureAutoSize();
 
 			// A constrained side is echoed back unchanged; only the unconstrained side comes from
@@ -409,9 +412,9 @@ namespace C1.Win.FlexReport
 				if (ReferenceEquals(_text, value))
 					return;
 
-				// AssignFrom reports whether anything changed, and the change notification is
+				// TryAssign reports whether anything changed, and the change notification is
 				// raised only in that case.
-				if (_text.AssignFrom(value))
+				if (_text.TryAssign(value))
 					OnPropertyChanged();
 			}
 		}
@@ -579,7 +582,7 @@ namespace C1.Win.FlexReport
 
 				_format = value;
 				// The format-specific notification is raised before the general property change.
-				OnFormatChanged();
+				InvalidateCachedRenderObjects();
 				OnPropertyChanged();
 			}
 		}
@@ -669,9 +672,9 @@ namespace C1.Win.FlexReport
 
 		}
 
-		static Matrix GetTransforMatrix(Rect r, int angle )
+		static System.Drawing.Drawing2D.Matrix GetTransforMatrix(Rect r, int angle )
 		{
-			Matrix m = new Matrix();
+			System.Drawing.Drawing2D.Matrix m = new System.Drawing.Drawing2D.Matrix();
 
 			// Folds the angle into 0..360, e.g. -90 gives -90 % 360 + 360 = 270, but -360 gives 0
 			// + 360 = 360, which is why the last quadrant branch includes 360.
@@ -765,8 +768,8 @@ namespace C1.Win.FlexReport
 				_text.Value = LegacyUtils.ReadString(node, "Text", null);
 
 			LegacyUtils.ReadFont(this.Font, node, "Font");
-			_align = _align = LegacyUtils.ReadEnum(node, "Align", FieldAlignEnum.General);
-			_foreColor = LegacyUtils.ReadColor(node, "ForeColor", CDefaultForeColor);
+			AlignValue = LegacyUtils.ReadEnum(node, "Align", FieldAlignEnum.General);
+			ForeColorValue = LegacyUtils.ReadColor(node, "ForeColor", BlackColor);
 
             #region Backward stuff
 
@@ -798,7 +801,7 @@ namespace C1.Win.FlexReport
 				lb.StartColor = clFrom;
 				lb.EndColor = clTo;
 
-				Matrix matrix = GetTransforMatrix(this.Bounds, angle );
+				System.Drawing.Drawing2D.Matrix matrix = GetTransforMatrix(this.Bounds, angle );
 
 				// Only the two ends of the top edge are transformed; they become the gradient's
 				// start and end.

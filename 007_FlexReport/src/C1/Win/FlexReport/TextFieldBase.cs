@@ -39,7 +39,7 @@ namespace C1.Win.FlexReport
       ForeColorValue = BlackColor;
       // The holder is created without an owner until ParentReport is set. The subscription makes
       // changes to the font's own properties invalidate render caches too.
-      m_font = new FontHolder(null);
+      m_font = new FontHolder((FontHolder)null);
       m_font.PropertyChanged += OnFontChanged;
     }
 
@@ -334,7 +334,7 @@ namespace C1.Win.FlexReport
         base.ParentReport = value;
         // Links the font holder to the report's font; the link is cleared when the field is
         // detached (value is null).
-        m_font.m_owner = value?.Font;
+        m_font.ParentFont = value?.Font;
       }
     }
 
@@ -411,9 +411,9 @@ namespace C1.Win.FlexReport
       public WritingMode WritingModeValue;
       public TextFitMode FitMode;
 
-      public override void ApplyTo(Style a)
+      public override void SetAttributesInto(Style a)
       {
-        base.ApplyTo(a);
+        base.SetAttributesInto(a);
         a.TextAlignHorz = AlignHorz;
         a.TextAlignVert = AlignVert;
         a.WritingMode = WritingModeValue;

@@ -12,7 +12,7 @@ namespace C1.Win.FlexReport
 	/// Base for report objects that have a border, background, outline entry and bookmark; it hosts
 	/// script expressions for the label and bookmark.
 	/// </summary>
-	public abstract class VisualReportObject : ReportObject, IScriptHost
+	public abstract class VisualReportObject : ReportObject, IScriptOwner
 	{
 		#region Fields
 		internal const string TransparentColorName = "Transparent";
@@ -26,7 +26,7 @@ namespace C1.Win.FlexReport
 		ScriptStringValue outlineLabel;
 		string outlineParent;
 		ScriptStringValue bookmark;
-		internal StyleObserver styleObserver;
+		internal StyleBinder styleObserver;
 
 		internal static readonly Color TransparentColor = C1.Win.Interop.C1Colors.Transparent;
 		#endregion
@@ -41,9 +41,9 @@ namespace C1.Win.FlexReport
 			border.PropertyChanged += new PropertyChangedEventHandler(border_PropertyChanged);
 			background = new C1SolidBrush(TransparentColor);
 			background.PropertyChanged += new PropertyChangedEventHandler(background_PropertyChanged);
-			// Owner is set so the script values can reach this object as their script host.
-			outlineLabel = new ScriptStringValue() { Owner = this };
-			bookmark = new ScriptStringValue() { Owner = this };
+			// Host is set so the script values can reach this object as their script host.
+			outlineLabel = new ScriptStringValue() { Host = this };
+			bookmark = new ScriptStringValue() { Host = this };
 		}
 		#endregion
 
@@ -239,9 +239,9 @@ namespace C1.Win.FlexReport
 			get { return outlineLabel; }
 			set
 			{
-				// Assign returns true only when something changed, so unchanged values raise no
+				// TryAssign returns true only when something changed, so unchanged values raise no
 				// notification.
-				if (outlineLabel.Assign(value))
+				if (outlineLabel.TryAssign(value))
 					OnPropertyChanged();
 			}
 		}
@@ -268,7 +268,7 @@ namespace C1.Win.FlexReport
 			get { return bookmark; }
 			set
 			{
-				if (bookmark.Assign(value))
+				if (bookmark.TryAssign(value))
 					OnPropertyChanged();
 			}
 		}
@@ -309,7 +309,7 @@ namespace C1.Win.FlexReport
 		{
 			// Requires ParentReport and its internal document to be set; the observer watches the
 			// document's child styles.
-			styleObserver = new StyleObserver(ParentReport.InternalDocument.Style.Children);
+			styleObserver = new StyleBinder(ParentReport.InternalDocument.Style.Children);
 		}
 
 		/// <summary>
@@ -319,15 +319,15 @@ namespace C1.Win.FlexReport
 		internal virtual void ReleaseStyleObserver()
 		{
 			styleObserver = null;
-			outlineLabel.ResetExpressionState();
-			bookmark.ResetExpressionState();
+			outlineLabel.Invalidate();
+			bookmark.Invalidate();
 		}
 	
 		internal virtual void NotifyStyleChanged()
 		{
 			// Does nothing unless an observer has been created.
 			if (styleObserver != null)
-				styleObserver.Changed();
+				styleObserver.NullRelevantStyle();
 		}
 		#endregion
 
@@ -355,14 +355,14 @@ namespace C1.Win.FlexReport
 
 		#endregion
 
-		#region IScriptHost Members
+		#region IScriptOwner Members
 
-		C1.Win.FlexReport.ScriptEngine.ReportScriptContextBase IScriptHost.ScriptContext
+		C1.Win.FlexReport.ScriptEngine.ReportScriptContextBase IScriptOwner.ScriptContext
 		{
 			get { return ParentReport.ScopeStack; }
 		}
 
-		void IScriptHost.ChangeExpression(object propertyOwner)
+		void IScriptOwner.NotifyChanged(object propertyOwner)
 		{
 			// An expression change in the label or bookmark is reported as a change to this
 			// object.

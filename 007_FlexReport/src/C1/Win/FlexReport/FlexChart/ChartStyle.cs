@@ -31,7 +31,7 @@ namespace C1.Win.FlexReport.FlexChart
 		internal void ReplaceFont(FontHolder newFont)
 		{
 			// Replaces only the fallback font; any font set explicitly on this style is kept.
-			_font._deffont = newFont;
+			_font.ParentFont = newFont;
 		}
 
 		#endregion
@@ -203,7 +203,7 @@ namespace C1.Win.FlexReport.FlexChart
 			{
 				// Set reports whether the font actually changed, so a notification is raised only
 				// on change.
-				if (_font.Set(value))
+				if (_font.Assign(value))
 					OnPropertyChanged();
 			}
 		}
@@ -252,7 +252,7 @@ namespace C1.Win.FlexReport.FlexChart
 		{
 			// The copy keeps the same owner element and default font, so its Field matches this
 			// style.
-			return new ChartStyle(OwnerElement, _font._deffont);
+			return new ChartStyle(OwnerElement, _font.ParentFont);
 		}
 
 		public override void AssignFrom(object source)
@@ -261,7 +261,7 @@ namespace C1.Win.FlexReport.FlexChart
 			// Any other source type is ignored and nothing changes.
 			if (tcs == null) return;
 			this._fillColor = tcs._fillColor;
-			this._font.Set(tcs._font);
+			this._font.Assign(tcs._font);
 			this._strokeColor = tcs._strokeColor;
 			this._strokeWidth = tcs._strokeWidth;
 			// The pattern is cloned here as well, so the two styles never share one array.

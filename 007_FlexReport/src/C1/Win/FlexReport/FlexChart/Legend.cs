@@ -1,6 +1,5 @@
 using C1.Chart;
 using C1.Win.Document;
-using C1.Win.Document.Data;
 using C1.Win.Document.FlexChart;
 using C1.Win.Document.Serialization;
 using System;

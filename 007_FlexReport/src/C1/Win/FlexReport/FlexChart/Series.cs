@@ -251,9 +251,9 @@ namespace C1.Win.FlexReport.FlexChart
             // All three styles take their font from the owning chart field. They get null when the
             // series is not inside a SeriesCollection owned by a FlexChartFieldBase.
             FontHolder font = Field == null ? null : Field.Font;
-            _style.Font.Source = font;
-            _altStyle.Font.Source = font;
-            _symbolStyle.Font.Source = font;
+            _style.Font.ParentFont = font;
+            _altStyle.Font.ParentFont = font;
+            _symbolStyle.Font.ParentFont = font;
         }
 
         public override object CreateSame()
@@ -597,7 +597,7 @@ namespace C1.Win.FlexReport.FlexChart
         /// Any change to a script value owned by this series, such as the label, is reported as a
         /// property change of the series.
         /// </summary>
-        void IScriptOwner.OnScriptValueChanged(object sender) { OnPropertyChanged(); }
+        void IScriptOwner.NotifyChanged(object sender) { OnPropertyChanged(); }
         ScriptEngine.ReportScriptContextBase IScriptOwner.ScriptContext 
         {
             get

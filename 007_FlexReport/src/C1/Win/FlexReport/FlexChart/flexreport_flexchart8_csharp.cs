@@ -1,5 +1,4 @@
 using C1.Win.Document;
-using C1.Win.FlexChart;
 using System;
 using System.Collections.Generic;
 using System.ComponentModel;
@@ -7,9 +6,7 @@ using System.Drawing;
 using System.Linq;
 using C1.Chart;
 using C1.Win;
-using C1.Win.Barcode;
 using C1.Win.Document.FlexChart;
-using C1.Win.Document.Providers;
 using C1.Win.Document.Serialization;
 namespace C1.Win.FlexReport.FlexChart
 {

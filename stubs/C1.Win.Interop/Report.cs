@@ -1,0 +1,98 @@
+// Members the report engine (007_FlexReport) calls on the C1.Win.Interop stand-ins.
+using System;
+using System.Drawing;
+
+namespace C1.Win.Interop
+{
+    public static partial class C1Colors
+    {
+        public static Color Black { get { return Color.Black; } }
+        public static Color White { get { return Color.White; } }
+        public static Color Red { get { return Color.Red; } }
+        public static Color Blue { get { return Color.Blue; } }
+        public static Color Transparent { get { return Color.Transparent; } }
+
+        public static Color FromRgb(byte r, byte g, byte b)
+        {
+            return Color.FromArgb(255, r, g, b);
+        }
+
+        /// <summary>A packed 0xRRGGBB value, opaque.</summary>
+        public static Color FromRgb(int rgb)
+        {
+            return Color.FromArgb(255, (rgb >> 16) & 0xFF, (rgb >> 8) & 0xFF, rgb & 0xFF);
+        }
+
+        /// <summary>Colours are equal when their ARGB values are (names do not matter).</summary>
+        public static bool AreColorsEqual(Color a, Color b)
+        {
+            return a.ToArgb() == b.ToArgb();
+        }
+
+        public static bool IsTransparent(Color c)
+        {
+            return c.A == 0;
+        }
+
+        public static bool IsVisible(Color c)
+        {
+            return c.A != 0;
+        }
+
+        public static bool TryGetColorByName(string name, out Color color)
+        {
+            color = Color.Empty;
+            if (string.IsNullOrEmpty(name))
+                return false;
+            Color c = Color.FromName(name.Trim());
+            if (!c.IsKnownColor)
+                return false;
+            color = c;
+            return true;
+        }
+    }
+
+    public partial struct Rect
+    {
+        public static Rect Empty { get { return new Rect(); } }
+
+        public bool IsEmpty { get { return Width <= 0 || Height <= 0; } }
+
+        public Point Location
+        {
+            get { return new Point(X, Y); }
+            set { X = value.X; Y = value.Y; }
+        }
+
+        /// <summary>Moves each side outwards by its own amount (negative values move it inwards).</summary>
+        public void Inflate(double left, double top, double right, double bottom)
+        {
+            X -= left;
+            Y -= top;
+            Width += left + right;
+            Height += top + bottom;
+        }
+
+        public void Inflate(double dx, double dy)
+        {
+            Inflate(dx, dy, dx, dy);
+        }
+
+        public bool IntersectsWith(Rect r)
+        {
+            return r.X < X + Width && X < r.X + r.Width && r.Y < Y + Height && Y < r.Y + r.Height;
+        }
+
+        public bool Contains(Point p)
+        {
+            return p.X >= X && p.X <= X + Width && p.Y >= Y && p.Y <= Y + Height;
+        }
+
+        public static Rect Union(Rect a, Rect b)
+        {
+            double l = Math.Min(a.X, b.X), t = Math.Min(a.Y, b.Y);
+            double r = Math.Max(a.X + a.Width, b.X + b.Width), bt = Math.Max(a.Y + a.Height, b.Y + b.Height);
+            return new Rect(l, t, r - l, bt - t);
+        }
+    }
+}
