@@ -1112,6 +1112,11 @@ internal class StyleItem
 	/// <returns>Converted value.</returns>
 	internal string ToInvariantString(object value)
 	{
+		// Margins are written with commas: Mono's MarginsConverter separates them with ';', which
+		// ends an entry of the style data.
+		System.Drawing.Printing.Margins m = value as System.Drawing.Printing.Margins;
+		if (m != null)
+			return string.Format(CultureInfo.InvariantCulture, "{0},{1},{2},{3}", m.Left, m.Right, m.Top, m.Bottom);
 		TypeConverter converter = TypeDescriptor.GetConverter(value);
 		if (converter != null && converter.CanConvertTo(null, typeof(string)))
 			return converter.ConvertToString(null, CultureInfo.InvariantCulture, value);
@@ -1125,6 +1130,12 @@ internal class StyleItem
 	/// <returns>Converted value, or null if no converter is found.</returns>
 	internal object ConvertFromText(string value, Type type)
 	{
+		if (type == typeof(System.Drawing.Printing.Margins))
+		{
+			string[] v = value.Split(',');
+			return new System.Drawing.Printing.Margins(int.Parse(v[0], CultureInfo.InvariantCulture), int.Parse(v[1], CultureInfo.InvariantCulture),
+				int.Parse(v[2], CultureInfo.InvariantCulture), int.Parse(v[3], CultureInfo.InvariantCulture));
+		}
 		TypeConverter converter = TypeDescriptor.GetConverter(type);
 		if (converter != null && converter.CanConvertFrom(null, typeof(string)))
 			return converter.ConvertFromString(null, CultureInfo.InvariantCulture, value);

@@ -457,7 +457,7 @@ namespace C1.Win.C1Chart3D
 			rmin.X = r1.X*m.Elements[0]+m.Elements[4];
 			rmin.Y = m.Elements[5]+(r1.Y+r1.Height)*m.Elements[3];
 			rmin.Width = r1.Width*m.Elements[0];
-			rmin.Height = r1.Height*m.Elements[3];
+			rmin.Height = -r1.Height*m.Elements[3];
 
 			float factorX = this.View.bb.Width /rmin.Width;
 			float factorY = this.View.bb.Height/rmin.Height;

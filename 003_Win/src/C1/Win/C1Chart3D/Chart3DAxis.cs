@@ -212,6 +212,24 @@ namespace C1.Win.C1Chart3D
 		#endregion
 
 		#region methods
+		/// <exclude/>
+		public bool ShouldSerializeMin()
+		{
+			return !_autoMinFlag;
+		}
+
+		/// <exclude/>
+		public bool ShouldSerializeMax()
+		{
+			return !_autoMaxFlag;
+		}
+
+		/// <exclude/>
+		public bool ShouldSerializeUnitMajor()
+		{
+			return !_autoMajor;
+		}
+
 		private static double AutoStep(double min, double max)
 		{
 			double range = Math.Abs(max - min);
@@ -330,6 +348,9 @@ namespace C1.Win.C1Chart3D
 			p1[a] = Max;
 			PointF d0 = view.DataToDevice(p0[0], p0[1], p0[2]);
 			PointF d1 = view.DataToDevice(p1[0], p1[1], p1[2]);
+			// An axis seen end-on (the Z axis from above) has no room for annotations.
+			if (Math.Abs(d1.X - d0.X) + Math.Abs(d1.Y - d0.Y) < 10)
+				return;
 			// Annotations go outward, away from the middle of the cube.
 			PointF center = view.ToDevice(view.Perspective.Project(0, 0, 0));
 			PointF mid = new PointF((d0.X + d1.X) / 2, (d0.Y + d1.Y) / 2);

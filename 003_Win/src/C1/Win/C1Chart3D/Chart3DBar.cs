@@ -357,6 +357,7 @@ namespace C1.Win.C1Chart3D {
 		/// Gets collection of <see cref="BarColor"/> objects
 		/// </summary>
 		[LocalizedDescription("Gets bar color collection."), RefreshProperties(RefreshProperties.Repaint), SerializedType(typeof(BarColor))]
+		[Editor(typeof(BarColorCollectionEditor), typeof(System.Drawing.Design.UITypeEditor))]
 		public BarColorCollection Colors
 		{
 			get { return this.m_colors; }

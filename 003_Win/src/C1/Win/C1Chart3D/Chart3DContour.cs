@@ -128,6 +128,7 @@ namespace C1.Win.C1Chart3D
         [LocalizedDescription("Gets levels list")]
         [RefreshProperties(RefreshProperties.Repaint)]
         [DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)]
+        [Editor(typeof(Chart3DContourLevelsCollectionEditor), typeof(System.Drawing.Design.UITypeEditor))]
         public Chart3DContourLevelsCollection Levels
         {
             // Sorted on each read so callers index levels in ascending order.

@@ -35,6 +35,7 @@ namespace C1.Win.C1Chart3D
 		/// Special collection for use in Chart3DContourStyles.
 		/// </summary>
 		[LocalizedDescription("Gets colors collection for contour"), RefreshProperties(RefreshProperties.Repaint), SerializedType(typeof(System.Drawing.Color))]
+		[Editor(typeof(Chart3DColorsCollectionEditor), typeof(System.Drawing.Design.UITypeEditor))]
 		public Chart3DColorsCollection Colors
 		{
 			get { return colorsCollection; }
@@ -81,6 +82,7 @@ namespace C1.Win.C1Chart3D
 		/// Returns collection of Chart3DContourStyle components, that holds attributes for each contour level surface.
 		/// </summary>
 		[DesignerSerializationVisibility(DesignerSerializationVisibility.Content), LocalizedDescription("Gets contour style collection"), RefreshProperties(RefreshProperties.Repaint), SerializedType(typeof(Chart3DContourStyle))]
+		[Editor(typeof(Chart3DContourStylesCollectionEditor), typeof(System.Drawing.Design.UITypeEditor))]
 		public Chart3DContourStylesCollection Styles
 		{
 			get { return stylesCollection; }

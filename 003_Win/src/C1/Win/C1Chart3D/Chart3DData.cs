@@ -1457,8 +1457,8 @@ namespace C1.Win.C1Chart3D
 			{
 				sw.WriteLine("{0} {1} {2}", GRID, dat.CountX, dat.CountY);
 				sw.WriteLine(dat.Hole.ToString(CultureInfo.InvariantCulture));
-				sw.WriteLine("{0} {1}", dat.RowDelta.ToString(CultureInfo.InvariantCulture), dat.ColumnDelta.ToString(CultureInfo.InvariantCulture));
-				sw.WriteLine("{0} {1}", dat.RowOrigin.ToString(CultureInfo.InvariantCulture), dat.ColumnOrigin.ToString(CultureInfo.InvariantCulture));
+				sw.WriteLine("{0} {1}", dat.ColumnDelta.ToString(CultureInfo.InvariantCulture), dat.RowDelta.ToString(CultureInfo.InvariantCulture));
+				sw.WriteLine("{0} {1}", dat.ColumnOrigin.ToString(CultureInfo.InvariantCulture), dat.RowOrigin.ToString(CultureInfo.InvariantCulture));
 
 				for (int i = 0; i < dat.CountX; i++)
 				{

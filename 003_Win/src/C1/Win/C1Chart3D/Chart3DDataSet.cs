@@ -22,7 +22,7 @@ namespace C1.Win.C1Chart3D
 		internal bool _fExtremaIsCorrect;
 		internal DataLayoutEnum fDataLayout;
 		internal Chart3DData fParent;
-		private double _hole = double.MaxValue;
+		private double _hole = double.NaN;
 		#endregion
 
 		internal Chart3DDataSet()
@@ -57,7 +57,7 @@ namespace C1.Win.C1Chart3D
 		/// Gets or sets the value that marks a missing data value.
 		/// </summary>
 		[XmlAttribute]
-		[DefaultValue(double.MaxValue)]
+		[DefaultValue(double.NaN)]
 		[LocalizedDescription("Gets or sets the value that marks missing data.")]
 		[RefreshProperties(RefreshProperties.Repaint)]
 		public double Hole

@@ -31,6 +31,7 @@ namespace C1.Win.C1Chart3D
 		[RefreshProperties(RefreshProperties.Repaint)]
 		[DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
 		[SerializedType(typeof(Chart3DPointSeries))]
+		[Editor(typeof(Chart3DPointSeriesCollectionEditor), typeof(System.Drawing.Design.UITypeEditor))]
 		public Chart3DPointSeriesCollection SeriesCollection
 		{
 			get {return seriesCollection;}

@@ -304,7 +304,6 @@ namespace C1.Win.C1Chart3D
 	/// <summary>
 	/// The styles shared by the point series of a chart.
 	/// </summary>
-	[Editor(typeof(Chart3DStylesCollectionEditor), typeof(System.Drawing.Design.UITypeEditor))]
 	public class Chart3DStylesCollection : CollectionBase
 	{
 		// Colors of the styles that are created on demand, in turn.
