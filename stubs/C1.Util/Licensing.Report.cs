@@ -83,5 +83,14 @@ namespace C1.Util.Licensing
 		{
 			return new LicenseHolder<LicenseDetails>(true);
 		}
+
+		/// <summary>
+		/// Shows the name and version of the component's assembly (the 3D chart designer's About verb).
+		/// </summary>
+		public static void ShowAboutBox(object component)
+		{
+			System.Reflection.AssemblyName name = (component != null ? component.GetType() : typeof(ProviderInfo)).Assembly.GetName();
+			System.Windows.Forms.MessageBox.Show(name.Name + " " + name.Version, "About");
+		}
 	}
 }
