@@ -66,9 +66,9 @@ internal class Toolbar
 		int Height = 0, Width = 0;
 		for (int i = 0; i < m_List.Count; i++)
 		{
-			if (m_List[i].Visible)
+			if (m_List[i].Enabled)
 			{
-				Size sz = m_List[i].MeasureSize(g, ItemFont);
+				Size sz = m_List[i].Measure(g, ItemFont);
 				if (m_isVertical)
 				{
 					Height += sz.Height + 2;
@@ -117,11 +117,11 @@ internal class Toolbar
 		for (int i = 0; i < m_List.Count; i++)
 		{
 			ToolbarButton button = m_List[i];
-			if (button.Visible)
+			if (button.Enabled)
 			{
 				// Each button stretches across the toolbar's cross axis, and its own measured size
 				// sets its length along the layout axis.
-				Rectangle r = m_isVertical ? new Rectangle(l, t, cx, button.ItemSize.Height) : new Rectangle(l, t, button.ItemSize.Width, cy);
+				Rectangle r = m_isVertical ? new Rectangle(l, t, cx, button.MeasuredSize.Height) : new Rectangle(l, t, button.MeasuredSize.Width, cy);
 
 				ButtonState state = ButtonState.Flat;
 				if (r.Contains(ptCur))
@@ -129,7 +129,7 @@ internal class Toolbar
 					// The button under the cursor is drawn checked to show hover.
 					state |= ButtonState.Checked;
 				}
-				button.Render(g, ItemFont, r, state);
+				button.Draw(g, ItemFont, r, state);
 				if (m_isVertical)
 				{
 					t = r.Bottom + 2;
@@ -149,7 +149,7 @@ internal class Toolbar
 			ToolbarButton button = m_List[i];
 			// VisibleBounds is the rectangle from the last Render, so clicks only hit buttons that
 			// have been painted; hidden ones return an empty rectangle.
-			if (button.VisibleBounds.Contains(point))
+			if (button.ButtonBounds.Contains(point))
 			{
 				button.OnClick(m_parent, EventArgs.Empty);
 				return;
@@ -178,9 +178,9 @@ internal class Toolbar
 		for (int i = 0; i < m_List.Count; i++)
 		{
 			ToolbarButton cb = m_List[i];
-			if (cb.VisibleBounds.Contains(x, y))
+			if (cb.ButtonBounds.Contains(x, y))
 			{
-				return cb.ToolTipText;
+				return cb.ToolTip;
 			}
 		}
 		return tip;

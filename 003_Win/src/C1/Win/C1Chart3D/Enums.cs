@@ -260,70 +260,20 @@ namespace C1.Win.C1Chart3D
 	}
 
 	/// <summary>
-	/// Specifies the gradient of a fill (numerically equal to C1.Util.Styles.GradientStyleEnum).
-	/// </summary>
-	public enum GradientStyleEnum
-	{
-		/// <summary>No gradient.</summary>
-		None,
-		/// <summary>Horizontal.</summary>
-		Horizontal,
-		/// <summary>Vertical.</summary>
-		Vertical,
-		/// <summary>Diagonal.</summary>
-		Diagonal,
-		/// <summary>Diagonal, the other way.</summary>
-		DiagonalBack,
-		/// <summary>Radial.</summary>
-		Radial,
-		/// <summary>From the center.</summary>
-		FromCenter,
-		/// <summary>Horizontal, from the center.</summary>
-		HorizontalCenter,
-		/// <summary>Vertical, from the center.</summary>
-		VerticalCenter,
-		/// <summary>Diagonal, from the center.</summary>
-		DiagonalCenter,
-		/// <summary>Diagonal the other way, from the center.</summary>
-		DiagonalBackCenter
-	}
-
-	/// <summary>
-	/// Specifies the hatch of a fill (numerically equal to C1.Util.Styles.HatchStyleEnum).
-	/// </summary>
-	public enum HatchStyleEnum
-	{
-		/// <summary>No hatch.</summary>
-		None = -1,
-		/// <summary>Horizontal lines.</summary>
-		Horizontal = 0,
-		/// <summary>Vertical lines.</summary>
-		Vertical = 1,
-		/// <summary>Diagonal lines, upwards.</summary>
-		ForwardDiagonal = 2,
-		/// <summary>Diagonal lines, downwards.</summary>
-		BackwardDiagonal = 3,
-		/// <summary>Horizontal and vertical lines.</summary>
-		Cross = 4,
-		/// <summary>Both diagonals.</summary>
-		DiagonalCross = 5
-	}
-
-	/// <summary>
-	/// Specifies the border style (numerically equal to C1.Util.Styles.Borders.BorderStyleEnum).
+	/// Specifies the border style.
 	/// </summary>
 	public enum BorderStyleEnum
 	{
 		/// <summary>No border.</summary>
-		None,
+		None = C1.Util.Styles.Borders.BorderStyleEnum.None,
 		/// <summary>Solid border.</summary>
-		Solid,
+		Solid = C1.Util.Styles.Borders.BorderStyleEnum.Solid,
 		/// <summary>Medium solid border.</summary>
-		MediumSolid,
+		MediumSolid = C1.Util.Styles.Borders.BorderStyleEnum.MediumSolid,
 		/// <summary>Thick solid border.</summary>
-		ThickSolid,
+		ThickSolid = C1.Util.Styles.Borders.BorderStyleEnum.ThickSolid,
 		/// <summary>Opaque border.</summary>
-		Opaque
+		Opaque = C1.Util.Styles.Borders.BorderStyleEnum.Opaque
 	}
 
 	/// <summary>

@@ -228,31 +228,31 @@ namespace C1.Win.C1Chart3D.Designer
 			MainToolbar = new Toolbar(control);	
 			MainToolbar.Position = new Point(8, 8);
 			ToolbarButton wnd = new ToolbarButton(">");
-			wnd.ToolTipText = LocalizationManager.GetString("Open toolbar");
+			wnd.ToolTip = LocalizationManager.GetString("Open toolbar");
 			wnd.Images = ChartImages.ToolbarButtonImages;
 			wnd.ImageIndex = 0;
 			wnd.Clicked += new EventHandler(pullback_btn);
 			MainToolbar.Items.Add(wnd);
 
 			wnd = new ToolbarButton(ChartImages.ChartType32x32Images, true);
-			wnd.ToolTipText = LocalizationManager.GetString("Chart type");
+			wnd.ToolTip = LocalizationManager.GetString("Chart type");
 			wnd.DropDownMenu = shape; 
 			wnd.ImageSize = new Size(32, 32);
 			// Hidden until the open button runs ShowToolbar(true).
-			wnd.Visible = false;
+			wnd.Enabled = false;
 
 			MainToolbar.Items.Add(wnd);
 			wnd = new ToolbarButton(ChartImages.Bar32x32Images, true);
-			wnd.ToolTipText = LocalizationManager.GetString("Chart sub-type");
+			wnd.ToolTip = LocalizationManager.GetString("Chart sub-type");
 			wnd.DropDownMenu = get_gallery; 
 			wnd.ImageSize = new Size(32, 32);
-			wnd.Visible = false;
+			wnd.Enabled = false;
 			MainToolbar.Items.Add(wnd);
 			wnd = new ToolbarButton(ChartImages.ToolbarImages, true);
 			wnd.ImageIndex = 5;
 			wnd.ImageSize = new Size(24, 24);
-			wnd.ToolTipText = LocalizationManager.GetString("Layout");
-			wnd.Visible = false;
+			wnd.ToolTip = LocalizationManager.GetString("Layout");
+			wnd.Enabled = false;
 			wnd.DropDownMenu = tip;
 			MainToolbar.Items.Add(wnd);
 			MainToolbar.BeforePaint2 += new EventHandler(ChangeToolImageIndex);
@@ -261,17 +261,17 @@ namespace C1.Win.C1Chart3D.Designer
 			// docking menu. PaintInternalToolStripRect shows and hides them by the same indexes.
 			SecondaryToolbar = new Toolbar(control);	
 			wnd = new ToolbarButton(ChartImages.ToolbarImages, false);
-			wnd.ToolTipText = LocalizationManager.GetString("Font");
+			wnd.ToolTip = LocalizationManager.GetString("Font");
 			wnd.ImageIndex = 2;
 			wnd.Clicked += new EventHandler(update);
 			SecondaryToolbar.Items.Add(wnd);
 			wnd = new ToolbarButton(ChartImages.ToolbarImages, false);
-			wnd.ToolTipText = LocalizationManager.GetString("Background");
+			wnd.ToolTip = LocalizationManager.GetString("Background");
 			wnd.ImageIndex = 3;
 			wnd.Clicked += new EventHandler(update);
 			SecondaryToolbar.Items.Add(wnd);
 			wnd = new ToolbarButton(ChartImages.ToolbarImages, false);
-			wnd.ToolTipText = LocalizationManager.GetString("Border");
+			wnd.ToolTip = LocalizationManager.GetString("Border");
 			wnd.ImageIndex = 4;
 			wnd.Clicked += new EventHandler(update);
 			SecondaryToolbar.Items.Add(wnd);
@@ -297,7 +297,7 @@ namespace C1.Win.C1Chart3D.Designer
 			{
 				ToolbarButton button = sender as ToolbarButton;
 				if (button != null)
-					button.Location = PointToScreen(new Point(button.VisibleBounds.Left, button.VisibleBounds.Bottom - SystemInformation.CaptionHeight));
+					button.Location = PointToScreen(new Point(button.ButtonBounds.Left, button.ButtonBounds.Bottom - SystemInformation.CaptionHeight));
 			}
 		}
 
@@ -369,12 +369,12 @@ namespace C1.Win.C1Chart3D.Designer
 						btn.Text = ">";
 						btn.ImageIndex = 0;
 						ShowToolbar(false);
-						btn.ToolTipText = LocalizationManager.GetString("Open toolbar");
+						btn.ToolTip = LocalizationManager.GetString("Open toolbar");
 						break;
 					case ">":
 						btn.Text = "<";
 						btn.ImageIndex = 1;
-						btn.ToolTipText = LocalizationManager.GetString("Close toolbar");
+						btn.ToolTip = LocalizationManager.GetString("Close toolbar");
 						ShowToolbar(true);
 						break;
 				}
@@ -398,16 +398,16 @@ namespace C1.Win.C1Chart3D.Designer
 						// returns.
 						m_inUI = true;
 						FontDialog dlg1 = new FontDialog();
-						dlg1.Font = rect.cn_.Font;
-						dlg1.Color = rect.cn_.ForeColor;
+						dlg1.Font = rect.ChartStyle.Font;
+						dlg1.Color = rect.ChartStyle.ForeColor;
 						dlg1.ShowColor = true;
 						if(dlg1.ShowDialog() == DialogResult.OK)
 						{
 							// m_dispChanges is called before the style is changed, as in every
 							// edit path here.
 							control.m_dispChanges();
-							rect.cn_.Font = dlg1.Font;
-							rect.cn_.ForeColor = dlg1.Color;
+							rect.ChartStyle.Font = dlg1.Font;
+							rect.ChartStyle.ForeColor = dlg1.Color;
 							control.ForceInvalidate();
 							NotifyChanges();
 						}
@@ -419,23 +419,23 @@ namespace C1.Win.C1Chart3D.Designer
 							return;
 						m_inUI = true;
 						FillPickerForm dlg2 = new FillPickerForm(null);
-						dlg2.Color1 = rect.cn_.BackColor;
-						dlg2.Color2 = rect.cn_.BackColor2;
-						dlg2.GradientStyle = (GradientStyleEnum)rect.cn_.cv_;
-						dlg2.HatchStyle = (HatchStyleEnum)rect.cn_.cw_;
-						dlg2.Opaque = rect.cn_.Opaque;
+						dlg2.FirstColor = rect.ChartStyle.BackColor;
+						dlg2.SecondColor = rect.ChartStyle.BackColor2;
+						dlg2.GradientStyle = (C1.Win.C1Chart.GradientStyleEnum)rect.ChartStyle.GradientStyle;
+						dlg2.HatchStyle = (C1.Win.C1Chart.HatchStyleEnum)rect.ChartStyle.HatchStyle;
+						dlg2.Opaque = rect.ChartStyle.Opaque;
 						// The fill dialog does not block, so the target part is kept in m_crect
 						// for BackColorDlgClose.
 						m_crect = rect;
 
-						Rectangle r = button.VisibleBounds;
+						Rectangle r = button.ButtonBounds;
 						r = RectangleToScreen(r);
 						dlg2.Location = new Point(r.Left, r.Bottom);
 						// m_inUI stays true until the close handler runs.
 						dlg2.WaitForClose = false;
 						dlg2.Closing += new System.ComponentModel.CancelEventHandler(this.BackColorDlgClose);
 						PlaceDialog(dlg2);
-						dlg2.ShowPickerDialog();
+						dlg2.ShowPicker();
 						break;
 					case 2:
 						rect = Selection;
@@ -443,19 +443,19 @@ namespace C1.Win.C1Chart3D.Designer
 						{
 							m_inUI = true;
 							BorderDialog dlg3 = new BorderDialog(null);
-							dlg3.SetBorderThicknesses(rect.cn_.Border.i, rect.cn_.Border.j);
+							dlg3.SetBorderThicknesses(rect.ChartStyle.Border.ThicknessLimit, rect.ChartStyle.Border.RadiusLimit);
 							// Extra height added to the border dialog before it is placed.
 							dlg3.Height += 8;
-							dlg3.BorderStyle = (BorderStyleEnum)rect.cn_.Border.BorderStyle;
-							dlg3.LineColor = rect.cn_.Border.Color;
-							dlg3.Thickness = rect.cn_.Border.Thickness;
-							dlg3.Nopop = rect.cn_.Border.k;
-							dlg3.NumVal = rect.cn_.Border.m;
-							dlg3.CornOut = rect.cn_.Border.n;
-							dlg3.CornIn = rect.cn_.Border.l;
+							dlg3.BorderStyle = (BorderStyleEnum)rect.ChartStyle.Border.BorderStyle;
+							dlg3.LineColor = rect.ChartStyle.Border.Color;
+							dlg3.Thickness = rect.ChartStyle.Border.Thickness;
+							dlg3.Nopop = rect.ChartStyle.Border.TopLeftRadius;
+							dlg3.NumVal = rect.ChartStyle.Border.TopRightRadius;
+							dlg3.CornOut = rect.ChartStyle.Border.BottomRightRadius;
+							dlg3.CornIn = rect.ChartStyle.Border.BottomLeftRadius;
 							m_crect = rect;
 
-							Rectangle r1 = button.VisibleBounds;
+							Rectangle r1 = button.ButtonBounds;
 							r1 = RectangleToScreen(r1);
 							dlg3.Location = new Point(r1.Left, r1.Bottom);
 							dlg3.WaitForClose = false;
@@ -478,11 +478,11 @@ namespace C1.Win.C1Chart3D.Designer
 			if(dlg != null && m_crect != null)
 			{
 				control.m_dispChanges();
-				m_crect.cn_.BackColor = dlg.Color1;
-				m_crect.cn_.BackColor2 = dlg.Color2;
-				m_crect.cn_.Opaque = dlg.Opaque;
-				m_crect.cn_.cv_ = (C1.Util.Styles.GradientStyleEnum)dlg.GradientStyle;
-				m_crect.cn_.cw_ = (C1.Util.Styles.HatchStyleEnum)dlg.HatchStyle;
+				m_crect.ChartStyle.BackColor = dlg.FirstColor;
+				m_crect.ChartStyle.BackColor2 = dlg.SecondColor;
+				m_crect.ChartStyle.Opaque = dlg.Opaque;
+				m_crect.ChartStyle.GradientStyle = (C1.Util.Styles.GradientStyleEnum)dlg.GradientStyle;
+				m_crect.ChartStyle.HatchStyle = (C1.Util.Styles.HatchStyleEnum)dlg.HatchStyle;
 				m_inUI = false;
 				control.ForceInvalidate();
 				NotifyChanges();
@@ -494,13 +494,13 @@ namespace C1.Win.C1Chart3D.Designer
 			if(dlg != null && m_crect != null)
 			{
 				control.m_dispChanges();
-				m_crect.cn_.Border.BorderStyle  = (C1.Win.C1Chart3DBase.BorderStyleEnum)dlg.BorderStyle;
-				m_crect.cn_.Border.Color = dlg.LineColor;
-				m_crect.cn_.Border.Thickness = dlg.Thickness;
-				m_crect.cn_.Border.k = dlg.Nopop;
-				m_crect.cn_.Border.m = dlg.NumVal;
-				m_crect.cn_.Border.n = dlg.CornOut;
-				m_crect.cn_.Border.l = dlg.CornIn;
+				m_crect.ChartStyle.Border.BorderStyle  = (C1.Win.C1ChartBase.BorderStyleEnum)dlg.BorderStyle;
+				m_crect.ChartStyle.Border.Color = dlg.LineColor;
+				m_crect.ChartStyle.Border.Thickness = dlg.Thickness;
+				m_crect.ChartStyle.Border.TopLeftRadius = dlg.Nopop;
+				m_crect.ChartStyle.Border.TopRightRadius = dlg.NumVal;
+				m_crect.ChartStyle.Border.BottomRightRadius = dlg.CornOut;
+				m_crect.ChartStyle.Border.BottomLeftRadius = dlg.CornIn;
 				control.ForceInvalidate();
 				m_inUI = false;
 				NotifyChanges();
@@ -816,7 +816,7 @@ namespace C1.Win.C1Chart3D.Designer
 				// Follows the selected part's current bounds, so the frame keeps up with layout
 				// changes after a hover.
 				if(chartrect != null)
-					m_backup_where = chartrect.cl_;
+					m_backup_where = chartrect.Bounds;
 				Pen pen = System.Drawing.SystemPens.ControlText;
 				PaintInternalToolStripRect(g, pen, m_backup_where);
 			}
@@ -844,16 +844,16 @@ namespace C1.Win.C1Chart3D.Designer
 				case ChartElement.Header:
 				case ChartElement.Footer:
 				case ChartElement.Legend:
-					SecondaryToolbar.Items[0].Visible = true;
-					SecondaryToolbar.Items[1].Visible = true;
-					SecondaryToolbar.Items[2].Visible = true;
-					SecondaryToolbar.Items[3].Visible = true;
+					SecondaryToolbar.Items[0].Enabled = true;
+					SecondaryToolbar.Items[1].Enabled = true;
+					SecondaryToolbar.Items[2].Enabled = true;
+					SecondaryToolbar.Items[3].Enabled = true;
 					break;
 				case ChartElement.ChartArea:
-					SecondaryToolbar.Items[0].Visible = false;
-					SecondaryToolbar.Items[1].Visible = true;
-					SecondaryToolbar.Items[2].Visible = true;
-					SecondaryToolbar.Items[3].Visible = false;
+					SecondaryToolbar.Items[0].Enabled = false;
+					SecondaryToolbar.Items[1].Enabled = true;
+					SecondaryToolbar.Items[2].Enabled = true;
+					SecondaryToolbar.Items[3].Enabled = false;
 					break;
 			}
 			m_handles.Paint(g, text);
@@ -950,19 +950,19 @@ namespace C1.Win.C1Chart3D.Designer
 			switch (m_where)
 			{
 				case ChartElement.Header:
-					backup_where = control.Header.c.cl_;
+					backup_where = control.Header.c.Bounds;
 					mouseover = true;
 					break;
 				case ChartElement.Footer:
-					backup_where = control.Footer.c.cl_;
+					backup_where = control.Footer.c.Bounds;
 					mouseover = true;
 					break;
 				case ChartElement.Legend:
-					backup_where = control.Legend.cl_;
+					backup_where = control.Legend.Bounds;
 					mouseover = true;
 					break;
 				case ChartElement.ChartArea:
-					backup_where = control.ChartArea.cl_;
+					backup_where = control.ChartArea.Bounds;
 					break;
 				case ChartElement.None:
 				default:
@@ -1044,13 +1044,13 @@ namespace C1.Win.C1Chart3D.Designer
 			C1Chart3D c = control;
 			// Tested in z-order: header, footer, legend, then chart area. The first visible part
 			// containing the point wins.
-			if (c.Header.c.cl_.Contains(x, y) && c.Header.Visible)
+			if (c.Header.c.Bounds.Contains(x, y) && c.Header.Visible)
 				return ChartElement.Header;
-			if (c.Footer.c.cl_.Contains(x, y) && c.Footer.Visible)
+			if (c.Footer.c.Bounds.Contains(x, y) && c.Footer.Visible)
 				return ChartElement.Footer;
-			if (c.Legend.cl_.Contains(x, y) && c.Legend.Visible)
+			if (c.Legend.Bounds.Contains(x, y) && c.Legend.Visible)
 				return ChartElement.Legend;
-			if (c.ChartArea.cl_.Contains(x, y) && c.ChartArea.Visible)
+			if (c.ChartArea.Bounds.Contains(x, y) && c.ChartArea.Visible)
 				return ChartElement.ChartArea;
 			return ChartElement.None;
 		}
@@ -1065,7 +1065,7 @@ namespace C1.Win.C1Chart3D.Designer
 		{
 			// Cleared first so no old part stays selected when the cursor is over nothing.
 			m_selection = null;
-			C1.Win.C1Chart3DBase.baseChart f;
+			C1.Win.C1ChartBase.baseChart f;
 			switch (m_where)
 			{
 				case ChartElement.Header:
@@ -1094,9 +1094,9 @@ namespace C1.Win.C1Chart3D.Designer
 			m_inUI = true;
 			TextEditForm dlg = new TextEditForm();
 			dlg.TextContent = r.Text;
-			dlg.TextFont = r.cn_.Font;
+			dlg.TextFont = r.ChartStyle.Font;
 			m_crect = r;
-			Rectangle rc = r.cl_;
+			Rectangle rc = r.Bounds;
 			rc = RectangleToScreen(rc);
 			// The editor is laid exactly over the part in screen coordinates.
 			dlg.Location = rc.Location;

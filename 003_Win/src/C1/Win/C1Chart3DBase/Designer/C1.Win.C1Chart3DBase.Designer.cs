@@ -217,7 +217,7 @@ namespace C1.Win.C1Chart3DBase.Designer
 			baseChart mychart = m_mychart;
 			if (mychart != null)
 			{
-				mychart.fireChanged = true;
+				mychart.SuppressChangeNotify = true;
 				try
 				{
 					mychart.Invalidate();
@@ -226,7 +226,7 @@ namespace C1.Win.C1Chart3DBase.Designer
 				{
 
 				}
-				mychart.fireChanged = false;
+				mychart.SuppressChangeNotify = false;
 			}
 		}
 		protected virtual void timer_Tick(object sender, EventArgs e)
@@ -266,7 +266,7 @@ namespace C1.Win.C1Chart3DBase.Designer
 		{
 			for (int i = 1; i < MainToolbar.Items.Count; i++)
 			{
-				MainToolbar.Items[i].Visible = show;
+				MainToolbar.Items[i].Enabled = show;
 			}
 			InvalidateNotFireChanged();
 		}
