@@ -98,7 +98,7 @@ namespace C1.Win.Document
         public ParameterCollection Parameters => parameters ?? (parameters = CreateParametersCollection());
 
         /// <summary>True to generate pages; false for one continuous page.</summary>
-        public bool Paginated { get; set; }
+        public bool Paginated { get; set; } = true;
         public int PageCount { get; protected set; }
         public bool Dirty { get; set; }
 
@@ -173,7 +173,7 @@ namespace C1.Win.Document
         }
 
         /// <summary>Generates the document: validation, pages and the completed event.</summary>
-        public void Generate() => Run(C1DocumentSourceBusyState.Generating, CancellationToken.None, c => InternalGenerate(c), false);
+        public void Generate() => Run(C1DocumentSourceBusyState.Generating, CancellationToken.None, c => InternalGenerate(c), true);
 
         public Task GenerateAsync() => GenerateAsyncEx().Task;
 
@@ -188,7 +188,7 @@ namespace C1.Win.Document
             BusyState = state;
             try
             {
-                if (state == C1DocumentSourceBusyState.Generating)
+                if (generate)
                     BeginGenerate();
                 action(context);
                 context.OnLongOperation(1, false);
@@ -205,7 +205,7 @@ namespace C1.Win.Document
             {
                 BusyState = C1DocumentSourceBusyState.None;
             }
-            if (state == C1DocumentSourceBusyState.Generating)
+            if (generate)
                 GenerateCompleted?.Invoke(this, new AsyncCompletedEventArgs(error, cancelled, null));
             if (error != null)
                 System.Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(error).Throw();

@@ -213,11 +213,12 @@ namespace C1.Win.Document
 
     public enum C1DocumentSourceBusyState
     {
-        None,
-        Generating,
-        Rendering,
-        GeneratingThumbnails,
-        Exporting,
+        None = 0,
+        Generating = 1,
+        /// <summary>The same state as Generating: generating a document is rendering its pages.</summary>
+        Rendering = Generating,
+        GeneratingThumbnails = 2,
+        Exporting = 3,
     }
 
     [Flags]

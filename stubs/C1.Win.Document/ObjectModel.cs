@@ -57,7 +57,7 @@ namespace C1.Win.Document
     }
 
     /// <summary>A collection whose items know it as their owner.</summary>
-    public class OwnedCollection<TItem> : Collection<TItem> where TItem : IOwnedObject, ICloneableObject
+    public class OwnedCollection<TItem> : Collection<TItem>, IOwnedObject where TItem : IOwnedObject, ICloneableObject
     {
         public object Owner { get; set; }
 

@@ -1190,6 +1190,8 @@ namespace C1.Win.FlexReport
 				PrintPageHeaderFooter(sectionCollection.PageFooter, layout.PageFooter, gIsReportHeaderDone, gIsReportFooterDone);
 				CommitRenderedPage();
 				OnEndPage(1);
+				// The page count is known now: page-number expressions are evaluated for good.
+				dataScopeManager.SecondPass = true;
 				foreach(DeferredAction action in deferredRenders)
 				{
 					action.Apply(this);

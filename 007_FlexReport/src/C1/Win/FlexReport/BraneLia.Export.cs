@@ -15,7 +15,9 @@ namespace C1.Win.FlexReport
         /// <param name="filter">The filter, with its output file or stream set.</param>
         public void Export(ExportFilter filter)
         {
-            Run(C1DocumentSourceBusyState.Exporting, CancellationToken.None, c => ExportCore(filter, c), false);
+            // Runs in the rendering state: a report not rendered yet is laid out first, and
+            // sections measure themselves only while the report renders.
+            Run(C1DocumentSourceBusyState.Rendering, CancellationToken.None, c => ExportCore(filter, c), false);
         }
 
         /// <summary>
@@ -23,7 +25,7 @@ namespace C1.Win.FlexReport
         /// </summary>
         public IAsyncActionWithProgress<double> ExportAsyncEx(ExportFilter filter)
         {
-            return RunAsync(C1DocumentSourceBusyState.Exporting, c => ExportCore(filter, c), false);
+            return RunAsync(C1DocumentSourceBusyState.Rendering, c => ExportCore(filter, c), false);
         }
 
         private void ExportCore(ExportFilter filter, IExecutionContext context)

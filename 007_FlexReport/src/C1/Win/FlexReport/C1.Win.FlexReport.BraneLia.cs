@@ -333,6 +333,8 @@ namespace C1.Win.FlexReport
 				this.OnEndPage(this.pageLayout.ColumnSets[this.pageLayout.ColumnSets.Count - 1].ColumnCount);
 				// Deferred renders run after all pages exist, including on abort, so the pages
 				// already produced are still completed.
+				// The page count is known now: page-number expressions are evaluated for good.
+				this.dataScopeManager.SecondPass = true;
 				foreach (DeferredAction deferredRender in this.deferredRenders)
 				{
 					deferredRender.Apply(this);
@@ -341,6 +343,8 @@ namespace C1.Win.FlexReport
 			}
 			catch (RenderAbortException)
 			{
+				// The page count is known now: page-number expressions are evaluated for good.
+				this.dataScopeManager.SecondPass = true;
 				foreach (DeferredAction deferredRender2 in this.deferredRenders)
 				{
 					deferredRender2.Apply(this);

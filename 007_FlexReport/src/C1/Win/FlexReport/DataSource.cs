@@ -1,4 +1,5 @@
 using System;
+using C1.Win.Document;
 using System.Collections;
 using System.Collections.Generic;
 using System.ComponentModel;
@@ -387,13 +388,77 @@ namespace C1.Win.FlexReport
 			var records = new List<object[]>();
 			if (table != null)
 			{
-				var view = new DataView(table) { RowFilter = CombineFilters(filter, extraFilter) ?? string.Empty, Sort = GetSort() ?? string.Empty };
+				var view = new DataView(table) { RowFilter = ReplaceParameters(CombineFilters(filter, extraFilter), table) ?? string.Empty, Sort = GetSort() ?? string.Empty };
 				foreach (DataColumn c in table.Columns)
 					columns.Add(new KeyValuePair<string, Type>(c.ColumnName, c.DataType));
 				foreach (DataRowView row in view)
 					records.Add(row.Row.ItemArray);
 			}
 			handler = new DataSourceHandler(this, columns, records);
+		}
+
+		/// <summary>
+		/// Replaces the report parameters named in a filter ("Price &gt;= [MinPrice]") by their values
+		/// written as filter literals. A bracketed name that is a column of the table stays a column.
+		/// </summary>
+		private string ReplaceParameters(string text, DataTable table)
+		{
+			if (string.IsNullOrEmpty(text) || report == null || report.Parameters.Count == 0)
+				return text;
+			var sb = new System.Text.StringBuilder();
+			int i = 0;
+			while (i < text.Length)
+			{
+				char c = text[i];
+				if (c == '\'')
+				{
+					int end = text.IndexOf('\'', i + 1);
+					while (end >= 0 && end + 1 < text.Length && text[end + 1] == '\'')
+						end = text.IndexOf('\'', end + 2);
+					end = end < 0 ? text.Length - 1 : end;
+					sb.Append(text, i, end - i + 1);
+					i = end + 1;
+					continue;
+				}
+				if (c == '[')
+				{
+					int end = text.IndexOf(']', i + 1);
+					if (end > i)
+					{
+						string name = text.Substring(i + 1, end - i - 1);
+						Parameter p = table.Columns.Contains(name) ? null : report.Parameters.FindByName(name);
+						if (p != null)
+						{
+							sb.Append(FilterLiteral(p.Value));
+							i = end + 1;
+							continue;
+						}
+					}
+				}
+				sb.Append(c);
+				i++;
+			}
+			return sb.ToString();
+		}
+
+		private static string FilterLiteral(object value)
+		{
+			switch (value)
+			{
+				case null:
+				case DBNull _:
+					return "NULL";
+				case string s:
+					return "'" + s.Replace("'", "''") + "'";
+				case DateTime d:
+					return "#" + d.ToString("MM/dd/yyyy HH:mm:ss", CultureInfo.InvariantCulture) + "#";
+				case bool b:
+					return b ? "true" : "false";
+				case IFormattable f:
+					return f.ToString(null, CultureInfo.InvariantCulture);
+				default:
+					return "'" + value.ToString().Replace("'", "''") + "'";
+			}
 		}
 
 		private static string CombineFilters(string a, string b)
