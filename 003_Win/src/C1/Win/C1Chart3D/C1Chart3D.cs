@@ -31,6 +31,8 @@ namespace C1.Win.C1Chart3D
 		// Suspends the mouse and key interaction.
 		internal bool s;
 		internal int _deserializing;
+		// While above zero (a collection editor is open), the chart area does not invalidate.
+		internal int m_PreventChartAreaInvalidation;
 		internal bool isLoaded;
 		#endregion
 

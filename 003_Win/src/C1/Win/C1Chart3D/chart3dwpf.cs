@@ -455,6 +455,22 @@ internal class Chart3DDesigner : C1.Win.C1ChartBase.baseChartDesigner
     {
         return GetService(type);
     }
+
+    /// <summary>
+    /// The design-time licence check: true only when the product is licensed on this machine.
+    /// </summary>
+    internal bool Watermark()
+    {
+        return C1.Util.Licensing.LicenseManager<C1.Util.Licensing.ProductLicense>.DesignTimeLicense.State == C1.Util.Licensing.ActivationState.ProductActivated;
+    }
+
+    /// <summary>
+    /// True when the chart is edited on a design surface, where the smart designer handles clicks.
+    /// </summary>
+    internal bool IsCommonDesigner()
+    {
+        return Component != null && Component.Site != null && Component.Site.DesignMode;
+    }
 }
 
 namespace C1.Win.C1Chart3D

@@ -74,7 +74,7 @@ namespace C1.Win.C1Chart3D
                 Chart3DGroups groups = dlc.m_owner as Chart3DGroups;
                 if(groups!=null)
                 {
-                    C1.Win.C1ChartBase.baseChart chart = groups.m_chart;
+                    C1Chart3D chart = groups.m_c1C3D;
                     // Chart-area invalidation is suppressed while the dialog is open, using a
                     // counter so nesting works. The web variant skips this. If the dialog throws,
                     // the counter is not decremented.
