@@ -86,7 +86,6 @@ namespace C1.Win.C1Chart3D.Tests
 				Assert.True(Count(bars, new Rectangle(chart.ChartArea.Location, chart.ChartArea.Size), c => c.R > 150 && c.G > 60 && c.B < 60) > 3000, "bars");
 
 			group.ChartType = Chart3DTypeEnum.Scatter;
-			chart.ChartGroups.ChartStyles.Add(new Chart3DStyle());
 			chart.ChartGroups.ChartStyles[0].SymbolStyle.Color = Color.Lime;
 			using (Bitmap scatter = Render(chart))
 			{

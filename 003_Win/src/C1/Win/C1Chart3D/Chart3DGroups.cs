@@ -25,6 +25,7 @@ namespace C1.Win.C1Chart3D
 			m_c1C3D = chart;
 			_groups = new Chart3DGroupsCollection(this);
 			ChartStyles = new Chart3DStylesCollection();
+			_styles.SetDefaults();
 			_contourStyles = new Chart3DContourStyles();
 			RowLabels = new Chart3DDataLabelsCollection();
 			ColumnLabels = new Chart3DDataLabelsCollection();

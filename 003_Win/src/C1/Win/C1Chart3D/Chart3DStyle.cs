@@ -348,15 +348,29 @@ namespace C1.Win.C1Chart3D
 			if (index < 0)
 				index = 0;
 			while (Count <= index)
-			{
-				int n = Count;
-				Color c = DefaultColors[n % DefaultColors.Length];
-				InnerList.Add(new Chart3DStyle(
-					new Chart3DLineStyle(c, LinePatternEnum.Solid, 1),
-					new Chart3DSymbolStyle(c, DefaultShapes[n % DefaultShapes.Length], 7)));
-				((Chart3DStyle)InnerList[n]).owner = this;
-			}
+				AddDefault();
 			return this[index];
+		}
+
+		// Adds the next default style: its color and symbol shape follow the position.
+		private void AddDefault()
+		{
+			int n = Count;
+			Color c = DefaultColors[n % DefaultColors.Length];
+			InnerList.Add(new Chart3DStyle(
+				new Chart3DLineStyle(c, LinePatternEnum.Solid, 1),
+				new Chart3DSymbolStyle(c, DefaultShapes[n % DefaultShapes.Length], 7)));
+			((Chart3DStyle)InnerList[n]).owner = this;
+		}
+
+		/// <summary>
+		/// Fills the collection with one default style for each default color.
+		/// </summary>
+		internal void SetDefaults()
+		{
+			InnerList.Clear();
+			while (Count < DefaultColors.Length)
+				AddDefault();
 		}
 
 		/// <summary>
