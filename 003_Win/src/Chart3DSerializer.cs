@@ -621,7 +621,7 @@ internal class ChartSerializer : SerializableChart
 		_chart.ChartLabels._coll = typedSource._labelsCol;
 		// ApplyToStyles returns the unbound collection's own StyleSet, so the chart takes
 		// ownership of that set.
-		_chart.StylesCollection = typedSource._styleCol.ApplyToStyles();
+		_chart.ChartStyles = typedSource._styleCol.ApplyToStyles();
 		_chart.ChartLabels.Initialize(_chart);
 		_chart.ChartGroups[0].Contour.NotifyChanges();
 
@@ -1181,7 +1181,7 @@ internal class StyleItemCollection : CollectionBase
 		{
 			if (this._owner == null)
 				return _defaultCollection;
-			return this._owner.StylesCollection;
+			return this._owner.ChartStyles;
 		}
 	}
 

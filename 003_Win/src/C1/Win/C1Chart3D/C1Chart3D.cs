@@ -24,7 +24,6 @@ namespace C1.Win.C1Chart3D
 		private Chart3DTitle _header;
 		private Chart3DTitle _footer;
 		private Chart3DLabels _labels;
-		private StyleSheet _styles = new StyleSheet();
 		private bool _repaint = true;
 		// Set when the whole chart must be drawn again (after a drag, for example).
 		internal bool bv_ = true;
@@ -136,12 +135,6 @@ namespace C1.Win.C1Chart3D
 		public Chart3DContourStyles ContourStyles
 		{
 			get { return _groups.ContourStyles; }
-		}
-
-		internal StyleSheet StylesCollection
-		{
-			get { return _styles; }
-			set { if (value != null) _styles = value; }
 		}
 
 		/// <summary>
