@@ -143,6 +143,8 @@ internal partial class DocxPackageWriter
       this.WriteParagraphProperties(writer, paragraph, null, true, false);
       paragraphOpened = true;
     }
+    // w:pict is run content, so the picture goes in a run of its own.
+    writer.WriteStartElement("r", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
     writer.WriteStartElement("pict", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
     Image image = picture.Parent;
     ImageFormat rawFormat = image.RawFormat;
@@ -278,6 +280,7 @@ internal partial class DocxPackageWriter
         writer.WriteEndElement();
       }
     }
+    writer.WriteEndElement();
     writer.WriteEndElement();
     if (paragraphOpened)
       writer.WriteEndElement();

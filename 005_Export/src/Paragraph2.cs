@@ -30,7 +30,7 @@ public class Paragraph2: RtfShading, C1.C1Word.Objects.IRtfContent, System.Colle
     internal System.Drawing.Color ak { get; set; }
     internal bool Clipped { get; set; }
     internal bool NoWrap { get; set; }
-    internal bool WordWrap => !this.NoWrap;
+    internal bool WordWrap { get => !this.NoWrap; set => this.NoWrap = !value; }
     public Paragraph2()
     {
         this.content = new ContentCollection(this);

@@ -336,7 +336,7 @@ public abstract class AlignedItem : BorderedFrame {
 /// <summary>
 ///  Table object.
 ///</summary>
-internal class Table2 : BorderedFrame, GroupNode, IRtfWritable {
+public class Table2 : BorderedFrame, GroupNode, IRtfWritable {
     private TableRowCollection rows;
     private System.Drawing.ContentAlignment alignment;
     private bool isHeaderRepeated;

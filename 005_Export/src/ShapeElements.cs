@@ -132,6 +132,8 @@ internal class PointPairShape10 : RtfShape
 internal class PointPairShape11 : RtfShape
 {
 	public PointPairShape11() : base((Canvas2)null) { StartPoint = new Point(0, 0); EndPoint = new Point(-1, -1); }
+	// Angle of the arc in degrees as RtfFilter gives it (start minus sweep); no writer reads it yet.
+	internal float Angle { get; set; }
 	internal override ShapeKind Kind { get { return ShapeKind.Kind11; } }
 	internal override ElementCategory Category { get { return ElementCategory.Default2; } }
 }

@@ -1,6 +1,6 @@
 using System.Xml;
 
-internal class TableStyle : ParagraphStyle {
+public class TableStyle : ParagraphStyle {
 	private Table2 grid;
 
 	public TableStyle() {

@@ -56,6 +56,9 @@ namespace C1.Util
 				if (!cache.TryGetValue(id, out subSet))
 				{
 					byte[] data = null;
+					// Only Windows hands the font file out (GDI); elsewhere the call fails after
+					// taking the bitmap's device context, and the Graphics then fails when finalized.
+					if (Environment.OSVersion.Platform == PlatformID.Win32NT)
 					try
 					{
 						RawFontSubSet raw = RawFontSubSet.GetFontSubSet(key.Name);

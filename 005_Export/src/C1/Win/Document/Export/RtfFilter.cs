@@ -5,8 +5,6 @@ using System.Drawing;
 using C1.C1Word;
 using C1.C1Word.Objects;
 using C1.Win.Interop;
-using GcWord = GrapeCity.Documents.Word;
-using GapeSoftware = GrapeCity.Documents.Word.Paragraph;
 
 namespace C1.Win.Document.Export
 {
@@ -77,18 +75,18 @@ namespace C1.Win.Document.Export
 
             // Document Info
             var docInfo = this._RtfDocument.ColorPalette;
-            docInfo.Operator = "VelteNor FlexReport";
+            docInfo.LastModifiedBy = "VelteNor FlexReport";
             var di = this.DocumentInfo != null ? this.DocumentInfo : this.Document.DocumentInfo;
             if (di != null)
             {
                 docInfo.Title = di.Title;
                 docInfo.Author = di.Author;
                 docInfo.Subject = di.Subject;
-                docInfo.Keywords = di.Keywords;
+                docInfo.Keywords = (di.Keywords ?? string.Empty).Split(new[] { ',', ';' }, StringSplitOptions.RemoveEmptyEntries); // the model keeps a list
                 docInfo.Manager = di.Manager;
-                docInfo.Operator = di.Operator;
+                docInfo.LastModifiedBy = di.Operator;
                 docInfo.Company = di.Company;
-                docInfo.Comment = di.Comment;
+                docInfo.Comments = di.Comment;
                 if (di.RevisionTime != DateTime.MinValue) docInfo.RevisionTime = di.RevisionTime;
             }
 
@@ -212,18 +210,18 @@ namespace C1.Win.Document.Export
         /// </summary>
         private static float Coord2PointH(double val)
         {
-            return (float)C1.Win.Interop.Unit.Convert(Utils.ToTwips(val, 96d), UnitTypeEnum.Twip, 96d);
+            return (float)C1.Win.Document.Unit.Convert(Utils.ToTwips(val, 96d), UnitTypeEnum.Twip, 96d);
         }
 
         private static float Coord2Point(UnitTypeEnum unit, double val)
         {
-            return (float)C1.Win.Interop.Unit.Convert(val, unit, 96d);
+            return (float)C1.Win.Document.Unit.Convert(val, unit, 96d);
         }
 
         /// <summary>
         /// A null offset yields the given default. Otherwise the unit is converted to points.
         /// </summary>
-        private static float Offset2Point(C1.Win.Interop.Unit offset, double defOffset)
+        private static float Offset2Point(C1.Win.Document.Unit offset, double defOffset)
         {
             return offset != null ? (float)(double)offset.Convert(UnitTypeEnum.Point) : (float)defOffset;
         }
@@ -466,10 +464,10 @@ namespace C1.Win.Document.Export
                 switch (style.TextFitMode)
                 {
                     case TextFitMode.AutoFontSize:
-                        rtfText.Font = DocumentContext.FontScaling(text, cdg, docScale);
+                        rtfText.Font = DocumentContext.FitTextCharHeight(text, cdg, docScale);
                         break;
                     case TextFitMode.AutoCharSpacing:
-                        rtfText.ContainingBlock = DocumentContext.CharScaling(text, cdg, docScale);
+                        rtfText.ContainingBlock = DocumentContext.FitTextCharSpacing(text, cdg, docScale);
                         break;
                 }
             }
@@ -546,11 +544,11 @@ namespace C1.Win.Document.Export
                 var ha = GetHyperlinkAttrs(renderObject.Style, renderObject.Hyperlink.HyperlinkKind);
                 if (ha != null)
                 {
-                    foreach (RtfNode o in result.ContainingSpan)
+                    foreach (RtfNode o in result.Contents)
                         if (o is TextRun)
                             ((TextRun)o).ForeColor = ha.ForeColor;
-                    if (ha.Underline.Value && !result.LeftColor.Underline)
-                        result.LeftColor = new Font(result.LeftColor, FontStyle.Underline);
+                    if (ha.Underline.Value && !result.Font.Underline)
+                        result.Font = new Font(result.Font, FontStyle.Underline);
                 }
             }
 
@@ -566,15 +564,15 @@ namespace C1.Win.Document.Export
                 // where the object's text has to be inserted.
                 if (assigned && tabPos != -1)
                 {
-                    var tabStops = new List<float>(result.ContainingBlock);
-                    int index = result.ContainingSpan.Count;
+                    var tabStops = new List<float>(result.TabStops);
+                    int index = result.Contents.Count;
                     for (int s = 0; s < tabStops.Count; s++)
                     {
                         if (x < tabStops[s])
                         {
-                            for (int i = s; i < result.ContainingSpan.Count; i++)
+                            for (int i = s; i < result.Contents.Count; i++)
                             {
-                                if ((result.ContainingSpan[i] is TextRun) && (((TextRun)result.ContainingSpan[i]).Parent.Equals("\t")))
+                                if ((result.Contents[i] is TextRun) && (((TextRun)result.Contents[i]).Parent.Equals("\t")))
                                 {
                                     index = i;
                                     break;
@@ -587,21 +585,21 @@ namespace C1.Win.Document.Export
                     // The new stop is appended without sorting, so the stop array follows
                     // insertion order, not position.
                     tabStops.Add(x);
-                    result.ContainingSpan.InsertItem(index, new TextRun("\t"));
-                    result.ContainingBlock = tabStops.ToArray();
+                    result.Contents.InsertItem(index, new TextRun("\t"));
+                    result.TabStops = tabStops.ToArray();
                     tabPos = index + 1;
                 }
                 else
                     if (x > 0)
                     {
-                        if (result.IsBlockContainer == 0 || x < result.IsBlockContainer)
-                            result.IsBlockContainer = (float)x;
+                        if (result.LeftIndent == 0 || x < result.LeftIndent)
+                            result.LeftIndent = (float)x;
                     }
 
                 // The paragraph keeps the tallest height among the objects merged into it.
                 float h = Offset2Point(co.Height, 0d);
-                if (h > result.HorizontalStyle)
-                    result.HorizontalStyle = (float)h;
+                if (h > result.LayoutValue)
+                    result.LayoutValue = (float)h;
             }
 
             return result;
@@ -627,53 +625,53 @@ namespace C1.Win.Document.Export
             var decWritingModeEnum = style.WritingMode;
             if (decWritingModeEnum == WritingMode.VerticalRightToLeft)
             {
-                hc.BottomStyle = RtfTextDirection.TopToBottom;
+                hc.TextDirection = RtfTextDirection.TopToBottom;
                 rotate = true;
             }
             else if (style.WritingMode == WritingMode.VerticalLeftToRight)
             {
-                hc.BottomStyle = RtfTextDirection.BottomToTop;
+                hc.TextDirection = RtfTextDirection.BottomToTop;
                 rotate = true;
             }
             var cdg = StructureFilter.GetFont(style);
             // The font is rebuilt only when it differs. The size is cut to a whole number and kept
             // at least 1, so a 0.5-point font becomes 1. Vertical writing forces a GDI vertical
             // font.
-            if (cdg != null && !cdg.Equals(hc.LeftColor))
+            if (cdg != null && !cdg.Equals(hc.Font))
             {
                 int size = (int)cdg.Size;
-                hc.LeftColor = new Font(cdg.FontFamily, Math.Max(size, 1), cdg.Style, cdg.Unit, cdg.GdiCharSet, cdg.GdiVerticalFont || rotate);
+                hc.Font = new Font(cdg.FontFamily, Math.Max(size, 1), cdg.Style, cdg.Unit, cdg.GdiCharSet, cdg.GdiVerticalFont || rotate);
             }
 
             switch (style.TextAlignHorz)
             {
-                case AlignHorzEnum.Center: hc.BottomColor = Alignment.Center2; break;
+                case AlignHorzEnum.Center: hc.Alignment = Alignment.Center2; break;
                 case AlignHorzEnum.Justify:
-                case AlignHorzEnum.JustifyChars: hc.BottomColor = Alignment.Justified; break;
-                case AlignHorzEnum.Far: hc.BottomColor = Alignment.Right2; break;
+                case AlignHorzEnum.JustifyChars: hc.Alignment = Alignment.Justified; break;
+                case AlignHorzEnum.Far: hc.Alignment = Alignment.Right2; break;
             }
 
             // The current paragraph values are passed as defaults, so a style value that is not
             // set leaves indent and line spacing unchanged.
-            hc.Parent = this.ToInch(style.TextIndent, hc.Parent);
+            hc.FirstLineIndent = this.ToInch(style.TextIndent, hc.FirstLineIndent);
 
-            hc.ContainingSection = this.ToInch(style.LineSpacing, hc.ContainingSection);
+            hc.LineSpacing = this.ToInch(style.LineSpacing, hc.LineSpacing);
 
             var top = style.Spacing.Top;
-            if (top > 0) hc.ContainingParagraph = (float)Math.Max(hc.ContainingParagraph, this.ToInch(top, 0d));
+            if (top > 0) hc.SpaceBefore = (float)Math.Max(hc.SpaceBefore, this.ToInch(top, 0d));
 
             var bottom = style.Spacing.Bottom;
-            if (bottom > 0) hc.ContainingRow = (float)Math.Max(hc.ContainingRow, this.ToInch(bottom, 0d));
+            if (bottom > 0) hc.SpaceAfter = (float)Math.Max(hc.SpaceAfter, this.ToInch(bottom, 0d));
 
-            if (style.Padding.Top > 0) hc.ContainingParagraph += this.ToInch(style.Padding.Top, 0d);
-            if (style.Padding.Left > 0) hc.IsBlockContainer += this.ToInch(style.Padding.Left, 0d);
-            if (style.Padding.Right > 0) hc.ContainingCell += this.ToInch(style.Padding.Right, 0d);
-            if (style.Padding.Bottom > 0) hc.ContainingRow += this.ToInch(style.Padding.Bottom, 0d);
+            if (style.Padding.Top > 0) hc.SpaceBefore += this.ToInch(style.Padding.Top, 0d);
+            if (style.Padding.Left > 0) hc.LeftIndent += this.ToInch(style.Padding.Left, 0d);
+            if (style.Padding.Right > 0) hc.RightIndent += this.ToInch(style.Padding.Right, 0d);
+            if (style.Padding.Bottom > 0) hc.SpaceAfter += this.ToInch(style.Padding.Bottom, 0d);
 
 
             if (!ThemeColor.IsTransparent(style.ForeColor))
             {
-                hc.RightColor = style.ForeColor;
+                hc.ForeColor = style.ForeColor;
             }
 
             this.ApplyStyleBackgroundColor(hc, style, forceText);
@@ -683,13 +681,13 @@ namespace C1.Win.Document.Export
             if (style.Rotation != 0)
             {
                 if (Math.Abs(style.Rotation - 90.0f) < 0.5f)
-                    hc.BottomStyle = RtfTextDirection.TopToBottom;
+                    hc.TextDirection = RtfTextDirection.TopToBottom;
                 if (Math.Abs(style.Rotation - 279.0f) < 0.5f)
-                    hc.BottomStyle = RtfTextDirection.BottomToTop;
+                    hc.TextDirection = RtfTextDirection.BottomToTop;
             }
 
 
-            hc.TopStyle = style.WordWrap;
+            hc.WordWrap = style.WordWrap;
 
             return hc;
         }
@@ -718,7 +716,7 @@ namespace C1.Win.Document.Export
                 switch (verticalAlignment)
                 {
                     case AlignVertEnum.Center:
-                        switch (result.BottomColor)
+                        switch (result.Alignment)
                         {
                             case Alignment.Right2:
                                 ((AlignedItem)cell).Parent = ContentAlignment.MiddleRight;
@@ -732,7 +730,7 @@ namespace C1.Win.Document.Export
                         }
                         break;
                     case AlignVertEnum.Bottom:
-                        switch (result.BottomColor)
+                        switch (result.Alignment)
                         {
                             case Alignment.Right2:
                                 ((AlignedItem)cell).Parent = ContentAlignment.BottomRight;
@@ -746,7 +744,7 @@ namespace C1.Win.Document.Export
                         }
                         break;
                     default:
-                        switch (result.BottomColor)
+                        switch (result.Alignment)
                         {
                             case Alignment.Right2:
                                 ((AlignedItem)cell).Parent = ContentAlignment.TopRight;
@@ -922,18 +920,18 @@ namespace C1.Win.Document.Export
             {
                 if (iAlign.KeepAspectRatio)
                 {
-                    result.ContainingRow = cell.TopStyle / result.ContainingParagraph * result.ContainingRow;
+                    result.ContainingRow = cell.Width / result.ContainingParagraph * result.ContainingRow;
                 }
-                result.ContainingParagraph = cell.TopStyle;
+                result.ContainingParagraph = cell.Width;
             }
 
             if (pictRect.IsEmpty && iAlign.StretchVert)
             {
                 if (iAlign.KeepAspectRatio)
                 {
-                    result.ContainingParagraph = cell.HasAnyBorder.Height / result.ContainingRow * result.ContainingParagraph;
+                    result.ContainingParagraph = cell.Row.LeftWidth / result.ContainingRow * result.ContainingParagraph;
                 }
-                result.ContainingRow = cell.HasAnyBorder.Height;
+                result.ContainingRow = cell.Row.LeftWidth;
             }
 
             return result;
@@ -1033,12 +1031,12 @@ namespace C1.Win.Document.Export
                 var link = new HyperlinkField(path);
                 if (attrs != null)
                 {
-                    link.Owner = attrs.ForeColor;
-                    link.IsBlockContainer = attrs.BackColor;
-                    if (StructureFilter.IsEmptyColor(link.Owner))
-                        link.ContainingCell = UnderlineStyle.None;
+                    link.ForeColor = attrs.ForeColor;
+                    link.BackColor = attrs.BackColor;
+                    if (StructureFilter.IsEmptyColor(link.ForeColor))
+                        link.Underline = UnderlineStyle.None;
                     else
-                        link.ContainingCell = attrs.Underline.Value ? UnderlineStyle.Single : UnderlineStyle.None;
+                        link.Underline = attrs.Underline.Value ? UnderlineStyle.Single : UnderlineStyle.None;
                 }
                 return link;
             }
@@ -1067,7 +1065,7 @@ namespace C1.Win.Document.Export
                 var para = this.NewPara(renderObject.Style, false);
                 para.Add(link);
                 CurrentContainer.Add(para);
-                CurrentContainer = link.ContainingParagraph;
+                CurrentContainer = link.Content;
             }
         }
 
@@ -1164,12 +1162,12 @@ namespace C1.Win.Document.Export
                     backColor = StructureFilter.GetBrushColor(style.Brush);
                 if (!StructureFilter.IsEmptyColor(backColor))
                 {
-                    shape.Fill2.Type = C1.C1Word.Canvas.FillType.Solid;
-                    shape.Fill2.Color = backColor;
+                    shape.Fill2.FillMode = C1.C1Word.Canvas.FillType.Solid;
+                    shape.Fill2.FillColor = backColor;
                     // Opacity is on a 0 to 65536 scale. For example, alpha 128 gives 65536*128/255
                     // = 32896.
                     if (backColor.A < 255)
-                        shape.Fill2.Opacity = 65536 * backColor.A / 255;
+                        shape.Fill2.Scale = 65536 * backColor.A / 255;
                 }
                 if (style.BackgroundImage != null)
                 {
@@ -1250,8 +1248,8 @@ namespace C1.Win.Document.Export
             if (renderObject.Shape is TriangleShapeBase)
             {
                 var triangle = (TriangleShapeBase)renderObject.Shape;
-                shape.FlipHorizontal = triangle.FlipHorizontal;
-                shape.FlipVertical = triangle.FlipVertical;
+                shape.FlipH = triangle.FlipHorizontal;
+                shape.FlipV = triangle.FlipVertical;
                 if (triangle.Angle != 0f)
                     shape.Element.Thickness += triangle.Angle;
             }
@@ -1267,10 +1265,10 @@ namespace C1.Win.Document.Export
             {
                 var background = new SegmentAnnotation42();
                 this.SetBackgroundMetrics(background, style, rect);
-                background.Fill2.Type = C1.C1Word.Canvas.FillType.Solid;
-                background.Fill2.Color = style.BackColor;
+                background.Fill2.FillMode = C1.C1Word.Canvas.FillType.Solid;
+                background.Fill2.FillColor = style.BackColor;
                 if (style.BackColor.A < 255)
-                    background.Fill2.Opacity = 65536 * style.BackColor.A / 255;
+                    background.Fill2.Scale = 65536 * style.BackColor.A / 255;
                 _RtfDocument.CurrentFrame.CreateFromSource(background);
             }
         }
@@ -1348,33 +1346,33 @@ namespace C1.Win.Document.Export
             line = style.Borders.Top;
             if ((line != null) && (line.Width > 0))
             {
-                if (line.Color.A > 0 && this.ToInch(line.Width, 0d) > borders.Parent)
+                if (line.Color.A > 0 && this.ToInch(line.Width, 0d) > borders.TopWidth)
                 {
                     borders.TopColor = line.Color;
                     borders.TopStyle = ToBorderObject(line.Style);
-                    borders.Parent = this.ToInch(line.Width, 1d);
+                    borders.TopWidth = this.ToInch(line.Width, 1d);
                 }
             }
 
             line = style.Borders.Right;
             if ((line != null) && (line.Width > 0))
             {
-                if (line.Color.A > 0 && this.ToInch(line.Width, 0d) > borders.IsBlockContainer)
+                if (line.Color.A > 0 && this.ToInch(line.Width, 0d) > borders.RightWidth)
                 {
                     borders.RightColor = line.Color;
                     borders.RightStyle = ToBorderObject(line.Style);
-                    borders.IsBlockContainer = this.ToInch(line.Width, 1d);
+                    borders.RightWidth = this.ToInch(line.Width, 1d);
                 }
             }
 
             line = style.Borders.Bottom;
             if ((line != null) && (line.Width > 0))
             {
-                if (line.Color.A > 0 && this.ToInch(line.Width, 0d) > borders.ContainingCell)
+                if (line.Color.A > 0 && this.ToInch(line.Width, 0d) > borders.BottomWidth)
                 {
                     borders.BottomColor = line.Color;
                     borders.BottomStyle = ToBorderObject(line.Style);
-                    borders.ContainingCell = this.ToInch(line.Width, 1d);
+                    borders.BottomWidth = this.ToInch(line.Width, 1d);
                 }
             }
         }
@@ -1487,7 +1485,7 @@ namespace C1.Win.Document.Export
                                 var sp = Offset2Point(posCurrent.Y, 0d) - Offset2Point(posLast.Y, 0d);
                                 if (CurrentParagraphContainer != null && sp > currentHeight)
                                 {
-                                    CurrentParagraphContainer.ContainingParagraph = (float)Math.Max(CurrentParagraphContainer.ContainingParagraph, sp - currentHeight);
+                                    CurrentParagraphContainer.SpaceBefore = (float)Math.Max(CurrentParagraphContainer.SpaceBefore, sp - currentHeight);
                                 }
                             }
                         }
@@ -1553,7 +1551,7 @@ namespace C1.Win.Document.Export
                                 var sp = Offset2Point(posCurrent.Y, 0d) - Offset2Point(posLast.Y, 0d);
                                 if (CurrentParagraphContainer != null && sp > currentHeight)
                                 {
-                                    CurrentParagraphContainer.ContainingParagraph = (float)Math.Max(CurrentParagraphContainer.ContainingParagraph, (sp - currentHeight));
+                                    CurrentParagraphContainer.SpaceBefore = (float)Math.Max(CurrentParagraphContainer.SpaceBefore, (sp - currentHeight));
                                 }
                             }
                         }
@@ -1684,37 +1682,37 @@ namespace C1.Win.Document.Export
                 var cell = (this.CurrentContainer is RtfNode) ? ((RtfNode)this.CurrentContainer).ContainingCell : null;
                 var curPara = this.CurrentRtfContainer(cell, renderObject, (mainFontSize > 0));
                 this.ApplyBorders(curPara, renderObject.Style);
-                if (mainFontSize > 0 && curPara.BottomStyle != RtfTextDirection.Horizontal)
+                if (mainFontSize > 0 && curPara.TextDirection != RtfTextDirection.Horizontal)
                 {
-                    var direction = curPara.BottomStyle;
+                    var direction = curPara.TextDirection;
                     if (direction == RtfTextDirection.TopToBottom)
                     {
                         // Top-to-bottom text in a box gets space before equal to the box width
                         // minus 4/3 of the font size.
-                        curPara.ContainingParagraph = (float)(container.Width / 20 - 4f * curPara.LeftColor.Size / 3f);
+                        curPara.SpaceBefore = (float)(container.Width / 20 - 4f * curPara.Font.Size / 3f);
                     }
                     else if (direction == RtfTextDirection.BottomToTop)
                     {
-                        curPara.BottomColor = Alignment.Right2;
+                        curPara.Alignment = Alignment.Right2;
                     }
 
-                    container.Content = curPara.BottomStyle;
+                    container.Content = curPara.TextDirection;
                 }
 
-                if (renderObject.Style.RightToLeft && curPara.BottomColor == Alignment.Default2)
+                if (renderObject.Style.RightToLeft && curPara.Alignment == Alignment.Default2)
                 {
-                    curPara.BottomColor = Alignment.Right2;
+                    curPara.Alignment = Alignment.Right2;
                 }
 
                 int drawedLength = 0;
                 foreach (RenderParagraphObject curPO in renderObject.Content)
                 {
-                    ContentCollection curContent = curPara.ContainingSpan;
+                    ContentCollection curContent = curPara.Contents;
                     HyperlinkField hyper2 = this.CurrentHyperLink(curPO.Style, curPO.Hyperlink);
                     if (hyper2 != null)
                     {
                         curPara.Add(hyper2);
-                        curContent = hyper2.ContainingParagraph;
+                        curContent = hyper2.Content;
                     }
 
                     if (curPO is RenderParagraphValue || curPO is RenderParagraphText)
@@ -1841,9 +1839,9 @@ namespace C1.Win.Document.Export
                     arr = this.SplitString(rawLine, binding.Style, binding.Hyperlink, mainFontSize);
                     // A single-node value goes into the tab slot reserved by CurrentPara, so it
                     // lines up with its tab stop.
-                    if (arr.Length == 1 && tabPos != -1 && curPara.ContainingSpan.Count > tabPos)
+                    if (arr.Length == 1 && tabPos != -1 && curPara.Contents.Count > tabPos)
                     {
-                        curPara.ContainingSpan.InsertItem(tabPos, arr[0]);
+                        curPara.Contents.InsertItem(tabPos, arr[0]);
                     }
                     else
                         foreach (var curRtfItem in arr)
@@ -1890,487 +1888,6 @@ namespace C1.Win.Document.Export
         }
 
         /// <summary>
-        /// Parses RTF text and adds each body item to a Word range, recursively.
-        /// </summary>
-        internal static void AddDrawnItems2(
-            string rtfText,
-            GcWord.Range range,
-            Style style,
-            UnitTypeEnum unit)
-        {
-            var dColl = new DocumentContext();
-            dColl.LoadFromString(rtfText);
-
-            foreach (object item in dColl.CurrentSectionBody.IsInline)
-            {
-                AddDrawnItem(item, range, style, unit);
-            }
-        }
-
-        /// <summary>
-        /// Maps one model node to Word objects: runs, inline pictures, paragraphs, tables, or
-        /// nested RTF. Any other object is written as its string in a new paragraph. A list item
-        /// returns the range of its own paragraph, so its later siblings go into it.
-        /// </summary>
-        private static GcWord.Range AddDrawnItem(
-            object obj,
-            GcWord.Range documentRange,
-            Style defStyle,
-            UnitTypeEnum scale)
-        {
-            if (obj is TextRun)
-            {
-                var text = obj as TextRun;
-                GcWord.Run run = documentRange.Runs.Add(text.Parent);
-                run.Font.Name = text.Font.Name;
-                run.Font.Size = text.Font.Size;
-                run.Font.Italic = text.Font.Italic;
-                run.Font.Bold = text.Font.Bold;
-                run.Font.Underline = GetWordUnderline(text.ContainingCell);
-                run.Font.StrikeThrough = text.Font.Strikeout;
-                if (!StructureFilter.IsEmptyColor(text.ForeColor))
-                    run.Font.Color.RGB = text.ForeColor;
-            }
-            else if (obj is Picture2)
-            {
-                var e = obj as Picture2;
-                System.Drawing.Image pict = e.Parent;
-                int w = pict.Width, h = pict.Height;
-                byte[] jpegBytes;
-                // The MIME type is built from the format's ToString. This only gives a proper type
-                // for known formats.
-                string fmt = pict.RawFormat.ToString().ToLower();
-                using (System.IO.MemoryStream ms = new System.IO.MemoryStream())
-                {
-                    pict.Save(ms, pict.RawFormat);
-                    ms.Flush();
-                    jpegBytes = ms.ToArray();
-                }
-                var gp = documentRange.Pictures.Add(jpegBytes, "image/" + fmt, w, h);
-                gp.WrapFormat.Type = GcWord.WrapType.Inline;
-                gp.Size.Width.Value = e.ContainingParagraph;
-                gp.Size.Height.Value = e.ContainingRow;
-            }
-            else if (obj is Paragraph2)
-            {
-                var e = obj as Paragraph2;
-
-                GapeSoftware paragraph;
-                // When the range already has text frames and paragraphs, content is added to the
-                // last paragraph instead of a new one.
-                if (documentRange.TextFrames.Count > 0 && documentRange.Paragraphs.Count > 0)
-                    paragraph = documentRange.Paragraphs.Last;
-                else
-                    paragraph = documentRange.Paragraphs.Add();
-
-                ApplyParagraphStyle(e, paragraph, defStyle, scale);
-                var listItem = obj as ListItem;
-                if (listItem != null) paragraph.Format.Indentation.FirstLineIndent += listItem.LeftWidth * 20;
-                GcWord.Range paragraphRange = paragraph.GetRange();
-                foreach (object item in e.ContainingSpan)
-                {
-                    if (item is ListItem)
-                    {
-                        paragraphRange = AddDrawnItem(item, documentRange, defStyle, scale);
-                    }
-                    else
-                    {
-                        AddDrawnItem(item, paragraphRange, defStyle, scale);
-                    }
-                }
-                if (listItem != null) return paragraphRange;
-            }
-            else if (obj is Table2)
-            {
-                var table = obj as Table2;
-
-                var columns = table.ContainingRow.Count;
-                var rows = table.ContainingParagraph;
-                var t = documentRange.Tables.Add(rows, columns);
-
-                ApplyBookBorders(table, t.Format.Borders);
-
-                // This loop runs up to the column count while indexing rows, so it only covers
-                // every row when the table has as many rows as columns.
-                for (int r = 0; r < columns; r++)
-                {
-                    var dr = table.ContainingRow[r];
-                    var wr = t.Rows[r];
-
-                    for (int c = 0; c < dr.ContainingSection.Count; c++)
-                    {
-                        var dc = dr.ContainingSection[c];
-                        var wrc = wr.Cells[c];
-
-                        wrc.Format.PreferredWidth.Type = GcWord.PreferredWidthType.Points;
-                        wrc.Format.PreferredWidth.Value = dc.TopStyle;
-
-                        ApplyBookBackground(dc, wrc.Format.Shading);
-
-                        ApplyBookBorders(dc, wrc.Format.Borders);
-
-                        GcWord.Range wr2 = wrc.GetRange();
-                        foreach (object contentItem in dc.HorizontalColor)
-                        {
-                            AddDrawnItem(contentItem, wr2, defStyle, scale);
-                        }
-                    }
-                }
-            }
-            else
-            {
-                string s = obj.ToString();
-                if (s.StartsWith("{\\rtf"))
-                {
-                    AddDrawnItems2(s, documentRange, defStyle, scale);
-                }
-                else
-                {
-                    GapeSoftware pp = documentRange.Paragraphs.Add(s);
-                    GsWordFilter.ApplyParagraphFormat(scale, defStyle, pp, false);
-                }
-            }
-            return documentRange;
-        }
-
-        private static void ApplyParagraphStyle(Paragraph2 p, GapeSoftware documentParagraph, Style defStyle, UnitTypeEnum scale)
-        {
-            var rRightToLeft = p.BottomStyle;
-            if (rRightToLeft == RtfTextDirection.TopToBottom)
-            {
-                documentParagraph.Format.TextFlowDirection = GcWord.TextFlowDirection.LeftToRightTopToBottom;
-            }
-            else if (rRightToLeft == RtfTextDirection.BottomToTop)
-            {
-                documentParagraph.Format.TextFlowDirection = GcWord.TextFlowDirection.BottomToTopLeftToRight;
-            }
-
-            switch (p.BottomColor)
-            {
-                case Alignment.Center2:
-                    documentParagraph.Format.Alignment = GcWord.ParagraphAlignment.Center;
-                    break;
-                case Alignment.Justified:
-                    documentParagraph.Format.Alignment = GcWord.ParagraphAlignment.Both;
-                    break;
-                case Alignment.None2:
-                    documentParagraph.Format.Alignment = GcWord.ParagraphAlignment.Left;
-                    break;
-                case Alignment.Right2:
-                    documentParagraph.Format.Alignment = GcWord.ParagraphAlignment.Right;
-                    break;
-            }
-
-            documentParagraph.Format.Indentation.FirstLineIndent = p.Parent;
-            documentParagraph.Format.Indentation.LeftIndent = p.IsBlockContainer;
-            documentParagraph.Format.Indentation.RightIndent = p.ContainingCell;
-
-            // 12 is treated as the default line spacing and is left to Word. Any other value
-            // becomes an exact spacing.
-            if (p.ContainingSection != 12f)
-            {
-                documentParagraph.Format.Spacing.LineSpacing = p.ContainingSection;
-                documentParagraph.Format.Spacing.LineSpacingRule = GcWord.LineSpacingRule.Exact;
-            }
-            // Spacing of 0.1 or less is ignored, so rounding noise does not override the automatic
-            // spacing.
-            if (p.ContainingParagraph > .1)
-            {
-                documentParagraph.Format.Spacing.SpaceBefore = p.ContainingParagraph;
-                documentParagraph.Format.Spacing.SpaceBeforeAuto = false;
-            }
-            if (p.ContainingRow > .1)
-            {
-                documentParagraph.Format.Spacing.SpaceAfter = p.ContainingRow;
-                documentParagraph.Format.Spacing.SpaceAfterAuto = false;
-            }
-
-            ApplyBookBackground(p, documentParagraph.Format.Shading);
-
-            documentParagraph.Format.WordWrap = p.TopStyle;
-
-            ApplyBookBorders(p, documentParagraph.Format.Borders);
-        }
-
-        private static void ApplyBookBackground(RtfShading p, GcWord.Shading paragraphShading)
-        {
-            if (p.BackgroundColor.A > 0)
-            {
-                paragraphShading.BackgroundPatternColor.RGB = p.BackgroundColor;
-            }
-            if (p.ForegroundColor.A > 0)
-            {
-                paragraphShading.ForegroundPatternColor.RGB = p.ForegroundColor;
-            }
-            if (p.PatternType != RtfPatternType.Background)
-            {
-                paragraphShading.Texture = ToWordPattern(p.PatternType);
-            }
-        }
-
-        private static void ApplyBookBorders(RtfBorders r, GcWord.BorderCollection rBorder)
-        {
-            if (r.LeftStyle != BorderStyle.None)
-            {
-                rBorder.Left.Color.RGB = r.LeftColor;
-                rBorder.Left.LineStyle = ToWordBorderStyle(r.LeftStyle);
-                rBorder.Left.LineWidth = r.LeftWidth;
-            }
-            if (r.TopStyle != BorderStyle.None)
-            {
-                rBorder.Top.Color.RGB = r.TopColor;
-                rBorder.Top.LineStyle = ToWordBorderStyle(r.TopStyle);
-                rBorder.Top.LineWidth = r.Parent;
-            }
-            if (r.RightStyle != BorderStyle.None)
-            {
-                rBorder.Right.Color.RGB = r.RightColor;
-                rBorder.Right.LineStyle = ToWordBorderStyle(r.RightStyle);
-                rBorder.Right.LineWidth = r.IsBlockContainer;
-            }
-            if (r.BottomStyle != BorderStyle.None)
-            {
-                rBorder.Bottom.Color.RGB = r.BottomColor;
-                rBorder.Bottom.LineStyle = ToWordBorderStyle(r.BottomStyle);
-                rBorder.Bottom.LineWidth = r.ContainingCell;
-            }
-
-            if (rBorder is GcWord.TableBorderCollection)
-            {
-                var tblBorder = rBorder as GcWord.TableBorderCollection;
-                if (r.HorizontalStyle != BorderStyle.None)
-                {
-                    tblBorder.InsideHorizontal.Color.RGB = r.HorizontalColor;
-                    tblBorder.InsideHorizontal.LineStyle = ToWordBorderStyle(r.HorizontalStyle);
-                    tblBorder.InsideHorizontal.LineWidth = r.ContainingParagraph;
-                }
-                if (r.VerticalStyle != BorderStyle.None)
-                {
-                    tblBorder.InsideVertical.Color.RGB = r.VerticalColor;
-                    tblBorder.InsideVertical.LineStyle = ToWordBorderStyle(r.VerticalStyle);
-                    tblBorder.InsideVertical.LineWidth = r.ContainingRow;
-                }
-            }
-
-            // Diagonal borders are only set on Word cells from bordered frames.
-            if (r is BorderedFrame && rBorder is GcWord.CellBorderCollection)
-            {
-                var cellBorder = rBorder as GcWord.CellBorderCollection;
-                var frame = (BorderedFrame)r;
-                if (frame.ContainingRow != BorderStyle.None)
-                {
-                    cellBorder.TopRightToBottomLeft.Color.RGB = frame.ContainingCell;
-                    cellBorder.TopRightToBottomLeft.LineStyle = ToWordBorderStyle(frame.ContainingRow);
-                    cellBorder.TopRightToBottomLeft.LineWidth = frame.LeftWidth;
-                }
-                if (frame.ContainingParagraph != BorderStyle.None)
-                {
-                    cellBorder.TopLeftToBottomRight.Color.RGB = frame.IsBlockContainer;
-                    cellBorder.TopLeftToBottomRight.LineStyle = ToWordBorderStyle(frame.ContainingParagraph);
-                    cellBorder.TopLeftToBottomRight.LineWidth = frame.Parent;
-                }
-            }
-        }
-
-        private static GcWord.TexturePattern ToWordPattern(RtfPatternType p)
-        {
-            switch (p)
-            {
-                case RtfPatternType.BackwardDiagonal:
-                    return GcWord.TexturePattern.DiagonalStripe;
-                case RtfPatternType.Cross:
-                    return GcWord.TexturePattern.DiagonalCross;
-                case RtfPatternType.DarkBackwardDiagonal:
-                    return GcWord.TexturePattern.DiagonalStripe;
-                case RtfPatternType.DarkCross:
-                    return GcWord.TexturePattern.ThinDiagonalCross;
-                case RtfPatternType.DarkForwardDiagonal:
-                    return GcWord.TexturePattern.ThinDiagonalStripe;
-                case RtfPatternType.DarkHorizontal:
-                    return GcWord.TexturePattern.ThinHorizontalStripe;
-                case RtfPatternType.DarkVertical:
-                    return GcWord.TexturePattern.ThinVerticalStripe;
-                case RtfPatternType.DiagonalCross:
-                    return GcWord.TexturePattern.DiagonalCross;
-                case RtfPatternType.ForwardDiagonal:
-                    return GcWord.TexturePattern.DiagonalCross;
-                case RtfPatternType.Horizontal:
-                    return GcWord.TexturePattern.HorizontalCross;
-                case RtfPatternType.Percent5:
-                case RtfPatternType.Percent2_5:
-                    return GcWord.TexturePattern.Percent5;
-                case RtfPatternType.Percent10:
-                case RtfPatternType.Percent7_5:
-                    return GcWord.TexturePattern.Percent10;
-                case RtfPatternType.Percent12_5:
-                    return GcWord.TexturePattern.Percent12;
-                case RtfPatternType.Percent15:
-                    return GcWord.TexturePattern.Percent15;
-                case RtfPatternType.Percent20:
-                case RtfPatternType.Percent17_5:
-                    return GcWord.TexturePattern.Percent20;
-                case RtfPatternType.Percent25:
-                case RtfPatternType.Percent22_5:
-                    return GcWord.TexturePattern.Percent25;
-                case RtfPatternType.Percent30:
-                case RtfPatternType.Percent27_5:
-                    return GcWord.TexturePattern.Percent30;
-                case RtfPatternType.Percent32_5:
-                case RtfPatternType.Percent35:
-                    return GcWord.TexturePattern.Percent35;
-                case RtfPatternType.Percent37_5:
-                    return GcWord.TexturePattern.Percent37;
-                case RtfPatternType.Percent40:
-                    return GcWord.TexturePattern.Percent40;
-                case RtfPatternType.Percent42_5:
-                case RtfPatternType.Percent45:
-                    return GcWord.TexturePattern.Percent45;
-                case RtfPatternType.Percent50:
-                case RtfPatternType.Percent47_5:
-                    return GcWord.TexturePattern.Percent50;
-                case RtfPatternType.Percent52_5:
-                case RtfPatternType.Percent55:
-                    return GcWord.TexturePattern.Percent55;
-                case RtfPatternType.Percent60:
-                case RtfPatternType.Percent57_5:
-                    return GcWord.TexturePattern.Percent60;
-                case RtfPatternType.Percent62_5:
-                    return GcWord.TexturePattern.Percent62;
-                case RtfPatternType.Percent65:
-                    return GcWord.TexturePattern.Percent65;
-                case RtfPatternType.Percent70:
-                case RtfPatternType.Percent67_5:
-                    return GcWord.TexturePattern.Percent70;
-                case RtfPatternType.Percent75:
-                case RtfPatternType.Percent72_5:
-                    return GcWord.TexturePattern.Percent75;
-                case RtfPatternType.Percent80:
-                case RtfPatternType.Percent77_5:
-                    return GcWord.TexturePattern.Percent80;
-                case RtfPatternType.Percent82_5:
-                case RtfPatternType.Percent85:
-                    return GcWord.TexturePattern.Percent85;
-                case RtfPatternType.Percent87_5:
-                    return GcWord.TexturePattern.Percent87;
-                case RtfPatternType.Percent90:
-                    return GcWord.TexturePattern.Percent90;
-                case RtfPatternType.Percent92_5:
-                case RtfPatternType.Percent95:
-                    return GcWord.TexturePattern.Percent95;
-                case RtfPatternType.Solid:
-                case RtfPatternType.Percent97_5:
-                    return GcWord.TexturePattern.Solid;
-                case RtfPatternType.Vertical:
-                    return GcWord.TexturePattern.VerticalStripe;
-                default:
-                    return GcWord.TexturePattern.Clear;
-            }
-        }
-
-        private static GcWord.LineStyle ToWordBorderStyle(BorderStyle id)
-        {
-            switch (id)
-            {
-                case BorderStyle.Striped:
-                    return GcWord.LineStyle.DashDotStroked;
-                case BorderStyle.Dashed:
-                    return GcWord.LineStyle.Dashed;
-                case BorderStyle.DashedSmall:
-                    return GcWord.LineStyle.DashSmallGap;
-                case BorderStyle.DotDash:
-                    return GcWord.LineStyle.DotDash;
-                case BorderStyle.DotDotDash:
-                    return GcWord.LineStyle.DotDotDash;
-                case BorderStyle.Dotted:
-                    return GcWord.LineStyle.Dotted;
-                case BorderStyle.Double:
-                    return GcWord.LineStyle.Double;
-                case BorderStyle.Thick:
-                    return GcWord.LineStyle.DoubleD;
-                case BorderStyle.DoubleWavy:
-                    return GcWord.LineStyle.DoubleWave;
-                case BorderStyle.Embossed:
-                    return GcWord.LineStyle.ThreeDEmboss;
-                case BorderStyle.Engraved:
-                    return GcWord.LineStyle.ThreeDEngrave;
-                case BorderStyle.Hairline:
-                    return GcWord.LineStyle.BasicThinLines;
-                case BorderStyle.Single:
-                case BorderStyle.Shadowed:
-                    return GcWord.LineStyle.Single;
-                case BorderStyle.ThinThickSmall:
-                    return GcWord.LineStyle.ThickThinSmallGap;
-                case BorderStyle.ThinThickLarge:
-                    return GcWord.LineStyle.ThickThinLargeGap;
-                case BorderStyle.ThinThickMedium:
-                    return GcWord.LineStyle.ThickThinMediumGap;
-                case BorderStyle.ThickThinSmall:
-                    return GcWord.LineStyle.ThinThickSmallGap;
-                case BorderStyle.ThickThinLarge:
-                    return GcWord.LineStyle.ThinThickThinLargeGap;
-                case BorderStyle.ThickThinMedium:
-                    return GcWord.LineStyle.DashDotStroked;
-                case BorderStyle.ThinThickThinSmall:
-                    return GcWord.LineStyle.ThinThickThinSmallGap;
-                case BorderStyle.ThinThickThinLarge:
-                    return GcWord.LineStyle.ThinThickThinLargeGap;
-                case BorderStyle.ThinThickThinMedium:
-                    return GcWord.LineStyle.ThinThickThinMediumGap;
-                case BorderStyle.Triple:
-                    return GcWord.LineStyle.Triple;
-                case BorderStyle.Wavy:
-                    return GcWord.LineStyle.Wave;
-                default:
-                    return GcWord.LineStyle.None;
-            }
-        }
-
-        private static GcWord.Underline GetWordUnderline(UnderlineStyle p)
-        {
-            switch (p)
-            {
-                case UnderlineStyle.Words:
-                    return GcWord.Underline.Words;
-                case UnderlineStyle.Dash:
-                    return GcWord.Underline.Dash;
-                case UnderlineStyle.DashHeavy:
-                    return GcWord.Underline.DashHeavy;
-                case UnderlineStyle.DashLong:
-                    return GcWord.Underline.DashLong;
-                case UnderlineStyle.DashLongHeavy:
-                    return GcWord.Underline.DashLongHeavy;
-                case UnderlineStyle.Hairline:
-                    return GcWord.Underline.Dotted;
-                case UnderlineStyle.DotDash:
-                    return GcWord.Underline.DotDash;
-                case UnderlineStyle.DotDashHeavy:
-                    return GcWord.Underline.DotDashHeavy;
-                case UnderlineStyle.DotDotDash:
-                    return GcWord.Underline.DotDotDash;
-                case UnderlineStyle.DotDotDashHeavy:
-                    return GcWord.Underline.DottedHeavy;
-                case UnderlineStyle.Dotted:
-                    return GcWord.Underline.Dotted;
-                case UnderlineStyle.DottedHeavy:
-                    return GcWord.Underline.DottedHeavy;
-                case UnderlineStyle.Double:
-                    return GcWord.Underline.Double;
-                case UnderlineStyle.Single:
-                    return GcWord.Underline.Single;
-                case UnderlineStyle.Thick:
-                    return GcWord.Underline.Thick;
-                case UnderlineStyle.Wave:
-                    return GcWord.Underline.Wavy;
-                case UnderlineStyle.WaveDouble:
-                    return GcWord.Underline.WavyDouble;
-                case UnderlineStyle.WaveHeavy:
-                    return GcWord.Underline.WavyHeavy;
-                default:
-                    return GcWord.Underline.None;
-            }
-        }
-
-        /// <summary>
         /// Shapes that have no native equivalent (arcs, pies, rotated triangles and edited or
         /// rotated polygons in paged mode) fall back to a fragment image when a fragment exists.
         /// Otherwise they produce nothing.
@@ -2396,7 +1913,7 @@ namespace C1.Win.Document.Export
                     if (!Paged)
                     {
                         var arc = (ArcShape)renderObject.Shape;
-                        rtfObject = new PointPairShape11() { Content = arc.StartAngle - arc.SweepAngle };
+                        rtfObject = new PointPairShape11() { Angle = arc.StartAngle - arc.SweepAngle };
                     }
                     break;
                 case ShapeType.IsoscelesTriangle:
@@ -2437,7 +1954,7 @@ namespace C1.Win.Document.Export
                             var freeform = this._RtfDocument.CurrentFrame.AddPolygon(pointsF);
                             this.SetDrawingMetrics(freeform.Element, renderObject, rect);
                             if (!StructureFilter.IsEmptyColor(style.ShapeFillColor))
-                                ((RtfShape)freeform.Element).Fill2.Color = style.ShapeFillColor;
+                                ((RtfShape)freeform.Element).Fill2.FillColor = style.ShapeFillColor;
                             // The fragment is cleared so the image fallback below does not draw
                             // the polygon a second time.
                             renderFragment = null;
@@ -2457,7 +1974,7 @@ namespace C1.Win.Document.Export
                 if (!StructureFilter.IsEmptyColor(style.ShapeFillColor))
                 {
                     var rsObj = rtfObject2.Element as RtfShape;
-                    if (rsObj != null) rsObj.Fill2.Color = style.ShapeFillColor;
+                    if (rsObj != null) rsObj.Fill2.FillColor = style.ShapeFillColor;
                 }
                 this.SetDoFlipSAXs(rtfObject2, renderObject);
             }
@@ -2596,7 +2113,7 @@ namespace C1.Win.Document.Export
                     this.CurrentContainer.Add(cp);
                     oldParagraph = this.CurrentParagraphContainer;
                     oldContainer = this.CurrentContainer;
-                    this.CurrentContainer = rv.ContainingParagraph;
+                    this.CurrentContainer = rv.Content;
                     this.CurrentParagraphContainer = null;
                     isLink = true;
                 }
@@ -2659,7 +2176,7 @@ namespace C1.Win.Document.Export
                         var isDrawing = this.isInDrawing;
                         try
                         {
-                            this.CurrentContainer = container.ContainingSpan;
+                            this.CurrentContainer = container.Contents;
                             this.isInDrawing = false;
                             this.FlushHeaderFooter(false);
                         }
@@ -2734,22 +2251,22 @@ namespace C1.Win.Document.Export
                 docFilter = ((RtfShape)shape).Content;
             }
             var para = this.CreateNodePara(node, docFilter.Current);
-            if (this.isInDrawing && para.BottomStyle != RtfTextDirection.Horizontal)
+            if (this.isInDrawing && para.TextDirection != RtfTextDirection.Horizontal)
             {
-                shape.Content = para.BottomStyle;
+                shape.Content = para.TextDirection;
             }
 
             if (this.headerFooterContent != null)
                 this.headerFooterContent.Add(para);
             else
                 docFilter.Add(para);
-            docFilter = para.ContainingSpan;
+            docFilter = para.Contents;
 
             var rtfObj1 = this.CurrentHyperLink(node.RenderObject.Style, node.RenderObject.Hyperlink);
             if (rtfObj1 != null)
             {
                 para.Add(rtfObj1);
-                docFilter = rtfObj1.ContainingParagraph;
+                docFilter = rtfObj1.Content;
             }
 
             var rawTx = rv.Text;
@@ -2775,24 +2292,24 @@ namespace C1.Win.Document.Export
             }
 
             var para = this.CreateNodePara(node, null);
-            if (this.isInDrawing && para.BottomStyle != RtfTextDirection.Horizontal)
+            if (this.isInDrawing && para.TextDirection != RtfTextDirection.Horizontal)
             {
-                shape.Content = para.BottomStyle;
+                shape.Content = para.TextDirection;
             }
 
-            if (lastPara.Style.RightToLeft && para.BottomColor == Alignment.Default2)
+            if (lastPara.Style.RightToLeft && para.Alignment == Alignment.Default2)
             {
-                para.BottomColor = Alignment.Right2;
+                para.Alignment = Alignment.Right2;
             }
 
             foreach (RenderParagraphObject linePart in lastPara.Content)
             {
-                ContentCollection destContent = para.ContainingSpan;
+                ContentCollection destContent = para.Contents;
                 var hyper = this.CurrentHyperLink(linePart.Style, linePart.Hyperlink);
                 if (hyper != null)
                 {
                     para.Add(hyper);
-                    destContent = hyper.ContainingParagraph;
+                    destContent = hyper.Content;
                 }
 
                 PageNumberingInfo pni = linePart.SpecialInfo as PageNumberingInfo;
@@ -2850,7 +2367,7 @@ namespace C1.Win.Document.Export
                     return;
             }
             var para = new Paragraph2();
-            para.LeftColor = new Font(para.LeftColor.FontFamily, 1f);
+            para.Font = new Font(para.Font.FontFamily, 1f);
             para.Add(new TextRun(""));
             this.CurrentContainer.Add(para);
         }
@@ -3023,7 +2540,7 @@ namespace C1.Win.Document.Export
             {
                 for (int c = 0; c < node.ColumnCount; c++)
                 {
-                    table.ContainingRow[r].ContainingSection[c].TopStyle = this.ToInch(node.ColumnWidths[c], 0d);
+                    table.ContainingRow[r].ContainingSection[c].Width = this.ToInch(node.ColumnWidths[c], 0d);
                 }
             }
             for (int i = 0; i < node.Children.Count; i++)
@@ -3036,7 +2553,7 @@ namespace C1.Win.Document.Export
             }
             if (top > 0d)
             {
-                table.ContainingRow[0].ContainingSection[0].BottomStyle = this.ToInch(top, 0d);
+                table.ContainingRow[0].ContainingSection[0].TopPadding = this.ToInch(top, 0d);
                 for (int i = 0; i < node.Children.Count; i++)
                 {
                     for (int j = 0; j < node.Children[i].Children.Count; j++)
@@ -3086,7 +2603,7 @@ namespace C1.Win.Document.Export
                         if (cellNode.RowSpan > 1 || cellNode.ColumnSpan > 1)
                             table.ContainingRow[r].ContainingSection[c].SpanCells(cellNode.RowSpan, cellNode.ColumnSpan);
                     }
-                    this.CurrentContainer = nested ? table.ContainingRow[row].ContainingSection[column].HorizontalColor : table.ContainingRow[r].ContainingSection[c].HorizontalColor;
+                    this.CurrentContainer = nested ? table.ContainingRow[row].ContainingSection[column].Paragraphs : table.ContainingRow[r].ContainingSection[c].Paragraphs;
                     for (int i = 0; i < cellNode.Children.Count; i++)
                     {
                         var child = cellNode.Children[i];
@@ -3187,8 +2704,8 @@ namespace C1.Win.Document.Export
                     var table = new Table2(1, 1);
                     this.CurrentContainer.Add(table);
                     table.ContainingRow[0].LeftWidth = this.ToInch(node.Bounds.Height, 0d);
-                    table.ContainingRow[0].ContainingSection[0].TopStyle = this.ToInch(node.Bounds.Width, 0d);
-                    container = table.ContainingRow[0].ContainingSection[0].HorizontalColor;
+                    table.ContainingRow[0].ContainingSection[0].Width = this.ToInch(node.Bounds.Width, 0d);
+                    container = table.ContainingRow[0].ContainingSection[0].Paragraphs;
                 }
                 container.Add(frame);
                 isNew = true;
@@ -3220,10 +2737,10 @@ namespace C1.Win.Document.Export
                 color = StructureFilter.GetBrushColor(brush);
             if (!StructureFilter.IsEmptyColor(color))
             {
-                shape.Fill2.Type = C1.C1Word.Canvas.FillType.Solid;
-                shape.Fill2.Color = color;
+                shape.Fill2.FillMode = C1.C1Word.Canvas.FillType.Solid;
+                shape.Fill2.FillColor = color;
                 if (color.A < 255)
-                    shape.Fill2.Opacity = 65536 * color.A / 255;
+                    shape.Fill2.Scale = 65536 * color.A / 255;
             }
         }
 
@@ -3235,23 +2752,23 @@ namespace C1.Win.Document.Export
         {
             var style = node.RenderObject.Style;
             var para = this.CurrentPara2(style, new Paragraph2(parent), false);
-            para.LeftColor = new Font(style.FontName, style.FontSize);
+            para.Font = new Font(style.FontName, style.FontSize);
             if (!this.isInDrawing)
             {
-                para.IsBlockContainer = this.ToInch(node.Bounds.Left + style.Padding.Left, 0d);
+                para.LeftIndent = this.ToInch(node.Bounds.Left + style.Padding.Left, 0d);
                 double right = RtfStructureFilter.GetRightIndent(node);
-                para.ContainingCell = this.ToInch(right + style.Padding.Right, 0d);
+                para.RightIndent = this.ToInch(right + style.Padding.Right, 0d);
                 double before = RtfStructureFilter.GetSpaceBefore(node);
-                para.ContainingParagraph = (float)Math.Max(para.ContainingParagraph, this.ToInch(before, 0d));
+                para.SpaceBefore = (float)Math.Max(para.SpaceBefore, this.ToInch(before, 0d));
                 this.ApplyBorders(para, style);
             }
             var writingMode = style.WritingMode;
             if (writingMode == WritingMode.VerticalRightToLeft)
-                para.BottomStyle = RtfTextDirection.TopToBottom;
+                para.TextDirection = RtfTextDirection.TopToBottom;
             else if (writingMode == WritingMode.VerticalLeftToRight)
-                para.BottomStyle = RtfTextDirection.BottomToTop;
+                para.TextDirection = RtfTextDirection.BottomToTop;
             this.ApplyStyleBackgroundColor(para, style, this.isInDrawing);
-            para.BottomColor = ToAlignment(style.TextAlignHorz);
+            para.Alignment = ToAlignment(style.TextAlignHorz);
             return para;
         }
 

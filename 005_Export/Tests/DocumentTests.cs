@@ -1,0 +1,170 @@
+using System;
+using System.IO;
+using System.Text;
+using Xunit;
+
+/// <summary>The jobs of the document model: build, save and load in each format.</summary>
+public class DocumentTests
+{
+	[Fact]
+	public void SaveToStream_Rtf_WritesEveryKindOfContent()
+	{
+		string rtf = Encoding.ASCII.GetString(TestDocs.Save(TestDocs.Full(), DocumentFileType.Rtf));
+		Assert.StartsWith(@"{\rtf1", rtf);
+		Assert.Contains("Heading", rtf);
+		Assert.Contains(@"\b", rtf);             // bold run
+		Assert.Contains(@"\ls", rtf);            // list paragraphs
+		Assert.Contains(@"\trowd", rtf);         // table rows
+		Assert.Contains(@"\cell", rtf);
+		Assert.Contains(@"\jpegblip", rtf);      // picture
+		Assert.Contains("HYPERLINK", rtf);
+		Assert.Contains(@"\bkmkstart mark1", rtf);
+		Assert.Contains(@"\page", rtf);
+		Assert.Contains(@"\shpinst", rtf);       // drawn shapes
+		Assert.Equal(rtf.Split('{').Length, rtf.Split('}').Length);
+	}
+
+	[Fact]
+	public void SaveToStream_Docx_WritesEveryKindOfContent()
+	{
+		byte[] docx = TestDocs.Save(TestDocs.Full(), DocumentFileType.Docx);
+		string body = TestDocs.Entry(docx, "word/document.xml");
+		Assert.Contains("Heading", body);
+		Assert.Contains("<w:b", body);
+		Assert.Contains("<w:numPr", body);
+		Assert.Contains("<w:tbl>", body);
+		Assert.Contains("cell11", body);
+		Assert.Contains("<w:hyperlink", body);
+		Assert.Contains("w:name=\"mark1\"", body);
+		Assert.Contains("w:type=\"page\"", body);
+		Assert.NotNull(TestDocs.Entry(docx, "word/numbering.xml"));
+		using (var zip = new System.IO.Compression.ZipArchive(new MemoryStream(docx)))
+			Assert.Contains(zip.Entries, e => e.FullName.StartsWith("word/media/"));
+	}
+
+	[Fact]
+	public void LoadRtfStream_ReadsBackTextTableAndList()
+	{
+		var doc = new DocumentContext();
+		doc.LoadRtfStream(new MemoryStream(TestDocs.Save(TestDocs.Full(), DocumentFileType.Rtf)));
+		string text = TestDocs.Text(doc);
+		Assert.Contains("Heading", text);
+		Assert.Contains("bold run", text);
+		Assert.Contains("second", text);
+		Assert.Contains("cell10", text);
+		Assert.Contains("After the break", text);
+		Assert.Equal(1, TestDocs.Count<Picture2>(doc));
+		Assert.Equal(1, TestDocs.Count<Table2>(doc));
+	}
+
+	[Fact]
+	public void LoadDocxStream_ReadsBackTextTableAndLink()
+	{
+		var doc = new DocumentContext();
+		doc.LoadDocxStream(new MemoryStream(TestDocs.Save(TestDocs.Full(), DocumentFileType.Docx)));
+		string text = TestDocs.Text(doc);
+		Assert.Contains("Heading", text);
+		Assert.Contains("cell01", text);
+		Assert.Contains("a link", text);
+		Assert.Contains("After the break", text);
+		Assert.Equal(1, TestDocs.Count<Picture2>(doc));
+		Assert.Equal(1, TestDocs.Count<Table2>(doc));
+	}
+
+	[Fact]
+	public void SaveToFile_And_LoadFromFile_FollowTheExtension()
+	{
+		foreach (string ext in new[] { ".rtf", ".docx" })
+		{
+			string path = TestDocs.TempFile(ext);
+			try
+			{
+				var doc = new DocumentContext();
+				doc.AddText("Saved as " + ext);
+				doc.SaveToFile(path);
+				Assert.Equal(ext == ".rtf" ? (byte)'{' : (byte)'P', File.ReadAllBytes(path)[0]);
+
+				var back = new DocumentContext();
+				back.LoadFromFile(path);
+				Assert.Contains("Saved as " + ext, TestDocs.Text(back));
+			}
+			finally
+			{
+				File.Delete(path);
+			}
+		}
+	}
+
+	[Fact]
+	public void LoadDocxFile_ReadsAFile()
+	{
+		string path = TestDocs.TempFile(".docx");
+		try
+		{
+			File.WriteAllBytes(path, TestDocs.Save(TestDocs.Full(), DocumentFileType.Docx));
+			var doc = new DocumentContext();
+			doc.LoadDocxFile(path);
+			Assert.Contains("second", TestDocs.Text(doc));
+		}
+		finally
+		{
+			File.Delete(path);
+		}
+	}
+
+	[Fact]
+	public void LoadFromString_ReadsRtfText()
+	{
+		var doc = new DocumentContext();
+		doc.LoadFromString(@"{\rtf1\ansi{\fonttbl{\f0 Arial;}}\pard\f0\fs24 Hello {\b bold}\b0  world\par\pard second line\par}");
+		string text = TestDocs.Text(doc);
+		Assert.Contains("Hello bold world", text);
+		Assert.Contains("second line", text);
+		Assert.Contains(@"\b", Encoding.ASCII.GetString(TestDocs.Save(doc, DocumentFileType.Rtf)));
+	}
+
+	// Word 2003 XML: the document properties and fonts are written; the section is written
+	// empty and reading stores nothing (ReadXml only passes over the nodes).
+	[Fact]
+	public void Word2003Xml_WritesPropertiesAndReadsWithoutContent()
+	{
+		string path = TestDocs.TempFile(".xml");
+		try
+		{
+			var doc = new DocumentContext();
+			doc.ColorPalette.Title = "Xml title";
+			doc.AddText("xml text");
+			doc.SaveToFile(path);
+			string xml = File.ReadAllText(path);
+			Assert.Contains("progid=\"Word.Document\"", xml);
+			Assert.Contains("<w:wordDocument", xml);
+			Assert.Contains("<o:Title>Xml title</o:Title>", xml);
+			var back = new DocumentContext();
+			back.LoadFromFile(path);
+			Assert.DoesNotContain("xml text", TestDocs.Text(back));
+		}
+		finally
+		{
+			File.Delete(path);
+		}
+	}
+
+	// Plain text: paragraphs and cells are written one a line; reading (ReadText) stores nothing.
+	[Fact]
+	public void TextStream_WritesLinesAndReadsNothing()
+	{
+		string text = TestDocs.Text(TestDocs.Full());
+		Assert.Contains("Heading" + Environment.NewLine + "Plain text, bold run", text);
+		Assert.Contains("cell00", text);
+		var doc = new DocumentContext();
+		doc.AddText("old");
+		doc.LoadTextStream(new MemoryStream(Encoding.UTF8.GetBytes("line one\r\n")));
+		Assert.Equal("", TestDocs.Text(doc).Trim('\uFEFF', '\r', '\n'));
+	}
+
+	[Fact]
+	public void LoadFromFile_MissingFile_Throws()
+	{
+		Assert.ThrowsAny<IOException>(() => new DocumentContext().LoadFromFile(TestDocs.TempFile(".rtf")));
+	}
+}

@@ -1,0 +1,119 @@
+using System.Collections.Generic;
+using System.IO;
+using System.Text;
+using Xunit;
+
+/// <summary>Rules of the RTF reader and writer, list numbering and shape kinds.</summary>
+public class RtfRulesTests
+{
+	private static string Write(System.Action<RtfWriter> write)
+	{
+		var ms = new MemoryStream();
+		using (var w = new RtfWriter(new DocumentContext(), ms))
+			write(w);
+		return Encoding.ASCII.GetString(ms.ToArray());
+	}
+
+	private static RtfReader Reader(string rtf)
+	{
+		return new RtfReader(new DocumentContext(), new MemoryStream(Encoding.ASCII.GetBytes(rtf)));
+	}
+
+	[Fact]
+	public void Writer_EscapesBracesBackslashControlAndNonAscii()
+	{
+		string rtf = Write(w => w.WriteText("a\\b{c}\t\u00e9\u20ac", true, false));
+		Assert.Equal(@"a\\b\{c\}\'09\u233?\u8364?", rtf);
+	}
+
+	[Fact]
+	public void Writer_SeparatesAWordFromTheTextAfterIt()
+	{
+		Assert.Equal(@"{\b text}", Write(w => { w.OpenGroup(); w.WriteControl("b"); w.WriteText("text", true, false); w.CloseGroup(); }));
+		Assert.Equal(@"\fs24", Write(w => w.WriteControl("fs", 24)));
+		Assert.Equal(@"\sl240", Write(w => w.WriteTwips("sl", 12f))); // points are written as twips
+	}
+
+	// A brace token carries the depth outside it; the tokens inside carry the depth inside.
+	[Fact]
+	public void Reader_GivesTokensWithTheirDepth()
+	{
+		var r = Reader(@"{\rtf1{\*\x y}{\b x}\par}");
+		var seen = new List<string>();
+		while (r.Read(false, false))
+		{
+			var group = r.Current as RtfGroup;
+			string token = group != null ? (group.IsClosing ? "}" : group is RtfIgnorableGroup ? "{*" : "{")
+				: r.CurrentKind == TokenKind.Text2 ? r.CurrentValue : "\\" + r.CurrentText;
+			seen.Add(token + r.Depth);
+		}
+		Assert.Equal(new[] { "{0", "\\rtf1", "{*1", "\\x2", "y2", "}1", "{1", "\\b2", "x2", "}1", "\\par1", "}0" }, seen);
+	}
+
+	[Fact]
+	public void Reader_PushBackGivesTheSameTokenAgain()
+	{
+		var r = Reader(@"\b x");
+		Assert.True(r.Read(false, false));
+		r.i();
+		Assert.True(r.Read(false, false));
+		Assert.Equal("b", r.CurrentText);
+	}
+
+	[Fact]
+	public void Reader_DecodesHexAndUnicodeEscapes()
+	{
+		var r = Reader(@"{\rtf1\ansi\ansicpg1252 caf\'e9 \uc1\u8364?}");
+		var text = new StringBuilder();
+		while (r.Read(false, false))
+			if (r.CurrentKind == TokenKind.Text2)
+				text.Append(r.CurrentValue);
+		Assert.Equal("caf\u00e9 \u20ac", text.ToString());
+	}
+
+	[Fact]
+	public void Unicode_RoundTripsThroughRtf()
+	{
+		var doc = new DocumentContext();
+		doc.AddText("Gr\u00fc\u00dfe \u20ac \u4e2d");
+		var back = new DocumentContext();
+		back.LoadRtfStream(new MemoryStream(TestDocs.Save(doc, DocumentFileType.Rtf)));
+		Assert.Contains("Gr\u00fc\u00dfe \u20ac \u4e2d", TestDocs.Text(back));
+	}
+
+	[Theory]
+	[InlineData(NumberFormat2.Decimal, 0, "decimal")]
+	[InlineData(NumberFormat2.UpperRoman, 1, "upperRoman")]
+	[InlineData(NumberFormat2.LowerLetter, 4, "lowerLetter")]
+	[InlineData(NumberFormat2.Bullet, 23, null)] // DOCX: the writer gives bullets numFmt "none" with the bullet as level text
+	public void Numbering_WritesTheLevelFormat(NumberFormat2 format, int levelnfc, string docxFormat)
+	{
+		Assert.Equal(levelnfc, (int)format);
+		var doc = new DocumentContext();
+		doc.AddListItems(format, new KeyValuePair<int, string>(1, "item"));
+		Assert.Contains(@"\levelnfc" + levelnfc, Encoding.ASCII.GetString(TestDocs.Save(doc, DocumentFileType.Rtf)));
+		if (docxFormat != null)
+			Assert.Contains("w:numFmt w:val=\"" + docxFormat + "\"", TestDocs.Entry(TestDocs.Save(doc, DocumentFileType.Docx), "word/numbering.xml"));
+	}
+
+	[Fact]
+	public void ShapeKind_HasTheOfficeShapeTypeNumbers()
+	{
+		Assert.Equal(1, (int)ShapeKind.Rectangle);
+		Assert.Equal(3, (int)ShapeKind.Ellipse);
+		Assert.Equal(19, (int)ShapeKind.Arc);
+		Assert.Equal(20, (int)ShapeKind.Line);
+		Assert.Equal(75, (int)ShapeKind.PictureFrame);
+		Assert.Equal(202, (int)ShapeKind.TextBox);
+		Assert.Equal(ShapeKind.Arc, new PointPairShape11().Kind);
+	}
+
+	[Fact]
+	public void DrawnShapes_KeepTheirShapeTypeInRtf()
+	{
+		var doc = new DocumentContext();
+		doc.AddFrame(new System.Drawing.RectangleF(0, 0, 100, 100));
+		doc.DrawEllipse(System.Drawing.Pens.Black, 10, 10, 50, 50);
+		Assert.Contains(@"{\sn shapeType}{\sv 3}", Encoding.ASCII.GetString(TestDocs.Save(doc, DocumentFileType.Rtf)));
+	}
+}
