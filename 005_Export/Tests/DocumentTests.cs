@@ -42,31 +42,20 @@ public class DocumentTests
 			Assert.Contains(zip.Entries, e => e.FullName.StartsWith("word/media/"));
 	}
 
-	[Fact]
-	public void LoadRtfStream_ReadsBackTextTableAndList()
+	[Theory]
+	[InlineData(DocumentFileType.Rtf)]   // LoadRtfStream
+	[InlineData(DocumentFileType.Docx)]  // LoadDocxStream
+	public void LoadStream_ReadsBackWhatWasSaved(DocumentFileType type)
 	{
 		var doc = new DocumentContext();
-		doc.LoadRtfStream(new MemoryStream(TestDocs.Save(TestDocs.Full(), DocumentFileType.Rtf)));
+		var saved = new MemoryStream(TestDocs.Save(TestDocs.Full(), type));
+		if (type == DocumentFileType.Rtf)
+			doc.LoadRtfStream(saved);
+		else
+			doc.LoadDocxStream(saved);
 		string text = TestDocs.Text(doc);
-		Assert.Contains("Heading", text);
-		Assert.Contains("bold run", text);
-		Assert.Contains("second", text);
-		Assert.Contains("cell10", text);
-		Assert.Contains("After the break", text);
-		Assert.Equal(1, TestDocs.Count<Picture2>(doc));
-		Assert.Equal(1, TestDocs.Count<Table2>(doc));
-	}
-
-	[Fact]
-	public void LoadDocxStream_ReadsBackTextTableAndLink()
-	{
-		var doc = new DocumentContext();
-		doc.LoadDocxStream(new MemoryStream(TestDocs.Save(TestDocs.Full(), DocumentFileType.Docx)));
-		string text = TestDocs.Text(doc);
-		Assert.Contains("Heading", text);
-		Assert.Contains("cell01", text);
-		Assert.Contains("a link", text);
-		Assert.Contains("After the break", text);
+		foreach (string part in new[] { "Heading", "bold run", "second", "cell10", "a link", "After the break" })
+			Assert.Contains(part, text);
 		Assert.Equal(1, TestDocs.Count<Picture2>(doc));
 		Assert.Equal(1, TestDocs.Count<Table2>(doc));
 	}
