@@ -247,7 +247,12 @@ namespace C1.Win.Document
                 if (stream == null)
                     return null;
                 using (var image = Image.FromStream(stream))
-                    return new Bitmap(image);
+                {
+                    var copy = new Bitmap(image);
+                    // The copy keeps the resolution of the stored image (it gives the image's size in twips).
+                    copy.SetResolution(image.HorizontalResolution > 0 ? image.HorizontalResolution : 96, image.VerticalResolution > 0 ? image.VerticalResolution : 96);
+                    return copy;
+                }
             }
         }
     }

@@ -148,15 +148,22 @@ namespace C1.Win.FlexReport
         internal override void OnBeginRun()
         {
             base.OnBeginRun();
-            // The text expression is evaluated once at the start of a run and reset at its end, so
-            // Text.Value holds the evaluated value while the run lasts.
-            this.text.Evaluate();
+            // A run parses the text expression afresh, and so does the next one.
+            this.text.Invalidate();
+        }
+
+        internal override void ResetScriptValues()
+        {
+            base.ResetScriptValues();
+            // The text is evaluated again for each record.
+            if (this.text.IsExpression)
+                this.text.MarkStale();
         }
 
         internal override void OnEndRun()
         {
             base.OnEndRun();
-            this.text.Reset();
+            this.text.Invalidate();
         }
 
         /// <summary>

@@ -335,6 +335,9 @@ namespace C1.Win.FlexReport
 			// EmfPlusDual stores both EMF+ and plain EMF records, so the image can also be played
 			// by GDI-only readers.
 			Metafile metafile = new Metafile(hdc, frameRect, MetafileFrameUnit.Pixel, EmfType.EmfPlusDual);
+			// The reference device context is only needed to create the metafile; it is released
+			// before drawing (Mono's libgdiplus keeps the reference graphics busy until then).
+			referenceGraphics.ReleaseHdc(hdc);
 			using (Graphics graphics = System.Drawing.Graphics.FromImage(metafile))
 			{
 				using (C1.Win.Document.Util.C1GdiGraphics graphics2 = new C1.Win.Document.Util.C1GdiGraphics(graphics))
@@ -342,7 +345,6 @@ namespace C1.Win.FlexReport
 					loadedPage.Draw(graphics2, C1.Win.Document.Utils.ZeroPoint, null, null, DrawAttrs.Whiten);
 				}
 			}
-			referenceGraphics.ReleaseHdc(hdc);
 			return metafile;
 		}
 

@@ -1,0 +1,83 @@
+using System.Drawing;
+using System.Drawing.Imaging;
+using System.Linq;
+using C1.Win.Document;
+using C1.Win.FlexReport;
+using Xunit;
+
+namespace C1.Win.FlexReport.Tests
+{
+    /// <summary>Rendering to pages and page images, and the rules that cut the report into pages.</summary>
+    public class RenderTests
+    {
+        [Fact]
+        public void PageImagesShowTheFields()
+        {
+            BraneLia rep = TestReports.Simple(TestReports.Products());
+            rep.Render();
+            using (Metafile image = rep.GetPageImage(0))
+            {
+                Assert.NotNull(image);
+                Assert.True(image.Width > 0 && image.Height > 0);
+            }
+            C1Page page = rep.GetLoadedPage(0);
+            Assert.Equal(8.5 * 1440, page.FullWidth, 0);
+            using (Bitmap bmp = page.ToBitmap(96))
+            {
+                // The detail rows start below the one-inch margin and the 400-twip page header.
+                int top = (1440 + 400) * 96 / 1440, left = 1440 * 96 / 1440;
+                Assert.True(TestReports.InkPixels(bmp, new Rectangle(left, top, 200, 100)) > 50);
+                // Nothing is drawn right of the fields (9000 twips wide from the left margin).
+                Assert.Equal(0, TestReports.InkPixels(bmp, new Rectangle((1440 + 9100) * 96 / 1440, top, 100, 400)));
+            }
+        }
+
+        [Fact]
+        public void LongReportBreaksIntoPagesWithHeadersAndNumbers()
+        {
+            BraneLia rep = TestReports.Simple(TestReports.Numbers(100));
+            rep.Sections.Detail.Fields.Clear();
+            rep.Sections.Detail.Fields.Add(TestReports.Text("N", "N", 0, 0, 2000, 300));
+            rep.Render();
+            // An 11in page less 1in margins, the 400-twip header and the 300-twip footer leaves 12260 twips:
+            // 40 rows a page.
+            Assert.Equal(3, rep.PageCount);
+            for (int i = 0; i < rep.PageCount; i++)
+            {
+                var texts = TestReports.PageTexts(rep, i);
+                Assert.Equal("Product list", texts.First());
+                Assert.Equal("Page " + (i + 1) + " of 3", texts.Last());
+            }
+            Assert.Equal("41", TestReports.PageTexts(rep, 1)[1]);
+        }
+
+        [Fact]
+        public void ForcedPageBreakStartsEachGroupOnANewPage()
+        {
+            BraneLia rep = TestReports.Simple(TestReports.Products());
+            Group g = rep.Groups.Add("ByCategory", "Category", SortEnum.Ascending);
+            g.SectionFooter.Visible = true;
+            g.SectionFooter.Height = 300;
+            g.SectionFooter.ForcePageBreak = ForcePageBreakEnum.After;
+            rep.Render();
+            Assert.Equal(2, rep.PageCount);
+            Assert.Contains("Cherry", TestReports.PageTexts(rep, 0));
+            Assert.Contains("Leek", TestReports.PageTexts(rep, 1));
+        }
+
+        [Fact]
+        public void GrowingFieldPushesTheFieldsBelowIt()
+        {
+            BraneLia rep = TestReports.Simple(TestReports.Products());
+            var note = new TextField("Note", string.Join(" ", Enumerable.Repeat("word", 60)), 0, 0, 2000, 300);
+            note.AutoHeight = AutoSizeBehavior.CanGrow;
+            rep.Sections.PageHeader.Height = 600;
+            rep.Sections.PageHeader.Fields.Add(note);
+            note.Top = 400;
+            rep.Render();
+            // The five detail rows are still on the first page, below the grown header.
+            Assert.Equal(1, rep.PageCount);
+            Assert.Contains("Cherry", TestReports.PageTexts(rep, 0));
+        }
+    }
+}
