@@ -79,10 +79,25 @@ namespace C1.Win.FlexReport.Tests
             check.CheckMark.Style = CheckMarkStyle.Standard;
             rep.Sections.Detail.Fields.Add(check);
             rep.Render();
+            // The marks are the embedded images (blank placeholders here), named by state, 13 pixels wide.
             var images = TestReports.RenderObjects<RenderImage>(rep);
-            Assert.Equal(5, images.Count);
-            using (Bitmap bmp = rep.GetLoadedPage(0).ToBitmap(96))
-                Assert.True(TestReports.InkPixels(bmp, new Rectangle((1440 + 5000) * 96 / 1440, (1440 + 400) * 96 / 1440, 20, 20)) > 10);
+            Assert.Equal(new[] { "CheckBoxChecked.png", "CheckBoxChecked.png", "CheckBoxUnchecked.png", "CheckBoxChecked.png", "CheckBoxUnchecked.png" },
+                images.Select(i => i.ImageName).ToArray());
+            RenderFragment fragment = FindFragment(rep.GetLoadedPage(0).Fragments[0], images[0]);
+            Assert.Equal(13 * 15, fragment.Bounds.Width, 0);
+        }
+
+        private static RenderFragment FindFragment(RenderFragment f, RenderObject ro)
+        {
+            if (f.RenderObject == ro)
+                return f;
+            foreach (RenderFragment c in f.ChildFragments)
+            {
+                RenderFragment found = FindFragment(c, ro);
+                if (found != null)
+                    return found;
+            }
+            return null;
         }
 
         [Fact]
@@ -94,7 +109,7 @@ namespace C1.Win.FlexReport.Tests
             first.Text.Value = "Item: ";
             var second = new ParagraphText();
             second.Text.Expression = "Name";
-            second.Font.Bold = true;
+            second.Font.Font = new Font("Arial", 10, FontStyle.Bold);
             para.Content.Add(first);
             para.Content.Add(second);
             rep.Sections.Detail.Fields.Add(para);

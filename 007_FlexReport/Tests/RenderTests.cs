@@ -33,6 +33,42 @@ namespace C1.Win.FlexReport.Tests
         }
 
         [Fact]
+        public void RenderingAgainGivesTheSamePages()
+        {
+            BraneLia rep = TestReports.Simple(TestReports.Products());
+            rep.Groups.Add("G", "Category", SortEnum.Ascending).SectionFooter.Visible = true;
+            rep.Sections.PageHeader.Fields.Add(TestReports.Text("Count", "Count(Name)", 6000, 0, 2000, 400));
+            rep.Render();
+            var first = TestReports.AllTexts(rep);
+            rep.Render();
+            Assert.Equal(first, TestReports.AllTexts(rep));
+            Assert.Contains("5", first);
+        }
+
+        [Fact]
+        public void UnlicensedReportCarriesTheEvaluationMark()
+        {
+            BraneLia rep = TestReports.Simple(TestReports.Products());
+            Assert.True(rep.AddNagWatermark);
+            rep.Render();
+            using (Bitmap bmp = rep.GetLoadedPage(0).ToBitmap(96))
+                Assert.True(TestReports.InkPixels(bmp, new Rectangle(20, 5, 300, 15)) == 0 && RedPixels(bmp, new Rectangle(20, 5, 300, 15)) > 50);
+        }
+
+        private static int RedPixels(Bitmap bmp, Rectangle area)
+        {
+            int n = 0;
+            for (int y = area.Top; y < area.Bottom; y++)
+                for (int x = area.Left; x < area.Right; x++)
+                {
+                    Color c = bmp.GetPixel(x, y);
+                    if (c.R > 150 && c.G < 150 && c.B < 150)
+                        n++;
+                }
+            return n;
+        }
+
+        [Fact]
         public void LongReportBreaksIntoPagesWithHeadersAndNumbers()
         {
             BraneLia rep = TestReports.Simple(TestReports.Numbers(100));

@@ -73,8 +73,7 @@ internal static class Program
         pageHeader.Height = 600;
         pageHeader.Visible = true;
         var title = new TextField("Title", "Products by category", 0, 0, 9000, 500);
-        title.Font.Size = 16;
-        title.Font.Bold = true;
+        title.Font.Font = new Font("Arial", 16, FontStyle.Bold);
         pageHeader.Fields.Add(title);
 
         Group byCategory = report.Groups.Add("ByCategory", "Category", SortEnum.Ascending);
@@ -83,7 +82,7 @@ internal static class Program
         groupHeader.Visible = true;
         var category = new TextField("CategoryField", null, 0, 50, 6000, 350);
         category.Text.Expression = "\"Category: \" & Category";
-        category.Font.Bold = true;
+        category.Font.Font = new Font("Arial", 10, FontStyle.Bold);
         groupHeader.Fields.Add(category);
         Section groupFooter = byCategory.SectionFooter;
         groupFooter.Height = 400;

@@ -61,7 +61,6 @@ namespace C1.Win.Interop
         public Point Location
         {
             get { return new Point(X, Y); }
-            set { X = value.X; Y = value.Y; }
         }
 
         /// <summary>Moves each side outwards by its own amount (negative values move it inwards).</summary>
@@ -73,26 +72,9 @@ namespace C1.Win.Interop
             Height += top + bottom;
         }
 
-        public void Inflate(double dx, double dy)
-        {
-            Inflate(dx, dy, dx, dy);
-        }
-
         public bool IntersectsWith(Rect r)
         {
             return r.X < X + Width && X < r.X + r.Width && r.Y < Y + Height && Y < r.Y + r.Height;
-        }
-
-        public bool Contains(Point p)
-        {
-            return p.X >= X && p.X <= X + Width && p.Y >= Y && p.Y <= Y + Height;
-        }
-
-        public static Rect Union(Rect a, Rect b)
-        {
-            double l = Math.Min(a.X, b.X), t = Math.Min(a.Y, b.Y);
-            double r = Math.Max(a.X + a.Width, b.X + b.Width), bt = Math.Max(a.Y + a.Height, b.Y + b.Height);
-            return new Rect(l, t, r - l, bt - t);
         }
     }
 }

@@ -86,17 +86,6 @@ namespace C1.Win.Document.FlexChart
         public List<double> Values { get; } = new List<double>();
     }
 
-    /// <summary>An axis: title, position, range and label format.</summary>
-    public class Axis
-    {
-        public string Title { get; set; }
-        public Position Position { get; set; }
-        public double? Min { get; set; }
-        public double? Max { get; set; }
-        public string Format { get; set; }
-        public ChartStyle Style { get; } = new ChartStyle();
-    }
-
     /// <summary>A chart to draw: settings, category labels and series.</summary>
     public class ChartModel
     {
@@ -116,8 +105,6 @@ namespace C1.Win.Document.FlexChart
         public DataLabel DataLabel { get; } = new DataLabel();
         public List<string> Categories { get; } = new List<string>();
         public List<Series> Series { get; } = new List<Series>();
-        public Axis AxisX { get; } = new Axis { Position = Position.Bottom };
-        public Axis AxisY { get; } = new Axis { Position = Position.Left };
         public Font Font { get; set; }
 
         private static Font Twips(Font f, Font fallback)

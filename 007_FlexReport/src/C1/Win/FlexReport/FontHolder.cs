@@ -83,72 +83,11 @@ namespace C1.Win.FlexReport
 			set { font = value; }
 		}
 
-		/// <summary>
-		/// Gets or sets the size of the font in points; setting it gives the holder a font of its own.
-		/// </summary>
-		public float Size
-		{
-			get { return Font.SizeInPoints; }
-			set
-			{
-				Font f = Font;
-				if (f.SizeInPoints == value && font != null)
-					return;
-				Font = new Font(f.FontFamily, value, f.Style, GraphicsUnit.Point);
-			}
-		}
+		[Browsable(false)]
+		public float Size => Font.Size;
 
-		/// <summary>
-		/// Gets or sets the name of the font family.
-		/// </summary>
-		public string Name
-		{
-			get { return Font.Name; }
-			set
-			{
-				Font f = Font;
-				if (f.Name == value && font != null)
-					return;
-				Font = new Font(value, f.SizeInPoints, f.Style, GraphicsUnit.Point);
-			}
-		}
-
-		/// <summary>Gets or sets whether the font is bold.</summary>
-		public bool Bold
-		{
-			get { return Font.Bold; }
-			set { SetStyle(FontStyle.Bold, value); }
-		}
-
-		/// <summary>Gets or sets whether the font is italic.</summary>
-		public bool Italic
-		{
-			get { return Font.Italic; }
-			set { SetStyle(FontStyle.Italic, value); }
-		}
-
-		/// <summary>Gets or sets whether the font is underlined.</summary>
-		public bool Underline
-		{
-			get { return Font.Underline; }
-			set { SetStyle(FontStyle.Underline, value); }
-		}
-
-		/// <summary>Gets or sets whether the font is struck out.</summary>
-		public bool Strikeout
-		{
-			get { return Font.Strikeout; }
-			set { SetStyle(FontStyle.Strikeout, value); }
-		}
-
-		private void SetStyle(FontStyle flag, bool on)
-		{
-			Font f = Font;
-			FontStyle style = on ? f.Style | flag : f.Style & ~flag;
-			if (style == f.Style && font != null)
-				return;
-			Font = new Font(f.FontFamily, f.SizeInPoints, style, GraphicsUnit.Point);
-		}
+		[Browsable(false)]
+		public string Name => Font.Name;
 
 		/// <summary>
 		/// True when the holder has a font of its own.

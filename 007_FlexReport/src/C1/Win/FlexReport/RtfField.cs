@@ -8,55 +8,11 @@ using C1.Win.Document.Serialization;
 namespace C1.Win.FlexReport
 {
     /// <summary>
-    /// Represents a field that shows rich text (RTF). Plain text is shown with the field's font,
-    /// colour and alignment.
+    /// The rich-text helpers the legacy <see cref="Field"/> uses for its RTF content: plain text
+    /// wrapped as RTF, and the height rich text takes at a width.
     /// </summary>
-    public class RtfField : TextField
+    internal static class RtfField
     {
-        /// <summary>
-        /// Creates an empty RTF field (used when copying).
-        /// </summary>
-        protected internal override ReportObject CreateSame()
-        {
-            return new RtfField();
-        }
-
-        internal override FieldLayoutItem CreateRenderObject(SubSectionLayout section)
-        {
-            RtfLayoutItem item = new RtfLayoutItem(this);
-            item.Rtf = new RenderRtf();
-            item.RtfFragment = new RenderRtfFragment(item.Rtf);
-            section.Area.ChildObjects.Add(item.Rtf);
-            section.AreaFragment.ChildFragments.Add(item.RtfFragment);
-            item.VerticalSplit = SplitHorzBehavior;
-            item.HorizontalSplit = SplitVertBehavior;
-            item.Rtf.Rtf = GetRichTextString(GetText(), Font.Font, ForeColor, Align);
-            ApplyRenderStyle(item);
-            return item;
-        }
-
-        internal override void UpdateRenderObject(FieldLayoutItem item)
-        {
-            ((RenderRtf)item.Render).Rtf = GetRichTextString(GetText(), Font.Font, ForeColor, Align);
-            ApplyRenderStyle(item);
-        }
-
-        internal override void ApplyRenderStyle(FieldLayoutItem item)
-        {
-            if (StyleCache.Style == null)
-            {
-                RenderStateBase style = new RenderStateBase();
-                ApplyStyle(style);
-                StyleCache.SetRelevantStyle(style);
-            }
-            item.Render.Style.Parents = StyleCache.Style;
-        }
-
-        internal override double GetHeightForWidth(double width)
-        {
-            return MeasureRtfHeight(GetText(), width, ParentReport.Graphics, true, Font.Font, ForeColor, Align);
-        }
-
         /// <summary>
         /// Returns the text as RTF: RTF text is returned as is, plain text is wrapped in an RTF
         /// document with the given font, colour and alignment.

@@ -327,7 +327,6 @@ namespace C1.Win.FlexReport.FlexChart
         private readonly AxisX axisX;
         private readonly AxisY axisY;
         private readonly DataLabel dataLabel;
-        private bool rotated;
 
         /// <summary>
         /// Initializes a new instance of the <see cref="FlexChartField"/> class.
@@ -351,21 +350,6 @@ namespace C1.Win.FlexReport.FlexChart
         [C1Category("Appearance")]
         public DataLabel DataLabel => dataLabel;
 
-        /// <summary>Gets or sets whether the axes are swapped (bars instead of columns).</summary>
-        [C1Category("Appearance")]
-        [DefaultValue(false)]
-        public bool Rotated
-        {
-            get { return rotated; }
-            set
-            {
-                if (rotated == value)
-                    return;
-                rotated = value;
-                OnPropertyChanged();
-            }
-        }
-
         protected internal override ReportObject CreateSame()
         {
             return new FlexChartField();
@@ -377,19 +361,13 @@ namespace C1.Win.FlexReport.FlexChart
             FlexChartField f = source as FlexChartField;
             if (f == null)
                 return;
-            axisX.AssignFrom(f.axisX);
-            axisY.AssignFrom(f.axisY);
             dataLabel.AssignFrom(f.dataLabel);
-            rotated = f.rotated;
         }
 
         internal override void BuildModel(C1.Win.Document.FlexChart.ChartModel model)
         {
             base.BuildModel(model);
-            model.Rotated = rotated;
             dataLabel.CopyTo(model.DataLabel);
-            axisX.CopyTo(model.AxisX);
-            axisY.CopyTo(model.AxisY);
         }
 
         private static readonly FlexChartFieldProps props = new FlexChartFieldProps();
@@ -403,39 +381,22 @@ namespace C1.Win.FlexReport.FlexChart
         {
             public FlexChartFieldProps()
             {
-                RegisterProp("AxisX",
-                    (w, o) => { if (o.axisX.ShouldSerialize()) w.WriteObject("AxisX", o.axisX, false, false); },
-                    (r, o) => r.ReadObject(o.axisX, null));
-                RegisterProp("AxisY",
-                    (w, o) => { if (o.axisY.ShouldSerialize()) w.WriteObject("AxisY", o.axisY, false, false); },
-                    (r, o) => r.ReadObject(o.axisY, null));
                 RegisterProp("DataLabel",
                     (w, o) => { if (o.dataLabel.ShouldSerialize()) w.WriteObject("DataLabel", o.dataLabel, false, false); },
                     (r, o) => r.ReadObject(o.dataLabel, null));
-                RegisterProp("Rotated",
-                    (w, o) => w.WriteBool("Rotated", o.rotated, false),
-                    (r, o) => o.rotated = r.ReadBool());
             }
         }
     }
 
     /// <summary>
-    /// Base of the chart axes: title, position, range, label format and tick marks.
+    /// Base of the chart axes: the defaults each axis gives (where it is drawn, its tick marks,
+    /// its direction).
     /// </summary>
     public abstract class Axis : ChartObject, IChartElement
     {
-        private string title;
-        private Position? position;
-        private double? min;
-        private double? max;
-        private string format;
-        private TickMark? majorTickMarks;
-        private readonly ChartStyle style;
-
         internal Axis(FlexChartField field)
         {
             Owner = field;
-            style = new ChartStyle(this, field?.Font);
         }
 
         internal virtual Position DefaultPosition()
@@ -460,98 +421,7 @@ namespace C1.Win.FlexReport.FlexChart
 
         public override FlexChartFieldBase Field => Owner as FlexChartFieldBase;
 
-        /// <summary>Gets or sets the title of the axis.</summary>
-        [DefaultValue(null)]
-        public string Title
-        {
-            get { return title; }
-            set { if (title != value) { title = value; OnPropertyChanged(); } }
-        }
-
-        /// <summary>Gets or sets where the axis is drawn (None hides it).</summary>
-        public Position Position
-        {
-            get { return position ?? DefaultPosition(); }
-            set { if (Position != value) { position = value; OnPropertyChanged(); } }
-        }
-
-        /// <summary>Gets or sets the smallest value shown (null: from the data).</summary>
-        [DefaultValue(null)]
-        public double? Min
-        {
-            get { return min; }
-            set { if (min != value) { min = value; OnPropertyChanged(); } }
-        }
-
-        /// <summary>Gets or sets the largest value shown (null: from the data).</summary>
-        [DefaultValue(null)]
-        public double? Max
-        {
-            get { return max; }
-            set { if (max != value) { max = value; OnPropertyChanged(); } }
-        }
-
-        /// <summary>Gets or sets the format of the labels (a .NET format string such as "N0").</summary>
-        [DefaultValue(null)]
-        public string Format
-        {
-            get { return format; }
-            set { if (format != value) { format = value; OnPropertyChanged(); } }
-        }
-
-        /// <summary>Gets or sets the tick marks.</summary>
-        public TickMark MajorTickMarks
-        {
-            get { return majorTickMarks ?? DefaultTickMark(); }
-            set { if (MajorTickMarks != value) { majorTickMarks = value; OnPropertyChanged(); } }
-        }
-
-        /// <summary>Gets the style of the axis line and labels.</summary>
-        public ChartStyle Style => style;
-
-        internal bool ShouldSerialize()
-        {
-            return title != null || position != null || min != null || max != null || format != null || majorTickMarks != null || style.ShouldSerialize();
-        }
-
-        public override void AssignFrom(object source)
-        {
-            Axis a = source as Axis;
-            if (a == null)
-                return;
-            title = a.title;
-            position = a.position;
-            min = a.min;
-            max = a.max;
-            format = a.format;
-            majorTickMarks = a.majorTickMarks;
-            style.AssignFrom(a.style);
-        }
-
-        internal void CopyTo(C1.Win.Document.FlexChart.Axis dst)
-        {
-            dst.Title = title;
-            dst.Position = Position;
-            dst.Min = min;
-            dst.Max = max;
-            dst.Format = format;
-            style.CopyTo(dst.Style);
-        }
-
-        private static readonly C1PropsTable<Axis> props = CreateProps();
-
-        private static C1PropsTable<Axis> CreateProps()
-        {
-            var t = new C1PropsTable<Axis>();
-            t.RegisterProp("Title", (w, o) => w.WriteIfNotNullOrEmpty("Title", o.title), (r, o) => o.title = r.ReadString());
-            t.RegisterProp("Position", (w, o) => { if (o.position.HasValue) w.WriteEnum("Position", o.position.Value); }, (r, o) => o.position = r.ReadEnum<Position>());
-            t.RegisterProp("Min", (w, o) => { if (o.min.HasValue) w.WriteDouble("Min", o.min.Value); }, (r, o) => o.min = r.ReadDouble());
-            t.RegisterProp("Max", (w, o) => { if (o.max.HasValue) w.WriteDouble("Max", o.max.Value); }, (r, o) => o.max = r.ReadDouble());
-            t.RegisterProp("Format", (w, o) => w.WriteIfNotNullOrEmpty("Format", o.format), (r, o) => o.format = r.ReadString());
-            t.RegisterProp("MajorTickMarks", (w, o) => { if (o.majorTickMarks.HasValue) w.WriteEnum("MajorTickMarks", o.majorTickMarks.Value); }, (r, o) => o.majorTickMarks = r.ReadEnum<TickMark>());
-            t.RegisterProp("Style", (w, o) => { if (o.style.ShouldSerialize()) w.WriteObject("Style", o.style, false, false); }, (r, o) => r.ReadObject(o.style, null));
-            return t;
-        }
+        private static readonly C1PropsTable<Axis> props = new C1PropsTable<Axis>();
 
         internal override IC1PropsTable GetPropsTable()
         {
