@@ -457,7 +457,9 @@ Public Class ControlSondaggioDatiGen
     Private Sub CheckedListBoxPamateri_SelectedValueChanged(ByVal sender As Object, ByVal e As EventArgs) Handles CheckedListBoxPamateri.SelectedValueChanged
         ' Selecting the last entry of the list opens the dialog for a custom parameter.
         If DirectCast(DirectCast(sender, CheckedListBox).SelectedItem, CheckParametro).Tag = EnumNomeParametro.ZPersonalizzato Then   'se l'utente ha schc+licato su crea un parametro personalizzato
-            Dim mDialog As New DialogParametroPersonalizzato
+            ' Disposed here: on Mono the message boxes it showed stay windows it owns, and a
+            ' finalizer that lets them go lays the dialog out with its fonts gone (the process ends).
+            Using mDialog As New DialogParametroPersonalizzato
             Select Case mDialog.ShowDialog
                 Case Windows.Forms.DialogResult.OK
                     Dim mTot As Integer = UBound(_SondaggioSel.Stratigrafia)
@@ -476,6 +478,7 @@ Public Class ControlSondaggioDatiGen
                     ' was added with Selected set.
                     CreaCheckList()
             End Select
+            End Using
 
 
         End If

@@ -176,8 +176,13 @@ Public Class ControlZona
         Url = Url & Indirizzo & Coda
 
         ' Without a connection the browser shows a blank page and the zone counts as not shown, so
-        ' saving clears its image.
-        If Module_PreClickOnce.InternetGetConnectedState(Flags, 0) Then
+        ' saving clears its image. Where wininet.dll is missing (not Windows) there is no connection.
+        Dim Connesso As Boolean
+        Try
+            Connesso = Module_PreClickOnce.InternetGetConnectedState(Flags, 0)
+        Catch ex As DllNotFoundException
+        End Try
+        If Connesso Then
             ControlWebBrowser1.Navigate(Indirizzo, True, Nothing, False)
         Else
             ControlWebBrowser1.SetHtml("about:blank")

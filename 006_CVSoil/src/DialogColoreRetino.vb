@@ -59,6 +59,7 @@ Public Class DialogColoreRetino
             Me.BinaryFile = New Byte(0) {}
             Dim MyOldBmp As New Bitmap(Me.PictureBox1.Width, Me.PictureBox1.Height)
             Me.FileName = ""
+            Me.ColoreSelezionato = ColoreSelezionato
             Dim g As Graphics = Graphics.FromImage(MyOldBmp)
             ' CInt throws OverflowException if the Long is outside Integer range. Values from
             ' ToArgb fit; opaque red is stored as -65536.
@@ -72,6 +73,7 @@ Public Class DialogColoreRetino
             Me.PictureBox1.Image = MyOldBmp
         Else
             Me.Scelta = EnumScelta.Texture
+            Me.FileName = FileName
             Me.RadioButtonTexture.Checked = True
             Me.PictureBox1.SizeMode = PictureBoxSizeMode.StretchImage
             ' The file stays open for as long as this bitmap exists.
