@@ -1,6 +1,6 @@
 using System.Linq;
 
-class Paragraph2: RtfShading, C1.C1Word.Objects.IRtfContent, System.Collections.IEnumerable, GroupNode, IRtfWritable
+public class Paragraph2: RtfShading, C1.C1Word.Objects.IRtfContent, System.Collections.IEnumerable, GroupNode, IRtfWritable
 {
     public const float DefaultFontSize = 12;
     ContentCollection content;
@@ -30,7 +30,7 @@ class Paragraph2: RtfShading, C1.C1Word.Objects.IRtfContent, System.Collections.
     internal System.Drawing.Color ak { get; set; }
     internal bool Clipped { get; set; }
     internal bool NoWrap { get; set; }
-    internal bool WordWrap => !this.NoWrap;
+    internal bool WordWrap { get => !this.NoWrap; set => this.NoWrap = !value; }
     public Paragraph2()
     {
         this.content = new ContentCollection(this);

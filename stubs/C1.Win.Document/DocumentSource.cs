@@ -98,9 +98,15 @@ namespace C1.Win.Document
         public ParameterCollection Parameters => parameters ?? (parameters = CreateParametersCollection());
 
         /// <summary>True to generate pages; false for one continuous page.</summary>
-        public bool Paginated { get; set; }
+        public bool Paginated { get; set; } = true;
         public int PageCount { get; protected set; }
         public bool Dirty { get; set; }
+
+        /// <summary>
+        /// True when the pages of this source carry the evaluation (nag) mark: set by a component whose licence
+        /// check failed.
+        /// </summary>
+        public bool AddNagWatermark { get; protected set; }
         public C1DocumentSourceBusyState BusyState { get; private set; }
         public bool IsBusy => BusyState != C1DocumentSourceBusyState.None;
         public List<LogEntry> Log { get; } = new List<LogEntry>();
@@ -167,7 +173,7 @@ namespace C1.Win.Document
         }
 
         /// <summary>Generates the document: validation, pages and the completed event.</summary>
-        public void Generate() => Run(C1DocumentSourceBusyState.Generating, CancellationToken.None, c => InternalGenerate(c), false);
+        public void Generate() => Run(C1DocumentSourceBusyState.Generating, CancellationToken.None, c => InternalGenerate(c), true);
 
         public Task GenerateAsync() => GenerateAsyncEx().Task;
 
@@ -182,7 +188,7 @@ namespace C1.Win.Document
             BusyState = state;
             try
             {
-                if (state == C1DocumentSourceBusyState.Generating)
+                if (generate)
                     BeginGenerate();
                 action(context);
                 context.OnLongOperation(1, false);
@@ -199,7 +205,7 @@ namespace C1.Win.Document
             {
                 BusyState = C1DocumentSourceBusyState.None;
             }
-            if (state == C1DocumentSourceBusyState.Generating)
+            if (generate)
                 GenerateCompleted?.Invoke(this, new AsyncCompletedEventArgs(error, cancelled, null));
             if (error != null)
                 System.Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(error).Throw();
