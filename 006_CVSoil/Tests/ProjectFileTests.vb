@@ -20,7 +20,8 @@ Public Class ProjectFileTests
             f.RibbonButtonNuovo.PerformClick()
             Assert.Equal(1, Progetto.Zone.Count)
             Assert.Equal(1, f.TreeView1.Nodes.Count)
-            Assert.Null(Module_PreClickOnce.OpenedControl)
+            ' The old editor is gone: the tree selects the new zone and shows its editor.
+            Assert.IsType(Of ControlZona)(Module_PreClickOnce.OpenedControl)
             Assert.Empty(ClassPub.ElencoErrori)
         Finally
             CloseMainForm(f)
