@@ -88,6 +88,78 @@ namespace C1.Win.FlexReport.Tests
         }
 
         [Fact]
+        public void ColumnsFillDownThenAcross()
+        {
+            BraneLia rep = TestReports.Simple(TestReports.Numbers(60));
+            rep.Sections.Detail.Fields.Clear();
+            rep.Sections.Detail.Fields.Add(TestReports.Text("N", "N", 0, 0, 2000, 300));
+            rep.Layout.Columns = 2;
+            rep.Layout.Width = 4000;
+            rep.Render();
+            Assert.Equal(1, rep.PageCount);
+            // Row 41 opens the second column, 4000 twips right of the first.
+            RenderFragment first = Fragment(rep, "1"), next = Fragment(rep, "41");
+            Assert.Equal(4000, Left(next) - Left(first), 0);
+            Assert.Equal(Top(first), Top(next), 0);
+        }
+
+        [Fact]
+        public void SubreportFieldRendersTheNestedReport()
+        {
+            BraneLia rep = TestReports.Simple(TestReports.Products());
+            BraneLia sub = TestReports.Simple(TestReports.Products());
+            sub.Sections.PageHeader.Visible = false;
+            sub.Sections.PageFooter.Visible = false;
+            var field = new SubreportField { Name = "Sub", Left = 0, Top = 0, Width = 6000, Height = 300, CanGrow = true, Subreport = sub };
+            rep.Sections.Header.Visible = true;
+            rep.Sections.Header.Fields.Add(field);
+            rep.Render();
+            var texts = TestReports.AllTexts(rep);
+            Assert.Equal(2, texts.Count(t => t == "Cherry"));
+            Assert.Equal(1, rep.PageCount);
+        }
+
+        private static RenderFragment Fragment(BraneLia rep, string text)
+        {
+            foreach (RenderFragment f in rep.GetLoadedPage(0).Fragments)
+            {
+                RenderFragment found = Find(f, text);
+                if (found != null)
+                    return found;
+            }
+            return null;
+        }
+
+        private static RenderFragment Find(RenderFragment f, string text)
+        {
+            if ((f.RenderObject as RenderTextBase)?.Text == text)
+                return f;
+            foreach (RenderFragment c in f.ChildFragments)
+            {
+                RenderFragment found = Find(c, text);
+                if (found != null)
+                    return found;
+            }
+            return null;
+        }
+
+        private static double Left(RenderFragment f)
+        {
+            double x = 0;
+            for (; f != null; f = f.ParentFragment)
+                x += f.Bounds.X;
+            return x;
+        }
+
+        private static double Top(RenderFragment f)
+        {
+            double y = 0;
+            for (; f != null; f = f.ParentFragment)
+                y += f.Bounds.Y;
+            return y;
+        }
+
+        [Fact]
         public void ForcedPageBreakStartsEachGroupOnANewPage()
         {
             BraneLia rep = TestReports.Simple(TestReports.Products());

@@ -94,7 +94,10 @@ internal class LayoutItemList<T0> : List<T0>, IList<LayoutItem> where T0 : Layou
     }
     System.Collections.Generic.IEnumerator<LayoutItem> System.Collections.Generic.IEnumerable<LayoutItem>.GetEnumerator()
     {
-        return ((IEnumerable<T0>)this).GetEnumerator();
+        // The list's own enumerator, seen as one of layout items (T0 is one); going through
+        // IEnumerable<T0> would call this method again when T0 is LayoutItem itself.
+        IEnumerator<T0> items = base.GetEnumerator();
+        return items;
     }
 
     System.Collections.IEnumerator System.Collections.IEnumerable.GetEnumerator()
