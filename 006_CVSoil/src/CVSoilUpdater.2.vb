@@ -9,12 +9,12 @@ Partial Public Class CVSoilUpdater
     Public Event Failed(ByVal sender As Object, ByVal ex As Exception)
 
     ''' <summary>
-    ''' Scarica la versione che la licenza indica, la prepara e passa all'aggiornatore esterno;
-    ''' fasi, avanzamento, fine ed errori arrivano agli ascoltatori.
+    ''' Scarica la versione che la licenza consente (UpdateVersionForUser), la prepara e passa
+    ''' all'aggiornatore esterno; fasi, avanzamento, fine ed errori arrivano agli ascoltatori.
     ''' </summary>
     Public Shared Async Function RunAsync(updater As CVSoilUpdater, lic As Object) As Task
         Try
-            Dim target As String = ThreeSegmentOf(CStr(lic.UpdateVersion))
+            Dim target As String = ThreeSegmentOf(CStr(lic.UpdateVersionForUser))
             updater.Fase("download")
             Dim progress As New Progress(Of DownloadProgress)(Sub(p) updater.Avanzamento(p))
             Dim staging As String = Await updater.DownloadAndStageAsync(target, progress, CancellationToken.None)

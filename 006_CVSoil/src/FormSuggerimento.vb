@@ -127,7 +127,7 @@ Public Class FormSuggerimento
         If Not inviato And Len(TextBoxTesto.Text) > 0 Then
             MsgBox(MatLan(6), MsgBoxStyle.Information)
         Else
-            SaveSetting(ClassPub.Aggiornamenti.KeyReg, ClassPub.Aggiornamenti.KeySectionSettings, "Non mostrare questo form", CStr(CheckBoxNonMostrare.Checked))
+            SaveSetting(ClassPub.Aggiornamenti.KeyReg, ClassPub.Aggiornamenti.KeySectionSettings, PromptResources.Formsuggeriemtofinestra, CStr(CheckBoxNonMostrare.Checked))
             Me.Close()
         End If
     End Sub

@@ -329,7 +329,7 @@ Partial Public Class MDIParent1
         Process.Start(New ProcessStartInfo("https://www.software-vendor.example/login") With {.UseShellExecute = True})
     End Sub
 
-    Private Sub RibbonButtonOnline_Click(sender As Object, e As EventArgs) Handles RibbonButtonGeoStruOnline.Click
+    Private Sub RibbonButtonOnline_Click(sender As Object, e As EventArgs) Handles RibbonButtonGeoStruOnline.Click, RibbonButtonDormeToOnline.Click
         ShowGeoApp()
     End Sub
 

@@ -41,8 +41,22 @@ Partial Module Module_PreClickOnce
         Return AvvisoVersione(Notifica, NascondiTrial, NascondiDemo)
     End Function
 
+    ''' <summary>
+    ''' Connessione a Internet presente; altrimenti un avviso nella barra di notifica e False.
+    ''' </summary>
     Public Function VerificaConnessione(ByVal Notifica As NotifyIcon, ByVal NascondiTrial As Boolean, ByVal NascondiDemo As Boolean) As Boolean
-        Return AvvisoVersione(Notifica, NascondiTrial, NascondiDemo)
+        Dim connesso As Boolean
+        Try
+            connesso = InternetGetConnectedState(0, 0)
+        Catch ex As Exception When TypeOf ex Is DllNotFoundException OrElse TypeOf ex Is EntryPointNotFoundException
+            ' Fuori da Windows non c'è wininet.dll
+            connesso = Net.NetworkInformation.NetworkInterface.GetIsNetworkAvailable()
+        End Try
+        If connesso Then Return True
+        Notifica.BalloonTipTitle = Application.ProductName
+        Notifica.BalloonTipText = If(ClassTranslate.Translate().CurrentLanguage = "Eng", "No internet connection", "Nessuna connessione a Internet")
+        Notifica.ShowBalloonTip(3000)
+        Return False
     End Function
 
     ''' <summary>

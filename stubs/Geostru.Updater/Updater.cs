@@ -1,4 +1,4 @@
-// Stand-in for the outside updater client: a manifest of key=value lines fetched over HTTP, a package downloaded to a staging folder, backups cleaned, texts untranslated.
+// Stand-in for the outside updater client: a manifest of key=value lines fetched over HTTP, a package downloaded to a staging file, backups cleaned, texts untranslated.
 using System;
 using System.Collections.Generic;
 using System.IO;
@@ -64,17 +64,16 @@ namespace Geostru.Updater
             }
         }
 
-        /// <summary>Downloads the manifest's package into the staging folder, reporting the bytes received.</summary>
-        public async Task DownloadStagingAsync(UpdateManifest manifest, string stagingDir, IProgress<DownloadProgress> progress, CancellationToken ct)
+        /// <summary>Downloads the manifest's package to the staging file, reporting the bytes received.</summary>
+        public async Task DownloadStagingAsync(UpdateManifest manifest, string stagingPath, IProgress<DownloadProgress> progress, CancellationToken ct)
         {
-            Directory.CreateDirectory(stagingDir);
+            Directory.CreateDirectory(Path.GetDirectoryName(Path.GetFullPath(stagingPath)));
             using (var r = await _http.GetAsync(manifest.PackageUrl, HttpCompletionOption.ResponseHeadersRead, ct).ConfigureAwait(false))
             {
                 r.EnsureSuccessStatusCode();
                 long total = r.Content.Headers.ContentLength ?? -1, done = 0;
-                string name = Path.GetFileName(new Uri(manifest.PackageUrl).LocalPath);
                 using (var src = await r.Content.ReadAsStreamAsync().ConfigureAwait(false))
-                using (var dst = File.Create(Path.Combine(stagingDir, string.IsNullOrEmpty(name) ? "package.zip" : name)))
+                using (var dst = File.Create(stagingPath))
                 {
                     var buf = new byte[81920];
                     int n;

@@ -24,6 +24,8 @@ namespace GeostruLicenseWP
         /// <summary>No activation, so no expiry date.</summary>
         public DateTime ExpirationDateReturnedActivation { get { return DateTime.MinValue; } }
         public string LastCheckResult { get; private set; } = "";
+        /// <summary>Where this licence's updates are published: nowhere.</summary>
+        public string Urn { get { return ""; } }
 
         /// <summary>Asks the licence server for the state of this copy: refused (status 0, no update, no maintenance).</summary>
         public void CheckUpdateUserCor(string code, ref short status, ref bool canUpdate, ref bool maintenanceExpired)
