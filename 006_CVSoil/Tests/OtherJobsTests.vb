@@ -318,6 +318,22 @@ Public Class OtherRulesTests
     End Sub
 
     ''' <summary>
+    ''' A DEMO copy is told, with a desktop notification that closes by itself, that it cannot
+    ''' save.
+    ''' </summary>
+    <Fact>
+    Public Sub DemoCopyIsToldByADesktopNotification()
+        ClassRegistrazione.LicenzaGPA_WP = New GeostruLicenseWP.Class_WPActivation()
+        Dim avviso = Function() Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(w) w.GetType().Name = "CustomNotification")
+        Assert.True(ClassRegistrazione.VersioneDiprovaGPA_WP(""))
+        Finestre.Attendi(Function() avviso() IsNot Nothing)
+        Dim testi = avviso().Controls(0).Controls.Cast(Of Control)().Select(Function(c) c.Text)
+        Assert.Contains("Non é possibile salvare, questa versione è una demo!", testi)
+        Finestre.Attendi(Function() avviso() Is Nothing)
+        Assert.Null(avviso())
+    End Sub
+
+    ''' <summary>
     ''' The maintenance bar shows from 30 days before the expiry, not again in a tier the user
     ''' dismissed, and never without an expiry date.
     ''' </summary>
