@@ -27,6 +27,7 @@ Public Class OtherJobsTests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
+        Module_PreClickOnce.OpenedControl = Nothing
         Progetto.FileModificato = False
         f.Close()
         Application.DoEvents()
@@ -34,10 +35,21 @@ Public Class OtherJobsTests
     End Sub
 
     ''' <summary>
-    ''' Options: the decimals typed in the dialog become the project's; Cancel keeps them.
+    ''' Options: the decimals typed in the dialog become the project's and the open stratigraphy
+    ''' editor is written again with them (its results with two decimals more); Cancel keeps them.
     ''' </summary>
     <Fact>
-    Public Sub OptionsSetTheDecimals()
+    Public Sub OptionsChangeTheDecimalsOfTheOpenEditor()
+        Dim s As New ClassSondaggio("S1")
+        s.Stratigrafia(0) = New ClassStrato()
+        s.Stratigrafia(0).Parametri.Add(New ClassParametroGeotecnico(ClassEnumType.EnumNomeParametro.NSPT) With {.Selected = True})
+        Progetto.Zone(0).Sondaggi.Add(s)
+        Progetto.ToTreeView(f.TreeView1)
+        f.TreeView1.SelectedNode = f.TreeView1.Nodes(0).Nodes(0).Nodes.Cast(Of TreeNode)().First(Function(n) n.Text = "STRATIGRAFIA")
+        Dim editor = CType(Module_PreClickOnce.OpenedControl, ControlSondaggio)
+        Dim risultati = CType(editor.SplitContainer1.Panel2.Controls(0), ControlParametro).C1FlexGridRisultati
+        Assert.Equal("0.0000", risultati.Cols(1).Format)
+
         Using r As New Risposte(Sub(d As DialogOpzioni)
                                     Assert.Equal("2", d.C1TextBox1.Text)
                                     d.C1TextBox1.Value = "4"
@@ -49,6 +61,7 @@ Public Class OtherJobsTests
                                 End Sub)
             Finestre.Premi(f, "RibbonButton4")
             Assert.Equal(4, ClassOpzioniProgetto.Istanza.CifreDecimali)
+            Assert.Equal("0.000000", risultati.Cols(1).Format)
             Finestre.Premi(f, "RibbonButtonOpzioni2")
             Assert.Equal(4, ClassOpzioniProgetto.Istanza.CifreDecimali)
             Assert.Equal({"Opzioni", "Opzioni"}, r.Titoli)
