@@ -7,8 +7,8 @@ Imports System.Threading
 Imports CVSoil
 
 ''' <summary>
-''' The other jobs of the main window (options, tip, updates, about and registration, support
-''' e-mail, connection check), each started as the window starts it: its ribbon button is pressed
+''' The other jobs of the main window (options, tip, update check, registration and about, help,
+''' language, status-bar box), each started as the window starts it: its ribbon item is pressed
 ''' and the windows it opens are answered.
 ''' </summary>
 Public Class OtherJobsTests
@@ -94,7 +94,7 @@ Public Class OtherJobsTests
 
     ''' <summary>
     ''' Update check of an unlicensed copy: the licence answers no result, so the user is told that
-    ''' the check could not be made, and nothing is downloaded.
+    ''' the check could not be made, and the wait cursor is gone.
     ''' </summary>
     <Fact>
     Public Sub UpdateCheckOfAnUnlicensedCopyEndsWithItsMessage()
@@ -117,6 +117,18 @@ Public Class OtherJobsTests
             Finestre.Premi(f, "RibbonLabelVersione")
             Assert.Equal(2, r.Titoli.Count)
             Assert.Contains("DEMO", r.Testi(1))
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Help opens the program's .chm (Mono has no viewer for it and says so in a message box).
+    ''' </summary>
+    <Fact>
+    Public Sub HelpAsksForTheChm()
+        Using r As New Risposte()
+            Finestre.Premi(f, "RibbonButton2")
+            Finestre.Attendi(Function() r.Testi.Count > 0)
+            Assert.Contains(ClassPub.HelpFile.Replace("\", "/"), r.Testi(0))
         End Using
     End Sub
 
