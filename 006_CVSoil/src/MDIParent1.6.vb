@@ -211,7 +211,7 @@ Partial Public Class MDIParent1
     Private Sub RibbonButtonStampa_Click(sender As Object, e As EventArgs) Handles RibbonButton7.Click
         SalvaUltimeModifiche(False)
         Dim formStampa = New DialogSelezionaStampa()
-        formStampa.ShowDialog()
+        If formStampa.ShowDialog() = DialogResult.OK Then StampaRelazione()
     End Sub
 
     Private Sub RibbonButtonEsci_Click(sender As Object, e As EventArgs) Handles RibbonApplicationMenu1.DoubleClick

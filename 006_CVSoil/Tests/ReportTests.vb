@@ -1,0 +1,299 @@
+Imports System.Collections.Generic
+Imports System.Drawing
+Imports System.IO.Compression
+Imports System.Linq
+Imports System.Reflection
+Imports CVSoil
+Imports Geostru.Report
+
+''' <summary>
+''' Runs, in order, an action on each form of the given type as soon as it shows (the modal windows
+''' that a job opens).
+''' </summary>
+Friend Class ModalForms
+    Implements IDisposable
+
+    Private ReadOnly steps As New Queue(Of KeyValuePair(Of Type, Action(Of Form)))
+    Private WithEvents timer As New Timer With {.Interval = 50}
+
+    Friend Sub New()
+        timer.Start()
+    End Sub
+
+    Friend Function [On](Of T As Form)(action As Action(Of T)) As ModalForms
+        steps.Enqueue(New KeyValuePair(Of Type, Action(Of Form))(GetType(T), Sub(f) action(CType(f, T))))
+        Return Me
+    End Function
+
+    Friend ReadOnly Property Left As Integer
+        Get
+            Return steps.Count
+        End Get
+    End Property
+
+    Private Sub Tick(sender As Object, e As EventArgs) Handles timer.Tick
+        If steps.Count = 0 Then Return
+        Dim f = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(x) x.Visible AndAlso x.GetType() Is steps.Peek().Key)
+        If f IsNot Nothing Then steps.Dequeue().Value.Invoke(f)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        timer.Dispose()
+    End Sub
+
+End Class
+
+''' <summary>
+''' The report: the print button with its choice of what to print, the cover and its picture, the
+''' technical office data, the table colours.
+''' </summary>
+Public Class ReportTests
+
+    Private Shared Function Ribbon(Of T)(f As MDIParent1, name As String) As T
+        Return CType(GetType(MDIParent1).GetProperty(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).GetValue(f), T)
+    End Function
+
+    ''' <summary>
+    ''' SampleProject (zone 1 with two boreholes, zone 2 with one; two layers each) whose friction
+    ''' angle and NSPT are chosen in each borehole's model layer, each with its chart picture.
+    ''' </summary>
+    Private Shared Function ReportProject() As ClassProgetto
+        Dim p = SampleProject()
+        For Each s In p.Zone.SelectMany(Function(z) z.Sondaggi)
+            For Each i In {0, 8}
+                s.Stratigrafia(0).Parametri(i).Selected = True
+                For l = 1 To 2
+                    s.Stratigrafia(l).Parametri(i).Imm = New Bitmap(40 + l, 30)
+                Next
+            Next
+        Next
+        Return p
+    End Function
+
+    ''' <summary>Prints through the ribbon button; the dialog's choice is made by the given action.</summary>
+    Private Shared Function Print(f As MDIParent1, choose As Action(Of DialogSelezionaStampa)) As ClassPrintReport
+        Dim report As ClassPrintReport = Nothing
+        Using modal As New ModalForms()
+            modal.On(Of DialogSelezionaStampa)(Sub(d)
+                                                   choose(d)
+                                                   d.C1ButtonOk.PerformClick()
+                                               End Sub)
+            modal.On(Of ReportForm)(Sub(r)
+                                        report = r.Report
+                                        r.Close()
+                                    End Sub)
+            Ribbon(Of C1.Win.Ribbon.RibbonButton)(f, "RibbonButton7").PerformClick()
+        End Using
+        Return report
+    End Function
+
+    Private Shared Function Headings(report As ClassPrintReport) As String()
+        Return report.Parts.OfType(Of ClassPrintReport.Bookmark).Select(Function(b) b.Level & " " & b.Text).ToArray()
+    End Function
+
+    ''' <summary>
+    ''' Zone 2 unticked: the report holds zone 1, its two boreholes, their layers with the chosen
+    ''' parameters (tables and chart pictures) in the table colours chosen on the ribbon, an index
+    ''' of all headings, the DEMO flag; the progress ends in the status bar; the DOCX holds it.
+    ''' </summary>
+    <Fact>
+    Public Sub PrintButtonReportsTheChosenZonesBoreholesLayersAndParameters()
+        Dim f = StartMainForm()
+        Dim file = TempFile(".docx")
+        Try
+            ReportProject()
+            Ribbon(Of C1.Win.Ribbon.RibbonColorPicker)(f, "RibbonColorPicker1").Color = Color.Red
+            Dim report = Print(f, Sub(d) d.TreeView1.Nodes(1).Checked = False)
+
+            Assert.Equal({"0 OS-Zones", "0 MD-Zone 1", "1 Sounding 1", "2 1.1 Layer 1", "2 1.2 Layer 2",
+                          "1 Sounding 2", "2 2.1 Layer 1", "2 2.2 Layer 2"}, Headings(report))
+            Assert.Single(report.Parts.OfType(Of ClassPrintReport.Index))
+            Dim par = Progetto.Zone(0).Sondaggi(1).Stratigrafia(2).Parametri(8)
+            Dim tables = report.Parts.OfType(Of ClassPrintReport.Table).ToList()
+            Dim results = tables.Where(Function(t) t.Cells(0, 0) = "5100").ToList()
+            Assert.Equal(8, results.Count)
+            Assert.Equal(par.ValoreCaratteristico, Double.Parse(results.Last().Cells(0, 1).Replace(" " & par.UnitMeasure, "")), 2)
+            Assert.Equal(CStr(UBound(par.Misure)), results.Last().Cells(1, 1))
+            Dim layer = tables(tables.IndexOf(results.Last()) - 2)
+            Assert.Equal({"2563", par.Name & vbCrLf & par.UnitMeasure}, {layer.Cells(0, 0), layer.Cells(0, 2)})
+            Assert.Equal(CSng(par.ValoreCaratteristico).ToString(), layer.Cells(1, 2))
+            Assert.Equal({41, 41, 42, 42, 41, 41, 42, 42}, report.Parts.OfType(Of ClassPrintReport.Picture).SelectMany(Function(p) If(p.Image.Width > 40, {p.Image.Width}, {})).ToArray())
+            Assert.All(tables.Skip(1), Sub(t) Assert.Equal(Color.Red, t.Header))
+            Assert.True(ClassPrintReport.DEMO)
+            Assert.Equal("Creating_report...", f.RibbonStatusDescription.Text)
+            Assert.False(Ribbon(Of C1.Win.Ribbon.RibbonProgressBar)(f, "RibbonMDIProgressBar1").Visible)
+
+            report.Save(file)
+            Using zip = ZipFile.OpenRead(file)
+                Dim xml = New IO.StreamReader(zip.GetEntry("word/document.xml").Open()).ReadToEnd()
+                Assert.Contains("2.2 Layer 2", xml)
+                Assert.Contains("DEMO", xml)
+                Assert.Contains(zip.Entries, Function(e) e.FullName.StartsWith("word/media/"))
+            End Using
+        Finally
+            CloseMainForm(f)
+            IO.File.Delete(file)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' With nothing ticked the code still makes the report: only its zones heading. Cancel makes none.
+    ''' </summary>
+    <Fact>
+    Public Sub NothingTickedGivesTheEmptyReportAndCancelNone()
+        Dim f = StartMainForm()
+        Try
+            ReportProject()
+            Dim report = Print(f, Sub(d)
+                                      d.TreeView1.Nodes(0).Checked = False
+                                      d.TreeView1.Nodes(1).Checked = False
+                                  End Sub)
+            Assert.Equal({"0 OS-Zones"}, Headings(report))
+            Assert.Empty(report.Parts.OfType(Of ClassPrintReport.Table))
+
+            Using modal As New ModalForms()
+                modal.On(Of DialogSelezionaStampa)(Sub(d) d.C1ButtonAnnulla.PerformClick())
+                modal.On(Of ReportForm)(Sub(r) r.Close())
+                Ribbon(Of C1.Win.Ribbon.RibbonButton)(f, "RibbonButton7").PerformClick()
+                Assert.Equal(1, modal.Left)
+            End Using
+        Finally
+            CloseMainForm(f)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The minimal borehole print keeps each layer's table and leaves out the parameters' results and
+    ''' charts; a parameter unticked for printing has no column, one without measures no results.
+    ''' </summary>
+    <Fact>
+    Public Sub MinimalPrintAndParameterChoice()
+        Dim f = StartMainForm()
+        Try
+            ReportProject()
+            Dim report = Print(f, Sub(d) d.CheckBoxMinimale.Checked = True)
+            Assert.Equal(6, report.Parts.OfType(Of ClassPrintReport.Table).Count(Function(t) t.Cells(0, 0) = "2563"))
+            Assert.DoesNotContain(report.Parts.OfType(Of ClassPrintReport.Table), Function(t) t.Cells(0, 0) = "5100")
+            Assert.Empty(report.Parts.OfType(Of ClassPrintReport.Picture))
+
+            For Each s In Progetto.Zone.SelectMany(Function(z) z.Sondaggi)
+                s.StampaMinimale = False
+                s.Stratigrafia(0).Parametri(8).Stampa = False
+                ReDim s.Stratigrafia(1).Parametri(0).Misure(0)
+            Next
+            report = Print(f, Sub(d) Assert.False(d.CheckBoxMinimale.Checked))
+            Dim layers = report.Parts.OfType(Of ClassPrintReport.Table).Where(Function(t) t.Cells(0, 0) = "2563").ToList()
+            Assert.All(layers, Sub(t) Assert.Equal(2, t.Cells.GetLength(1)))
+            Assert.Equal("", layers(0).Cells(1, 1))
+            Assert.Equal(3, report.Parts.OfType(Of ClassPrintReport.Table).Count(Function(t) t.Cells(0, 0) = "5100"))
+        Finally
+            CloseMainForm(f)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The progress step divides by the units to print: with none (no zone ticked, no borehole)
+    ''' the report cannot be made.
+    ''' </summary>
+    <Fact>
+    Public Sub ReportNeedsSomethingToCount()
+        ClassRegistrazione.LicenzaGPA_WP = New GeostruLicenseWP.Class_WPActivation()
+        Progetto = New ClassProgetto
+        Progetto.AddZona(New ClassZona("Zone") With {.Stampa = False})
+        Assert.Throws(Of OverflowException)(Sub() ClassReport.getInstance(True).Stampa())
+    End Sub
+
+    ''' <summary>
+    ''' The cover button makes a report of the cover alone; without its template (not in the test
+    ''' runner's folder) the code leaves the cover out.
+    ''' </summary>
+    <Fact>
+    Public Sub CoverButtonLeavesTheCoverOutWithoutItsTemplate()
+        Dim f = StartMainForm()
+        Try
+            Dim report As ClassPrintReport = Nothing
+            Using modal As New ModalForms()
+                modal.On(Of ReportForm)(Sub(r)
+                                            report = r.Report
+                                            r.Close()
+                                        End Sub)
+                Ribbon(Of C1.Win.Ribbon.RibbonButton)(f, "RibbonButton1").PerformClick()
+            End Using
+            Assert.False(IO.File.Exists(IO.Path.Combine(Application.StartupPath, "stampe", "Sondaggio.dot")))
+            Assert.Equal("", report.Template)
+            Assert.Empty(report.Parts)
+        Finally
+            CloseMainForm(f)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The technical office data: the dialog shows the project's, OK keeps the edits (and the logo)
+    ''' in the project, Cancel drops them.
+    ''' </summary>
+    <Fact>
+    Public Sub TechnicalOfficeDataGoToTheProject()
+        Dim f = StartMainForm()
+        Try
+            Progetto.DatiStudioTecnico.Via = "Old street"
+            Progetto.FileModificato = False
+            Dim shown As String = Nothing
+            Using modal As New ModalForms()
+                modal.On(Of DialogDatiStudioTecnico)(Sub(d)
+                                                         shown = d.TxtVia.Text
+                                                         d.TxtDatiIntestazione.Text = "Studio"
+                                                         d.PictureBox1.Image = New Bitmap(6, 9)
+                                                         d.C1Button3.PerformClick()
+                                                     End Sub)
+                modal.On(Of DialogDatiStudioTecnico)(Sub(d)
+                                                         d.TxtDatiIntestazione.Text = "Other"
+                                                         d.C1Button4.PerformClick()
+                                                     End Sub)
+                Dim button = Ribbon(Of C1.Win.Ribbon.RibbonButton)(f, "RibbonButtonDatiStudioTecnico")
+                button.PerformClick()
+                Assert.Equal("Old street", shown)
+                Assert.Equal("Studio", Progetto.DatiStudioTecnico.DatiIntestazione)
+                Assert.Equal(New Size(6, 9), Progetto.DatiStudioTecnico.getImage().Size)
+                Assert.True(Progetto.FileModificato)
+                button.PerformClick()
+                Assert.Equal(0, modal.Left)
+            End Using
+            Assert.Equal("Studio", Progetto.DatiStudioTecnico.DatiIntestazione)
+        Finally
+            CloseMainForm(f)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The cover picture: the dialog starts from the project's, OK puts its picture in the project,
+    ''' Cancel leaves the project's.
+    ''' </summary>
+    <Fact>
+    Public Sub CoverPictureGoesToTheProject()
+        Dim f = StartMainForm()
+        Try
+            Progetto.ImmagineCoperina = New Bitmap(5, 4)
+            Dim shown As Size
+            Using modal As New ModalForms()
+                modal.On(Of DialogImmagineCopertina)(Sub(d)
+                                                         shown = d.PictureBox1.Image.Size
+                                                         d.PictureBox1.Image = New Bitmap(7, 3)
+                                                         d.C1Button2.PerformClick()
+                                                     End Sub)
+                modal.On(Of DialogImmagineCopertina)(Sub(d)
+                                                         d.PictureBox1.Image = New Bitmap(2, 2)
+                                                         d.C1Button3.PerformClick()
+                                                     End Sub)
+                Dim button = Ribbon(Of C1.Win.Ribbon.RibbonButton)(f, "RibbonButton3")
+                button.PerformClick()
+                Assert.Equal(New Size(5, 4), shown)
+                Assert.Equal(New Size(7, 3), Progetto.ImmagineCoperina.Size)
+                button.PerformClick()
+            End Using
+            Assert.Equal(New Size(7, 3), Progetto.ImmagineCoperina.Size)
+        Finally
+            CloseMainForm(f)
+        End Try
+    End Sub
+
+End Class
