@@ -33,6 +33,42 @@ namespace C1.Win.FlexReport.Tests
         }
 
         [Fact]
+        public void RenderingAgainGivesTheSamePages()
+        {
+            BraneLia rep = TestReports.Simple(TestReports.Products());
+            rep.Groups.Add("G", "Category", SortEnum.Ascending).SectionFooter.Visible = true;
+            rep.Sections.PageHeader.Fields.Add(TestReports.Text("Count", "Count(Name)", 6000, 0, 2000, 400));
+            rep.Render();
+            var first = TestReports.AllTexts(rep);
+            rep.Render();
+            Assert.Equal(first, TestReports.AllTexts(rep));
+            Assert.Contains("5", first);
+        }
+
+        [Fact]
+        public void UnlicensedReportCarriesTheEvaluationMark()
+        {
+            BraneLia rep = TestReports.Simple(TestReports.Products());
+            Assert.True(rep.AddNagWatermark);
+            rep.Render();
+            using (Bitmap bmp = rep.GetLoadedPage(0).ToBitmap(96))
+                Assert.True(TestReports.InkPixels(bmp, new Rectangle(20, 5, 300, 15)) == 0 && RedPixels(bmp, new Rectangle(20, 5, 300, 15)) > 50);
+        }
+
+        private static int RedPixels(Bitmap bmp, Rectangle area)
+        {
+            int n = 0;
+            for (int y = area.Top; y < area.Bottom; y++)
+                for (int x = area.Left; x < area.Right; x++)
+                {
+                    Color c = bmp.GetPixel(x, y);
+                    if (c.R > 150 && c.G < 150 && c.B < 150)
+                        n++;
+                }
+            return n;
+        }
+
+        [Fact]
         public void LongReportBreaksIntoPagesWithHeadersAndNumbers()
         {
             BraneLia rep = TestReports.Simple(TestReports.Numbers(100));
@@ -49,6 +85,78 @@ namespace C1.Win.FlexReport.Tests
                 Assert.Equal("Page " + (i + 1) + " of 3", texts.Last());
             }
             Assert.Equal("41", TestReports.PageTexts(rep, 1)[1]);
+        }
+
+        [Fact]
+        public void ColumnsFillDownThenAcross()
+        {
+            BraneLia rep = TestReports.Simple(TestReports.Numbers(60));
+            rep.Sections.Detail.Fields.Clear();
+            rep.Sections.Detail.Fields.Add(TestReports.Text("N", "N", 0, 0, 2000, 300));
+            rep.Layout.Columns = 2;
+            rep.Layout.Width = 4000;
+            rep.Render();
+            Assert.Equal(1, rep.PageCount);
+            // Row 41 opens the second column, 4000 twips right of the first.
+            RenderFragment first = Fragment(rep, "1"), next = Fragment(rep, "41");
+            Assert.Equal(4000, Left(next) - Left(first), 0);
+            Assert.Equal(Top(first), Top(next), 0);
+        }
+
+        [Fact]
+        public void SubreportFieldRendersTheNestedReport()
+        {
+            BraneLia rep = TestReports.Simple(TestReports.Products());
+            BraneLia sub = TestReports.Simple(TestReports.Products());
+            sub.Sections.PageHeader.Visible = false;
+            sub.Sections.PageFooter.Visible = false;
+            var field = new SubreportField { Name = "Sub", Left = 0, Top = 0, Width = 6000, Height = 300, CanGrow = true, Subreport = sub };
+            rep.Sections.Header.Visible = true;
+            rep.Sections.Header.Fields.Add(field);
+            rep.Render();
+            var texts = TestReports.AllTexts(rep);
+            Assert.Equal(2, texts.Count(t => t == "Cherry"));
+            Assert.Equal(1, rep.PageCount);
+        }
+
+        private static RenderFragment Fragment(BraneLia rep, string text)
+        {
+            foreach (RenderFragment f in rep.GetLoadedPage(0).Fragments)
+            {
+                RenderFragment found = Find(f, text);
+                if (found != null)
+                    return found;
+            }
+            return null;
+        }
+
+        private static RenderFragment Find(RenderFragment f, string text)
+        {
+            if ((f.RenderObject as RenderTextBase)?.Text == text)
+                return f;
+            foreach (RenderFragment c in f.ChildFragments)
+            {
+                RenderFragment found = Find(c, text);
+                if (found != null)
+                    return found;
+            }
+            return null;
+        }
+
+        private static double Left(RenderFragment f)
+        {
+            double x = 0;
+            for (; f != null; f = f.ParentFragment)
+                x += f.Bounds.X;
+            return x;
+        }
+
+        private static double Top(RenderFragment f)
+        {
+            double y = 0;
+            for (; f != null; f = f.ParentFragment)
+                y += f.Bounds.Y;
+            return y;
         }
 
         [Fact]
