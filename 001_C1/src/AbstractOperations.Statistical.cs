@@ -14,7 +14,7 @@ internal class Statistics
 			throw new System.ArgumentNullException("arr");
 		}
 
-		double[] aValues = arr.dataSeries.YValues.GetValues(arr.arrayIndex);
+		double[] aValues = arr.dataSeries.DataStore.GetArray(arr.arrayIndex);
 		double dHole = ConvertToDouble(arr.Hole);
 		return MeanExcluding(aValues, dHole);
 	}
@@ -105,7 +105,7 @@ internal class Statistics
 			throw new System.ArgumentNullException("arr");
 		}
 
-		double[] aValues = arr.dataSeries.YValues.GetValues(arr.arrayIndex);
+		double[] aValues = arr.dataSeries.DataStore.GetArray(arr.arrayIndex);
 		double dHole = ConvertToDouble(arr.Hole);
 		return MinExcluding(aValues, dHole);
 	}
@@ -201,7 +201,7 @@ internal class Statistics
 			throw new System.ArgumentNullException("arr");
 		}
 
-		double[] aValues = arr.dataSeries.YValues.GetValues(arr.arrayIndex);
+		double[] aValues = arr.dataSeries.DataStore.GetArray(arr.arrayIndex);
 		double dHole = ConvertToDouble(arr.Hole);
 		return MaxExcluding(aValues, dHole);
 	}
@@ -297,7 +297,7 @@ internal class Statistics
 			throw new System.ArgumentNullException("arr");
 		}
 
-		double[] aValues = arr.dataSeries.YValues.GetValues(arr.arrayIndex);
+		double[] aValues = arr.dataSeries.DataStore.GetArray(arr.arrayIndex);
 		double dHole = ConvertToDouble(arr.Hole);
 		return VarianceExcluding(aValues, dHole);
 	}
@@ -443,7 +443,7 @@ internal class Statistics
 			throw new System.ArgumentNullException("arr");
 		}
 
-		double[] aValues = arr.dataSeries.YValues.GetValues(arr.arrayIndex);
+		double[] aValues = arr.dataSeries.DataStore.GetArray(arr.arrayIndex);
 		double dHole = ConvertToDouble(arr.Hole);
 		return StdDevExcluding(aValues, dHole);
 	}

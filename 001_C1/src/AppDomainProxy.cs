@@ -205,13 +205,13 @@ internal class FunctionCompiler: MarshalByRefObject
 	public object CompileFunction(FunctionCodeLanguageEnum iCodeLanguage, FunctionCodeTypeEnum iCodeType, string st, string r, System.Collections.ArrayList le, string fun_k, bool bExistingInterface)
 	{
 		// Create a provider for selected .NET language 
-		CodeDomProvider p = (iCodeLanguage == FunctionCodeLanguageEnum.CS)?this.CodeProvider:this.VBCodeProvider;
+		CodeDomProvider p = (iCodeLanguage == FunctionCodeLanguageEnum.CSharp)?this.CodeProvider:this.VBCodeProvider;
 
 		// System.Object is default base type, must be removed. 
 		_cls.BaseTypes.Clear();
 		if (!bExistingInterface)
 		{
-			if (iCodeLanguage == FunctionCodeLanguageEnum.CS)
+			if (iCodeLanguage == FunctionCodeLanguageEnum.CSharp)
 				_cls.BaseTypes.Add(typeof(ISimpleFunction));
 			else
 			{
@@ -225,7 +225,7 @@ internal class FunctionCompiler: MarshalByRefObject
 		CodeCompileUnit cu = _ccu;
 		switch (iCodeType)
 		{
-			case FunctionCodeTypeEnum.Expression: // simple expression string only - build around into unit, class and method
+			case FunctionCodeTypeEnum.Formula: // simple expression string only - build around into unit, class and method
 			case FunctionCodeTypeEnum.Method:
 				_cm.Statements.Clear();
 				_cm.Parameters.Clear();
@@ -233,22 +233,22 @@ internal class FunctionCompiler: MarshalByRefObject
 				_cm.ImplementationTypes.Clear();
 
 				string se;
-				if (iCodeLanguage == FunctionCodeLanguageEnum.CS)
+				if (iCodeLanguage == FunctionCodeLanguageEnum.CSharp)
 				{
 					// In C#, an expression becomes "return <expr>;". Method code is used as the
 					// full body.
-					se = iCodeType == FunctionCodeTypeEnum.Expression? "return "+ st + ";": st;
+					se = iCodeType == FunctionCodeTypeEnum.Formula? "return "+ st + ";": st;
 				}
 				else
 				{
 					if (!bExistingInterface)
 						_cm.ImplementationTypes.Add(typeof(ISimpleFunction));
-					se = iCodeType == FunctionCodeTypeEnum.Expression? "return "+ st: st;
+					se = iCodeType == FunctionCodeTypeEnum.Formula? "return "+ st: st;
 				}
 				_cm.Statements.Add(new CodeExpressionStatement(new CodeSnippetExpression(se)));
 				break;
 			case FunctionCodeTypeEnum.Unit: // complete compilation unit
-				if (iCodeLanguage == FunctionCodeLanguageEnum.CS)
+				if (iCodeLanguage == FunctionCodeLanguageEnum.CSharp)
 				{
 					if (bExistingInterface)
 						cu = new CodeSnippetCompileUnit("namespace UserFunction{ public interface ISimpleFunction{double Calculate( double x);}}" + st);

@@ -45,11 +45,11 @@ internal class CategoryCircularSeries:CircularSeries
 		{
 			return result;
 		}
-		x = this.circular.c;
+		x = this.circular.FullCircle;
 		// The first category sits at a quarter of circular.c, and each next one is c/count
 		// further. With 4 categories, category 2 is at 0.75 c.
 		x = 0.25 * x + (double)i * x / (double)count;
-		double angle = this.circular.b(x + this.angleOffset);
+		double angle = this.circular.ToRadians(x + this.angleOffset);
 		double length;
 		if (!this.isClockwise)
 		{

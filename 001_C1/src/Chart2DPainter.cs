@@ -78,11 +78,11 @@ internal class Chart2DPainter : ChartRendererBase
 	void DrawSeparator( GraphicsPath path, 
 		CoordinateMapper2 coordSyst, PointF[] p, double fromValue )
 	{
-		PointF toPoint = coordSyst.ToScreenPoint( new DataPoint( fromValue, fromValue ) );
+		PointF toPoint = coordSyst.TransformToPointF( new DataPoint( fromValue, fromValue ) );
 		float prevValue = float.MinValue;
 		foreach ( PointF f in p )
 		{
-			if ( InvertedCoordinates )
+			if ( IsInverted )
 			{
 				if ( f.Y != prevValue )
 				{
@@ -115,7 +115,7 @@ internal class Chart2DPainter : ChartRendererBase
 		float fx, float fy )
 	{
 		bool swap = false;
-		if ( InvertedCoordinates )
+		if ( IsInverted )
 		{
 			swap = IsXReversed;
 			xCrossed = yCrossed; 
@@ -183,7 +183,7 @@ internal class Chart2DPainter : ChartRendererBase
 			data[0] = p[p.Length - 1];
 			data[1].X = data[0].X;
 			data[2].X = p[0].X;
-			coordSyst.Transform( data );
+			coordSyst.TransformDoublePoints( data );
 			path.AddLines( DataPoint.ToPointFArray( data ) );
 		}
 	}
@@ -218,25 +218,25 @@ internal class Chart2DPainter : ChartRendererBase
 				DataPoint[] data = new DataPoint[]{
 													  new DataPoint( p[curveLength - 1].X, fromValue ), 
 													  new DataPoint( annot[0].X, fromValue ), annot[0]};
-				coordSyst.Transform( data );
+				coordSyst.TransformDoublePoints( data );
 				path.AddLines( DataPoint.ToPointFArray( data ) );
 			}
 			// A spline is only valid for the snapshot when its points are still ordered and
 			// unchanged; otherwise straight lines keep the edge exact.
 			if ( merger.SnapshotOrdered && !merger.SnapshotModified )
 			{
-				path.AddCurve( coordSyst.ToScreenPoints( annot ) );
+				path.AddCurve( coordSyst.TransformToPointFArray( annot ) );
 			}
 			else
 			{
-				path.AddLines( coordSyst.ToScreenPoints( annot ) );
+				path.AddLines( coordSyst.TransformToPointFArray( annot ) );
 			}
 			if ( annotLength > 1 && p[0].X < annot[annotLength - 1].X )
 			{
 				DataPoint[] data = new DataPoint[]{
 													  new DataPoint( annot[annotLength - 1].X, fromValue ), 
 													  new DataPoint( p[0].X, fromValue ), p[0]};
-				coordSyst.Transform( data );
+				coordSyst.TransformDoublePoints( data );
 				path.AddLines( DataPoint.ToPointFArray( data ) );
 			}
 		}
@@ -261,7 +261,7 @@ internal class Chart2DPainter : ChartRendererBase
 
 		if ( ChartPlotArea.Visible )
 		{
-			bool isSpiral3D = ChartPlotArea.view3D.Enabled && ChartCore.Use3D;
+			bool isSpiral3D = ChartPlotArea.view3D.Has3DDepth && ChartCore.Use3D;
 			GraphicsState cliptmp = g.Save();
 			Rectangle plotRect = ChartLayout.GetPlotRectangle( ChartPlotArea.Bounds );
 			// One extra pixel on each side keeps edges that lie exactly on the plot border from
@@ -296,15 +296,15 @@ internal class Chart2DPainter : ChartRendererBase
 			double yScale = ya.PixelsPerUnit;
 			double xOffset = xa.PixelOffset;
 			double yOffset = ya.PixelOffset;
-			coordSyst.SetScaling( InvertedCoordinates, xScale, yScale, xOffset, yOffset );
+			coordSyst.SetScaling( IsInverted, xScale, yScale, xOffset, yOffset );
 			coordSyst.ExtraItems = new ArrayList();
 
-			data.FunctionsList.Draw( g, false );
+			data.FunctionsList.DrawFiltered( g, false );
 
 			#region Draw series
 			if ( data.SeriesList.Count > 0 )
 			{
-				data.TrendsList.Draw( g, ChartCore, false );
+				data.TrendsList.DrawFiltered( g, ChartCore, false );
 
 				CoordinateMapper2 trCoordSyst = CreateCoordinateMapper( xScale, yScale, xOffset, yOffset );
 				coordSyst.ExtraSeries = new ArrayList();
@@ -328,7 +328,7 @@ internal class Chart2DPainter : ChartRendererBase
 				int j = 0;
 				// The control-level draw event is raised only if there are handlers; the value
 				// stays fixed for every series in this paint.
-				bool isFirstIteration = ChartDrawer.HasDrawDataSeriesHandlers;
+				bool isFirstIteration = ChartDrawer.isHandleDrawDataSeries;
 				ClipBatch clipBatch = UseClipBatch ? new ClipBatch() : null;
 				foreach ( ChartDataSeries cds in data.SeriesList )
 				{
@@ -380,7 +380,7 @@ internal class Chart2DPainter : ChartRendererBase
 									}
 									else
 									{
-										pa = ApplyLogScaleToStack( pa, data.Hole, xa_inv, ya_inv );
+										pa = ApplyStackedLogScale( pa, data.Hole, xa_inv, ya_inv );
 									}
 								}
 
@@ -446,19 +446,19 @@ internal class Chart2DPainter : ChartRendererBase
 									}
 									if ( brush == null )
 									{
-										PointStyle ps = data.PointStylesList.GetByIndexes( serIndexShown, -1 );
+										PointStyle ps = data.PointStylesList.GetPointStyleAt( serIndexShown, -1 );
 										if ( ps != null )
 										{
-											brush = ps.FillStyle.GetBrush( rect );
+											brush = ps.FillStyle.GetFillBrush( rect );
 										}
 									}
 									if ( brush == null )
 									{
-										brush = cds.FillStyle.GetBrush( rect );
+										brush = cds.FillStyle.GetFillBrush( rect );
 									}
 								}
 								Pen pen = null;
-								if ( HasSeparator )
+								if ( HasOutlineColor )
 								{
 									CreatePen( ref pen, cds.FillStyle );
 								}
@@ -532,7 +532,7 @@ internal class Chart2DPainter : ChartRendererBase
 										bi++;
 									}
 
-									PointF[] clereLines2D = trCoordSyst.ToScreenPoints( curve );
+									PointF[] clereLines2D = trCoordSyst.TransformToPointFArray( curve );
 									int n = clereLines2D.Length;
 									if ( n > 1 )
 									{
@@ -568,7 +568,7 @@ internal class Chart2DPainter : ChartRendererBase
 												// starting from the last Bézier point so there is no
 												// gap; e.g. 9 points give 7 Bézier points and 2 line
 												// points.
-												int bezierPointsCount = InclineLength( lineLen - 4, 3 ) * 3 + 4;
+												int bezierPointsCount = IntegerDivide( lineLen - 4, 3 ) * 3 + 4;
 												int lineLabels = lineLen - bezierPointsCount;
 												if ( bezierPointsCount > 0 )
 												{
@@ -616,9 +616,9 @@ internal class Chart2DPainter : ChartRendererBase
 											// with it, so only paths painted here are disposed.
 											if ( clipBatch != null )
 											{
-												ColoredPath p2 = new ColoredPath( cds.FillStyle.ActualColor, path );
-												p2.ClipRegion = g.Clip;
-												clipBatch.AddPath( p2 );
+												ColoredPath p2 = new ColoredPath( cds.FillStyle.EffectivePrimaryColor, path );
+												p2.clippath = g.Clip;
+												clipBatch.Add( p2 );
 											}
 											else
 											{
@@ -676,7 +676,7 @@ internal class Chart2DPainter : ChartRendererBase
 				{
 					double[] tmpa2 = null;
 					Pen p3 = null;
-					if ( HasSeparator )
+					if ( HasOutlineColor )
 					{
 						CreatePen( ref p3, null );
 					}
@@ -749,14 +749,14 @@ internal class Chart2DPainter : ChartRendererBase
 									}
 									if ( brush == null )
 									{
-										brush = data[i].FillStyle.GetBrush( PlotBounds );
+										brush = data[i].FillStyle.GetFillBrush( PlotBounds );
 									}
 									FitTypeEnum fitTypeTMP = data[i].FitType;
 									foreach ( DataPoint[] curve in helpers[i] )
 									{
 										coordSyst.ExtraSeries.Add( new SeriesPointData( i, pointIndex, curve ) ); 
 										pointIndex++;
-										PointF[] clereLines2D = trCoordSyst.ToScreenPoints( curve );
+										PointF[] clereLines2D = trCoordSyst.TransformToPointFArray( curve );
 										if ( clereLines2D.Length > 1 )
 										{
 											GraphicsPath path = new GraphicsPath();
@@ -782,9 +782,9 @@ internal class Chart2DPainter : ChartRendererBase
 											coordSyst.ExtraItems.Add( new GroupRenderer.PointSet( i, path.PathPoints ) );
 											if ( clipBatch != null )
 											{
-												ColoredPath p2 = new ColoredPath( s.FillStyle.ActualColor, path );
-												p2.ClipRegion = g.Clip;
-												clipBatch.AddPath( p2 );
+												ColoredPath p2 = new ColoredPath( s.FillStyle.EffectivePrimaryColor, path );
+												p2.clippath = g.Clip;
+												clipBatch.Add( p2 );
 											}
 											else
 											{
@@ -792,7 +792,7 @@ internal class Chart2DPainter : ChartRendererBase
 												{
 													g.FillPath( brush, path );
 												}
-												if ( HasSeparator )
+												if ( HasOutlineColor )
 												{
 													CreatePen( ref p3, s.FillStyle );
 												}
@@ -889,23 +889,23 @@ internal class Chart2DPainter : ChartRendererBase
 						coordSyst.pointList = new PolygonShapeList();
 					}
 					// decrease the sizes of the 3d shapes
-					width = ChartPlotArea.view3D.ShiftX / serCountShown;
-					height = ChartPlotArea.view3D.ShiftY / serCountShown;
+					width = ChartPlotArea.view3D.StepX / serCountShown;
+					height = ChartPlotArea.view3D.StepY / serCountShown;
 					// Offset of the front face for this chart group, based on how many groups
 					// remain in front of it.
-					elevationTop = ChartPlotArea.view3D.ShiftX * ( depth - drawnGroups );
-					elevationBottom = ChartPlotArea.view3D.ShiftY * ( depth - drawnGroups );
+					elevationTop = ChartPlotArea.view3D.StepX * ( depth - drawnGroups );
+					elevationBottom = ChartPlotArea.view3D.StepY * ( depth - drawnGroups );
 
-					if ( HasSeparator )
+					if ( HasOutlineColor )
 					{
-						hpen = new Pen( SeparatorColor );
+						hpen = new Pen( OutlineColor );
 					}
 					else
 					{
 						hpen = new Pen( Color.Empty );
 					}
 					sbrush2 = new SolidBrush( Color.Empty );
-					bool isXAxisReversed = IsXAxisReversed( -width, -height );
+					bool isXAxisReversed = IsDepthReversed( -width, -height );
 					PointF[] sbrush = (PointF[])Array.CreateInstance( typeof( PointF ), 4 );
 					PointF[] sbrushY = (PointF[])Array.CreateInstance( typeof( PointF ), 4 );
 					int indCounter = -1;
@@ -928,7 +928,7 @@ internal class Chart2DPainter : ChartRendererBase
 							if ( helpers[ k ] != null )
 							{
 								sbrush2.Color = cds.LineStyle.Color;
-								if ( !HasSeparator )
+								if ( !HasOutlineColor )
 								{
 									hpen.Color = cds.LineStyle.Color;
 								}
@@ -951,7 +951,7 @@ internal class Chart2DPainter : ChartRendererBase
 
 								if ( brush == null )
 								{
-									brush = cds.FillStyle.GetBrush( PlotBounds );
+									brush = cds.FillStyle.GetFillBrush( PlotBounds );
 								}
 
 								// With a reversed X axis the segments are reversed so the faces
@@ -978,7 +978,7 @@ internal class Chart2DPainter : ChartRendererBase
 									sah.SetLastPoint( xShift1 - width, yShift1 - height );
 									coordSyst.ExtraSeries.Add( sah );
 									c2++;
-									PointF[] clereLines2D = trCoordSyst.ToScreenPoints( aa );
+									PointF[] clereLines2D = trCoordSyst.TransformToPointFArray( aa );
 									int subLen = clereLines2D.Length;
 									GraphicsPath path = new GraphicsPath();
 									// add lines
@@ -1016,10 +1016,10 @@ internal class Chart2DPainter : ChartRendererBase
 									}
 									topP.Y = ox;
 
-									float yShiftRight = GraphicsMathUtility.ClampSingle( clereLines2D[0].Y, PlotTop, PlotBottom );
-									float yShiftLeft = GraphicsMathUtility.ClampSingle( clereLines2D[subLen - 1].Y, PlotTop, PlotBottom );
-									float xShiftLeft = GraphicsMathUtility.ClampSingle( clereLines2D[0].X, PlotLeft, PlotRight );
-									float xShiftRight = GraphicsMathUtility.ClampSingle( clereLines2D[subLen - 1].X, PlotLeft, PlotRight );
+									float yShiftRight = ChartMath.ClampFloat( clereLines2D[0].Y, PlotTop, PlotBottom );
+									float yShiftLeft = ChartMath.ClampFloat( clereLines2D[subLen - 1].Y, PlotTop, PlotBottom );
+									float xShiftLeft = ChartMath.ClampFloat( clereLines2D[0].X, PlotLeft, PlotRight );
+									float xShiftRight = ChartMath.ClampFloat( clereLines2D[subLen - 1].X, PlotLeft, PlotRight );
 
 									if ( isXAxisReversed )
 									{
@@ -1033,9 +1033,9 @@ internal class Chart2DPainter : ChartRendererBase
 									}
 									sbrush[1].X = sbrush[0].X - width * seriesWidthf;
 									sbrush[1].Y = sbrush[0].Y - height * seriesWidthf;
-									sbrush[3] = trCoordSyst.ToScreenPoint( topP );
-									sbrush[3].X = GraphicsMathUtility.ClampSingle( sbrush[3].X, PlotLeft, PlotRight );
-									sbrush[3].Y = GraphicsMathUtility.ClampSingle( sbrush[3].Y, PlotTop, PlotBottom );
+									sbrush[3] = trCoordSyst.TransformToPointF( topP );
+									sbrush[3].X = ChartMath.ClampFloat( sbrush[3].X, PlotLeft, PlotRight );
+									sbrush[3].Y = ChartMath.ClampFloat( sbrush[3].Y, PlotTop, PlotBottom );
 									sbrush[3].X = sbrush[3].X + xShift1 - width * ceilingPartf;
 									sbrush[3].Y = sbrush[3].Y + yShift1 - height * ceilingPartf;
 									sbrush[2].X = sbrush[3].X - width * seriesWidthf;
@@ -1043,22 +1043,22 @@ internal class Chart2DPainter : ChartRendererBase
 
 									topP.X = aa[0].X;
 									topP.Y = ox;
-									sbrushY[0] = trCoordSyst.ToScreenPoint( topP );
-									sbrushY[0].X = GraphicsMathUtility.ClampSingle( sbrushY[0].X, PlotLeft, PlotRight );
-									sbrushY[0].Y = GraphicsMathUtility.ClampSingle( sbrushY[0].Y, PlotTop, PlotBottom );
+									sbrushY[0] = trCoordSyst.TransformToPointF( topP );
+									sbrushY[0].X = ChartMath.ClampFloat( sbrushY[0].X, PlotLeft, PlotRight );
+									sbrushY[0].Y = ChartMath.ClampFloat( sbrushY[0].Y, PlotTop, PlotBottom );
 									YAxisConnector = sbrushY[0];
 
 									bool usualChecker;
 									// Chooses whether the underside face is visible from this
 									// view. The answer depends on the sign of the elevation and on
 									// reversed axes, for both normal and swapped coordinates.
-									if ( ( !InvertedCoordinates && elevationBottom > 0f && !IsYReversed ) ||
-										( !InvertedCoordinates && elevationBottom < 0f && IsYReversed ) ||
-										( InvertedCoordinates && elevationTop < 0f && !IsXReversed ) )
+									if ( ( !IsInverted && elevationBottom > 0f && !IsYReversed ) ||
+										( !IsInverted && elevationBottom < 0f && IsYReversed ) ||
+										( IsInverted && elevationTop < 0f && !IsXReversed ) )
 									{
 										usualChecker = true;
 									}
-									else if ( InvertedCoordinates && elevationTop > 0f )
+									else if ( IsInverted && elevationTop > 0f )
 									{
 										usualChecker = IsXReversed;
 									}
@@ -1068,9 +1068,9 @@ internal class Chart2DPainter : ChartRendererBase
 									}
 									topP.X = aa[subLen - 1].X;
 									topP.Y = ox;
-									sbrushY[3] = trCoordSyst.ToScreenPoint( topP );
-									sbrushY[3].X = GraphicsMathUtility.ClampSingle( sbrushY[3].X, PlotLeft, PlotRight );
-									sbrushY[3].Y = GraphicsMathUtility.ClampSingle( sbrushY[3].Y, PlotTop, PlotBottom );
+									sbrushY[3] = trCoordSyst.TransformToPointF( topP );
+									sbrushY[3].X = ChartMath.ClampFloat( sbrushY[3].X, PlotLeft, PlotRight );
+									sbrushY[3].Y = ChartMath.ClampFloat( sbrushY[3].Y, PlotTop, PlotBottom );
 									sbrushY[0].X += xShift1 - width * ceilingPartf;
 									sbrushY[0].Y += yShift1 - height * ceilingPartf;
 									sbrushY[1].X = sbrushY[0].X - width * seriesWidthf;
@@ -1096,7 +1096,7 @@ internal class Chart2DPainter : ChartRendererBase
 										}
 									}
 
-									sbrush2.Color = ChartPlotArea.view3D.GetShadedColor( cds.FillStyle.ActualColor, ColorSlot.Horizontal2 );
+									sbrush2.Color = ChartPlotArea.view3D.GetShadedColor( cds.FillStyle.EffectivePrimaryColor, ColorSlot.Horizontal2 );
 									if ( usualChecker )
 									{
 										if ( historgamCheck && ( hpen != null ) )
@@ -1104,7 +1104,7 @@ internal class Chart2DPainter : ChartRendererBase
 											DrawSeparator( g, hpen, clereLines2D, xa.Reversed, ya.Reversed,
 												xShift1, yShift1 );
 										}
-										DrawYFace( g, sbrush2, hpen, clereLines2D, 
+										DrawArea3D( g, sbrush2, hpen, clereLines2D, 
 											xShift1 - width * ceilingPartf,
 											yShift1 - height * ceilingPartf,
 											-width * seriesWidthf, -height * seriesWidthf,
@@ -1129,7 +1129,7 @@ internal class Chart2DPainter : ChartRendererBase
 											DrawSeparator( g, hpen, clereLines2D, xa.Reversed, ya.Reversed,
 												xShift1, yShift1 );
 										}
-										DrawYFace( g, sbrush2, hpen, clereLines2D, 
+										DrawArea3D( g, sbrush2, hpen, clereLines2D, 
 											xShift1 - width * ceilingPartf,	
 											yShift1 - height * ceilingPartf,
 											-width * seriesWidthf, -height * seriesWidthf,
@@ -1157,7 +1157,7 @@ internal class Chart2DPainter : ChartRendererBase
 										(int)Math.Round( PlotRight - PlotLeft ) + 1,
 										(int)Math.Round( PlotBottom - PlotTop ) + 1 );
 									g.SetClip( rt );
-									sbrush2.Color = cds.FillStyle.ActualColor;
+									sbrush2.Color = cds.FillStyle.EffectivePrimaryColor;
 									if ( clipBatch == null )
 									{
 										if ( brush != null )
@@ -1184,7 +1184,7 @@ internal class Chart2DPainter : ChartRendererBase
 											sbrush[0] = XFacePoints[1];
 											sbrush[1] = XFacePoints[2];
 										}
-										if ( InvertedCoordinates )
+										if ( IsInverted )
 										{
 											sbrush[2].Y = sbrush[1].Y;
 											sbrush[3].Y = sbrush[0].Y;
@@ -1194,7 +1194,7 @@ internal class Chart2DPainter : ChartRendererBase
 											sbrush[2].X = sbrush[1].X;
 											sbrush[3].X = sbrush[0].X;
 										}
-										sbrush2.Color = ChartPlotArea.view3D.GetShadedColor( cds.FillStyle.ActualColor, ColorSlot.Vertical2 );
+										sbrush2.Color = ChartPlotArea.view3D.GetShadedColor( cds.FillStyle.EffectivePrimaryColor, ColorSlot.Vertical2 );
 										g.FillPolygon( sbrush2, sbrush );
 										if ( hpen != null )
 										{
@@ -1208,7 +1208,7 @@ internal class Chart2DPainter : ChartRendererBase
 									// kept alive by the batch rather than disposed.
 									if ( clipBatch != null )
 									{
-										Color col = cds.FillStyle.ActualColor;
+										Color col = cds.FillStyle.EffectivePrimaryColor;
 										ColoredPath pd2 = null;
 										foreach ( PolygonShape dp2 in coordSyst.pointList )
 										{
@@ -1222,13 +1222,13 @@ internal class Chart2DPainter : ChartRendererBase
 												{
 													pd2 = new GradientPath( col, dp2.GetPath() );
 												}
-												pd2.ClipRegion = g.Clip;
-												clipBatch.AddPath( pd2 );
+												pd2.clippath = g.Clip;
+												clipBatch.Add( pd2 );
 											}
 										}
 										pd2 = new ColoredPath( col, path );
-										pd2.ClipBounds = rt;
-										clipBatch.AddPath( pd2 );
+										pd2.bound = rt;
+										clipBatch.Add( pd2 );
 									}
 									else
 									{
@@ -1263,24 +1263,24 @@ internal class Chart2DPainter : ChartRendererBase
 				{
 					if ( isSpiral3D )
 					{
-						ChartOverlay.DrawBatch3D( g, clipBatch, ChartOverlay.ViewMatrix, PaintOptions.Depth3D );
+						ChartOverlay.DrawItems( g, clipBatch, ChartOverlay.Bounds, PaintOptions.Depth3D );
 					}
 					else
 					{
-						ChartOverlay.DrawBatch( g, clipBatch );
+						ChartOverlay.Draw( g, clipBatch );
 					}
 					clipBatch.Dispose();
 				}
-				trCoordSyst.Clear();
+				trCoordSyst.Reset();
 			}
 			else
 			{
-				coordSyst.SetScaling( InvertedCoordinates, xa.PixelsPerUnit, ya.PixelsPerUnit, xa.PixelOffset, ya.PixelOffset );
+				coordSyst.SetScaling( IsInverted, xa.PixelsPerUnit, ya.PixelsPerUnit, xa.PixelOffset, ya.PixelOffset );
 			}
 			#endregion
 
-			data.TrendsList.Draw( g, ChartCore, true );
-			data.FunctionsList.Draw( g, true );
+			data.TrendsList.DrawFiltered( g, ChartCore, true );
+			data.FunctionsList.DrawFiltered( g, true );
 
 			g.Restore( cliptmp );
 		}
@@ -1365,15 +1365,15 @@ internal class Chart2DPainter : ChartRendererBase
 		{
 			point.X = reg[ ii * 2 ];
 			point.Y = ox;
-			pf[0] = co.ToScreenPoint( point );
-			pf[0].X = GraphicsMathUtility.ClampSingle( pf[0].X, PlotLeft, PlotRight );
-			pf[0].Y = GraphicsMathUtility.ClampSingle( pf[0].Y, PlotTop, PlotBottom );
+			pf[0] = co.TransformToPointF( point );
+			pf[0].X = ChartMath.ClampFloat( pf[0].X, PlotLeft, PlotRight );
+			pf[0].Y = ChartMath.ClampFloat( pf[0].Y, PlotTop, PlotBottom );
 
 			point.X = reg[ ii * 2 + 1 ];
 			point.Y = ox;
-			pf[3] = co.ToScreenPoint( point );
-			pf[3].X = GraphicsMathUtility.ClampSingle( pf[3].X, PlotLeft, PlotRight );
-			pf[3].Y = GraphicsMathUtility.ClampSingle( pf[3].Y, PlotTop, PlotBottom );
+			pf[3] = co.TransformToPointF( point );
+			pf[3].X = ChartMath.ClampFloat( pf[3].X, PlotLeft, PlotRight );
+			pf[3].Y = ChartMath.ClampFloat( pf[3].Y, PlotTop, PlotBottom );
 
 			pf[0].X += dx;
 			pf[0].Y += dy;

@@ -136,12 +136,12 @@ internal class ChartCoordSerializer
 
     private string toString(double[] vec)
     {
-        return GraphicsMathUtility.JoinDoubleValues(vec, constSeperatorChar);
+        return ChartMath.JoinDoubles(vec, constSeperatorChar);
     }
 
     private double[] toVector(string s)
     {
-        return GraphicsMathUtility.SplitDoubleValues(s, constSeperatorChar);
+        return ChartMath.ParseDoubles(s, constSeperatorChar);
     }
 
 

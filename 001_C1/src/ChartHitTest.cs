@@ -14,7 +14,7 @@ internal class ChartHitTest
         {
             // The tolerance depends on chart type. Line-like charts allow the scaled symbol size,
             // while solid shapes need an exact hit (dy == 0).
-            SmartPainter2 r = chartGroup._GroupRenderer.AxesRenderer;
+            SmartPainter2 r = chartGroup.Chart.SmartPainter;
 
             ChartDataSeries cds = null;
 
@@ -60,7 +60,7 @@ internal class ChartHitTest
     private static bool CheckUsingPlotData(ChartGroup chartGroup, int x, int y, ref int seriesIndex)
     {
         bool found = false;
-        CoordinateMapper cr = chartGroup.PlotRenderer as CoordinateMapper;
+        CoordinateMapper cr = chartGroup.Mapper as CoordinateMapper;
 
         if (cr == null)
             return false;
@@ -75,7 +75,7 @@ internal class ChartHitTest
                     GroupRenderer.PointSet ra = cr.ExtraItems[i] as GroupRenderer.PointSet;
                     if (ra != null)
                     {
-                        if (GraphicsMathUtility.IsPointInPolygon(ra.Points.Length, ra.Points, x, y))
+                        if (ChartMath.IsPointInPolygon(ra.Points.Length, ra.Points, x, y))
                         {
                             seriesIndex = ra.SeriesIndex;
                             found = true;
@@ -85,7 +85,7 @@ internal class ChartHitTest
                 }
             }
         }
-        if (chartGroup.FastRendering && cr.pointList != null)
+        if (chartGroup.Is3DView && cr.pointList != null)
         {
             // An empty point list returns false even if a polygon above already matched.
             if (cr.pointList.Count == 0)
@@ -94,7 +94,7 @@ internal class ChartHitTest
             for (int i = 0; i < cr.pointList.Count; i++)
             {
                 PolygonShape ai = cr.pointList[i];
-                if (GraphicsMathUtility.IsPointInPolygon(ai.Points.Length, ai.Points, x, y))
+                if (ChartMath.IsPointInPolygon(ai.Points.Length, ai.Points, x, y))
                 {
                     if (!found)
                     {
@@ -124,15 +124,15 @@ internal class ChartHitTest
         // These chart types are hit-tested against the stored polygons instead of
         // CoordToSeriesIndex.
         if (chartGroup.ChartType == Chart2DTypeEnum.Area
-            || chartGroup.ChartType == Chart2DTypeEnum.XYPlot && chartGroup.FastRendering && (chartGroup.PlotRenderer != null && ((CoordinateMapper)chartGroup.PlotRenderer).pointList != null)
-            || chartGroup.ChartType == Chart2DTypeEnum.Histogram && chartGroup.PlotRenderer != null && (((CoordinateMapper)chartGroup.PlotRenderer).ExtraSeries != null || ((CoordinateMapper)chartGroup.PlotRenderer).pointList != null)
+            || chartGroup.ChartType == Chart2DTypeEnum.XYPlot && chartGroup.Is3DView && (chartGroup.Mapper != null && ((CoordinateMapper)chartGroup.Mapper).pointList != null)
+            || chartGroup.ChartType == Chart2DTypeEnum.Histogram && chartGroup.Mapper != null && (((CoordinateMapper)chartGroup.Mapper).ExtraSeries != null || ((CoordinateMapper)chartGroup.Mapper).pointList != null)
             )
         {
             return CheckUsingPlotData(chartGroup, x, y, ref seriesIndex);
         }
 		else if (chartGroup.CoordToSeriesIndex(x, y, PlotElementEnum.Series, ref seriesIndex, ref dy))
 		{
-			SmartPainter2 r = chartGroup._GroupRenderer.AxesRenderer;
+			SmartPainter2 r = chartGroup.Chart.SmartPainter;
 
 			switch (chartGroup.ChartType)
 			{

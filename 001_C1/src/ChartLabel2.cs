@@ -66,7 +66,7 @@ internal class ChartLabel2 : baseChartRect, IDisposable, iNotifyChanges
 	{
 		m_attachMethodData = new AttachMethodData();
 		// Both anchors start at the invalid marker until AutoPosition computes them.
-		anchorPoints = new System.Drawing.Point[] { DataPoint.f, DataPoint.f };
+		anchorPoints = new System.Drawing.Point[] { DataPoint.EmptyPoint, DataPoint.EmptyPoint };
 		isPositioned = true;
 		compass = LabelCompassEnum.East;
 		m_styleName = String.Empty;
@@ -86,7 +86,7 @@ internal class ChartLabel2 : baseChartRect, IDisposable, iNotifyChanges
 		: base(style, chart)
 	{
 		m_attachMethodData = new AttachMethodData();
-		anchorPoints = new System.Drawing.Point[] { DataPoint.f, DataPoint.f };
+		anchorPoints = new System.Drawing.Point[] { DataPoint.EmptyPoint, DataPoint.EmptyPoint };
 		isPositioned = true;
 		compass = LabelCompassEnum.East;
 		m_styleName = String.Empty;
@@ -106,7 +106,7 @@ internal class ChartLabel2 : baseChartRect, IDisposable, iNotifyChanges
 	{
 		// Only the style and chart are carried over; the caller must still call CopyFrom to copy
 		// position and attachment values.
-		ChartLabel2 ret = new ChartLabel2(styles.ai(m_styleName), chart);
+		ChartLabel2 ret = new ChartLabel2(styles.GetStyleByName(m_styleName), chart);
 		return ret;
 	}
 
@@ -145,7 +145,7 @@ internal class ChartLabel2 : baseChartRect, IDisposable, iNotifyChanges
 			else if (m_owner != null && this.m_ChartStyle != null)
 			{
 				// ChartArea
-				styleName = m_ChartStyle.ag();
+				styleName = m_ChartStyle.GetName();
 			}
 			return styleName;
 		}
@@ -168,7 +168,7 @@ internal class ChartLabel2 : baseChartRect, IDisposable, iNotifyChanges
 		}
 	}
 
-	internal ChartGroup2 CurrentGroup
+	internal GroupRenderer CurrentGroup
 	{
 		get
 		{
@@ -177,7 +177,7 @@ internal class ChartLabel2 : baseChartRect, IDisposable, iNotifyChanges
 			// valid attachment.
 			if (groupIndex >= 0 && groupIndex < OwnerChart.ChartGroups.Count)
 			{
-				return OwnerChart.ChartGroups[groupIndex].z;
+				return OwnerChart.ChartGroups[groupIndex].Mapper;
 			}
 			return null;
 		}
@@ -187,7 +187,7 @@ internal class ChartLabel2 : baseChartRect, IDisposable, iNotifyChanges
 	{
 		get
 		{
-			return DataPoint.f;
+			return DataPoint.EmptyPoint;
 		}
 	}
 
@@ -195,18 +195,18 @@ internal class ChartLabel2 : baseChartRect, IDisposable, iNotifyChanges
 	{
 		get
 		{
-			return DataPoint.e;
+			return DataPoint.EmptyPointF;
 		}
 	}
 
 	internal bool ContainsPoint(System.Drawing.Point pt)
 	{
-		return DataPoint.a(pt);
+		return DataPoint.IsValidPoint(pt);
 	}
 
 	internal bool ContainsPointF(System.Drawing.PointF pt)
 	{
-		return DataPoint.b(pt);
+		return DataPoint.IsValidPointF(pt);
 	}
 
 	// enforce iDisposable pattern
@@ -214,7 +214,7 @@ internal class ChartLabel2 : baseChartRect, IDisposable, iNotifyChanges
 	{
 		if (m_ChartStyle != null)
 		{
-			m_ChartStyle.d();
+			m_ChartStyle.Release();
 			m_ChartStyle = null;
 		}
 	}
@@ -395,7 +395,7 @@ internal class ChartLabel2 : baseChartRect, IDisposable, iNotifyChanges
 				{
 					// never validated point index
 
-					m_location = new DataPoint(AttachData.X + bounds.X, AttachData.Y + bounds.Y).f();
+					m_location = new DataPoint(AttachData.X + bounds.X, AttachData.Y + bounds.Y).ToPoint();
 					anchorPoints[0] = m_location;
 					anchorPoints[1] = m_location;
 				}
@@ -468,11 +468,11 @@ internal class ChartLabel2 : baseChartRect, IDisposable, iNotifyChanges
 					// For DataIndexY, X comes from the data point and Y from AttachData.Y.
 					System.Drawing.PointF pf = InvalidPointF;
 
-					if (OwnerChart.aa.x.u_)
+					if (OwnerChart.ChartObject.AxisX.IsValueAnnotated)
 					{
 						// find x value at specified point index
 						DataPoint valuePointXY = CurrentGroup.GetValueAt(AttachData.SeriesIndex, AttachData.PointIndex);
-						if (!DataPoint.c(valuePointXY))
+						if (!DataPoint.IsValidDoublePoint(valuePointXY))
 						{
 							// not plottable
 							m_location = Point.Empty;
@@ -481,7 +481,7 @@ internal class ChartLabel2 : baseChartRect, IDisposable, iNotifyChanges
 						}
 
 						// The point's X value is combined with the user-given Y value.
-						pf = ToPointF(CurrentGroup.ToScreenPoint(valuePointXY.h, AttachData.Y));
+						pf = ToPointF(CurrentGroup.ToScreenPoint(valuePointXY.X, AttachData.Y));
 					}
 					else
 					{
@@ -506,10 +506,10 @@ internal class ChartLabel2 : baseChartRect, IDisposable, iNotifyChanges
 
 					// When set, one coordinate snaps back to the data point's own screen position,
 					// along the axis that the orientation flag selects.
-					if (OwnerChart.aa.x.v_)
+					if (OwnerChart.ChartObject.AxisX.IsLabelAnnotated)
 					{
 						// move to given point
-						if (OwnerChart.aa.o)
+						if (OwnerChart.ChartObject.IsInverted)
 						{
 							// horizontal
 							pf.Y = p.Y;
@@ -549,7 +549,7 @@ internal class ChartLabel2 : baseChartRect, IDisposable, iNotifyChanges
 		}
 
 		autoPosAxis = System.Drawing.PointF.Empty;
-		autoPosRadii = DataPoint.g;
+		autoPosRadii = DataPoint.Empty;
 
 		direction = compass;
 
@@ -580,15 +580,15 @@ internal class ChartLabel2 : baseChartRect, IDisposable, iNotifyChanges
 				}
 				else
 				{
-					ChartPanel o = OwnerChart.ChartArea.PlotArea.b;
+					ChartPanel o = OwnerChart.ChartArea.PlotArea.core;
 					autoPosRadii = GroupRenderer.GetUnitDirection(AttachData.X, AttachData.Y,
 						(o.LeftEdge + o.RightEdge) / 2,
 						(o.TopEdge + o.BottomEdge) / 2);
 				}
 				// check for validity
-				if (!Double.IsNaN(autoPosRadii.h) && !Double.IsNaN(autoPosRadii.i))
+				if (!Double.IsNaN(autoPosRadii.X) && !Double.IsNaN(autoPosRadii.Y))
 				{
-					autoPosAxis = autoPosRadii.g();
+					autoPosAxis = autoPosRadii.ToPointF();
 				}
 				break;
 			case LabelCompassEnum.Radial:
@@ -599,21 +599,21 @@ internal class ChartLabel2 : baseChartRect, IDisposable, iNotifyChanges
 				}
 				else
 				{
-					ChartPanel o = OwnerChart.ChartArea.PlotArea.b;
+					ChartPanel o = OwnerChart.ChartArea.PlotArea.core;
 					autoPosRadii = GroupRenderer.GetUnitDirection(AttachData.X, AttachData.Y,
 						(o.LeftEdge + o.RightEdge) / 2,
 						(o.TopEdge + o.BottomEdge) / 2);
 				}
 				// check for validity
-				if (!Double.IsNaN(autoPosRadii.h) && !Double.IsNaN(autoPosRadii.i))
+				if (!Double.IsNaN(autoPosRadii.X) && !Double.IsNaN(autoPosRadii.Y))
 				{
-					autoPosAxis = autoPosRadii.g();
+					autoPosAxis = autoPosRadii.ToPointF();
 					if (compass == LabelCompassEnum.RadialText)
 					{
 						// Angle in degrees from the radial direction, for example direction (0, 1)
 						// gives 90; with a negative offset it turns to 270 so the text faces the
 						// other way.
-						double angle = Math.Atan2(autoPosRadii.i, autoPosRadii.h) * 180 / Math.PI;
+						double angle = Math.Atan2(autoPosRadii.Y, autoPosRadii.X) * 180 / Math.PI;
 						// reverse angle for negative offset
 						if (Offset < 0)
 						{
@@ -802,13 +802,13 @@ internal class ChartLabel2 : baseChartRect, IDisposable, iNotifyChanges
 		{
 			// Notifications are dropped while this counter is non-zero, so changes made in that
 			// state cause no redraw and no label list update.
-			if (c.ap == 0)
+			if (c.m_suspend == 0)
 			{
 				base.NotifyChanges();
 
 				if (c.ChartLabels != null)
 				{
-					c.ChartLabels.m();
+					c.ChartLabels.InvalidateArrangement();
 				}
 			}
 		}

@@ -8,7 +8,7 @@ using System.Drawing.Drawing2D;
 /// Numeric helpers for clipping plotted lines and spotting data spans that dwarf the visible axis
 /// range.
 /// </summary>
-internal class ChartMath
+internal partial class ChartMath
 {
 	public static bool IsFinite(double x)
 	{
@@ -39,7 +39,7 @@ internal class ChartMath
 			if (ChartMath.IsValidPointF(p))
 			{
 				PointF p2 = points[i + 1];
-				PointF[] array = GraphicsMathUtility.ClipLineSegment(rect, new PointF[]
+				PointF[] array = ChartMath.ClipLineSegment(rect, new PointF[]
 				{
 					p,
 					p2

@@ -127,9 +127,9 @@ internal class ChartPanel : baseChartRect
         int i = 0;
         if (Visible)
         {
-            if (chartLayout.x.IsCircular)
+            if (chartLayout.AxisX.IsCircular)
             {
-                ChartAxis f = chartLayout.x;
+                ChartAxis f = chartLayout.AxisX;
                 Rectangle g = f.AxisRectangle;
                 if (g.Contains(a, b))
                 {
@@ -254,7 +254,7 @@ internal class ChartPanel : baseChartRect
         {
             if (c != null)
             {
-                c.ci(a, b);
+                c.PostRender(a, b);
             }
         }
         f = Chart.ChartGroups[0];
@@ -262,7 +262,7 @@ internal class ChartPanel : baseChartRect
         {
             if (e != null)
             {
-                e.ci(a, b);
+                e.PostRender(a, b);
             }
         }
     }
@@ -323,21 +323,21 @@ internal class ChartPanel : baseChartRect
         baseChartRect f;
         // Layout.o swaps which axis sets the horizontal extent and which sets the vertical one, so
         // the frame spans both axis areas either way.
-        if (Layout.o)
+        if (Layout.IsInverted)
         {
-            f = (baseChartRect) Layout.y;
+            f = (baseChartRect) Layout.AxisY;
             i = Math.Min(i, f.Bounds.Left);
             l = Math.Max(l, f.Bounds.Right);
-            f = (baseChartRect) Layout.x;
+            f = (baseChartRect) Layout.AxisX;
             j = Math.Min(j, f.Bounds.Top);
             k = Math.Max(k, f.Bounds.Bottom);
         }
         else
         {
-            f = (baseChartRect) Layout.x;
+            f = (baseChartRect) Layout.AxisX;
             i = Math.Min(i, f.Bounds.Left);
             l = Math.Max(l, f.Bounds.Right);
-            f = (baseChartRect) Layout.y;
+            f = (baseChartRect) Layout.AxisY;
             j = Math.Min(j, f.Bounds.Top);
             k = Math.Max(k, f.Bounds.Bottom);
         }
@@ -413,25 +413,25 @@ internal class ChartPanel : baseChartRect
             {
                 a.SmoothingMode = SmoothingMode.AntiAlias;
             } 
-            if (chartLayout.x.IsCircular)
+            if (chartLayout.AxisX.IsCircular)
             {
                 // The clip is saved and restored so the ellipse limits only the background of a
                 // round plot.
                 Region e = a.Clip;
                 GraphicsPath f = new GraphicsPath();
-                f.AddEllipse(chartLayout.x.AxisRectangle);
+                f.AddEllipse(chartLayout.AxisX.AxisRectangle);
                 a.SetClip(f);
                 base.Draw(a, b);
                 a.SetClip(e, CombineMode.Replace);
                 f.Dispose();
             }
             else if (m_ChartStyle.Border.BorderStyle != 
-                BorderStyleEnum.None)
+                C1.Win.C1ChartBase.BorderStyleEnum.None)
             {
                 // Grown by one pixel so the border lies just outside the plot rectangle.
                 c.Inflate(1, 1);
                 c = DrawShadowFrame(a, c);
-                m_ChartStyle.Border.g(ChartStyle.ForeColor);
+                m_ChartStyle.Border.Color = ChartStyle.ForeColor;
                 m_ChartStyle.Draw(a, c, m_text, null);
             }
             else if (HasShadow)
@@ -443,9 +443,9 @@ internal class ChartPanel : baseChartRect
             {
                 base.Draw(a, b);
             } 
-            if (chart.ad)
+            if (chart.isHandlePaintPlotArea)
             {
-                chart.g(chart.ChartArea.PlotArea, 
+                chart.OnPaintPlotArea(chart.ChartArea.PlotArea, 
                      new PaintEventArgs(a, c));
             }
             // Overlays and foreground normal curves come after the background so they are drawn
@@ -469,28 +469,28 @@ internal class ChartPanel : baseChartRect
         int i = 0;
         foreach (ChartGroup g in e.ChartGroupsCollection)
         {
-            if (g.w)
+            if (g.IsHistogram)
             {
                 NormalCurve f = g.Histogram.NormalDisplay;
                 if (f != null && f.Visible)
                 {
                     if (f.ForegroundDisplay.Equals(c))
                     {
-                        Pen l = f.LineStyle.d();
+                        Pen l = f.LineStyle.CreatePen();
                         Brush m = null;
                         if (!f.FillStyle.Color1.Equals(Color.Empty))
                         {
                             if (!f.FillStyle.Color1.Equals(
                                     Color.Transparent))
                             {
-                                m = f.FillStyle.d(b);
+                                m = f.FillStyle.GetFillBrush(b);
                             }
                         }
-                        int h = Chart.aa.o ? 1 : 0;
+                        int h = Chart.ChartObject.IsInverted ? 1 : 0;
                         // The bit values passed to DrawDensity are 1 when Layout.o is set and 2
                         // when the group's axis is reversed; the axis is taken by position from
                         // index 1 upward.
-                        if (g.w && Chart.aa.aa[1 + i].Reversed)
+                        if (g.IsHistogram && Chart.ChartObject.Axes[1 + i].Reversed)
                         {
                             h = h + 2;
                         }
@@ -512,8 +512,8 @@ internal class ChartPanel : baseChartRect
             ChartGroups c = Chart.ChartGroups;
             drawnGroupCount = 0;
             Chart2DTypeEnum d = c[0].ChartType;
-            ArrayList e = Chart.ChartLabels.aga;
-            ArrayList f = Chart.ChartLabels.agb;
+            ArrayList e = Chart.ChartLabels.extraItems;
+            ArrayList f = Chart.ChartLabels.extraRects;
             SmoothingMode s = a.SmoothingMode;
             if (useSmoothing)
             {
@@ -540,21 +540,21 @@ internal class ChartPanel : baseChartRect
                     bool l = j == 0 || AreTypesCompatible(d, c[j].ChartType);                        
                     if (k != null & l)
                     {
-                        k.ch(a, b);
+                        k.Render(a, b);
                     }
                     // Background normal curves draw once for each group pass, not once for all
                     // groups.
                     DrawNormalCurves(a, b, true);
-                    if (c[j].aa)
+                    if (c[j].Is3DView)
                     {
                         drawnGroupCount++;
                     }
                     ChartDataSeriesCollection m = 
                         c[j].ChartData.SeriesList;
-                    Rectangle n = Chart.aa.Bounds;
+                    Rectangle n = Chart.ChartObject.Bounds;
                     for (int o = 0; o < m.Count; o++)
                     {
-                        m[o].b(a, n, j, o, e, f);
+                        m[o].LayoutDataLabels(a, n, j, o, e, f);
                     }
                 }
                 j += h;
@@ -622,7 +622,7 @@ internal class ChartPanel : baseChartRect
     {
         get
         {
-            return view3D.Has3DDepth && chart.ChartGroups.bk_;
+            return view3D.Has3DDepth && chart.ChartGroups.Uses3D;
         }
     }
 
@@ -640,7 +640,7 @@ internal class ChartPanel : baseChartRect
             {
                 return c;
             }
-            if (b[i].aa)
+            if (b[i].Is3DView)
             {
                 c++;
             }

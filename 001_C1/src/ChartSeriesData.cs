@@ -53,13 +53,13 @@ internal class ChartSeriesData
 	private float ConvDoubleToFloat( //friend function
 		double val)
 	{
-		return (float)C1ChartDataConverter.DoubleToFloat(val,true,false);
+		return (float)C1ChartDataConverter.ToFloat(val,true,false);
 	}
 
 	private double ConvFloatToDouble( //friend function - unused
 		float val)
 	{
-		return C1ChartDataConverter.FloatToDouble(val,true,false);
+		return C1ChartDataConverter.ToDouble(val,true,false);
 	}
 
 	internal double FillValue { //friend
@@ -283,13 +283,13 @@ internal class ChartSeriesData
 			xValues = CreateIndexed(count);
 		// The array is extended only for a non-hole value; a hole past the end is still written at
 		// that index.
-		if (ndx >= xValues.Length && !_series.IsHole(val.x))
+		if (ndx >= xValues.Length && !_series.IsHole(val.X))
 			xValues = ExtendArrayOrNull(xValues, count, holeVal);
-		xValues[ndx] = val.x;
+		xValues[ndx] = val.X;
 
-		if (ndx >= yValues.Length && !_series.IsHole(val.y))
+		if (ndx >= yValues.Length && !_series.IsHole(val.Y))
 			yValues = ExtendArrayOrNull(yValues, count, holeVal);
-		yValues[ndx] = val.y;
+		yValues[ndx] = val.Y;
 	}		
 	#endregion GetPoint, SetPoint
 
@@ -577,8 +577,8 @@ internal class ChartSeriesData
 		double[] newY = new double[count];
 		for (int runner = 0; runner < count; ++runner)
 		{
-			newX[runner] = arr[runner].x;
-			newY[runner] = arr[runner].y;
+			newX[runner] = arr[runner].X;
+			newY[runner] = arr[runner].Y;
 		}
 		xValues = newX;
 		yValues = newY;
@@ -627,13 +627,13 @@ internal class ChartSeriesData
 		for (int runner = 0; runner < count; ++runner)
 		{
 			if (runner < xCount && valX[runner] != holeValX)
-				arr[runner].x = valX[runner];
+				arr[runner].X = valX[runner];
 			else
-				arr[runner].x = defVal;
+				arr[runner].X = defVal;
 			if (runner < yCount && valY[runner] != holeValY)
-				arr[runner].y = valY[runner];
+				arr[runner].Y = valY[runner];
 			else
-				arr[runner].y = defVal;
+				arr[runner].Y = defVal;
 		}
 		return arr;
 	}

@@ -66,7 +66,7 @@ internal class CircularSeries:GroupRenderer
 	{
 		get
 		{
-			return this.Context.Layout.x;
+			return this.Context.Layout.AxisX;
 		}
 	}
 
@@ -74,14 +74,14 @@ internal class CircularSeries:GroupRenderer
 	{
 		get
 		{
-			return this.Context.Layout.y;
+			return this.Context.Layout.AxisY;
 		}
 	}
 
 	public override System.Drawing.Point ToScreenPoint(double x, double y)
 	{
 		System.Drawing.Point result = this.OriginPoint;
-		double angle = this.circular.b(x + this.angleOffset);
+		double angle = this.circular.ToRadians(x + this.angleOffset);
 		double length;
 		if (!this.isClockwise)
 		{
@@ -124,7 +124,7 @@ internal class CircularSeries:GroupRenderer
 		}
 		if (this.useRadialScale)
 		{
-			angle = this.circular.f(angle);
+			angle = this.circular.FromRadians(angle);
 		}
 		// Inverse of the length mapping in ToScreenPoint.
 		length /= this.scaleFactor;
@@ -248,7 +248,7 @@ internal class CircularSeries:GroupRenderer
 		for (; s < count; s++)
 		{
 			C1.Win.C1Chart.ChartDataSeries chartDataSeries = this.SeriesCollection[s];
-			DataPoint[] values = chartDataSeries.PointData.k();
+			DataPoint[] values = chartDataSeries.PointData.GetPoints();
 			int length = values.Length;
 			for (int i = 0; i < length; i++)
 			{
@@ -289,7 +289,7 @@ internal class CircularSeries:GroupRenderer
 		for (; s < count; s++)
 		{
 			C1.Win.C1Chart.ChartDataSeries chartDataSeries = this.SeriesCollection[s];
-			DataPoint[] values = chartDataSeries.PointData.k();
+			DataPoint[] values = chartDataSeries.PointData.GetPoints();
 			int length = values.Length;
 			// Distance to segments between consecutive non-hole points. A series with fewer than
 			// two points adds nothing.
@@ -301,7 +301,7 @@ internal class CircularSeries:GroupRenderer
 				{
 					first = this.ToDoubleValue(s, i);
 					second = this.ToDoubleValue(s, i + 1);
-					current = GraphicsMathUtility.DistanceToSegment(first.X, first.Y, second.X, second.Y, (double)x, (double)y);
+					current = ChartMath.DistanceToSegment(first.X, first.Y, second.X, second.Y, (double)x, (double)y);
 					if (current < nearest)
 					{
 						series = s;

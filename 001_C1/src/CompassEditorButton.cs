@@ -1,6 +1,7 @@
 using System;
 using System.ComponentModel;
 using C1.Win.C1Chart;
+using C1.Win.C1ChartBase;
 
 internal class CompassEditorButton : FillSwatchBase
 {

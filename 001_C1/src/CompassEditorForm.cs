@@ -3,6 +3,7 @@ using System.ComponentModel;
 using System.Drawing;
 using System.Windows.Forms;
 using C1.Win.C1Chart;
+using C1.Win.C1ChartBase;
 
 internal class CompassEditorForm : EditorFormBase
 {

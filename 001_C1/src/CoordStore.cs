@@ -21,7 +21,7 @@ internal class CoordStore
 
     private float toSingle(double value)
     {
-        return C1ChartDataConverter.d(value, true, false);
+        return C1ChartDataConverter.ToFloat(value, true, false);
     }
 
     internal double HoleValue
@@ -155,13 +155,13 @@ internal class CoordStore
 
         // The array is extended only for a non-hole value; writing a hole past the end then
         // indexes out of range.
-        if (index >= XValues.Length && !m_holder.IsHole(point.h))
+        if (index >= XValues.Length && !m_holder.IsHole(point.X))
             XValues = ExtendArrayOrNull(XValues, count, hole);
-        XValues[index] = point.h;
+        XValues[index] = point.X;
 
-        if (index >= YValues.Length && !m_holder.IsHole(point.i))
+        if (index >= YValues.Length && !m_holder.IsHole(point.Y))
             YValues = ExtendArrayOrNull(YValues, count, hole);
-        YValues[index] = point.i;
+        YValues[index] = point.Y;
     }
 
     internal Type GetDataType(CoordKind kind)
@@ -366,8 +366,8 @@ internal class CoordStore
         double[] ys = new double[count];
         for (int i = 0; i < count; i++)
         {
-            xs[i] = points[i].h;
-            ys[i] = points[i].i;
+            xs[i] = points[i].X;
+            ys[i] = points[i].Y;
         }
         XValues = xs;
         YValues = ys;
@@ -416,14 +416,14 @@ internal class CoordStore
         for (int i = 0; i < count; i++)
         {
             if (i < xLength && xs[i] != xHole)
-                points[i].h = xs[i];
+                points[i].X = xs[i];
             else
-                points[i].h = hole;
+                points[i].X = hole;
 
             if (i < yLength && ys[i] != yHole)
-                points[i].i = ys[i];
+                points[i].Y = ys[i];
             else
-                points[i].i = hole;
+                points[i].Y = hole;
         }
         return points;
     }

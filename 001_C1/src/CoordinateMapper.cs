@@ -72,21 +72,21 @@ internal class CoordinateMapper : GroupRenderer
 
 	internal void UpdateBounds()
 	{
-		minX = Context.Layout.x.cj;
-		maxX = Context.Layout.x.ci;
-		xIsLogarithmic = Context.Layout.x.df;
+		minX = Context.Layout.AxisX.Minimum;
+		maxX = Context.Layout.AxisX.Maximum;
+		xIsLogarithmic = Context.Layout.AxisX.LogScale;
 		// When the data source's be_ is Group1 of its ChartGroups, the Y bounds and log flag come
 		// from Layout.z instead of Layout.y.
-		if (ChartDataSource.be_.Equals(ChartDataSource.bd_.ChartGroups.Group1))
+		if (ChartDataSource.Group.Equals(ChartDataSource.ChartControl.ChartGroups.Group1))
 		{
-			minY = Context.Layout.z.cj;
-			maxY = Context.Layout.z.ci;
-			yIsLogarithmic = Context.Layout.z.df;
+			minY = Context.Layout.AxisY2.Minimum;
+			maxY = Context.Layout.AxisY2.Maximum;
+			yIsLogarithmic = Context.Layout.AxisY2.LogScale;
 			return;
 		}
-		minY = Context.Layout.y.cj;
-		maxY = Context.Layout.y.ci;
-		yIsLogarithmic = Context.Layout.y.df;
+		minY = Context.Layout.AxisY.Minimum;
+		maxY = Context.Layout.AxisY.Maximum;
+		yIsLogarithmic = Context.Layout.AxisY.LogScale;
 	}
 
 	public override bool IsInRange(double x, double y)
@@ -201,12 +201,12 @@ internal class CoordinateMapper : GroupRenderer
 
 	public PointF ToScreenPointF(double x, double y)
 	{
-		return ToScreenPointD(x, y).g();
+		return ToScreenPointD(x, y).ToPointF();
 	}
 
 	public override Point ToScreenPoint(double x, double y)
 	{
-		return ToScreenPointD(x, y).f();
+		return ToScreenPointD(x, y).ToPoint();
 	}
 
 	/// <summary>
@@ -245,7 +245,7 @@ internal class CoordinateMapper : GroupRenderer
 			return OriginPoint;
 		}
 		// Points outside the axis bounds map to OriginPoint unless ChartGroup.s is set.
-		if (!ChartGroup.s && !ContainsPoint(value.h, value.i))
+		if (!ChartGroup.AllowOutOfRange && !ContainsPoint(value.X, value.Y))
 		{
 			return OriginPoint;
 		}
@@ -258,9 +258,9 @@ internal class CoordinateMapper : GroupRenderer
 			for (i = 0; i < count; i++)
 			{
 				PointRecord record = Points[i];
-				if (record.SeriesIndex == seriesIndex && record.X == value.h)
+				if (record.SeriesIndex == seriesIndex && record.X == value.X)
 				{
-					value.i = record.Y;
+					value.Y = record.Y;
 					break;
 				}
 			}
@@ -269,14 +269,14 @@ internal class CoordinateMapper : GroupRenderer
 				return OriginPoint;
 			}
 		}
-		Point point = ToScreenPoint(value.h, value.i);
-		if (Context.view3D.cv_)
+		Point point = ToScreenPoint(value.X, value.Y);
+		if (Context.view3D.Has3DDepth)
 		{
-			if (ChartGroup.aa)
+			if (ChartGroup.Is3DView)
 			{
 				// Groups drawn later sit nearer the front, so depthIndex counts back from the
 				// total depth (view3D.s) to this group's draw slot.
-				int depthIndex = Context.view3D.s - Context.GetDrawOrderIndex(ChartGroup) - 1;
+				int depthIndex = Context.view3D.GroupCount - Context.GetDrawOrderIndex(ChartGroup) - 1;
 				float fraction = 0f;
 				if (ChartGroup.ChartType == Chart2DTypeEnum.Bar || ChartGroup.ChartType == Chart2DTypeEnum.Area || ChartGroup.ChartType == Chart2DTypeEnum.Step || ChartGroup.ChartType == Chart2DTypeEnum.Histogram)
 				{
@@ -308,15 +308,15 @@ internal class CoordinateMapper : GroupRenderer
 						}
 					}
 				}
-				float shiftX = Context.view3D.cz_ * ((float)depthIndex + fraction);
-				float shiftY = Context.view3D.r * ((float)depthIndex + fraction);
+				float shiftX = Context.view3D.StepX * ((float)depthIndex + fraction);
+				float shiftY = Context.view3D.StepY * ((float)depthIndex + fraction);
 				point.X = (int)((float)point.X + shiftX);
 				point.Y = (int)((float)point.Y + shiftY);
 			}
-			else if (ChartGroup.u.ChartGroups.ChartGroupsCollection.c(ChartGroup) != 0)
+			else if (ChartGroup.Chart.ChartGroups.ChartGroupsCollection.IndexOf(ChartGroup) != 0)
 			{
-				point.X = (int)(point.X + Context.view3D.cx_);
-				point.Y = (int)(point.Y + Context.view3D.cy_);
+				point.X = (int)(point.X + Context.view3D.OffsetX);
+				point.Y = (int)(point.Y + Context.view3D.OffsetY);
 			}
 		}
 		return point;
@@ -329,11 +329,11 @@ internal class CoordinateMapper : GroupRenderer
 	private PointF GetDepthOffset(int seriesIndex)
 	{
 		PointF result = PointF.Empty;
-		if (Context.view3D.cv_)
+		if (Context.view3D.Has3DDepth)
 		{
-			if (ChartGroup.aa)
+			if (ChartGroup.Is3DView)
 			{
-				int depthIndex = Context.view3D.s - Context.GetDrawOrderIndex(ChartGroup) - 1;
+				int depthIndex = Context.view3D.GroupCount - Context.GetDrawOrderIndex(ChartGroup) - 1;
 				float fraction = 0f;
 				if (ChartGroup.ChartType == Chart2DTypeEnum.Bar || ChartGroup.ChartType == Chart2DTypeEnum.Area || ChartGroup.ChartType == Chart2DTypeEnum.Step || ChartGroup.ChartType == Chart2DTypeEnum.Histogram)
 				{
@@ -362,15 +362,15 @@ internal class CoordinateMapper : GroupRenderer
 						}
 					}
 				}
-				float x = Context.view3D.cz_ * ((float)depthIndex + fraction);
-				float y = Context.view3D.r * ((float)depthIndex + fraction);
+				float x = Context.view3D.StepX * ((float)depthIndex + fraction);
+				float y = Context.view3D.StepY * ((float)depthIndex + fraction);
 				result.X = x;
 				result.Y = y;
 			}
-			else if (ChartGroup.u.ChartGroups.ChartGroupsCollection.c(ChartGroup) != 0)
+			else if (ChartGroup.Chart.ChartGroups.ChartGroupsCollection.IndexOf(ChartGroup) != 0)
 			{
-				result.X = Context.view3D.cx_;
-				result.Y = Context.view3D.cy_;
+				result.X = Context.view3D.OffsetX;
+				result.Y = Context.view3D.OffsetY;
 			}
 		}
 		return result;
@@ -421,7 +421,7 @@ internal class CoordinateMapper : GroupRenderer
 		}
 		// Direction from the point toward the middle of the panel.
 		DataPoint center = new DataPoint((panel.LeftEdge + panel.RightEdge) / 2, (panel.TopEdge + panel.BottomEdge) / 2);
-		center = GroupRenderer.GetUnitDirection(value.h, value.i, center.h, center.i);
+		center = GroupRenderer.GetUnitDirection(value.X, value.Y, center.X, center.Y);
 		return center;
 	}
 
@@ -443,7 +443,7 @@ internal class CoordinateMapper : GroupRenderer
 		for (i = pointIndex; i < GetSeries(seriesIndex).PointData.Length - 1 && !IsValidPoint(next); i++, next = ToDoubleValue(seriesIndex, i))
 		{
 		}
-		if (previous.e(next))
+		if (!IsValidPoint(previous) && !IsValidPoint(next))
 		{
 			return EmptyValue;
 		}
@@ -457,12 +457,12 @@ internal class CoordinateMapper : GroupRenderer
 		{
 			next = value;
 		}
-		next.h -= previous.h;
-		next.i -= previous.i;
+		next.X -= previous.X;
+		next.Y -= previous.Y;
 		// The result is a unit vector perpendicular to the previous-to-next direction, turned
 		// toward the side the current point lies on, e.g. for labels placed off a bend.
-		double angle = Math.Atan2(next.i, next.h);
-		if (Math.Atan2(value.i - previous.i, value.h - previous.h) >= angle)
+		double angle = Math.Atan2(next.Y, next.X);
+		if (Math.Atan2(value.Y - previous.Y, value.X - previous.X) >= angle)
 		{
 			angle += Math.PI / 2.0;
 		}
@@ -470,8 +470,8 @@ internal class CoordinateMapper : GroupRenderer
 		{
 			angle -= Math.PI / 2.0;
 		}
-		value.h = Math.Cos(angle);
-		value.i = Math.Sin(angle);
+		value.X = Math.Cos(angle);
+		value.Y = Math.Sin(angle);
 		return value;
 	}
 
@@ -503,7 +503,7 @@ internal class CoordinateMapper : GroupRenderer
 			{
 				// For 3D bars each series has its own depth shift, so the mouse position is moved
 				// back by that series' offset before being turned into data values.
-				if (Context.view3D.cv_ && ChartGroup.aa && ChartGroup.ChartType == Chart2DTypeEnum.Bar)
+				if (Context.view3D.Has3DDepth && ChartGroup.Is3DView && ChartGroup.ChartType == Chart2DTypeEnum.Bar)
 				{
 					PointF depthOffset = GetDepthOffset(record.SeriesIndex);
 					target = GetDataValue((int)((float)x - depthOffset.X), (int)((float)y - depthOffset.Y));
@@ -538,8 +538,8 @@ internal class CoordinateMapper : GroupRenderer
 							while (i < groupEnd)
 							{
 								other = Points[i];
-								bins[binIndex].h = other.X;
-								bins[binIndex].i = other.Y;
+								bins[binIndex].X = other.X;
+								bins[binIndex].Y = other.Y;
 								binIndex++;
 								i++;
 							}
@@ -555,7 +555,7 @@ internal class CoordinateMapper : GroupRenderer
 							if (IsInsideHistogramBar(target, series, focus, bins, record.SeriesIndex, ref pointIndex, ref distance))
 							{
 								seriesIndex = record.SeriesIndex;
-								bins = series.PointData.k();
+								bins = series.PointData.GetPoints();
 								return IsInsideHistogramBar(target, series, CoordinateFocusEnum.XCoord, bins, seriesIndex, ref pointIndex, ref distance);
 							}
 							if (!TryFindNearestBin(x, y, series, target, record.SeriesIndex, focus, bins, ref best, ref groupEnd, ref pointIndex, bypassXCheck: true))
@@ -583,60 +583,60 @@ internal class CoordinateMapper : GroupRenderer
 							// Squared distances are compared and rooted at the end.
 							if (xIsLogarithmic)
 							{
-								delta.h = (record.Y - ScaleXValue(target.i)) * ScaleX;
+								delta.X = (record.Y - ScaleXValue(target.Y)) * ScaleX;
 							}
 							else
 							{
-								delta.h = (record.Y - target.i) * ScaleX;
+								delta.X = (record.Y - target.Y) * ScaleX;
 							}
 							if (yIsLogarithmic)
 							{
-								delta.i = (record.X - ScaleYValue(target.h)) * ScaleY;
+								delta.Y = (record.X - ScaleYValue(target.X)) * ScaleY;
 							}
 							else
 							{
-								delta.i = (record.X - target.h) * ScaleY;
+								delta.Y = (record.X - target.X) * ScaleY;
 							}
 						}
 						else
 						{
 							if (xIsLogarithmic)
 							{
-								delta.h = (record.X - ScaleXValue(target.h)) * ScaleX;
+								delta.X = (record.X - ScaleXValue(target.X)) * ScaleX;
 							}
 							else
 							{
-								delta.h = (record.X - target.h) * ScaleX;
+								delta.X = (record.X - target.X) * ScaleX;
 							}
 							if (yIsLogarithmic)
 							{
-								delta.i = (record.Y - ScaleYValue(target.i)) * ScaleY;
+								delta.Y = (record.Y - ScaleYValue(target.Y)) * ScaleY;
 							}
 							else
 							{
-								delta.i = (record.Y - target.i) * ScaleY;
+								delta.Y = (record.Y - target.Y) * ScaleY;
 							}
 						}
-						current = delta.h * delta.h + delta.i * delta.i;
+						current = delta.X * delta.X + delta.Y * delta.Y;
 						break;
 					case CoordinateFocusEnum.XCoord:
 						if (xIsLogarithmic)
 						{
-							current = Math.Abs(record.X - ScaleXValue(target.h));
+							current = Math.Abs(record.X - ScaleXValue(target.X));
 						}
 						else
 						{
-							current = Math.Abs(record.X - target.h);
+							current = Math.Abs(record.X - target.X);
 						}
 						break;
 					case CoordinateFocusEnum.YCoord:
 						if (yIsLogarithmic)
 						{
-							current = Math.Abs(record.Y - ScaleYValue(target.i));
+							current = Math.Abs(record.Y - ScaleYValue(target.Y));
 						}
 						else
 						{
-							current = Math.Abs(record.Y - target.i);
+							current = Math.Abs(record.Y - target.Y);
 						}
 						break;
 					}
@@ -676,7 +676,7 @@ internal class CoordinateMapper : GroupRenderer
 		ChartDataSeries nearestSeries = SeriesCollection[seriesIndex];
 		// The winning record is mapped back to an index in the series' own point data by matching
 		// X.
-		DataPoint[] points = nearestSeries.PointData.k();
+		DataPoint[] points = nearestSeries.PointData.GetPoints();
 		if (histogramState > 0)
 		{
 			if (nearestSeries.Histogram.DisplayType.Equals(DisplayTypeEnum.FrequencyGraph))
@@ -696,7 +696,7 @@ internal class CoordinateMapper : GroupRenderer
 		bestIndex = 0;
 		while (bestIndex < length)
 		{
-			if (points[bestIndex].h == record.X && ContainsPoint(record.X, record.Y))
+			if (points[bestIndex].X == record.X && ContainsPoint(record.X, record.Y))
 			{
 				pointIndex = bestIndex;
 				break;
@@ -713,34 +713,34 @@ internal class CoordinateMapper : GroupRenderer
 	/// </summary>
 	private bool IsInsideHistogramBar(DataPoint target, ChartDataSeries series, CoordinateFocusEnum focus, DataPoint[] bins, int seriesIndex, ref int pointIndex, ref int distance)
 	{
-		double baseline = YScale.cj;
+		double baseline = YScale.Minimum;
 		if (bins == null)
 		{
 			return false;
 		}
 		if (focus.Equals(CoordinateFocusEnum.YCoord))
 		{
-			if (target.i < baseline)
+			if (target.Y < baseline)
 			{
 				return false;
 			}
 		}
-		else if (target.h < bins[0].h || target.h > bins[bins.Length - 1].h)
+		else if (target.X < bins[0].X || target.X > bins[bins.Length - 1].X)
 		{
 			return false;
 		}
 		bool inside = false;
 		for (int i = 0; i < bins.Length - 1; i++)
 		{
-			if (!ContainsPoint(bins[i].h, bins[i].i))
+			if (!ContainsPoint(bins[i].X, bins[i].Y))
 			{
 				continue;
 			}
 			if (focus.Equals(CoordinateFocusEnum.YCoord))
 			{
-				inside = (target.i >= 0.0 && target.i <= bins[i].i);
+				inside = (target.Y >= 0.0 && target.Y <= bins[i].Y);
 			}
-			else if (target.h > bins[i].h && target.h < bins[i + 1].h)
+			else if (target.X > bins[i].X && target.X < bins[i + 1].X)
 			{
 				if (focus.Equals(CoordinateFocusEnum.XCoord))
 				{
@@ -748,7 +748,7 @@ internal class CoordinateMapper : GroupRenderer
 				}
 				else if (focus.Equals(CoordinateFocusEnum.XandYCoord))
 				{
-					inside = (target.i >= baseline && target.i <= bins[i].i);
+					inside = (target.Y >= baseline && target.Y <= bins[i].Y);
 				}
 			}
 			if (inside)
@@ -768,13 +768,13 @@ internal class CoordinateMapper : GroupRenderer
 		{
 			return false;
 		}
-		double baseline = YScale.cj;
+		double baseline = YScale.Minimum;
 		// Copy of the bins with every Y but the first lowered to the baseline, giving the bottom
 		// outline so distances to the floor of the bars are also measured.
 		DataPoint[] baselinePoints = (DataPoint[])bins.Clone();
 		for (int i = 1; i < baselinePoints.Length; i++)
 		{
-			baselinePoints[i].i = baseline;
+			baselinePoints[i].Y = baseline;
 		}
 		bins = Chart2DPainter.BuildStepPoints(bins, series);
 		int stepIndex = -1;
@@ -798,7 +798,7 @@ internal class CoordinateMapper : GroupRenderer
 				// The step outline has about two vertices per bin; an even segment index maps to
 				// bin index/2, an odd one to the bin on whichever side of the vertex the target
 				// lies.
-				stepIndex = ((stepIndex % 2 == 0) ? (stepIndex / 2) : ((target.h <= bins[stepIndex].h) ? ((stepIndex + 1) / 2) : (stepIndex / 2)));
+				stepIndex = ((stepIndex % 2 == 0) ? (stepIndex / 2) : ((target.X <= bins[stepIndex].X) ? ((stepIndex + 1) / 2) : (stepIndex / 2)));
 			}
 		}
 		else
@@ -846,7 +846,7 @@ internal class CoordinateMapper : GroupRenderer
 		double current = 0.0;
 		int end = SeriesCollection.Count;
 		// In 3D mode the target is recomputed per series with that series' depth offset.
-		DataPoint target = ((ChartGroup.aa && Context.view3D.cv_) ? DataPoint.g : GetDataValue(x, y));
+		DataPoint target = ((ChartGroup.Is3DView && Context.view3D.Has3DDepth) ? DataPoint.Empty : GetDataValue(x, y));
 		int i = 0;
 		if (seriesIndex >= 0 && seriesIndex < end)
 		{
@@ -856,7 +856,7 @@ internal class CoordinateMapper : GroupRenderer
 		for (; i < end; i++)
 		{
 			PointF depthOffset = PointF.Empty;
-			if (ChartGroup.aa && Context.view3D.cv_)
+			if (ChartGroup.Is3DView && Context.view3D.Has3DDepth)
 			{
 				depthOffset = GetDepthOffset(i);
 				target = GetDataValue((int)((float)x - depthOffset.X), (int)((float)y - depthOffset.Y));
@@ -866,7 +866,7 @@ internal class CoordinateMapper : GroupRenderer
 			{
 				continue;
 			}
-			DataPoint[] points = series.PointData.k();
+			DataPoint[] points = series.PointData.GetPoints();
 			if (series.HasIntervalBins)
 			{
 				DisplayTypeEnum displayType = series.Histogram.DisplayType;
@@ -892,7 +892,7 @@ internal class CoordinateMapper : GroupRenderer
 			for (int j = 0; j < length; j++)
 			{
 				DataPoint point = points[j];
-				if (series.IsHole(point.h) || series.IsHole(point.i) || !ContainsPoint(point.h, point.i))
+				if (series.IsHole(point.X) || series.IsHole(point.Y) || !ContainsPoint(point.X, point.Y))
 				{
 					continue;
 				}
@@ -905,60 +905,60 @@ internal class CoordinateMapper : GroupRenderer
 						{
 							// On a log axis the difference of logarithms is taken as the log of
 							// the ratio.
-							delta.h = ScaleXValue(point.i / target.i) * ScaleX;
+							delta.X = ScaleXValue(point.Y / target.Y) * ScaleX;
 						}
 						else
 						{
-							delta.h = (point.i - target.i) * ScaleX;
+							delta.X = (point.Y - target.Y) * ScaleX;
 						}
 						if (yIsLogarithmic)
 						{
-							delta.i = ScaleYValue(point.h / target.h) * ScaleY;
+							delta.Y = ScaleYValue(point.X / target.X) * ScaleY;
 						}
 						else
 						{
-							delta.i = (point.h - target.h) * ScaleY;
+							delta.Y = (point.X - target.X) * ScaleY;
 						}
 					}
 					else
 					{
 						if (xIsLogarithmic)
 						{
-							delta.h = ScaleXValue(point.h / target.h) * ScaleX;
+							delta.X = ScaleXValue(point.X / target.X) * ScaleX;
 						}
 						else
 						{
-							delta.h = (point.h - target.h) * ScaleX;
+							delta.X = (point.X - target.X) * ScaleX;
 						}
 						if (yIsLogarithmic)
 						{
-							delta.i = ScaleYValue(point.i / target.i) * ScaleY;
+							delta.Y = ScaleYValue(point.Y / target.Y) * ScaleY;
 						}
 						else
 						{
-							delta.i = (point.i - target.i) * ScaleY;
+							delta.Y = (point.Y - target.Y) * ScaleY;
 						}
 					}
-					current = delta.h * delta.h + delta.i * delta.i;
+					current = delta.X * delta.X + delta.Y * delta.Y;
 					break;
 				case CoordinateFocusEnum.XCoord:
 					if (xIsLogarithmic)
 					{
-						current = Math.Abs(ScaleXValue(point.h / target.h));
+						current = Math.Abs(ScaleXValue(point.X / target.X));
 					}
 					else
 					{
-						current = Math.Abs(point.h - target.h);
+						current = Math.Abs(point.X - target.X);
 					}
 					break;
 				case CoordinateFocusEnum.YCoord:
 					if (yIsLogarithmic)
 					{
-						current = Math.Abs(ScaleYValue(point.i / target.i));
+						current = Math.Abs(ScaleYValue(point.Y / target.Y));
 					}
 					else
 					{
-						current = Math.Abs(point.i - target.i);
+						current = Math.Abs(point.Y - target.Y);
 					}
 					break;
 				}
@@ -997,10 +997,10 @@ internal class CoordinateMapper : GroupRenderer
 		ChartDataSeries series = SeriesCollection[seriesIndex];
 		if (IsDisplayed(series))
 		{
-			DataPoint[] points = series.PointData.k();
+			DataPoint[] points = series.PointData.GetPoints();
 			if (ChartGroup.ChartType == Chart2DTypeEnum.Step)
 			{
-				points = SeriesRenderer2D.b(points, series);
+				points = SeriesRenderer2D.ExpandStepPoints(points, series);
 			}
 			else if (series.HasIntervalBins)
 			{
@@ -1024,8 +1024,8 @@ internal class CoordinateMapper : GroupRenderer
 		{
 			DataPoint start = points[i];
 			DataPoint end = points[i + 1];
-			bool startIsHole = series.IsHole(start.h) || series.IsHole(start.i);
-			bool endIsHole = series.IsHole(end.h) || series.IsHole(end.i);
+			bool startIsHole = series.IsHole(start.X) || series.IsHole(start.Y);
+			bool endIsHole = series.IsHole(end.X) || series.IsHole(end.Y);
 			// A segment with one hole endpoint collapses to its valid endpoint, so isolated points
 			// are still hit as zero-length segments; two hole ends are skipped.
 			if (startIsHole && !endIsHole)
@@ -1043,60 +1043,60 @@ internal class CoordinateMapper : GroupRenderer
 			// With swapped axes the data Y goes to screen X and data X to screen Y.
 			if (IsSwapped)
 			{
-				double startX = start.h;
-				double endX = end.h;
+				double startX = start.X;
+				double endX = end.X;
 				if (yIsLogarithmic)
 				{
-					start.h = ScaleXValue(start.i) * ScaleX + OffsetX;
-					end.h = ScaleXValue(end.i) * ScaleX + OffsetX;
+					start.X = ScaleXValue(start.Y) * ScaleX + OffsetX;
+					end.X = ScaleXValue(end.Y) * ScaleX + OffsetX;
 				}
 				else
 				{
-					start.h = start.i * ScaleX + OffsetX;
-					end.h = end.i * ScaleX + OffsetX;
+					start.X = start.Y * ScaleX + OffsetX;
+					end.X = end.Y * ScaleX + OffsetX;
 				}
 				if (xIsLogarithmic)
 				{
-					start.i = ScaleYValue(startX) * ScaleY + OffsetY;
-					end.i = ScaleYValue(endX) * ScaleY + OffsetY;
+					start.Y = ScaleYValue(startX) * ScaleY + OffsetY;
+					end.Y = ScaleYValue(endX) * ScaleY + OffsetY;
 				}
 				else
 				{
-					start.i = startX * ScaleY + OffsetY;
-					end.i = endX * ScaleY + OffsetY;
+					start.Y = startX * ScaleY + OffsetY;
+					end.Y = endX * ScaleY + OffsetY;
 				}
 			}
 			else
 			{
 				if (xIsLogarithmic)
 				{
-					start.h = ScaleXValue(start.h) * ScaleX + OffsetX;
-					end.h = ScaleXValue(end.h) * ScaleX + OffsetX;
+					start.X = ScaleXValue(start.X) * ScaleX + OffsetX;
+					end.X = ScaleXValue(end.X) * ScaleX + OffsetX;
 				}
 				else
 				{
-					start.h = start.h * ScaleX + OffsetX;
-					end.h = end.h * ScaleX + OffsetX;
+					start.X = start.X * ScaleX + OffsetX;
+					end.X = end.X * ScaleX + OffsetX;
 				}
 				if (yIsLogarithmic)
 				{
-					start.i = ScaleYValue(start.i) * ScaleY + OffsetY;
-					end.i = ScaleYValue(end.i) * ScaleY + OffsetY;
+					start.Y = ScaleYValue(start.Y) * ScaleY + OffsetY;
+					end.Y = ScaleYValue(end.Y) * ScaleY + OffsetY;
 				}
 				else
 				{
-					start.i = start.i * ScaleY + OffsetY;
-					end.i = end.i * ScaleY + OffsetY;
+					start.Y = start.Y * ScaleY + OffsetY;
+					end.Y = end.Y * ScaleY + OffsetY;
 				}
 			}
 			if (!offsetVal.IsEmpty)
 			{
-				start.h += offsetVal.X;
-				start.i += offsetVal.Y;
-				end.h += offsetVal.X;
-				end.i += offsetVal.Y;
+				start.X += offsetVal.X;
+				start.Y += offsetVal.Y;
+				end.X += offsetVal.X;
+				end.Y += offsetVal.Y;
 			}
-			double segmentDistance = GraphicsMathUtility.DistanceToSegment(start.h, start.i, end.h, end.i, x, y);
+			double segmentDistance = ChartMath.DistanceToSegment(start.X, start.Y, end.X, end.Y, x, y);
 			if (segmentDistance < distance)
 			{
 				distance = segmentDistance;
@@ -1132,55 +1132,55 @@ internal class CoordinateMapper : GroupRenderer
 			{
 				continue;
 			}
-			DataPoint start = DataPoint.g;
-			DataPoint end = DataPoint.g;
+			DataPoint start = DataPoint.Empty;
+			DataPoint end = DataPoint.Empty;
 			if (IsSwapped)
 			{
 				if (xIsLogarithmic)
 				{
-					start.h = record.Y * ScaleX + OffsetX;
-					end.h = next.Y * ScaleX + OffsetX;
+					start.X = record.Y * ScaleX + OffsetX;
+					end.X = next.Y * ScaleX + OffsetX;
 				}
 				else
 				{
-					start.h = record.Y * ScaleX + OffsetX;
-					end.h = next.Y * ScaleX + OffsetX;
+					start.X = record.Y * ScaleX + OffsetX;
+					end.X = next.Y * ScaleX + OffsetX;
 				}
 				if (yIsLogarithmic)
 				{
-					start.i = record.X * ScaleY + OffsetY;
-					end.i = next.X * ScaleY + OffsetY;
+					start.Y = record.X * ScaleY + OffsetY;
+					end.Y = next.X * ScaleY + OffsetY;
 				}
 				else
 				{
-					start.i = record.X * ScaleY + OffsetY;
-					end.i = next.X * ScaleY + OffsetY;
+					start.Y = record.X * ScaleY + OffsetY;
+					end.Y = next.X * ScaleY + OffsetY;
 				}
 			}
 			else
 			{
 				if (xIsLogarithmic)
 				{
-					start.h = record.X * ScaleX + OffsetX;
-					end.h = next.X * ScaleX + OffsetX;
+					start.X = record.X * ScaleX + OffsetX;
+					end.X = next.X * ScaleX + OffsetX;
 				}
 				else
 				{
-					start.h = record.X * ScaleX + OffsetX;
-					end.h = next.X * ScaleX + OffsetX;
+					start.X = record.X * ScaleX + OffsetX;
+					end.X = next.X * ScaleX + OffsetX;
 				}
 				if (yIsLogarithmic)
 				{
-					start.i = record.Y * ScaleY + OffsetY;
-					end.i = next.Y * ScaleY + OffsetY;
+					start.Y = record.Y * ScaleY + OffsetY;
+					end.Y = next.Y * ScaleY + OffsetY;
 				}
 				else
 				{
-					start.i = record.Y * ScaleY + OffsetY;
-					end.i = next.Y * ScaleY + OffsetY;
+					start.Y = record.Y * ScaleY + OffsetY;
+					end.Y = next.Y * ScaleY + OffsetY;
 				}
 			}
-			current = GraphicsMathUtility.DistanceToSegment(start.h, start.i, end.h, end.i, x, y);
+			current = ChartMath.DistanceToSegment(start.X, start.Y, end.X, end.Y, x, y);
 			if (current < best)
 			{
 				seriesIndex = record.SeriesIndex;
@@ -1236,13 +1236,13 @@ internal class CoordinateMapper : GroupRenderer
 	/// </summary>
 	protected DataPoint ApplyDepthOffset(DataPoint point)
 	{
-		if (ChartGroup.aa)
+		if (ChartGroup.Is3DView)
 		{
-			int depthIndex = Context.view3D.s - Context.GetDrawOrderIndex(ChartGroup) - 1;
-			float shiftX = Context.view3D.cz_ * (float)depthIndex;
-			float shiftY = Context.view3D.r * (float)depthIndex;
-			point.h += shiftX;
-			point.i -= shiftY;
+			int depthIndex = Context.view3D.GroupCount - Context.GetDrawOrderIndex(ChartGroup) - 1;
+			float shiftX = Context.view3D.StepX * (float)depthIndex;
+			float shiftY = Context.view3D.StepY * (float)depthIndex;
+			point.X += shiftX;
+			point.Y -= shiftY;
 		}
 		return point;
 	}
@@ -1260,7 +1260,7 @@ internal class CoordinateMapper : GroupRenderer
 	{
 		if (pointList != null)
 		{
-			return pointList[index].a();
+			return pointList[index].GetAnchorPoint();
 		}
 		return Point.Empty;
 	}
@@ -1269,7 +1269,7 @@ internal class CoordinateMapper : GroupRenderer
 	{
 		if (pointList != null && index >= 0 && index < pointList.Count)
 		{
-			return pointList[index].e();
+			return pointList[index].GetOutlinePoints();
 		}
 		return null;
 	}

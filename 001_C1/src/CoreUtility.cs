@@ -480,19 +480,19 @@ struct LayoutRect
 	/// <summary>
 	/// Gets the x-coordinate of the left edge of this LayoutRect
 	/// </summary>
-	public double MinX { get { return _x; } }
+	public double MinX { get { return _x; } set { _width += _x - value; _x = value; } }
 	/// <summary>
 	/// Gets the y-coordinate of the top edge of this LayoutRect
 	/// </summary>
-	public double MinY { get { return _y; } }
+	public double MinY { get { return _y; } set { _height += _y - value; _y = value; } }
 	/// <summary>
 	/// Gets the x-coordinate of the right edge of this LayoutRect
 	/// </summary>
-	public double MaxX { get { return _x + _width; } }
+	public double MaxX { get { return _x + _width; } set { _width = value - _x; } }
 	/// <summary>
 	/// Gets the y-coordinate of the bottom edge of this LayoutRect
 	/// </summary>
-	public double MaxY { get { return _y + _height; } }
+	public double MaxY { get { return _y + _height; } set { _height = value - _y; } }
 	/// <summary>
 	/// True if LayoutRect is empty
 	/// </summary>

@@ -18,7 +18,7 @@ class CurvePainter : ColoredPath
 		// Bounds grow by half the stroke width on every side, because widening extends the path by
 		// that much beyond the points.
 		rect.Inflate(0.5F * diameter, 0.5F * diameter);
-		Bounds = rect;
+		bound = rect;
 	}
 
 	public CurvePainter(Color color, GraphicsPath path, float diameter, System.Drawing.Region region)
@@ -27,8 +27,8 @@ class CurvePainter : ColoredPath
 		CurvePainter.BorderRender(path, diameter);
 		// This overload widens the given path in place and keeps it as the outline rather than as
 		// the fill path.
-		OutlinePath = path;
-		ClipRegion = region;
+		gpath = path;
+		clippath = region;
 	}
 
 	static GraphicsPath Path(PointF[] points, float diameter, FitTypeEnum fitType)

@@ -137,10 +137,10 @@ internal class LineEditorForm : EditorFormBase
 		Size = new Size(Size.Width, Size.Height - FontHeight );
 		if (control != null)
 		{
-			ChartImageState.SetParentControl(control, this);
+			DataFieldLister.PositionFormBelow(control, this);
 		}
 
-		ShowCustomTitleBar();
+		((CustomTitleBarForm)this).ShowCustomTitleBar();
 		LocalizationManager.ApplyLocalization(this, components);            
 	}
 
@@ -180,7 +180,7 @@ internal class LineEditorForm : EditorFormBase
 		this.btnLinePattern.TabIndex = 5;
 		this.btnLinePattern.Text = "Pattern";
 		this.btnLinePattern.TextAlign = System.Drawing.ContentAlignment.MiddleLeft;
-		this.btnLinePattern.Value = null;
+		this.btnLinePattern.SelectedValue = null;
 		this.btnLinePattern.Click += new System.EventHandler(this.btnLineColor_Click);
 		// 
 		// btnLineColor
@@ -202,7 +202,7 @@ internal class LineEditorForm : EditorFormBase
 		this.btnLineWidth.TabIndex = 4;
 		this.btnLineWidth.Text = "Width";
 		this.btnLineWidth.TextAlign = System.Drawing.ContentAlignment.MiddleLeft;
-		this.btnLineWidth.Value = null;
+		this.btnLineWidth.SelectedValue = null;
 		this.btnLineWidth.Click += new System.EventHandler(this.btnLineColor_Click);
 		// 
 		// button1
@@ -313,11 +313,11 @@ internal class LineEditorForm : EditorFormBase
 		{
 			// Unboxing throws when Value is null, and the designer code sets it to null, so
 			// LineWidth must be assigned before it is read.
-			return (int)btnLineWidth.Value;
+			return (int)btnLineWidth.SelectedValue;
 		}
 		set
 		{
-			btnLineWidth.Value = value;
+			btnLineWidth.SelectedValue = value;
 		}
 	}
 
@@ -325,15 +325,15 @@ internal class LineEditorForm : EditorFormBase
 	{
 		get
 		{
-			if (btnLinePattern.Value != null)
+			if (btnLinePattern.SelectedValue != null)
 			{
-				return (LinePatternEnum)btnLinePattern.Value;
+				return (LinePatternEnum)btnLinePattern.SelectedValue;
 			}
 			return LinePatternEnum.None;
 		}
 		set
 		{
-			btnLinePattern.Value = value;
+			btnLinePattern.SelectedValue = value;
 		}
 	}
 }
@@ -487,9 +487,9 @@ internal class SymbolEditorForm : EditorFormBase
 		Size = new Size(Size.Width, Size.Height - FontHeight );
 		if (control != null)
 		{
-			ChartImageState.SetParentControl(control, this);
+			DataFieldLister.PositionFormBelow(control, this);
 		}
-		ShowCustomTitleBar();
+		((CustomTitleBarForm)this).ShowCustomTitleBar();
 		LocalizationManager.ApplyLocalization(this, components);            
 	}
 
@@ -595,7 +595,7 @@ internal class SymbolEditorForm : EditorFormBase
 		this.btnSymbol.TabIndex = 10;
 		this.btnSymbol.Text = "Shape";
 		this.btnSymbol.TextAlign = System.Drawing.ContentAlignment.MiddleLeft;
-		this.btnSymbol.Value = null;
+		this.btnSymbol.SelectedValue = null;
 		this.btnSymbol.Click += new System.EventHandler(this.profileColor_Click);
 		//
 		// lblOutlineWidth
@@ -785,15 +785,15 @@ internal class SymbolEditorForm : EditorFormBase
 	{
 		get
 		{
-			if (btnSymbol.Value != null)
+			if (btnSymbol.SelectedValue != null)
 			{
-				return (SymbolShapeEnum)btnSymbol.Value;
+				return (SymbolShapeEnum)btnSymbol.SelectedValue;
 			}
 			return SymbolShapeEnum.None;
 		}
 		set
 		{
-			btnSymbol.Value = value;
+			btnSymbol.SelectedValue = value;
 		}
 	}
 }

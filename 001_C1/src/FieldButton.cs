@@ -1,3 +1,4 @@
+using System;
 using System.Windows.Forms;
 
 /// <summary>
@@ -14,7 +15,7 @@ internal class FieldButton : FieldSelectorBase
 	/// </summary>
 	protected override void OnPaint(PaintEventArgs e)
 	{
-		this.Text = _button.Text;
+		this.Text = Convert.ToString(SelectedValue);
 		base.OnPaint(e);
 	}
 
@@ -26,7 +27,7 @@ internal class FieldButton : FieldSelectorBase
 		// Returns the inner button's text, which may be the "none" entry rather than a field name.
 		get
 		{
-			return _button.Text;
+			return Convert.ToString(SelectedValue);
 		}
 	}
 }

@@ -107,7 +107,7 @@ internal class FieldSelectorBase : FillSwatchBase
 		DropDownForm.ResumeLayout();
 
 		if (owner != null)
-			GraphicsMathUtility.PositionFormBelowControl(owner, DropDownForm);
+			ChartMath.PositionFormBelowControl(owner, DropDownForm);
 
 		DropDownForm.Show();
 		DropDownForm.Width = Width;

@@ -98,7 +98,7 @@ internal class FillPickerForm : EditorFormBase
 					{
 						Bitmap bmp = new Bitmap(images.ImageSize.Width, images.ImageSize.Height);
 						Rectangle rc = new Rectangle(Point.Empty, bmp.Size);
-						Brush brush = GraphicsMathUtility.CreateGradientBrush(FirstColor, SecondColor, rc, (C1.Util.Styles.GradientStyleEnum)style);
+						Brush brush = ChartMath.CreateGradientBrush(FirstColor, SecondColor, rc, (C1.Util.Styles.GradientStyleEnum)style);
 						// If no gradient brush is returned, the preview falls back to a solid
 						// first color.
 						if (brush == null) brush = new SolidBrush(FirstColor);
@@ -158,10 +158,10 @@ internal class FillPickerForm : EditorFormBase
 		if (owner != null)
 		{
 			// The dialog opens just under the control that launched it.
-			GraphicsMathUtility.PositionFormBelowControl(owner, this);
+			ChartMath.PositionFormBelowControl(owner, this);
 			_owner= owner;
 		}
-		ShowCustomTitleBar();
+		((CustomTitleBarForm)this).ShowCustomTitleBar();
 		LocalizationManager.ApplyLocalization(this, this.components);
 		btnSwap.FlatStyle = FlatStyle.System;
 	}
@@ -303,7 +303,7 @@ internal class FillPickerForm : EditorFormBase
 	/// </summary>
 	public System.Windows.Forms.DialogResult ShowPicker()
 	{
-		base.Final();
+		base.ShowPopup();
 		if (simpleRadio.Checked)
 		{
 			_hatchStyle = HatchStyleEnum.None;

@@ -2,7 +2,6 @@ using System;
 using System.ComponentModel;
 using System.ComponentModel.Design;
 using System.Windows.Forms;
-using C1.Util.Design;
 using System.Drawing;
 using System.Drawing.Drawing2D;
 using C1.Win.C1Chart;
@@ -119,7 +118,7 @@ internal class FillSwatch : FillSwatchBase
 			Brush brush = null;
 			if(_gradientStyle != GradientStyleEnum.None)
 			{
-				brush = GraphicsMathUtility.CreateGradientBrush(_color1, _color2, rc, (C1.Util.Styles.GradientStyleEnum)_gradientStyle);
+				brush = ChartMath.CreateGradientBrush(_color1, _color2, rc, (C1.Util.Styles.GradientStyleEnum)_gradientStyle);
 			}
 			else if(_hatchStyle != HatchStyleEnum.None)
 			{

@@ -32,43 +32,43 @@ internal class GanttChartRenderer : ChartRendererBase
 	{
 		// The hit-test object is cleared first, so nothing stale is hit-tested when the plot area
 		// is hidden.
-		ChartCore.ActiveHitTest = null;
+		ChartCore.Mapper = null;
 		if (ChartPlotArea.Visible)
 		{
 			ChartData cd = ChartCore.ChartData;
 
 			ChartAxis xa = ChartLayout.AxisX;
 			ChartAxis ya;
-			if (ChartCore.DrawingOrder == DrawingOrderEnum.FrontToBack)
+			if (ChartCore.DrawingOrder == 0)
 				ya = ChartLayout.AxisY;
 			else
 				ya = ChartLayout.AxisY2;
 			ShapeBarGroup hi = new ShapeBarGroup(ChartPlotArea, ChartCore);
 			hi.ShapeLayout = new HitTestRegistry();
-			ChartCore.ActiveHitTest = hi;
+			ChartCore.Mapper = hi;
 
 			int seriesCount = cd.SeriesList.Count;
 			double xScale = xa.PixelsPerUnit;
 			double yScale = ya.PixelsPerUnit;
 			double xOffset = xa.PixelOffset;
 			double yOffset = ya.PixelOffset;
-			hi.SetScaling(_inverted, xScale, yScale, xOffset, yOffset);
+			hi.SetScaling(IsInverted, xScale, yScale, xOffset, yOffset);
 
-			cd.FunctionsList.Draw(g, false);
+			cd.FunctionsList.DrawFiltered(g, false);
 
 			if (seriesCount > 0)
 			{
-				bool cX = ChartCore.Gantt.AxisLabelsSource == AxisLabelsSourceEnum.XValues;
+				bool cX = ChartCore.Gantt.AxisLabelsSource == GanttAxisLabelEnum.XValues;
 
 				// Model Cartesian to Screen transformation
-				CoordinateMapper2 mdCS = this.initModelToScreenTransformation(xScale, yScale, xOffset, yOffset);
+				CoordinateMapper2 mdCS = this.CreateCoordinateMapper(xScale, yScale, xOffset, yOffset);
 
-				Pen pn = new Pen(_borderColor);
+				Pen pn = new Pen(OutlineColor);
 				Brush brush = null;
 				double BW = this.BarWidth;
 				// Depth is used only when the 3D view has depth and 3D is enabled. In that case,
 				// extruded shapes are collected for hit-testing.
-				bool Depth = ChartPlotArea.view3D.HasDepth && ChartCore.Use3D;
+				bool Depth = ChartPlotArea.view3D.Has3DDepth && ChartCore.Use3D;
 				bool f1 = xa.LogScale;
 				bool f2 = ya.LogScale;
 
@@ -80,18 +80,18 @@ internal class GanttChartRenderer : ChartRendererBase
 						hi.pointList = new PolygonShapeList();
 					else
 						hi.pointList.Clear();
-					reverse = ChartPlotArea.view3D.ReverseSeries;
-					order = ChartPlotArea.view3D.CalculateDrawingOrder(ya);
+					reverse = ChartPlotArea.view3D.ShowsBackFace;
+					order = ChartPlotArea.view3D.IsAxisVisible(ya);
 				}
 				ChartDataSeries cds = null;
 				ArrayList us = new ArrayList();
 				IComparer srt = new RangeComparer(order);
 				int maxI = cd.SeriesList.Count;
 				int n = 0;
-				int np = cd.SeriesList.MaxPointCount;
+				int np = cd.GetMaxPointCount();
 				// When anti-aliasing is off, shapes are batched into gp and drawn once after the
 				// loop, instead of being drawn immediately.
-				ClipBatch gp = NoAntiAliasing ? new ClipBatch() : null;
+				ClipBatch gp = UseClipBatch ? new ClipBatch() : null;
 
 				for (int i = 0; i < maxI; i++)
 				{
@@ -155,14 +155,14 @@ internal class GanttChartRenderer : ChartRendererBase
 
 								// The ends are clamped to the axis range, so bars that run past
 								// the axes are drawn cut off, not left out.
-								ss[0].X = GraphicsMathUtility.ClampDouble(ss[0].X, xa.Minimum, xa.Maximum);
-								ss[0].Y = GraphicsMathUtility.ClampDouble(ss[0].Y, ya.Minimum, ya.Maximum);
-								ss[1].X = GraphicsMathUtility.ClampDouble(ss[1].X, xa.Minimum, xa.Maximum);
-								ss[1].Y = GraphicsMathUtility.ClampDouble(ss[1].Y, ya.Minimum, ya.Maximum);
+								ss[0].X = ChartMath.ClampDouble(ss[0].X, xa.Minimum, xa.Maximum);
+								ss[0].Y = ChartMath.ClampDouble(ss[0].Y, ya.Minimum, ya.Maximum);
+								ss[1].X = ChartMath.ClampDouble(ss[1].X, xa.Minimum, xa.Maximum);
+								ss[1].Y = ChartMath.ClampDouble(ss[1].Y, ya.Minimum, ya.Maximum);
 								if (f1 | f2)
-									ss = holeFilterRectangle(ss, cd.Hole, xa, ya);
+									ss = ApplyLogScale(ss, cd.Hole, xa, ya);
 								// Convert points from model to screen coordinates
-								ss = mdCS.Transform(ss);
+								ss = mdCS.TransformToDoublePoints(ss);
 
 								// Normalize rectangle
 								double tmp = 0;
@@ -213,7 +213,7 @@ internal class GanttChartRenderer : ChartRendererBase
 									brush = fill.GetFillBrush(a_rectf);
 								}
 
-								if (!useHatchPattern)
+								if (!HasOutlineColor)
 								{
 									// With no hatching, the outline pen is rebuilt from the fill
 									// brush for each bar, and the previous pen is disposed.
@@ -223,7 +223,7 @@ internal class GanttChartRenderer : ChartRendererBase
 									pn = new Pen(brush);
 								}
 								else
-									setFillHatch(ref pn, fill);
+									CreatePen(ref pn, fill);
 								#endregion
 
 								if (Depth && a_rectf.Width > 0 && a_rectf.Height > 0)
@@ -231,7 +231,7 @@ internal class GanttChartRenderer : ChartRendererBase
 									PolygonShape[] ar;
 									if (gp != null)
 									{
-										ar = ChartPlotArea.view3D.GetExtrudedShapes(g, null, null, a_rectf, true, 1f);
+										ar = ChartPlotArea.view3D.BuildFaces(g, null, null, a_rectf, true, 1f);
 										for (int ib = 0; ib < ar.Length; ib++)
 										{
 											GraphicsPath gg = new GraphicsPath();
@@ -246,9 +246,9 @@ internal class GanttChartRenderer : ChartRendererBase
 										// Each group is shifted one 3D step. The later a group is
 										// drawn, the smaller its k, so it sits closer to the
 										// front.
-										int k = ChartPlotArea.view3D.MaxIndex - m_nIndex - 1;
+										int k = ChartPlotArea.view3D.GroupCount - m_nIndex - 1;
 										a_rectf.Offset(k * ChartPlotArea.view3D.OffsetX, k * ChartPlotArea.view3D.OffsetY);
-										ar = ChartPlotArea.view3D.GetExtrudedShapes(g, pn, sb, a_rectf, true, 1f);
+										ar = ChartPlotArea.view3D.BuildFaces(g, pn, sb, a_rectf, true, 1f);
 										sb.Dispose();
 									}
 									// The anchors store the series and point index, so a hit on a
@@ -299,7 +299,7 @@ internal class GanttChartRenderer : ChartRendererBase
 										{
 											DataPoint pt = new DataPoint(jj, dd.Values[1]);
 											if (f1 | f2)
-												pt = holeFilterPoint(pt, cd.Hole, xa, ya);
+												pt = ApplyLogScale(pt, cd.Hole, xa, ya);
 											PointF pts = mdCS.TransformToPointF(pt);
 											if (gp != null)
 											{
@@ -318,7 +318,7 @@ internal class GanttChartRenderer : ChartRendererBase
 										{
 											DataPoint pt = new DataPoint(jj, dd.Values[2]);
 											if (f1 | f2)
-												pt = holeFilterPoint(pt, cd.Hole, xa, ya);
+												pt = ApplyLogScale(pt, cd.Hole, xa, ya);
 											PointF pts = mdCS.TransformToPointF(pt);
 											if (gp != null)
 											{
@@ -350,23 +350,23 @@ internal class GanttChartRenderer : ChartRendererBase
 					hi.pointList.Reverse();
 
 				pn.Dispose();
-				mdCS.Release();
+				mdCS.Reset();
 
 				if (gp != null)
 				{
 					if (Depth)
-						ChartOverlay.DrawExtruded(g, gp, ChartOverlay.TextPass, PaintOptions.Grouped);
+						ChartOverlay.DrawItems(g, gp, ChartOverlay.Bounds, PaintOptions.Grouped);
 					else
-						ChartOverlay.DrawAliased(g, gp);
+						ChartOverlay.Draw(g, gp);
 					gp.Dispose();
 				}
 			}
 			else
 			{
-				hi.SetScaling(_inverted, xa.PixelsPerUnit, ya.PixelsPerUnit, xa.PixelOffset, ya.PixelOffset);
+				hi.SetScaling(IsInverted, xa.PixelsPerUnit, ya.PixelsPerUnit, xa.PixelOffset, ya.PixelOffset);
 			}
 
-			cd.FunctionsList.Draw(g, true);
+			cd.FunctionsList.DrawFiltered(g, true);
 		}
 	}
 

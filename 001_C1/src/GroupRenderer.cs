@@ -9,7 +9,7 @@ using C1.Win.C1Chart;
 #pragma warning disable 649
 #pragma warning disable 169
 
-internal abstract class GroupRenderer : ChartGroup2
+internal abstract class GroupRenderer
 {
 	#region class PointList
 	public class PointList : ArrayList
@@ -47,7 +47,7 @@ internal abstract class GroupRenderer : ChartGroup2
 		}
 		public PointRecord(int seriesIndex,DataPoint point)
 		{
-			this.Set(seriesIndex,point.h,point.i);
+			this.Set(seriesIndex,point.X,point.Y);
 		}
 	}
 	#endregion
@@ -100,16 +100,16 @@ internal abstract class GroupRenderer : ChartGroup2
 	{
 		Context = panel;
 		ChartGroup = group;
-		XScale = panel.Layout.x;
+		XScale = panel.Layout.AxisX;
 		// Group1 is plotted against panel.Layout.z and every other group against panel.Layout.y,
 		// so the two groups can use separate vertical axes.
-		if (ChartGroup.Equals(ChartGroup.u.ChartGroups.Group1))
+		if (ChartGroup.Equals(ChartGroup.Chart.ChartGroups.Group1))
 		{
-			YScale = panel.Layout.z;
+			YScale = panel.Layout.AxisY2;
 		}
 		else
 		{
-			YScale = panel.Layout.y;
+			YScale = panel.Layout.AxisY;
 		}
 	}
 
@@ -138,19 +138,19 @@ internal abstract class GroupRenderer : ChartGroup2
 
 	internal bool ContainsPoint(Point point)
 	{
-		return DataPoint.a(point);
+		return DataPoint.IsValidPoint(point);
 	}
 
 	internal bool IsValidPoint(DataPoint point)
 	{
-		return DataPoint.c(point);
+		return DataPoint.IsValidDoublePoint(point);
 	}
 
 	internal Point OriginPoint
 	{
 		get
 		{
-			return DataPoint.f;
+			return DataPoint.EmptyPoint;
 		}
 	}
 
@@ -158,28 +158,28 @@ internal abstract class GroupRenderer : ChartGroup2
 	{
 		get
 		{
-			return DataPoint.d;
+			return DataPoint.Empty;
 		}
 	}
 
 	internal int SnapIndex(int a,int b)
 	{
-		return GraphicsMathUtility.IntegerDivide(a,b);
+		return ChartMath.IntegerDivide(a,b);
 	}
 
 	internal int SnapSingle(float value)
 	{
-		return GraphicsMathUtility.TruncateFloat(value);
+		return ChartMath.FloatToInt(value);
 	}
 
 	internal int SnapDouble(double value)
 	{
-		return GraphicsMathUtility.TruncateDouble(value);
+		return ChartMath.DoubleToInt(value);
 	}
 
 	internal int SnapInt(int value)
 	{
-		return GraphicsMathUtility.HalveInt(value);
+		return ChartMath.HalveInt(value);
 	}
 
 	internal PointF ToPointF(Point point)
@@ -234,8 +234,8 @@ internal abstract class GroupRenderer : ChartGroup2
 					// For bin n the value is the count of bin n placed at the midpoint of its
 					// bounds; bounds must hold one more entry than counts, e.g. bounds 0,10,20 and
 					// counts 4,7 give index 1 as (15, 7).
-					value.i = counts[index];
-					value.h = (bounds[index] + bounds[index + 1]) * 0.5;
+					value.Y = counts[index];
+					value.X = (bounds[index] + bounds[index + 1]) * 0.5;
 				}
 			}
 			else
@@ -246,7 +246,7 @@ internal abstract class GroupRenderer : ChartGroup2
 					value = new DataPoint(values[0], values[1]);
 					// A hole in either coordinate discards the whole point, so callers see the
 					// same empty value as for an out-of-range index.
-					if (dataSeries.IsHole(value.h) || dataSeries.IsHole(value.i))
+					if (dataSeries.IsHole(value.X) || dataSeries.IsHole(value.Y))
 					{
 						value = EmptyValue;
 					}
@@ -318,10 +318,10 @@ internal abstract class GroupRenderer : ChartGroup2
 		DataPoint direction = new DataPoint(x2 - x1,y2 - y1);
 		// Equal endpoints give a length of zero, and the division below then yields NaN components
 		// rather than an exception.
-		double length = Math.Sqrt(direction.h * direction.h + direction.i * direction.i);
+		double length = Math.Sqrt(direction.X * direction.X + direction.Y * direction.Y);
 
-		direction.h = direction.h / length;
-		direction.i = direction.i / length;
+		direction.X = direction.X / length;
+		direction.Y = direction.Y / length;
 
 		return direction;
 	}
@@ -331,7 +331,7 @@ internal abstract class GroupRenderer : ChartGroup2
 	}
 	public double ComputeSegment(double a, double b, double c, double d, double e, double f)
 	{
-		return GraphicsMathUtility.DistanceToSegment(a, b, c, d, e, f);
+		return ChartMath.DistanceToSegment(a, b, c, d, e, f);
 	}
 
 	public virtual int GetCount()

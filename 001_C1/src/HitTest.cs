@@ -121,7 +121,7 @@ internal class PathShape : PolygonShape
         if (Points == null)
             return double.MaxValue;
 
-        if (GraphicsMathUtility.IsPointInPolygon(Points.Length, Points, X, Y))
+        if (ChartMath.IsPointInPolygon(Points.Length, Points, X, Y))
             return 0.0;
 
         double num = double.MaxValue;
@@ -134,7 +134,7 @@ internal class PathShape : PolygonShape
             // closed.
             PointF pf2 = (i == 0 ? Points[length - 1] : Points[i - 1]);
 
-            double num2 = GraphicsMathUtility.DistanceToSegment(pf2.X, pf2.Y, pf1.X, pf1.Y, X, Y);
+            double num2 = ChartMath.DistanceToSegment(pf2.X, pf2.Y, pf1.X, pf1.Y, X, Y);
 
             if (num2 < num)
                 num = num2;
@@ -223,9 +223,9 @@ internal class ArcSurface : HitShape
         // On the outer side, a point left of the end edge or right of the start edge is measured
         // against that straight vertical edge of the band.
         if (X < ptEnd.X && !IsInnerSide)
-            dis = GraphicsMathUtility.DistanceToSegment(ptEnd.X, ptEnd.Y, ptEnd.X, ptEnd.Y + _depth, X, Y);
+            dis = ChartMath.DistanceToSegment(ptEnd.X, ptEnd.Y, ptEnd.X, ptEnd.Y + _depth, X, Y);
         else if (X > ptStart.X && !IsInnerSide)
-            dis = GraphicsMathUtility.DistanceToSegment(ptStart.X, ptStart.Y, ptStart.X, ptStart.Y + _depth, X, Y);
+            dis = ChartMath.DistanceToSegment(ptStart.X, ptStart.Y, ptStart.X, ptStart.Y + _depth, X, Y);
         else
         {
             float ax = Bounds.Width * 0.5f;
@@ -300,10 +300,10 @@ internal class ArcSurface : HitShape
                 // be closer, so they are checked too.
                 if (dis > 0.0)
                 {
-                    double dtemp = GraphicsMathUtility.DistanceToSegment(ptEnd.X, ptEnd.Y, ptEnd.X, ptEnd.Y + _depth, X, Y);
+                    double dtemp = ChartMath.DistanceToSegment(ptEnd.X, ptEnd.Y, ptEnd.X, ptEnd.Y + _depth, X, Y);
                     if (dtemp < dis)
                         dis = dtemp;
-                    dtemp = GraphicsMathUtility.DistanceToSegment(ptStart.X, ptStart.Y, ptStart.X, ptStart.Y + _depth, X, Y);
+                    dtemp = ChartMath.DistanceToSegment(ptStart.X, ptStart.Y, ptStart.X, ptStart.Y + _depth, X, Y);
                     if (dtemp < dis)
                         dis = dtemp;
                 }
@@ -331,15 +331,15 @@ internal class ArcSurface : HitShape
     {
         // The centre, the radii and the angles are cut to whole numbers before the arc points are
         // made.
-        int rcx = GraphicsMathUtility.TruncateFloat(Bounds.X + Bounds.Width * 0.5f);
-        int rcy = GraphicsMathUtility.TruncateFloat(Bounds.Y + Bounds.Height * 0.5f);
+        int rcx = ChartMath.FloatToInt(Bounds.X + Bounds.Width * 0.5f);
+        int rcy = ChartMath.FloatToInt(Bounds.Y + Bounds.Height * 0.5f);
 
-        int rayX = GraphicsMathUtility.TruncateFloat(Bounds.Width * 0.5f);
-        int rayY = GraphicsMathUtility.TruncateFloat(Bounds.Height * 0.5f);
+        int rayX = ChartMath.FloatToInt(Bounds.Width * 0.5f);
+        int rayY = ChartMath.FloatToInt(Bounds.Height * 0.5f);
 
-        int startAngle = GraphicsMathUtility.TruncateFloat(_startAngle);
-        int endAngle = GraphicsMathUtility.TruncateFloat(_startAngle + _sweepAngle);
-        Point[] ptTest = GraphicsMathUtility.CreateEllipseArcPoints(new Point(rcx, rcy), startAngle, endAngle, rayX, rayY);
+        int startAngle = ChartMath.FloatToInt(_startAngle);
+        int endAngle = ChartMath.FloatToInt(_startAngle + _sweepAngle);
+        Point[] ptTest = ChartMath.GetEllipseArcPoints(new Point(rcx, rcy), startAngle, endAngle, rayX, rayY);
 
         // The result has 2n-2 slots. The first arc point is skipped; points 1..n-1 fill the front
         // half in order, and the same points moved down by the depth fill the back half in
@@ -586,11 +586,11 @@ internal class PieSlice
         {
             // doesn't pass a control angle, we check the middle of the pie
             double half = this.StartAngle + this.SweepAngle / 2;
-            midSine = (float)Math.Sin(half * GraphicsMathUtility.DegreesToRadians);
+            midSine = (float)Math.Sin(half * ChartMath.DegreesToRadians);
         }
 
-        startSine = (float)Math.Sin(this.StartAngle * GraphicsMathUtility.DegreesToRadians);
-        endSine = (float)Math.Sin(endAngle * GraphicsMathUtility.DegreesToRadians);
+        startSine = (float)Math.Sin(this.StartAngle * ChartMath.DegreesToRadians);
+        endSine = (float)Math.Sin(endAngle * ChartMath.DegreesToRadians);
     }
 
     // Get the point on an ellipse boundary given the elllipse RECTANGLE and arbitrary 
@@ -601,7 +601,7 @@ internal class PieSlice
         float rayX = (float)r.Width / 2;
         float rayY = (float)r.Height / 2;
 
-        float A = (float)(angle * GraphicsMathUtility.DegreesToRadians);
+        float A = (float)(angle * ChartMath.DegreesToRadians);
         double B = Math.Atan(rayX / rayY * Math.Tan(A));
 
         if (A > Math.PI / 2 && A <= 3 * Math.PI / 2)
@@ -634,8 +634,8 @@ internal class PieSlice
         float rayX = (float)boundingRect.Width * 0.5f;
         float rayY = (float)boundingRect.Height * 0.5f;
 
-        float rs = (float)(startAngle * GraphicsMathUtility.DegreesToRadians);
-        float re = (float)(endAngle * GraphicsMathUtility.DegreesToRadians);
+        float rs = (float)(startAngle * ChartMath.DegreesToRadians);
+        float re = (float)(endAngle * ChartMath.DegreesToRadians);
         float toRad = rayX / rayY;
 
         double v1 = Math.Atan(toRad * Math.Tan(rs));
@@ -728,7 +728,7 @@ internal class PieSlice
             if (b > a)
             {
                 ArcSurface pla = new ArcSurface(CenterX, CenterY, boundingRect1, a, b - a, zOffsetRatio);
-                pla.SortDepth = (float)Math.Sin((a + (b - a) * 0.5f) * GraphicsMathUtility.DegreesToRadians) * Depth * 0.01;
+                pla.SortDepth = (float)Math.Sin((a + (b - a) * 0.5f) * ChartMath.DegreesToRadians) * Depth * 0.01;
                 pla.OutlinePen = this.OutlinePen;
                 pla.FillBrush = this.FillBrush;
                 pla.IsInnerSide = true;
@@ -745,7 +745,7 @@ internal class PieSlice
                 b = (startAngle + sweepAngle - 360);
                 {
                     ArcSurface pla = new ArcSurface(CenterX, CenterY, boundingRect1, a, b - a, zOffsetRatio);
-                    pla.SortDepth = (float)Math.Sin((a + (b - a) * 0.5f) * GraphicsMathUtility.DegreesToRadians) * Depth * 0.01;
+                    pla.SortDepth = (float)Math.Sin((a + (b - a) * 0.5f) * ChartMath.DegreesToRadians) * Depth * 0.01;
                     pla.OutlinePen = this.OutlinePen;
                     pla.FillBrush = this.FillBrush;
                     pla.IsInnerSide = true;
@@ -807,7 +807,7 @@ internal class PieSlice
             {
                 ArcSurface pla = new ArcSurface(CenterX, CenterY, boundingRect, startAngle, 180 - startAngle, zOffsetRatio);
                 if (startAngle > (float)(90))
-                    pla.SortDepth = (float)Math.Sin((startAngle + (180 - startAngle) * 0.5f) * GraphicsMathUtility.DegreesToRadians);
+                    pla.SortDepth = (float)Math.Sin((startAngle + (180 - startAngle) * 0.5f) * ChartMath.DegreesToRadians);
                 else
                     pla.SortDepth = midSine;
                 pla.OutlinePen = this.OutlinePen;
@@ -834,7 +834,7 @@ internal class PieSlice
                 ArcSurface pla = new ArcSurface(CenterX, CenterY, boundingRect, 0, startAngle + sweepAngle - 360, zOffsetRatio);
                 if (startAngle + sweepAngle < 450)
                 {
-                    pla.SortDepth = (float)Math.Sin((startAngle + sweepAngle - 360) * 0.5f * GraphicsMathUtility.DegreesToRadians);
+                    pla.SortDepth = (float)Math.Sin((startAngle + sweepAngle - 360) * 0.5f * ChartMath.DegreesToRadians);
                 }
                 else
                     pla.SortDepth = midSine;
@@ -912,7 +912,7 @@ internal class HitShapeList : ArrayList
                 found = true;
 
                 dist = d1;
-                perpendicular = GraphicsMathUtility.TruncateDouble(d1);
+                perpendicular = ChartMath.DoubleToInt(d1);
                 seriesIndex = ht.AnchorX;
                 pointIndex = ht.AnchorY;
 
@@ -996,7 +996,7 @@ internal class PolygonShapeList : ArrayList
                 found = true;
 
                 dist = d1;
-                perpendicular = GraphicsMathUtility.TruncateDouble(d1);
+                perpendicular = ChartMath.DoubleToInt(d1);
                 seriesIndex = ht.AnchorX;
                 pointIndex = ht.AnchorY;
 
@@ -1022,7 +1022,7 @@ internal class InteriorPolygonShape : PolygonShape
     /// </summary>
     public override double DistanceTo(float X, float Y)
     {
-        if (Points != null && GraphicsMathUtility.IsPointInPolygon(Points.Length, Points, X, Y))
+        if (Points != null && ChartMath.IsPointInPolygon(Points.Length, Points, X, Y))
             return 0.0;
 
         return base.DistanceTo(X, Y);

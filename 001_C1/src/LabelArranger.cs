@@ -41,10 +41,10 @@ internal class LabelArranger {
 
     public void ApplySettings(AutoLabelArrangement autoLabelArrangement)
     {
-        relativeLocation = autoLabelArrangement.b;
-        maxIterations = autoLabelArrangement.c;
-        algorithm = autoLabelArrangement.e;
-        boundPenalty = autoLabelArrangement.d;
+        relativeLocation = autoLabelArrangement.ArrangeOptions;
+        maxIterations = autoLabelArrangement.MaxIterations;
+        algorithm = autoLabelArrangement.ArrangeMethod;
+        boundPenalty = autoLabelArrangement.BoundPenalty;
     }
 
     public ArrangeItem[] Labels
@@ -88,7 +88,7 @@ internal class LabelArranger {
     {
         foreach (ArrangeItem label in labels)
         {
-            label.a(g);
+            label.Draw(g);
         }
     }
 
@@ -141,7 +141,7 @@ internal class LabelArranger {
         {
             // With fixedPenalty at 0, fixed labels add nothing and are skipped as either side of
             // an overlap.
-            if (plotlabels[i].m)
+            if (plotlabels[i].Fixed)
             {
                 conflicts += fixedPenalty;
             }
@@ -151,12 +151,12 @@ internal class LabelArranger {
                 {
                     if (i != j)
                     {
-                        if (!(plotlabels[j].m))
+                        if (!(plotlabels[j].Fixed))
                         {
-                            if (plotlabels[j].c(plotlabels[i]))
+                            if (plotlabels[j].Overlaps(plotlabels[i]))
                             {
-                                plotlabels[i].h++;
-                                plotlabels[j].h++;
+                                plotlabels[i].Conflicts++;
+                                plotlabels[j].Conflicts++;
                                 conflicts++;
                             }
                         }
@@ -184,15 +184,15 @@ internal class LabelArranger {
         {
             // Only free labels are checked, but against every other label, fixed or not. The h
             // penalty goes to label j.
-            if (!(plotlabels[i].m))
+            if (!(plotlabels[i].Fixed))
             {
                 for (int j = 0; j < n; j++)
                 {
                     if (i != j)
                     {
-                        if (plotlabels[j].d(plotlabels[i]))
+                        if (plotlabels[j].CoversAnchorOf(plotlabels[i]))
                         {
-                            plotlabels[j].h += pointPenalty;
+                            plotlabels[j].Conflicts += pointPenalty;
                             conflicts++;
                         }
                     }
@@ -220,11 +220,11 @@ internal class LabelArranger {
             int n = plotlabels.Length;
             for (int j = 0; j < n; j++)
             {
-                if (!plotlabels[j].m)
+                if (!plotlabels[j].Fixed)
                 {
-                    if (!boundary.Contains(plotlabels[j].q))
+                    if (!boundary.Contains(plotlabels[j].Bounds))
                     {
-                        plotlabels[j].h++;
+                        plotlabels[j].Conflicts++;
                         conflicts++;
                     }
                 }
@@ -251,13 +251,13 @@ internal class LabelArranger {
             int x = obstacles.Length;
             for (int i = 0; i < n; i++)
             {
-                if (!plotlabels[i].m)
+                if (!plotlabels[i].Fixed)
                 {
                     for (int j = 0; j < x; j++)
                     {
-                        if (plotlabels[i].q.IntersectsWith(obstacles[j]))
+                        if (plotlabels[i].Bounds.IntersectsWith(obstacles[j]))
                         {
-                            plotlabels[i].h++;
+                            plotlabels[i].Conflicts++;
                             conflicts++;
                         }
                     }
@@ -274,20 +274,20 @@ internal class LabelArranger {
     private int UpdateConflicts(ArrangeItem[] plotlabels, int index)
     {
         int conflicts = 0;
-        plotlabels[index].h = 0;
+        plotlabels[index].Conflicts = 0;
         int n = plotlabels.Length;
         for (int i = 0; i < n; i++)
         {
             if (index != i)
             {
-                if (plotlabels[index].d(plotlabels[i]))
+                if (plotlabels[index].CoversAnchorOf(plotlabels[i]))
                 {
-                    plotlabels[index].h += 2;
+                    plotlabels[index].Conflicts += 2;
                 }
-                if (plotlabels[i].c(plotlabels[index]))
+                if (plotlabels[i].Overlaps(plotlabels[index]))
                 {
-                    plotlabels[index].h++;
-                    plotlabels[i].h++;
+                    plotlabels[index].Conflicts++;
+                    plotlabels[i].Conflicts++;
                     conflicts += 2;
                 }
             }
@@ -295,9 +295,9 @@ internal class LabelArranger {
 
         if (!boundary.IsEmpty)
         {
-            if (!boundary.Contains(plotlabels[index].q))
+            if (!boundary.Contains(plotlabels[index].Bounds))
             {
-                plotlabels[index].h++;
+                plotlabels[index].Conflicts++;
                 conflicts++;
             }
         }
@@ -390,25 +390,25 @@ internal class LabelArranger {
         {
             // New items are built so that trial moves do not change the live labels until the step
             // is accepted. h is cleared after this so ComputeEnergy counts from zero.
-            tmp[i] = new ArrangeItem(labels[i].o, labels[i].p, boundPenalty);
-            tmp[i].r = labels[i].r;
-            tmp[i].h = labels[i].h;
-            tmp[i].i = labels[i].i;
-            tmp[i].j = labels[i].j;
-            tmp[i].s = labels[i].s;
+            tmp[i] = new ArrangeItem(labels[i].Anchor, labels[i].Size, boundPenalty);
+            tmp[i].Position = labels[i].Position;
+            tmp[i].Conflicts = labels[i].Conflicts;
+            tmp[i].Tag = labels[i].Tag;
+            tmp[i].name = labels[i].name;
+            tmp[i].hidden = labels[i].hidden;
         }
 
         for (int i = 0; i < n; i++)
         {
-            if (tmp[i].h > 0)
+            if (tmp[i].Conflicts > 0)
             {
-                tmp[i].r = locations[random.Next(locations.Length)];
+                tmp[i].Position = locations[random.Next(locations.Length)];
             }
         }
 
         for (int i = 0; i < n; i++)
         {
-            tmp[i].h = 0;
+            tmp[i].Conflicts = 0;
         }
 
         int newenergy = ComputeEnergy(tmp);
@@ -543,7 +543,7 @@ internal class LabelArranger {
             int bestpos = 0;
             for (int j = 0; j < numLocations; j++)
             {
-                labels[i].r = locations[j];
+                labels[i].Position = locations[j];
                 int conflicts = CountPlacementConflicts(labels, i);
                 if (conflicts < best)
                 {
@@ -553,13 +553,13 @@ internal class LabelArranger {
             }
             if (best == 0)
             {
-                labels[i].r = locations[bestpos];
+                labels[i].Position = locations[bestpos];
             }
             else
             {
                 // A fixed label keeps whatever candidate was tried last, which is the final one in
                 // the list.
-                labels[i].m = true;
+                labels[i].Fixed = true;
             }
         }
     }
@@ -574,13 +574,13 @@ internal class LabelArranger {
         ArrangeItem ll = plotlabels[l];
         for (int i = 0; i < l; i++)
         {
-            if (ll.d(plotlabels[i]))
+            if (ll.CoversAnchorOf(plotlabels[i]))
             {
                 conflicts += pointPenalty;
             }
-            if (!(plotlabels[i].m))
+            if (!(plotlabels[i].Fixed))
             {
-                if (ll.c(plotlabels[i]))
+                if (ll.Overlaps(plotlabels[i]))
                 {
                     conflicts += rectPenalty;
                 }
@@ -589,7 +589,7 @@ internal class LabelArranger {
 
         if (!boundary.IsEmpty)
         {
-            if (!boundary.Contains(ll.q))
+            if (!boundary.Contains(ll.Bounds))
             {
                 conflicts++;
             }
@@ -599,7 +599,7 @@ internal class LabelArranger {
             int x = obstacles.Length;
             for (int i = 0; i < x; i++)
             {
-                if (ll.q.IntersectsWith(obstacles[i]))
+                if (ll.Bounds.IntersectsWith(obstacles[i]))
                 {
                     conflicts++;
                 }
@@ -610,7 +610,7 @@ internal class LabelArranger {
             int p = pointObstacles.Length;
             for (int i = 0; i < p; i++)
             {
-                if (ll.q.Contains(pointObstacles[i]))
+                if (ll.Bounds.Contains(pointObstacles[i]))
                 {
                     conflicts++;
                 }

@@ -26,6 +26,9 @@ internal partial class LabelDragger : System.IDisposable {
 
   [DllImport("gdi32.dll", EntryPoint = "SetGraphicsMode")]
   public static extern int SetGraphicsMode(IntPtr a, int b);
+
+  [DllImport("gdi32.dll", EntryPoint = "SetROP2")]
+  static extern int SetROP2(IntPtr a, int b);
   #endregion
 
   /// <summary>

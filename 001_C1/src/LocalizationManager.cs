@@ -705,6 +705,45 @@ internal partial class LocalizationManager
 		}
 	}
 	/// <summary>
+	/// Translates the texts of a control, of the controls inside it, and of the components of
+	/// its container (menus, dialogs), by the control's table.
+	/// </summary>
+	private static void InitControl(Control control, System.ComponentModel.IContainer container, Hashtable hashControl)
+	{
+		InitControlTree(control, hashControl);
+		if (container != null)
+		{
+			foreach (System.ComponentModel.IComponent component in container.Components)
+			{
+				if (component is ToolStrip && !(component is ContextMenuStrip))
+					InitToolStripItemCollection(((ToolStrip)component).Items, hashControl);
+				else
+					AddToolStrip(component, hashControl);
+			}
+		}
+	}
+
+	private static void InitControlTree(Control control, Hashtable hashControl)
+	{
+		string localStr = ResolveText(control.Text, hashControl);
+		if (localStr != null)
+			control.Text = localStr;
+
+		if (control is ToolStrip)
+			InitToolStripItemCollection(((ToolStrip)control).Items, hashControl);
+		else if (control is ListView)
+			InitColumns(((ListView)control).Columns, hashControl);
+		else if (control is DataGridView)
+			InitDataGridViewColumns((DataGridView)control, hashControl);
+		else if (control is ComboBox)
+			InitList(((ComboBox)control).Items, hashControl);
+		else if (control is ListBox)
+			InitList(((ListBox)control).Items, hashControl);
+
+		foreach (Control child in control.Controls)
+			InitControlTree(child, hashControl);
+	}
+	/// <summary>
 	/// Initializes a list collection object.
 	/// </summary>
 	private static void InitList(IList list, Hashtable hashControl)

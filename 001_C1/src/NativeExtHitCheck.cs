@@ -22,8 +22,8 @@ internal class HiLoGroup : CoordinateMapper
 
             if (!series.IsHole(da[0]) && !series.IsHole(da[1]) && !series.IsHole(da[2]))
             {
-                value.h = da[0];
-                value.i = 0.5 * (da[1] + da[2]);
+                value.X = da[0];
+                value.Y = 0.5 * (da[1] + da[2]);
             }
         }
         return value;
@@ -46,7 +46,7 @@ internal class HiLoGroup : CoordinateMapper
             {
                 int count = da.Length;
 
-                int lineWidth = series.LineStyle.sw;
+                int lineWidth = series.LineStyle.Thickness;
 
                 if (count > 3)
                 {
@@ -110,7 +110,7 @@ internal class HiLoGroup : CoordinateMapper
         }
         else
         {
-            cv = DataPoint.g;
+            cv = DataPoint.Empty;
         }
 
         double minDistance = Double.MaxValue;
@@ -176,21 +176,21 @@ internal class HiLoGroup : CoordinateMapper
                             case CoordinateFocusEnum.XCoord:
                                 // In XCoord and YCoord modes dist is still in data units here. It
                                 // becomes pixels only after the loop, once the winner is known.
-                                dist = Math.Abs(da[0] - cv.h);
+                                dist = Math.Abs(da[0] - cv.X);
                                 break;
                             case CoordinateFocusEnum.YCoord:
                                 // The high and low may come in either order, so both orders are
                                 // tested. A value lying between them is a direct hit with distance
                                 // 0.
-                                if ((da[2] <= cv.i && cv.i <= da[1]) ||
-                                    (da[1] <= cv.i && cv.i <= da[2]))
+                                if ((da[2] <= cv.Y && cv.Y <= da[1]) ||
+                                    (da[1] <= cv.Y && cv.Y <= da[2]))
                                 {
                                     dist = 0;
                                 }
                                 else
                                 {
-                                    double d0 = Math.Abs(da[1] - cv.i);
-                                    dist = Math.Abs(da[2] - cv.i);
+                                    double d0 = Math.Abs(da[1] - cv.Y);
+                                    dist = Math.Abs(da[2] - cv.Y);
                                     if (d0 < dist)
                                     {
                                         dist = d0;
@@ -253,7 +253,7 @@ internal class BarGroup : CoordinateMapper
 
     internal BarGroup(ChartPanel panel, ChartGroup cg) : base(panel, cg) {}
 
-    private bool HTL { get { return this.Context.Layout.y.HitValue; } }
+    private bool HTL { get { return this.Context.Layout.AxisY.Reversed; } }
 
     /// <summary>
     /// Returns the pixel where a bar ends, centred across its width. With no bar box, OriginPoint
@@ -307,10 +307,10 @@ internal class BarGroup : CoordinateMapper
 
         if (this.BarLayout == null) return bounds;
 
-        double values_x = currPoint.h;
+        double values_x = currPoint.X;
         // When the X data is Single, the value is converted before the group lookup.
         if (GetSeries(seriesI).X.DataType == typeof(System.Single))
-            values_x = C1ChartDataConverter.b(values_x);
+            values_x = C1ChartDataConverter.RoundToFloat(values_x);
 
         XValueIndex.XValueGroup? currXV = BarLayout.FindGroup(values_x);
         if (currXV != null)
@@ -510,7 +510,7 @@ internal class BarGroup : CoordinateMapper
         // skipped and only pointList is asked. In that case distance stays -1 and minDist stays
         // Double.MaxValue.
         bool shaped = pointList != null && pointList.Count > 0 && pointList[0] is PathShape;
-        bool multiRow = pointList != null && pointList.Count > 0 && ChartGroup.Bar.MultiRow && !ChartGroup.x;
+        bool multiRow = pointList != null && pointList.Count > 0 && ChartGroup.Bar.MultiRow && !ChartGroup.Stacked;
         bool cone = (ChartGroup.Bar.Appearance == BarAppearanceEnum.Cone) || (ChartGroup.Bar.Appearance == BarAppearanceEnum.Pyramid);
 
         if (!shaped && !multiRow && !cone)
@@ -518,13 +518,13 @@ internal class BarGroup : CoordinateMapper
             for (int j = startSeriesI; j < nSeries; j++)
             {
                 ChartDataSeries currSeries = SeriesCollection[j];
-                var pd = currSeries.PointData.k();
+                var pd = currSeries.PointData.GetPoints();
                 var nPoints = pd.Length;
 
                 for (int i = 0; i < nPoints; i++)
                 {
                     var currPointValue = pd[i];
-                    if (currSeries.IsHole(currPointValue.h) || currSeries.IsHole(currPointValue.i))
+                    if (currSeries.IsHole(currPointValue.X) || currSeries.IsHole(currPointValue.Y))
                         continue;
 
                     currDist = GetPointPixelDist(j, i, focusCoord, nPixX, nPixY);
@@ -554,7 +554,7 @@ internal class BarGroup : CoordinateMapper
             int innerSeriesI = hitSeriesI;
             int innerPointI;
             int innerDist;
-            if (pointList.b(nPixX, nPixY, minDist, ref innerSeriesI, out innerPointI, out innerDist))
+            if (pointList.FindNearestInGroup(nPixX, nPixY, minDist, ref innerSeriesI, out innerPointI, out innerDist))
             {
                 seriesI = innerSeriesI;
                 pointI = innerPointI;
@@ -584,7 +584,7 @@ internal class ShapeBarGroup : BarGroup
         RectangleF bounds = Rectangle.Empty;
         if (this.ShapeLayout != null)
         {
-            return this.ShapeLayout.a(seriesI, pointI);
+            return this.ShapeLayout.GetBounds(seriesI, pointI);
         }
         return bounds;
     }
@@ -760,7 +760,7 @@ internal class ShapeBarGroup : BarGroup
         // their empty box.
         for (int j = startSeriesI; j < nSeries; j++)
         {
-            var nPoints = SeriesCollection[j].PointData.k().Length;
+            var nPoints = SeriesCollection[j].PointData.GetPoints().Length;
 
             for (int i = 0; i < nPoints; i++)
             {
@@ -789,7 +789,7 @@ internal class ShapeBarGroup : BarGroup
             int innerSeriesI = hitSeriesI;
             int innerPointI;
             int innerDist;
-            if (pointList.b(nPixX, nPixY, minDist, ref innerSeriesI, out innerPointI, out innerDist))
+            if (pointList.FindNearestInGroup(nPixX, nPixY, minDist, ref innerSeriesI, out innerPointI, out innerDist))
             {
                 seriesI = innerSeriesI;
                 pointI = innerPointI;

@@ -85,7 +85,7 @@ internal class ObjectXmlSerializer
         {
             if (value != null)
             {
-                this.excludedPrefixes = value.Split(';', StringSplitOptions.None);
+                this.excludedPrefixes = value.Split(new char[] { ';' }, StringSplitOptions.None);
             }
         }
     }
@@ -503,7 +503,7 @@ internal class ObjectXmlSerializer
         }
         if (Owner != null)
         {
-            Owner.cw();
+            Owner.OnValue();
         }
         bool asAttribute = false;
         object defaultValue = null;
@@ -658,7 +658,7 @@ internal class ObjectXmlSerializer
         }
         if (Owner != null)
         {
-            Owner.cw();
+            Owner.OnValue();
         }
         BindingFlags bindingFlags = BindingFlags.Instance | BindingFlags.Static | BindingFlags.Public;
         if (includeNonPublic)

@@ -15,9 +15,9 @@ internal class PieChartRenderer : ChartRendererBase
 	{
 	}
 
-	private int StartAngle { get { return Group.Pie.Start; } }
-	private int OtherOffset { get { return Group.Pie.OtherOffset; } }
-	private int InnerRadius { get { return Group.Pie.InnerRadius; } }
+	private int StartAngle { get { return ChartCore.Pie.Start; } }
+	private int OtherOffset { get { return ChartCore.Pie.OtherOffset; } }
+	private int InnerRadius { get { return ChartCore.Pie.InnerRadius; } }
 
 	/// <summary>
 	/// Picks the grid of rows and columns that gives each pie the largest square side, and returns
@@ -38,16 +38,16 @@ internal class PieChartRenderer : ChartRendererBase
 		{
 			return 0;
 		}
-		bool vertical = Layout.AnnotationAxis.IsVertical;
-		bool hideLabels = Group.HideValueLabels;
+		bool vertical = !ChartLayout.AnnotationAxis.IsHorizontal;
+		bool hideLabels = ChartCore.HideValueLabels;
 		int size = 0;
 		// Tries every column count from 1 to count. Rows are the ceiling of count over columns, so
 		// 5 pies in 2 columns need 3 rows.
 		for (int i = 1; i <= count; i++)
 		{
-			int rowCount = this.Divide(count + i - 1, i);
-			int width = this.Divide(bounds.Width, i);
-			int height = this.Divide(bounds.Height, rowCount);
+			int rowCount = IntegerDivide(count + i - 1, i);
+			int width = IntegerDivide(bounds.Width, i);
+			int height = IntegerDivide(bounds.Height, rowCount);
 			Size labelSize = hideLabels ? Size.Empty : this.MeasureValueLabels(graphics, new Size(width, height));
 			if (!labelSize.IsEmpty)
 			{
@@ -78,7 +78,7 @@ internal class PieChartRenderer : ChartRendererBase
 		}
 		// The side is computed again from plain cell sizes, and any shortfall from the labels is
 		// taken out below.
-		Size cellSize = new Size(this.Divide(bounds.Width, columns), this.Divide(bounds.Height, rows));
+		Size cellSize = new Size(IntegerDivide(bounds.Width, columns), IntegerDivide(bounds.Height, rows));
 		size = ((cellSize.Width < cellSize.Height) ? cellSize.Width : cellSize.Height);
 		spacing = bounds.Size;
 		spacing.Width -= columns * size;
@@ -113,7 +113,7 @@ internal class PieChartRenderer : ChartRendererBase
 			// The label offset is relative to the pie's top-left corner. North and West give
 			// negative offsets and South and East give positive ones, and the drawing code relies
 			// on those signs.
-			switch (Layout.AnnotationAxis.AxisPosition)
+			switch (ChartLayout.AnnotationAxis.AxisPosition)
 			{
 			case CompassEnum.North:
 				labelRect.Y = -labelRect.Height - gap / 2;
@@ -144,7 +144,7 @@ internal class PieChartRenderer : ChartRendererBase
 	private Size MeasureValueLabels(Graphics graphics, Size available)
 	{
 		Size result = Size.Empty;
-		ChartAxis axis = Layout.AnnotationAxis;
+		ChartAxis axis = ChartLayout.AnnotationAxis;
 		if (axis.Visible && axis.AnnotationMethod == AnnotationMethodEnum.ValueLabels && axis.ValueLabels.Count > 0)
 		{
 			Graphics measureGraphics = null;
@@ -152,7 +152,7 @@ internal class PieChartRenderer : ChartRendererBase
 			{
 				// Borrows the caller's Graphics when one is given; otherwise it creates one from
 				// the owner control and disposes it on both paths.
-				measureGraphics = ((graphics != null) ? graphics : ((Control)Owner).CreateGraphics());
+				measureGraphics = ((graphics != null) ? graphics : ((Control)ChartDrawer).CreateGraphics());
 				Size size = result;
 				foreach (object obj in axis.ValueLabels)
 				{
@@ -201,7 +201,7 @@ internal class PieChartRenderer : ChartRendererBase
 	/// </summary>
 	private double ApplyDirection(double angle)
 	{
-		if (!Group.Pie.Clockwise)
+		if (!ChartCore.Pie.Clockwise)
 		{
 			return angle;
 		}
@@ -257,23 +257,23 @@ internal class PieChartRenderer : ChartRendererBase
 	{
 		// Clears the previous hit info first, so a hidden panel or an early return leaves no stale
 		// hit testing.
-		Group.HitInfo = null;
-		if (Panel.Visible)
+		ChartCore.Mapper = null;
+		if (ChartPlotArea.Visible)
 		{
 			GraphicsState state = graphics.Save();
 			bool use3D = false;
-			bool stacked = Group.Stacked;
+			bool stacked = ChartCore.Stacked;
 			PieSliceList slices = null;
-			use3D = (Panel.view3D.IsEnabled && Group.Use3D);
+			use3D = (ChartPlotArea.view3D.Has3DDepth && ChartCore.Use3D);
 			if (use3D)
 			{
 				slices = new PieSliceList();
-				Panel.view3D.Prepare();
+				ChartPlotArea.view3D.UpdateLayout();
 			}
-			Rectangle plotRect = Panel.Bounds;
-			Panel.ApplyMargins(ref plotRect, 5);
+			Rectangle plotRect = ChartPlotArea.Bounds;
+			ChartPlotArea.ApplyMargins(ref plotRect, 5);
 			graphics.SetClip(plotRect);
-			ChartData chartData = Group.ChartData;
+			ChartData chartData = ChartCore.ChartData;
 			int seriesCount = chartData.SeriesList.Count;
 			int pieCount = 0;
 			int maxOffset = this.OtherOffset;
@@ -299,7 +299,7 @@ internal class PieChartRenderer : ChartRendererBase
 			}
 			// Point styles can carry larger explode offsets than any series, and all pies are
 			// shrunk by the largest one so exploded slices stay inside their cell.
-			int styleOffset = chartData.PointStylesList.GetMaxOffset();
+			int styleOffset = chartData.PointStylesList.MaxOffset();
 			if (styleOffset > maxOffset)
 			{
 				maxOffset = styleOffset;
@@ -320,9 +320,9 @@ internal class PieChartRenderer : ChartRendererBase
 			bool hasLabels = !labelRect.Size.IsEmpty;
 			Rectangle cell = new Rectangle(plotRect.X, plotRect.Y, pieSize, pieSize);
 			float stackCenterY = 0f;
-			PieHitInfo hitInfo = new PieHitInfo(Panel, Group, this.ConvertRectangle(plotRect), rows, columns, seriesCount, pieCount);
-			Group.HitInfo = hitInfo;
-			bool raiseDraw = Owner.HasDrawDataSeriesHandlers;
+			PieSeries hitInfo = new PieSeries(ChartPlotArea, ChartCore, this.ConvertRectangle(plotRect), rows, columns, seriesCount, pieCount);
+			ChartCore.Mapper = hitInfo;
+			bool raiseDraw = ChartDrawer.isHandleDrawDataSeries;
 			ClipBatch batch = UseClipBatch ? new ClipBatch() : null;
 			for (int i = 0; i < pieCount; i++)
 			{
@@ -340,7 +340,7 @@ internal class PieChartRenderer : ChartRendererBase
 							// missing indices, so the slice counting stays aligned.
 							if (i < pointCount)
 							{
-								value = pointSeries.Y.GetDouble(i);
+								value = pointSeries.Y.GetDoubleElement(i);
 							}
 							else
 							{
@@ -378,12 +378,12 @@ internal class PieChartRenderer : ChartRendererBase
 					// A negative label offset (North or West) shifts the pie by the label size
 					// plus gap, so its label fits in front of it.
 					pieRect.X += i % columns * size.Width + spacing.Width - ((labelRect.X < 0) ? (labelRect.X - gap) : 0);
-					pieRect.Y += this.Divide(i, columns) * size.Height + spacing.Height - ((labelRect.Y < 0) ? (labelRect.Y - gap) : 0);
+					pieRect.Y += IntegerDivide(i, columns) * size.Height + spacing.Height - ((labelRect.Y < 0) ? (labelRect.Y - gap) : 0);
 					// Leaves a 5% margin on each side of the pie inside its cell.
-					pieRect.Inflate(this.Divide(-pieSize, 20), this.Divide(-pieSize, 20));
+					pieRect.Inflate(IntegerDivide(-pieSize, 20), IntegerDivide(-pieSize, 20));
 				}
-				hitInfo.Centers[i].X = pieRect.X + pieRect.Width / 2;
-				hitInfo.Centers[i].Y = pieRect.Y + pieRect.Height / 2;
+				hitInfo.centers[i].X = pieRect.X + pieRect.Width / 2;
+				hitInfo.centers[i].Y = pieRect.Y + pieRect.Height / 2;
 				if (!stacked && hasLabels)
 				{
 					Rectangle layoutRectangle = pieRect;
@@ -397,7 +397,7 @@ internal class PieChartRenderer : ChartRendererBase
 						layoutRectangle.X += ((labelRect.X > 0) ? (pieRect.Width + gap / 2) : (labelRect.X - gap / 2));
 						layoutRectangle.Width = labelRect.Width;
 					}
-					ChartAxis axis = Layout.AnnotationAxis;
+					ChartAxis axis = ChartLayout.AnnotationAxis;
 					if (axis.ValueLabels.Count > i)
 					{
 						ValueLabel valueLabel = axis.ValueLabels[i];
@@ -417,11 +417,11 @@ internal class PieChartRenderer : ChartRendererBase
 				}
 				if (stacked)
 				{
-					hitInfo.SetStackRadius(i, this.Half(pieRect.Width));
+					hitInfo.SetPointValue(i, this.Half(pieRect.Width));
 				}
 				else
 				{
-					hitInfo.SetRadius(this.Half(pieRect.Width));
+					hitInfo.SetDefaultValue(this.Half(pieRect.Width));
 				}
 				seriesIndex = 0;
 				foreach (ChartDataSeries sliceSeries in chartData.SeriesList)
@@ -433,7 +433,7 @@ internal class PieChartRenderer : ChartRendererBase
 						{
 							if (i < pointCount)
 							{
-								value = sliceSeries.Y.GetDouble(i);
+								value = sliceSeries.Y.GetDoubleElement(i);
 							}
 							else
 							{
@@ -457,7 +457,7 @@ internal class PieChartRenderer : ChartRendererBase
 								// slice counterclockwise.
 								double startAngle = angle - (double)this.StartAngle;
 								Rectangle sliceRect = pieRect;
-								PointStyle pointStyle = chartData.PointStylesList.FindPointStyle(seriesIndex, i);
+								PointStyle pointStyle = chartData.PointStylesList.GetPointStyleAt(seriesIndex, i);
 								int offset = (pointStyle != null) ? pointStyle.Offset : sliceSeries.Offset;
 								if (offset > 0 && !stacked)
 								{
@@ -467,7 +467,7 @@ internal class PieChartRenderer : ChartRendererBase
 										// In 3D the vertical explode distance is foreshortened by
 										// the sine of the elevation angle.
 										float shift = (float)(pieRect.Y - sliceRect.Y);
-										shift = (float)(Math.Sin(Panel.view3D.Elevation * 3.141592653589793 / 180.0) * (double)shift);
+										shift = (float)(Math.Sin(ChartPlotArea.view3D.Elevation * 3.141592653589793 / 180.0) * (double)shift);
 										sliceRect.Y = (int)((float)pieRect.Y - shift);
 									}
 									else
@@ -483,13 +483,13 @@ internal class PieChartRenderer : ChartRendererBase
 								DrawDataSeriesEventArgs drawArgs = null;
 								if (raiseDraw)
 								{
-									drawArgs = new DrawDataSeriesEventArgs(Chart, seriesIndex, sliceBounds);
+									drawArgs = new DrawDataSeriesEventArgs(ChartSender, seriesIndex, sliceBounds);
 								}
-								if (sliceSeries.Display == SeriesDisplayEnum.Visible || sliceSeries.Display == SeriesDisplayEnum.ExcludeHoles)
+								if (sliceSeries.Display == SeriesDisplayEnum.Show || sliceSeries.Display == SeriesDisplayEnum.ExcludeHoles)
 								{
 									if (!use3D && raiseDraw)
 									{
-										Owner.OnDrawDataSeries(sliceSeries, drawArgs);
+										ChartDrawer.OnDrawDataSeries(sliceSeries, drawArgs);
 									}
 									if (drawArgs != null && drawArgs.Brush != null)
 									{
@@ -497,15 +497,15 @@ internal class PieChartRenderer : ChartRendererBase
 									}
 									else if (pointStyle != null)
 									{
-										brush = pointStyle.FillStyle.CreateBrush(sliceBounds);
+										brush = pointStyle.FillStyle.GetFillBrush(sliceBounds);
 									}
 									else
 									{
-										brush = sliceSeries.FillStyle.CreateBrush(sliceBounds);
+										brush = sliceSeries.FillStyle.GetFillBrush(sliceBounds);
 									}
-									if (this.UseStyleOutline)
+									if (this.HasOutlineColor)
 									{
-										this.CreateOutlinePen(ref pen, sliceSeries.FillStyle);
+										this.CreatePen(ref pen, sliceSeries.FillStyle);
 									}
 									else
 									{
@@ -600,8 +600,8 @@ internal class PieChartRenderer : ChartRendererBase
 					// The side depth is scaled by the cosine of the elevation and the face height
 					// by the sine. If both together exceed the pie height, both are scaled down to
 					// fit and the result is centered vertically.
-					float depth = (float)(Panel.view3D.Depth * pieRect.Width / 100 * Math.Cos(Panel.view3D.Elevation * 3.141592653589793 / 180.0));
-					float height = (float)(Math.Sin(Panel.view3D.Elevation * 3.141592653589793 / 180.0) * (double)pieRect.Height);
+					float depth = (float)(ChartPlotArea.view3D.Depth * pieRect.Width / 100 * Math.Cos(ChartPlotArea.view3D.Elevation * 3.141592653589793 / 180.0));
+					float height = (float)(Math.Sin(ChartPlotArea.view3D.Elevation * 3.141592653589793 / 180.0) * (double)pieRect.Height);
 					float totalHeight = height + depth;
 					float scale = 1f;
 					if (totalHeight > (float)pieRect.Height)
@@ -613,13 +613,13 @@ internal class PieChartRenderer : ChartRendererBase
 					float top = ((float)pieRect.Height - totalHeight) / 2f;
 					if (stacked)
 					{
-						hitInfo.SetStackEllipse(i, pieRect.Width * scale / 2.0, height * scale / 2f);
+						hitInfo.SetPointRadiusAndAngle(i, pieRect.Width * scale / 2.0, height * scale / 2f);
 					}
 					else
 					{
-						hitInfo.SetEllipse(pieRect.Width * scale / 2.0, height * scale / 2f);
+						hitInfo.SetDefaultRadiusAndAngle(pieRect.Width * scale / 2.0, height * scale / 2f);
 					}
-					hitInfo.VerticalOffset = (int)top;
+					hitInfo.labelOffset = (int)top;
 					HitShapeList shapes = new HitShapeList();
 					foreach (PieSlice slice in slices)
 					{
@@ -644,8 +644,8 @@ internal class PieChartRenderer : ChartRendererBase
 								sliceBounds.Y = stackCenterY - sliceBounds.Height / 2f;
 							}
 						}
-						double start = hitInfo.ProjectAngle(i, (double)slice.StartAngle * 3.141592653589793 / 180.0, true);
-						double end = hitInfo.ProjectAngle(i, (double)(slice.StartAngle + slice.SweepAngle) * 3.141592653589793 / 180.0, true);
+						double start = hitInfo.GetAngleForPoint(i, (double)slice.StartAngle * 3.141592653589793 / 180.0, true);
+						double end = hitInfo.GetAngleForPoint(i, (double)(slice.StartAngle + slice.SweepAngle) * 3.141592653589793 / 180.0, true);
 						// After projection the end may wrap below the start, so it is lifted one
 						// turn. A full circle is forced to exactly 2π so it cannot collapse to
 						// zero.
@@ -679,19 +679,19 @@ internal class PieChartRenderer : ChartRendererBase
 											// Side faces use the shaded vertical color. The top
 											// faces get their colors back through RestoreColors
 											// before they are filled.
-											sideColors[j] = Panel.view3D.ShadeColor(sideColors[j], ColorSlot.Vertical2);
+											sideColors[j] = ChartPlotArea.view3D.GetShadedColor(sideColors[j], ColorSlot.Vertical2);
 										}
 										slice.SetColors(sideColors);
-										if (!this.UseStyleOutline && slice.OutlinePen != null)
+										if (!this.HasOutlineColor && slice.OutlinePen != null)
 										{
 											slice.OutlinePen.Color = Color.Transparent;
 										}
 									}
 									else
 									{
-										Color sideColor = Panel.view3D.ShadeColor(slice.BaseColor, ColorSlot.Vertical2);
+										Color sideColor = ChartPlotArea.view3D.GetShadedColor(slice.BaseColor, ColorSlot.Vertical2);
 										slice.SetSolidColor(sideColor);
-										if (!this.UseStyleOutline && slice.OutlinePen != null)
+										if (!this.HasOutlineColor && slice.OutlinePen != null)
 										{
 											slice.OutlinePen.Color = sideColor;
 										}
@@ -727,8 +727,8 @@ internal class PieChartRenderer : ChartRendererBase
 								{
 									ColoredPath coloredPath = new ColoredPath(shapeColor, graphicsPath);
 									RectangleF pathBounds = graphicsPath.GetBounds();
-									pathBounds.Height += Overlay.ToPixels(Overlay.Thickness);
-									coloredPath.Bounds = pathBounds;
+									pathBounds.Height += ChartOverlay.ScaleIfEnabled(ChartOverlay.EdgeWidth);
+									coloredPath.bound = pathBounds;
 									batch.Add(coloredPath);
 								}
 							}
@@ -740,7 +740,7 @@ internal class PieChartRenderer : ChartRendererBase
 					}
 					shapes.RemoveHidden();
 					shapes.Reverse();
-					hitInfo.SetShapes(i, shapes);
+					hitInfo.SetSliceLabels(i, shapes);
 					foreach (PieSlice slice in slices)
 					{
 						if (batch != null)
@@ -770,10 +770,10 @@ internal class PieChartRenderer : ChartRendererBase
 								DrawDataSeriesEventArgs drawArgs = null;
 								if (raiseDraw)
 								{
-									drawArgs = new DrawDataSeriesEventArgs(Chart, slice.CenterX, slice.BoundsF);
+									drawArgs = new DrawDataSeriesEventArgs(ChartSender, slice.CenterX, slice.BoundsF);
 									// Here CenterX holds the series index passed to PieSlice, not
 									// a coordinate.
-									Owner.OnDrawDataSeries(Group.ChartData.SeriesList[slice.CenterX], drawArgs);
+									ChartDrawer.OnDrawDataSeries(ChartCore.ChartData.SeriesList[slice.CenterX], drawArgs);
 								}
 								if (innerRadius > 0 && !stacked)
 								{
@@ -798,7 +798,7 @@ internal class PieChartRenderer : ChartRendererBase
 							}
 							if (slice.OutlinePen != null)
 							{
-								if (!this.UseStyleOutline && !slice.BaseColor.IsEmpty)
+								if (!this.HasOutlineColor && !slice.BaseColor.IsEmpty)
 								{
 									slice.OutlinePen.Color = slice.BaseColor;
 								}
@@ -828,11 +828,11 @@ internal class PieChartRenderer : ChartRendererBase
 			{
 				if (use3D)
 				{
-					Overlay.DrawBatch3D(graphics, batch, Overlay.Projection, PaintOptions.Default);
+					ChartOverlay.DrawItems(graphics, batch, ChartOverlay.Bounds, PaintOptions.Default);
 				}
 				else
 				{
-					Overlay.DrawBatch(graphics, batch);
+					ChartOverlay.Draw(graphics, batch);
 				}
 				batch.Dispose();
 			}

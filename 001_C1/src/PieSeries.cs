@@ -31,6 +31,7 @@ internal class PieSeries:GroupRenderer
 	internal double[] pointValues;
 	internal double[] pointRadii;
 	internal double[] pointAngles;
+	internal double[] pointTotals;
 
 	internal int labelOffset;
 
@@ -79,6 +80,22 @@ internal class PieSeries:GroupRenderer
 		// point of 2 leaves series 1.
 		series = index - point * this.seriesCount;
 		return point;
+	}
+
+	/// <summary>
+	/// Keeps the sum of the slice values of a pie.
+	/// </summary>
+	internal void SetTotal(int point, double total)
+	{
+		if (this.pointTotals == null)
+		{
+			this.pointTotals = new double[this.pointCount];
+		}
+		if (point < 0 || point >= this.pointCount)
+		{
+			throw new System.ArgumentException(LocalizationManager.GetString("Invalid point index specified"));
+		}
+		this.pointTotals[point] = total;
 	}
 
 	internal void SetPointValue(int point, double value)

@@ -68,9 +68,9 @@ class PointMarker
 
 	public PointMarker(SymbolShape shape, Color color, int size, Matrix transform) { Initialize(shape, color, size, transform); }
 
-	internal int RoundSingle(float value) { return GraphicsMathUtility.TruncateFloat(value); }
+	internal int RoundSingle(float value) { return ChartMath.FloatToInt(value); }
 
-	internal int RoundDouble(double value) { return GraphicsMathUtility.TruncateDouble(value); }
+	internal int RoundDouble(double value) { return ChartMath.DoubleToInt(value); }
 
 	public Color MarkerColor
 	{

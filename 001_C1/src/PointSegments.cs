@@ -99,9 +99,9 @@ internal class PointSegments : ArrayList
                 d[i] = c[a + i];
                 // Zeroed Y values are flagged so the drawing can still tell them apart from real
                 // zeros.
-                if (zeroInvalidValues && IsInvalid(d[i].i))
+                if (zeroInvalidValues && IsInvalid(d[i].Y))
                 {
-                    d[i].i = 0;
+                    d[i].Y = 0;
                     if (f != null)
                     {
                         f[i] = true;
@@ -115,9 +115,9 @@ internal class PointSegments : ArrayList
             for (int j = 0; j < length; j++)
             {
                 d[j] = c[a + j];
-                if (zeroInvalidValues && IsInvalid(d[j].i))
+                if (zeroInvalidValues && IsInvalid(d[j].Y))
                 {
-                    d[j].i = 0;
+                    d[j].Y = 0;
                     if (f != null)
                     {
                         f[j] = true;
@@ -156,7 +156,7 @@ internal class PointSegments : ArrayList
             int p = b;
             for (i = 0; i < b; i++)
             {
-                if (IsInvalid(a[i].h) || !ignoreYInvalid && IsInvalid(a[i].i))
+                if (IsInvalid(a[i].X) || !ignoreYInvalid && IsInvalid(a[i].Y))
                 {
                     p--;
                 }
@@ -174,15 +174,15 @@ internal class PointSegments : ArrayList
                 int[] e = (int[])Array.CreateInstance(typeof(int), p);
                 for (i = 0; i < b; i++)
                 {
-                    if (!IsInvalid(a[i].h))
+                    if (!IsInvalid(a[i].X))
                     {
-                        if (ignoreYInvalid || !IsInvalid(a[i].i))
+                        if (ignoreYInvalid || !IsInvalid(a[i].Y))
                         {
                             e[s] = i;
                             d[s] = a[i];
-                            if (ignoreYInvalid && IsInvalid(d[s].i))
+                            if (ignoreYInvalid && IsInvalid(d[s].Y))
                             {
-                                d[s].i = 0;
+                                d[s].Y = 0;
                                 if (r != null)
                                 {
                                     r[s] = true;
@@ -198,14 +198,14 @@ internal class PointSegments : ArrayList
             {
                 for (i = 0; i < b; i++)
                 {
-                    if (!IsInvalid(a[i].h))
+                    if (!IsInvalid(a[i].X))
                     {
-                        if (ignoreYInvalid || !IsInvalid(a[i].i))
+                        if (ignoreYInvalid || !IsInvalid(a[i].Y))
                         {
                             d[s] = a[i];
-                            if (ignoreYInvalid && IsInvalid(d[s].i))
+                            if (ignoreYInvalid && IsInvalid(d[s].Y))
                             {
-                                d[s].i = 0;
+                                d[s].Y = 0;
                                 if (r != null)
                                 {
                                     r[s] = true;
@@ -226,7 +226,7 @@ internal class PointSegments : ArrayList
         {
             for (i = 0; i < b; i++)
             {
-                if (IsInvalid(a[i].h) || IsInvalid(a[i].i) && !zeroInvalidValues)
+                if (IsInvalid(a[i].X) || IsInvalid(a[i].Y) && !zeroInvalidValues)
                 {
                     // Consecutive invalid points, or one at the very start, only move the start of
                     // the next run forward and never create an empty segment.

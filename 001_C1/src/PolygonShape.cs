@@ -32,7 +32,7 @@ internal class PolygonShape : HitShape
     internal bool ContainsPoint(float X, float Y)
     {
         return Points != null &&
-            GraphicsMathUtility.HasConsistentSide(Points.Length, Points, X, Y);
+            ChartMath.IsConvexPolygon(Points.Length, Points, X, Y);
     }
 
     #region polymorphic methods
@@ -49,7 +49,7 @@ internal class PolygonShape : HitShape
         double num = double.MaxValue;
         for (int i = 0; i < Points.Length - 1; i++)
         {
-            double num2 = GraphicsMathUtility.DistanceToSegment(Points[i].X, Points[i].Y, Points[i + 1].X, Points[i + 1].Y, X, Y);
+            double num2 = ChartMath.DistanceToSegment(Points[i].X, Points[i].Y, Points[i + 1].X, Points[i + 1].Y, X, Y);
             if (num2 < num)
                 num = num2;
         }

@@ -19,21 +19,21 @@ internal class RotatedChartTitle : baseChartTitle
 			Rectangle rect = new Rectangle(m_location, m_size);
 			// The style name decides whether header or footer item keys are used; any style not
 			// starting with "Header" is treated as a footer.
-			string prefix = this.ChartStyle.ag().StartsWith("Header") ? "Header" : "Footer";
+			string prefix = this.ChartStyle.GetName().StartsWith("Header") ? "Header" : "Footer";
 			if (rect.Width > 0 && rect.Height > 0)
 			{
-				ChartItem cs_1 = owner.ah.c(prefix);
+				ChartItem cs_1 = owner.SmartPainter.GetPreset(prefix);
 				string key2 = prefix + ".Text";
-				ChartItem cs_2 = owner.ah.c(key2);
-				bool hasBackdrop = cs_1 != null && cs_1.i;
-				bool hasText = cs_2 != null && cs_2.i;
+				ChartItem cs_2 = owner.SmartPainter.GetPreset(key2);
+				bool hasBackdrop = cs_1 != null && cs_1.Enabled;
+				bool hasText = cs_2 != null && cs_2.Enabled;
 				// Without either item the base title drawing is used unchanged.
 				if (hasBackdrop || hasText)
 				{
 					if (hasBackdrop)
 					{
 						if (this.ChartStyle.Opaque)
-							owner.ah.aa(g, this.ChartStyle.BackColor, rect, prefix);
+							owner.SmartPainter.DrawWithPreset(g, this.ChartStyle.BackColor, rect, prefix);
 					}
 					else
 						this.m_ChartStyle.Draw(g, rect, "", null);
@@ -43,10 +43,10 @@ internal class RotatedChartTitle : baseChartTitle
 							this.m_ChartStyle.DrawContent(g, rect, "", this.m_ChartStyle.Image);
 						if (this.Text.Length > 0)
 						{
-							StringFormat format = this.m_ChartStyle.c().ad(this.Text, g, this.ChartStyle.Font);
-							RotationEnum rotation = this.m_ChartStyle.ej_;
+							StringFormat format = this.m_ChartStyle.GetChartStyle().CreateStringFormat(this.Text, g, this.ChartStyle.Font);
+							RotationEnum rotation = this.m_ChartStyle.Rotation;
 							if (rotation == RotationEnum.Rotate0)
-								owner.ah.at(g, this.Text, this.ChartStyle.Font, this.ChartStyle.ForeColor, rect, key2, format, 0f);
+								owner.SmartPainter.DrawStringWithPreset(g, this.Text, this.ChartStyle.Font, this.ChartStyle.ForeColor, rect, key2, format, 0f);
 							else
 							{
 								// Vertical text gets a few pixels of extra offset per angle; these
@@ -91,7 +91,7 @@ internal class RotatedChartTitle : baseChartTitle
 										}
 										break;
 								}
-                                owner.ah.at(g, this.Text, this.ChartStyle.Font, this.ChartStyle.ForeColor, newRect, key2, format, rotateAngle);
+                                owner.SmartPainter.DrawStringWithPreset(g, this.Text, this.ChartStyle.Font, this.ChartStyle.ForeColor, newRect, key2, format, rotateAngle);
 							}
 						}
 					}

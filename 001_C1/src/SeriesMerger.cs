@@ -185,7 +185,7 @@ internal class SeriesMerger
             {
                 // Extend the start when one series begins before the other and the other's first Y
                 // is nonzero; a one-point new series never triggers the second case.
-                extendStart = t[0] < x[0] && interpolator.points[0].b != 0 || x[0] < t[0] && added.points[0].b != 0 && l != 1;
+                extendStart = t[0] < x[0] && interpolator.points[0].Y != 0 || x[0] < t[0] && added.points[0].Y != 0 && l != 1;
             }
             else
             {
@@ -193,7 +193,7 @@ internal class SeriesMerger
             }
             if (m > 0 && l > 0)
             {
-                extendEnd = t[l - 1] > x[m - 1] && interpolator.points[m - 1].b != 0 || x[m - 1] > t[l - 1] && added.points[l - 1].b != 0 && l != 1;
+                extendEnd = t[l - 1] > x[m - 1] && interpolator.points[m - 1].Y != 0 || x[m - 1] > t[l - 1] && added.points[l - 1].Y != 0 && l != 1;
             }
             else
             {
@@ -250,14 +250,14 @@ internal class SeriesMerger
                         if (t[i] < x[0])
                         {
                             visibility[k] = ApplyHidden(true, c, i);
-                            a[k] = new DataPoint(t[i], added.points[i].b);
+                            a[k] = new DataPoint(t[i], added.points[i].Y);
                             k++;
                             i++;
                         }
                         else if (t[i] == x[0])
                         {
                             visibility[k] = false;
-                            a[k] = new DataPoint(t[i], added.points[i].b);
+                            a[k] = new DataPoint(t[i], added.points[i].Y);
                             k++;
                             break;
                         }
@@ -282,14 +282,14 @@ internal class SeriesMerger
                         if (x[j] < t[0])
                         {
                             visibility[k] = false;
-                            a[k] = new DataPoint(x[j], interpolator.points[j].b);
+                            a[k] = new DataPoint(x[j], interpolator.points[j].Y);
                             k++;
                             j++;
                         }
                         else if (x[j] == t[0])
                         {
                             visibility[k] = false;
-                            a[k] = new DataPoint(x[j], interpolator.points[j].b);
+                            a[k] = new DataPoint(x[j], interpolator.points[j].Y);
                             k++;
                             break;
                         }
@@ -308,7 +308,7 @@ internal class SeriesMerger
             }
             // Each slot starts as a copy of DataPoint.d, so Y keeps its default and is filled in
             // by the final pass where that default is NaN.
-            DataPoint ds = DataPoint.d;
+            DataPoint ds = DataPoint.Empty;
             while (i < l && j < m)
             {
                 DataPoint o = ds;
@@ -316,24 +316,24 @@ internal class SeriesMerger
                 if (t[i] < x[j])
                 {
                     p = ApplyHidden(true, c, i);
-                    o.h = t[i];
+                    o.X = t[i];
                     i++;
                 }
                 else if (t[i] > x[j])
                 {
-                    o.h = x[j];
+                    o.X = x[j];
                     // Points only in the old series stay hidden, except the upper of two duplicate
                     // X entries in modified data.
-                    p = modified && j > 0 && x[j - 1] == x[j] && interpolator.points[j - 1].b < interpolator.points[j].b;
+                    p = modified && j > 0 && x[j - 1] == x[j] && interpolator.points[j - 1].Y < interpolator.points[j].Y;
                     j++;
                 }
                 else
                 {
-                    o.h = t[i];
+                    o.X = t[i];
                     p = ApplyHidden(true, c, i);
                     // On a shared X with a duplicate that rises next, this entry is hidden and the
                     // following one is shown instead.
-                    if (p && modified && j < m - 1 && x[j] == x[j + 1] && interpolator.points[j].b < interpolator.points[j + 1].b)
+                    if (p && modified && j < m - 1 && x[j] == x[j + 1] && interpolator.points[j].Y < interpolator.points[j + 1].Y)
                     {
                         p = false;
                     }
@@ -358,7 +358,7 @@ internal class SeriesMerger
                 while (i < l)
                 {
                     visibility[k] = ApplyHidden(true, c, i);
-                    a[k] = added.points[i].a();
+                    a[k] = added.points[i].ToPoint();
                     k++;
                     i++;
                 }
@@ -378,7 +378,7 @@ internal class SeriesMerger
                 {
                     // Trailing points from the old series are always hidden.
                     visibility[k] = false;
-                    a[k] = interpolator.points[j].a();
+                    a[k] = interpolator.points[j].ToPoint();
                     k++;
                     j++;
                 }
@@ -388,10 +388,10 @@ internal class SeriesMerger
             // stacks the new series on the old.
             for (i = 0; i < k; i++)
             {
-                double filler = a[i].h;
-                if (double.IsNaN(a[i].i))
+                double filler = a[i].X;
+                if (double.IsNaN(a[i].Y))
                 {
-                    a[i].i = interpolator.Evaluate(filler) + added.Evaluate(filler);
+                    a[i].Y = interpolator.Evaluate(filler) + added.Evaluate(filler);
                 }
             }
         }

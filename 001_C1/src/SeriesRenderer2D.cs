@@ -189,7 +189,7 @@ internal class SeriesRenderer2D : ChartRendererBase
 		if (ChartPlotArea.Visible)
 		{
 
-			bool cb_ = ChartPlotArea.view3D.Enabled && !IsBubble && ChartCore.Use3D;
+			bool cb_ = ChartPlotArea.view3D.Has3DDepth && !IsBubble && ChartCore.Use3D;
 			GraphicsState k = gr.Save();
 			RectangleF l = (RectangleF)ChartLayout.ToPixelRectangle(ChartPlotArea.Bounds);
 
@@ -203,7 +203,7 @@ internal class SeriesRenderer2D : ChartRendererBase
 			ChartData m = ChartCore.ChartData;
 			ChartAxis n = ChartLayout.AxisX;
 			ChartAxis o;
-			if (ChartCore.DrawingOrder == ChartDrawingOrderEnum.XAxisYAxis)
+			if (ChartCore.DrawingOrder == 0)
 				o = ChartLayout.AxisY;
 			else o = ChartLayout.AxisY2;
 			bool p = n.LogScale;
@@ -237,15 +237,15 @@ internal class SeriesRenderer2D : ChartRendererBase
 			double ci_ = n.PixelOffset;
 			double cj_ = o.PixelOffset;
 			cf_.SetScaling(IsInverted, cg_, ch_, ci_, cj_);
-			m.FunctionsList.Draw(gr, false);
-			m.TrendsList.Draw(gr, ChartCore, false);
+			m.FunctionsList.DrawFiltered(gr, false);
+			m.TrendsList.DrawFiltered(gr, ChartCore, false);
 
-			bool cm_ = m.PointStylesList.Count > 0 || m.HighLight.Enabled;
-			ClipBatch cn_ = (IsBatched) ? new ClipBatch() : null;
+			bool cm_ = m.PointStylesList.Count > 0 || m.HighLight.IsActive;
+			ClipBatch cn_ = (UseClipBatch) ? new ClipBatch() : null;
 			int co_ = m.SeriesList.Count;
 			if (co_ > 0)
 			{
-				CoordinateMapper2 cp_ = CreateMapper(cg_, ch_, ci_, cj_);
+				CoordinateMapper2 cp_ = CreateCoordinateMapper(cg_, ch_, ci_, cj_);
 				int[][] cq_ = null;
 				if (ComputeBubbleRange(m))
 				{
@@ -268,7 +268,7 @@ internal class SeriesRenderer2D : ChartRendererBase
 				int cw_ = 0;
 				// Cached filtered points are only valid while the layout and scale stay unchanged;
 				// either change forces a rebuild.
-				bool cx_ = ChartDrawer.IsLayoutChanged || m.CheckScaleChanged(cf_);
+				bool cx_ = ChartDrawer.IsLayoutChanged || m.UpdateLayoutCache(cf_);
 				foreach (ChartDataSeries cy_ in m.SeriesList)
 				{
 					bool cz_ = false;
@@ -277,7 +277,7 @@ internal class SeriesRenderer2D : ChartRendererBase
 					cu_++;
 					if (cy_.PointData.Length > 0)
 					{
-						if ((cy_.Display == SeriesDisplayEnum.Include) || (cy_.Display == SeriesDisplayEnum.ExcludeHoles))
+						if ((cy_.Display == SeriesDisplayEnum.Show) || (cy_.Display == SeriesDisplayEnum.ExcludeHoles))
 						{
 							FitTypeEnum da_ = cy_.FitType;
 							// Bézier series are skipped when stacking, because merged stacked
@@ -316,7 +316,7 @@ internal class SeriesRenderer2D : ChartRendererBase
 										}
 										else
 										{
-											PointStyle dk_ = m.PointStylesList.GetSeriesStyle(cu_);
+											PointStyle dk_ = m.PointStylesList.FindSelectedPointStyle(cu_);
 											if (dk_ != null)
 												db_ = dk_.LineStyle.CreatePen();
 											else db_ = cy_.LineStyle.CreatePen();
@@ -324,7 +324,7 @@ internal class SeriesRenderer2D : ChartRendererBase
 									}
 
 									df_ = null;
-									if ((cy_.SymbolStyle.Shape != global::C1.Win.C1Chart.SymbolShapeEnum.Nothing) && !cb_)
+									if ((cy_.SymbolStyle.Shape != global::C1.Win.C1Chart.SymbolShapeEnum.None) && !cb_)
 									{
 										df_ = new PointMarker((SymbolShape)cy_.SymbolStyle.Shape, cy_.SymbolStyle.Color, cy_.SymbolStyle.Size, null);
 										Color dl_ = cy_.SymbolStyle.OutlineColor;
@@ -344,7 +344,7 @@ internal class SeriesRenderer2D : ChartRendererBase
 									}
 									else
 									{
-										dg_ = cy_.PointData.ToDataPoints();
+										dg_ = cy_.PointData.GetPoints();
 										// Points taken straight from the data are in data units,
 										// so they need log scaling whenever an axis is
 										// logarithmic.
@@ -404,7 +404,7 @@ internal class SeriesRenderer2D : ChartRendererBase
 										PointF[] do_ = null;
 										if (!cb_ && !cz_)
 										{
-											do_ = cp_.ToPointsF(dn_);
+											do_ = cp_.TransformToPointFArray(dn_);
 											int dp_ = do_.Length;
 											if ((dp_ > 1) && (db_ != null))
 											{
@@ -420,9 +420,9 @@ internal class SeriesRenderer2D : ChartRendererBase
 														int[] dr_ = di_.GetRowIndexes(dn_);
 														PointStyle[] ds_ = null;
 														if (dh_ != null)
-															ds_ = m.PointStylesList.GetStylesInRange(cu_, dh_[dr_[0]], dh_[dr_[dr_.Length - 1]]);
-														else ds_ = m.PointStylesList.GetStylesInRange(cu_, dr_[0], dr_[dr_.Length - 1]);
-														int dt_ = (m.PointStylesList.SelectionMode == PointSelectionModeEnum.Series) ? cu_ : -1;
+															ds_ = m.PointStylesList.GetVisiblePointStyles(cu_, dh_[dr_[0]], dh_[dr_[dr_.Length - 1]]);
+														else ds_ = m.PointStylesList.GetVisiblePointStyles(cu_, dr_[0], dr_[dr_.Length - 1]);
+														int dt_ = (m.PointStylesList.FindSelectedPointStyle(cu_) != null) ? cu_ : -1;
 
 														if (dd_)
 															DrawStyledClippedLines(gr, db_, cp_, dt_, dn_, dr_, ds_, dh_);
@@ -430,8 +430,8 @@ internal class SeriesRenderer2D : ChartRendererBase
 															DrawStyledLines(gr, db_, dt_, do_, dr_, ds_, dh_);
 														else if (cn_ != null)
 														{
-															CurvePainter du_ = new CurvePainter(db_.Color, do_, ChartOverlay.ScaleSize(cy_.LineStyle.Thickness), da_, l);
-															du_.ClipRectangle = l;
+															CurvePainter du_ = new CurvePainter(db_.Color, do_, ChartOverlay.ScaleIfEnabled(cy_.LineStyle.Thickness), da_, l);
+															du_.bound = l;
 															cn_.Add(du_);
 														}
 														else DrawPolyline(gr, db_, do_);
@@ -440,8 +440,8 @@ internal class SeriesRenderer2D : ChartRendererBase
 														this.DrawClippedLines(gr, db_, cp_, dn_);
 													else if (cn_ != null)
 													{
-														CurvePainter dv_ = new CurvePainter(db_.Color, do_, ChartOverlay.ScaleSize(cy_.LineStyle.Thickness), da_, l);
-														dv_.ClipRectangle = l;
+														CurvePainter dv_ = new CurvePainter(db_.Color, do_, ChartOverlay.ScaleIfEnabled(cy_.LineStyle.Thickness), da_, l);
+														dv_.bound = l;
 														cn_.Add(dv_);
 													}
 													else DrawPolyline(gr, db_, do_);
@@ -450,8 +450,8 @@ internal class SeriesRenderer2D : ChartRendererBase
 												{
 													if (cn_ != null)
 													{
-														CurvePainter dw_ = new CurvePainter(db_.Color, do_, ChartOverlay.ScaleSize(cy_.LineStyle.Thickness), da_, l);
-														dw_.ClipRectangle = l;
+														CurvePainter dw_ = new CurvePainter(db_.Color, do_, ChartOverlay.ScaleIfEnabled(cy_.LineStyle.Thickness), da_, l);
+														dw_.bound = l;
 														cn_.Add(dw_);
 													}
 													else DrawSpline(gr, db_, do_);
@@ -474,8 +474,8 @@ internal class SeriesRenderer2D : ChartRendererBase
 
 														if (cn_ != null)
 														{
-															CurvePainter eb_ = new CurvePainter(db_.Color, ea_, ChartOverlay.ScaleSize(cy_.LineStyle.Thickness), da_, l);
-															eb_.ClipRectangle = l;
+															CurvePainter eb_ = new CurvePainter(db_.Color, ea_, ChartOverlay.ScaleIfEnabled(cy_.LineStyle.Thickness), da_, l);
+															eb_.bound = l;
 															cn_.Add(eb_);
 														}
 														else
@@ -503,8 +503,8 @@ internal class SeriesRenderer2D : ChartRendererBase
 
 															if (cn_ != null)
 															{
-																CurvePainter ec_ = new CurvePainter(db_.Color, ea_, ChartOverlay.ScaleSize(cy_.LineStyle.Thickness), FitTypeEnum.Line, l);
-																ec_.ClipRectangle = l;
+																CurvePainter ec_ = new CurvePainter(db_.Color, ea_, ChartOverlay.ScaleIfEnabled(cy_.LineStyle.Thickness), FitTypeEnum.Line, l);
+																ec_.bound = l;
 																cn_.Add(ec_);
 															}
 															else
@@ -544,8 +544,8 @@ internal class SeriesRenderer2D : ChartRendererBase
 															{
 																PointStyle eh_ = null;
 																if (cm_)
-																	eh_ = m.PointStylesList.GetStyle(cu_, cv_);
-																if ((eh_ != null) && (eh_.SymbolStyle.Shape != global::C1.Win.C1Chart.SymbolShapeEnum.Nothing))
+																	eh_ = m.PointStylesList.GetPointStyleAt(cu_, cv_);
+																if ((eh_ != null) && (eh_.SymbolStyle.Shape != global::C1.Win.C1Chart.SymbolShapeEnum.None))
 																{
 																	PointMarker ei_ = new PointMarker((SymbolShape)eh_.SymbolStyle.Shape, eh_.SymbolStyle.Color, eh_.SymbolStyle.Size, null);
 																	Color ej_ = eh_.SymbolStyle.OutlineColor;
@@ -562,7 +562,7 @@ internal class SeriesRenderer2D : ChartRendererBase
 																		if (ek_.Contains(eg_))
 																		{
 																			SymbolPainter el_ = new SymbolPainter(ei_.MarkerColor, eg_, eh_.SymbolStyle.Shape, ei_.MarkerSize);
-																			el_.ClipRectangle = PlotBounds;
+																			el_.bound = PlotBounds;
 																			cn_.Add(el_);
 																		}
 																	}
@@ -583,7 +583,7 @@ internal class SeriesRenderer2D : ChartRendererBase
 																		if (em_.Contains(eg_))
 																		{
 																			SymbolPainter en_ = new SymbolPainter(df_.MarkerColor, eg_, cy_.SymbolStyle.Shape, df_.MarkerSize);
-																			en_.ClipRectangle = PlotBounds;
+																			en_.bound = PlotBounds;
 																			cn_.Add(en_);
 																		}
 																	}
@@ -639,12 +639,12 @@ internal class SeriesRenderer2D : ChartRendererBase
 																	if (dh_ != null)
 																		ew_ = dh_[et_[cv_]];
 																	if (ew_ != -1)
-																		ev_ = m.PointStylesList.GetStyle(cu_, ew_);
+																		ev_ = m.PointStylesList.GetPointStyleAt(cu_, ew_);
 																}
 																else
 																{
 																	int ex_ = MapFilteredIndex(cu_, et_[cv_], dn_, ref er_, ref es_);
-																	ev_ = m.PointStylesList.GetStyle(cu_, ex_);
+																	ev_ = m.PointStylesList.GetPointStyleAt(cu_, ex_);
 																}
 															}
 
@@ -652,8 +652,8 @@ internal class SeriesRenderer2D : ChartRendererBase
 															{
 																if (cn_ != null)
 																{
-																	SymbolPainter ey_ = new SymbolPainter(ev_.SymbolStyle.Color, do_[cv_], ev_.SymbolStyle.Shape, ChartOverlay.ScaleSize(ev_.SymbolStyle.Size));
-																	ey_.ClipRectangle = PlotBounds;
+																	SymbolPainter ey_ = new SymbolPainter(ev_.SymbolStyle.Color, do_[cv_], ev_.SymbolStyle.Shape, ChartOverlay.ScaleIfEnabled(ev_.SymbolStyle.Size));
+																	ey_.bound = PlotBounds;
 																	cn_.Add(ey_);
 																}
 																else
@@ -661,8 +661,8 @@ internal class SeriesRenderer2D : ChartRendererBase
 															}
 															else if (cn_ != null)
 															{
-																SymbolPainter ez_ = new SymbolPainter(df_.MarkerColor, do_[cv_], cy_.SymbolStyle.Shape, ChartOverlay.ScaleSize(df_.MarkerSize));
-																ez_.ClipRectangle = PlotBounds;
+																SymbolPainter ez_ = new SymbolPainter(df_.MarkerColor, do_[cv_], cy_.SymbolStyle.Shape, ChartOverlay.ScaleIfEnabled(df_.MarkerSize));
+																ez_.bound = PlotBounds;
 																cn_.Add(ez_);
 															}
 															else
@@ -739,7 +739,7 @@ internal class SeriesRenderer2D : ChartRendererBase
 					// slot.
 					float fn_ = 1.0f - fm_;
 
-					this.SetVisibleRange(an_, aq_, ap_, au_, cp_);
+					this.CalcOrdinates(an_, aq_, ap_, au_, cp_);
 
 					foreach (ChartDataSeries fo_ in m.SeriesList)
 					{
@@ -755,10 +755,10 @@ internal class SeriesRenderer2D : ChartRendererBase
 
 					// Depth is shared evenly among the included series; fe_ counts only series
 					// that are not excluded.
-					ff_ = ChartPlotArea.view3D.DepthX / fe_;
-					fg_ = ChartPlotArea.view3D.DepthY / fe_;
-					fh_ = ChartPlotArea.view3D.DepthX * (fd_ - fc_);
-					fi_ = ChartPlotArea.view3D.DepthY * (fd_ - fc_);
+					ff_ = ChartPlotArea.view3D.StepX / fe_;
+					fg_ = ChartPlotArea.view3D.StepY / fe_;
+					fh_ = ChartPlotArea.view3D.StepX * (fd_ - fc_);
+					fi_ = ChartPlotArea.view3D.StepY * (fd_ - fc_);
 
 					if (HasOutlineColor)
 						fj_ = new Pen(OutlineColor);
@@ -796,11 +796,11 @@ internal class SeriesRenderer2D : ChartRendererBase
 									ft_ = fu_.Brush;
 								else
 								{
-									PointStyle fv_ = m.PointStylesList.GetStyle(fr_, -1);
+									PointStyle fv_ = m.PointStylesList.GetPointStyleAt(fr_, -1);
 									if (fv_ != null)
 									{
 										fk_.Color = fv_.LineStyle.Color;
-										ft_ = fv_.FillStyle.CreateBrush(PlotBounds);
+										ft_ = fv_.FillStyle.GetFillBrush(PlotBounds);
 									}
 									else ft_ = fk_;
 								}
@@ -814,7 +814,7 @@ internal class SeriesRenderer2D : ChartRendererBase
 
 								foreach (DataPoint[] fw_ in ct_[fr_])
 								{
-									PointF[] fx_ = cp_.ToPointsF(fw_);
+									PointF[] fx_ = cp_.TransformToPointFArray(fw_);
 									int[] fy_ = ct_[fr_].GetRowIndexes(fw_);
 									DrawArea3D(gr, ft_, fj_, fx_, fh_ - ff_ * fq_ - ff_ * fn_, fi_ - fg_ * fq_ - fg_ * fn_,
 									-ff_ * fm_, -fg_ * fm_, fp_, fr_, fy_, cf_.pointList, false);
@@ -830,8 +830,8 @@ internal class SeriesRenderer2D : ChartRendererBase
 						{
 							foreach (PolygonShape fz_ in cf_.pointList)
 							{
-								ColoredPath ga_ = new ColoredPath(m.SeriesList[fz_.AnchorX].FillStyle.PrimaryColor, fz_.GetPath());
-								ga_.ClipRectangle = PlotBounds;
+								ColoredPath ga_ = new ColoredPath(m.SeriesList[fz_.AnchorX].FillStyle.EffectivePrimaryColor, fz_.GetPath());
+								ga_.bound = PlotBounds;
 								cn_.Add(ga_);
 							}
 						}
@@ -847,19 +847,19 @@ internal class SeriesRenderer2D : ChartRendererBase
 					}
 				}
 
-				cp_.Release();
+				cp_.Reset();
 			}
 			if (cn_ != null)
 			{
 				if (cb_)
-					ChartOverlay.RenderBatch3D(gr, cn_, ChartOverlay.RenderMode, PaintOptions.Depth);
+					ChartOverlay.DrawItems(gr, cn_, ChartOverlay.Bounds, PaintOptions.Depth);
 				else
-					ChartOverlay.RenderBatch(gr, cn_);
+					ChartOverlay.Draw(gr, cn_);
 				cn_.Dispose();
 			}
 			gr.SetClip(l);
-			m.TrendsList.Draw(gr, ChartCore, true);
-			m.FunctionsList.Draw(gr, true);
+			m.TrendsList.DrawFiltered(gr, ChartCore, true);
+			m.FunctionsList.DrawFiltered(gr, true);
 			gr.Restore(k);
 		}
 	}
@@ -1086,7 +1086,7 @@ internal class SeriesRenderer2D : ChartRendererBase
 
 	void DrawClippedLines(System.Drawing.Graphics a_, System.Drawing.Pen b_, CoordinateMapper2 c_, DataPoint[] d_)
 	{
-		DataPoint[] a = c_.ToPixelPoints(d_);
+		DataPoint[] a = c_.TransformToDoublePoints(d_);
 
 		PointF[] b = ClipSegments(ChartPlotArea.Bounds, a);
 
@@ -1107,7 +1107,7 @@ internal class SeriesRenderer2D : ChartRendererBase
 			DrawClippedLines(a_, b_, c_, e_);
 			return;
 		}
-		DataPoint[] a = c_.ToPixelPoints(e_);
+		DataPoint[] a = c_.TransformToDoublePoints(e_);
 		Rectangle b = ChartPlotArea.Bounds;
 
 		double[] c = null;
@@ -1146,7 +1146,7 @@ internal class SeriesRenderer2D : ChartRendererBase
 
 			// Each segment is clipped on its own, so a segment that falls wholly outside the plot
 			// is skipped.
-			if (GraphicsMathUtility.ClipLineSegmentDouble(b, ref j, ref k, ref l, ref m))
+			if (ChartMath.ClipLineSegmentInPlace(b, ref j, ref k, ref l, ref m))
 				a_.DrawLine(b_, (float)j, (float)k, (float)l, (float)m);
 		}
 	}

@@ -808,7 +808,7 @@ internal class SmartPainter2
 				}
 				else if (pshape.clippath != null)
 				{
-					gx.SetClip(pshape.clippath);
+					gx.SetClip(pshape.clippath, CombineMode.Replace);
 				}
 				else
 				{
@@ -821,7 +821,7 @@ internal class SmartPainter2
 						RectItem rp = (RectItem)pshape;
 						if (rp.size.Width > 0 && rp.size.Height > 0)
 						{
-							GraphicsPath gpth = PathFactory.CreatePath(rp.size, radius);
+							GraphicsPath gpth = PathFactory.GetRoundedPath(rp.size, radius);
 							this.DrawPathShadowCore(gx, this.ShadowColor, gpth, shadowDistance);
 						}
 						break;
@@ -891,7 +891,7 @@ internal class SmartPainter2
 			}
 			else if (pshape.clippath != null)
 			{
-				gx.SetClip(pshape.clippath);
+				gx.SetClip(pshape.clippath, CombineMode.Replace);
 			}
 			else
 			{
@@ -1177,7 +1177,7 @@ internal class SmartPainter2
 		if (rect.Width == 0 || rect.Height == 0) return;
 		if (shadow && !_shadowColor.IsEmpty)
 		{
-			using (GraphicsPath sp = PathFactory.CreatePath(rect, radius))
+			using (GraphicsPath sp = PathFactory.GetRoundedPath(rect, radius))
 			{
 				this.DrawPathShadow(gx, sp);
 			}
@@ -1190,7 +1190,7 @@ internal class SmartPainter2
 		{
 			rc.Inflate(-edgewidth * 0.5f, -edgewidth * 0.5f);
 		}
-		using (GraphicsPath gp = PathFactory.CreatePath(rc, radius))
+		using (GraphicsPath gp = PathFactory.GetRoundedPath(rc, radius))
 		{
 			this.FillPathWithEdge(gx, brushcolor, gp, edgewidth, false);
 		}

@@ -3,7 +3,7 @@ using C1.Win.C1ChartBase;
 
 /// <summary>
 /// Carries the style that changed and optional text, data and context taken from the underlying
-/// StyleChangedEventArgs.
+/// MessageEventArgs.
 /// </summary>
 internal class StyleChangeEventArgs : EventArgs
 {
@@ -25,11 +25,11 @@ internal class StyleChangeEventArgs : EventArgs
 		this.Style = style;
 		this.Text = text;
 	}
-	public StyleChangeEventArgs(baseChartStyle style, StyleChangedEventArgs args)
+	public StyleChangeEventArgs(baseChartStyle style, MessageEventArgs args)
 	{
 		this.Style = style;
-		this.Text = args.nd;
-		this.Data = args.c;
-		this.Context = args.d;
+		this.Text = args.Message;
+		this.Data = args.Context;
+		this.Context = args.State;
 	}
 }

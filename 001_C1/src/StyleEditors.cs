@@ -8,6 +8,6 @@ internal class GradientStyleEditor : GradientStyleEditorBase
 /// <summary>
 /// Editor for the hatch style of a plot area.
 /// </summary>
-internal class HatchStyleEditor2 : HatchStyleEditorBase
+internal class HatchStyleEditor2 : HatchStyleEditor
 {
 }

@@ -17,7 +17,7 @@ internal class StyleRenderer
     // register styles. The base style is kept outside the table, so it cannot be removed or
     // cleared.
     Styles = new Hashtable();
-    BaseStyle = new ChartStyle(this, "Base", null);
+    BaseStyle = new Style2(this, "Base", null);
     InitializeStyles();
   }
 
@@ -82,7 +82,7 @@ internal class StyleRenderer
   // ** event
   public event StyleChangedEventHandler Changed;
 
-  public virtual void OnStyleChanged(StyleChangedEventArgs change)
+  public virtual void OnStyleChanged(MessageEventArgs change)
   {
     if(Changed != null)
     {
@@ -93,23 +93,23 @@ internal class StyleRenderer
   // ** invalidate method
   public virtual void NotifyStyleChanged(string name)
   {
-    StyleChangedEventArgs change = new StyleChangedEventArgs(name);
+    MessageEventArgs change = new MessageEventArgs(name);
     OnStyleChanged(change);
   }
 
   // ** styles object model
 
   // adding a style with a parent
-  public ChartStyle CreateStyle(string name, ChartStyle parent)
+  public Style2 CreateStyle(string name, Style2 parent)
   {
     // Naming a style explicitly restarts the automatic counter, so the next generated name
     // searches again from Style1.
-    ChartStyle item;
+    Style2 item;
     if(name == null)
       name = this.GenerateStyleName();
     else
       ResetStyleCount();
-    item = new ChartStyle(this,name,parent);
+    item = new Style2(this,name,parent);
     // Hashtable.Add throws on a duplicate name, so nothing is replaced silently; a null parent
     // makes a root style.
     Styles.Add(name,item);
@@ -117,19 +117,19 @@ internal class StyleRenderer
   }
 
   // add a custom style with a named parent
-  public ChartStyle CreateDerivedStyle(string name, string parentName)
+  public Style2 CreateDerivedStyle(string name, string parentName)
   {
     return CreateStyle(name, this.GetStyle(parentName));
   }
 
   // add a custom style
-  public ChartStyle AddStyle(string name)
+  public Style2 AddStyle(string name)
   {
     return CreateStyle(name, null);
   }
 
   // add a custom style with no name
-  public ChartStyle CreateUnnamedStyle()
+  public Style2 CreateUnnamedStyle()
   {
     return CreateStyle(null, null);
   }
@@ -141,13 +141,13 @@ internal class StyleRenderer
   }
 
   // removing a custom style
-  public void RemoveStyle(ChartStyle item)
+  public void RemoveStyle(Style2 item)
   {
     // Children of the removed style are moved up to its parent so that inheritance chains stay
     // connected.
-    ChartStyle currentparent = item.GetParent();
+    Style2 currentparent = item.GetParent();
     string styleName;
-    foreach(ChartStyle otherstyle in GetStyleValues())
+    foreach(Style2 otherstyle in GetStyleValues())
     {
       if(otherstyle.GetParent() == item)
       {
@@ -175,18 +175,18 @@ internal class StyleRenderer
     return Styles.Count;
   }
 
-  public ChartStyle GetBaseStyle()
+  public Style2 GetBaseStyle()
   {
     return BaseStyle;
   }
 
   // getting the style with Name, and throwing an exception if none found
-  public ChartStyle GetStyle(string name)
+  public Style2 GetStyle(string name)
   {
     // A missing name throws rather than returning null; use HasStyle to test first.
-    if ((ChartStyle)Styles[name] == null)
+    if ((Style2)Styles[name] == null)
       throw new ArgumentException((LocalizationManager.GetString("Style")+" '" + name + "' " + LocalizationManager.GetString("not defined")));
-    return (ChartStyle)Styles[name];
+    return (Style2)Styles[name];
   }
 
   // Does this style exist
@@ -202,26 +202,26 @@ internal class StyleRenderer
   }
 
   // get the area inside the margins, border and padding
-  public virtual Rectangle GetContentRectangle(ChartStyle style, Rectangle bounds)
+  public virtual Rectangle GetContentRectangle(Style2 style, Rectangle bounds)
   {
     System.Drawing.Printing.Margins margins;
 
     // first look for the outside margins
     margins = (System.Drawing.Printing.Margins)
-      style.InternalItem(StyleAttributesEnum.Margins);
+      style.GetAttribute(StyleAttributesEnum.Margins);
     // indent by the margins
     bounds = DeflateRectangle(bounds, margins);
 
     // then indent for the border
     Border2 border;
     border = (Border2)
-      style.InternalItem(StyleAttributesEnum.Border);
-    if(border.Style != BorderStyleEnum.None)
-      bounds = border.GetInterior(bounds);
+      style.GetAttribute(StyleAttributesEnum.Border);
+    if(border.BorderStyle != BorderStyleEnum.None)
+      bounds = border.GetInnerRectangle(bounds);
 
     // then indent for the padding
     margins = (System.Drawing.Printing.Margins)
-      style.InternalItem(StyleAttributesEnum.Padding);
+      style.GetAttribute(StyleAttributesEnum.Padding);
     // indent by the margins
     bounds = DeflateRectangle(bounds, margins);
 
@@ -229,11 +229,11 @@ internal class StyleRenderer
     return bounds;
   }
 
-  Brush getGradientBrush(ChartStyle style, Rectangle r, GradientStyleEnum gradient)
+  Brush getGradientBrush(Style2 style, Rectangle r, GradientStyleEnum gradient)
   {
-    Color c0 = ((SolidBrush)style.InternalItem
+    Color c0 = ((SolidBrush)style.GetAttribute
       (StyleAttributesEnum.BackColor)).Color;
-    Color c1 = (Color)style.InternalItem
+    Color c1 = (Color)style.GetAttribute
       (StyleAttributesEnum.BackColor2);
     // make rectangle slightly larger for gradient
     r.Offset(-1,-1);
@@ -241,11 +241,11 @@ internal class StyleRenderer
     return BuildGradientBrush(c0,c1,r,gradient);
   }
 
-  Brush getHatchBrush(ChartStyle style, HatchStyleEnum hatch)
+  Brush getHatchBrush(Style2 style, HatchStyleEnum hatch)
   {
-    Color c0 = ((SolidBrush)style.InternalItem
+    Color c0 = ((SolidBrush)style.GetAttribute
       (StyleAttributesEnum.BackColor)).Color;
-    Color c1 = (Color)style.InternalItem
+    Color c1 = (Color)style.GetAttribute
       (StyleAttributesEnum.BackColor2);
     if (hatch == HatchStyleEnum.None || c1.IsEmpty)
       return null;
@@ -402,14 +402,14 @@ internal class StyleRenderer
     return new LinearGradientBrush(p0, p1, c0, c1);
   }
 
-  Color getParentColor(ChartStyle style, string name)
+  Color getParentColor(Style2 style, string name)
   {
     Color res = Color.Transparent;
     try
     {
       // Walks up the parent chain until a style has a non-transparent brush color; a root that is
       // still transparent yields Transparent.
-      while((res = ((SolidBrush)style.InternalItem(name)).Color).Equals(Color.Transparent))
+      while((res = ((SolidBrush)style.GetAttribute(name)).Color).Equals(Color.Transparent))
       {
         if((style = style.GetParent()) == null)
           break;
@@ -426,12 +426,12 @@ internal class StyleRenderer
   /// and every other style takes the back color. Returns true only when the border was changed, so
   /// the caller can put Transparent back.
   /// </summary>
-  bool applyParentColor(ChartStyle style, Border2 border)
+  bool applyParentColor(Style2 style, Border2 border)
   {
     if(border.Color.Equals(Color.Transparent))
     {
       Color color = border.Color;
-      switch(border.Style)
+      switch(border.BorderStyle)
       {
         case BorderStyleEnum.Solid:
         case BorderStyleEnum.ThickSolid:
@@ -452,35 +452,35 @@ internal class StyleRenderer
   }
 
   // given a particular style, paint its border.
-  public virtual void DrawBorder(ChartStyle style, Graphics graph, Rectangle bounds)
+  public virtual void DrawBorder(Style2 style, Graphics graph, Rectangle bounds)
   {
     System.Drawing.Printing.Margins margins;
     // first indent for the margins
     margins = (System.Drawing.Printing.Margins)
-      style.InternalItem(StyleAttributesEnum.Margins);
+      style.GetAttribute(StyleAttributesEnum.Margins);
     // indent by the margins
     bounds = DeflateRectangle(bounds, margins);
     // paint the border
     Border2 border;
     border = (Border2)
-      style.InternalItem(StyleAttributesEnum.Border);
-    border.Paint(graph, bounds);
+      style.GetAttribute(StyleAttributesEnum.Border);
+    border.Draw(graph, bounds);
   }
 
   // given a particular style, paint the background and content.
-  public virtual void DrawCell(ChartStyle style, Graphics graph, Rectangle bounds, string text, Image graphic)
+  public virtual void DrawCell(Style2 style, Graphics graph, Rectangle bounds, string text, Image graphic)
   {
-    Border2 border = (Border2)style.InternalItem(StyleAttributesEnum.Border);
+    Border2 border = (Border2)style.GetAttribute(StyleAttributesEnum.Border);
 
     // Only opaque styles fill the background; the border and content are drawn either way.
-    if ((bool)style.InternalItem(StyleAttributesEnum.Opaque))
+    if ((bool)style.GetAttribute(StyleAttributesEnum.Opaque))
     {
       Brush solidBrush = null;
       Brush hatchBrush = null;
       GradientStyleEnum gradient = (GradientStyleEnum)
-        style.InternalItem(StyleAttributesEnum.GradientStyle);
+        style.GetAttribute(StyleAttributesEnum.GradientStyle);
       HatchStyleEnum hatch = (HatchStyleEnum)
-        style.InternalItem(StyleAttributesEnum.HatchStyle);
+        style.GetAttribute(StyleAttributesEnum.HatchStyle);
       if(gradient != GradientStyleEnum.None)
       {
         hatchBrush = getGradientBrush(style,bounds,gradient);
@@ -490,27 +490,27 @@ internal class StyleRenderer
       // the style and is not disposed, while the brush made here is.
       if(hatchBrush == null)
       {
-        solidBrush = (Brush) style.InternalItem(StyleAttributesEnum.BackColor);
-        border.Fill(graph,solidBrush, bounds);
+        solidBrush = (Brush) style.GetAttribute(StyleAttributesEnum.BackColor);
+        border.FillArea(graph,solidBrush, bounds);
       }
       else
       {
-        border.Fill(graph,hatchBrush, bounds);
+        border.FillArea(graph,hatchBrush, bounds);
         hatchBrush.Dispose();
       }
     }
 
     System.Drawing.Printing.Margins margins;
     margins = (System.Drawing.Printing.Margins)
-      style.InternalItem(StyleAttributesEnum.Margins);
+      style.GetAttribute(StyleAttributesEnum.Margins);
     // indent by the margins
     bounds = DeflateRectangle(bounds, margins);
     // The border object comes from the style and is shared, so the borrowed color must be reset
     // once the border has been used, or it would stick to the style.
     bool changed = applyParentColor(style,border);
     // indent for the border
-    if (border.Style != BorderStyleEnum.None)
-      bounds = border.GetInterior(bounds);
+    if (border.BorderStyle != BorderStyleEnum.None)
+      bounds = border.GetInnerRectangle(bounds);
     // Reset after GetInterior so the interior is measured with the same border state that
     // PaintCell paints.
     if(changed)
@@ -521,26 +521,26 @@ internal class StyleRenderer
 
     // indent by the padding
     margins = (System.Drawing.Printing.Margins)
-      style.InternalItem(StyleAttributesEnum.Padding);
+      style.GetAttribute(StyleAttributesEnum.Padding);
     bounds = DeflateRectangle(bounds, margins);
 
     // paint the text and graphic
     this.DrawContent(style,graph,bounds,text,graphic);
   }
 
-  public virtual void PaintCell(ChartStyle style, Graphics graph, Rectangle bounds, string text, Image graphic)
+  public virtual void PaintCell(Style2 style, Graphics graph, Rectangle bounds, string text, Image graphic)
   {
     PaintCell(style,graph,bounds,text,graphic,double.NaN);
   }
 
-  public virtual void PaintCell(ChartStyle style, Graphics graph, Rectangle bounds, string text, Image graphic, double angle)
+  public virtual void PaintCell(Style2 style, Graphics graph, Rectangle bounds, string text, Image graphic, double angle)
   {
     PaintCell(style,graph,bounds,text,graphic,angle, new PointF(float.NaN, float.NaN));
   }
 
-  public virtual void PaintCell(ChartStyle style, Graphics graph, Rectangle bounds, string text, Image graphic, double angle, PointF angleReference)
+  public virtual void PaintCell(Style2 style, Graphics graph, Rectangle bounds, string text, Image graphic, double angle, PointF angleReference)
   {
-    Border2 border = (Border2)style.InternalItem(StyleAttributesEnum.Border);
+    Border2 border = (Border2)style.GetAttribute(StyleAttributesEnum.Border);
     GraphicsState gs = null;
     Matrix ctm = null;
     // NaN means no rotation; then no transform is saved or changed.
@@ -570,14 +570,14 @@ internal class StyleRenderer
       graph.Transform = ctm;
     }
 
-    if ((bool)style.InternalItem(StyleAttributesEnum.Opaque))
+    if ((bool)style.GetAttribute(StyleAttributesEnum.Opaque))
     {
       Brush solidBrush = null;
       Brush hatchBrush = null;
       GradientStyleEnum gradient = (GradientStyleEnum)
-        style.InternalItem(StyleAttributesEnum.GradientStyle);
+        style.GetAttribute(StyleAttributesEnum.GradientStyle);
       HatchStyleEnum hatch = (HatchStyleEnum)
-        style.InternalItem(StyleAttributesEnum.HatchStyle);
+        style.GetAttribute(StyleAttributesEnum.HatchStyle);
       if(gradient != GradientStyleEnum.None)
       {
         hatchBrush = getGradientBrush(style,bounds,gradient);
@@ -585,26 +585,26 @@ internal class StyleRenderer
       else hatchBrush = getHatchBrush(style,hatch);
       if(hatchBrush == null)
       {
-        solidBrush = (Brush) style.InternalItem(StyleAttributesEnum.BackColor);
-        border.Fill(graph,solidBrush, bounds);
+        solidBrush = (Brush) style.GetAttribute(StyleAttributesEnum.BackColor);
+        border.FillArea(graph,solidBrush, bounds);
       }
       else
       {
-        border.Fill(graph,hatchBrush, bounds);
+        border.FillArea(graph,hatchBrush, bounds);
         hatchBrush.Dispose();
       }
     }
 
     System.Drawing.Printing.Margins margins;
     margins = (System.Drawing.Printing.Margins)
-      style.InternalItem(StyleAttributesEnum.Margins);
+      style.GetAttribute(StyleAttributesEnum.Margins);
     // indent by the margins
     bounds = DeflateRectangle(bounds, margins);
     bool changed = applyParentColor(style,border);
     // paint the border
-    border.Paint(graph, bounds);
-    if (border.Style != BorderStyleEnum.None)
-      bounds = border.GetInterior(bounds);
+    border.Draw(graph, bounds);
+    if (border.BorderStyle != BorderStyleEnum.None)
+      bounds = border.GetInnerRectangle(bounds);
     if(changed)
     {
       // undo changes
@@ -613,7 +613,7 @@ internal class StyleRenderer
 
     // indent by the padding
     margins = (System.Drawing.Printing.Margins)
-      style.InternalItem(StyleAttributesEnum.Padding);
+      style.GetAttribute(StyleAttributesEnum.Padding);
     bounds = DeflateRectangle(bounds, margins);
 
     // paint the text and graphic
@@ -625,12 +625,12 @@ internal class StyleRenderer
       graph.Restore(gs);
   }
 
-  public virtual void PaintCell(ChartStyle style, Graphics graph, Rectangle bounds, string text)
+  public virtual void PaintCell(Style2 style, Graphics graph, Rectangle bounds, string text)
   {
     PaintCell(style,graph,bounds,text,(Image)null);
   }
 
-  public virtual void PaintCell(ChartStyle style, Graphics graph, Rectangle bounds, Image pic)
+  public virtual void PaintCell(Style2 style, Graphics graph, Rectangle bounds, Image pic)
   {
     PaintCell(style,graph,bounds,(string)null,pic);
   }
@@ -641,7 +641,7 @@ internal class StyleRenderer
   //     if the width (or height) is greater than 0, then the
   //     height (width) is calculated (necessary for text
   //     calculations)
-  public virtual SizeF MeasureContent(ChartStyle style, Graphics graph,
+  public virtual SizeF MeasureContent(Style2 style, Graphics graph,
     SizeF bounds, string text, Image pic)
   {
     SizeF Return = SizeF.Empty;
@@ -655,24 +655,24 @@ internal class StyleRenderer
     // first include the margins
     System.Drawing.Printing.Margins margins;
     margins = (System.Drawing.Printing.Margins)
-      style.InternalItem(StyleAttributesEnum.Margins);
+      style.GetAttribute(StyleAttributesEnum.Margins);
     Return.Width += margins.Left + margins.Right;
     Return.Height += margins.Top + margins.Bottom;
 
     // include the padding
     margins = (System.Drawing.Printing.Margins)
-      style.InternalItem(StyleAttributesEnum.Padding);
+      style.GetAttribute(StyleAttributesEnum.Padding);
     Return.Width += margins.Left + margins.Right;
     Return.Height += margins.Top + margins.Bottom;
 
     if(text != null && text.Length > 0)
     {
-      Font font = (Font) style.InternalItem(StyleAttributesEnum.Font);
+      Font font = (Font) style.GetAttribute(StyleAttributesEnum.Font);
       this.ApplyStringFormat(style,text,graph,font);
 
       // see if we need to swap our measurements
       RotationEnum rotation = (RotationEnum)
-        style.InternalItem(StyleAttributesEnum.Rotation);
+        style.GetAttribute(StyleAttributesEnum.Rotation);
       float temp;
       // For 90 and 270 degree text the available area is measured with width and height exchanged
       // and the result exchanged back, so wrapping follows the rotated line length.
@@ -706,9 +706,9 @@ internal class StyleRenderer
     if(pic != null)
     {
       AlignImageEnum alignment = (AlignImageEnum)
-        style.InternalItem(StyleAttributesEnum.AlignImage);
+        style.GetAttribute(StyleAttributesEnum.AlignImage);
       int spacing = (int)
-        style.InternalItem(StyleAttributesEnum.Spacing);
+        style.GetAttribute(StyleAttributesEnum.Spacing);
       if(alignment == AlignImageEnum.Left || alignment == AlignImageEnum.Right)
       {
         Return.Width += pic.Width + spacing;
@@ -747,29 +747,29 @@ internal class StyleRenderer
   }
 
   // given a particular style, return the proper width if given a height
-  public virtual int MeasureWidth(ChartStyle style, Graphics graph, int Height, string text, Image pic)
+  public virtual int MeasureWidth(Style2 style, Graphics graph, int Height, string text, Image pic)
   {
     // A width of -1 means unknown, which MeasureContent replaces with DefaultSize.Width.
     return (int)(MeasureContent(style,graph,new SizeF(-1,Height),text,pic).Width);
   }
 
   // given a particular style, return the proper width if given nothing.
-  public virtual int MeasureWidth(ChartStyle style, Graphics graph, string text, Image pic)
+  public virtual int MeasureWidth(Style2 style, Graphics graph, string text, Image pic)
   {
     return (int)(MeasureContent(style,graph,new SizeF(-1,-1),text,pic).Width);
   }
 
   // given a particular style, return the proper width if given a height + borders
-  public virtual int MeasureWidthWithBorder(ChartStyle style, Graphics graph, int Height, string text, Image pic)
+  public virtual int MeasureWidthWithBorder(Style2 style, Graphics graph, int Height, string text, Image pic)
   {
     int Return = MeasureWidth(style, graph, Height, text, pic);
-    Border2 border = (Border2)style.InternalItem(StyleAttributesEnum.Border);
-    if(border.Style != BorderStyleEnum.None)
+    Border2 border = (Border2)style.GetAttribute(StyleAttributesEnum.Border);
+    if(border.BorderStyle != BorderStyleEnum.None)
     {
-      System.Drawing.Printing.Margins margins = border.GetMargins();
+      System.Drawing.Printing.Margins margins = border.GetPadding();
       // The added border width is capped by the measured width, and below by half the measured
       // height, so thick borders around tiny content do not dominate the result.
-      int borderWidth = Math.Min(border.GetWidth(), Return);
+      int borderWidth = Math.Min(border.GetMaxRadius(), Return);
       Return += margins.Left + margins.Right + borderWidth;
     }
 
@@ -778,40 +778,40 @@ internal class StyleRenderer
 
   // given a particular style, return the proper width + borders if given no
   // height.
-  public virtual int MeasureWidthWithBorder(ChartStyle style, Graphics graph, string text, Image pic)
+  public virtual int MeasureWidthWithBorder(Style2 style, Graphics graph, string text, Image pic)
   {
     return MeasureWidthWithBorder(style, graph, -1, text, pic);
   }
 
   // given a particular style, return the proper height if given a width
-  public virtual int MeasureHeight(ChartStyle style, Graphics graph, int width, string text, Image pic)
+  public virtual int MeasureHeight(Style2 style, Graphics graph, int width, string text, Image pic)
   {
     return (int)(MeasureContent(style,graph,new SizeF(width,-1),text,pic).Height);
   }
 
   // given a particular style, return the proper height if given a width + borders
-  public virtual int MeasureHeightWithBorder(ChartStyle style, Graphics graph, int width, string text, Image pic)
+  public virtual int MeasureHeightWithBorder(Style2 style, Graphics graph, int width, string text, Image pic)
   {
     int Return = MeasureHeight(style, graph, width, text, pic);
-    Border2 border = (Border2)style.InternalItem(StyleAttributesEnum.Border);
-    if(border.Style != BorderStyleEnum.None)
+    Border2 border = (Border2)style.GetAttribute(StyleAttributesEnum.Border);
+    if(border.BorderStyle != BorderStyleEnum.None)
     {
-      System.Drawing.Printing.Margins margins = border.GetMargins();
-      int borderWidth = Math.Min(border.GetWidth(), Return/2);
+      System.Drawing.Printing.Margins margins = border.GetPadding();
+      int borderWidth = Math.Min(border.GetMaxRadius(), Return/2);
       Return += margins.Top + margins.Bottom + borderWidth;
     }
 
     return Return;
   }
 
-  public virtual SizeF MeasureSizeWithBorder(ChartStyle style, Graphics graph, SizeF bounds, string text, Image pic)
+  public virtual SizeF MeasureSizeWithBorder(Style2 style, Graphics graph, SizeF bounds, string text, Image pic)
   {
     SizeF Return = MeasureContent(style, graph, bounds, text, pic);
-    Border2 border = (Border2)style.InternalItem(StyleAttributesEnum.Border);
-    if(border.Style != BorderStyleEnum.None)
+    Border2 border = (Border2)style.GetAttribute(StyleAttributesEnum.Border);
+    if(border.BorderStyle != BorderStyleEnum.None)
     {
-      System.Drawing.Printing.Margins margins = border.GetMargins();
-      int borderWidth = border.GetWidth();
+      System.Drawing.Printing.Margins margins = border.GetPadding();
+      int borderWidth = border.GetMaxRadius();
       // Here the border width is counted twice across but once down, unlike the single capped
       // amount used by the separate width and height measures.
       Return.Width += margins.Left + margins.Right + 2*borderWidth;
@@ -822,13 +822,13 @@ internal class StyleRenderer
   }
 
   // paint the text using the bounds and graphic
-  public virtual void DrawContent(ChartStyle style, Graphics graph,
+  public virtual void DrawContent(Style2 style, Graphics graph,
                          Rectangle bounds, string text, Image pic)
   {
     DrawContent(style, graph, bounds, text, pic, true);
   }
 
-  public virtual void DrawContent(ChartStyle style, Graphics graph,
+  public virtual void DrawContent(Style2 style, Graphics graph,
     Rectangle bounds, string text, Image pic, bool rotate)
   {
     // do I have anything to paint?
@@ -850,11 +850,11 @@ internal class StyleRenderer
   }
 
   // draw the image inside the given rectangle
-  public virtual void DrawImage(ChartStyle style, Graphics graph, Rectangle bounds, Image pic)
+  public virtual void DrawImage(Style2 style, Graphics graph, Rectangle bounds, Image pic)
   {
     // get the image alignment
     AlignImageEnum imageAlignment = (AlignImageEnum)
-      style.InternalItem(StyleAttributesEnum.AlignImage);
+      style.GetAttribute(StyleAttributesEnum.AlignImage);
 
     switch(imageAlignment)
     {
@@ -883,24 +883,24 @@ internal class StyleRenderer
     }
   }
 
-  public virtual void DrawText(ChartStyle style, Graphics graph, Rectangle bounds, string text)
+  public virtual void DrawText(Style2 style, Graphics graph, Rectangle bounds, string text)
   {
     DrawText(style,graph,bounds,text,true);
   }
 
-  public virtual void DrawText(ChartStyle style, Graphics graph, Rectangle bounds, string text, bool rotate)
+  public virtual void DrawText(Style2 style, Graphics graph, Rectangle bounds, string text, bool rotate)
   {
     if (text.Length == 0 || bounds.Width <= 0 || bounds.Height <= 0)
       return;
 
-    Font font = (Font) style.InternalItem(StyleAttributesEnum.Font);
-    Brush foreBrush = (Brush) style.InternalItem(StyleAttributesEnum.ForeColor);
+    Font font = (Font) style.GetAttribute(StyleAttributesEnum.Font);
+    Brush foreBrush = (Brush) style.GetAttribute(StyleAttributesEnum.ForeColor);
 
     ApplyStringFormat(style,text,graph,font);
 
     // find out what the rotation is
     RotationEnum rotation = rotate?
-      (RotationEnum)style.InternalItem(StyleAttributesEnum.Rotation):
+      (RotationEnum)style.GetAttribute(StyleAttributesEnum.Rotation):
       RotationEnum.Rotate0;
 
     // swap the rect around if its vertical
@@ -977,10 +977,10 @@ internal class StyleRenderer
   }
 
   protected virtual Rectangle ComputeImageRectangle
-    (ChartStyle style, Rectangle bounds, Image pic)
+    (Style2 style, Rectangle bounds, Image pic)
   {
     AlignImageEnum alignment = (AlignImageEnum)
-      style.InternalItem(StyleAttributesEnum.AlignImage);
+      style.GetAttribute(StyleAttributesEnum.AlignImage);
     switch(alignment)
     {
       case AlignImageEnum.Stretch:
@@ -1037,16 +1037,16 @@ internal class StyleRenderer
   }
 
   protected virtual Rectangle ComputeTextRectangle
-    (ChartStyle style, Rectangle bounds, Image pic)
+    (Style2 style, Rectangle bounds, Image pic)
   {
     AlignImageEnum alignment = (AlignImageEnum)
-      style.InternalItem(StyleAttributesEnum.AlignImage);
+      style.GetAttribute(StyleAttributesEnum.AlignImage);
     // Stretch and Tile images lie under the text, so the text keeps the whole area; Center, Scale
     // and Hide also leave the text rectangle unchanged.
     if(alignment == AlignImageEnum.Stretch || alignment == AlignImageEnum.Tile)
       return bounds;
 
-    int spacing = (int)style.InternalItem(StyleAttributesEnum.Spacing);
+    int spacing = (int)style.GetAttribute(StyleAttributesEnum.Spacing);
     int horz = pic.Width + spacing;
     int vert = pic.Height + spacing;
     switch(alignment)
@@ -1078,35 +1078,35 @@ internal class StyleRenderer
     return align;
   }
 
-  internal StringFormat GetStringFormat(ChartStyle style, string text, Graphics graph, Font font)
+  internal StringFormat GetStringFormat(Style2 style, string text, Graphics graph, Font font)
   {
     ApplyStringFormat(style,text,graph,font);
     return DefaultStringFormat;
   }
 
-  protected virtual void ApplyStringFormat(ChartStyle style, string text, Graphics graph, Font font)
+  protected virtual void ApplyStringFormat(Style2 style, string text, Graphics graph, Font font)
   {
     // Every setting of the shared format is rewritten here, so nothing left over from the previous
     // style carries into this one.
-    DefaultStringFormat.Trimming = (StringTrimming)style.InternalItem(StyleAttributesEnum.Trimming);
+    DefaultStringFormat.Trimming = (StringTrimming)style.GetAttribute(StyleAttributesEnum.Trimming);
 
     // The flags are cleared first so NoWrap and DirectionVertical from an earlier style cannot
     // survive; the tab stops below are reset for the same reason.
     DefaultStringFormat.FormatFlags = 0;
-    bool wrap = (bool) style.InternalItem(StyleAttributesEnum.Wrap);
+    bool wrap = (bool) style.GetAttribute(StyleAttributesEnum.Wrap);
     if(wrap) DefaultStringFormat.FormatFlags &= ~StringFormatFlags.NoWrap;
     else DefaultStringFormat.FormatFlags |= StringFormatFlags.NoWrap;
 
-    bool vertical = (bool) style.InternalItem(StyleAttributesEnum.VerticalText);
+    bool vertical = (bool) style.GetAttribute(StyleAttributesEnum.VerticalText);
     if(vertical) DefaultStringFormat.FormatFlags |= StringFormatFlags.DirectionVertical;
     else DefaultStringFormat.FormatFlags &= ~StringFormatFlags.DirectionVertical;
 
     AlignHorzEnum alignHorz = (AlignHorzEnum)
-      style.InternalItem(StyleAttributesEnum.AlignHorz);
+      style.GetAttribute(StyleAttributesEnum.AlignHorz);
     AlignVertEnum alignVert = (AlignVertEnum)
-      style.InternalItem(StyleAttributesEnum.AlignVert);
+      style.GetAttribute(StyleAttributesEnum.AlignVert);
     RotationEnum rotation = (RotationEnum)
-      style.InternalItem(StyleAttributesEnum.Rotation);
+      style.GetAttribute(StyleAttributesEnum.Rotation);
 
     switch(rotation)
     {
@@ -1202,11 +1202,11 @@ internal class StyleRenderer
     return GuessAlignment(NumText);
   }
 
-  protected virtual StringAlignment GetAlignment(ChartStyle style, string NumText)
+  protected virtual StringAlignment GetAlignment(Style2 style, string NumText)
   {
     StringAlignment Return = GuessAlignment(NumText);
     RotationEnum rotation = (RotationEnum)
-      style.InternalItem(StyleAttributesEnum.Rotation);
+      style.GetAttribute(StyleAttributesEnum.Rotation);
     // Under a 90 or 270 rotation the guessed alignment is flipped here and then moved onto
     // LineAlignment, where Near and Far are already crossed, so numbers still end up at the same
     // visual side.
@@ -1229,7 +1229,7 @@ internal class StyleRenderer
 
   // ** fields
 #pragma warning disable 1591
-  protected internal ChartStyle BaseStyle;
+  protected internal Style2 BaseStyle;
   protected internal Hashtable Styles;
   protected internal SizeF DefaultSize;
   private int _styleCount;

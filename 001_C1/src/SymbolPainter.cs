@@ -24,7 +24,7 @@ class SymbolPainter : ColoredPath
 	/// Builds the marker outline centred on location, spanning size on each axis; None yields a
 	/// null path, and so does any shape not handled by the switch.
 	/// </summary>
-	static GraphicsPath Path(PointF location, SymbolShapeEnum symbol, float size)
+	internal static GraphicsPath Path(PointF location, SymbolShapeEnum symbol, float size)
 	{
 		if (symbol == SymbolShapeEnum.None)
 			return null;

@@ -35,7 +35,7 @@ class VisualEffectsDialog : Form, IDisposable
     {
         base.OnPaint(a);
         // A rounded separator line sits just above the button strip, which is 37 pixels high.
-        GraphicsPath gp = PathFactory.Round(new RectangleF(1, ClientSize.Height - 36, ClientSize.Width-4, 2), 2);
+        GraphicsPath gp = PathFactory.GetRoundedPath(new RectangleF(1, ClientSize.Height - 36, ClientSize.Width-4, 2), 2);
         a.Graphics.DrawPath(SystemPens.ControlDark, gp);
         gp.Dispose();
     }
@@ -65,7 +65,7 @@ class VisualEffectsDialog : Form, IDisposable
 	            Point p = f.PointToScreen(new Point(_chart.Right, _chart.Top));
 	            DesktopLocation = p;
 	            StartPosition = FormStartPosition.Manual;
-	            ChartImageState.AttachDialog(_chart, this);
+	            ChartMath.KeepFormOnScreen(_chart, this);
 	        }
 
 	        propGrid.Colors = GetColors(_chart);

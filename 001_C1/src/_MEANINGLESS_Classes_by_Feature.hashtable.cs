@@ -17,5 +17,5 @@ internal partial class TableDispatcher
 	/// <summary>
 	/// Passes all five arguments on unchanged, in the same order.
 	/// </summary>
-	static internal void ForwardTables(Hashtable first, Hashtable second, Hashtable third, Hashtable fourth, string name) { TableDispatcher.b(first, second, third, fourth, name); }
+	static internal void ForwardTables(Hashtable first, Hashtable second, Hashtable third, Hashtable fourth, string name) { TableDispatcher.LoadTables(first, second, third, fourth, name); }
 }

@@ -10,7 +10,7 @@ using C1.Util.Styles;
 /// Static numeric, geometry, string and drawing helpers shared by the 3D chart. Members keep no
 /// state between calls.
 /// </summary>
-internal class ChartMath
+internal partial class ChartMath
 {
             public static int IntegerDivide(int dividend, int divisor) {
                 return dividend / divisor;
@@ -330,7 +330,7 @@ internal class ChartMath
                                     v[idx] = System.Math.Round((min + idx * step) / step, decimals + 1) * step;
                             else
                             if (exact && step <= 1.0)
-                            v[idx] = RoundingHelper.h(min + idx * step, step, false);
+                            v[idx] = RoundingHelper.RoundToStep(min + idx * step, step, false);
                         else
                             v[idx] = min + idx * step;
                     }
@@ -746,7 +746,7 @@ internal class ChartMath
             public static Point[] BuildArcPoints(Point center, int startAngle, int endAngle, int radiusX, int radiusY, int minAngle)
             {
                 if (minAngle <= 0)
-                    throw new ArgumentException(Localizer.GetString("Minimal angle should be positive"));
+                    throw new ArgumentException(LocalizationManager.GetString("Minimal angle should be positive"));
                 bool full = false;
                 int extra = 2;
                 // Spans of 360 or 720 both become one full circle. Other reversed spans are

@@ -11,23 +11,23 @@ using C1.Util.Styles.Borders;
 
 internal class Style2
 {
-	internal StyleSheet Context;
+	internal StyleRenderer Context;
 	internal string Name;
 	internal Style2 ParentStyle;
 	internal Hashtable Attributes;
 
-	public Style2(StyleSheet context, string stylename, Style2 parentStyle)
+	public Style2(StyleRenderer context, string stylename, Style2 parentStyle)
 	{
 		if (context == null)
-			throw new ArgumentException(Localizer.GetString("Invalid context"));
+			throw new ArgumentException(LocalizationManager.GetString("Invalid context"));
 
 		// Names must be non-empty and unique within the style sheet, and a parent must belong to
 		// the same sheet.
-		if ((stylename == null) || (stylename.Length == 0) || context.ContainsStyle(stylename))
-			throw new ArgumentException(Localizer.GetString("Invalid name"));
+		if ((stylename == null) || (stylename.Length == 0) || context.HasStyle(stylename))
+			throw new ArgumentException(LocalizationManager.GetString("Invalid name"));
 
 		if ((parentStyle != null) && ((object)parentStyle.GetContext() != (object)context))
-			throw new ArgumentException(Localizer.GetString("Invalid parent style"));
+			throw new ArgumentException(LocalizationManager.GetString("Invalid parent style"));
 
 		Context = context;
 		Attributes = new Hashtable();
@@ -37,7 +37,7 @@ internal class Style2
 
 	#region --- public event handlers ---
 
-	public event StyleChangedHandler StyleChanged3;
+	public event StyleChangedEventHandler StyleChanged3;
 	#endregion
 
 	#region --- public virtual methods ---
@@ -93,9 +93,24 @@ internal class Style2
 		SetParent(parentStyle, true);
 	}
 
-	public StyleSheet GetContext()
+	public StyleRenderer GetContext()
 	{
 		return Context;
+	}
+
+	// The styles of the sheet whose parent is this style.
+	public ArrayList Children
+	{
+		get
+		{
+			ArrayList children = new ArrayList();
+			foreach (Style2 style in Context.GetStyleValues())
+			{
+				if (style.ParentStyle == this)
+					children.Add(style);
+			}
+			return children;
+		}
 	}
 
 	public void SetAttribute(string attributename, object val)
@@ -104,10 +119,10 @@ internal class Style2
 		// to the type of the base default. A null val throws on GetType.
 		object defval = Context.GetBaseStyle().GetAttribute(attributename);
 		if (defval == null)
-			throw new ArgumentException(Localizer.GetString("Invalid attribute name"));
+			throw new ArgumentException(LocalizationManager.GetString("Invalid attribute name"));
 
 		if (!defval.GetType().IsAssignableFrom(val.GetType()))
-			throw new ArgumentException(Localizer.GetString("Incompatible attribute value for") + " '" + attributename + "'");
+			throw new ArgumentException(LocalizationManager.GetString("Incompatible attribute value for") + " '" + attributename + "'");
 
 		// get current value and store new one
 		object curVal = this.Attributes[attributename];
@@ -200,7 +215,7 @@ internal class Style2
 		return clone;
 	}
 
-	private Style2(StyleSheet context, Style2 parent)
+	private Style2(StyleRenderer context, Style2 parent)
 	{
 		Context = context;
 		Attributes = new Hashtable();
@@ -237,19 +252,19 @@ internal class Style2
 
 	internal int ScaleValue(int width)
 	{
-		return Context.Halve(width);
+		return Context.Half(width);
 	}
 
 	// methods:
 
 	public void DrawText(Graphics graphics, Rectangle bounds, string text)
 	{
-		this.GetContext().DrawContent(this, graphics, bounds, text);
+		this.GetContext().DrawText(this, graphics, bounds, text);
 	}
 
 	public void DrawImage(Graphics graphics, Rectangle bounds, Image image)
 	{
-		this.GetContext().DrawContent(this, graphics, bounds, image);
+		this.GetContext().DrawImage(this, graphics, bounds, image);
 	}
 
 	public void DrawTextAndImage(Graphics graphics, Rectangle bounds, string text, Image image)
@@ -259,17 +274,17 @@ internal class Style2
 
 	public void DrawTextAndImageWithScale(Graphics graphics, Rectangle bounds, string text, Image image, double rotationAngle)
 	{
-		this.GetContext().DrawContent(this, graphics, bounds, text, image, rotationAngle);
+		this.GetContext().PaintCell(this, graphics, bounds, text, image, rotationAngle);
 	}
 
 	public void DrawTextAndImageWithScaleAndOffset(Graphics graphics, Rectangle bounds, string text, Image image, double rotationAngle, PointF center)
 	{
-		this.GetContext().DrawContent(this, graphics, bounds, text, image, rotationAngle, center);
+		this.GetContext().PaintCell(this, graphics, bounds, text, image, rotationAngle, center);
 	}
 
 	public void DrawTextAndImageLayout(Graphics graphics, Rectangle bounds, string text, Image image)
 	{
-		this.GetContext().DrawImageAndText(this, graphics, bounds, text, image);
+		this.GetContext().PaintCell(this, graphics, bounds, text, image);
 	}
 
 	public void DrawBackground(Graphics graphics, Rectangle bounds)
@@ -284,62 +299,62 @@ internal class Style2
 
 	public virtual int MeasureText(Graphics graphics, string text, Image image)
 	{
-		return this.GetContext().MeasureBorderedWidth(this, graphics, text, image);
+		return this.GetContext().MeasureWidthWithBorder(this, graphics, text, image);
 	}
 
 	public virtual int MeasureText(Graphics graphics, string text)
 	{
-		return this.GetContext().MeasureBorderedWidth(this, graphics, text, null);
+		return this.GetContext().MeasureWidthWithBorder(this, graphics, text, null);
 	}
 
 	public virtual int MeasureText(Graphics graphics, Image image)
 	{
-		return this.GetContext().MeasureBorderedWidth(this, graphics, null, image);
+		return this.GetContext().MeasureWidthWithBorder(this, graphics, null, image);
 	}
 
 	public virtual int MeasureText(Graphics graphics, int height, string text, Image image)
 	{
-		return this.GetContext().MeasureBorderedWidth(this, graphics, height, text, image);
+		return this.GetContext().MeasureWidthWithBorder(this, graphics, height, text, image);
 	}
 
 	public virtual int MeasureText(Graphics graphics, int height, string text)
 	{
-		return this.GetContext().MeasureBorderedWidth(this, graphics, height, text, null);
+		return this.GetContext().MeasureWidthWithBorder(this, graphics, height, text, null);
 	}
 
 	public virtual int MeasureText(Graphics graphics, int height, Image image)
 	{
-		return this.GetContext().MeasureBorderedWidth(this, graphics, height, null, image);
+		return this.GetContext().MeasureWidthWithBorder(this, graphics, height, null, image);
 	}
 
 	public virtual int MeasureTextLines(Graphics graphics, int height, string text, Image image)
 	{
-		return this.GetContext().MeasureBorderedHeight(this, graphics, height, text, image);
+		return this.GetContext().MeasureHeightWithBorder(this, graphics, height, text, image);
 	}
 
 	public virtual int MeasureTextLines(Graphics graphics, int height, string text)
 	{
-		return this.GetContext().MeasureBorderedHeight(this, graphics, height, text, null);
+		return this.GetContext().MeasureHeightWithBorder(this, graphics, height, text, null);
 	}
 
 	public virtual int MeasureTextLines(Graphics graphics, int height, Image image)
 	{
-		return this.GetContext().MeasureBorderedHeight(this, graphics, height, null, image);
+		return this.GetContext().MeasureHeightWithBorder(this, graphics, height, null, image);
 	}
 
 	public virtual SizeF MeasureTextSize(Graphics graphics, SizeF size, string text, Image image)
 	{
-		return this.GetContext().MeasureBorderedSize(this, graphics, size, text, image);
+		return this.GetContext().MeasureSizeWithBorder(this, graphics, size, text, image);
 	}
 
 	public virtual SizeF MeasureTextSize(Graphics graphics, SizeF size, string text)
 	{
-		return this.GetContext().MeasureBorderedSize(this, graphics, size, text, null);
+		return this.GetContext().MeasureSizeWithBorder(this, graphics, size, text, null);
 	}
 
 	public virtual SizeF MeasureTextSize(Graphics graphics, SizeF size, Image image)
 	{
-		return this.GetContext().MeasureBorderedSize(this, graphics, size, null, image);
+		return this.GetContext().MeasureSizeWithBorder(this, graphics, size, null, image);
 	}
 
 	public virtual int GetTextExtent(Graphics graphics, string text, Image image)
@@ -370,7 +385,7 @@ internal class Style2
 	public virtual AlignHorzEnum GetHorizontalAlignment(string text)
 	{
 		// Only a Far numeric alignment maps to Far. Every other result becomes Near.
-		if (this.GetContext().GetNumericAlignment(text) == StringAlignment.Far)
+		if (this.GetContext().GuessAlignment(text) == StringAlignment.Far)
 			return AlignHorzEnum.Far;
 		else
 			return AlignHorzEnum.Near;
@@ -511,6 +526,19 @@ internal class Border2 : IDisposable
 		}
 	}
 
+	// Uniform border width: every side of the padding gets the value.
+	public int Thickness
+	{
+		get { return Padding.Left; }
+		set
+		{
+			if (value < 0)
+				value = 0;
+			Padding = new Margins(value, value, value, value);
+			CurrentScale = (value > 0) ? value : 1;
+		}
+	}
+
 	// Checks for forbidden value (smaller then 1)
 	public virtual int Scale
 	{
@@ -539,7 +567,7 @@ internal class Border2 : IDisposable
 	{
 		Margins margin = GetPadding();
 		
-		Rectangle returnBounds = StyleSheet.ApplyMargins(bounds, margin);
+		Rectangle returnBounds = StyleRenderer.DeflateRectangle(bounds, margin);
 
 		// shrink bounds according to rounded corners
 		if (this.HasRoundedCorners && BorderStyle != BorderStyleEnum.Opaque)
@@ -569,7 +597,7 @@ internal class Border2 : IDisposable
 	public Rectangle GetPaddedRectangle(Rectangle bounds)
 	{
 		Margins margin = GetPadding();
-		return StyleSheet.ApplyMargins(bounds, margin);
+		return StyleRenderer.DeflateRectangle(bounds, margin);
 	}
 
 	#endregion // public methods

@@ -127,7 +127,7 @@ namespace C1.Util.VisualEffects
 		public SmartPainterEditorCtrl()
 		{
 			InitializeComponent();
-            for (int i = 0; i < ChartItem.ColorSchemes.Length; i++)
+            for (int i = 0; i < ChartItem.Presets.Length; i++)
                 lbPresets.Items.Add(i);
                         
             pnlPreview = new PaintablePanel();
@@ -871,7 +871,7 @@ namespace C1.Util.VisualEffects
 			{
 				Document.notifyEnabled = false;
 				float[] sv = Document.GetAllValues();
-				Document.SetBaseValues(ChartItem.ColorSchemes[e.Index].Params);
+				Document.SetBaseValues(ChartItem.Presets[e.Index].Params);
 				Document.ShadowDistance = 0f;
 				Document.UseRelativeSize = false;
 				Document.DrawRectangleEdge(e.Graphics, Color.Red, r,  3);
@@ -896,9 +896,9 @@ namespace C1.Util.VisualEffects
             // An element whose id contains ".Text" and has no values of its own borrows the values
             // of the base element named by the part before ".Text". For example, "Axis.Text" uses
             // "Axis".
-            if (uRecolor != null && uRecolor.Params == null && uRecolor.Id.IndexOf(".Text") > 0)
+            if (uRecolor != null && uRecolor.Params == null && uRecolor.Alias.IndexOf(".Text") > 0)
             {
-                string basePropName = uRecolor.Id.Substring(0, uRecolor.Id.IndexOf(".Text"));
+                string basePropName = uRecolor.Alias.Substring(0, uRecolor.Alias.IndexOf(".Text"));
                 uRecolor = Document.GetPreset(basePropName);
             }
 
@@ -909,7 +909,7 @@ namespace C1.Util.VisualEffects
                 float[] basePaletteVal = Document.GetAllValues();
                 Document.SetAllValues(uRecolor.Params);
                 
-                float[] colorScheme = ChartItem.ColorSchemes[lbPresets.SelectedIndex].Params;
+                float[] colorScheme = ChartItem.Presets[lbPresets.SelectedIndex].Params;
                 Document.SetBaseValues(colorScheme);
                 float[] newColorScheme = Document.GetAllValues();
                 // Slot 9 of a value array holds the element's enabled flag (1 or 0). The scheme
@@ -920,7 +920,7 @@ namespace C1.Util.VisualEffects
                 Document.SetAllValues(basePaletteVal);
             }
             else
-                Document.SetBaseValues(ChartItem.ColorSchemes[lbPresets.SelectedIndex].Params);
+                Document.SetBaseValues(ChartItem.Presets[lbPresets.SelectedIndex].Params);
 
             pnlPreview.Invalidate();
             Document.NotifyChanges();
@@ -1174,23 +1174,23 @@ namespace C1.Util.VisualEffects
                 if (cs != null)
                 {
                     tempValParams = cs.Params;
-                    this.SelectedPainter.SelectedProperty = cs.Id;
+                    this.SelectedPainter.SelectedProperty = cs.Alias;
                     // isColLock stops cbCustom_CheckedChanged from treating this programmatic
                     // update as a user edit, which would create or drop the element's values.
                     isColLock = true;
                     cbCustom.Checked = (cs.Params != null);
                     isColLock = false;
                     cbCustom.Enabled = true;
-                    label1.Text = cs.Description;
+                    label1.Text = cs.Name;
 
-                    if (cs.Params == null && cs.Id.IndexOf(".Text") > 0)
+                    if (cs.Params == null && cs.Alias.IndexOf(".Text") > 0)
                     {
-                        string basePropName = cs.Id.Substring(0, cs.Id.IndexOf(".Text"));
+                        string basePropName = cs.Alias.Substring(0, cs.Alias.IndexOf(".Text"));
                         cs = Document.GetPreset(basePropName);
                         if (cs.Params != null)
                         {
                             tempValParams = cs.Params;
-                            this.SelectedPainter.SelectedProperty = cs.Id;
+                            this.SelectedPainter.SelectedProperty = cs.Alias;
                             SelectedPainter.FromBaseElement = true;
                         }
                     }
@@ -1243,16 +1243,16 @@ namespace C1.Util.VisualEffects
                     else
                     {
                         cs.Params = null;
-                        if (cs.Id.IndexOf(".Text") > 0)
+                        if (cs.Alias.IndexOf(".Text") > 0)
                         {
-                            string basePropName = cs.Id.Substring(0, cs.Id.IndexOf(".Text"));
+                            string basePropName = cs.Alias.Substring(0, cs.Alias.IndexOf(".Text"));
                             ChartItem temp = Document.GetPreset(basePropName);
                             if (temp != null)
                                 if (temp.Params != null)
                                     cs = temp;
                         }
                     }
-                    this.SelectedPainter.SelectedProperty = cs.Id;
+                    this.SelectedPainter.SelectedProperty = cs.Alias;
                     tempValParams = cs.Params;
                     PainterDocument(tempValParams);
                     pnlPreview.Invalidate();

@@ -60,20 +60,20 @@ namespace C1.Win.C1Chart
 
 		/// <summary>
 		/// Gives each action the event in insertion order and stops at the first one that returns
-		/// something other than Default, so later actions never see that event.
+		/// something other than None, so later actions never see that event.
 		/// </summary>
 		internal ActionResult Raise(System.EventArgs eparg)
 		{
 			foreach (Action action in InnerList)
 			{
-				ActionResult result = action.Invoke(eparg);
-				if (result != ActionResult.Default)
+				ActionResult result = action.GetActionKind(eparg);
+				if (result != ActionResult.None)
 				{
 					return result;
 				}
 			}
 			// Also returned when the collection is empty.
-			return ActionResult.Default;
+			return ActionResult.None;
 		}
 
 		/// <summary>

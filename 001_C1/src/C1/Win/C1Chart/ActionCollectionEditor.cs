@@ -51,7 +51,7 @@ namespace C1.Win.C1Chart
       {
         // Restore original data states for each action
         for (int i = 0; i < originalData.Length; i++)
-          actionCollection[i].FromString(originalData[i]);
+          actionCollection[i].LoadState(originalData[i]);
       }
       originalData = null;
     }

@@ -39,7 +39,7 @@ namespace C1.Win.C1Chart
 			m_background = Color.Empty;
 			m_foreground = Color.Empty;
 			m_patternStyle = HatchStyle.BackwardDiagonal;
-			m_zone = LayoutRect.e;
+			m_zone = LayoutRect.Zero;
 			// Polygon data is created with this zone as parent so edits to it reach the owner's
 			// change notifications.
 			m_polygonData = new PolygonData(this);
@@ -50,7 +50,7 @@ namespace C1.Win.C1Chart
 			this.m_background = Color.Empty;
 			this.m_foreground = Color.Empty;
 			m_patternStyle = HatchStyle.BackwardDiagonal;
-			this.m_zone = LayoutRect.e;
+			this.m_zone = LayoutRect.Zero;
 			this.m_owner = owner;
 			m_polygonData = new PolygonData(this);
 		}
@@ -254,7 +254,7 @@ namespace C1.Win.C1Chart
 				return null;
 			for (i = 0; i < scaledCoords.Length; i++)
 			{
-				if (chartData.IsHole(scaledCoords[i].h) || chartData.IsHole(scaledCoords[i].i))
+				if (chartData.IsHole(scaledCoords[i].X) || chartData.IsHole(scaledCoords[i].Y))
 					++countHoles;
 			}
 			// This drops any polygon that would be left with fewer than three vertices.
@@ -266,7 +266,7 @@ namespace C1.Win.C1Chart
 				result = new DataPoint[scaledCoords.Length - countHoles];
 				for (i = 0; i < scaledCoords.Length; i++)
 				{
-					if (!(chartData.IsHole(scaledCoords[i].h) || chartData.IsHole(scaledCoords[i].i)))
+					if (!(chartData.IsHole(scaledCoords[i].X) || chartData.IsHole(scaledCoords[i].Y)))
 						result[j++] = scaledCoords[i];
 				}
 				scaledCoords = result;
@@ -367,10 +367,10 @@ namespace C1.Win.C1Chart
 		[XmlAttribute]
 		public double NearExtent
 		{
-			get { return this.m_zone.f; }
+			get { return this.m_zone.MinX; }
 			set
 			{
-				this.m_zone.f = value;
+				this.m_zone.MinX = value;
 				NotifyChanges();
 			}
 		}
@@ -383,10 +383,10 @@ namespace C1.Win.C1Chart
 		[XmlAttribute]
 		public double FarExtent
 		{
-			get { return this.m_zone.h; }
+			get { return this.m_zone.MaxX; }
 			set
 			{
-				this.m_zone.h = value;
+				this.m_zone.MaxX = value;
 				NotifyChanges();
 			}
 		}
@@ -399,10 +399,10 @@ namespace C1.Win.C1Chart
 		[XmlAttribute]
 		public double LowerExtent
 		{
-			get { return this.m_zone.g; }
+			get { return this.m_zone.MinY; }
 			set
 			{
-				this.m_zone.g = value;
+				this.m_zone.MinY = value;
 				NotifyChanges();
 			}
 		}
@@ -415,10 +415,10 @@ namespace C1.Win.C1Chart
 		[XmlAttribute]
 		public double UpperExtent
 		{
-			get { return this.m_zone.i; }
+			get { return this.m_zone.MaxY; }
 			set
 			{
-				this.m_zone.i = value;
+				this.m_zone.MaxY = value;
 				NotifyChanges();
 			}
 		}
@@ -517,6 +517,62 @@ namespace C1.Win.C1Chart
 		#endregion
 
 		/// <summary>
+		/// Fills the zone: the X range from NearExtent to FarExtent and the Y range from
+		/// LowerExtent to UpperExtent of its group's axes (Y for group 0, Y2 for group 1), as a
+		/// rectangle or an ellipse at least MinWidth by MinHeight pixels, or the polygon of its
+		/// data. The drawn geometry is kept for hit testing.
+		/// </summary>
+		internal void Draw(Graphics g, Rectangle plot)
+		{
+			SetGeometry(null);
+			if (!m_visible || m_owner == null || m_GroupIndex < 0 || m_GroupIndex > 1)
+				return;
+			ChartAreaCore area = m_owner.Chart.ChartObject;
+			ChartAxis xAxis = area.AxisX;
+			ChartAxis yAxis = m_GroupIndex == 0 ? area.AxisY : area.AxisY2;
+			bool inverted = area.IsInverted;
+			using (Brush brush = CreateBrush())
+			{
+				if (m_zoneShape == AlarmZoneShapeEnum.Polygon)
+				{
+					ChartGroup group = OwnerGroup;
+					DataPoint[] points = group != null ? GetVisiblePoints(group.ChartData) : null;
+					if (points == null)
+						return;
+					PointF[] pixels = new PointF[points.Length];
+					for (int i = 0; i < points.Length; i++)
+						pixels[i] = ToPixel(xAxis, yAxis, inverted, points[i].X, points[i].Y);
+					if (brush != null)
+						g.FillPolygon(brush, pixels);
+					SetGeometry(pixels);
+					return;
+				}
+				PointF p1 = ToPixel(xAxis, yAxis, inverted, m_zone.MinX, m_zone.MinY);
+				PointF p2 = ToPixel(xAxis, yAxis, inverted, m_zone.MaxX, m_zone.MaxY);
+				RectangleF rect = RectangleF.FromLTRB(Math.Min(p1.X, p2.X), Math.Min(p1.Y, p2.Y), Math.Max(p1.X, p2.X), Math.Max(p1.Y, p2.Y));
+				if (rect.Width < m_minWidth)
+					rect.Inflate((m_minWidth - rect.Width) / 2f, 0);
+				if (rect.Height < m_minHeight)
+					rect.Inflate(0, (m_minHeight - rect.Height) / 2f);
+				if (brush != null)
+				{
+					if (m_zoneShape == AlarmZoneShapeEnum.Ellipse)
+						g.FillEllipse(brush, rect);
+					else
+						g.FillRectangle(brush, rect);
+				}
+				SetGeometry(rect);
+			}
+		}
+
+		static PointF ToPixel(ChartAxis xAxis, ChartAxis yAxis, bool inverted, double x, double y)
+		{
+			float px = xAxis.ValueToPixel(x);
+			float py = yAxis.ValueToPixel(y);
+			return inverted ? new PointF(py, px) : new PointF(px, py);
+		}
+
+		/// <summary>
 		/// Stores the last drawn geometry: a PointF array for polygons, or a LayoutRect or
 		/// RectangleF for other shapes. Hit testing uses only this stored geometry.
 		/// </summary>
@@ -538,13 +594,13 @@ namespace C1.Win.C1Chart
 			{
 				PointF[] plotPoints = m_objDrawCoords as PointF[];
 				if (null != plotPoints && plotPoints.Length > 2)
-					return GraphicsMathUtility.IsPointInPolygon(plotPoints.Length, plotPoints, XCoord, YCoord);
+					return ChartMath.IsPointInPolygon(plotPoints.Length, plotPoints, XCoord, YCoord);
 			}
 			else
 			{
 				RectangleF plotRect = RectangleF.Empty;
 				if (this.m_objDrawCoords is LayoutRect)
-					plotRect = ((LayoutRect)m_objDrawCoords).g();
+					plotRect = ((LayoutRect)m_objDrawCoords).ToRectangleF();
 				else if (this.m_objDrawCoords is RectangleF)
 					plotRect = (RectangleF)(this.m_objDrawCoords);
 				// The bounding rectangle is tested first, so the ellipse test only runs for points

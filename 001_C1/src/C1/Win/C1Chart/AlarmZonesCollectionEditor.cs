@@ -57,7 +57,7 @@ namespace C1.Win.C1Chart
         AlarmZonesCollection col = (AlarmZonesCollection)value;
         m_chart = col.ChartOwner.Chart;
         // Box images are saved so Cancel can repaint the chart as it was before the edit.
-        boxImages = ChartImageState.SaveBoxes((C1Chart)m_chart);
+        boxImages = ChartImageState.SaveImages((C1Chart)m_chart);
       }
 
       return base.EditValue (context, provider, value);
@@ -68,7 +68,7 @@ namespace C1.Win.C1Chart
       base.OnCancelButtonClick (sender, e);
 
       if (boxImages != null && m_chart != null)
-        ChartImageState.RestoreBoxes((C1Chart)m_chart, boxImages);
+        ChartImageState.RestoreImages((C1Chart)m_chart, boxImages);
     }
   }
 }

@@ -55,7 +55,7 @@ namespace C1.Win.C1Chart
                 // The wrapper is created on first access and cached, so repeated reads return the
                 // same PlotArea instance.
                 if (_plotArea == null)
-                    _plotArea = PlotArea.FromCore(core._hPlotArea);
+                    _plotArea = PlotArea.FromCore(core.PlotArea);
                 return _plotArea;
             }
         }
@@ -72,7 +72,7 @@ namespace C1.Win.C1Chart
                 // The axis wrappers are cached the same way, one instance per axis for the life of
                 // this Area.
                 if(_dataX == null)
-                   _dataX = Axis.FromBaseObj(core._hDataX);
+                   _dataX = Axis.FromBaseObj(core.AxisX);
                 return _dataX;
             }
         }
@@ -87,7 +87,7 @@ namespace C1.Win.C1Chart
             get
             {
                 if(_dataY == null)
-                   _dataY = Axis.FromBaseObj(core._hDataY);
+                   _dataY = Axis.FromBaseObj(core.AxisY);
                 return _dataY;
             }
         }
@@ -102,7 +102,7 @@ namespace C1.Win.C1Chart
             get
             {
                 if(_dataY2 == null)
-                    _dataY2 = Axis.FromBaseObj(core._hDataY2);
+                    _dataY2 = Axis.FromBaseObj(core.AxisY2);
                 return _dataY2;
             }
         }
@@ -115,7 +115,7 @@ namespace C1.Win.C1Chart
         {
             get
             {
-                return core._hAxes;
+                return core.Axes;
             }
         }
 
@@ -205,7 +205,7 @@ namespace C1.Win.C1Chart
         {
             // Margins are written to generated code only when they are set explicitly, not when
             // they are calculated automatically.
-            return !((baseChartRect)core).PaddingValue._bHasValuesCalculated;
+            return !((baseChartRect)core).PaddingValue.IsUnset;
         }
 
         /// <summary>
@@ -277,7 +277,7 @@ namespace C1.Win.C1Chart
             get
             {
                 if (_style == null)
-                    _style = Style.FromBaseObj(((baseChartRect)core).ChartStyle);
+                    _style = Style.FromBaseStyle(((baseChartRect)core).ChartStyle);
                 return _style;
             }
         }
@@ -316,8 +316,8 @@ namespace C1.Win.C1Chart
                 {
                     // Chart labels are forced to lay out again before the area is shown or hidden,
                     // because their placement depends on the area.
-                    if(core._baseclass != null && core._baseclass.ChartLabels != null)
-                        core._baseclass.ChartLabels.ForceLayout();
+                    if(core.Chart != null && core.Chart.ChartLabels != null)
+                        core.Chart.ChartLabels.InvalidateArrangement();
                     core.Visible = value;
                 }
             }

@@ -66,6 +66,14 @@ namespace C1.Win.C1Chart
 		/// Copies values only; the owner stays the same, so notifications still go to this object's
 		/// label and no change notice is raised.
 		/// </summary>
+		/// <summary>
+		/// Sets the group without notifying the owner; null clears it.
+		/// </summary>
+		internal void SetParentGroup(ChartGroup group)
+		{
+			m_groupIndex = (group != null && group.Chart != null) ? group.Chart.ChartGroups.ChartGroupsCollection.IndexOf(group) : -1;
+		}
+
 		internal void CopyFrom(AttachMethodData source)
 		{
 			m_groupIndex = source.m_groupIndex;

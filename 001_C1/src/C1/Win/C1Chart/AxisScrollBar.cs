@@ -134,7 +134,7 @@ namespace C1.Win.C1Chart
         private double PerformScroll(double newValue, ScrollHitPart buttonClicked, bool allowChange)
         {
             double oldValue = Value;
-            if (AxisScroll != null || (_list != null && _list.ChartControl != null && _list.ChartControl.ae))
+            if (AxisScroll != null || (_list != null && _list.ChartControl != null && _list.ChartControl.isHandleAxisScroll))
             {
                 // A zero delta never raises the event.
                 if (!double.IsNaN(newValue) && newValue == 0) return oldValue;  // keep the value
@@ -168,8 +168,8 @@ namespace C1.Win.C1Chart
                         AxisScrollEventArgs e = new AxisScrollEventArgs(_list.AxisIdValue, t, oldValue, value, o);
                         if (AxisScroll != null)
                             AxisScroll(this, e);
-                        if (_list != null && _list.ChartControl != null && _list.ChartControl.ae)
-                            _list.ChartControl.i(e);
+                        if (_list != null && _list.ChartControl != null && _list.ChartControl.isHandleAxisScroll)
+                            _list.ChartControl.OnAxisScroll(e);
                         // Handlers may replace NewValue for every type except ThumbPosition, and
                         // the result is clamped again.
                         if (t != ScrollEventType.ThumbPosition)
@@ -196,7 +196,7 @@ namespace C1.Win.C1Chart
             {
                 if (_list != null)
                 {
-                    if (!_list.ChartControl.aa.l_)
+                    if (!_list.ChartControl.ChartObject.Visible)
                         return false;
                     // Pie groups have no cartesian value axis to scroll.
                     if (_list.IsYAxis && _list.ChartControl.ChartGroups[0].ChartType == Chart2DTypeEnum.Pie)
@@ -331,7 +331,7 @@ namespace C1.Win.C1Chart
 
         private void UsefulStyle()
         {
-            if (Appearance == ScrollBarAppearanceEnum.XP && _scrollBar != null && _scrollBar.ag != null && bc.e)
+            if (Appearance == ScrollBarAppearanceEnum.XP && _scrollBar != null && _scrollBar.ScrollBarPainter != null && ScrollBarRenderer.IsSupported)
                 _usefulStyle = true;
             else
                 _usefulStyle = false;
@@ -712,7 +712,7 @@ namespace C1.Win.C1Chart
         {
             if (_scrollBar != null)
             {
-                _scrollBar.dj_ = true;
+                _scrollBar.IsLayoutChanged = true;
                 _scrollBar.Invalidate();
             }
         }
@@ -812,7 +812,7 @@ namespace C1.Win.C1Chart
 
         protected void UpdateHandlers()
         {
-            if (_scrollBar != null && !_scrollBar.m_isWeb && !_scrollBar.af)
+            if (_scrollBar != null && !_scrollBar.m_isWeb && !_scrollBar.LooksLikeInDesigner)
             {
                 // Visible and Parent call this only on a change, so handlers are not added twice.
                 // Removal with new delegate instances works because delegates compare by target
@@ -983,23 +983,23 @@ namespace C1.Win.C1Chart
                     bb2 = ButtonVisualStyle.b;
                 if (part == ScrollPart.Thumb)
                 {
-                    _scrollBar.ag.e(g, r2, IsVertical ? Orientation.Vertical : Orientation.Horizontal, bb2);
-                    _scrollBar.ag.d(g, r2, IsVertical ? Orientation.Vertical : Orientation.Horizontal, bb2);
+                    _scrollBar.ScrollBarPainter.DrawThumb(g, r2, IsVertical ? Orientation.Vertical : Orientation.Horizontal, bb2);
+                    _scrollBar.ScrollBarPainter.DrawThumbGrip(g, r2, IsVertical ? Orientation.Vertical : Orientation.Horizontal, bb2);
                     return;
                 }
                 switch (sb)
                 {
                     case ScrollButton.Right:
-                        _scrollBar.ag.b(g, r2, Orientation.Horizontal, bb2, true);
+                        _scrollBar.ScrollBarPainter.DrawArrowButton(g, r2, Orientation.Horizontal, bb2, true);
                         break;
                     case ScrollButton.Left:
-                        _scrollBar.ag.b(g, r2, Orientation.Horizontal, bb2, false);
+                        _scrollBar.ScrollBarPainter.DrawArrowButton(g, r2, Orientation.Horizontal, bb2, false);
                         break;
                     case ScrollButton.Up:
-                        _scrollBar.ag.b(g, r2, Orientation.Vertical, bb2, false);
+                        _scrollBar.ScrollBarPainter.DrawArrowButton(g, r2, Orientation.Vertical, bb2, false);
                         break;
                     case ScrollButton.Down:
-                        _scrollBar.ag.b(g, r2, Orientation.Vertical, bb2, true);
+                        _scrollBar.ScrollBarPainter.DrawArrowButton(g, r2, Orientation.Vertical, bb2, true);
                         break;
                 }
             }
@@ -1304,7 +1304,7 @@ namespace C1.Win.C1Chart
             if (!_visible2)
                 _usefulStyle = false;
             if (_usefulStyle)
-                _scrollBar.ag.f(g, _r2, IsVertical ? Orientation.Vertical : Orientation.Horizontal, ButtonVisualStyle.a, true);
+                _scrollBar.ScrollBarPainter.DrawTrack(g, _r2, IsVertical ? Orientation.Vertical : Orientation.Horizontal, ButtonVisualStyle.a, true);
             else
                 if (FlatAppearance)
                     g.FillRectangle(SystemBrushes.ControlDark, _r2); // Bk color for Flat appearance

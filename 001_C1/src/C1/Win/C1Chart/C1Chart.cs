@@ -68,9 +68,9 @@ namespace C1.Win.C1Chart
 			if (m_chartarea != null)
 			{
 				ChartAreaCore oldArea = m_chartarea as ChartAreaCore;
-				oldArea.AxisXCore.Tracker.Clear();
-				oldArea.AxisYCore.Tracker.Clear();
-				oldArea.AxisY2Core.Tracker.Clear();
+				oldArea.AxisX.Tracker.Clear();
+				oldArea.AxisY.Tracker.Clear();
+				oldArea.AxisY2.Tracker.Clear();
 			}
 			m_chartarea = new ChartAreaCore(m_areaStyle, this);
 			// Interaction is created only for a non-web chart. On later inits the same Interaction
@@ -81,7 +81,7 @@ namespace C1.Win.C1Chart
 				if (myInteraction == null)
 					myInteraction = new Interaction((ChartAreaCore)m_chartarea);
 				else
-					myInteraction.ChartAreaCore = (ChartAreaCore)m_chartarea;
+					myInteraction.ChartContext = (ChartAreaCore)m_chartarea;
 			}
 			m_legend = new SeriesLegend(m_legendStyle, this);
 			cs_Labels = new ChartLabels(this);
@@ -179,9 +179,9 @@ namespace C1.Win.C1Chart
 				// The handler is detached while the theme's control style is copied in, so the
 				// copy does not raise Style_Changed. After it is reattached, each element applies
 				// the new style explicitly.
-				m_ctrlStyle.StyleChange -= new ChartStyleChangedHandler(this.Style_Changed);
-				m_ctrlStyle.AssignStyle(m_theme.GetStyle("Control"));
-				m_ctrlStyle.StyleChange += new ChartStyleChangedHandler(this.Style_Changed);
+				m_ctrlStyle.StyleChanged -= new ChartStyleChangedHandler(this.Style_Changed);
+				m_ctrlStyle.CopyFrom(m_theme.GetStyle("Control"));
+				m_ctrlStyle.StyleChanged += new ChartStyleChangedHandler(this.Style_Changed);
 				m_chartarea.ApplyStyleChange(m_ctrlStyle);
 				m_footer.ApplyStyleChange(m_ctrlStyle);
 				m_header.ApplyStyleChange(m_ctrlStyle);
@@ -387,7 +387,7 @@ namespace C1.Win.C1Chart
 				// so after a Reset they wrap the new core objects.
 				if(this.cs_Style == null)
 				{
-					this.cs_Style = Style.CreateInstance(m_ctrlStyle);
+					this.cs_Style = Style.FromBaseStyle(m_ctrlStyle);
 				}
 				return this.cs_Style;
 			}
@@ -1129,17 +1129,17 @@ namespace C1.Win.C1Chart
 				// An axis with a visible scrollbar takes its new range through the scrollbar, so
 				// the thumb stays aligned. Otherwise the core min and max are set directly.
 				if (ChartArea.AxisX.ScrollBar.Visible)
-					ChartArea.AxisX.ScrollBar.AligmentRange(e);
+					ChartArea.AxisX.ScrollBar.SyncWithTransform(e);
 				else
-					ChartArea.core.AxisXCore.SetMinMax(e.MinX, e.MaxX);
+					ChartArea.core.AxisX.SetMinMax(e.MinX, e.MaxX);
 				if (ChartArea.AxisY.ScrollBar.Visible)
-					ChartArea.AxisY.ScrollBar.AligmentRange(e);
+					ChartArea.AxisY.ScrollBar.SyncWithTransform(e);
 				else
-					ChartArea.core.AxisYCore.SetMinMax(e.MinY, e.MaxY);
+					ChartArea.core.AxisY.SetMinMax(e.MinY, e.MaxY);
 				if (ChartArea.AxisY2.ScrollBar.Visible)
-					ChartArea.AxisY2.ScrollBar.AligmentRange(e);
+					ChartArea.AxisY2.ScrollBar.SyncWithTransform(e);
 				else
-					ChartArea.core.AxisY2Core.SetMinMax(e.MinY2, e.MaxY2);
+					ChartArea.core.AxisY2.SetMinMax(e.MinY2, e.MaxY2);
 				Repaint = true;
 			}
 		}
@@ -1695,8 +1695,8 @@ namespace C1.Win.C1Chart
 					}
                     colorGeneration = value;
                     ColorPalettes.UpdateColors(value);
-                    ChartGroups.Group0.ChartData.SeriesList.OnUpdate(copyColorSourceToTarget);
-                    ChartGroups.Group1.ChartData.SeriesList.OnUpdate(copyColorSourceToTarget);
+                    ChartGroups.Group0.ChartData.SeriesList.ApplyAutoStyles(copyColorSourceToTarget);
+                    ChartGroups.Group1.ChartData.SeriesList.ApplyAutoStyles(copyColorSourceToTarget);
                 }
             }
         }
@@ -2012,7 +2012,7 @@ namespace C1.Win.C1Chart
 			/// </summary>
 			/// <param name="area">Chart area.</param>
 			public ChartAreaAccessibleObject(Area area) :
-				base("ChartArea", area.Core, area.Core.m_chartObject)
+				base("ChartArea", area.Core, area.Core.Chart)
 			{
 				this.property = area;
 			}
@@ -2043,13 +2043,13 @@ namespace C1.Win.C1Chart
 					switch (index)
 					{
 						case 0:
-							return new baseChart.baseChartRectAccessibleObject("AxisX", this.property.AxisX.PackedStructBase, this.property.Core.m_chartObject, this);
+							return new baseChart.baseChartRectAccessibleObject("AxisX", this.property.AxisX.PackedStructBase, this.property.Core.Chart, this);
 						case 1:
-							return new baseChart.baseChartRectAccessibleObject("AxisY", this.property.AxisY.PackedStructBase, this.property.Core.m_chartObject, this);
+							return new baseChart.baseChartRectAccessibleObject("AxisY", this.property.AxisY.PackedStructBase, this.property.Core.Chart, this);
 						case 2:
-							return new baseChart.baseChartRectAccessibleObject("AxisY2", this.property.AxisY2.PackedStructBase, this.property.Core.m_chartObject, this);
+							return new baseChart.baseChartRectAccessibleObject("AxisY2", this.property.AxisY2.PackedStructBase, this.property.Core.Chart, this);
 						case 3:
-							return new baseChart.baseChartRectAccessibleObject("PlotArea", this.property.PlotArea.Core, this.property.Core.m_chartObject, this);
+							return new baseChart.baseChartRectAccessibleObject("PlotArea", this.property.PlotArea.Core, this.property.Core.Chart, this);
 					}
 				}
 				return null;

@@ -222,7 +222,7 @@ internal class SeriesLegend : baseChartLegend
         // The sample bounds are stored on the series so other code can find where its legend image
         // was drawn.
         sr.BoundsValue = bounds;
-        SmartPainter2 painter = sr.OwnerGroup.OwnerChart.SmartPainter;
+        SmartPainter2 painter = sr.OwnerGroup.Chart.SmartPainter;
         bool scrambledColors = false;
         string groupID = null;
         if (painter != null)
@@ -257,7 +257,7 @@ internal class SeriesLegend : baseChartLegend
             case Chart2DTypeEnum.XYPlot:
             case Chart2DTypeEnum.Step:
             {
-                if (sr.OwnerGroup.Is3DView && sr.OwnerGroup.OwnerChart.Axes.Y.AutoMin)
+                if (sr.OwnerGroup.Is3DView && sr.OwnerGroup.Chart.ChartArea.AxisY.AutoMin)
                 {
                     chartType = Chart2DTypeEnum.Area;
                     // In 3D with an automatic Y minimum the series is drawn as a box filled from
@@ -285,7 +285,7 @@ internal class SeriesLegend : baseChartLegend
             case Chart2DTypeEnum.Step:
             {
                 e = new DrawDataSeriesEventArgs(group, series, new RectangleF(bounds.X, bounds.Y, bounds.Width, bounds.Height), true);
-                sr.OwnerGroup.OwnerChart.OnDrawDataSeries(sr, e);
+                sr.OwnerGroup.Chart.OnDrawDataSeries(sr, e);
 
                 const int lineOffset = 3;
                 Pen pen = null;
@@ -323,7 +323,7 @@ internal class SeriesLegend : baseChartLegend
                     // Rotation and vertical text decide whether the sample line is horizontal or
                     // vertical. Vertical text with 90/270 rotation, or horizontal text with 0/180,
                     // gives a horizontal line.
-                    bool rotateMatches = (ChartStyle.Rotation == RotationEnum.Rotate0 || ChartStyle.Rotation == RotationEnum.Rotate180);
+                    bool rotateMatches = (ChartStyle.Rotation == C1.Util.Styles.RotationEnum.Rotate0 || ChartStyle.Rotation == C1.Util.Styles.RotationEnum.Rotate180);
                     if (ChartStyle.VerticalText != rotateMatches)
                     {
                         p1 = new Point(bounds.X + lineOffset, bounds.Y + bounds.Height / 2);
@@ -374,12 +374,12 @@ internal class SeriesLegend : baseChartLegend
                 if (scrambledColors)
                 {
                     SymbolPainter sct = new SymbolPainter(ss.Color, new PointF(bounds.X + 0.5F * bounds.Width, bounds.Y + 0.5F * bounds.Height), ss.Shape, symbolSize);
-                    if (sct.Path != null)
+                    if (sct.gpath != null)
                     {
                         if (groupID != null)
-                            painter.DrawPathWithPreset(g, sct.FillColor, sct.Path, groupID);
+                            painter.DrawPathWithPreset(g, sct.brushcolor, sct.gpath, groupID);
                         else
-                            painter.FillPathWithEdge(g, sct.FillColor, sct.Path, 0.1F, false);
+                            painter.FillPathWithEdge(g, sct.brushcolor, sct.gpath, 0.1F, false);
                     }
                 }
                 else
@@ -405,7 +405,7 @@ internal class SeriesLegend : baseChartLegend
 				bounds.Inflate(-bounds.Width / 5, -bounds.Height / 5);
                 RectangleF rf = new RectangleF(bounds.X, bounds.Y, bounds.Width, bounds.Height);
                 e = new DrawDataSeriesEventArgs(group, series, rf, true);
-                sr.OwnerGroup.OwnerChart.OnDrawDataSeries(sr, e);
+                sr.OwnerGroup.Chart.OnDrawDataSeries(sr, e);
                 // The handler's pen is disposed at once when asked, and cleared so it is not used
                 // again.
                 if (e.Pen != null && e.DisposePen)
@@ -456,7 +456,7 @@ internal class SeriesLegend : baseChartLegend
                         Color outlineColor = sr.OwnerGroup.OutlineColor;
 						// With no outline colour set, the Y axis fore colour is used.
 						if (outlineColor.IsEmpty)
-							outlineColor = sr.OwnerGroup.OwnerChart.Axes.Y.ChartStyle.ForeColor;
+							outlineColor = sr.OwnerGroup.Chart.ChartObject.AxisY.ChartStyle.ForeColor;
                         ChartRendererBase.CreateUnselectedPen(ref title, fillStyle, outlineColor);
                         if (title != null)
                         {
@@ -483,7 +483,7 @@ internal class SeriesLegend : baseChartLegend
 				// As for bars, the sample box is inset by a fifth on each side.
 				bounds.Inflate(-bounds.Width / 5, -bounds.Height / 5);
                 e = new DrawDataSeriesEventArgs(group, series, new RectangleF(bounds.X, bounds.Y, bounds.Width, bounds.Height), true);
-                sr.OwnerGroup.OwnerChart.OnDrawDataSeries(sr, e);
+                sr.OwnerGroup.Chart.OnDrawDataSeries(sr, e);
                 Brush brush = null;
                 Brush disposeBrush = null;
                 PointStyle p = sr.OwnerGroup.ChartData.PointStylesList.FindSelectedPointStyle(series);
@@ -529,7 +529,7 @@ internal class SeriesLegend : baseChartLegend
             case Chart2DTypeEnum.Candle:
             {
                 e = new DrawDataSeriesEventArgs(group, series, new RectangleF(bounds.X, bounds.Y, bounds.Width, bounds.Height), true);
-                sr.OwnerGroup.OwnerChart.OnDrawDataSeries(sr, e);
+                sr.OwnerGroup.Chart.OnDrawDataSeries(sr, e);
                 
                 const int lineOffset = 3;
                 Pen pen = null;
@@ -557,7 +557,7 @@ internal class SeriesLegend : baseChartLegend
 
                 Color col1;
                 if (sr.OwnerGroup.HiLoData.FillTransparent)
-                    col1 = sr.OwnerGroup.OwnerChart.ChartArea.PlotArea.Frame.ChartStyle.BackColor;
+                    col1 = sr.OwnerGroup.Chart.ChartArea.PlotArea.core.ChartStyle.BackColor;
                 else
                 {
                     if (p != null)
@@ -671,7 +671,7 @@ internal class SeriesLegend : baseChartLegend
             PointStyle ps = (PointStyle)ce;
             // A point style sample is drawn in the style of the group that owns it, using the
             // point style's own line and symbol.
-            DrawNonDataLegendImage(g, bounds, ps.OwnerCollection.OwnerChartData.OwnerGroup, ps.LineStyle, ps.SymbolStyle);
+            DrawNonDataLegendImage(g, bounds, ps.OwnerCollection.OwnerChartData.Group, ps.LineStyle, ps.SymbolStyle);
             return;
         }
         // Any other element type makes no pen, so nothing is drawn.
@@ -708,7 +708,7 @@ internal class SeriesLegend : baseChartLegend
             }
             case Chart2DTypeEnum.XYPlot:
             {
-                if (group.Is3DView && group.OwnerChart.Axes.Y.AutoMin)
+                if (group.Is3DView && group.Chart.ChartArea.AxisY.AutoMin)
                     chartType = Chart2DTypeEnum.Area;
                 break;
             }
@@ -777,7 +777,7 @@ internal class SeriesLegend : baseChartLegend
 
                 Color col1;
                 if (group.HiLoData.FillTransparent)
-                    col1 = group.OwnerChart.ChartArea.PlotArea.Frame.ChartStyle.BackColor;
+                    col1 = group.Chart.ChartArea.PlotArea.core.ChartStyle.BackColor;
                 else
                     col1 = ss.Color;
 

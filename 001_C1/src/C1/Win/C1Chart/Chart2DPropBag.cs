@@ -137,7 +137,7 @@ namespace C1.Win.C1Chart
 		[DesignerSerializationVisibility(DesignerSerializationVisibility.Visible)]
 		public ChartAreaBase ChartArea
 		{
-			get { return (m_owner != null) ? m_owner.ChartArea.m_ca.AreaBase : m_chartArea; }
+			get { return (m_owner != null) ? m_owner.ChartArea.core.AreaBase : m_chartArea; }
 			set { m_chartArea = value; }
 		}
 
@@ -147,7 +147,7 @@ namespace C1.Win.C1Chart
 		{
 			get 
 			{
-				return (m_owner != null) ? m_owner.ChartArea.Axes.LoadAxes() :
+				return (m_owner != null) ? m_owner.ChartArea.Axes.ToAxisList() :
 					m_axes; 
 			}
 			set
@@ -165,7 +165,7 @@ namespace C1.Win.C1Chart
 		{
 			get 
 			{
-				return (m_owner != null) ? m_owner.ChartArea.m_ca.AlarmZones.m_az : 
+				return (m_owner != null) ? m_owner.ChartArea.core.PlotArea.AlarmZones : 
 					m_alarmZones; 
 			}
 			set
@@ -210,7 +210,7 @@ namespace C1.Win.C1Chart
 		public bool ShouldSerializeAutoLabelArrangement()
 		{
 			AutoLabelArrangement pal = AutoLabelArrangement;
-			if (pal != null && pal.Arrangement != LabelArrangement.None)
+			if (pal != null && pal.Arrangement != C1.Win.C1ChartBase.LabelArrangement.None)
 				return true;
 			return false;
 		}
@@ -305,28 +305,28 @@ namespace C1.Win.C1Chart
 			m_owner.Legend.ThisPlaneStyle.CopyFrom(src.m_legend.ThisPlaneStyle);
 
 			// ChartArea
-			m_owner.ChartArea.m_ca.AreaBase = src.ChartArea;
+			m_owner.ChartArea.core.AreaBase = src.ChartArea;
 
 			// AlarmZones
-			m_owner.ChartArea.m_ca.AlarmZones.m_az.CopyFrom(src.m_alarmZones);
+			m_owner.ChartArea.core.PlotArea.AlarmZones.CopyFrom(src.m_alarmZones);
 			
 			// The count checks let a file with fewer axes leave the remaining chart axes
 			// untouched.
 			if (src.m_axes.Count >= 1)
-				m_owner.ChartArea.m_ca.XAxis.CopyFrom(src.m_axes[0].m_axis);
+				m_owner.ChartArea.core.AxisX.CopyFrom(src.m_axes[0].m_axis);
 			if (src.m_axes.Count >= 2)
-				m_owner.ChartArea.m_ca.YAxis.CopyFrom(src.m_axes[1].m_axis);
+				m_owner.ChartArea.core.AxisY.CopyFrom(src.m_axes[1].m_axis);
 			if (src.m_axes.Count >= 3)
-				m_owner.ChartArea.m_ca.ZAxis.CopyFrom(src.m_axes[2].m_axis);
+				m_owner.ChartArea.core.AxisY2.CopyFrom(src.m_axes[2].m_axis);
 
 			// Named styles are applied after the axes have been copied, and the axis border reset
 			// below runs after that. This clears any border those steps left on the axes.
 			if (src.m_namedStyles.Count > 0)
 				m_owner.ChartStyles = src.m_namedStyles.ApplyStyles();
 
-			m_owner.ChartArea.m_ca.XAxis.m_ChartStyle.Border.BorderStyle = C1.Win.C1ChartBase.BorderStyleEnum.None;
-			m_owner.ChartArea.m_ca.YAxis.m_ChartStyle.Border.BorderStyle = C1.Win.C1ChartBase.BorderStyleEnum.None;
-			m_owner.ChartArea.m_ca.ZAxis.m_ChartStyle.Border.BorderStyle = C1.Win.C1ChartBase.BorderStyleEnum.None;
+			m_owner.ChartArea.core.AxisX.m_ChartStyle.Border.BorderStyle = C1.Win.C1ChartBase.BorderStyleEnum.None;
+			m_owner.ChartArea.core.AxisY.m_ChartStyle.Border.BorderStyle = C1.Win.C1ChartBase.BorderStyleEnum.None;
+			m_owner.ChartArea.core.AxisY2.m_ChartStyle.Border.BorderStyle = C1.Win.C1ChartBase.BorderStyleEnum.None;
 
 			if (src.m_groups.Count >= 1)
 				m_owner.ChartGroups.Group0.CopyFrom(src.m_groups[0]);
@@ -358,8 +358,8 @@ namespace C1.Win.C1Chart
 		/// </summary>
 		private void LoadImages()
 		{
-			Image[] images = m_owner.PropImages;
-			string[] ids = m_owner.PropIDs;
+			Image[] images = m_owner.m_images;
+			string[] ids = m_owner.m_imageNames;
 			if (images != null && ids != null && images.Length == ids.Length)
 			{
 				for (int i = 0; i < images.Length; ++i)
@@ -388,8 +388,8 @@ namespace C1.Win.C1Chart
 					}
 				}
 			}
-			m_owner.PropImages = null;
-			m_owner.PropIDs = null;
+			m_owner.m_images = null;
+			m_owner.m_imageNames = null;
 		}
 
 		protected override void endLoad()

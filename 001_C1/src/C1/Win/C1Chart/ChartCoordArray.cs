@@ -152,7 +152,7 @@ namespace C1.Win.C1Chart
                     val = Holder.Hole;
 
                 if (isPointData)
-                    return C1ChartDataConverter.d(val, true, false);
+                    return C1ChartDataConverter.ToFloat(val, true, false);
 
                 // For double the raw hole is returned unconverted; other types go through the
                 // converter, so the result has the external type, for example a DateTime.
@@ -160,7 +160,7 @@ namespace C1.Win.C1Chart
                     return val;
 
                 C1ChartDataConverter j = new C1ChartDataConverter(val);
-                return j.q(datatype);
+                return j.ToNewDataType(datatype);
             }
          }
 
@@ -180,7 +180,7 @@ namespace C1.Win.C1Chart
             // The hole is converted to the type of the tested value so that both can be compared
             // with Equals; DateTime values are compared through their OLE Automation dates
             // instead.
-            Object testhole = convObjHoleVal.q(value.GetType());
+            Object testhole = convObjHoleVal.ToNewDataType(value.GetType());
             if (testhole is DateTime && value is DateTime)
             {
                 return ((DateTime)testhole).ToOADate() == ((DateTime)value).ToOADate();
@@ -237,7 +237,7 @@ namespace C1.Win.C1Chart
                     DataPoint p = ChartData.GetPoint(index);
                     // Point reads return whatever the DataPoint conversion yields, not a value of
                     // the stored data type.
-                    return p.g();
+                    return p.ToPointF();
                 }
 
                 double doubleRetVal = 0.0;
@@ -245,7 +245,7 @@ namespace C1.Win.C1Chart
                 C1ChartDataConverter val = new C1ChartDataConverter(doubleRetVal);
                 // Values are stored as doubles and converted back to the external data type on
                 // every read.
-                return val.q(datatype);
+                return val.ToNewDataType(datatype);
             }
 
             set
@@ -272,7 +272,7 @@ namespace C1.Win.C1Chart
                 else
                 {
                     C1ChartDataConverter gconv = new C1ChartDataConverter(0.0);
-                    gconv.r(value);
+                    gconv.FromDataType(value);
                     double revDouble = gconv.DoubleVal;
                     // While no type has been set explicitly, each write replaces the data type
                     // with the type of the value written, so mixed writes leave the type of the
@@ -351,7 +351,7 @@ namespace C1.Win.C1Chart
             if (arr0 != null)
             {
                 C1ChartDataConverter res = new C1ChartDataConverter(arr0);
-                o = res.q(datatype);
+                o = res.ToNewDataType(datatype);
             }
 
             return o;
@@ -385,7 +385,7 @@ namespace C1.Win.C1Chart
                 C1ChartDataConverter res = new C1ChartDataConverter(arr0);
                 // The requested type is used instead of the stored data type, and the stored type
                 // is left unchanged.
-                o = res.q(t);
+                o = res.ToNewDataType(t);
             }
 
             return o;

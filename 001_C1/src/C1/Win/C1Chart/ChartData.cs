@@ -152,11 +152,48 @@ namespace C1.Win.C1Chart
 			HighlightStore.BindChartData = this;
 		}
 
+		/// <summary>
+		/// While set, <see cref="OnUpdate"/> does not pass changes on.
+		/// </summary>
+		internal bool HoldUpdate;
+
+		/// <summary>
+		/// Passes a change of the data on (to the chart), unless updates are held.
+		/// </summary>
+		internal void OnUpdate()
+		{
+			if (!HoldUpdate)
+				NotifyChanges();
+		}
+
+		/// <summary>
+		/// Takes the settings, series and series collections of another ChartData (one read from
+		/// XML) over.
+		/// </summary>
+		internal void CopyFrom(ChartData source)
+		{
+			hole = source.hole;
+			LayoutMode = source.LayoutMode;
+			SeriesWidthPercent = source.SeriesWidthPercent;
+			ChartDataSeries[] series = new ChartDataSeries[source.seriesList.Count];
+			((System.Collections.ICollection)source.seriesList).CopyTo(series, 0);
+			seriesList.Clear();
+			foreach (ChartDataSeries s in series)
+			{
+				s.ParentData = this;
+				seriesList.Add(s);
+			}
+			SetTrendLines(source.TrendLinesStore);
+			SetFunctions(source.FunctionsStore);
+			SetPointStyles(source.PointStylesStore);
+			SetHighlight(source.HighlightStore);
+		}
+
 		internal C1Chart ChartControl
 		{
 			// Throws when no group is set; the private constructor leaves the group null until
 			// SetGroup is called.
-			get{return m_ChartGroup.ChartControl;}
+			get{return m_ChartGroup.Chart;}
 		}
 
 		internal ChartGroup Group
@@ -259,10 +296,10 @@ namespace C1.Win.C1Chart
 			if (ctrl != null)
 			{
 				ctrl.autoSizeRequired = true;
-				if (ctrl.axys != null)
-					ctrl.axys.myMinMax = null;
+				// The axes work their ranges out from the data again at the next layout.
+				ctrl.IsLayoutChanged = true;
 				if (ctrl.ChartLabels != null)
-					ctrl.ChartLabels.ArrangeChartLabels();
+					ctrl.ChartLabels.InvalidateArrangement();
 				ctrl.Invalidate();
 			}
 		}
@@ -274,11 +311,11 @@ namespace C1.Win.C1Chart
 
 		private float GetVal(double d)
 		{
-			return C1ChartDataConverter.DoubleValToIsLogVal(d,true, false);
+			return C1ChartDataConverter.ToFloat(d,true, false);
 		}
 		private double GetDouble(float val)
 		{
-			return C1ChartDataConverter.DoubleValFromIsLogVal(val, true, false);
+			return C1ChartDataConverter.ToDouble(val, true, false);
 		}
 
 		internal object GetSeriesStates()
@@ -411,7 +448,7 @@ namespace C1.Win.C1Chart
 			double serMinY = double.MaxValue;
 			// Inverted groups take bounds from the merged, fitted first segment of each series
 			// rather than from the cached ranges.
-			if (m_ChartGroup.Inverted)
+			if (m_ChartGroup.Stacked)
 			{
 				maxY = double.MinValue;
 				maxX = maxY;
@@ -474,7 +511,7 @@ namespace C1.Win.C1Chart
 			maxX = double.MinValue;
 			minY = double.MaxValue;
 			maxY = double.MinValue;
-			if (m_ChartGroup.Inverted)
+			if (m_ChartGroup.Stacked)
 			{
 				SeriesMerger merger = new SeriesMerger();
 				foreach (ChartDataSeries ser in seriesList)
@@ -721,7 +758,7 @@ namespace C1.Win.C1Chart
 			double res = double.NaN;
 			// In inverted groups useHide is ignored and fitted points are used. With no qualifying
 			// series the result is double.MinValue, not NaN.
-			if (m_ChartGroup.Inverted)
+			if (m_ChartGroup.Stacked)
 			{
 				res = double.MinValue;
 				SeriesMerger merger = new SeriesMerger();
@@ -777,7 +814,7 @@ namespace C1.Win.C1Chart
 		internal double ComputeMinY(bool useHide)
 		{
 			double res = double.NaN;
-			if (m_ChartGroup.Inverted)
+			if (m_ChartGroup.Stacked)
 			{
 				res = double.MaxValue;
 				SeriesMerger merger = new SeriesMerger();
@@ -905,7 +942,7 @@ namespace C1.Win.C1Chart
 				// Only Draw and ExcludeHoles series count. A point is skipped when its X or Y is a
 				// hole. For Y values 20 and 22 the result is 21. With no points counted it returns
 				// 0.
-				if (s.Display == SeriesDisplayEnum.Draw || s.Display == SeriesDisplayEnum.ExcludeHoles)
+				if (s.Display == SeriesDisplayEnum.Show || s.Display == SeriesDisplayEnum.ExcludeHoles)
 				{
 					ChartDataArray cxa = s.X;
 					ChartDataArray cya = s.Y;
@@ -914,7 +951,7 @@ namespace C1.Win.C1Chart
 					{
 						if (!(this.IsHole(cxa[i]) || this.IsHole(cya[i])))
 						{
-							double p = C1ChartDataConverter.DoubleValFromDoubleValFromIsLogVal(cya[i],false, false);
+							double p = C1ChartDataConverter.ConvertToDouble(cya[i], false, false);
 							res += p;
 							cnt++;
 						}

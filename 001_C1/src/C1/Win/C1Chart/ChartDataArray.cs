@@ -310,7 +310,7 @@ namespace C1.Win.C1Chart
 					throw new ArgumentOutOfRangeException();
 				if (IsPointXY)
 				{
-					return dataSeries.DataStore.GetPoint(index).toPointF();
+					return dataSeries.DataStore.GetPoint(index).ToPointF();
 				}
 				else
 				{
@@ -391,9 +391,9 @@ namespace C1.Win.C1Chart
 							ChartAxis ca = null;
 							// Every array other than X labels the Y axis.
 							if (arrayIndex == ChartSeriesData._arrayIndexEnum.X)
-								ca = dataSeries.OwnerGroup.Chart.PlotArea.XAxis;
+								ca = dataSeries.OwnerGroup.Chart.ChartObject.AxisX;
 							else
-								ca = dataSeries.OwnerGroup.Chart.PlotArea.YAxis;
+								ca = dataSeries.OwnerGroup.Chart.ChartObject.AxisY;
 							// Old labels are cleared first so labels from earlier data don't
 							// remain.
 							ca.ValueLabels.Clear();
@@ -476,7 +476,7 @@ namespace C1.Win.C1Chart
 			// stored data.
 			if (dataSeries.HasIntervalBins)
 			{
-				double[] x = dataSeries.BinsValue.GetBoundaries();
+				double[] x = dataSeries.BinsValue.GetBounds();
 				double[] y = dataSeries.BinsValue.GetCounts();
 				if (x != null && y != null)
 				{
@@ -486,13 +486,13 @@ namespace C1.Win.C1Chart
 					int i = 0;
 					for (i = 0; i < x.Length - 1; i++)
 					{
-						pta[i].x = x[i];
-						pta[i].y = y[i];
+						pta[i].X = x[i];
+						pta[i].Y = y[i];
 					}
 					// After the loop i is x.Length - 1, the last boundary.
-					pta[i].x = x[i];
+					pta[i].X = x[i];
 					// The last boundary has no count of its own, so its Y is the data hole.
-					pta[i].y = dataSeries.DataHole;
+					pta[i].Y = dataSeries.DataHole;
 				}
 			}
 			else
@@ -579,7 +579,7 @@ namespace C1.Win.C1Chart
 					if (arrayIndex != ChartSeriesData._arrayIndexEnum.PointData)
 						BindToDataSource();
 					// In design mode or on the web the binding is set up but no data is loaded.
-					if (dataSeries.OwnerGroup.Chart.IsDesignMode || dataSeries.OwnerGroup.Chart.m_isWeb)
+					if (dataSeries.OwnerGroup.Chart.LooksLikeInDesigner || dataSeries.OwnerGroup.Chart.m_isWeb)
 						return;
 					if (dataSeries.OwnerGroup.Chart is C1.Win.C1Chart.Designer.IDataFieldProvider)
 						((C1.Win.C1Chart.Designer.IDataFieldProvider)dataSeries.OwnerGroup.Chart).FieldNamesChanged();
@@ -688,9 +688,9 @@ namespace C1.Win.C1Chart
 			{
 				ChartAxis ca = null;
 				if (arrayIndex == ChartSeriesData._arrayIndexEnum.X)
-					ca = dataSeries.OwnerGroup.Chart.PlotArea.XAxis;
+					ca = dataSeries.OwnerGroup.Chart.ChartObject.AxisX;
 				else
-					ca = dataSeries.OwnerGroup.Chart.PlotArea.YAxis;
+					ca = dataSeries.OwnerGroup.Chart.ChartObject.AxisY;
 				ca.ValueLabels.Clear();
 				for (int i = 0; i < l; i++)
 				{
@@ -730,7 +730,7 @@ namespace C1.Win.C1Chart
 			{
 				// Throws if the series has no ParentData; callers reach the control through this
 				// chain.
-				return dataSeries.ParentData.ChartBase.ParentControl;
+				return dataSeries.ParentData.ChartControl;
 			}
 		}
 
@@ -775,7 +775,7 @@ namespace C1.Win.C1Chart
 			}
 			// if we are in design mode and we just want to get the type information,
 			// than we do not want to set the currency manager.
-			if ((control.Site != null && control.Site.DesignMode) || (control.IsDesignMode || control.m_isWeb))
+			if ((control.Site != null && control.Site.DesignMode) || (control.LooksLikeInDesigner || control.m_isWeb))
 			{
 				// In design mode only the DataType is taken from the field; no events are hooked
 				// up.
@@ -826,6 +826,34 @@ namespace C1.Win.C1Chart
 					bindingManager.PositionChanged += new EventHandler(ConnectedPositionChanged);
 				}
 			}
+		}
+
+		/// <summary>
+		/// Binds the array again to its data field and reloads its values, as after a change of
+		/// the chart's data source.
+		/// </summary>
+		internal void ReSetData()
+		{
+			if (arrayIndex == ChartSeriesData._arrayIndexEnum.PointData)
+				return;
+			BindToDataSource();
+			RefreshFromBinding();
+		}
+
+		/// <summary>
+		/// Detaches the array from the data source; its values stay.
+		/// </summary>
+		internal void UnSetData()
+		{
+			if (bindingList != null && bindingList.SupportsChangeNotification)
+				bindingList.ListChanged -= new ListChangedEventHandler(BindingListChanged);
+			if (bindingManager != null)
+			{
+				bindingManager.PositionChanged -= new EventHandler(ConnectedPositionChanged);
+				bindingManager.ItemChanged -= new ItemChangedEventHandler(eventItemChanged);
+			}
+			bindingManager = null;
+			bindingList = null;
 		}
 
 		void eventItemChanged(object o, ItemChangedEventArgs e)

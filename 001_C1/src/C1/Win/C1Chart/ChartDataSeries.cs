@@ -51,12 +51,12 @@ namespace C1.Win.C1Chart
 				// generated name stored, so later calls reuse it instead of creating another.
 				if (DataLabelValue.StyleName.Length > 0)
 				{
-					s = chart.ChartLabels.LabelsCollection.GetItem(DataLabelValue.StyleName);
+					s = chart.ChartLabels.StyleBase.GetStyleByName(DataLabelValue.StyleName);
 					DataLabelValue.LabelState.ChangeStyle(s);
 				}
 				else
 				{
-					s = chart.ChartLabels.LabelsCollection.CreateItem(null, true);
+					s = chart.ChartLabels.StyleBase.GetDefaultStyle(null);
 
 					DataLabelValue.LabelState.StyleName = s.GetName();
 					DataLabelValue.LabelState.ChangeStyle(s);
@@ -115,7 +115,7 @@ namespace C1.Win.C1Chart
 							Chart2DTypeEnum chartType = this.OwnerGroup.ChartType;
 							if (chartType == Chart2DTypeEnum.Pie || chartType == Chart2DTypeEnum.Bar)
 							{
-								GroupRenderer cc = this.OwnerGroup.mCalculator as GroupRenderer;
+								GroupRenderer cc = this.OwnerGroup.Mapper as GroupRenderer;
 								if (cc != null && cc.Accumulated != null)
 								{
 									// Pie totals are looked up by point index, bar totals by the
@@ -163,7 +163,7 @@ namespace C1.Win.C1Chart
 									l.anchorPoints[1],
 									l.Size,
 									l.m_text);
-								ja.mDataSeriesLabel = l;
+								ja.Tag = l;
 								arrColl.Add(ja);
 							}
 							else
@@ -572,7 +572,7 @@ namespace C1.Win.C1Chart
 				{
 					return null;
 				}
-				return _data.mSeriesList;
+				return _data.Group;
 			}
 		}
 
@@ -1159,10 +1159,10 @@ namespace C1.Win.C1Chart
 			// Only style, label and display settings are copied. Point data, tooltips, data labels
 			// and histogram settings are not, and the clone has no parent.
 			ChartDataSeries cloneSeries = new ChartDataSeries();
-			cloneSeries.LineStyleValue.Color = this.LineStyleValue.mColor;
+			cloneSeries.LineStyleValue.Color = this.LineStyleValue.color;
 			cloneSeries.LineStyleValue.mPattern = this.LineStyleValue.mPattern;
 			cloneSeries.LineStyleValue.mThickness = this.LineStyleValue.mThickness;
-			cloneSeries.LineStyleValue.mColorSet = true;
+			cloneSeries.LineStyleValue.isActualColor = true;
 			cloneSeries.LineStyleValue.mCalculated = false;
 			cloneSeries.LineStyleValue.mVisible = this.LineStyleValue.mVisible;
 			cloneSeries.LineStyleValue.mJoin = this.LineStyleValue.mJoin;
@@ -1250,7 +1250,8 @@ namespace C1.Win.C1Chart
 		{
 			get
 			{
-				return (ParentData != null && ParentData.mParentCollection != null && ParentData.mParentCollection.Linear);
+				// Linear: the X axis the series is drawn against is not logarithmic.
+				return (ParentData != null && ParentData.ChartControl != null && !ParentData.ChartControl.ChartArea.AxisX.IsLogarithmic);
 			}
 		}
 
@@ -1324,8 +1325,8 @@ namespace C1.Win.C1Chart
 				// Unsorted data falls back to the full range, 0..xlen-1.
 				if (DataStore.isXSorted)
 				{
-					startIndex = GraphicsMathUtility.FindLowerIndex(dataX, ax.XScale.Minimum);
-					lastIndex = GraphicsMathUtility.FindUpperIndex(dataX, ax.XScale.Maximum);
+					startIndex = ChartMath.FindFloorIndex(dataX, ax.XScale.Minimum);
+					lastIndex = ChartMath.FindCeilIndex(dataX, ax.XScale.Maximum);
 
 					if (startIndex == -1 || lastIndex == -1 || lastIndex < startIndex)
 					{
@@ -1334,8 +1335,8 @@ namespace C1.Win.C1Chart
 				}
 				else if (DataStore.isYSorted)
 				{
-					startIndex = GraphicsMathUtility.FindLowerIndex(dataY, ax.YScale.Minimum);
-					lastIndex = GraphicsMathUtility.FindUpperIndex(dataY, ax.YScale.Maximum);
+					startIndex = ChartMath.FindFloorIndex(dataY, ax.YScale.Minimum);
+					lastIndex = ChartMath.FindCeilIndex(dataY, ax.YScale.Maximum);
 
 					if (startIndex == -1 || lastIndex == -1 || lastIndex < startIndex)
 					{
@@ -1477,8 +1478,8 @@ namespace C1.Win.C1Chart
 				lastIndex = xlen - 1;
 				if (DataStore.isXSorted)
 				{
-					startIndex = GraphicsMathUtility.FindLowerIndex(dataX, ax.XScale.Minimum);
-					lastIndex = GraphicsMathUtility.FindUpperIndex(dataX, ax.XScale.Maximum);
+					startIndex = ChartMath.FindFloorIndex(dataX, ax.XScale.Minimum);
+					lastIndex = ChartMath.FindCeilIndex(dataX, ax.XScale.Maximum);
 
 					if (startIndex == -1 || lastIndex == -1 || lastIndex < startIndex)
 					{
@@ -1487,8 +1488,8 @@ namespace C1.Win.C1Chart
 				}
 				else if (DataStore.isYSorted)
 				{
-					startIndex = GraphicsMathUtility.FindLowerIndex(dataY, ax.YScale.Minimum);
-					lastIndex = GraphicsMathUtility.FindUpperIndex(dataY, ax.YScale.Maximum);
+					startIndex = ChartMath.FindFloorIndex(dataY, ax.YScale.Minimum);
+					lastIndex = ChartMath.FindCeilIndex(dataY, ax.YScale.Maximum);
 
 					if (startIndex == -1 || lastIndex == -1 || lastIndex < startIndex)
 					{
@@ -1602,8 +1603,8 @@ namespace C1.Win.C1Chart
 				int lastIndex = xlen - 1;
 				if (DataStore.isXSorted)
 				{
-					startIndex = GraphicsMathUtility.FindLowerIndex(dataX, ax.XScale.Minimum);
-					lastIndex = GraphicsMathUtility.FindUpperIndex(dataX, ax.XScale.Maximum);
+					startIndex = ChartMath.FindFloorIndex(dataX, ax.XScale.Minimum);
+					lastIndex = ChartMath.FindCeilIndex(dataX, ax.XScale.Maximum);
 
 					if (startIndex == -1 || lastIndex == -1 || lastIndex < startIndex)
 					{
@@ -1612,8 +1613,8 @@ namespace C1.Win.C1Chart
 				}
 				else
 				{
-					startIndex = GraphicsMathUtility.FindLowerIndex(dataY, ax.YScale.Minimum);
-					lastIndex = GraphicsMathUtility.FindUpperIndex(dataY, ax.YScale.Maximum);
+					startIndex = ChartMath.FindFloorIndex(dataY, ax.YScale.Minimum);
+					lastIndex = ChartMath.FindCeilIndex(dataY, ax.YScale.Maximum);
 
 					if (startIndex == -1 || lastIndex == -1 || lastIndex < startIndex)
 					{
@@ -1796,8 +1797,8 @@ namespace C1.Win.C1Chart
 				int lastIndex = xlen - 1;
 				if (DataStore.isXSorted)
 				{
-					startIndex = GraphicsMathUtility.FindLowerIndex(dataX, ax.XScale.Minimum);
-					lastIndex = GraphicsMathUtility.FindUpperIndex(dataX, ax.XScale.Maximum);
+					startIndex = ChartMath.FindFloorIndex(dataX, ax.XScale.Minimum);
+					lastIndex = ChartMath.FindCeilIndex(dataX, ax.XScale.Maximum);
 
 					if (startIndex == -1 || lastIndex == -1 || lastIndex < startIndex)
 					{
@@ -1806,8 +1807,8 @@ namespace C1.Win.C1Chart
 				}
 				else
 				{
-					startIndex = GraphicsMathUtility.FindLowerIndex(dataY, ax.YScale.Minimum);
-					lastIndex = GraphicsMathUtility.FindUpperIndex(dataY, ax.YScale.Maximum);
+					startIndex = ChartMath.FindFloorIndex(dataY, ax.YScale.Minimum);
+					lastIndex = ChartMath.FindCeilIndex(dataY, ax.YScale.Maximum);
 
 					if (startIndex == -1 || lastIndex == -1 || lastIndex < startIndex)
 					{

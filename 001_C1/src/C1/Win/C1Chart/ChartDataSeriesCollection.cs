@@ -43,10 +43,28 @@ namespace C1.Win.C1Chart
 			set { m_Owner = value; }
 		}
 
+		/// <summary>
+		/// While set (when an editor changes the collection), changes are not passed on.
+		/// </summary>
+		internal bool IgnoreChanges;
+
 		internal void NotifyChanges()
 		{
-			if (m_Owner != null)
+			if (m_Owner != null && !IgnoreChanges)
 				m_Owner.NotifyChanges();
+		}
+
+		/// <summary>
+		/// Makes the legend list the series (labels) again.
+		/// </summary>
+		internal void ValidateLegends()
+		{
+			if (m_Owner != null && m_Owner.Group != null && m_Owner.ChartControl != null)
+			{
+				C1.Win.C1ChartBase.baseChartLegend legend = ((C1.Win.C1ChartBase.baseChart)m_Owner.ChartControl).Legend;
+				if (legend != null)
+					legend.ResetLegend();
+			}
 		}
 
 		internal bool StyleResetSuspended
@@ -90,7 +108,7 @@ namespace C1.Win.C1Chart
 				ReleaseStyles();
 
 			if (m_Owner != null && m_Owner.ChartControl != null && m_Owner.ChartControl.ChartLabels != null)
-				m_Owner.ChartControl.ChartLabels.Clear();
+				m_Owner.ChartControl.ChartLabels.InvalidateArrangement();
 
 			//delete all contents!
 			InnerList.RemoveRange(0, this.Count);
@@ -143,8 +161,8 @@ namespace C1.Win.C1Chart
 					ser.SymbolStyle.actualOutlineColor = ser.SymbolStyle.outlineColor;
 					ser.SymbolStyle.isActualColor = ser.LineStyle.isActualColor = true;
 				}
-				Color backColor = ParentChartData.ChartControl.axys.chartGroupAreas.Style.BackColor;
-				Color backColor2 = ParentChartData.ChartControl.ChartLabels.Style.BackColor;
+				Color backColor = ParentChartData.ChartControl.ChartArea.Style.BackColor;
+				Color backColor2 = ParentChartData.ChartControl.ChartLabels.DefaultLabelStyle.BackColor;
 				bool tryAgain = false;
 				while (!tryAgain)
 				{
@@ -268,7 +286,7 @@ namespace C1.Win.C1Chart
 			// does not discard them.
 			if (!forLoad)
 			{
-				C1.Win.C1ChartBase.baseChartStyle cont = (value as ChartDataSeries).DataLabelValue.ChartStyle.m_ChartStyle;
+				C1.Win.C1ChartBase.baseChartStyle cont = (value as ChartDataSeries).DataLabelValue.ChartStyle;
 				if (cont != null)
 				{
 					cont.Release();
@@ -346,7 +364,7 @@ namespace C1.Win.C1Chart
 			int count = this.Count;
 			for(int i = 0;i< count;i++)
 			{
-				C1.Win.C1ChartBase.baseChartStyle cont = this[i].DataLabelValue.ChartStyle.m_ChartStyle;
+				C1.Win.C1ChartBase.baseChartStyle cont = this[i].DataLabelValue.ChartStyle;
 				if (cont != null)
 				{
 					cont.Release();

@@ -57,7 +57,7 @@ namespace C1.Win.C1Chart
       {
         newStyles = new System.Collections.Generic.List<string>();	// Created with this instance of the editor
         m_cds = (ChartDataSeriesCollection)value;
-        StyleRenderer styles = m_cds.m_data.m_chart.m_ctrlStyle.GetChartStyle().GetRenderer();
+        StyleRenderer styles = m_cds.ParentChartData.ChartControl.m_ctrlStyle.GetChartStyle().Context;
         if (m_cds.Count > 0)
         {
           originalData = new string[m_cds.Count];
@@ -69,7 +69,7 @@ namespace C1.Win.C1Chart
             newStyles.Add(m_cds[i].DataLabelValue.StyleName); // Update number of SeriesStyles with those that have been created with the designer
           }
         }
-        C1.Win.C1ChartBase.baseChart chart = m_cds.m_data.m_chart;
+        C1.Win.C1ChartBase.baseChart chart = m_cds.ParentChartData.ChartControl;
         if (!chart.m_isWeb)
           chart.DesignEditLevel++;
 

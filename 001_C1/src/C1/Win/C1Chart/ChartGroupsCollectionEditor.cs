@@ -59,9 +59,9 @@ namespace C1.Win.C1Chart
       if (value is ChartGroupsCollection)
       {
         ChartGroupsCollection col = (ChartGroupsCollection)value;
-        m_chart = col.Owner.Chart;
+        m_chart = col.m_owner.Chart;
         // Box images are saved so Cancel can repaint the chart as it was before the edit.
-        boxImages = ChartImageState.SaveBoxes((C1Chart)m_chart);
+        boxImages = ChartImageState.SaveImages((C1Chart)m_chart);
       }
       object obj = base.EditValue (context, provider, value);
       // refresh parent designer
@@ -86,7 +86,7 @@ namespace C1.Win.C1Chart
       base.OnCancelButtonClick (sender, e);
 
       if (boxImages != null && m_chart != null)
-        ChartImageState.RestoreBoxes ((C1Chart)m_chart, boxImages);
+        ChartImageState.RestoreImages((C1Chart)m_chart, boxImages);
     }
   }
 }

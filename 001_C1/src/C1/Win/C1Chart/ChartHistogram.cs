@@ -186,7 +186,7 @@ namespace C1.Win.C1Chart
 				if (dataSeries.HasIntervalBins == true)
 				{
 					// Index 0 of the outside counts holds values below the first interval.
-					return dataSeries.BinsValue.GetOutsideCounts()[0];
+					return dataSeries.BinsValue.GetOutOfRange()[0];
 				}
 				return 0.0;
 			}
@@ -203,7 +203,7 @@ namespace C1.Win.C1Chart
 				if (dataSeries.HasIntervalBins == true)
 				{
 					// A clone is returned so callers cannot change the bin data.
-					return (double[])dataSeries.BinsValue.GetBoundaries().Clone();
+					return (double[])dataSeries.BinsValue.GetBounds().Clone();
 				}
 				return null;
 			}
@@ -236,7 +236,7 @@ namespace C1.Win.C1Chart
 				// Unlike BelowIntervalCount, this also handles a missing series and returns 0.
 				if (dataSeries != null && dataSeries.HasIntervalBins == true)
 				{
-					return dataSeries.BinsValue.GetOutsideCounts()[1];
+					return dataSeries.BinsValue.GetOutOfRange()[1];
 				}
 				return 0.0;
 			}
@@ -312,14 +312,14 @@ namespace C1.Win.C1Chart
 			width = (high - low) / _intervalNumber;
 
 			// Rounding to decimal places applies only to a linear X axis.
-			if (dataSeries.OwnerGroup.Chart.PlotArea.XAxis.LogScale == false)
+			if (dataSeries.OwnerGroup.Chart.ChartObject.AxisX.LogScale == false)
 			{
-				int places = GraphicsMathUtility.DecimalMagnitude(high - low);
+				int places = ChartMath.GetOrderOfMagnitude(high - low);
 				// Places outside 0..15 are treated as 0, since Math.Round takes no other counts.
 				if (places < 0 || places > 15)
 					places = 0;
 				low = System.Math.Round(low, places);
-				places = GraphicsMathUtility.DecimalMagnitude(width);
+				places = ChartMath.GetOrderOfMagnitude(width);
 				if (places < 0 || places > 15)
 					places = 0;
 				width = System.Math.Round(width, places);

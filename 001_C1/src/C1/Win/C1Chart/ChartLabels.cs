@@ -79,7 +79,7 @@ namespace C1.Win.C1Chart
 		{
 			m_chart = chart;
 		}
-		internal void ApplyStyle(ChartStyle a)
+		internal void ApplyStyle(Style2 a)
 		{
 			// The handler is detached while copying so that the copy does not raise a burst of
 			// notifications.
@@ -298,7 +298,7 @@ namespace C1.Win.C1Chart
         // Check last time.
 		internal void CheckPlotChanged()
 		{
-			ChartAreaCore area = Chart.AreaCore;
+			ChartAreaCore area = Chart.ChartObject;
 			ChartAxis x = area.AxisX;
 			ChartAxis y = area.AxisY;
 			ChartAxis y2 = area.AxisY2;
@@ -359,7 +359,7 @@ namespace C1.Win.C1Chart
 		{
 			// Computes the auto arrangement of labels.
 			// Ensures the latest axes.
-			Rectangle plotArea = Chart.ChartArea.PlotArea.ViewportArea.Bounds;
+			Rectangle plotArea = Chart.ChartArea.PlotArea.core.Bounds;
 			// A plot-area change already invalidates the arrangement, so the axis check is only
 			// needed when the area is unchanged.
 			if (lastTime_plotArea != plotArea)
@@ -475,15 +475,15 @@ namespace C1.Win.C1Chart
 						}
 						else
 						{
-							blbl.m_location = lbItem.tmpLoc.Location;
+							blbl.m_location = lbItem.Bounds.Location;
 							blbl.anchorPoints[0] = lbItem.GetBestGlobalPoint();
 
 							// Re-draw the value strings.
 							if (lbItem.name != null)
 							{
-								blbl.m_size = lbItem.tmpSize;
+								blbl.m_size = lbItem.Size;
 								blbl.m_text = lbItem.name;
-								blbl.anchorPoints[1] = lbItem.localPoint;
+								blbl.anchorPoints[1] = lbItem.Anchor;
 								blbl.isPositioned = true;
 
 								blbl.Draw(g, rect);
@@ -504,9 +504,9 @@ namespace C1.Win.C1Chart
 			{
 				// Only XY plots whose renderer is a CoordinateMapper contribute points; other
 				// chart types add no point obstacles.
-				if (cg.ChartType == ChartTypeEnum.XYPlot)
+				if (cg.ChartType == Chart2DTypeEnum.XYPlot)
 				{
-					CoordinateMapper xyPlot = cg.Renderer as CoordinateMapper;
+					CoordinateMapper xyPlot = cg.Mapper as CoordinateMapper;
 					if (xyPlot != null)
 					{
 						double xMin = xyPlot.XScale.Minimum, xMax = xyPlot.XScale.Maximum;
@@ -598,7 +598,7 @@ namespace C1.Win.C1Chart
 		/// Gets or sets the options of label arrangement.
 		/// </summary>
         [DefaultValue(AutoLabelArrangementOptions.Default)]
-        [Editor(typeof(AutoLabelOptionsEditor), typeof(System.Drawing.Design.UITypeEditor))]
+        [Editor(typeof(AppearanceEditor), typeof(System.Drawing.Design.UITypeEditor))]
         [RefreshProperties(RefreshProperties.All)]
         [LocalizedDescription("Gets or sets the options of label arrangement."), XmlAttribute()]
 		public AutoLabelArrangementOptions Options
@@ -747,7 +747,7 @@ namespace C1.Win.C1Chart
 		[EditorBrowsable(EditorBrowsableState.Never)]
 		public bool ShouldSerializeStyle()
 		{
-			return Style.m_chartStyle.HasValues();
+			return Style.m_chartStyle._IsPropertyBag();
 		}
 
 		/// <exclude/>
@@ -755,7 +755,7 @@ namespace C1.Win.C1Chart
 		[EditorBrowsable(EditorBrowsableState.Never)]
 		public void ResetStyle()
 		{
-			Style.m_chartStyle.ResetValues();
+			Style.m_chartStyle._ResetDefaultStyle();
 		}
 
 		/// <summary>

@@ -51,10 +51,10 @@ namespace C1.Win.C1Chart
         {
             if (chart != null)
             {
-                ((baseChart)chart).a -= DetachFromChart;
+                ((baseChart)chart).Disposed -= DetachFromChart;
                 // When the chart reports this flag as set, Enabled never subscribed the mouse
                 // handlers, so they are not removed here either.
-                if (!chart.af)
+                if (!chart.LooksLikeInDesigner)
                 {
                     chart.MouseMove -= new MouseEventHandler(OnChartMouseMove);
                     chart.Click -= new EventHandler(OnChartClick);
@@ -70,14 +70,14 @@ namespace C1.Win.C1Chart
                 {
                     if (chart != null)
                     {
-                        ((baseChart)chart).a -= DetachFromChart;
+                        ((baseChart)chart).Disposed -= DetachFromChart;
                     }
                     // Only the reference changes here; handlers already attached to a previous
                     // chart stay on that chart.
                     chart = value;
                     if (chart != null)
                     {
-                        ((baseChart)chart).a += DetachFromChart;
+                        ((baseChart)chart).Disposed += DetachFromChart;
                     }
                 }
             }
@@ -293,7 +293,7 @@ namespace C1.Win.C1Chart
         private void UpdateMouseHandlers()
         {
             // When the chart reports this flag as set, no mouse handlers are attached or removed.
-            if (chart.af)
+            if (chart.LooksLikeInDesigner)
             {
                 return;
             }
@@ -402,7 +402,7 @@ namespace C1.Win.C1Chart
             }
             ShowTooltipEventArgs args = new ShowTooltipEventArgs(text);
             // The chart gets a chance to change args.TooltipText before it is shown.
-            chart.j(sender, args);
+            chart.OnShowTooltip(sender, args);
             toolTip.SetToolTip(chart, args.TooltipText);
         }
 
@@ -413,7 +413,7 @@ namespace C1.Win.C1Chart
         private void ShowTooltip(object sender, string text, int groupIndex, int seriesIndex, int pointIndex)
         {
             ShowTooltipEventArgs args = new ShowTooltipEventArgs(text, groupIndex, seriesIndex, pointIndex);
-            chart.j(sender, args);
+            chart.OnShowTooltip(sender, args);
             toolTip.SetToolTip(chart, args.TooltipText);
         }
 
@@ -580,12 +580,12 @@ namespace C1.Win.C1Chart
                 Chart2DTypeEnum chartType = series.OwnerGroup.ChartType;
                 if ((chartType == Chart2DTypeEnum.Pie) || (chartType == Chart2DTypeEnum.Bar))
                 {
-                    GroupRenderer renderer = series.OwnerGroup.p as GroupRenderer;
+                    GroupRenderer renderer = series.OwnerGroup.Mapper as GroupRenderer;
                     if (renderer != null && renderer.Accumulated != null)
                     {
                         // Pie totals are keyed by point index and bar totals by the point's X
                         // value; a NaN X value leaves the total at zero.
-                        double key = chartType == Chart2DTypeEnum.Pie ? (double)pointIndex : series.X.d(pointIndex);
+                        double key = chartType == Chart2DTypeEnum.Pie ? (double)pointIndex : series.X.GetDoubleElement(pointIndex);
                         if (double.IsNaN(key) == false)
                         {
                             total = renderer.GetAccumulated(key);
@@ -596,7 +596,7 @@ namespace C1.Win.C1Chart
                 // 0.25. With a zero total it is not set at all.
                 if (total != 0.0)
                 {
-                    formatter["%YVAL"] = series.Y.d(pointIndex) / total;
+                    formatter["%YVAL"] = series.Y.GetDoubleElement(pointIndex) / total;
                 }
             }
             if (pointIndex < series.Y1.Length)

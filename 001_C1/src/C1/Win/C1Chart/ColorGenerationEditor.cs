@@ -39,7 +39,7 @@ namespace C1.Win.C1Chart
 				// drawn as a "C" on a white background instead.
 				if(colorgen != ColorGeneration.Custom && colorgen != ColorGeneration.CopyCurrentToCustom)
 				{
-					Color[] cg = ColorPalettes.getColorPalette((ColorGenerationValue)colorgen);
+					Color[] cg = ColorPalettes.GetPalette(colorgen).Colors;
 					if(cg!=null)
 					{
 						// Integer division leaves the remainder at the right edge undrawn. For

@@ -180,8 +180,8 @@ namespace C1.Win.C1Chart
             // point style does not notify anyone.
             pointStyle.FillStyle.changeNotifier = null;
 
-            symbolStyle.a(this);
-            lineStyle.a(this);
+            symbolStyle.SetParent(this);
+            lineStyle.SetParent(this);
             fillStyle.changeNotifier = this;
         }
 
@@ -202,7 +202,7 @@ namespace C1.Win.C1Chart
                     activation = value;
                     // Only one of Click and MouseMove stays subscribed; the other is removed so a
                     // switch between them does not leave both active.
-                    if ((chart != null) && (!chart.af))
+                    if ((chart != null) && (!chart.LooksLikeInDesigner))
                     {
                         if (activation == HighlightActivationEnum.Click)
                         {
@@ -228,7 +228,7 @@ namespace C1.Win.C1Chart
         /// <summary>
         /// Gets or sets a bitwise combination of <see cref="DataAppearanceEnum">DataAppearanceEnum</see> values specifying appearance properties for highlight.
         /// </summary>
-        [System.Xml.Serialization.XmlAttribute, System.ComponentModel.Editor(typeof(AutoLabelOptionsEditor), typeof(UITypeEditor)), LocalizedDescription("Gets or sets the highlight appearance."), System.ComponentModel.DefaultValue(DataAppearanceEnum.Offset | DataAppearanceEnum.SymbolSize | DataAppearanceEnum.SymbolColor | DataAppearanceEnum.LineColor | DataAppearanceEnum.LineThickness | DataAppearanceEnum.FillColor1)]
+        [System.Xml.Serialization.XmlAttribute, System.ComponentModel.Editor(typeof(AppearanceEditor), typeof(UITypeEditor)), LocalizedDescription("Gets or sets the highlight appearance."), System.ComponentModel.DefaultValue(DataAppearanceEnum.Offset | DataAppearanceEnum.SymbolSize | DataAppearanceEnum.SymbolColor | DataAppearanceEnum.LineColor | DataAppearanceEnum.LineThickness | DataAppearanceEnum.FillColor1)]
         public DataAppearanceEnum Appearance
         {
             get
@@ -282,7 +282,7 @@ namespace C1.Win.C1Chart
             }
             // These are the values the constructor produces, so a style left at its construction
             // defaults is not persisted.
-            if ((symbolStyle.Color == DefaultColor) && (symbolStyle.OutlineColor.IsEmpty) && (symbolStyle.OutlineWidth == 1) && (symbolStyle.Shape == ChartSymbolShapeEnum.None) && (symbolStyle.Size == 10))
+            if ((symbolStyle.Color == DefaultColor) && (symbolStyle.OutlineColor.IsEmpty) && (symbolStyle.OutlineWidth == 1) && (symbolStyle.Shape == SymbolShapeEnum.None) && (symbolStyle.Size == 10))
             {
                 return false;
             }
@@ -302,7 +302,7 @@ namespace C1.Win.C1Chart
             set
             {
                 lineStyle = value;
-                lineStyle.j = false;
+                lineStyle._isDefault = false;
             }
         }
 
@@ -316,7 +316,7 @@ namespace C1.Win.C1Chart
             {
                 return false;
             }
-            if ((lineStyle.Color == DefaultColor) && (lineStyle.Pattern == LinePatternEnum.Solid) && (this.lineStyle.Thickness == 2) && (this.lineStyle.MiterLimit == 10f) && (this.lineStyle.LineJoin == ChartLineJoinEnum.Round))
+            if ((lineStyle.Color == DefaultColor) && (lineStyle.Pattern == LinePatternEnum.Solid) && (this.lineStyle.Thickness == 2) && (this.lineStyle.MiterLimit == 10f) && (this.lineStyle.LineJoin == System.Drawing.Drawing2D.LineJoin.Round))
             {
                 return false;
             }
@@ -349,7 +349,7 @@ namespace C1.Win.C1Chart
             {
                 return false;
             }
-            if ((fillStyle.Alpha == 255) && (fillStyle.Color1 == DefaultColor) && (fillStyle.Color2 == Color.White) && (fillStyle.FillType == FillTypeEnum.Solid) && (fillStyle.GradientStyle == GradientStyleEnum.Horizontal) && (fillStyle.HatchStyle == HatchStyleEnum.Horizontal))
+            if ((fillStyle.Alpha == 255) && (fillStyle.Color1 == DefaultColor) && (fillStyle.Color2 == Color.White) && (fillStyle.FillType == FillTypeEnum.SolidColor) && (fillStyle.GradientStyle == GradientStyleEnum.Horizontal) && (fillStyle.HatchStyle == HatchStyleEnum.Horizontal))
             {
                 return false;
             }
@@ -433,8 +433,8 @@ namespace C1.Win.C1Chart
         {
             if (chart != null)
             {
-                ((baseChart)chart).a -= new EventHandler(this.DetachFromChart);
-                if (!chart.af)
+                ((baseChart)chart).Disposed -= new EventHandler(this.DetachFromChart);
+                if (!chart.LooksLikeInDesigner)
                 {
                     chart.MouseMove -= new MouseEventHandler(OnChartMouseMove);
                     chart.Click -= new EventHandler(OnChartClick);
@@ -449,17 +449,17 @@ namespace C1.Win.C1Chart
                 chartData = value;
                 // The chart is taken from the group that owns the data, and it is swapped only
                 // when that owner changes, so the unhook event is never subscribed twice.
-                group = chartData.be_;
-                if (chart != group.u)
+                group = chartData.Group;
+                if (chart != group.Chart)
                 {
                     if (chart != null)
                     {
-                        ((baseChart)chart).a -= new EventHandler(this.DetachFromChart);
+                        ((baseChart)chart).Disposed -= new EventHandler(this.DetachFromChart);
                     }
-                    chart = group.u;
+                    chart = group.Chart;
                     if (chart != null)
                     {
-                        ((baseChart)chart).a += new EventHandler(this.DetachFromChart);
+                        ((baseChart)chart).Disposed += new EventHandler(this.DetachFromChart);
                     }
                 }
                 // The highlight style is rebuilt against the newly bound series.
@@ -558,12 +558,12 @@ namespace C1.Win.C1Chart
                 return;
             }
             UpdatePointStyle();
-            ((baseChart)chart).b();
+            ((baseChart)chart).BeginUpdate();
             // The notification to the chart is raised between b and c, after the style is rebuilt.
             HighlightChangedEventArgs args = new HighlightChangedEventArgs(group, seriesIndex, pointIndex);
-            chart.k(this, args);
-            chart.dj_ = true;
-            ((baseChart)chart).c();
+            chart.OnHighlightChanged(this, args);
+            chart.IsLayoutChanged = true;
+            ((baseChart)chart).EndUpdate();
         }
 
         private void UpdateHighlight(int x, int y)
@@ -590,13 +590,13 @@ namespace C1.Win.C1Chart
                     // When both the old and new targets can be measured, the highlight moves only
                     // if the new point is strictly closer, which keeps it from flickering between
                     // overlapping points.
-                    PointDistanceCalculator calculator = group.p as PointDistanceCalculator;
+                    PieSeries calculator = group.Mapper as PieSeries;
                     if (calculator != null)
                     {
                         if (seriesIndex != -1 && pointIndex != -1)
                         {
-                            int currentDistance = calculator.s(seriesIndex, pointIndex, x, y, true);
-                            int newDistance = calculator.s(series, point, x, y, true);
+                            int currentDistance = calculator.GetHitDistance(seriesIndex, pointIndex, x, y, true);
+                            int newDistance = calculator.GetHitDistance(series, point, x, y, true);
                             if (currentDistance <= newDistance)
                             {
                                 return;
@@ -608,14 +608,14 @@ namespace C1.Win.C1Chart
             }
             else
             {
-                PointDistanceCalculator calculator = group.p as PointDistanceCalculator;
+                PieSeries calculator = group.Mapper as PieSeries;
                 if (calculator != null)
                 {
                     if (seriesIndex != -1 && pointIndex != -1)
                     {
                         // A distance of zero means the cursor is still on the current point, so
                         // the highlight stays on it even though the hit test failed.
-                        if (calculator.s(seriesIndex, pointIndex, x, y, true) == 0)
+                        if (calculator.GetHitDistance(seriesIndex, pointIndex, x, y, true) == 0)
                         {
                             return;
                         }
@@ -650,7 +650,7 @@ namespace C1.Win.C1Chart
                 {
                     UpdatePointStyle();
                 }
-                chart.dj_ = true;
+                chart.IsLayoutChanged = true;
                 chart.Invalidate();
             }
         }
@@ -704,7 +704,7 @@ namespace C1.Win.C1Chart
                     {
                         // The hit radius is half the symbol size plus one: a size-10 symbol gives
                         // (10 + 2) / 2 = 6, so distances up to 5 count as a hit.
-                        if (hitSeries == seriesIndex && pointStyle.SymbolStyle.Shape != ChartSymbolShapeEnum.None && (pointStyle.SymbolStyle.Size + 2) / 2 > distance)
+                        if (hitSeries == seriesIndex && pointStyle.SymbolStyle.Shape != SymbolShapeEnum.None && (pointStyle.SymbolStyle.Size + 2) / 2 > distance)
                         {
                             series = seriesIndex;
                             return true;
@@ -736,7 +736,7 @@ namespace C1.Win.C1Chart
                     int hitPoint = -1;
                     if (group.CoordToDataIndex(x, y, CoordinateFocusEnum.XandYCoord, ref hitSeries, ref hitPoint, ref distance))
                     {
-                        if (hitSeries == seriesIndex && hitPoint == pointIndex && pointStyle.SymbolStyle.Shape != ChartSymbolShapeEnum.None)
+                        if (hitSeries == seriesIndex && hitPoint == pointIndex && pointStyle.SymbolStyle.Shape != SymbolShapeEnum.None)
                         {
                             if ((pointStyle.SymbolStyle.Size + 2) / 2 > distance)
                             {
@@ -768,11 +768,11 @@ namespace C1.Win.C1Chart
                 {
                     // An XY plot counts as filled only when this flag is set and its renderer has
                     // built a point list.
-                    filled = group.ChartType == Chart2DTypeEnum.XYPlot && group.aa && (group.p != null && ((CoordinateMapper)group.p).pointList != null);
+                    filled = group.ChartType == Chart2DTypeEnum.XYPlot && group.Is3DView && (group.Mapper != null && ((CoordinateMapper)group.Mapper).pointList != null);
                 }
                 if (!filled)
                 {
-                    filled = group.ChartType == Chart2DTypeEnum.Histogram && group.p != null && (((CoordinateMapper)group.p).ExtraSeries != null || ((CoordinateMapper)group.p).pointList != null);
+                    filled = group.ChartType == Chart2DTypeEnum.Histogram && group.Mapper != null && (((CoordinateMapper)group.Mapper).ExtraSeries != null || ((CoordinateMapper)group.Mapper).pointList != null);
                 }
                 return filled;
             }

@@ -53,16 +53,16 @@ namespace C1.Win.C1Chart
         internal FunctionBase()
         {
             m_lstyle.Color = SystemColors.ControlText;
-            m_lstyle.a(this);
-            m_lstyle.j = true;
+            m_lstyle.SetParent(this);
+            m_lstyle._isDefault = true;
         }
 
         internal FunctionBase(bool byProxy)
         {
             _byProxy = byProxy;
             m_lstyle.Color = SystemColors.ControlText;
-            m_lstyle.a(this);
-            m_lstyle.j = true;
+            m_lstyle.SetParent(this);
+            m_lstyle._isDefault = true;
         }
 
         /// <summary>
@@ -84,7 +84,7 @@ namespace C1.Win.C1Chart
                 // There is no chart until the function is added to a collection. Until then
                 // NotifyChanges does nothing.
                 if (functionsCollection != null)
-                    return functionsCollection.Data.bd_;
+                    return functionsCollection.Data.ChartControl;
                 return null;
             }
         }
@@ -111,15 +111,15 @@ namespace C1.Win.C1Chart
         protected PointF ConvertPoint(double x, double y)
         {
             PointF p = PointF.Empty;
-            if (functionsCollection.Data.be_.z is CoordinateMapper)
+            if (functionsCollection.Data.Group.Mapper is CoordinateMapper)
             {
-                CoordinateMapper cmap = (CoordinateMapper)functionsCollection.Data.be_.z;
+                CoordinateMapper cmap = (CoordinateMapper)functionsCollection.Data.Group.Mapper;
                 p = cmap.ToScreenPointF(x, y);
                 // When the scale's df flag is set, a non-positive coordinate has no screen
                 // position. It is marked NaN so that Draw breaks the line there.
-                if (cmap.XScale.df && x <= 0)
+                if (cmap.XScale.LogScale && x <= 0)
                     p.X = float.NaN;
-                if (cmap.YScale.df && y <= 0)
+                if (cmap.YScale.LogScale && y <= 0)
                     p.Y = float.NaN;
             }
             else
@@ -128,7 +128,7 @@ namespace C1.Win.C1Chart
                 // this path.
                 int X = 0;
                 int Y = 0;
-                functionsCollection.Data.be_.DataCoordToCoord(x, y, ref X, ref Y);
+                functionsCollection.Data.Group.DataCoordToCoord(x, y, ref X, ref Y);
                 p.X = X;
                 p.Y = Y;
             }
@@ -150,10 +150,10 @@ namespace C1.Win.C1Chart
         /// <returns>The Compiled object.</returns>
         internal object CompileFunction(FunctionCodeLanguageEnum lang, FunctionCodeTypeEnum type, string code, string parName, ArrayList errorList, string prefix, bool loose)
         {
-            // The compiler in a separate proxy is used only when _byProxy is set and baseChart.a()
+            // The compiler in a separate proxy is used only when _byProxy is set and baseChart.IsPartiallyTrusted()
             // is false. Otherwise one shared static compiler is created on first use and reused by
             // every function.
-            if (_byProxy && !C1.Win.C1ChartBase.baseChart.a())
+            if (_byProxy && !C1.Win.C1ChartBase.baseChart.IsPartiallyTrusted())
             {
                 return proxyCompiler.CompileInProxy(lang, type, code, parName, errorList, prefix, loose);
             }
@@ -328,8 +328,8 @@ namespace C1.Win.C1Chart
                     m_lstyle = value;
                     if (m_lstyle != null)
                     {
-                        m_lstyle.a(this);
-                        m_lstyle.j = true;
+                        m_lstyle.SetParent(this);
+                        m_lstyle._isDefault = true;
                     }
                     NotifyChanges();
                 }
@@ -497,7 +497,7 @@ namespace C1.Win.C1Chart
             {
                 // The flag is set before Invalidate so that the next paint recalculates function
                 // data.
-                Chart.dj_ = true;
+                Chart.IsLayoutChanged = true;
                 Chart.Invalidate();
             }  
         }
@@ -597,7 +597,7 @@ namespace C1.Win.C1Chart
                 if (pen == null)
                 {
                     pen = new Pen(LineStyle.Color, LineStyle.Thickness);
-                    pen.DashStyle = LineStyle.Pattern;
+                    pen.DashStyle = (DashStyle)LineStyle.Pattern;
                     pen.LineJoin = LineJoin.Round;
                 }
                 else
@@ -607,13 +607,13 @@ namespace C1.Win.C1Chart
                 }
                 // The dash pattern is reapplied on every draw because a reused pen would otherwise
                 // keep an old pattern.
-                pen.DashStyle = LineStyle.Pattern;
+                pen.DashStyle = (DashStyle)LineStyle.Pattern;
                 ArrayList arl = new ArrayList(screenPoints.Length);
                 // Each run of valid points between NaN breaks is drawn as its own polyline.
                 // Clipping is switched on for a run only if one of its points lies more than 100
                 // plot widths or heights from the plot centre. For example, a 400-pixel-wide plot
                 // gives maxDx = 40000.
-                Rectangle ezCenter = functionsCollection.Data.bd_.aa.w.ea_;
+                Rectangle ezCenter = functionsCollection.Data.ChartControl.ChartObject.PlotArea.Bounds;
                 float maxDx = top * ezCenter.Width;
                 float maxDy = top * ezCenter.Height;
                 Point ezCenterPoint = new Point(ezCenter.X + ezCenter.Width / 2, ezCenter.Y + ezCenter.Height / 2);
@@ -686,7 +686,7 @@ namespace C1.Win.C1Chart
             {
                 // Relaxed compilation is requested only when the function belongs to a chart and
                 // either of the flags af or u is set on it.
-                bool loose = (Chart != null && (Chart.af || Chart.u));
+                bool loose = (Chart != null && (Chart.LooksLikeInDesigner || Chart.m_isWeb));
                 ret = CompileFunction(m_codeLang, m_codeType, code, parName, ErrorList, prefix, loose);
             }
 
@@ -850,18 +850,18 @@ namespace C1.Win.C1Chart
             {
                 for (int i = 0; i < points.Length; i++)
                 {
-                    if (!Double.IsNaN(points[i].h) && !Double.IsNaN(points[i].i))
+                    if (!Double.IsNaN(points[i].X) && !Double.IsNaN(points[i].Y))
                     {
-                        if (!b2 && (points[i].h < minX || Double.IsNaN(minX)))
-                            minX = points[i].h;
+                        if (!b2 && (points[i].X < minX || Double.IsNaN(minX)))
+                            minX = points[i].X;
                         // Y is compared without a NaN check, so a NaN starting minY or maxY is
                         // never replaced here.
-                        if (points[i].i < minY)
-                            minY = points[i].i;
-                        if (!b2 && (points[i].h > maxX || Double.IsNaN(maxX)))
-                            maxX = points[i].h;
-                        if (points[i].i > maxY)
-                            maxY = points[i].i;
+                        if (points[i].Y < minY)
+                            minY = points[i].Y;
+                        if (!b2 && (points[i].X > maxX || Double.IsNaN(maxX)))
+                            maxX = points[i].X;
+                        if (points[i].Y > maxY)
+                            maxY = points[i].Y;
                     }
                 }
                 if (b2 && !autoMin && (storedMin < minX || Double.IsNaN(minX)))
@@ -879,24 +879,24 @@ namespace C1.Win.C1Chart
             {
                 for (int i = 0; i < points.Length; i++)
                 {
-                    if (!Double.IsNaN(points[i].h) && !Double.IsNaN(points[i].i))
+                    if (!Double.IsNaN(points[i].X) && !Double.IsNaN(points[i].Y))
                     {
-                        if (!b2 && (points[i].h < minX || Double.IsNaN(minX)))
+                        if (!b2 && (points[i].X < minX || Double.IsNaN(minX)))
                         {
                             // For logarithmic axes, non-positive values are never used as bounds,
                             // including fixed Min/Max.
-                            if (points[i].h > 0)
-                                minX = points[i].h;
+                            if (points[i].X > 0)
+                                minX = points[i].X;
                         }
-                        if (points[i].i < minY && points[i].i > 0)
-                            minY = points[i].i;
-                        if (!b2 && (points[i].h > maxX || Double.IsNaN(maxX)))
+                        if (points[i].Y < minY && points[i].Y > 0)
+                            minY = points[i].Y;
+                        if (!b2 && (points[i].X > maxX || Double.IsNaN(maxX)))
                         {
-                            if (points[i].h > 0)
-                                maxX = points[i].h;
+                            if (points[i].X > 0)
+                                maxX = points[i].X;
                         }
-                        if (points[i].i > maxY && points[i].i > 0)
-                            maxY = points[i].i;
+                        if (points[i].Y > maxY && points[i].Y > 0)
+                            maxY = points[i].Y;
                     }
                 }
                 if (b2 && !autoMin && (storedMin < minX || Double.IsNaN(minX)))

@@ -40,7 +40,7 @@ namespace C1.Win.C1Chart
 				// touch this function. LockUpdate keeps the copy from pushing changes while the
 				// clone is still being built.
 				x.m_lstyle = (ChartLineStyle)((ICloneable)m_lstyle).Clone();
-				x.m_lstyle.Parent = x;
+				x.m_lstyle.SetParent(x);
 				x.m_lstyle.LockUpdate = true;
 			}
 			x.m_method = m_method;
@@ -467,18 +467,18 @@ namespace C1.Win.C1Chart
 				}
 				if (cross == -1)
 				{					
-					pts[i-1].x = double.NaN;
-					pts[i-1].y = double.NaN;
+					pts[i-1].X = double.NaN;
+					pts[i-1].Y = double.NaN;
 				}
 				if (this.IsHoleAt(xValue)||this.IsHoleAt(yValue)||cross == 1)
 				{
-					pts[i].x = double.NaN;
-					pts[i].y = double.NaN;
+					pts[i].X = double.NaN;
+					pts[i].Y = double.NaN;
 				}
 				else
 				{
-					pts[i].x = xValue;
-					pts[i].y = yValue;
+					pts[i].X = xValue;
+					pts[i].Y = yValue;
 				}
 			}
 			return pts;
@@ -827,7 +827,7 @@ namespace C1.Win.C1Chart
 		/// <returns></returns>
 		internal YFunction AddNewYFunction()
 		{
-			YFunction yf = new YFunction(Data.bd_.m_webChart==null);
+			YFunction yf = new YFunction(Data.ChartControl.m_webChart==null);
 			Add(yf);
 			return yf;
 		}
@@ -838,7 +838,7 @@ namespace C1.Win.C1Chart
 		/// <returns></returns>
 		internal ParametricFunction AddNewParametricFunction()
 		{
-			ParametricFunction pf = new ParametricFunction(Data.bd_.m_webChart==null);
+			ParametricFunction pf = new ParametricFunction(Data.ChartControl.m_webChart==null);
 			Add(pf);
 			return pf;
 		}

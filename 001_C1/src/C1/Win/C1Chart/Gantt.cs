@@ -217,7 +217,7 @@ namespace C1.Win.C1Chart
 		/// <summary>
 		/// Gets or sets the index of data series associated with the point style.
 		/// </summary>
-		[TypeConverter(typeof(SeriesIndexConverter))]
+		[TypeConverter(typeof(IndexTypeConverter))]
 		[DefaultValue(0)]
 		[LocalizedDescription("Gets or sets the index of data series associated with the point style.")]
 		public int SeriesIndex
@@ -251,7 +251,7 @@ namespace C1.Win.C1Chart
 		/// <summary>
 		/// Gets or sets the index of data point associated with the point style.
 		/// </summary>
-		[TypeConverter(typeof(SeriesIndexConverter))]
+		[TypeConverter(typeof(IndexTypeConverter))]
 		[DefaultValue(0)]
 		[LocalizedDescription("Gets or sets the index of data point associated with the point style.")]
 		public int PointIndex
@@ -668,10 +668,10 @@ namespace C1.Win.C1Chart
 
 		internal PointStyle FindSelectedPointStyle(int seriesIndex)
 		{
-			if (_parent != null && _parent._activeSelection != null && _parent._activeSelection.Highlight)
+			if (_parent != null && _parent.HighlightStore != null && _parent.HighlightStore.IsActive)
 			{
-				var ps = _parent._activeSelection.PointStyle;
-				if (_parent._activeSelection.PlotElement == PlotElementEnum.Series)
+				var ps = _parent.HighlightStore.HighlightPointStyle;
+				if (_parent.HighlightStore.PlotElement == PlotElementEnum.Series)
 				{
 					if (ps.SeriesIndex == seriesIndex)
 					{
@@ -751,11 +751,11 @@ namespace C1.Win.C1Chart
 		/// </summary>
 		internal PointStyle GetPointStyleAt(int seriesIndex, int pointIndex)
 		{
-			if (_parent != null && _parent._activeSelection != null && _parent._activeSelection.Highlight)
+			if (_parent != null && _parent.HighlightStore != null && _parent.HighlightStore.IsActive)
 			{
-				var ps = _parent._activeSelection.PointStyle;
+				var ps = _parent.HighlightStore.HighlightPointStyle;
 				// A series-level selection matches every point of its series.
-				if (_parent._activeSelection.PlotElement == PlotElementEnum.DataPoint)
+				if (_parent.HighlightStore.PlotElement == PlotElementEnum.Points)
 				{
 					if (ps.SeriesIndex == seriesIndex &&
 						ps.PointIndex == pointIndex)

@@ -26,6 +26,8 @@ namespace C1.Win.C1Chart
 		internal Rectangle selectionRectangle = Rectangle.Empty;
 		private ActionCollection actions = new ActionCollection();
 		internal bool allowDataLoad = true;
+		// Cleared while an editor edits the actions, so that they do not run meanwhile.
+		internal bool m_editing = true;
 		private double savedMinX, savedMaxX, savedMinY, savedMaxY, savedMinY2, savedMaxY2;
 		private double minSizeX, minSizeY, minSizeY2;
 		private bool highPrecision;
@@ -306,20 +308,20 @@ namespace C1.Win.C1Chart
 			double old_x_min, old_x_max, old_y_min, old_y_max, old_z_min, old_z_max;
 			// X and Y limits come from the first group's data. The axisZ limits come from the
 			// second group's Y data.
-			old_x_min = group1.ChartData.GetMinX(true);
-			old_x_max = group1.ChartData.GetMaxX(true);
-			old_y_min = group1.ChartData.GetMinY(true);
-			old_y_max = group1.ChartData.GetMaxY(true);
-			old_z_min = group2.ChartData.GetMinY(true);
-			old_z_max = group2.ChartData.GetMaxY(true);
+			old_x_min = group1.ChartData.ComputeMinX(true);
+			old_x_max = group1.ChartData.ComputeMaxX(true);
+			old_y_min = group1.ChartData.ComputeMinY(true);
+			old_y_max = group1.ChartData.ComputeMaxY(true);
+			old_z_min = group2.ChartData.ComputeMinY(true);
+			old_z_max = group2.ChartData.ComputeMaxY(true);
 
 			highPrecision =
 					(group1.ChartType == Chart2DTypeEnum.XYPlot || group1.ChartType == Chart2DTypeEnum.Area) &&
 					(group2.ChartType == Chart2DTypeEnum.XYPlot || group2.ChartType == Chart2DTypeEnum.Area);
 
-			PrepareMinAxis(owner.axisX, ref old_x_min, ref old_x_max);
-			PrepareMinAxis(owner.axisY, ref old_y_min, ref old_y_max);
-			PrepareMinAxis(owner.axisZ, ref old_z_min, ref old_z_max);
+			PrepareMinAxis(owner.AxisX, ref old_x_min, ref old_x_max);
+			PrepareMinAxis(owner.AxisY, ref old_y_min, ref old_y_max);
+			PrepareMinAxis(owner.AxisY2, ref old_z_min, ref old_z_max);
 
 			minSizeX = GetMinSize(old_x_min, old_x_max);
 			minSizeY = GetMinSize(old_y_min, old_y_max);
@@ -331,29 +333,29 @@ namespace C1.Win.C1Chart
 		{
 			// The snapshot seeds the event arguments, so axes not touched keep their bounds. It is
 			// also the rollback used by the catch blocks.
-			savedMinX = owner.axisX.Minimum;
-			savedMaxX = owner.axisX.Maximum;
-			savedMinY = owner.axisY.Minimum;
-			savedMaxY = owner.axisY.Maximum;
-			savedMinY2 = owner.axisZ.Minimum;
-			savedMaxY2 = owner.axisZ.Maximum;
+			savedMinX = owner.AxisX.Minimum;
+			savedMaxX = owner.AxisX.Maximum;
+			savedMinY = owner.AxisY.Minimum;
+			savedMaxY = owner.AxisY.Maximum;
+			savedMinY2 = owner.AxisY2.Minimum;
+			savedMaxY2 = owner.AxisY2.Maximum;
 			return new TransformEventArgs(savedMinX, savedMinY, savedMinY2, savedMaxX, savedMaxY, savedMaxY2);
 		}
 
 		private void RestoreValues()
 		{
-			owner.axisX.Minimum = savedMinX;
-			owner.axisX.Maximum = savedMaxX;
-			owner.axisY.Minimum = savedMinY;
-			owner.axisY.Maximum = savedMaxY;
-			owner.axisZ.Minimum = savedMinY2;
-			owner.axisZ.Maximum = savedMaxY2;
+			owner.AxisX.Minimum = savedMinX;
+			owner.AxisX.Maximum = savedMaxX;
+			owner.AxisY.Minimum = savedMinY;
+			owner.AxisY.Maximum = savedMaxY;
+			owner.AxisY2.Minimum = savedMinY2;
+			owner.AxisY2.Maximum = savedMaxY2;
 		}
 
 		private void ChartMouseDown(object sender, MouseEventArgs e)
 		{
 			// Presses outside the plot area start nothing.
-			if (!owner.PlotArea.Bounds.Contains(e.X, e.Y))
+			if (!owner.PlotArea.Bounds.Contains(e.X, e.Y) || !m_editing)
 				return;
 			ActionResult act = actions.Raise(e);
 
@@ -417,7 +419,7 @@ namespace C1.Win.C1Chart
 		{
 			get
 			{
-				return owner.axisX.IsCartesian;
+				return owner.AxisX.IsCartesian;
 			}
 		}
 
@@ -428,7 +430,7 @@ namespace C1.Win.C1Chart
 			if (action != ActionResult.Rotate && !UseTransformActions)
 				return;
 			if (action == ActionResult.Rotate)
-				if (owner.ChartArea.View3D.Depth == 0 || !owner.Chart.ChartGroups[0].Use3D && !owner.Chart.ChartGroups[1].Use3D)
+				if (owner.PlotArea.view3D.Depth == 0 || !owner.Chart.ChartGroups[0].Use3D && !owner.Chart.ChartGroups[1].Use3D)
 					return;
 
 			currentAction = action;
@@ -627,9 +629,9 @@ namespace C1.Win.C1Chart
 							{
 								if (scalingX)
 								{
-									min = owner.axisX.Minimum;
-									max = owner.axisX.Maximum;
-									xc = PrepareMinAxis(owner.axisX, ref min, ref max, xc);
+									min = owner.AxisX.Minimum;
+									max = owner.AxisX.Maximum;
+									xc = PrepareMinAxis(owner.AxisX, ref min, ref max, xc);
 									siz = max - min;
 									// This is the anchor's fractional position within the current
 									// range. On log axes it is measured in log space.
@@ -643,7 +645,7 @@ namespace C1.Win.C1Chart
 									max = min + siz;
 									min = xc - val * siz;
 
-									PrepareAxis(owner.axisX, ref min, ref max);
+									PrepareAxis(owner.AxisX, ref min, ref max);
 
 									ea.MinX = min;
 									ea.MaxX = max;
@@ -652,9 +654,9 @@ namespace C1.Win.C1Chart
 								}
 								if (scalingY)
 								{
-									min = owner.axisY.Minimum;
-									max = owner.axisY.Maximum;
-									yc = PrepareMinAxis(owner.axisY, ref min, ref max, yc);
+									min = owner.AxisY.Minimum;
+									max = owner.AxisY.Maximum;
+									yc = PrepareMinAxis(owner.AxisY, ref min, ref max, yc);
 									siz = max - min;
 									val = (yc - min) / siz;
 									siz *= k;
@@ -666,7 +668,7 @@ namespace C1.Win.C1Chart
 									max = min + siz;
 									min = yc - val * siz;
 
-									PrepareAxis(owner.axisY, ref min, ref max);
+									PrepareAxis(owner.AxisY, ref min, ref max);
 
 									ea.MinY = min;
 									ea.MaxY = max;
@@ -681,9 +683,9 @@ namespace C1.Win.C1Chart
 								{
 									if (scalingX && !scalingIsDone)
 									{
-										min = owner.axisX.Minimum;
-										max = owner.axisX.Maximum;
-										xc = PrepareMinAxis(owner.axisX, ref min, ref max, xc);
+										min = owner.AxisX.Minimum;
+										max = owner.AxisX.Maximum;
+										xc = PrepareMinAxis(owner.AxisX, ref min, ref max, xc);
 										siz = max - min;
 										val = (xc - min) / siz;
 										siz *= k;
@@ -695,15 +697,15 @@ namespace C1.Win.C1Chart
 										max = min + siz;
 										min = xc - val * siz;
 
-										PrepareAxis(owner.axisX, ref min, ref max);
+										PrepareAxis(owner.AxisX, ref min, ref max);
 
 										ea.MinX = min;
 										ea.MaxX = max;
 
 									}
-									min = owner.axisZ.Minimum;
-									max = owner.axisZ.Maximum;
-									yc = PrepareMinAxis(owner.axisZ, ref min, ref max, yc);
+									min = owner.AxisY2.Minimum;
+									max = owner.AxisY2.Maximum;
+									yc = PrepareMinAxis(owner.AxisY2, ref min, ref max, yc);
 									siz = max - min;
 									val = (yc - min) / siz;
 									siz *= k;
@@ -715,7 +717,7 @@ namespace C1.Win.C1Chart
 									max = min + siz;
 									min = yc - val * siz;
 
-									PrepareAxis(owner.axisZ, ref min, ref max);
+									PrepareAxis(owner.AxisY2, ref min, ref max);
 
 									ea.MinY2 = min;
 									ea.MaxY2 = max;
@@ -797,12 +799,12 @@ namespace C1.Win.C1Chart
 					// Comparing with Inverted decides the horizontal extent. When the two are
 					// equal, the selection spans the whole plot width, as on a non-inverted chart
 					// whose X is not zoomed. The same rule sets the vertical extent from Y or Z.
-					if (zoomingX == owner.Inverted)
+					if (zoomingX == owner.IsInverted)
 					{
 						currentPoint.X = plot.RightEdge;
 						anchorPoint.X = plot.LeftEdge;
 					}
-					if ((zoomingY || zoomingZ) == owner.Inverted)
+					if ((zoomingY || zoomingZ) == owner.IsInverted)
 					{
 						currentPoint.Y = plot.TopEdge;
 						anchorPoint.Y = plot.BottomEdge;
@@ -844,7 +846,7 @@ namespace C1.Win.C1Chart
 								// dark.
 								if (fill.IsEmpty)
 								{
-									if (owner.ChartArea.ChartStyle.BackColor.GetBrightness() > .5)
+									if (owner.PlotArea.ChartStyle.BackColor.GetBrightness() > .5)
 										fill = Color.FromArgb(32, Color.Black);
 									else
 										fill = Color.FromArgb(32, Color.White);
@@ -902,7 +904,7 @@ namespace C1.Win.C1Chart
 						cx = Math.Min(old_min_x, old_max_x);
 						cy = Math.Max(old_min_x, old_max_x);
 
-						PrepareMinAxis(owner.axisX, ref cx, ref cy);
+						PrepareMinAxis(owner.AxisX, ref cx, ref cy);
 
 						do
 						{
@@ -925,7 +927,7 @@ namespace C1.Win.C1Chart
 						if (salt <= minSizeX) return;
 
 						// prepare for logarithmic axis
-						PrepareAxis(owner.axisX, ref cx, ref cy);
+						PrepareAxis(owner.AxisX, ref cx, ref cy);
 						ea.MinX = cx;
 						ea.MaxX = cy;
 
@@ -939,7 +941,7 @@ namespace C1.Win.C1Chart
 						cx = Math.Min(old_min_y, old_max_y);
 						cy = Math.Max(old_min_y, old_max_y);
 
-						PrepareMinAxis(owner.axisY, ref cx, ref cy);
+						PrepareMinAxis(owner.AxisY, ref cx, ref cy);
 
 						do
 						{
@@ -956,7 +958,7 @@ namespace C1.Win.C1Chart
 
 						// prepare for logarithmic axis
 
-						PrepareAxis(owner.axisY, ref cx, ref cy);
+						PrepareAxis(owner.AxisY, ref cx, ref cy);
 
 						ea.MinY = cx;
 						ea.MaxY = cy;
@@ -978,7 +980,7 @@ namespace C1.Win.C1Chart
 							cx = Math.Min(old_min_x, old_max_x);
 							cy = Math.Max(old_min_x, old_max_x);
 
-							PrepareMinAxis(owner.axisX, ref cx, ref cy);
+							PrepareMinAxis(owner.AxisX, ref cx, ref cy);
 
 							do
 							{
@@ -994,7 +996,7 @@ namespace C1.Win.C1Chart
 							if (salt <= minSizeX) return;
 
 							// prepare for logarithmic axis
-							PrepareAxis(owner.axisX, ref cx, ref cy);
+							PrepareAxis(owner.AxisX, ref cx, ref cy);
 							ea.MinX = cx;
 							ea.MaxX = cy;
 						}
@@ -1004,7 +1006,7 @@ namespace C1.Win.C1Chart
 						cc = Math.Min(old_min_y, old_max_y);
 						cd = Math.Max(old_min_y, old_max_y);
 
-						PrepareMinAxis(owner.axisZ, ref cc, ref cd);
+						PrepareMinAxis(owner.AxisY2, ref cc, ref cd);
 
 						do
 						{
@@ -1020,7 +1022,7 @@ namespace C1.Win.C1Chart
 						if (salt0 <= minSizeY2) return;
 
 						// prepare for logarithmic axis
-						PrepareAxis(owner.axisZ, ref cc, ref cd);
+						PrepareAxis(owner.AxisY2, ref cc, ref cd);
 						ea.MinY2 = cc;
 						ea.MaxY2 = cd;
 					}
@@ -1060,20 +1062,20 @@ namespace C1.Win.C1Chart
 
 					// && binds tighter than ||, so on an inverted chart with X set this branch
 					// also runs when dx is zero, adding zero.
-					if (dx != 0 && (rotatingY || rotatingZ) && !owner.Inverted || rotatingX && owner.Inverted)
+					if (dx != 0 && (rotatingY || rotatingZ) && !owner.IsInverted || rotatingX && owner.IsInverted)
 					{
 						// A horizontal drag equal to the chart's height turns the view 180
 						// degrees. With Height 300, dx 30 gives -18.
 						double rotate = -dx / owner.Height * 180f;
-						owner.ChartArea.View3D.Rotation += GraphicsMathUtility.TruncateDouble(rotate);
+						owner.PlotArea.view3D.Rotation += ChartMath.DoubleToInt(rotate);
 					}
 					if (dy != 0)
 					{
-						if (rotatingX && !owner.Inverted || (rotatingY || rotatingZ) && owner.Inverted)
+						if (rotatingX && !owner.IsInverted || (rotatingY || rotatingZ) && owner.IsInverted)
 						{
 							// Elevation is scaled by Width. With Width 600, dy 60 adds 18 degrees.
 							double elevate = dy / owner.Width * 180f;
-							owner.ChartArea.View3D.Elevation += GraphicsMathUtility.TruncateDouble(elevate);
+							owner.PlotArea.view3D.Elevation += ChartMath.DoubleToInt(elevate);
 						}
 					}
 				}

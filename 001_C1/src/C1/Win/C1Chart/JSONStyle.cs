@@ -21,7 +21,7 @@ namespace C1.Win.C1Chart
 		/// When set, the getters read live from this style, and the m_ fields below are ignored.
 		/// When null, the getters return whatever deserialization put into the fields.
 		/// </summary>
-		private ChartStyle m_style;
+		private Style2 m_style;
 
 		private string m_name = string.Empty;
 		private string m_parentName = string.Empty;
@@ -36,7 +36,7 @@ namespace C1.Win.C1Chart
 		/// Used when saving. Name, ParentName and StyleData are computed from the live style, so
 		/// the name passed here is only a fallback.
 		/// </summary>
-		public NamedStyle(string name, ChartStyle style)
+		public NamedStyle(string name, Style2 style)
 		{
 			m_name = name;
 			m_style = style;
@@ -45,14 +45,14 @@ namespace C1.Win.C1Chart
 		[System.Xml.Serialization.XmlAttribute()]
 		public string Name
 		{
-			get { return (m_style != null ? m_style.StyleName : m_name); }
+			get { return (m_style != null ? m_style.Name : m_name); }
 			set { m_name = value; }
 		}
 
 		[System.Xml.Serialization.XmlAttribute()]
 		public string ParentName
 		{
-			get { return (m_style != null && m_style.Parent != null ? m_style.Parent.StyleName : m_parentName); }
+			get { return (m_style != null && m_style.ParentStyle != null ? m_style.ParentStyle.Name : m_parentName); }
 			set { m_parentName = value; }
 		}
 
@@ -78,25 +78,25 @@ namespace C1.Win.C1Chart
 			if (bs != null)
 			{
 				sb.Append("Border=");
-				sb.Append(toString(bs.Left));
+				sb.Append(toString(bs.BorderStyle));
 				sb.Append(',');
-				sb.Append(toString(bs.Right));
+				sb.Append(toString(bs.Color));
 				sb.Append(',');
 				sb.Append(bs.Thickness);
 				sb.Append(';');
 			}
 		}
 
-		internal string buildString(ChartStyle style)
+		internal string buildString(Style2 style)
 		{
 			StringBuilder sb = new StringBuilder();
 			// Copying into a SortedList orders entries by key, so the same style always produces
 			// the same text regardless of dictionary order.
-			IDictionaryEnumerator enumerator = new SortedList(style.StyleAttributes).GetEnumerator();
+			IDictionaryEnumerator enumerator = new SortedList(style.Attributes).GetEnumerator();
 			string rounding = string.Empty;
 			// Styles whose name starts with "Axis" skip Border, Opaque and Spacing. initChart sets
 			// axis borders to None after loading anyway.
-			bool isAxis = style.StyleName.StartsWith("Axis");
+			bool isAxis = style.Name.StartsWith("Axis");
 			while (enumerator.MoveNext())
 			{
 				string key = toString(enumerator.Key);
@@ -116,13 +116,13 @@ namespace C1.Win.C1Chart
 						if (val is Border2)
 						{
 							Border2 bs = (Border2)val;
-							if (bs.RectangularRounding)
+							if (bs.HasRoundedCorners)
 							{
 								// Rounding is held back and written once after all attributes. On
 								// load it must be applied to the border that already exists, so it
 								// has to come last.
 								rounding = string.Format("{0} {1} {2} {3};",
-									bs.BottomLeft, bs.BottomRight, bs.TopRight, bs.TopLeft);
+									bs.BottomLeftRadius, bs.BottomRightRadius, bs.TopRightRadius, bs.TopLeftRadius);
 							}
 						}
 						buildBorder(sb, val);
@@ -178,10 +178,10 @@ namespace C1.Win.C1Chart
 			string[] parts = s.Split(null);
 			if (parts.Length == 4)
 			{
-				b.BottomLeft = int.Parse(parts[0]);
-				b.BottomRight = int.Parse(parts[1]);
-				b.TopRight = int.Parse(parts[2]);
-				b.TopLeft = int.Parse(parts[3]);
+				b.BottomLeftRadius = int.Parse(parts[0]);
+				b.BottomRightRadius = int.Parse(parts[1]);
+				b.TopRightRadius = int.Parse(parts[2]);
+				b.TopLeftRadius = int.Parse(parts[3]);
 			}
 		}
 
@@ -189,7 +189,7 @@ namespace C1.Win.C1Chart
 		/// Parses "key=value;" pairs in order. Every pair must end with ';' and contain '='.
 		/// Otherwise IndexOf returns -1 and Substring throws.
 		/// </summary>
-		internal void populateStyle(string body, ChartStyle style)
+		internal void populateStyle(string body, Style2 style)
 		{
 			Border2 border = null;
 			string rounding = string.Empty;
@@ -272,7 +272,7 @@ namespace C1.Win.C1Chart
                     // Attributes without a case here, or whose converter cannot read strings, are
                     // skipped silently.
                     if (attrVal != null)
-                        style.SetStyleAttribute(attr, attrVal);
+                        style.SetAttribute(attr, attrVal);
                 }
 			}
 			if (border != null && rounding.Length > 0)
@@ -345,10 +345,10 @@ internal class NamedStyleCollection : CollectionBase
 	public NamedStyleCollection()
 	{
 		m_styles = new StyleSheet();
-		ChartStyle baseStyle = m_styles.BaseStyle;
-		baseStyle.SetStyleAttribute(C1.Util.Styles.StyleAttributesEnum.AlignVert, C1.Util.Styles.AlignVertEnum.Center);
-		baseStyle.SetStyleAttribute(C1.Util.Styles.StyleAttributesEnum.AlignHorz, C1.Util.Styles.AlignHorzEnum.Center);
-		baseStyle.SetStyleAttribute(C1.Util.Styles.StyleAttributesEnum.AlignImage, C1.Util.Styles.AlignImageEnum.Center);
+		Style2 baseStyle = m_styles.BaseStyle;
+		baseStyle.SetAttribute(C1.Util.Styles.StyleAttributesEnum.AlignVert, C1.Util.Styles.AlignVertEnum.Center);
+		baseStyle.SetAttribute(C1.Util.Styles.StyleAttributesEnum.AlignHorz, C1.Util.Styles.AlignHorzEnum.Center);
+		baseStyle.SetAttribute(C1.Util.Styles.StyleAttributesEnum.AlignImage, C1.Util.Styles.AlignImageEnum.Center);
 	}
 
 	public NamedStyleCollection(C1.Win.C1Chart.C1Chart owner)
@@ -359,13 +359,13 @@ internal class NamedStyleCollection : CollectionBase
 	public void Reload()
 	{
 		Clear();
-		foreach (ChartStyle style in ActiveSheet.SimpleStyles)
+		foreach (Style2 style in ActiveSheet.Styles.Values)
 		{
 			// Only styles that are parents, or that have names not starting with "Style", are
 			// written out. Leaf styles named "Style..." are left out.
 			if (style.Children.Count > 0 ||
-				!style.StyleName.StartsWith("Style"))
-				List.Add(new C1.Win.C1Chart.NamedStyle(style.StyleName, style));
+				!style.Name.StartsWith("Style"))
+				List.Add(new C1.Win.C1Chart.NamedStyle(style.Name, style));
 		}
 	}
 
@@ -397,7 +397,7 @@ internal class NamedStyleCollection : CollectionBase
 			C1.Win.C1Chart.NamedStyle ns = (C1.Win.C1Chart.NamedStyle)List[i];
 			if (ns != null && ns.Name != null && ns.Name.Length > 0)
 			{
-				ChartStyle style = ActiveSheet.CreateStyle(ns.Name);
+				Style2 style = ActiveSheet.AddStyle(ns.Name);
 				ns.populateStyle(ns.StyleData, style);
 			}
 		}
@@ -407,9 +407,9 @@ internal class NamedStyleCollection : CollectionBase
 			C1.Win.C1Chart.NamedStyle ns = (C1.Win.C1Chart.NamedStyle)List[i];
 			if (ns != null && ns.ParentName != null && ns.ParentName.Length > 0)
 			{
-				ChartStyle style = ActiveSheet.GetStyle(ns.Name);
-				ChartStyle parentStyle = ActiveSheet.GetStyle(ns.ParentName);
-				style.Inherit(parentStyle, false);
+				Style2 style = ActiveSheet.GetStyle(ns.Name);
+				Style2 parentStyle = ActiveSheet.GetStyle(ns.ParentName);
+				style.SetParent(parentStyle, false);
 			}
 		}
 

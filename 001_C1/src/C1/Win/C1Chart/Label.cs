@@ -168,13 +168,13 @@ namespace C1.Win.C1Chart
 		public bool ShouldSerializeStyle()
 		{
 			// Reading Style here forces the cached wrapper to be created if it does not exist yet.
-			return Style.m_chartStyle.HasValues();
+			return Style.m_chartStyle._IsPropertyBag();
 		}
 
 		/// <exclude/>
 		public void ResetStyle()
 		{
-			Style.m_chartStyle.ResetValues();
+			Style.m_chartStyle._ResetDefaultStyle();
 		}
 
 		/// <summary>

@@ -97,7 +97,7 @@ namespace C1.Win.C1Chart
         /// </summary>
         internal bool IsAuto()
         {
-            return _bkm._bHasValuesCalculated;
+            return _bkm.IsUnset;
         }
 
         internal static Margin FromCore(ChartPadding m)

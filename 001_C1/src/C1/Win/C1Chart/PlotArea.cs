@@ -8,7 +8,7 @@ namespace C1.Win.C1Chart
 	/// <summary>
 	/// Represents the plotting area of a ChartArea.
 	/// </summary>
-	[TypeConverter(typeof(PlotAreaConverter))]
+	[TypeConverter(typeof(c1ChartTypeConverter))]
 	public class PlotArea
 	{
 		/// <summary>
@@ -199,12 +199,12 @@ namespace C1.Win.C1Chart
 			{
 				// Any border style other than None counts as boxed, not only the Solid style this
 				// setter applies.
-				return core.ChartStyle.Border.BorderStyle != BorderStyleEnum.None;
+				return core.ChartStyle.Border.BorderStyle != C1.Win.C1ChartBase.BorderStyleEnum.None;
 			}
 			set 
 			{
 				baseChartBorder border = core.ChartStyle.Border;
-				bool isBound = border.BorderStyle != BorderStyleEnum.None;
+				bool isBound = border.BorderStyle != C1.Win.C1ChartBase.BorderStyleEnum.None;
 				// Returns early when the state already matches, so an existing border keeps its
 				// own thickness, style and color.
 				if (value == isBound)return;
@@ -213,11 +213,11 @@ namespace C1.Win.C1Chart
 					// Turning the box on always gives a 1-pixel solid border in the current
 					// foreground color.
 					border.Thickness = 1;
-					border.BorderStyle = BorderStyleEnum.Solid;
+					border.BorderStyle = C1.Win.C1ChartBase.BorderStyleEnum.Solid;
 					border.Color = core.ChartStyle.ForeColor;
 				}
 				else
-					core.ChartStyle.Border.BorderStyle = BorderStyleEnum.None;
+					core.ChartStyle.Border.BorderStyle = C1.Win.C1ChartBase.BorderStyleEnum.None;
 			}
 		}
 		/// <summary>

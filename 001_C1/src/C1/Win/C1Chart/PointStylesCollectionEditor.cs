@@ -60,7 +60,7 @@ namespace C1.Win.C1Chart
         ChartData cd = context.Instance as ChartData;
         if (cd != null)
         {
-          chart = cd.m_chart;
+          chart = cd.ChartControl;
           if (!chart.m_isWeb)
             chart.DesignEditLevel++;
         }

@@ -114,7 +114,7 @@ namespace C1.Win.C1Chart
         internal DataPoint[] GetPoints()
         {
             if (sourceKind == PolygonSourceEnum.Arrays)
-                return PointData.c();
+                return PointData.GetPoints();
             else if (sourceKind == PolygonSourceEnum.DataSeries && seriesNumber >= 0)
             {
                 ChartGroup g = this.ChartGroup;
@@ -122,7 +122,7 @@ namespace C1.Win.C1Chart
                 {
                     ChartDataSeriesCollection list = g.ChartData.SeriesList;
                     if (list != null && seriesNumber < list.Count)
-                        return list[seriesNumber].PointData.k();
+                        return list[seriesNumber].PointData.GetPoints();
                 }
             }
             return null;

@@ -62,7 +62,7 @@ namespace C1.Win.C1Chart
 		{
 			if (chart != null)
 			{
-				using (VisualEffectsDialog dlg = new VisualEffectsDialog(chart.VisualEffectsRes, chart))
+				using (VisualEffectsDialog dlg = new VisualEffectsDialog(chart.SmartPainter, chart))
 					return dlg.ShowDialog();
 			}
 			// Ignore tells the caller that no chart was given and no dialog was shown.

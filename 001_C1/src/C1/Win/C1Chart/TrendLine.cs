@@ -58,8 +58,8 @@ namespace C1.Win.C1Chart
             if (lineStyle != null)
             {
                 trendLine.lineStyle = (ChartLineStyle)((ICloneable)lineStyle).Clone();
-                trendLine.lineStyle.a(trendLine);
-                trendLine.lineStyle.j = true;
+                trendLine.lineStyle.SetParent(trendLine);
+                trendLine.lineStyle._isDefault = true;
             }
             trendLine.plotLinesMethod = plotLinesMethod;
             trendLine.plotNumPoints = plotNumPoints;
@@ -146,7 +146,7 @@ namespace C1.Win.C1Chart
             get
             {
                 if (dataSeries != null)
-                    return dataSeries.OwnerGroup.u.aa.x;
+                    return dataSeries.OwnerGroup.Chart.ChartObject.AxisX;
                 return null;
             }
         }
@@ -161,9 +161,9 @@ namespace C1.Win.C1Chart
                 if (dataSeries != null)
                 {
                     if (dataSeries.OwnerGroup.DrawingOrder == 0)
-                        return dataSeries.OwnerGroup.u.aa.y;
+                        return dataSeries.OwnerGroup.Chart.ChartObject.AxisY;
                     else
-                        return dataSeries.OwnerGroup.u.aa.z;
+                        return dataSeries.OwnerGroup.Chart.ChartObject.AxisY2;
                 }
                 return null;
             }
@@ -174,8 +174,8 @@ namespace C1.Win.C1Chart
         public TrendLine()
 		{
             m_rOptions = new RegressionOptions(this);
-            lineStyle.a(this);
-            lineStyle.j = true;
+            lineStyle.SetParent(this);
+            lineStyle._isDefault = true;
         }
 
         #region Default Values
@@ -196,7 +196,7 @@ namespace C1.Win.C1Chart
             Color c = Color.Empty;
             if (dataSeries.LineStyle.Pattern != LinePatternEnum.None)
                 c = dataSeries.LineStyle.Color;
-            else if (dataSeries.SymbolStyle.Shape != SymbolShapeEnum.NoSymbol)
+            else if (dataSeries.SymbolStyle.Shape != SymbolShapeEnum.None)
                 c = dataSeries.SymbolStyle.Color;
 
             if (!c.IsEmpty && c != Color.Transparent)
@@ -239,7 +239,7 @@ namespace C1.Win.C1Chart
         /// </summary>
         private double ForecastUp(ChartGroup group)
         {
-            return Math.Min(dataSeries.CachedMaxX + forecastForward, group.u.ChartArea.AxisX.Max);
+            return Math.Min(dataSeries.CachedMaxX + forecastForward, group.Chart.ChartArea.AxisX.Max);
         }
 
         /// <summary>
@@ -247,7 +247,7 @@ namespace C1.Win.C1Chart
         /// </summary>
         private double ForecastDown(ChartGroup group)
         {
-            return Math.Max(dataSeries.CachedMinX - forecastBackward, group.u.ChartArea.AxisX.Min);
+            return Math.Max(dataSeries.CachedMinX - forecastBackward, group.Chart.ChartArea.AxisX.Min);
         }
 
         #endregion
@@ -256,9 +256,9 @@ namespace C1.Win.C1Chart
 		private void MapPoint(ChartGroup group, ref PointF point, double x, double y)
 		{
 			CoordinateMapper mapper;
-			if (group.z is CoordinateMapper)
+			if (group.Mapper is CoordinateMapper)
 			{
-				mapper = (CoordinateMapper)group.z;
+				mapper = (CoordinateMapper)group.Mapper;
 				point = mapper.ToScreenPointF(x, y);
 				return;
 			}
@@ -468,8 +468,8 @@ namespace C1.Win.C1Chart
                         double xCur = xFrom;
                         // The y extent starts at the axis range and is widened by the predicted
                         // values to decide clipping.
-                        double yMax = group.u.aa.y.Maximum;
-                        double yMin = group.u.aa.y.Minimum;
+                        double yMax = group.Chart.ChartObject.AxisY.Maximum;
+                        double yMin = group.Chart.ChartObject.AxisY.Minimum;
                         for (int i = 0; i < pointCount; i++)
                         {
                             if (i != 0)
@@ -484,7 +484,7 @@ namespace C1.Win.C1Chart
                             this.MapPoint(group, ref pfs[i], xCur, yValue);
                         }
 
-                        clipNeeded = ChartMath.IsSpanTooLarge(xFrom, yMin, xTo, yMax, group.u.aa.x, group.u.aa.y);
+                        clipNeeded = ChartMath.IsSpanTooLarge(xFrom, yMin, xTo, yMax, group.Chart.ChartObject.AxisX, group.Chart.ChartObject.AxisY);
                         return pfs;
 					}
 					catch (OverflowException)
@@ -527,13 +527,13 @@ namespace C1.Win.C1Chart
             if (lineStyle.Pattern != LinePatternEnum.None)
             {
                 Pen pen = new Pen(lineStyle.Color, (float)lineStyle.Thickness);
-                pen.DashStyle = lineStyle.Pattern;
+                pen.DashStyle = (DashStyle)lineStyle.Pattern;
                 pen.LineJoin = LineJoin.Round;
                 // When the line runs far outside the axes, it is clipped to the plot area first.
                 // The result may be several separate pieces.
                 if (withRefinement)
                 {
-                    Array lines = ChartMath.ClipPolyline(cg.u.ChartArea.h.w.Bounds, points);
+                    Array lines = ChartMath.ClipPolyline(cg.Chart.ChartObject.PlotArea.Bounds, points);
                     if (lines != null)
                     {
                         for (int i = 0; i < lines.Length; i++)
@@ -900,8 +900,8 @@ namespace C1.Win.C1Chart
 					lineStyle = value;
                     if (lineStyle != null)
                     {
-                        lineStyle.a(this);
-                        lineStyle.j = true;
+                        lineStyle.SetParent(this);
+                        lineStyle._isDefault = true;
                     }
 					NotifyChanges();
 				}

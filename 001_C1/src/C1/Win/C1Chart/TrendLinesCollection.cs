@@ -172,10 +172,10 @@ namespace C1.Win.C1Chart
 		/// </summary>
 		internal void NotifyChanges()
 		{
-			if (chartData != null && chartData.ChartDesigner != null)
+			if (chartData != null && chartData.ChartControl != null)
 			{
-				chartData.ChartDesigner.changing = true;
-				chartData.ChartDesigner.Invalidate();
+				chartData.ChartControl.IsLayoutChanged = true;
+				chartData.ChartControl.Invalidate();
 			}
 		}
 		/// <summary>

@@ -34,7 +34,7 @@ namespace C1.Win.C1Chart
       if (tlc != null)
       {
         // Throws if the collection has no OwnerData.
-        chart = tlc.OwnerData.m_chart;
+        chart = tlc.OwnerData.ChartControl;
         if (!chart.m_isWeb)
           chart.DesignEditLevel++;
       }

@@ -39,9 +39,9 @@ namespace C1.Win.C1Chart
 				ValueLabelsCollection vlc = (ValueLabelsCollection)value;
 				// Only labels owned by an axis get the design edit level and the Gantt check;
 				// other owners fall through to a plain save and edit.
-				if (vlc.m_owner is ChartAxis)
+				if (vlc.owner is ChartAxis)
 				{
-					ChartAxis axis = (ChartAxis)vlc.m_owner;
+					ChartAxis axis = (ChartAxis)vlc.owner;
 					// disable editing of labels of Gantt Start and End data collections
 					if (axis.AnnotationMethod == AnnotationMethodEnum.Values && axis.ChartControl.ChartGroups[0].ChartType == Chart2DTypeEnum.Gantt &&
 						axis.ChartControl.ChartGroups[0].Gantt.AxisLabelsSource == GanttAxisLabelEnum.StartAndEnd)

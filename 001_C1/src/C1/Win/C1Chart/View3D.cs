@@ -47,13 +47,13 @@ namespace C1.Win.C1Chart
 					return false;
 				// When Layout.o is set, the roles of the X and Y offsets are swapped. A reversed x
 				// axis flips which sign of the offset exposes the back face.
-				if (Context.Layout.o) 
+				if (Context.Layout.IsInverted) 
 				{
-					if (Context.Layout.x.Reversed)
+					if (Context.Layout.AxisX.Reversed)
 						return offsetY < 0;
 					return offsetY > 0;
 				}
-				if (Context.Layout.x.Reversed)
+				if (Context.Layout.AxisX.Reversed)
 					return offsetX > 0;
 				return offsetX < 0;
 			}
@@ -67,7 +67,7 @@ namespace C1.Win.C1Chart
 		{
 			if (!Has3DDepth)
 				return false;
-			if (Context.Layout.o)
+			if (Context.Layout.IsInverted)
 			{
 				if (a.Reversed)
 					return offsetX > 0;
@@ -163,7 +163,7 @@ namespace C1.Win.C1Chart
 			ChartGroups smChartGroups = Context.Chart.ChartGroups;
 			int nVisibleGroups = 0;
 			foreach (ChartGroup sf in smChartGroups.ChartGroupsCollection)
-				if (sf.aa)
+				if (sf.Is3DView)
 					nVisibleGroups ++;
 			// With no visible group there is nothing to push back, so the offsets are also zeroed.
 			// This also avoids dividing by zero below.
@@ -196,9 +196,9 @@ namespace C1.Win.C1Chart
 			{
 				C1Chart chart = Context.Chart;
 				if(chart.ChartLabels != null)
-					chart.ChartLabels.m();
+					chart.ChartLabels.InvalidateArrangement();
 				Context.Layout.NotifyChanges();
-				chart.ato.NotifyChanges();
+				chart.m_legend.NotifyChanges();
 			}
 		}
 
@@ -384,7 +384,7 @@ namespace C1.Win.C1Chart
 			points[1].Y = vertex.Y+yDepth;
 			// When Layout.o is set and axes are hidden, only the horizontal plane is drawn, and
 			// only the vertical plane otherwise.
-			if (showAxes || Context.Layout.o)
+			if (showAxes || Context.Layout.IsInverted)
 			{
 				if (offsetX >= 0)
 				{
@@ -413,7 +413,7 @@ namespace C1.Win.C1Chart
 				// use below stores the array itself.
 				sides[faceCount-1] = new PolygonShape((PointF[])points.Clone());
 			}
-			if (showAxes || !Context.Layout.o)
+			if (showAxes || !Context.Layout.IsInverted)
 			{
 				if (offsetY >= 0)
 				{
@@ -452,7 +452,7 @@ namespace C1.Win.C1Chart
 				return null;
 			// Quadrant 1 or 3 is chosen by the sign of offsetX when Layout.o is set. Otherwise
 			// quadrant 0 or 2 is chosen by the sign of offsetY.
-			if (Context.Layout.o) 
+			if (Context.Layout.IsInverted) 
 			{
 				if (offsetX >= 0 && offsetY < 0)
 					return BuildWallsForQuadrant(graphics,pen,brush,rect,1, minLabelHeight);
@@ -684,7 +684,7 @@ namespace C1.Win.C1Chart
 		{
 			if (rect.Width <= 1 || rect.Height <= 1)
 				return null;
-			if (Context.Layout.o) 
+			if (Context.Layout.IsInverted) 
 			{
 				if (offsetX >= 0 && offsetY < 0)
 					return BuildBarsForQuadrant(graphics,pen,brush,rect,1, minLabelHeight, valueAxisEnd, valueAxisEnd2, isCube, notMinZero);
@@ -947,7 +947,7 @@ namespace C1.Win.C1Chart
 						if (cubeDy < 0) cubeFace_nFace = 3;
 				}
 
-				if (Context.Layout.o) cubeFace_nFace += 4;
+				if (Context.Layout.IsInverted) cubeFace_nFace += 4;
 
 				// list of faces to be removed, depending on the cube orientation.
 				// i.e., if cube's right-bottom point is moved toward top-left corner

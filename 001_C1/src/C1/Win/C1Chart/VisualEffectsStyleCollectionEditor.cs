@@ -32,14 +32,14 @@ namespace C1.Win.C1Chart
 					// Snapshot taken before the dialog opens; Cancel and the web path reload the
 					// owner from this string.
 					Val = Col.owner.SaveToString();
-					Chart = Col.owner.Chart;
+					Chart = Col.owner.OwnerChart;
 					if ( Chart != null)
 					{
 						// Web charts redraw on renderer changes instead of using DesignEditLevel,
 						// so the handler must be detached after the dialog closes.
 						if (Chart.m_isWeb)
 						{
-							Col.owner.Renderer.Changed += new EventHandler(Restore);
+							Col.owner.Res.Changed2 += new EventHandler(Restore);
 						}
 						else
 						{
@@ -65,7 +65,7 @@ namespace C1.Win.C1Chart
 						if (Val != null) Col.owner.LoadFromString (Val);
 						// A new delegate over the same target and method compares equal, so this
 						// removes the handler added before the dialog.
-						Col.owner.Renderer.Changed -= new EventHandler(Restore);
+						Col.owner.Res.Changed2 -= new EventHandler(Restore);
 						return obj;
 					}
 				}

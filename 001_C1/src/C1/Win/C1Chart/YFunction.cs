@@ -32,8 +32,8 @@ namespace C1.Win.C1Chart
                 // The line style is cloned and re-attached to the clone, so style changes on one
                 // function do not notify the other.
                 clone.m_lstyle = (ChartLineStyle)((ICloneable)m_lstyle).Clone();
-                clone.m_lstyle.a(clone); ;
-                clone.m_lstyle.j = true;
+                clone.m_lstyle.SetParent(clone); ;
+                clone.m_lstyle._isDefault = true;
 			}
             clone.m_method = m_method;
             clone.m_npoints = m_npoints;
@@ -253,7 +253,7 @@ namespace C1.Win.C1Chart
                 // While the maximum is automatic, the value comes from the chart's X axis and
                 // storedMax is ignored. Without a chart, storedMax is returned.
                 if (autoMax && Chart != null)
-                    return Chart.aa.x.ci;
+                    return Chart.ChartObject.AxisX.Maximum;
                 return storedMax;
             }
 			set
@@ -300,7 +300,7 @@ namespace C1.Win.C1Chart
 			get
 			{
                 if (autoMin && Chart != null)
-                    return Chart.aa.x.cj;
+                    return Chart.ChartObject.AxisX.Minimum;
                 return storedMin;
             }
 			set
@@ -493,18 +493,18 @@ namespace C1.Win.C1Chart
                     codey = CheckDiscontinuity(dblx[i - 1], dbly[i - 1], dx, dy);
                 if (codey == -1)
                 {
-                    points[i - 1].h = double.NaN;
-                    points[i - 1].i = double.NaN;
+                    points[i - 1].X = double.NaN;
+                    points[i - 1].Y = double.NaN;
                 }
                 if (IsHoleAt(dx) || IsHoleAt(dy) || codey == 1)
                 {
-                    points[i].h = double.NaN;
-                    points[i].i = double.NaN;
+                    points[i].X = double.NaN;
+                    points[i].Y = double.NaN;
                 }
                 else
                 {
-                    points[i].h = dx;
-                    points[i].i = dy;
+                    points[i].X = dx;
+                    points[i].Y = dy;
                 }
             }
             return points;

@@ -152,7 +152,7 @@ namespace C1.Win.C1ChartBase
 				// at is raised before the dialog and lowered after it, so the two steps must stay
 				// paired on every non-web path.
 				if(!m_chart.m_isWeb)
-					m_chart.at++;
+					m_chart.DesignEditLevel++;
 			}
 
 			object ret = base.EditValue(context, provider, value);
@@ -173,7 +173,7 @@ namespace C1.Win.C1ChartBase
 						return ret;
 					}
 				} else
-					m_chart.at--;
+					m_chart.DesignEditLevel--;
 			}
 
 			return ret;
@@ -293,7 +293,7 @@ namespace C1.Win.C1ChartBase
 				m_savedChart = m_chart.SaveChartToString();
 				bkImg = m_chart.BackgroundImage;
 				if(!m_chart.m_isWeb)
-					m_chart.at++;
+					m_chart.DesignEditLevel++;
 			}
 
 			object ret = base.EditValue(context, provider, value);
@@ -312,7 +312,7 @@ namespace C1.Win.C1ChartBase
 						return ret;
 					}
 				} else
-					m_chart.at--;
+					m_chart.DesignEditLevel--;
 			}
 
 			return ret;

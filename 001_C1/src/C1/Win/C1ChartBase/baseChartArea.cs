@@ -30,9 +30,11 @@ namespace C1.Win.C1ChartBase
             }
         }
 
-        internal ChartStyle GetStyle(string bindFont)
+        internal Style2 GetStyle(string bindFont)
         {
-            return m_ChartStyle.BaseStyle.FontManager.LoadFont(bindFont, m_ChartStyle.BaseStyle);
+            // The style of that name in the chart's sheet, else the base style.
+            StyleRenderer sheet = m_ChartStyle.BaseStyle.Context;
+            return sheet.HasStyle(bindFont) ? sheet.GetStyle(bindFont) : m_ChartStyle.BaseStyle;
         }
 
         #region automatic size/location

@@ -8,7 +8,6 @@ namespace C1.Win.C1ChartBase
     using System.Drawing.Drawing2D;
     using System.Windows.Forms;
 #if !ANALYSES_ONLY
-    using C1.Util.Design;
 #endif
 
     public class baseChartDesigner : ControlDesigner

@@ -2,7 +2,6 @@ using System.ComponentModel;
 using System.Drawing;
 using System.Xml.Serialization;
 using C1.Util;
-using C1.Util.Data;
 using C1.Util.Styles;
 
 namespace C1.Win.C1ChartBase
@@ -31,7 +30,7 @@ namespace C1.Win.C1ChartBase
 			: base(c1Style, ctrl)
 		{
 			if (c1Style != null)
-				m_ChartStyle.c().g(StyleAttributesEnum.Wrap, false);
+				m_ChartStyle.GetChartStyle().SetAttribute(StyleAttributesEnum.Wrap, false);
 
 			m_compass = CompassEnum.East;
 			HitValue = 4;
@@ -122,7 +121,7 @@ namespace C1.Win.C1ChartBase
 				int height1 = GetContentHeightVert(g, 100000);
 
 				if (m_compass == CompassEnum.North || m_compass == CompassEnum.South)
-					height = GraphicsMathUtility.HalveInt(height);
+					height = ChartMath.HalveInt(height);
 
 				string[] labels = si.GetLabels();
 
@@ -155,20 +154,20 @@ namespace C1.Win.C1ChartBase
 					if (height1 > height)
 					{
 						if (height > m_hh)
-							m_col = GraphicsMathUtility.IntegerDivide(height1 - m_hh, height - m_hh) + 1;
+							m_col = ChartMath.IntegerDivide(height1 - m_hh, height - m_hh) + 1;
 						else
 							m_col = si.Count;
 
 						if (m_rowh != 0)
 						{
-							rwpp = GraphicsMathUtility.IntegerDivide(height - m_hh, m_rowh);
+							rwpp = ChartMath.IntegerDivide(height - m_hh, m_rowh);
 
 							if (rwpp < 1)
 								rwpp = 1;
 						}
 					}
 
-					m_colser = GraphicsMathUtility.IntegerDivide(si.Count, m_col);
+					m_colser = ChartMath.IntegerDivide(si.Count, m_col);
 					if (rwpp == 0)
 						rwpp = si.Count;
 
@@ -192,7 +191,7 @@ namespace C1.Win.C1ChartBase
 						else
 						{
 							m_col++;
-							m_colser = GraphicsMathUtility.IntegerDivide(si.Count, m_col);
+							m_colser = ChartMath.IntegerDivide(si.Count, m_col);
 						}
 					}
 
@@ -347,7 +346,7 @@ namespace C1.Win.C1ChartBase
 			int width1 = GetContentWidthHor(g, 100000);
 
 			if (m_compass == CompassEnum.East || m_compass == CompassEnum.West)
-				width = GraphicsMathUtility.HalveInt(width);
+				width = ChartMath.HalveInt(width);
 
 			ret = base.GetContentHeight(g, width);
 
@@ -382,17 +381,17 @@ namespace C1.Win.C1ChartBase
 					// A width of zero or less is never divided by and leaves a single row.
 					if (width1 > width && width > 0)
 					{
-						m_row = GraphicsMathUtility.IntegerDivide(width1, width) + 1;
+						m_row = ChartMath.IntegerDivide(width1, width) + 1;
 						if (m_colw != 0)
 						{
-							th = GraphicsMathUtility.IntegerDivide(width - m_dx, m_colw);
+							th = ChartMath.IntegerDivide(width - m_dx, m_colw);
 
 							if (th < 1)
 								th = 1;
 						}
 					}
 
-					m_rowser = GraphicsMathUtility.IntegerDivide(si.Count, m_row);
+					m_rowser = ChartMath.IntegerDivide(si.Count, m_row);
 					if (th == 0)
 						th = si.Count;
 
@@ -414,7 +413,7 @@ namespace C1.Win.C1ChartBase
 						else
 						{
 							m_row++;
-							m_rowser = GraphicsMathUtility.IntegerDivide(si.Count, m_row);
+							m_rowser = ChartMath.IntegerDivide(si.Count, m_row);
 						}
 					}
 				}
@@ -529,7 +528,7 @@ namespace C1.Win.C1ChartBase
 								m_rowh = GetMaxLabelHeight(g, loc.Width, labels);
 								m_rowh = AdjustRowHeight(m_rowh);
 
-								m_colser = GraphicsMathUtility.IntegerDivide(rc, m_rowh);
+								m_colser = ChartMath.IntegerDivide(rc, m_rowh);
 
 								if (IsContinious)
 									m_colser--;
@@ -555,10 +554,10 @@ namespace C1.Win.C1ChartBase
 
 						m_ignoreChanges = true;
 
-						AlignHorzEnum ss = m_ChartStyle.eg_;
-						m_ChartStyle.eg_ = AlignHorzEnum.Near;
-						AlignVertEnum sv = m_ChartStyle.eh_;
-						m_ChartStyle.eh_ = AlignVertEnum.Center;
+						AlignHorzEnum ss = m_ChartStyle.AlignHorz;
+						m_ChartStyle.AlignHorz = AlignHorzEnum.Near;
+						AlignVertEnum sv = m_ChartStyle.AlignVert;
+						m_ChartStyle.AlignVert = AlignVertEnum.Center;
 
 						string[] ls = si.GetLabelsUnique();
 						Rectangle cr = loc;
@@ -615,8 +614,8 @@ namespace C1.Win.C1ChartBase
 							row++;
 						}
 
-						m_ChartStyle.eg_ = ss;
-						m_ChartStyle.eh_ = sv;
+						m_ChartStyle.AlignHorz = ss;
+						m_ChartStyle.AlignVert = sv;
 
 						m_ignoreChanges = ic;
 
@@ -676,7 +675,7 @@ namespace C1.Win.C1ChartBase
 								int cw = loc.Width;
 
 								m_colw = GetLabelsWidth(g, loc.Height, labels);
-								m_rowser = GraphicsMathUtility.IntegerDivide(cw, m_colw);
+								m_rowser = ChartMath.IntegerDivide(cw, m_colw);
 
 								if (IsContinious)
 									m_rowser--;
@@ -699,10 +698,10 @@ namespace C1.Win.C1ChartBase
 						bool ic = m_ignoreChanges;
 						m_ignoreChanges = true;
 
-						AlignHorzEnum ss = m_ChartStyle.eg_;
-						m_ChartStyle.eg_ = AlignHorzEnum.Near;
-						AlignVertEnum sv = m_ChartStyle.eh_;
-						m_ChartStyle.eh_ = labelVertAlign;
+						AlignHorzEnum ss = m_ChartStyle.AlignHorz;
+						m_ChartStyle.AlignHorz = AlignHorzEnum.Near;
+						AlignVertEnum sv = m_ChartStyle.AlignVert;
+						m_ChartStyle.AlignVert = labelVertAlign;
 
 						string[] ls = si.GetLabelsUnique();
 						int col = 0;
@@ -758,8 +757,8 @@ namespace C1.Win.C1ChartBase
 							row++;
 						}
 
-						m_ChartStyle.eg_ = ss;
-						m_ChartStyle.eh_ = sv;
+						m_ChartStyle.AlignHorz = ss;
+						m_ChartStyle.AlignVert = sv;
 
 						m_ignoreChanges = ic;
 

@@ -71,7 +71,7 @@ namespace C1.Win.C1ChartBase
 			this.m_sizeDefault = source.m_sizeDefault;
 			this.m_visible = source.m_visible;
 			this.m_compass = source.m_compass;
-			Padding.c(source.Padding);
+			Padding.CopyFrom(source.Padding);
 			TooltipValue = source.TooltipValue;
 		}
 		#region members
@@ -122,12 +122,12 @@ namespace C1.Win.C1ChartBase
 		internal baseChartRect()
 		{
 			// Padding is bound to this element so that later padding changes can refer back to it.
-			Padding.a(this);
+			Padding.SetOwner(this);
 		}
 
 		internal baseChartRect(iChartRect owner)
 		{
-			Padding.a(this);
+			Padding.SetOwner(this);
 			this.m_owner = owner;
 		}
 
@@ -137,19 +137,19 @@ namespace C1.Win.C1ChartBase
 		}
 		internal int ToPixelPair(int value, int divisor)
 		{
-			return GraphicsMathUtility.IntegerDivide(value, divisor);
+			return ChartMath.IntegerDivide(value, divisor);
 		}
 		internal int ToPixelInt(int value)
 		{
-			return GraphicsMathUtility.HalveInt(value);
+			return ChartMath.HalveInt(value);
 		}
 		internal int ToPixelFloat(float value)
 		{
-			return GraphicsMathUtility.TruncateFloat(value);
+			return ChartMath.FloatToInt(value);
 		}
 		internal int ToPixelDouble(double value)
 		{
-			return GraphicsMathUtility.TruncateDouble(value);
+			return ChartMath.DoubleToInt(value);
 		}
 		internal RectangleF ToRectangleF(Rectangle r)
 		{
@@ -194,27 +194,27 @@ namespace C1.Win.C1ChartBase
 			{
 				// The element redraws when its style changes; ChangeStyle must detach this handler
 				// before attaching to another style.
-				m_ChartStyle.a += new ChartStyleChangedHandler(this.OnStyleChanged);
+				m_ChartStyle.StyleChanged += new ChartStyleChangedHandler(this.OnStyleChanged);
 			}
-			Padding.a(this);
+			Padding.SetOwner(this);
 		}
 
 		internal virtual void ChangeStyle(baseChartStyle style)
 		{
 			if (m_ChartStyle != null)
 			{
-				m_ChartStyle.a -= new ChartStyleChangedHandler(this.OnStyleChanged);
+				m_ChartStyle.StyleChanged -= new ChartStyleChangedHandler(this.OnStyleChanged);
 				m_ChartStyle = null;
 			}
 			m_ChartStyle = style;
 			// style must not be null here; unlike the constructor, this line does not check for
 			// null.
-			m_ChartStyle.a += new ChartStyleChangedHandler(this.OnStyleChanged);
+			m_ChartStyle.StyleChanged += new ChartStyleChangedHandler(this.OnStyleChanged);
 		}
 
 		internal virtual void ApplyStyleChange(baseChartStyle style)
 		{
-			m_ChartStyle.af(style.c());
+			m_ChartStyle.SetParent(style.GetChartStyle());
 		}
 
 		#endregion
@@ -247,7 +247,7 @@ namespace C1.Win.C1ChartBase
 					// This flag is set only when the direct owner is the chart itself, not a
 					// nested element.
 					if (B != null)
-						B.dj_ = true;
+						B.IsLayoutChanged = true;
 					m_owner.Invalidate();
 				}
 			}
@@ -508,9 +508,9 @@ namespace C1.Win.C1ChartBase
 				// designer site, and only when ap is 0.
 				if (!bc.m_isWeb)  // not web
 				{
-					if (bc.ag || bc.Site != null)
+					if (bc.m_layoutDone || bc.Site != null)
 					{
-						if (bc.ap == 0)
+						if (bc.m_suspend == 0)
 						{
 							Graphics g = null;
 							try
@@ -712,16 +712,16 @@ namespace C1.Win.C1ChartBase
 		protected virtual CompassEnum GetTextCompass()
 		{
 			CompassEnum retCompass = CompassEnum.North;			
-			AlignHorzEnum alignHorz = m_ChartStyle.eg_;
-			AlignVertEnum alignVert = m_ChartStyle.eh_;
-			RotationEnum rotation = m_ChartStyle.ej_;
+			AlignHorzEnum alignHorz = m_ChartStyle.AlignHorz;
+			AlignVertEnum alignVert = m_ChartStyle.AlignVert;
+			RotationEnum rotation = m_ChartStyle.Rotation;
 
 			// got alignment based on text and font
 			if (alignHorz == AlignHorzEnum.AutoCenter)
 			{
 				// AutoCenter is first resolved against the current text, so the result can change
 				// when Text changes.
-				alignHorz = m_ChartStyle.e(Text);
+				alignHorz = m_ChartStyle.GetHorizontalAlignment(Text);
 			}
 
 			bool vertText = (rotation == RotationEnum.Rotate90 || rotation == RotationEnum.Rotate270);
@@ -1070,7 +1070,7 @@ namespace C1.Win.C1ChartBase
 			{
 				baseChart B = this.m_owner as baseChart;
 				if (B != null)
-					B.dj_ = true;
+					B.IsLayoutChanged = true;
 				m_owner.Invalidate(r);
 			}
 		}
@@ -1100,7 +1100,7 @@ namespace C1.Win.C1ChartBase
 			}
 			ChartPadding margins = new ChartPadding(marginY, marginX, marginY, marginX);
 			// The element's Padding is merged into the computed margins before they are applied.
-			margins.b(Padding);
+			margins.Merge(Padding);
 			rect.X += margins.Left;
 			// The -1 keeps one extra pixel. For example, Width 100 with margins of 10 on each side
 			// gives Width 81.
@@ -1317,13 +1317,13 @@ namespace C1.Win.C1ChartBase
 		/// </summary>
 		private void Clone()
 		{
-			if (_owner.f())
+			if (_owner.OwnsBorder())
 			{
 				return;
 			}
 
 			Border2 _source = _myTheBorderStyle;
-			Border2 _dest = BorderFactory.c(_source.l, _source.n, _source.o, _source.p, _source.q, _source.r, _source.s);
+			Border2 _dest = BorderFactory.Create(_source.BorderStyle, _source.Color, _source.Thickness, _source.TopLeftRadius, _source.TopRightRadius, _source.BottomRightRadius, _source.BottomLeftRadius);
 			this._myTheBorderStyle = _dest;
 		}
 
@@ -1334,18 +1334,18 @@ namespace C1.Win.C1ChartBase
 
 		internal void CacheColor()
 		{
-			_myColor = _myTheBorderStyle.n;
+			_myColor = _myTheBorderStyle.Color;
 		}
 
-		private ChartStyle Style
+		private Style2 Style
 		{
-			get { return _owner.c(); }
+			get { return _owner.GetChartStyle(); }
 		}
 
 		private Border2 _myTheBorderStyle
 		{
-			get { return (Border2)Style.i(C1.Util.Styles.StyleAttributesEnum.Border); }
-			set { Style.g(C1.Util.Styles.StyleAttributesEnum.Border, value); }
+			get { return (Border2)Style.GetAttribute(C1.Util.Styles.StyleAttributesEnum.Border); }
+			set { Style.SetAttribute(C1.Util.Styles.StyleAttributesEnum.Border, value); }
 		}
 		
 		/// <summary>
@@ -1353,12 +1353,12 @@ namespace C1.Win.C1ChartBase
 		/// </summary>
 		private void Remember(string property_name, object oldvalue, object newvalue)
 		{
-			Style.ai(property_name, oldvalue, newvalue);
+			Style.NotifyChanged(property_name, oldvalue, newvalue);
 		}
 		
 		private void SetBorder(BorderStyleEnum value)
 		{
-			_myTheBorderStyle = BorderFactory.b((C1.Util.Styles.Borders.BorderStyleEnum)value, _myTheBorderStyle);
+			_myTheBorderStyle = BorderFactory.Create((C1.Util.Styles.Borders.BorderStyleEnum)value, _myTheBorderStyle);
 		}
 
 		/// <summary>
@@ -1372,7 +1372,7 @@ namespace C1.Win.C1ChartBase
 		{
 			get
 			{
-				return (BorderStyleEnum)_myTheBorderStyle.l;
+				return (BorderStyleEnum)_myTheBorderStyle.BorderStyle;
 			}
 			set
 			{
@@ -1383,7 +1383,7 @@ namespace C1.Win.C1ChartBase
 					return;
 				}
 
-				object oldvalue = _myTheBorderStyle.l;
+				object oldvalue = _myTheBorderStyle.BorderStyle;
 				SetBorder(value);
 				Remember("BorderStyleEnum", oldvalue, value);
 			}
@@ -1391,14 +1391,14 @@ namespace C1.Win.C1ChartBase
 
 		internal void ClearBorder()
 		{
-			Style.l("Border");
+			Style.RemoveAttribute("Border");
 		}
 
 		internal void SetColorRaw(System.Drawing.Color value)
 		{
 			// The color is written without Clone or Remember, so no copy is made and the change is
 			// not recorded.
-			_myTheBorderStyle.n = value;
+			_myTheBorderStyle.Color = value;
 		}
 
 		/// <summary>
@@ -1412,15 +1412,15 @@ namespace C1.Win.C1ChartBase
 		{
 			get
 			{
-				return _myTheBorderStyle.n;
+				return _myTheBorderStyle.Color;
 			}
 			set
 			{
-				if (!_myTheBorderStyle.n.Equals(value))
+				if (!_myTheBorderStyle.Color.Equals(value))
 				{
-					object oldvalue = _myTheBorderStyle.n;
+					object oldvalue = _myTheBorderStyle.Color;
 					Clone();
-					_myTheBorderStyle.n = value;
+					_myTheBorderStyle.Color = value;
 					Remember("BorderColor", oldvalue, value);
 				}
 			}
@@ -1450,7 +1450,7 @@ namespace C1.Win.C1ChartBase
 		{
 			get
 			{
-				return _myTheBorderStyle.o;
+				return _myTheBorderStyle.Thickness;
 			}
 			set
 			{
@@ -1462,9 +1462,9 @@ namespace C1.Win.C1ChartBase
 				}
 				else
 				{
-					int oldvalue = _myTheBorderStyle.o;
+					int oldvalue = _myTheBorderStyle.Thickness;
 					Clone();
-					_myTheBorderStyle.o = value;
+					_myTheBorderStyle.Thickness = value;
 					Remember("BorderThickness", oldvalue, value);
 				}
 			}
@@ -1474,7 +1474,7 @@ namespace C1.Win.C1ChartBase
 		{
 			get
 			{
-				return _myTheBorderStyle.p;
+				return _myTheBorderStyle.TopLeftRadius;
 			}
 			set
 			{
@@ -1484,9 +1484,9 @@ namespace C1.Win.C1ChartBase
 				}
 				else
 				{
-					int oldvalue = _myTheBorderStyle.p;
+					int oldvalue = _myTheBorderStyle.TopLeftRadius;
 					Clone();
-					_myTheBorderStyle.p = value;
+					_myTheBorderStyle.TopLeftRadius = value;
 					Remember("BorderRadius", oldvalue, value);
 				}
 			}
@@ -1496,7 +1496,7 @@ namespace C1.Win.C1ChartBase
 		{
 			get
 			{
-				return _myTheBorderStyle.s;
+				return _myTheBorderStyle.BottomLeftRadius;
 			}
 			set
 			{
@@ -1506,9 +1506,9 @@ namespace C1.Win.C1ChartBase
 				}
 				else
 				{
-					int oldvalue = _myTheBorderStyle.s;
+					int oldvalue = _myTheBorderStyle.BottomLeftRadius;
 					Clone();
-					_myTheBorderStyle.s = value;
+					_myTheBorderStyle.BottomLeftRadius = value;
 					Remember("BorderRadius", oldvalue, value);
 				}
 			}
@@ -1518,7 +1518,7 @@ namespace C1.Win.C1ChartBase
 		{
 			get
 			{
-				return _myTheBorderStyle.q;
+				return _myTheBorderStyle.TopRightRadius;
 			}
 			set
 			{
@@ -1528,9 +1528,9 @@ namespace C1.Win.C1ChartBase
 				}
 				else
 				{
-					int oldvalue = _myTheBorderStyle.q;
+					int oldvalue = _myTheBorderStyle.TopRightRadius;
 					Clone();
-					_myTheBorderStyle.q = value;
+					_myTheBorderStyle.TopRightRadius = value;
 					Remember("BorderRadius", oldvalue, value);
 				}
 			}
@@ -1540,7 +1540,7 @@ namespace C1.Win.C1ChartBase
 		{
 			get
 			{
-				return _myTheBorderStyle.r;
+				return _myTheBorderStyle.BottomRightRadius;
 			}
 			set
 			{
@@ -1550,9 +1550,9 @@ namespace C1.Win.C1ChartBase
 				}
 				else
 				{
-					int oldvalue = _myTheBorderStyle.r;
+					int oldvalue = _myTheBorderStyle.BottomRightRadius;
 					Clone();
-					_myTheBorderStyle.r = value;
+					_myTheBorderStyle.BottomRightRadius = value;
 					Remember("BorderRadius", oldvalue, value);
 				}
 			}
@@ -1564,11 +1564,11 @@ namespace C1.Win.C1ChartBase
 			{
 				// A single radius exists only when all four corners are equal; otherwise this
 				// returns 0.
-				if (_myTheBorderStyle.p == _myTheBorderStyle.q &&
-					_myTheBorderStyle.q == _myTheBorderStyle.r &&
-					_myTheBorderStyle.r == _myTheBorderStyle.s)
+				if (_myTheBorderStyle.TopLeftRadius == _myTheBorderStyle.TopRightRadius &&
+					_myTheBorderStyle.TopRightRadius == _myTheBorderStyle.BottomRightRadius &&
+					_myTheBorderStyle.BottomRightRadius == _myTheBorderStyle.BottomLeftRadius)
 				{
-					return _myTheBorderStyle.p;
+					return _myTheBorderStyle.TopLeftRadius;
 				}
 				return 0;
 			}
@@ -1582,18 +1582,18 @@ namespace C1.Win.C1ChartBase
 				{
 					// One copy is made, and then each corner is recorded separately under the same
 					// name, which gives four entries.
-					int oldvalue = _myTheBorderStyle.p;
+					int oldvalue = _myTheBorderStyle.TopLeftRadius;
 					Clone();
-					_myTheBorderStyle.p = value;
+					_myTheBorderStyle.TopLeftRadius = value;
 					Remember("BorderRadius", oldvalue, value);
-					oldvalue = _myTheBorderStyle.q;
-					_myTheBorderStyle.q = value;
+					oldvalue = _myTheBorderStyle.TopRightRadius;
+					_myTheBorderStyle.TopRightRadius = value;
 					Remember("BorderRadius", oldvalue, value);
-					oldvalue = _myTheBorderStyle.r;
-					_myTheBorderStyle.r = value;
+					oldvalue = _myTheBorderStyle.BottomRightRadius;
+					_myTheBorderStyle.BottomRightRadius = value;
 					Remember("BorderRadius", oldvalue, value);
-					oldvalue = _myTheBorderStyle.s;
-					_myTheBorderStyle.s = value;
+					oldvalue = _myTheBorderStyle.BottomLeftRadius;
+					_myTheBorderStyle.BottomLeftRadius = value;
 					Remember("BorderRadius", oldvalue, value);
 
 				}

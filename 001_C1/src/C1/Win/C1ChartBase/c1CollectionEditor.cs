@@ -88,7 +88,7 @@ namespace C1.Win.C1ChartBase
                 m_savedChart = m_chart.SaveChartToString();
                 backgroundImg = m_chart.BackgroundImage;
                 if (!m_chart.m_isWeb)
-                    m_chart.at++;
+                    m_chart.DesignEditLevel++;
             }
             m_value = value;
             Object obj = base.EditValue(context, provider, value);
@@ -100,7 +100,7 @@ namespace C1.Win.C1ChartBase
                     m_chart.BackgroundImage = backgroundImg;
                 }
                 if (!m_chart.m_isWeb)
-                    m_chart.at--;
+                    m_chart.DesignEditLevel--;
             }
             return obj;
         }

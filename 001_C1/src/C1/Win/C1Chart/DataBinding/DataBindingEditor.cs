@@ -788,7 +788,7 @@ namespace C1.Win.C1Chart.DataBinding
 				if ((tn.PrevNode != null) && (tn.PrevNode.Text != null))
 					seriesName = tn.PrevNode.Text;
 				ChartDataSeries cds = (ChartDataSeries)tn.Tag;
-				cds.cda.SeriesList.Remove(cds);
+				cds.ParentData.SeriesList.Remove(cds);
 				UpdateChart();
 				if ((groupName != null) && (groupName.Length > 0))
 				{

@@ -91,7 +91,7 @@ namespace C1.Win.C1Chart.Designer
 					}
 					else
 					{
-						fields = ChartImageState.GetFieldNames(m_ctl);
+						fields = DataFieldLister.GetBindableColumns(m_ctl, m_ctl.DataSource);
 					}
 					string[] items = null;
 					if( fields != null )
@@ -102,11 +102,11 @@ namespace C1.Win.C1Chart.Designer
 					else
 						items = new string[1];
 					items[0] = none;
-					btnX.Items = items;
-					btnY.Items = items;
-					btnY1.Items = items;
-					btnY2.Items = items;
-					btnY3.Items = items;
+					btnX.DataSource = items;
+					btnY.DataSource = items;
+					btnY1.DataSource = items;
+					btnY2.DataSource = items;
+					btnY3.DataSource = items;
 				}
 			}
 		}
@@ -129,25 +129,25 @@ namespace C1.Win.C1Chart.Designer
 				{
 					// An empty DataField is shown as the "none" entry.
 					if (m_series.X.DataField.Length > 0)
-						btnX.SelectedField = m_series.X.DataField;
+						btnX.SelectedValue = m_series.X.DataField;
 					else
-						btnX.SelectedField = none;
+						btnX.SelectedValue = none;
 					if (m_series.Y.DataField.Length > 0)
-						btnY.SelectedField = m_series.Y.DataField;
+						btnY.SelectedValue = m_series.Y.DataField;
 					else
-						btnY.SelectedField = none;
+						btnY.SelectedValue = none;
 					if (m_series.Y1.DataField.Length > 0)
-						btnY1.SelectedField = m_series.Y1.DataField;
+						btnY1.SelectedValue = m_series.Y1.DataField;
 					else
-						btnY1.SelectedField = none;
+						btnY1.SelectedValue = none;
 					if (m_series.Y2.DataField.Length > 0)
-						btnY2.SelectedField = m_series.Y2.DataField;
+						btnY2.SelectedValue = m_series.Y2.DataField;
 					else
-						btnY2.SelectedField = none;
+						btnY2.SelectedValue = none;
 					if (m_series.Y3.DataField.Length > 0)
-						btnY3.SelectedField = m_series.Y3.DataField;
+						btnY3.SelectedValue = m_series.Y3.DataField;
 					else
-						btnY3.SelectedField = none;
+						btnY3.SelectedValue = none;
 					UpdateImages();
 				}
 			}
@@ -336,7 +336,7 @@ namespace C1.Win.C1Chart.Designer
 			this.btnX.Size = new System.Drawing.Size(126, 23);
 			this.btnX.TabIndex = 22;
 			this.btnX.TextAlign = System.Drawing.ContentAlignment.MiddleLeft;
-			this.btnX.SelectedField = null;
+			this.btnX.SelectedValue = null;
 			this.btnX.Click += new System.EventHandler(this.Item_SelectedIndexChanged);
 			// 
 			// btnY
@@ -348,7 +348,7 @@ namespace C1.Win.C1Chart.Designer
 			this.btnY.Size = new System.Drawing.Size(126, 23);
 			this.btnY.TabIndex = 23;
 			this.btnY.TextAlign = System.Drawing.ContentAlignment.MiddleLeft;
-			this.btnY.SelectedField = null;
+			this.btnY.SelectedValue = null;
 			this.btnY.Click += new System.EventHandler(this.Item_SelectedIndexChanged);
 			// 
 			// btnY1
@@ -360,7 +360,7 @@ namespace C1.Win.C1Chart.Designer
 			this.btnY1.Size = new System.Drawing.Size(126, 23);
 			this.btnY1.TabIndex = 24;
 			this.btnY1.TextAlign = System.Drawing.ContentAlignment.MiddleLeft;
-			this.btnY1.SelectedField = null;
+			this.btnY1.SelectedValue = null;
 			this.btnY1.Click += new System.EventHandler(this.Item_SelectedIndexChanged);
 			// 
 			// btnY2
@@ -372,7 +372,7 @@ namespace C1.Win.C1Chart.Designer
 			this.btnY2.Size = new System.Drawing.Size(126, 23);
 			this.btnY2.TabIndex = 25;
 			this.btnY2.TextAlign = System.Drawing.ContentAlignment.MiddleLeft;
-			this.btnY2.SelectedField = null;
+			this.btnY2.SelectedValue = null;
 			this.btnY2.Click += new System.EventHandler(this.Item_SelectedIndexChanged);
 			// 
 			// btnY3
@@ -384,7 +384,7 @@ namespace C1.Win.C1Chart.Designer
 			this.btnY3.Size = new System.Drawing.Size(126, 23);
 			this.btnY3.TabIndex = 26;
 			this.btnY3.TextAlign = System.Drawing.ContentAlignment.MiddleLeft;
-			this.btnY3.SelectedField = null;
+			this.btnY3.SelectedValue = null;
 			this.btnY3.Click += new System.EventHandler(this.Item_SelectedIndexChanged);
 			// 
 			// BindingEditor

@@ -123,7 +123,7 @@ namespace C1.Win.C1ChartBase.Designer
                 // The flag is set only around the repaint. Going by the method name, it keeps this
                 // repaint from raising a changed notification. Invalidate errors are swallowed so
                 // that a failed repaint does not break the editing UI.
-                bc.@as = true;
+                bc.SuppressChangeNotify = true;
 				// this.Invalidate();でエラーになる場合がある。
 				try
 				{
@@ -133,7 +133,7 @@ namespace C1.Win.C1ChartBase.Designer
 				{
 					// 例外が発生してもあきらめる
 				}
-                bc.@as = false;
+                bc.SuppressChangeNotify = false;
 			}
 		}
 
@@ -160,9 +160,9 @@ namespace C1.Win.C1ChartBase.Designer
         protected void ShowToolbar(bool show)
         {
             // Starts at 1, so the first main toolbar button always stays enabled.
-            for (int i = 1; i < MainToolbar.l.Count; i++)
+            for (int i = 1; i < MainToolbar.Buttons.Count; i++)
             {
-                MainToolbar.l[i].Enabled = show;
+                MainToolbar.Buttons[i].Enabled = show;
             }
             InvalidateNotFireChanged();
         }
@@ -187,7 +187,7 @@ namespace C1.Win.C1ChartBase.Designer
 				Rectangle rectStatusText = new Rectangle(2, GetSize().Height - (int)sizeFont.Height - 3, (int)sizeFont.Width, (int)sizeFont.Height);
 
                 SolidBrush brush = new SolidBrush(Color.FromArgb(192, SystemColors.Window));
-                GraphicsMathUtility.DrawRoundedRectangle(g, brush, SystemPens.Highlight, rectStatusText, 2);
+                ChartMath.DrawRoundedRectangle(g, brush, SystemPens.Highlight, rectStatusText, 2);
                 brush.Dispose();
 
                 g.DrawString(m_statusText, font, System.Drawing.SystemBrushes.ControlText, rectStatusText, sf);
@@ -204,13 +204,13 @@ namespace C1.Win.C1ChartBase.Designer
 		protected virtual string GetToolTipText(int x,int y)
 		{
 			string strToolTip = "";
-			if (MainToolbar != null && MainToolbar.m.Contains(x,y))
+			if (MainToolbar != null && MainToolbar.Bounds.Contains(x,y))
 			{
-				strToolTip = MainToolbar.e(x,y);
+				strToolTip = MainToolbar.GetToolTipText(x,y);
 			}
-			else if (SecondaryToolbar != null && SecondaryToolbar.m.Contains(x,y))
+			else if (SecondaryToolbar != null && SecondaryToolbar.Bounds.Contains(x,y))
 			{
-				strToolTip = SecondaryToolbar.e(x,y);
+				strToolTip = SecondaryToolbar.GetToolTipText(x,y);
 			}
             return strToolTip;
 		}
@@ -232,7 +232,7 @@ namespace C1.Win.C1ChartBase.Designer
 			{
 				frm.StartPosition = FormStartPosition.Manual;
 				frm.Location = pt;
-                GraphicsMathUtility.KeepFormInWorkingArea(basechart, frm);
+                ChartMath.KeepFormOnScreen(basechart, frm);
 			}
 		}
 		#endregion Dialog
@@ -351,7 +351,7 @@ namespace C1.Win.C1ChartBase.Designer
                                 }
                             }
 
-                            GraphicsMathUtility.DrawRoundedRectangle(g,
+                            ChartMath.DrawRoundedRectangle(g,
                                 SystemBrushes.Info,
                                 SystemPens.InfoText,
                                 rectBase,3);

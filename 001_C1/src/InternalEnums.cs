@@ -1,0 +1,141 @@
+using System;
+
+/// <summary>
+/// Candidate positions of a label around its anchor, tried by the label arranger.
+/// </summary>
+internal enum LabelPosition
+{
+	MiddleLeft,
+	MiddleRight,
+	LeftOf,
+	RightOf,
+	Above,
+	Below,
+	BottomLeft,
+	BottomRight,
+	Left2,
+	Right2,
+	TopLeft,
+	TopRight,
+	Center2,
+	Overlap,
+	Top2,
+	Bottom2,
+}
+
+/// <summary>
+/// Groups of label positions the arranger may use (a to h); i marks the arrangement of data and
+/// other labels together and is no position.
+/// </summary>
+[Flags]
+internal enum ArrangeFlags
+{
+	a = 0x1,
+	b = 0x2,
+	c = 0x4,
+	d = 0x8,
+	e = 0x10,
+	f = 0x20,
+	g = 0x40,
+	h = 0x80,
+	i = 0x100,
+}
+
+/// <summary>
+/// Algorithm of the label arranger.
+/// </summary>
+internal enum ArrangeMode
+{
+	Greedy,
+	Annealing,
+}
+
+/// <summary>
+/// Kind of a paint item of the visual effects painter.
+/// </summary>
+internal enum ItemKind
+{
+	Rect,
+	Pie,
+	Donut,
+	Line,
+	Axis,
+}
+
+/// <summary>
+/// Options of a paint pass of the visual effects painter.
+/// </summary>
+[Flags]
+internal enum PaintOptions
+{
+	None = 0,
+	Default = 0x1,
+	Shadow = 0x2,
+	Depth = 0x4,
+	Depth3D = 0x8,
+	Grouped = 0x10,
+}
+
+/// <summary>
+/// Parts of an axis scroll bar a point can hit: a nothing, b the increment button, c the
+/// decrement button, d the scale button, e the thumb, f the track before the thumb, g the track
+/// after it, h the first position, i the last position.
+/// </summary>
+internal enum ScrollHitPart
+{
+	a,
+	b,
+	c,
+	d,
+	e,
+	f,
+	g,
+	h,
+	i,
+}
+
+/// <summary>
+/// Visual state of a scroll bar button: a normal, b hot, c pressed.
+/// </summary>
+internal enum ButtonVisualStyle
+{
+	a,
+	b,
+	c,
+}
+
+/// <summary>
+/// How a printed chart is scaled on the page.
+/// </summary>
+internal enum PrintScaleMode
+{
+	ActualSize,
+	ScaleToFit,
+	ScaleToWidth,
+	ScaleToHeight,
+	Stretch,
+}
+
+/// <summary>
+/// Shape of a point marker; the values match <see cref="C1.Win.C1Chart.SymbolShapeEnum"/>, which
+/// is cast to it.
+/// </summary>
+internal enum SymbolShape
+{
+	None,
+	Dot,
+	Box,
+	Tri,
+	Diamond,
+	Star,
+	VerticalLine,
+	HorizontalLine,
+	Cross,
+	Circle,
+	OpenBox,
+	InvertedTri,
+	OpenTri,
+	OpenInvertedTri,
+	OpenDiamond,
+	DiagonalCross,
+}
