@@ -69,6 +69,7 @@ internal class ChartAxis : baseChartRect, iNotifyChanges
 	/// An axis that is not part of a chart; a loaded chart copies it into its own.
 	/// </summary>
 	internal ChartAxis()
+		: base(new baseChartStyle(new StyleSheet().CreateStyle("Axis", null)), null)
 	{
 		m_id = AxisIdEnum.AxisX;
 		m_visible = true;
@@ -433,8 +434,16 @@ internal class ChartAxis : baseChartRect, iNotifyChanges
 		}
 		if (unit <= 0 || Maximum <= Minimum || (Maximum - Minimum) / unit > 1000)
 			return new double[0];
-		double[] values = ChartMath.BuildTicks(Maximum, Minimum, unit, 0, false, true);
-		return values != null ? values : new double[0];
+		// the multiples of the unit from the minimum to the maximum
+		ArrayList multiples = new ArrayList();
+		double first = Math.Ceiling(Minimum / unit - 1e-9);
+		for (double k = first; k * unit <= Maximum + unit * 1e-9; k++)
+		{
+			double v = k * unit;
+			// no -0 and no rounding noise such as 0.30000000000000004
+			multiples.Add(Math.Abs(v) < unit * 1e-9 ? 0.0 : Math.Round(v, 12));
+		}
+		return (double[])multiples.ToArray(typeof(double));
 	}
 
 	#endregion
@@ -486,8 +495,9 @@ internal class ChartAxis : baseChartRect, iNotifyChanges
 		double major = m_unitMajor;
 		if (m_autoMajor)
 		{
-			// About one major tick every 50 pixels, at least two on the axis.
-			int count = Math.Max(2, Math.Min(10, length / 50));
+			// About one major tick every 80 pixels across and every 50 pixels up, at least two
+			// on the axis.
+			int count = Math.Max(2, Math.Min(10, length / (IsHorizontal ? 80 : 50)));
 			major = NiceUnit((max - min) / count);
 		}
 		if (m_autoMin)
@@ -506,8 +516,8 @@ internal class ChartAxis : baseChartRect, iNotifyChanges
 	}
 
 	/// <summary>
-	/// The nearest unit of the series 1, 2, 5, 10, 20, 50, ... that is at least the given
-	/// unit.
+	/// The unit of the series 1, 2, 5, 10, 20, 50, ... nearest to the given unit (by ratio): 0.52
+	/// gives 0.5, 0.8 gives 1, 3 gives 2.
 	/// </summary>
 	internal static double NiceUnit(double unit)
 	{
@@ -516,9 +526,9 @@ internal class ChartAxis : baseChartRect, iNotifyChanges
 		double magnitude = Math.Pow(10, Math.Floor(Math.Log10(unit)));
 		double f = unit / magnitude;
 		double nice;
-		if (f <= 1.0 + 1e-9) nice = 1;
-		else if (f <= 2.0 + 1e-9) nice = 2;
-		else if (f <= 5.0 + 1e-9) nice = 5;
+		if (f < Math.Sqrt(2)) nice = 1;
+		else if (f < Math.Sqrt(10)) nice = 2;
+		else if (f < Math.Sqrt(50)) nice = 5;
 		else nice = 10;
 		return nice * magnitude;
 	}

@@ -276,23 +276,23 @@ namespace C1.Win.C1Chart
 		}
 
 		/// <summary>
-		/// Gets the grid lines drawn at the major ticks.
+		/// Gets or sets (copies) the grid lines drawn at the major ticks.
 		/// </summary>
 		[LocalizedDescription("Gets the major grid lines.")]
-		[DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
 		public ChartGridStyle GridMajor
 		{
 			get { return m_axis.GridMajor; }
+			set { if (value != null) m_axis.GridMajor.CopyFrom(value); }
 		}
 
 		/// <summary>
-		/// Gets the grid lines drawn at the minor ticks.
+		/// Gets or sets (copies) the grid lines drawn at the minor ticks.
 		/// </summary>
 		[LocalizedDescription("Gets the minor grid lines.")]
-		[DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
 		public ChartGridStyle GridMinor
 		{
 			get { return m_axis.GridMinor; }
+			set { if (value != null) m_axis.GridMinor.CopyFrom(value); }
 		}
 
 		/// <summary>

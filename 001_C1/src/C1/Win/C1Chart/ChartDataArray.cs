@@ -12,7 +12,7 @@ namespace C1.Win.C1Chart
 	/// in the series data store and converted to DataType on the way out.
 	/// </summary>
 	[TypeConverter(typeof(C1.Win.C1ChartBase.c1ChartTypeConverter)),]
-	public class ChartDataArray : IList
+	public class ChartDataArray : IList, IFunctionCollection
 	{
 		internal ChartDataSeries dataSeries;
 		internal bool dataTypeAssigned;
@@ -876,6 +876,28 @@ namespace C1.Win.C1Chart
 		void ConnectedPositionChanged(object o, EventArgs e)
 		{
 		}
+		#region item names in XML
+
+		// The element names the values are saved under, so that they are read back in their types.
+		static readonly TypeNameMap s_itemTypes = new TypeNameMap(new object[,] {
+			{ typeof(double), "Double" }, { typeof(float), "Single" }, { typeof(DateTime), "DateTime" },
+			{ typeof(int), "Int32" }, { typeof(short), "Int16" }, { typeof(long), "Int64" },
+			{ typeof(byte), "Byte" }, { typeof(decimal), "Decimal" }, { typeof(string), "String" },
+			{ typeof(System.Drawing.PointF), "PointF" } });
+
+		string IFunctionCollection.TypeToString(object value)
+		{
+			string name = s_itemTypes.TypeToString(value);
+			return name != null ? name : value.GetType().Name;
+		}
+
+		Type IFunctionCollection.StringToType(string name)
+		{
+			return s_itemTypes.StringToType(name);
+		}
+
+		#endregion
+
 		#region IList Members
 		/// <summary>
 		/// Gets a value indicating whether the ChartDataArray has a fixed size.

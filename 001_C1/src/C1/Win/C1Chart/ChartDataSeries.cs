@@ -745,6 +745,8 @@ namespace C1.Win.C1Chart
 		[LocalizedDescription("Gets the ChartDataArray object for the PointF data")]
 		[LocalizedCategory("Data")]
 		[RefreshProperties(RefreshProperties.All)]
+		// The points are the X and Y arrays seen together; those are saved, so the points are not.
+		[DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)]
 		public ChartDataArray PointData
 		{
 			get

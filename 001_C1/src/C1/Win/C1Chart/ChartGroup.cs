@@ -108,6 +108,24 @@ namespace C1.Win.C1Chart
 
 		#region properties
 
+		// the series read from a chart's XML, which the chart takes over when it loads them
+		private ChartDataSeries[] m_loadedSeries;
+
+		/// <summary>
+		/// The series of the group as the chart's XML holds them.
+		/// </summary>
+		[DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
+		internal ChartDataSeries[] SeriesData
+		{
+			get
+			{
+				ChartDataSeries[] series = new ChartDataSeries[m_data.SeriesList.Count];
+				((System.Collections.ICollection)m_data.SeriesList).CopyTo(series, 0);
+				return series;
+			}
+			set { m_loadedSeries = value; }
+		}
+
 		/// <summary>
 		/// Gets the data of the group.
 		/// </summary>
@@ -318,33 +336,26 @@ namespace C1.Win.C1Chart
 			}
 		}
 
-		/// <summary>Gets the settings of pie charts.</summary>
-		[DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
-		public Pie Pie { get { return m_pie; } }
+		/// <summary>Gets or sets (copies) the settings of pie charts.</summary>
+		public Pie Pie { get { return m_pie; } set { if (value != null) m_pie.CopyFrom(value); } }
 
-		/// <summary>Gets the settings of bar charts.</summary>
-		[DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
-		public Bar Bar { get { return m_bar; } }
+		/// <summary>Gets or sets (copies) the settings of bar charts.</summary>
+		public Bar Bar { get { return m_bar; } set { if (value != null) m_bar.CopyFrom(value); } }
 
-		/// <summary>Gets the settings of bubble charts.</summary>
-		[DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
-		public Bubble Bubble { get { return m_bubble; } }
+		/// <summary>Gets or sets (copies) the settings of bubble charts.</summary>
+		public Bubble Bubble { get { return m_bubble; } set { if (value != null) m_bubble.CopyFrom(value); } }
 
-		/// <summary>Gets the settings of Gantt charts.</summary>
-		[DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
-		public Gantt Gantt { get { return m_gantt; } }
+		/// <summary>Gets or sets (copies) the settings of Gantt charts.</summary>
+		public Gantt Gantt { get { return m_gantt; } set { if (value != null) m_gantt.CopyFrom(value); } }
 
-		/// <summary>Gets the settings of HiLo, HiLoOpenClose and candle charts.</summary>
-		[DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
-		public HiLoData HiLoData { get { return m_hiLo; } }
+		/// <summary>Gets or sets (copies) the settings of HiLo, HiLoOpenClose and candle charts.</summary>
+		public HiLoData HiLoData { get { return m_hiLo; } set { if (value != null) m_hiLo.CopyFrom(value); } }
 
-		/// <summary>Gets the settings of histograms.</summary>
-		[DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
-		public Histogram Histogram { get { return m_histogram; } }
+		/// <summary>Gets or sets (copies) the settings of histograms.</summary>
+		public Histogram Histogram { get { return m_histogram; } set { if (value != null) m_histogram.CopyFrom(value); } }
 
-		/// <summary>Gets the settings of radar charts.</summary>
-		[DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
-		public Radar Radar { get { return m_radar; } }
+		/// <summary>Gets or sets (copies) the settings of radar charts.</summary>
+		public Radar Radar { get { return m_radar; } set { if (value != null) m_radar.CopyFrom(value); } }
 
 		/// <summary>
 		/// Whether the group is drawn with depth: it uses the 3D view and the view has depth.
@@ -501,7 +512,14 @@ namespace C1.Win.C1Chart
 			m_hiLo.CopyFrom(source.m_hiLo);
 			m_histogram.CopyFrom(source.m_histogram);
 			m_radar.CopyFrom(source.m_radar);
-			m_data.CopyFrom(source.m_data);
+			if (source.m_loadedSeries != null)
+			{
+				m_data.SeriesList.Clear();
+				foreach (ChartDataSeries series in source.m_loadedSeries)
+					m_data.SeriesList.Add(series);
+			}
+			else
+				m_data.CopyFrom(source.m_data);
 			NotifyChanges();
 		}
 	}

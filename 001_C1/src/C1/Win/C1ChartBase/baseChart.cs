@@ -691,10 +691,65 @@ namespace C1.Win.C1ChartBase
 		internal Image GetImage(Size sz)
 		{
 			ControlImageExporter exporter = CreateExporter(sz);
-			Image img = exporter.CreateImage(new ControlImageExporter.DrawDelegate(DrawImage));
+			Image img = MetafilesReplay ? exporter.CreateImage(new ControlImageExporter.DrawDelegate(DrawImage)) : null;
 			if (img == null)
 				img = exporter.CreateImageWithFormat(new ControlImageExporter.DrawDelegate(DrawImage), ImageFormat.Png);
 			return img;
+		}
+
+		static int s_metafilesReplay;
+
+		/// <summary>
+		/// Whether the graphics library draws recorded metafiles back (some do not record what is
+		/// drawn into a metafile); found out once, by recording a filled square and drawing it.
+		/// </summary>
+		static bool MetafilesReplay
+		{
+			get
+			{
+				if (s_metafilesReplay == 0)
+					s_metafilesReplay = ProbeMetafiles() ? 1 : -1;
+				return s_metafilesReplay > 0;
+			}
+		}
+
+		static bool ProbeMetafiles()
+		{
+			try
+			{
+				using (Bitmap reference = new Bitmap(8, 8))
+				using (Graphics rg = Graphics.FromImage(reference))
+				{
+					IntPtr hdc = rg.GetHdc();
+					Metafile meta;
+					try
+					{
+						meta = new Metafile(hdc, new Rectangle(0, 0, 8, 8), MetafileFrameUnit.Pixel, EmfType.EmfPlusDual);
+					}
+					finally
+					{
+						rg.ReleaseHdc(hdc);
+					}
+					using (meta)
+					{
+						using (Graphics mg = Graphics.FromImage(meta))
+							mg.FillRectangle(Brushes.Black, 0, 0, 8, 8);
+						using (Bitmap check = new Bitmap(8, 8))
+						{
+							using (Graphics cg = Graphics.FromImage(check))
+							{
+								cg.Clear(Color.White);
+								cg.DrawImage(meta, 0, 0, 8, 8);
+							}
+							return check.GetPixel(4, 4).ToArgb() == Color.Black.ToArgb();
+						}
+					}
+				}
+			}
+			catch (Exception)
+			{
+				return false;
+			}
 		}
 
 		/// <summary>
