@@ -127,10 +127,21 @@ internal class ChartAreaCore : baseChartArea
 	{
 		double gMaxX = double.NaN, gMinX = double.NaN, gMaxY = double.NaN, gMinY = double.NaN;
 		g.ChartData.ComputeBounds(ref gMaxX, ref gMinX, ref gMaxY, ref gMinY);
-		Extend(ref minX, ref maxX, gMinX, gMaxX);
-		// Filled charts start at zero, unless all values lie on one side of it.
 		Chart2DTypeEnum t = g.ChartType;
-		if (IsValue(gMinY) && IsValue(gMaxY) && (t == Chart2DTypeEnum.Bar || t == Chart2DTypeEnum.Histogram || (t == Chart2DTypeEnum.Area && g.Stacked)))
+		// Bars and the bodies of HiLo charts stand across their X value: half the smallest step
+		// between two X values is kept free at both ends.
+		if (IsValue(gMinX) && IsValue(gMaxX) && (t == Chart2DTypeEnum.Bar || t == Chart2DTypeEnum.HiLo
+			|| t == Chart2DTypeEnum.HiLoOpenClose || t == Chart2DTypeEnum.Candle))
+		{
+			double half = new XValueIndex(g.ChartData).GetMinimumGap() / 2;
+			gMinX -= half;
+			gMaxX += half;
+		}
+		Extend(ref minX, ref maxX, gMinX, gMaxX);
+		// Filled charts and the radius of polar and radar charts start at zero, unless all
+		// values lie on one side of it.
+		if (IsValue(gMinY) && IsValue(gMaxY) && (t == Chart2DTypeEnum.Bar || t == Chart2DTypeEnum.Histogram || (t == Chart2DTypeEnum.Area && g.Stacked)
+			|| t == Chart2DTypeEnum.Polar || t == Chart2DTypeEnum.Radar))
 		{
 			if (gMinY > 0) gMinY = 0;
 			if (gMaxY < 0) gMaxY = 0;
@@ -182,6 +193,9 @@ internal class ChartAreaCore : baseChartArea
 
 		int lengthX = m_inverted ? inner.Height : inner.Width;
 		int lengthY = m_inverted ? inner.Width : inner.Height;
+		// On a circle the values run along the radius.
+		if (circular)
+			lengthY = Math.Min(inner.Width, inner.Height) / 2;
 		Rectangle plot = inner;
 		// Two passes: the units depend on the axis length, the axis extents on the units.
 		for (int pass = 0; pass < 2; pass++)
@@ -190,7 +204,15 @@ internal class ChartAreaCore : baseChartArea
 			AxisY.ComputeRange(minY, maxY, lengthY);
 			AxisY2.ComputeRange(minY2, maxY2, lengthY);
 			plot = inner;
-			if (!pie && !circular)
+			if (circular)
+			{
+				// room round the circle for the annotation of the angles
+				int room = (int)Math.Ceiling(g.MeasureString("000", AxisX.m_ChartStyle.Font).Width) + 4;
+				plot = Rectangle.Inflate(inner, -room, -room);
+				if (plot.Width < 1 || plot.Height < 1)
+					plot = inner;
+			}
+			else if (!pie)
 			{
 				int ex = AxisX.MeasureExtent(g);
 				int ey = AxisY.MeasureExtent(g);
@@ -212,7 +234,7 @@ internal class ChartAreaCore : baseChartArea
 				if (plot.Height < 1) plot.Height = 1;
 			}
 			lengthX = m_inverted ? plot.Height : plot.Width;
-			lengthY = m_inverted ? plot.Width : plot.Height;
+			lengthY = circular ? Math.Min(plot.Width, plot.Height) / 2 : (m_inverted ? plot.Width : plot.Height);
 		}
 
 		PlotArea.AutoPosition(g, plot);
