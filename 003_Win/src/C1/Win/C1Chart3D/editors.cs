@@ -559,7 +559,9 @@ namespace C1.Win.C1Chart3D
                         // is not disposed by this editor.
                         m_service.ShowDialog(Chart3DDesigner.CreateChart3DWizard(ia.m_chartGroups.m_c1C3D, 2));
 
-                        C1.Win.C1ChartBase.c1PreorderedReadOnlyCollectionEditor.RefreshPropertyGrid(context);
+                        // 001's c1PreorderedReadOnlyCollectionEditor has no RefreshPropertyGrid; the property
+                        // grid refreshes when the described object is refreshed.
+                        TypeDescriptor.Refresh(context.Instance);
                         ia.m_chartGroups.m_c1C3D.Repaint = repaint;
                     }
 
