@@ -128,9 +128,9 @@ internal class ChartAreaCore : baseChartArea
 		double gMaxX = double.NaN, gMinX = double.NaN, gMaxY = double.NaN, gMinY = double.NaN;
 		g.ChartData.ComputeBounds(ref gMaxX, ref gMinX, ref gMaxY, ref gMinY);
 		Chart2DTypeEnum t = g.ChartType;
-		// Bars and the bodies of HiLo charts stand across their X value: half the smallest step
+		// Bars, Gantt bars and the bodies of HiLo charts stand across their X value: half the smallest step
 		// between two X values is kept free at both ends.
-		if (IsValue(gMinX) && IsValue(gMaxX) && (t == Chart2DTypeEnum.Bar || t == Chart2DTypeEnum.HiLo
+		if (IsValue(gMinX) && IsValue(gMaxX) && (t == Chart2DTypeEnum.Bar || t == Chart2DTypeEnum.Gantt || t == Chart2DTypeEnum.HiLo
 			|| t == Chart2DTypeEnum.HiLoOpenClose || t == Chart2DTypeEnum.Candle))
 		{
 			double half = new XValueIndex(g.ChartData).GetMinimumGap() / 2;

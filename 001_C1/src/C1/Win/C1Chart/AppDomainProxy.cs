@@ -11,6 +11,7 @@ namespace C1.Win.C1Chart
   {
     protected TAppClass Processor;
     private bool IsDisposed = false;
+    private AppDomain Domain;
 
     public AppDomainProxy(string AppName)
     {
@@ -45,12 +46,41 @@ namespace C1.Win.C1Chart
       if (!IsDisposed)
       {
         IsDisposed = true;
+        Processor = default(TAppClass);
+        AppDomain.CurrentDomain.DomainUnload -= new EventHandler(OnOwnerUnload);
+        if (Domain != null)
+        {
+          try { AppDomain.Unload(Domain); }
+          catch (CannotUnloadAppDomainException) { }
+          Domain = null;
+        }
       }
     }
 
+    /// <summary>
+    /// Makes an application domain of the given name, beside this assembly, and the TAppClass
+    /// object in it: from the assembly's file, or by the assembly's name.
+    /// </summary>
     private bool LoadApplication(string AppName, bool FromFile)
     {
-      return true;
+      Type type = typeof(TAppClass);
+      string location = type.Assembly.Location;
+      AppDomainSetup setup = new AppDomainSetup();
+      setup.ApplicationName = AppName;
+      setup.ApplicationBase = System.IO.Path.GetDirectoryName(location);
+      Domain = AppDomain.CreateDomain(AppName, null, setup);
+      object instance = FromFile
+        ? Domain.CreateInstanceFromAndUnwrap(location, type.FullName)
+        : Domain.CreateInstanceAndUnwrap(type.Assembly.FullName, type.FullName);
+      Processor = (TAppClass)instance;
+      // The domain goes with the domain that made it.
+      AppDomain.CurrentDomain.DomainUnload += new EventHandler(OnOwnerUnload);
+      return Processor != null;
+    }
+
+    private void OnOwnerUnload(object sender, EventArgs e)
+    {
+      Dispose(true);
     }
   }
 }

@@ -155,6 +155,8 @@ namespace C1.Win.C1Chart
             // every function.
             if (_byProxy && !C1.Win.C1ChartBase.baseChart.IsPartiallyTrusted())
             {
+                if (proxyCompiler == null)
+                    proxyCompiler = new FunctionCompilerProxy();
                 return proxyCompiler.CompileInProxy(lang, type, code, parName, errorList, prefix, loose);
             }
             else

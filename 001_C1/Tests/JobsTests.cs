@@ -1,0 +1,217 @@
+using System;
+using System.Data;
+using System.Drawing;
+using System.Drawing.Imaging;
+using System.Drawing.Printing;
+using System.Reflection;
+using System.Windows.Forms;
+using C1.Win.C1Chart;
+using Xunit;
+
+namespace C1.Win.C1Chart.Tests
+{
+	/// <summary>
+	/// The jobs the library offers a caller besides the parameter chart: each chart type,
+	/// functions, trend lines and statistics, labels and zones, XML, printing, interaction and
+	/// data binding.
+	/// </summary>
+	public class JobsTests
+	{
+		[Theory]
+		[InlineData(Chart2DTypeEnum.XYPlot)]
+		[InlineData(Chart2DTypeEnum.Bubble)]
+		[InlineData(Chart2DTypeEnum.Step)]
+		[InlineData(Chart2DTypeEnum.Area)]
+		[InlineData(Chart2DTypeEnum.Histogram)]
+		[InlineData(Chart2DTypeEnum.Bar)]
+		[InlineData(Chart2DTypeEnum.HiLo)]
+		[InlineData(Chart2DTypeEnum.HiLoOpenClose)]
+		[InlineData(Chart2DTypeEnum.Candle)]
+		[InlineData(Chart2DTypeEnum.Pie)]
+		[InlineData(Chart2DTypeEnum.Polar)]
+		[InlineData(Chart2DTypeEnum.Radar)]
+		[InlineData(Chart2DTypeEnum.Gantt)]
+		public void EachChartTypeDrawsItsSeriesInThePlotArea(Chart2DTypeEnum type)
+		{
+			C1Chart chart = TestCharts.New();
+			chart.ChartGroups[0].ChartType = type;
+			ChartDataSeries s = TestCharts.AddSeries(chart, 0, new double[] { 1, 2, 3, 4, 5 }, new double[] { 20, 22, 19, 24, 25 });
+			s.Y1.CopyDataIn(new double[] { 8, 12, 10, 12, 15 });
+			s.Y2.CopyDataIn(new double[] { 10, 16, 17, 15, 23 });
+			s.Y3.CopyDataIn(new double[] { 16, 19, 15, 22, 18 });
+			s.LineStyle.Color = Color.Red;
+			s.LineStyle.Thickness = 3;
+			s.SymbolStyle.Color = Color.Red;
+			s.FillStyle.Color1 = Color.Red;
+			Bitmap picture = TestCharts.Picture(chart);
+			Assert.True(TestCharts.Count(picture, TestCharts.Plot(chart), TestCharts.Red) > 150, type + " draws no series");
+		}
+
+		[Fact]
+		public void AChartSavedAsXmlLoadsBackWithItsSeriesAndSettings()
+		{
+			C1Chart chart = TestCharts.New();
+			chart.ChartGroups[0].ChartType = Chart2DTypeEnum.Bar;
+			chart.ChartGroups[0].Stacked = true;
+			chart.ChartGroups[0].Bar.ClusterWidth = 70;
+			ChartDataSeries s = TestCharts.AddSeries(chart, 0, new double[] { 1, 2, 3 }, new double[] { 4, 5, 6 });
+			s.Label = "Sand";
+			s.LineStyle.Color = Color.Green;
+			chart.ChartArea.AxisY.Min = -1;
+			chart.ChartArea.AxisY.GridMajor.Visible = true;
+			chart.Header.Text = "Saved";
+
+			C1Chart loaded = TestCharts.New();
+			loaded.LoadChartFromString(chart.SaveChartToString());
+			Assert.Equal(Chart2DTypeEnum.Bar, loaded.ChartGroups[0].ChartType);
+			Assert.True(loaded.ChartGroups[0].Stacked);
+			Assert.Equal(70, loaded.ChartGroups[0].Bar.ClusterWidth);
+			ChartDataSeries r = loaded.ChartGroups[0].ChartData.SeriesList[0];
+			Assert.Equal("Sand", r.Label);
+			Assert.Equal(Color.Green.ToArgb(), r.LineStyle.Color.ToArgb());
+			Assert.Equal(new double[] { 4, 5, 6 }, (double[])r.Y.CopyDataOut(typeof(double[])));
+			Assert.Equal(-1.0, loaded.ChartArea.AxisY.Min);
+			Assert.False(loaded.ChartArea.AxisY.AutoMin);
+			Assert.True(loaded.ChartArea.AxisY.GridMajor.Visible);
+			Assert.Equal("Saved", loaded.Header.Text);
+
+			// the property bag is the same XML
+			C1Chart bagged = TestCharts.New();
+			bagged.PropBag = chart.PropBag;
+			Assert.Equal(3, bagged.ChartGroups[0].ChartData.SeriesList[0].Length);
+			bagged.PropBag = "";
+			Assert.Equal(3, bagged.ChartGroups[0].ChartData.SeriesList[0].Length);
+		}
+
+		[Fact]
+		public void FunctionsTrendLinesAndStatisticsWorkOnTheData()
+		{
+			C1Chart chart = TestCharts.New();
+			YFunction f = new YFunction();
+			f.CodeText = "x*x";
+			f.MinX = -2;
+			f.MaxX = 2;
+			f.LineStyle.Color = Color.Red;
+			f.LineStyle.Thickness = 2;
+			chart.ChartGroups[0].ChartData.FunctionsList.Add(f);
+			Assert.True(f.CodeValid);
+			Assert.Equal(9.0, f.GetY(3), 9);
+			Assert.True(TestCharts.Count(TestCharts.Picture(chart), TestCharts.Plot(chart), TestCharts.Red) > 200);
+
+			ChartDataSeries s = TestCharts.AddSeries(chart, 0, new double[] { 0, 1, 2, 3, 4 }, new double[] { 1, 3, 5, 7, 9 });
+			TrendLine line = chart.ChartGroups[0].ChartData.TrendsList.AddNewTrendLine();
+			line.SeriesIndex = 0;
+			line.TrendLineType = TrendLineTypeEnum.Polynom;
+			line.NumTerms = 2;
+			Assert.Equal(21.0, line.GetY(10), 6);
+			Assert.Equal(5.0, s.Y.Statistics.Mean, 9);
+			Assert.Equal(5.0, s.Y.Statistics.Median, 9);
+		}
+
+		[Fact]
+		public void AlarmZonesLabelsAndValueLabelsAreDrawn()
+		{
+			C1Chart chart = TestCharts.New();
+			TestCharts.AddSeries(chart, 0, new double[] { 0, 10 }, new double[] { 0, 10 }).LineStyle.Color = Color.Black;
+			AlarmZone zone = chart.ChartArea.PlotArea.AlarmZones.AddNewZone();
+			zone.BackColor = Color.FromArgb(0, 160, 0);
+			zone.NearExtent = 2;
+			zone.FarExtent = 4;
+			zone.LowerExtent = 6;
+			zone.UpperExtent = 8;
+			zone.Visible = true;
+			Axis y = chart.ChartArea.AxisY;
+			y.AnnoMethod = AnnotationMethodEnum.ValueLabels;
+			y.ValueLabels.Add(5.0, "middle");
+			C1.Win.C1Chart.Label label = chart.ChartLabels.LabelsCollection.AddNewLabel();
+			label.Text = "note";
+			label.AttachMethod = AttachMethodEnum.Coordinate;
+			label.AttachMethodData.X = 300;
+			label.AttachMethodData.Y = 100;
+			label.Visible = true;
+
+			Bitmap picture = TestCharts.Picture(chart);
+			int px = 0, py = 0;
+			Assert.True(chart.ChartGroups[0].DataCoordToCoord(3, 7, ref px, ref py));
+			Assert.True(TestCharts.Green(picture.GetPixel(px, py)));
+			Assert.True(zone.IsInsideZone(px, py));
+			Assert.False(zone.IsInsideZone(px, py + 80));
+			Assert.Equal("middle", y.m_axis.GetAnnotation(5.0));
+			// the label's text stands beside the point it is attached to
+			Assert.True(TestCharts.Count(picture, new Rectangle(270, 80, 90, 40), c => c.GetBrightness() < 0.5f) > 10, "label text");
+		}
+
+		[Fact]
+		public void APrintedPageShowsTheChartScaledToFit()
+		{
+			C1Chart chart = TestCharts.New();
+			TestCharts.AddSeries(chart, 0, new double[] { 1, 2, 3 }, new double[] { 1, 3, 2 }).LineStyle.Color = Color.Red;
+			chart.ChartGroups[0].ChartData.SeriesList[0].LineStyle.Thickness = 3;
+			using (Bitmap page = new Bitmap(850, 1100))
+			using (Graphics g = Graphics.FromImage(page))
+			{
+				g.Clear(Color.White);
+				PrintManager manager = new PrintManager(chart, (gr, bounds, scale) => chart.Draw(gr, bounds));
+				Type rendererType = typeof(PrintManager).GetNestedType("PrintPageRenderer", BindingFlags.NonPublic);
+				object renderer = Activator.CreateInstance(rendererType, manager, chart);
+				Rectangle margins = new Rectangle(100, 100, 650, 900);
+				PrintPageEventArgs args = new PrintPageEventArgs(g, margins, new Rectangle(0, 0, 850, 1100), new PageSettings());
+				rendererType.GetMethod("OnPrintPage").Invoke(renderer, new object[] { null, args });
+				Assert.False(args.HasMorePages);
+				Assert.True(TestCharts.Count(page, margins, TestCharts.Red) > 100, "chart on the page");
+				Assert.Equal(0, TestCharts.Count(page, new Rectangle(0, 0, 850, 100), c => c.ToArgb() != Color.White.ToArgb()));
+			}
+		}
+
+		class MouseChart : C1Chart
+		{
+			internal void Mouse(string what, int x, int y)
+			{
+				MouseEventArgs e = new MouseEventArgs(what == "move" ? MouseButtons.None : MouseButtons.Left, 1, x, y, 0);
+				if (what == "down") OnMouseDown(e);
+				else if (what == "move") OnMouseMove(e);
+				else OnMouseUp(e);
+			}
+		}
+
+		[Fact]
+		public void DraggingWithTheTranslateActionMovesTheAxes()
+		{
+			MouseChart chart = new MouseChart();
+			chart.Size = new Size(600, 400);
+			TestCharts.AddSeries(chart, 0, new double[] { 0, 10 }, new double[] { 0, 10 });
+			chart.Interaction.Enabled = true;
+			foreach (C1.Win.C1Chart.Action action in chart.Interaction.Actions)
+				action.Modifier = action.Name == "Translate" ? Keys.None : Keys.Control | Keys.Alt | Keys.Shift;
+			chart.GetImage().Dispose();
+			double minX = chart.ChartArea.AxisX.Min;
+			int x0 = 0, y0 = 0, x1 = 0, y1 = 0;
+			chart.ChartGroups[0].DataCoordToCoord(5, 5, ref x0, ref y0);
+			chart.ChartGroups[0].DataCoordToCoord(7, 5, ref x1, ref y1);
+			chart.Mouse("down", x0, y0);
+			chart.Mouse("move", x1, y1);
+			chart.Mouse("up", x1, y1);
+			Assert.Equal(minX - 2, chart.ChartArea.AxisX.Min, 1);
+		}
+
+		[Fact]
+		public void BoundSeriesTakeTheirValuesFromTheDataSource()
+		{
+			DataTable table = new DataTable();
+			table.Columns.Add("Depth", typeof(double));
+			table.Columns.Add("Value", typeof(double));
+			table.Rows.Add(1.0, 10.0);
+			table.Rows.Add(2.0, 20.0);
+			table.Rows.Add(3.0, 15.0);
+			C1Chart chart = TestCharts.New();
+			chart.BindingContext = new BindingContext();
+			chart.DataSource = table;
+			ChartDataSeries s = chart.ChartGroups[0].ChartData.SeriesList.AddNewSeries();
+			s.X.DataField = "Depth";
+			s.Y.DataField = "Value";
+			Assert.Equal(new double[] { 10, 20, 15 }, (double[])s.Y.CopyDataOut(typeof(double[])));
+			table.Rows[1]["Value"] = 25.0;
+			Assert.Equal(25.0, Convert.ToDouble(s.Y[1]));
+		}
+	}
+}
