@@ -494,10 +494,10 @@ Public Class ClassParametroGeotecnico
                 ValoreCaratteristico = Percentile
             Case EnumTipoRisultato.EMedia
                 ValoreCaratteristico = PercentileMedia
-            ' The mean value result here is Media, which in this mode is the mean of the
-            ' logarithms.
+            ' Media is the mean of the logarithms: like the percentiles, the mean value is taken
+            ' back to the scale of the measurements.
             Case EnumTipoRisultato.EValoreMedio
-                ValoreCaratteristico = Media
+                ValoreCaratteristico = Math.Exp(Media)
         End Select
     End Sub
     Sub GeneraVettoriStandardizzata(ByRef X() As Double, ByRef Y() As Double, ByRef XMedia() As Double, ByRef YMedia() As Double, ByRef XPercentile() As Double, ByRef YPercentile() As Double, ByRef XMis() As Double, ByRef YMis() As Double)

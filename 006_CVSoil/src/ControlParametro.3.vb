@@ -207,7 +207,7 @@ Partial Public Class ControlParametro
         ' disabled whatever that test set.
         If nummisure < 2 Then
             InputRadioButton3Sigma.Enabled = False
-        Else
+        ElseIf nummisure < 30 Then
             InputRadioButton3Sigma.Enabled = True
         End If
     End Sub
@@ -243,7 +243,14 @@ Partial Public Class ControlParametro
         If VerificaVersioneRuntime(MDIParent1.NotifyIcon1, True, False) = False Then
             Exit Sub
         End If
+        Calcola()
+    End Sub
 
+    ''' <summary>
+    ''' The calculation behind the licence check of the Calculate command: results, chart, stored
+    ''' image, results grid and the value in the layer grid.
+    ''' </summary>
+    Friend Sub Calcola()
         Dim I As Image
         Dim CF As C1.Win.FlexGrid.C1FlexGrid
 

@@ -20,4 +20,28 @@ Public Class DialogApplicaLegge
     Private Sub DialogApplicaLegge_Load(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
         ClassTranslate.Translate().translateForm(Me)
     End Sub
+
+    ''' <summary>
+    ''' Gives a parameter the choices of the dialog (method, result, percentile, tangent, manual COV),
+    ''' as the parameter panel sets them before Calculate.
+    ''' </summary>
+    Friend Sub Applica(ByVal Parametro As ClassParametroGeotecnico)
+        With Parametro
+            If InputRadioButtonNormale.Checked Then .TipoElaborazione = ClassParametroGeotecnico.EnumTipoElaborazione.ElabStandard
+            If InputRadioButtonLogaritmo.Checked Then .TipoElaborazione = ClassParametroGeotecnico.EnumTipoElaborazione.ElabLog
+            If InputRadioButtonStudent.Checked Then .TipoElaborazione = ClassParametroGeotecnico.EnumTipoElaborazione.ElabStudent
+            If InputRadioButton3Sigma.Checked Then .TipoElaborazione = ClassParametroGeotecnico.EnumTipoElaborazione.Elab3Sigma
+
+            If InputRadioButtonValorePopolazione.Checked Then .TipoRisultato = ClassParametroGeotecnico.EnumTipoRisultato.EPopolazione
+            If InputRadioButton1.Checked Then .TipoRisultato = ClassParametroGeotecnico.EnumTipoRisultato.EMedia
+            If InputRadioButtonValoreMedio.Checked Then .TipoRisultato = ClassParametroGeotecnico.EnumTipoRisultato.EValoreMedio
+
+            If InputRadioButtonPercentile05.Checked Then .TipoPercentile = ClassParametroGeotecnico.EnumPercentile.Percentile05
+            If InputRadioButtonPercentile95.Checked Then .TipoPercentile = ClassParametroGeotecnico.EnumPercentile.Percentile95
+
+            .DistrTangente = InputCheckBoxtangente.Checked
+            .CovManuale = InputCheckBoxCovManuale.Checked
+            If .CovManuale Then .COV = Valr(InputTextBoxCOV.Text)
+        End With
+    End Sub
 End Class

@@ -268,20 +268,21 @@ Module Module_PreClickOnce
             Nomefile = soluzione.FileName()
             TipoFile = Imaging.ImageFormat.Bmp
             TipoIndex = soluzione.FilterIndex()
+            ' FilterIndex counts the filter's entries from 1, in their order.
             Select Case TipoIndex
-                Case 0
+                Case 2
                     TipoFile = Imaging.ImageFormat.Jpeg
 
                 Case 1
                     TipoFile = Imaging.ImageFormat.Bmp
 
-                Case 2
+                Case 3
                     TipoFile = Imaging.ImageFormat.Png
 
-                Case 3
+                Case 4
                     TipoFile = Imaging.ImageFormat.Gif
 
-                Case 4
+                Case 5
                     TipoFile = Imaging.ImageFormat.Emf
             End Select
             Stampato.Save(Nomefile, TipoFile)

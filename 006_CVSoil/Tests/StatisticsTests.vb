@@ -1,0 +1,173 @@
+Imports System.Linq
+Imports CVSoil
+Imports P = CVSoil.ClassParametroGeotecnico
+
+''' <summary>
+''' Statistics of a parameter: each method against its formula worked by hand, the answers for too
+''' few measurements, and the jobs of the parameter panel behind the licence check.
+''' </summary>
+Public Class StatisticsTests
+
+    Public Sub New()
+        If Progetto Is Nothing Then Progetto = New ClassProgetto()
+    End Sub
+
+    Private Shared Function Parametro(Metodo As P.EnumTipoElaborazione, ParamArray Misure() As Single) As P
+        Dim R As New P(ClassEnumType.EnumNomeParametro.CoesioneDrenata)
+        ReDim R.Misure(Misure.Length)
+        For i As Integer = 1 To Misure.Length
+            R.Misure(i) = Misure(i - 1)
+        Next
+        R.TipoElaborazione = Metodo
+        Return R
+    End Function
+
+    ''' <summary>
+    ''' Normal, 28 30 32: mean 30, σ = √((4+0+4)/2) = 2, σ of the mean 2/√3 = 1.1547;
+    ''' 5%: 30 − 1.645·2 = 26.71 (population), 30 − 1.645·1.1547 = 28.100518 (mean); COV 2/30.
+    ''' </summary>
+    <Fact>
+    Public Sub NormalGivesTheHandWorkedPercentiles()
+        Dim R = Parametro(P.EnumTipoElaborazione.ElabStandard, 28, 30, 32)
+        R.Calcola()
+        Assert.Equal(30, R.Media, 6)
+        Assert.Equal(2, R.Devstandard, 6)
+        Assert.Equal(1.154701, R.DevStandardMedia, 5)
+        Assert.Equal(26.71, R.Percentile, 6)
+        Assert.Equal(28.100518, R.PercentileMedia, 5)
+        Assert.Equal(2 / 30, R.COV, 6)
+        Assert.Equal(26.71, R.ValoreCaratteristico, 6)
+        Assert.Equal(28, R.Min, 6)
+        Assert.Equal(32, R.Max, 6)
+
+        R.TipoRisultato = P.EnumTipoRisultato.EMedia
+        R.Calcola()
+        Assert.Equal(28.100518, R.ValoreCaratteristico, 5)
+        R.TipoRisultato = P.EnumTipoRisultato.EValoreMedio
+        R.Calcola()
+        Assert.Equal(30, R.ValoreCaratteristico, 6)
+
+        R.TipoRisultato = P.EnumTipoRisultato.EPopolazione
+        R.TipoPercentile = P.EnumPercentile.Percentile95
+        R.Calcola()
+        Assert.Equal(33.29, R.ValoreCaratteristico, 6)
+    End Sub
+
+    ''' <summary>
+    ''' 3-sigma, 28 30 32: σ = range / coefficient for n = 3 (1.7) = 4 / 1.7 = 2.352941;
+    ''' 5%: 30 − 1.645·2.352941 = 26.129412, of the mean 30 − 1.645·2.352941/√3 = 27.765315 (the
+    ''' table holds Singles). For n = 15 the coefficient is 3.3 + 0.05·3 = 3.45.
+    ''' </summary>
+    <Fact>
+    Public Sub ThreeSigmaTakesSigmaFromTheRange()
+        Dim R = Parametro(P.EnumTipoElaborazione.Elab3Sigma, 28, 30, 32)
+        R.Calcola()
+        Assert.Equal(30, R.Media, 6)
+        Assert.Equal(2.352941, R.Devstandard, 5)
+        Assert.Equal(26.129412, R.ValoreCaratteristico, 5)
+        Assert.Equal(27.765315, R.PercentileMedia, 4)
+
+        Dim k As New Class3Sigma
+        Assert.Equal(6 / 3.45, k.CalcolaSigma(10, 4, 15), 5)
+        Assert.Equal(6 / 1.1, k.CalcolaSigma(10, 4, 2), 5)
+        Assert.Equal(6 / 4.1, k.CalcolaSigma(10, 4, 30), 5)
+        ' Out of the table the coefficient is 0: the code answers an infinite σ.
+        Assert.True(Double.IsInfinity(k.CalcolaSigma(10, 4, 31)))
+    End Sub
+
+    ''' <summary>
+    ''' Student, 28 30 32: 2 degrees of freedom, t = −2.92; σ = 2·√(3/2) = 2.449490;
+    ''' 5%: 30 − 2.92·2.449490 = 22.847489, of the mean 30 − 2.92·2.449490/√3 = 25.870496.
+    ''' </summary>
+    <Fact>
+    Public Sub StudentUsesTheTableOfT()
+        Dim R = Parametro(P.EnumTipoElaborazione.ElabStudent, 28, 30, 32)
+        R.Calcola()
+        Assert.Equal(-2.92, R.TStudent, 6)
+        Assert.Equal(2.44949, R.Devstandard, 5)
+        Assert.Equal(22.847489, R.Percentile, 5)
+        Assert.Equal(25.870496, R.PercentileMedia, 5)
+
+        R.TipoPercentile = P.EnumPercentile.Percentile95
+        R.Calcola()
+        Assert.Equal(2.92, R.TStudent, 6)
+        Assert.Equal(37.152511, R.Percentile, 5)
+
+        Dim t As New ClassStudent
+        Assert.Equal(-6.314, t.Get_t(0), 6)
+        Assert.Equal(-1.697, t.Get_t(30), 6)
+        Assert.Equal(-1.684, t.Get_t(40), 6)
+        Assert.Equal(-1.645, t.Get_t(500), 6)
+        Assert.Equal(0.0, t.Get_t(35), 6)
+        Assert.Equal(Math.Sqrt(Math.PI), t.Gamma(0.5), 9)
+        Assert.Equal(24, t.Gamma(5), 9)
+    End Sub
+
+    ''' <summary>
+    ''' Log-normal, 10 20 40: mean of the logarithms ln 20, σ = ln 2; 5%: 20·2^−1.645 = 6.394928;
+    ''' the mean value goes back to the measurements' scale as the percentiles do: 20.
+    ''' </summary>
+    <Fact>
+    Public Sub LogNormalWorksOnTheLogarithms()
+        Dim R = Parametro(P.EnumTipoElaborazione.ElabLog, 10, 20, 40)
+        R.Calcola()
+        Assert.Equal(Math.Log(20), R.Media, 6)
+        Assert.Equal(Math.Log(2), R.Devstandard, 6)
+        Assert.Equal(6.394928, R.ValoreCaratteristico, 5)
+        R.TipoRisultato = P.EnumTipoRisultato.EValoreMedio
+        R.Calcola()
+        Assert.Equal(20, R.ValoreCaratteristico, 5)
+    End Sub
+
+    ''' <summary>
+    ''' Tangent: angles are replaced by their tangents (the results are tangents; the results grid
+    ''' shows the percentiles back in degrees). Manual COV: σ = COV·mean, also for one measurement.
+    ''' </summary>
+    <Fact>
+    Public Sub TangentAndManualCov()
+        Dim R = Parametro(P.EnumTipoElaborazione.ElabStandard, 28, 30, 32)
+        R.DistrTangente = True
+        R.Calcola()
+        Dim T() As Double = {Math.Tan(28 * Math.PI / 180), Math.Tan(30 * Math.PI / 180), Math.Tan(32 * Math.PI / 180)}
+        Dim M As Double = T.Average()
+        Dim S As Double = Math.Sqrt(T.Sum(Function(x) (x - M) ^ 2) / 2)
+        Assert.Equal(M, R.Media, 9)
+        Assert.Equal(M - 1.645 * S, R.Percentile, 9)
+        Dim G As New C1.Win.FlexGrid.C1FlexGrid
+        G.Rows.Count = 9
+        G.Cols.Count = 2
+        R.ReportToGrid(G)
+        Assert.Equal(Math.Atan(M - 1.645 * S) * 180 / Math.PI, CDbl(G(6, 1)), 9)
+        Assert.Equal(32.0, CDbl(G(0, 1)), 6)
+
+        Dim C = Parametro(P.EnumTipoElaborazione.ElabStandard, 30)
+        C.CovManuale = True
+        C.COV = 0.1
+        C.Calcola()
+        Assert.Equal(3, C.Devstandard, 6)
+        Assert.Equal(25.065, C.ValoreCaratteristico, 6)
+        Assert.Equal(0.1, C.COV, 9)
+    End Sub
+
+    ''' <summary>
+    ''' Too few measurements, as the code answers them: none gives zeros; one (without a manual COV)
+    ''' is every statistic, whatever the method.
+    ''' </summary>
+    <Fact>
+    Public Sub TooFewMeasurements()
+        Dim R = Parametro(P.EnumTipoElaborazione.Elab3Sigma)
+        R.Media = 5
+        R.Calcola()
+        Assert.Equal(0, R.Media)
+        Assert.Equal(0, R.ValoreCaratteristico)
+
+        For Each Metodo As P.EnumTipoElaborazione In [Enum].GetValues(GetType(P.EnumTipoElaborazione))
+            Dim U = Parametro(Metodo, 17)
+            U.Calcola()
+            Assert.Equal(17, U.ValoreCaratteristico)
+            Assert.Equal(17, U.Percentile)
+            Assert.Equal(0, U.Devstandard)
+        Next
+    End Sub
+
+End Class
