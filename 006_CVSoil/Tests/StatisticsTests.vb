@@ -12,6 +12,29 @@ Public Class StatisticsTests
         If Progetto Is Nothing Then Progetto = New ClassProgetto()
     End Sub
 
+    ''' <summary>
+    ''' A borehole as the program adds one (layer 0 the template with the 17 parameters), with one
+    ''' layer for each list of cohesion measurements.
+    ''' </summary>
+    Private Shared Function Sondaggio(Zona As ClassZona, Nome As String, ParamArray Strati()() As Single) As ClassSondaggio
+        Dim S As New ClassSondaggio(Nome)
+        S.Stratigrafia(0) = New ClassStrato()
+        S.Stratigrafia(0).AggiungiTuttiParametri()
+        For Each Misure In Strati
+            S.AddStrato(S.Stratigrafia(0))
+            Dim L = S.Stratigrafia(UBound(S.Stratigrafia))
+            L.ID = Progetto.NextID()
+            For Each Par In L.Parametri
+                Par.ID = Progetto.NextID()
+            Next
+            Dim C = L.getParametro(ClassEnumType.EnumNomeParametro.CoesioneDrenata)
+            ReDim C.Misure(Misure.Length)
+            Array.Copy(Misure, 0, C.Misure, 1, Misure.Length)
+        Next
+        Zona.Sondaggi.Add(S)
+        Return S
+    End Function
+
     Private Shared Function Parametro(Metodo As P.EnumTipoElaborazione, ParamArray Misure() As Single) As P
         Dim R As New P(ClassEnumType.EnumNomeParametro.CoesioneDrenata)
         ReDim R.Misure(Misure.Length)
@@ -168,6 +191,34 @@ Public Class StatisticsTests
             Assert.Equal(17, U.Percentile)
             Assert.Equal(0, U.Devstandard)
         Next
+    End Sub
+
+    ''' <summary>
+    ''' Summary borehole: the dialog lists, per ordinary borehole of the zone, its layers (those
+    ''' already summed up ticked); OK gives their measurements one after the other from index 1, and
+    ''' the IDs of the ticked layers.
+    ''' </summary>
+    <Fact>
+    Public Sub SelezionaDatiGathersTheTickedLayers()
+        Dim Z As New ClassZona("Z")
+        Dim S1 = Sondaggio(Z, "S1", {10.0F, 11.0F}, {20.0F, 21.0F, 22.0F})
+        Dim S2 = Sondaggio(Z, "S2", {30.0F})
+        Dim R = Sondaggio(Z, "R")
+        R.IsRiepilogo = True
+        Dim Scelti As New List(Of Integer) From {CInt(S1.Stratigrafia(2).ID)}
+        Using D As New DialogSelezionaDati(Z, ClassEnumType.EnumNomeParametro.CoesioneDrenata, Scelti, "")
+            D.Show()
+            Dim Pannelli = D.FlowLayoutPanel1.Controls.OfType(Of C1.Win.InputPanel.C1InputPanel)().ToList()
+            Assert.Equal(2, Pannelli.Count)
+            Dim Strati1 = Pannelli(0).Items.OfType(Of C1.Win.InputPanel.InputCheckBox)().ToList()
+            Assert.Equal({False, True}, Strati1.Select(Function(c) c.Checked).ToArray())
+            Assert.StartsWith("1", Strati1(0).Text)
+            Pannelli(1).Items.OfType(Of C1.Win.InputPanel.InputCheckBox)().Single().Checked = True
+            D.C1Button1.PerformClick()
+            Assert.Equal(DialogResult.OK, D.DialogResult)
+            Assert.Equal(New Single() {0, 20, 21, 22, 30}, D.Valori)
+            Assert.Equal(New Integer() {CInt(S1.Stratigrafia(2).ID), CInt(S2.Stratigrafia(1).ID)}, D.IDStratiInRiepilogo.ToArray())
+        End Using
     End Sub
 
 End Class
