@@ -211,7 +211,7 @@ Partial Public Class MDIParent1
     Private Sub RibbonButtonStampa_Click(sender As Object, e As EventArgs) Handles RibbonButton7.Click
         SalvaUltimeModifiche(False)
         Dim formStampa = New DialogSelezionaStampa()
-        formStampa.ShowDialog()
+        If formStampa.ShowDialog() = DialogResult.OK Then StampaRelazione()
     End Sub
 
     Private Sub RibbonButtonEsci_Click(sender As Object, e As EventArgs) Handles RibbonApplicationMenu1.DoubleClick
@@ -329,7 +329,7 @@ Partial Public Class MDIParent1
         Process.Start(New ProcessStartInfo("https://www.software-vendor.example/login") With {.UseShellExecute = True})
     End Sub
 
-    Private Sub RibbonButtonOnline_Click(sender As Object, e As EventArgs) Handles RibbonButtonGeoStruOnline.Click
+    Private Sub RibbonButtonOnline_Click(sender As Object, e As EventArgs) Handles RibbonButtonGeoStruOnline.Click, RibbonButtonDormeToOnline.Click
         ShowGeoApp()
     End Sub
 
