@@ -1,3 +1,4 @@
+Imports System.Drawing
 Imports System.Linq
 Imports CVSoil
 Imports P = CVSoil.ClassParametroGeotecnico
@@ -220,5 +221,106 @@ Public Class StatisticsTests
             Assert.Equal(New Integer() {CInt(S1.Stratigrafia(2).ID), CInt(S2.Stratigrafia(1).ID)}, D.IDStratiInRiepilogo.ToArray())
         End Using
     End Sub
+
+    ''' <summary>
+    ''' A zone of the project with the given boreholes; the cohesion column is the layer grid's
+    ''' column 2.
+    ''' </summary>
+    Private Shared Function Zona() As ClassZona
+        Dim Z As New ClassZona("Z")
+        Progetto.AddZona(Z)
+        Return Z
+    End Function
+
+    Private Shared Sub SelezionaCoesione(S As ClassSondaggio)
+        For Each L In S.Stratigrafia
+            L.getParametro(ClassEnumType.EnumNomeParametro.CoesioneDrenata).Selected = True
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' The stratigraphy editor of the borehole in a window, with the parameter panel opened by the
+    ''' button of its layer's cohesion cell.
+    ''' </summary>
+    Private Shared Function ApriParametro(S As ClassSondaggio, Strato As Integer, ByRef Editor As ControlSondaggio) As ControlParametro
+        SelezionaCoesione(S)
+        Editor = New ControlSondaggio(S) With {.Dock = DockStyle.Fill}
+        Dim F As New Form With {.Size = New Size(1100, 750)}
+        F.Controls.Add(Editor)
+        F.Show()
+        Editor.C1FlexGridStratigrafia.Select(Strato, 2)
+        Editor.C1FlexGridStratigrafia.PerformCellButtonClick(Strato, 2)
+        Application.DoEvents()
+        Return CType(Editor.SplitContainer1.Panel2.Controls(0), ControlParametro)
+    End Function
+
+    Private Shared Function Membro(o As Object, Nome As String) As Object
+        Return o.GetType().GetProperty(Nome, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public).GetValue(o)
+    End Function
+
+    ''' <summary>
+    ''' Pixels of the picture near the colour (the chart's curves are drawn in plain colours).
+    ''' </summary>
+    Private Shared Function Pixel(Img As Image, Colore As Color) As Integer
+        Dim N As Integer = 0
+        Using B As New Bitmap(Img)
+            For x As Integer = 0 To B.Width - 1
+                For y As Integer = 0 To B.Height - 1
+                    Dim c = B.GetPixel(x, y)
+                    If Math.Abs(CInt(c.R) - Colore.R) + Math.Abs(CInt(c.G) - Colore.G) + Math.Abs(CInt(c.B) - Colore.B) < 60 Then N += 1
+                Next
+            Next
+        End Using
+        Return N
+    End Function
+
+    ''' <summary>
+    ''' Summary borehole: its panel's import button opens the data selection; the chosen layers'
+    ''' measurements become the parameter's, shown in the measurement grid.
+    ''' </summary>
+    <Fact>
+    Public Sub SummaryBoreholeImportsTheChosenMeasurements()
+        Dim f = StartMainForm()
+        Try
+            Dim Z = Zona()
+            Dim S1 = Sondaggio(Z, "S1", {10.0F, 11.0F})
+            Dim S2 = Sondaggio(Z, "S2", {30.0F, 31.0F, 32.0F})
+            Dim R = Sondaggio(Z, "R", New Single() {})
+            R.IsRiepilogo = True
+            Dim cp = ApriParametro(R, 1, Nothing)
+            Assert.True(cp.C1ButtonImportaMisure.Visible)
+            Using T As New Timer With {.Interval = 50}
+                AddHandler T.Tick, Sub()
+                                       For Each D In Application.OpenForms.OfType(Of DialogSelezionaDati)().ToList()
+                                           For Each Ip In D.FlowLayoutPanel1.Controls.OfType(Of C1.Win.InputPanel.C1InputPanel)()
+                                               For Each Cb In Ip.Items.OfType(Of C1.Win.InputPanel.InputCheckBox)()
+                                                   Cb.Checked = True
+                                               Next
+                                           Next
+                                           D.C1Button1.PerformClick()
+                                       Next
+                                   End Sub
+                T.Start()
+                cp.C1ButtonImportaMisure.PerformClick()
+            End Using
+            Assert.Equal(New Single() {0, 10, 11, 30, 31, 32}, cp._ParametroSel.Misure)
+            Assert.Equal(6, cp.C1FlexGridMisure.Rows.Count)
+            Assert.Equal((31.0).ToString("0.00"), CStr(cp.C1FlexGridMisure(4, 1)))
+            Assert.Equal(2, cp._ParametroSel.IDStratiRiepilogo.Count)
+        Finally
+            CloseMainForm(f)
+        End Try
+    End Sub
+
+    Private Shared Function Campo(o As Object, Nome As String) As Object
+        Dim t As Type = o.GetType()
+        While t IsNot Nothing
+            Dim fi = t.GetField(Nome, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public)
+            If fi IsNot Nothing Then Return fi.GetValue(o)
+            t = t.BaseType
+        End While
+        Return Nothing
+    End Function
+
 
 End Class
