@@ -254,6 +254,15 @@ Public Class StatisticsTests
         Return CType(Editor.SplitContainer1.Panel2.Controls(0), ControlParametro)
     End Function
 
+    ''' <summary>
+    ''' Closes the windows that the test opened besides the main window.
+    ''' </summary>
+    Private Shared Sub ChiudiEditor()
+        For Each Fm In Application.OpenForms.Cast(Of Form)().Where(Function(x) TypeOf x IsNot MDIParent1).ToList()
+            Fm.Close()
+        Next
+    End Sub
+
     Private Shared Function Membro(o As Object, Nome As String) As Object
         Return o.GetType().GetProperty(Nome, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public).GetValue(o)
     End Function
@@ -276,7 +285,8 @@ Public Class StatisticsTests
 
     ''' <summary>
     ''' Summary borehole: its panel's import button opens the data selection; the chosen layers'
-    ''' measurements become the parameter's, shown in the measurement grid.
+    ''' measurements become the parameter's, shown in the measurement grid with the decimals of the
+    ''' options (2) and two more, as an edited cell shows them.
     ''' </summary>
     <Fact>
     Public Sub SummaryBoreholeImportsTheChosenMeasurements()
@@ -305,9 +315,10 @@ Public Class StatisticsTests
             End Using
             Assert.Equal(New Single() {0, 10, 11, 30, 31, 32}, cp._ParametroSel.Misure)
             Assert.Equal(6, cp.C1FlexGridMisure.Rows.Count)
-            Assert.Equal((31.0).ToString("0.00"), CStr(cp.C1FlexGridMisure(4, 1)))
+            Assert.Equal((31.0).ToString("0.0000"), CStr(cp.C1FlexGridMisure(4, 1)))
             Assert.Equal(2, cp._ParametroSel.IDStratiRiepilogo.Count)
         Finally
+            ChiudiEditor()
             CloseMainForm(f)
         End Try
     End Sub
@@ -322,5 +333,177 @@ Public Class StatisticsTests
         Return Nothing
     End Function
 
+
+    ''' <summary>
+    ''' Calculate: refused unlicensed (nothing changes); behind the check the value is the normal
+    ''' 5% of 28 30 32 (26.71), it is in the results grid (its row selected) and in the layer's cell,
+    ''' the chart shows the curves and the parameter keeps its picture. The combo's second entry
+    ''' draws the population distribution at the next Calculate.
+    ''' </summary>
+    <Fact>
+    Public Sub CalculateDrawsTheChartAndWritesTheLayerGrid()
+        Dim f = StartMainForm()
+        Try
+            Dim S = Sondaggio(Zona(), "S", {28.0F, 30.0F, 32.0F})
+            Dim Ed As ControlSondaggio = Nothing
+            Dim cp = ApriParametro(S, 1, Ed)
+            cp.C1CommandCalcola.PerformClick()
+            Assert.Equal("DEMO", f.NotifyIcon1.BalloonTipTitle)
+            Assert.Equal(0, cp._ParametroSel.ValoreCaratteristico)
+            Assert.Null(cp._ParametroSel.Imm)
+
+            cp.Calcola()
+            Assert.Equal(26.71, cp._ParametroSel.ValoreCaratteristico, 6)
+            Assert.Equal(26.71, CDbl(Ed.C1FlexGridStratigrafia(1, 2)), 6)
+            ' The layer grid shows it with the decimals of the options (2) and two more.
+            Assert.Equal("0.0000", Ed.C1FlexGridStratigrafia.Cols(2).Format)
+            Assert.Equal(26.71, CDbl(cp.C1FlexGridRisultati(6, 1)), 6)
+            Assert.Equal(6, cp.C1FlexGridRisultati.Row)
+            Assert.Equal(4, cp.C1Chart1.ChartGroups(0).ChartData.SeriesList.Count + cp.C1Chart1.ChartGroups(1).ChartData.SeriesList.Count)
+            Dim Img = cp._ParametroSel.Imm
+            Assert.Equal(cp.C1Chart1.Size, Img.Size)
+            Assert.True(Pixel(Img, Color.Blue) > 100)
+            Assert.True(Pixel(Img, Color.Red) > 100)
+
+            cp.ComboBox1.SelectedIndex = 1
+            cp.Calcola()
+            Assert.Equal(3, cp.C1Chart1.ChartGroups(0).ChartData.SeriesList.Count + cp.C1Chart1.ChartGroups(1).ChartData.SeriesList.Count)
+            Assert.True(Pixel(cp._ParametroSel.Imm, Color.Blue) > 100)
+            Assert.Equal(0, Pixel(cp._ParametroSel.Imm, Color.Red) \ 1000)
+        Finally
+            ChiudiEditor()
+            CloseMainForm(f)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The measurement count: Student and 3-sigma are offered below 30 measurements, 3-sigma from
+    ''' two on.
+    ''' </summary>
+    <Fact>
+    Public Sub MeasurementCountEnablesTheMethods()
+        Dim f = StartMainForm()
+        Try
+            Dim S = Sondaggio(Zona(), "S", {28.0F, 30.0F, 32.0F})
+            Dim cp = ApriParametro(S, 1, Nothing)
+            Dim Student = CType(Membro(cp, "InputRadioButtonStudent"), C1.Win.InputPanel.InputRadioButton)
+            Dim Sigma = CType(Membro(cp, "InputRadioButton3Sigma"), C1.Win.InputPanel.InputRadioButton)
+            For Each Caso In {({1, 1, 0}), ({10, 1, 1}), ({35, 0, 0})}
+                cp.TextBoxNumeroMisure.Text = CStr(Caso(0))
+                cp.AggiornaDimensione()
+                Assert.Equal(Caso(0), UBound(cp._ParametroSel.Misure))
+                Assert.Equal(Caso(1) = 1, Student.Enabled)
+                Assert.Equal(Caso(2) = 1, Sigma.Enabled)
+            Next
+        Finally
+            ChiudiEditor()
+            CloseMainForm(f)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Applica distribuzione: refused unlicensed before its dialog; behind the check every
+    ''' parameter of every layer takes the dialog's law and is calculated (Student, mean: 28 30 32
+    ''' gives 25.870496), and one with measurements gets its chart picture.
+    ''' </summary>
+    <Fact>
+    Public Sub ApplyDistributionSetsAndCalculatesEveryParameter()
+        Dim f = StartMainForm()
+        Try
+            Dim S = Sondaggio(Zona(), "S", {28.0F, 30.0F, 32.0F}, {10.0F, 20.0F, 40.0F})
+            Progetto.ToTreeView(f.TreeView1)
+            f.TreeView1.SelectedNode = f.TreeView1.Nodes(1).Nodes(0).Nodes(1)
+            Dim Aperti As Integer = 0
+            Using T As New Timer With {.Interval = 50}
+                AddHandler T.Tick, Sub()
+                                       For Each D In Application.OpenForms.OfType(Of DialogApplicaLegge)().ToList()
+                                           Aperti += 1
+                                           D.DialogResult = DialogResult.Cancel
+                                       Next
+                                   End Sub
+                T.Start()
+                CType(Membro(f, "RibbonButtonApplicaDistribuzione"), C1.Win.Ribbon.RibbonButton).PerformClick()
+            End Using
+            Assert.Equal(0, Aperti)
+            Assert.Equal("DEMO", f.NotifyIcon1.BalloonTipTitle)
+
+            Using D As New DialogApplicaLegge
+                D.InputRadioButtonStudent.Checked = True
+                D.InputRadioButton1.Checked = True
+                MDIParent1.ApplicaDistribuzione(S.Id, D)
+            End Using
+            For i As Integer = 1 To 2
+                For Each Par In S.Stratigrafia(i).Parametri
+                    Assert.Equal(P.EnumTipoElaborazione.ElabStudent, Par.TipoElaborazione)
+                    Assert.Equal(P.EnumTipoRisultato.EMedia, Par.TipoRisultato)
+                Next
+            Next
+            Dim C = S.Stratigrafia(1).getParametro(ClassEnumType.EnumNomeParametro.CoesioneDrenata)
+            Assert.Equal(25.870496, C.ValoreCaratteristico, 5)
+            Assert.NotNull(C.Imm)
+            Assert.Null(S.Stratigrafia(1).Parametri(0).Imm)
+            Assert.True(Progetto.FileModificato)
+        Finally
+            ChiudiEditor()
+            CloseMainForm(f)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The chart's menu: copy puts its picture on the clipboard, print preview opens the preview of
+    ''' the picture.
+    ''' </summary>
+    <Fact>
+    Public Sub ChartPictureCopyAndPreview()
+        Dim f = StartMainForm()
+        Try
+            Dim S = Sondaggio(Zona(), "S", {28.0F, 30.0F, 32.0F})
+            Dim cp = ApriParametro(S, 1, Nothing)
+            cp.Calcola()
+
+            Clipboard.Clear()
+            cp.MnuCopiaImmagine.PerformClick()
+            Assert.True(Clipboard.ContainsImage())
+
+            Using Risposte As New DialogAnswers("OK", "OK")
+                cp.MnuPrintPreview.PerformClick()
+                Dim Anteprima = Application.OpenForms.OfType(Of FormPreview)().Single()
+                Application.DoEvents()
+                Assert.NotNull(Anteprima.C1PreviewPane1.Document)
+                Assert.NotNull(Campo(Anteprima, "Imm"))
+                Anteprima.Close()
+            End Using
+        Finally
+            ChiudiEditor()
+            CloseMainForm(f)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Saving a picture: the format is that of the chosen filter entry, counted from 1 (the second,
+    ''' JPEG).
+    ''' </summary>
+    <Fact>
+    Public Sub SavedPictureTakesTheChosenFormat()
+        Dim File = TempFile(".jpeg")
+        Try
+            Using T As New Timer With {.Interval = 50}
+                AddHandler T.Tick, Sub()
+                                       For Each Fm As Form In Application.OpenForms.Cast(Of Form)().ToList()
+                                           If Fm.GetType().Name <> "DialogForm" OrElse Not Fm.Visible Then Continue For
+                                           Dim Dlg = CType(Campo(Fm, "owner"), FileDialog)
+                                           CType(Campo(Dlg, "fileTypeComboBox"), ComboBox).SelectedIndex = 1
+                                           CType(Campo(Dlg, "fileNameComboBox"), ComboBox).Text = File
+                                           CType(Campo(Dlg, "openSaveButton"), Button).PerformClick()
+                                       Next
+                                   End Sub
+                T.Start()
+                Module_PreClickOnce.SaveBitmap(New Bitmap(20, 10))
+            End Using
+            Assert.Equal(New Byte() {&HFF, &HD8}, IO.File.ReadAllBytes(File).Take(2).ToArray())
+        Finally
+            If IO.File.Exists(File) Then IO.File.Delete(File)
+        End Try
+    End Sub
 
 End Class

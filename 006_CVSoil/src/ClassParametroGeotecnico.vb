@@ -180,7 +180,7 @@ Public Class ClassParametroGeotecnico
     End Function
 
     Sub ToGrid(ByVal Gr As C1.Win.FlexGrid.C1FlexGrid)
-        Dim NumCifre As String = "0."
+        Dim NumCifre As String = "0.00"
 
         If ClassOpzioniProgetto.Istanza.CifreDecimali > 0 Then
             For i As Int32 = ClassOpzioniProgetto.Istanza.CifreDecimali To 1 Step -1

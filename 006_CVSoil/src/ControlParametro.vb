@@ -33,7 +33,7 @@ Partial Public Class ControlParametro
     'Richiesto da Progettazione Windows Form
     Private components As System.ComponentModel.IContainer
 
-    Friend WithEvents LabelImporta As Label
+    Friend WithEvents LabelImporta As System.Windows.Forms.Label
     Friend WithEvents C1ButtonImportaMisure As C1.Win.Input.C1Button
     Friend WithEvents Panel4 As Panel
     Friend WithEvents C1ThemeController1 As C1.Win.Themes.C1ThemeController

@@ -350,8 +350,8 @@ Public Class ControlSondaggio
     End Sub
 
     Public Sub ToGrid()
-        Dim strFormato As String = "#######"
-        ' Example: CifreDecimali = 2 gives "#######00", and 0 or less gives "0".
+        Dim strFormato As String = "0.00"
+        ' Example: CifreDecimali = 2 gives "0.0000", and 0 or less gives "0".
         If ClassOpzioniProgetto.Istanza.CifreDecimali > 0 Then
             For qq As Integer = 1 To ClassOpzioniProgetto.Istanza.CifreDecimali
                 strFormato &= "0"

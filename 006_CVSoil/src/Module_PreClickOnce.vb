@@ -314,7 +314,8 @@ Module Module_PreClickOnce
     Sub AppuntiBitmap(ByVal NewImageOutput As System.Drawing.Image)
 
         Try
-            Clipboard.SetDataObject(NewImageOutput, True)
+            ' As a bitmap: Mono's clipboard keeps no format for a bare image object.
+            Clipboard.SetImage(NewImageOutput)
         Catch ex As Exception
 
         End Try
