@@ -255,12 +255,15 @@ Public Class StatisticsTests
     End Function
 
     ''' <summary>
-    ''' Closes the windows that the test opened besides the main window.
+    ''' Closes the windows that the test opened, then the main window; its tray icon is hidden first
+    ''' (on Mono a licence notice left on it breaks the unloading of the tests).
     ''' </summary>
-    Private Shared Sub ChiudiEditor()
-        For Each Fm In Application.OpenForms.Cast(Of Form)().Where(Function(x) TypeOf x IsNot MDIParent1).ToList()
+    Private Shared Sub Chiudi(f As MDIParent1)
+        For Each Fm In Application.OpenForms.Cast(Of Form)().Where(Function(x) x IsNot f).ToList()
             Fm.Close()
         Next
+        f.NotifyIcon1.Visible = False
+        CloseMainForm(f)
     End Sub
 
     Private Shared Function Membro(o As Object, Nome As String) As Object
@@ -318,8 +321,7 @@ Public Class StatisticsTests
             Assert.Equal((31.0).ToString("0.0000"), CStr(cp.C1FlexGridMisure(4, 1)))
             Assert.Equal(2, cp._ParametroSel.IDStratiRiepilogo.Count)
         Finally
-            ChiudiEditor()
-            CloseMainForm(f)
+            Chiudi(f)
         End Try
     End Sub
 
@@ -371,8 +373,7 @@ Public Class StatisticsTests
             Assert.True(Pixel(cp._ParametroSel.Imm, Color.Blue) > 100)
             Assert.Equal(0, Pixel(cp._ParametroSel.Imm, Color.Red) \ 1000)
         Finally
-            ChiudiEditor()
-            CloseMainForm(f)
+            Chiudi(f)
         End Try
     End Sub
 
@@ -396,8 +397,7 @@ Public Class StatisticsTests
                 Assert.Equal(Caso(2) = 1, Sigma.Enabled)
             Next
         Finally
-            ChiudiEditor()
-            CloseMainForm(f)
+            Chiudi(f)
         End Try
     End Sub
 
@@ -444,18 +444,18 @@ Public Class StatisticsTests
             Assert.Null(S.Stratigrafia(1).Parametri(0).Imm)
             Assert.True(Progetto.FileModificato)
         Finally
-            ChiudiEditor()
-            CloseMainForm(f)
+            Chiudi(f)
         End Try
     End Sub
 
     ''' <summary>
-    ''' The chart's menu: copy puts its picture on the clipboard, print preview opens the preview of
-    ''' the picture.
+    ''' The chart's menu: copy puts its picture on the clipboard, save writes it (in the format of the
+    ''' first filter entry, BMP), print preview opens the preview of the picture.
     ''' </summary>
     <Fact>
-    Public Sub ChartPictureCopyAndPreview()
+    Public Sub ChartPictureCopySaveAndPreview()
         Dim f = StartMainForm()
+        Dim File = TempFile(".bmp")
         Try
             Dim S = Sondaggio(Zona(), "S", {28.0F, 30.0F, 32.0F})
             Dim cp = ApriParametro(S, 1, Nothing)
@@ -464,6 +464,11 @@ Public Class StatisticsTests
             Clipboard.Clear()
             cp.MnuCopiaImmagine.PerformClick()
             Assert.True(Clipboard.ContainsImage())
+
+            Using Risposte As New DialogAnswers(File)
+                cp.MnuSaveAs.PerformClick()
+            End Using
+            Assert.Equal(New Byte() {&H42, &H4D}, IO.File.ReadAllBytes(File).Take(2).ToArray())
 
             Using Risposte As New DialogAnswers("OK", "OK")
                 cp.MnuPrintPreview.PerformClick()
@@ -474,8 +479,8 @@ Public Class StatisticsTests
                 Anteprima.Close()
             End Using
         Finally
-            ChiudiEditor()
-            CloseMainForm(f)
+            Chiudi(f)
+            If IO.File.Exists(File) Then IO.File.Delete(File)
         End Try
     End Sub
 
