@@ -180,7 +180,7 @@ Public Class ClassParametroGeotecnico
     End Function
 
     Sub ToGrid(ByVal Gr As C1.Win.FlexGrid.C1FlexGrid)
-        Dim NumCifre As String = "0"
+        Dim NumCifre As String = "0.00"
 
         If ClassOpzioniProgetto.Istanza.CifreDecimali > 0 Then
             For i As Int32 = ClassOpzioniProgetto.Istanza.CifreDecimali To 1 Step -1
@@ -494,10 +494,10 @@ Public Class ClassParametroGeotecnico
                 ValoreCaratteristico = Percentile
             Case EnumTipoRisultato.EMedia
                 ValoreCaratteristico = PercentileMedia
-            ' The mean value result here is Media, which in this mode is the mean of the
-            ' logarithms.
+            ' Media is the mean of the logarithms: like the percentiles, the mean value is taken
+            ' back to the scale of the measurements.
             Case EnumTipoRisultato.EValoreMedio
-                ValoreCaratteristico = Media
+                ValoreCaratteristico = Math.Exp(Media)
         End Select
     End Sub
     Sub GeneraVettoriStandardizzata(ByRef X() As Double, ByRef Y() As Double, ByRef XMedia() As Double, ByRef YMedia() As Double, ByRef XPercentile() As Double, ByRef YPercentile() As Double, ByRef XMis() As Double, ByRef YMis() As Double)
