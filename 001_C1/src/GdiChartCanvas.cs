@@ -199,12 +199,25 @@ internal class GdiChartCanvas : IDisposable
 		{
 
 			IntPtr desktop = g.GetHdc();
-
-			float LogicalScreenHeight = (float)GetDeviceCaps(desktop, RecordOffsets.Offset10);
-
-			float PhysicalScreenHeight = (float)GetDeviceCaps(desktop, RecordOffsets.Offset117);
-
-			g.ReleaseHdc(desktop);
+			float LogicalScreenHeight, PhysicalScreenHeight;
+			try
+			{
+				LogicalScreenHeight = (float)GetDeviceCaps(desktop, RecordOffsets.Offset10);
+				PhysicalScreenHeight = (float)GetDeviceCaps(desktop, RecordOffsets.Offset117);
+			}
+			catch (EntryPointNotFoundException)
+			{
+				// Without gdi32 (on Mono) the screen is taken as unscaled.
+				return 1f;
+			}
+			catch (DllNotFoundException)
+			{
+				return 1f;
+			}
+			finally
+			{
+				g.ReleaseHdc(desktop);
+			}
 
 			// Ratio of the two device capabilities, for example 1500 over 1000 gives a scale of
 			// 1.5.
