@@ -195,6 +195,26 @@ namespace C1.Win.C1Chart.Tests
 		}
 
 		[Fact]
+		public void AScrollBarShowsAWindowOfTheDataRangeAndScrollsIt()
+		{
+			C1Chart chart = TestCharts.New();
+			TestCharts.AddSeries(chart, 0, new double[] { 0, 10 }, new double[] { 0, 10 });
+			AxisScrollBar bar = chart.ChartArea.AxisX.ScrollBar;
+			bar.Visible = true;
+			bar.Scale = 0.5;
+			Bitmap picture = TestCharts.Picture(chart);
+			Assert.Equal(0.0, chart.ChartArea.AxisX.Min, 6);
+			Assert.Equal(5.0, chart.ChartArea.AxisX.Max, 6);
+			// the bar lies along the bottom of the plot area
+			Rectangle plot = TestCharts.Plot(chart);
+			Color under = picture.GetPixel(plot.Left + plot.Width / 2, plot.Bottom + bar.Size / 2);
+			Assert.NotEqual(Color.White.ToArgb(), under.ToArgb());
+			bar.Scroll(System.Windows.Forms.ScrollEventType.LargeIncrement);
+			Assert.True(chart.ChartArea.AxisX.Min > 0);
+			Assert.Equal(5.0, chart.ChartArea.AxisX.Max - chart.ChartArea.AxisX.Min, 6);
+		}
+
+		[Fact]
 		public void BoundSeriesTakeTheirValuesFromTheDataSource()
 		{
 			DataTable table = new DataTable();

@@ -45,7 +45,6 @@ internal class ChartAreaCore : baseChartArea
 		axisStyle.setAsDefaultStyle();
 		ChartAxis axis = new ChartAxis(this, axisStyle, id);
 		axis.ScrollBar.Parent = Chart;
-		axis.ScrollBar.PlotArea = axis;
 		return axis;
 	}
 
@@ -203,6 +202,11 @@ internal class ChartAreaCore : baseChartArea
 			AxisX.ComputeRange(minX, maxX, lengthX);
 			AxisY.ComputeRange(minY, maxY, lengthY);
 			AxisY2.ComputeRange(minY2, maxY2, lengthY);
+			// A scroll bar joins its axis at the first layout: the range worked out from the data
+			// is the range it scrolls through, and the axis shows the window it sets.
+			if (LinkScrollBar(AxisX)) AxisX.ComputeRange(minX, maxX, lengthX);
+			if (LinkScrollBar(AxisY)) AxisY.ComputeRange(minY, maxY, lengthY);
+			if (LinkScrollBar(AxisY2)) AxisY2.ComputeRange(minY2, maxY2, lengthY);
 			plot = inner;
 			if (circular)
 			{
@@ -265,6 +269,17 @@ internal class ChartAreaCore : baseChartArea
 
 		foreach (ChartAxis axis in new ChartAxis[] { AxisX, AxisY, AxisY2 })
 			axis.PlaceBeside(plot, axis.Visible ? axis.MeasureExtent(g) : 0);
+	}
+
+	private static bool LinkScrollBar(ChartAxis axis)
+	{
+		if (axis.ScrollBar.PlotArea != null)
+			return false;
+		axis.ScrollBar.PlotArea = axis;
+		if (!axis.ScrollBar.IsScrollActive)
+			return false;
+		axis.ScrollBar.ApplyRange(false);
+		return true;
 	}
 
 	#endregion

@@ -626,7 +626,13 @@ internal class ChartAxis : baseChartRect, iNotifyChanges
 		}
 		if (Text != null && Text.Length > 0)
 			m_titleExtent = (int)Math.Ceiling(g.MeasureString(Text, font).Height) + 2;
-		return TickLength + 2 + m_annoExtent + m_titleExtent;
+		return ScrollBarExtent + TickLength + 2 + m_annoExtent + m_titleExtent;
+	}
+
+	/// <summary>The room of the scroll bar, which lies along the plot area inside the axis.</summary>
+	private int ScrollBarExtent
+	{
+		get { return ScrollBar.PlotArea != null && ScrollBar.IsScrollActive ? ScrollBar.Size : 0; }
 	}
 
 	/// <summary>
@@ -716,6 +722,21 @@ internal class ChartAxis : baseChartRect, iNotifyChanges
 			}
 			float edge = m_compass == CompassEnum.South ? plot.Bottom : m_compass == CompassEnum.North ? plot.Top :
 				m_compass == CompassEnum.West ? plot.Left : plot.Right;
+
+			// the scroll bar along the plot area; the ticks and the annotation lie beyond it
+			int bar = ScrollBarExtent;
+			if (bar > 0)
+			{
+				switch (m_compass)
+				{
+					case CompassEnum.South: ScrollBar.LayoutParts(new Rectangle(plot.Left, plot.Bottom, plot.Width, bar)); break;
+					case CompassEnum.North: ScrollBar.LayoutParts(new Rectangle(plot.Left, plot.Top - bar, plot.Width, bar)); break;
+					case CompassEnum.West: ScrollBar.LayoutParts(new Rectangle(plot.Left - bar, plot.Top, bar, plot.Height)); break;
+					case CompassEnum.East: ScrollBar.LayoutParts(new Rectangle(plot.Right, plot.Top, bar, plot.Height)); break;
+				}
+				ScrollBar.Paint(g);
+				edge += sign * bar;
+			}
 
 			// the minor and major ticks, outside the plot area
 			foreach (double v in GetMinorTickValues())

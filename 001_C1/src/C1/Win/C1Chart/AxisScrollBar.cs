@@ -1244,21 +1244,26 @@ namespace C1.Win.C1Chart
         static private void InitDpi()
         {
             Graphics g = null;
+            IntPtr p = IntPtr.Zero;
             try
             {
                 // An HDC from a null window handle is the screen's device context.
                 g = Graphics.FromHwnd(IntPtr.Zero);
-                IntPtr p = g.GetHdc();
+                p = g.GetHdc();
                 _dpiX = GetDeviceCaps(p, 88 /*LOGPIXELSX*/);
                 _dpiY = GetDeviceCaps(p, 90 /*LOGPIXELSY*/);
-                // The HDC is released before the Graphics is disposed in finally.
-                g.ReleaseHdc(p);
                 return;
             }
             catch { return; }
             finally
             {
-                if (g != null) g.Dispose();
+                // The HDC is released (also when gdi32 is missing, on Mono) before the Graphics
+                // is disposed.
+                if (g != null)
+                {
+                    if (p != IntPtr.Zero) g.ReleaseHdc(p);
+                    g.Dispose();
+                }
             }
         }
 
