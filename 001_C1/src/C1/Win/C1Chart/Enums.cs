@@ -387,8 +387,8 @@ namespace C1.Win.C1Chart
 	/// </summary>
 	public enum PointStyleSelectionEnum
 	{
-		Custom,
 		Index,
+		Custom,
 		SeriesMinX,
 		SeriesMaxX,
 		SeriesMinY,
@@ -589,8 +589,8 @@ namespace C1.Win.C1Chart
 	/// </summary>
 	public enum SelectActionEnum
 	{
-		Click,
 		MouseOver,
+		Click,
 	}
 
 	/// <summary>
