@@ -4,7 +4,7 @@ using System.Drawing.Imaging;
 using System.IO;
 using C1.Win.C1Chart;
 
-// Draws a chart of each kind into a PNG file in the folder given, saves the first chart as XML,
+// Draws a chart of each type into a PNG file in the folder given, saves the first chart as XML,
 // loads it into a new chart and draws that too.
 static class Program
 {
@@ -72,6 +72,19 @@ static class Program
 		for (int i = 0; i < names.Length; i++)
 			Series(pie, 0, Chart2DTypeEnum.Pie, names[i], new double[] { 1 }, new double[] { shares[i] });
 		Save(pie, dir, "pie.png");
+
+		// the other types from the same five points: Y is the value (high for HiLo charts, the
+		// start for Gantt bars), Y1 the size of a bubble, the low value or the end of a Gantt bar
+		foreach (Chart2DTypeEnum type in new Chart2DTypeEnum[] { Chart2DTypeEnum.Bubble, Chart2DTypeEnum.Step,
+			Chart2DTypeEnum.Histogram, Chart2DTypeEnum.HiLo, Chart2DTypeEnum.HiLoOpenClose, Chart2DTypeEnum.Gantt })
+		{
+			C1Chart other = NewChart(type.ToString());
+			ChartDataSeries s = Series(other, 0, type, "Series", new double[] { 1, 2, 3, 4, 5 }, new double[] { 20, 22, 19, 24, 25 });
+			s.Y1.CopyDataIn(new double[] { 8, 12, 10, 12, 15 });
+			s.Y2.CopyDataIn(new double[] { 10, 16, 17, 15, 23 });
+			s.Y3.CopyDataIn(new double[] { 16, 19, 15, 22, 18 });
+			Save(other, dir, type.ToString().ToLowerInvariant() + ".png");
+		}
 	}
 
 	static C1Chart NewChart(string title)
