@@ -94,6 +94,17 @@ namespace C1.Win.C1Chart.Tests
 			Assert.True(chart.ChartGroups[1].DataCoordToCoord(4, 17, ref px, ref overBand));
 			Assert.True(Bluish(picture.GetPixel(px, inBand)));
 			Assert.False(Bluish(picture.GetPixel(px, overBand)));
+
+			// GetImage() without a format, as the program saves and copies the chart: the same
+			// picture (a metafile where metafiles draw back, else a bitmap)
+			using (Image image = chart.GetImage())
+			using (Bitmap copy = new Bitmap(image.Width, image.Height))
+			{
+				using (Graphics g = Graphics.FromImage(copy))
+					g.DrawImage(image, 0, 0, image.Width, image.Height);
+				Assert.Equal(picture.Size, copy.Size);
+				Assert.True(Count(copy, plot, Reddish) > 100, "line pixels of GetImage()");
+			}
 		}
 	}
 }
