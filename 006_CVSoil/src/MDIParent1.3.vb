@@ -219,6 +219,9 @@ Partial Public Class MDIParent1
             a.Text = a.Text.ToUpper
         Next
 
+        ' The recent list is made before a project given on the command line is added to it.
+        Module_PreClickOnce.CaricaDocumentiRecenti()
+
         ' Any failure in the loading steps below shows a message and closes the main window.
         Try
             'Setta variabile globale KEY_KEY
@@ -306,8 +309,6 @@ Partial Public Class MDIParent1
         Windows.Forms.Application.DoEvents()
 
         Module_PreClickOnce.CaricaImpostazioni()
-
-        Module_PreClickOnce.CaricaDocumentiRecenti()
 
         AggiornaTextStatus()
 
