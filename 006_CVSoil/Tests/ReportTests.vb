@@ -102,6 +102,8 @@ Public Class ReportTests
         Dim file = TempFile(".docx")
         Try
             ReportProject()
+            Progetto.Zone(0).Nazione = "Italia"
+            Progetto.Zone(0).email = "zona@cvsoil.example"
             Ribbon(Of C1.Win.Ribbon.RibbonColorPicker)(f, "RibbonColorPicker1").Color = Color.Red
             Dim report = Print(f, Sub(d) d.TreeView1.Nodes(1).Checked = False)
 
@@ -110,6 +112,8 @@ Public Class ReportTests
             Assert.Single(report.Parts.OfType(Of ClassPrintReport.Index))
             Dim par = Progetto.Zone(0).Sondaggi(1).Stratigrafia(2).Parametri(8)
             Dim tables = report.Parts.OfType(Of ClassPrintReport.Table).ToList()
+            Dim zone = tables.First(Function(t) t.Cells(0, 0) = "MD-Name")
+            Assert.Equal({"Italia", "zona@cvsoil.example"}, {zone.Cells(5, 1), zone.Cells(7, 1)})
             Dim results = tables.Where(Function(t) t.Cells(0, 0) = "5100").ToList()
             Assert.Equal(8, results.Count)
             Assert.Equal(par.ValoreCaratteristico, Double.Parse(results.Last().Cells(0, 1).Replace(" " & par.UnitMeasure, "")), 2)

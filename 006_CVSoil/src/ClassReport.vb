@@ -194,7 +194,7 @@ Partial Public Class ClassReport
         MatriceDati(4, 1) = Zona.Indirizzo
         MatriceDati(5, 1) = Zona.Nazione
         MatriceDati(6, 1) = Zona.OperatoreProva
-        MatriceDati(5, 1) = Zona.email
+        MatriceDati(7, 1) = Zona.email
         MatriceDati(8, 1) = Zona.ResponsabileProva
         MatriceDati(9, 1) = Zona.Note
 
