@@ -43,6 +43,14 @@ Partial Public Class MDIParent1
     Private Sub RemoveProgetto()
     End Sub
 
+    ''' <summary>
+    ''' The tray icon goes with the window: on Mono an icon left to the finalizer after a balloon
+    ''' fails once the display is closed.
+    ''' </summary>
+    Private Sub MDIParent1_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
+        NotifyIcon1.Dispose()
+    End Sub
+
     Private Sub MDIParent1_Resize(sender As Object, e As EventArgs)
         If OpenedControl IsNot Nothing Then CType(OpenedControl, Control).Refresh()
     End Sub
