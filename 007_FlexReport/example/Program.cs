@@ -6,11 +6,12 @@ using System.Drawing.Imaging;
 using System.IO;
 using C1.Win.Document;
 using C1.Win.FlexReport;
+using C1.Win.FlexReport.Chart;
 using export::C1.Win.Document.Export;
 
 /// <summary>
-/// Defines a report over a few rows (page header, a group by category with its header and footer, a detail of
-/// text fields, page numbers in the page footer), saves its definition as XML and loads it into a new report,
+/// Defines a report over a few rows (page header, a bar chart of the prices by category in the report header, a
+/// group by category with its header and footer, a detail of text fields, page numbers in the page footer), saves its definition as XML and loads it into a new report,
 /// renders the pages, writes each page as a PNG image and exports the report to RTF.
 /// Usage: C1.Win.FlexReport.Example [output folder]
 /// </summary>
@@ -75,6 +76,16 @@ internal static class Program
         var title = new TextField("Title", "Products by category", 0, 0, 9000, 500);
         title.Font.Font = new Font("Arial", 16, FontStyle.Bold);
         pageHeader.Fields.Add(title);
+
+        Section header = report.Sections.Header;
+        header.Height = 3000;
+        header.Visible = true;
+        var chart = new ChartField { Name = "PriceChart", Left = 0, Top = 0, Width = 6000, Height = 2900 };
+        chart.ChartGroup2D.ChartType = Chart2DType.Bar;
+        chart.ChartData.CategoryGroups.AddNewValue("Category");
+        chart.ChartData.SeriesValues.AddNewSeries("Price");
+        chart.Header.Text = "Prices by category";
+        header.Fields.Add(chart);
 
         Group byCategory = report.Groups.Add("ByCategory", "Category", SortEnum.Ascending);
         Section groupHeader = byCategory.SectionHeader;

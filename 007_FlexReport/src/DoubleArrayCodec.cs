@@ -8,7 +8,7 @@ internal static class DoubleArrayCodec
 	/// Invariant culture keeps '.' as the decimal point, so it cannot clash with a ',' separator.
 	/// For example, {1.5, 2} with ';' and "0.0" gives "1.5;2.0".
 	/// </summary>
-	public static string JoinFormatted(double[] x, char sep, string format)
+	public static string ToStringCore(this double[] x, char sep, string format)
 	{
 		if (x == null || x.Length == 0)
 		{
@@ -29,7 +29,7 @@ internal static class DoubleArrayCodec
 	/// Null or empty input returns null, not an empty array. Empty entries are dropped, so "1;;2"
 	/// gives two values. An unparsable entry becomes 0.
 	/// </summary>
-	public static double[] ParseValues(string x, char sep)
+	public static double[] DoubleArrayFromString(this string x, char sep)
 	{
 		if (string.IsNullOrEmpty(x))
 		{

@@ -1281,10 +1281,7 @@ namespace C1.Win.FlexReport
 		/// </summary>
 		private FieldBase CreateChartField(XmlNodeWrapperBase node, string version)
 		{
-			// The legacy chart field (C1.Win.FlexReport.Chart) is left out of this build (README,
-			// "Files left out of the build"): an old chart is read as a chart field with the same
-			// name, place and frame, and no series.
-			FlexChart.FlexChartField chartField = new FlexChart.FlexChartField();
+			ChartField chartField = new ChartField();
 			chartField.ParentReport = this;
 			chartField.ReadLegacyXml(node);
 			return chartField;

@@ -116,13 +116,13 @@ namespace C1.Win.FlexReport.Chart
 			}
 		}
 
-		internal override bool HasDefaultValues
+		internal override bool IsDefault
 		{
 			get
 			{
 				// The style counts as default only if the base line settings and all three grid
 				// settings match their defaults.
-				return base.HasDefaultValues
+				return base.IsDefault
 					&& autoSpacing == AutoSpacingDef
 					&& spacing == SpacingDef
 					&& visible == VisibleDef;
@@ -208,7 +208,7 @@ namespace C1.Win.FlexReport.Chart
 	{
 		#region Internals
 
-		internal override void AddItem(object o)
+		internal override void AddUntyped(object o)
 		{
 			Chart2DValueLabel item = (Chart2DValueLabel)o;
 			InternalAdd(item);
@@ -752,7 +752,7 @@ namespace C1.Win.FlexReport.Chart
 
 		#region Internals
 
-		internal override void AddItem(object o)
+		internal override void AddUntyped(object o)
 		{
 			ChartAlarmZone item = (ChartAlarmZone)o;
 			InternalAdd(item);

@@ -13,7 +13,7 @@ namespace C1.Win.FlexReport.Chart
 		/// Adds the specified object to the list.
 		/// </summary>
 		/// <param name="data">The object to add.</param>
-		internal override void AddObject(object data)
+		internal override void AddUntyped(object data)
 		{
 			Chart3DDataLabel valueLabel = (Chart3DDataLabel)data;
 			InternalAdd(valueLabel);

@@ -3,7 +3,6 @@ using C1.Win.Document.Serialization;
 using System;
 using System.Drawing;
 using System.ComponentModel;
-using C1.Win.FlexReport.Internal;
 using C1.Win.FlexReport.Design;
 
 namespace C1.Win.FlexReport.Chart
@@ -500,7 +499,7 @@ namespace C1.Win.FlexReport.Chart
                 // The zone's style inherits from the owning chart's style while attached and
                 // stands alone once detached, so unset colours follow the chart only while the
                 // zone is in a collection. Assumes a non-null collection always has a chart.
-                _style.SetBaseStyle(_myCollection == null ? null : _myCollection.MyChart.Style);
+                _style.SetBaseStyle(_myCollection == null ? null : _myCollection.Owner.Style);
             }
         }
 

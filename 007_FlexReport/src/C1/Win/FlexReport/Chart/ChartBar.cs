@@ -387,7 +387,7 @@ namespace C1.Win.FlexReport.Chart
 			this._multirow = src._multirow;
 		}
 
-		internal override IC1PropsTable GetStaticPropsDictImpl()
+		internal override IC1PropsTable GetPropsTable()
 		{
 			return s_instance;
 		}

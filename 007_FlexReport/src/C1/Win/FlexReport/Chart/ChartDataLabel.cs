@@ -222,7 +222,7 @@ namespace C1.Win.FlexReport.Chart
 
 		private void ResetStyle()
 		{
-			_style.AssignLocalValuesFromParent();
+			_style.Reset();
 		}
 		#endregion
 

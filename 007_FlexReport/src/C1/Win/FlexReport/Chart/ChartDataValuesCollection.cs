@@ -10,7 +10,7 @@ namespace C1.Win.FlexReport.Chart
         /// <summary>
         /// The cast throws if value is not a ChartDataValue.
         /// </summary>
-        internal override void AddCore(object value)
+        internal override void AddUntyped(object value)
         {
             ChartDataValue dvl = (ChartDataValue)value;
             InternalAdd(dvl);

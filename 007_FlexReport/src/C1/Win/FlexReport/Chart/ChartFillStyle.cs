@@ -105,7 +105,7 @@ namespace C1.Win.FlexReport.Chart
             {
                 // For a normal curve the report is three parents up; the chain is not checked for
                 // null at any level here.
-                return nc.Parent.Parent.Parent.ParentReport;
+                return nc.Parent.Parent.ParentReport;
             }
             ChartDataSeries ds = _owner as ChartDataSeries;
             if (ds != null)
@@ -116,7 +116,7 @@ namespace C1.Win.FlexReport.Chart
                 {
                     return null;
                 }
-                return ds.Parent.Parent.Parent.ParentReport;
+                return ds.Parent.Parent.Field.ParentReport;
             }
             // Any other owner type has no known route to a report.
             return null;
@@ -398,7 +398,7 @@ namespace C1.Win.FlexReport.Chart
             {
                 // The equality check runs before wrapping, so assigning an equal image does not
                 // raise a notification or build a new holder.
-                if (PictureHolder.AreEqual(_image, value))
+                if (PictureHolder.AreSame(_image, value))
                 {
                     return;
                 }
@@ -412,13 +412,13 @@ namespace C1.Win.FlexReport.Chart
         /// <summary>
         /// Indicates whether all of the properties have their default values.
         /// </summary>
-        internal override bool HasDefaultValues
+        internal override bool IsDefault
         {
             get
             {
                 // Color1 is checked through ShouldSerializeColor1 so that a series-owned style is
                 // judged by its line colour and not by the unused local field.
-                return base.HasDefaultValues
+                return base.IsDefault
                     && _fillType == DefaultFillType
                     && _gradientStyle == DefaultGradientStyle
                     && _hatchStyle == DefaultHatchStyle
@@ -457,7 +457,7 @@ namespace C1.Win.FlexReport.Chart
             _outlineThickness = src._outlineThickness;
             // The image content is copied into this object's holder instead of sharing the
             // source's holder, so later edits to one style do not affect the other.
-            PictureHolder.CopyContent(ref _image, src._image);
+            PictureHolder.Assign(ref _image, src._image);
         }
 
         #endregion

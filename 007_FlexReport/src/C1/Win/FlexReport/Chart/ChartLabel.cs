@@ -23,7 +23,7 @@ namespace C1.Win.FlexReport.Chart
       // The base setup runs first. Then the style object and both change subscriptions are
       // created, because IsDefault, AssignFrom and the property table all use _style and
       // _attachMethodData directly and need them to exist.
-      Initialize(false);
+      SetVisibleValue(false);
       _style = new ChartStyle();
       // Any change inside the style is reported as a change of the Style property. The literal
       // matches StylePropName.
@@ -53,7 +53,7 @@ namespace C1.Win.FlexReport.Chart
         // Attaching the label to a collection makes the chart's DefaultLabelStyle the base of this
         // label's style. Detaching it, by setting null, clears that base. A non-null collection
         // must already have its Chart set, or this line throws.
-        _style.SetBaseStyle(_labelsCollection == null ? null : _labelsCollection.Chart.DefaultLabelStyle);
+        _style.SetBaseStyle(_labelsCollection == null ? null : _labelsCollection.Labels.DefaultLabelStyle);
       }
     }
     #region Location
@@ -441,7 +441,7 @@ namespace C1.Win.FlexReport.Chart
         {
           // A label that is not attached to a collection has no report. In that case the base path
           // is computed from a null report.
-          var report = _labelsCollection == null ? null : _labelsCollection.Chart.Field.ParentReport;
+          var report = _labelsCollection == null ? null : _labelsCollection.Labels.OwnerField.ParentReport;
           _image = PictureHolder.FromObject(value, BraneLia.GetActualBasePath(report));
           OnPropertyChanged(ImagePropName);
         }

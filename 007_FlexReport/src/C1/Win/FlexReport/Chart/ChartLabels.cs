@@ -79,7 +79,7 @@ namespace C1.Win.FlexReport.Chart
 
 		private void ResetDefaultLabelStyle()
 		{
-			_style.AssignLocalValuesFromParent();
+			_style.Reset();
 		}
 
 		/// <summary>

@@ -20,36 +20,36 @@ namespace C1.Win.FlexReport.Chart
 		/// The cast throws InvalidCastException for anything that is not a ChartLabel. A valid item
 		/// is added here.
 		/// </summary>
-		internal override void CheckValidType(object item)
+		internal override void AddUntyped(object item)
 		{
 			var obj = (ChartLabel)item;
 			InternalAdd(obj);
 		}
 
-		internal override void OnItemAdd(int index, ChartLabel item)
+		internal override void InsertItemChecked(int index, ChartLabel item)
 		{
-			base.OnItemAdd(index, item);
+			base.InsertItemChecked(index, item);
 			this.SetLabelName(item);
 		}
 
-		internal override void OnInsertComplete(int index, ChartLabel value)
+		internal override void InsertItem(int index, ChartLabel value)
 		{
 			// A label belongs to at most one collection. Inserting one that is already owned
 			// throws, and the back-reference is set only after the base insert completes.
 			if (value.LabelsCollection != null)
 				throw new System.ArgumentException(
 					string.Format(Strings.ChartFieldExceptionItemNotBelong, "ChartLabel"));
-			base.OnInsertComplete(index, value);
+			base.InsertItem(index, value);
 			value.LabelsCollection = this;
 		}
-		internal override void OnRemoveComplete(int index, ChartLabel value)
+		internal override void RemoveItem(int index, ChartLabel value)
 		{
-			base.OnRemoveComplete(index, value);
+			base.RemoveItem(index, value);
 			value.LabelsCollection = null;
 		}
-		internal override void OnClearComplete()
+		internal override void ClearItems()
 		{
-			base.OnClearComplete();
+			base.ClearItems();
 			foreach (var item in this)
 			{
 				item.LabelsCollection = null;

@@ -10,7 +10,7 @@ public class ChartLegend : ChartRect
 	/// Maps each saved property name to its writer and reader. One static instance serves every
 	/// legend.
 	/// </summary>
-	private class ChartLegendPropsTable : ChartRect.PropsTableBase<ChartLegend>
+	private class ChartLegendPropsTable : ChartRect.RectPropsTable<ChartLegend>
 	{
 		public ChartLegendPropsTable()
 		{
@@ -51,7 +51,7 @@ public class ChartLegend : ChartRect
 			});
 			RegisterProp("Reversed", delegate(C1.Win.Document.Serialization.C1WriterBase w, ChartLegend o)
 			{
-				w.WriteBool(ReversedPropName, o.legend2DReversed, defVal: false);
+				w.WriteBool(ReversedPropName, o.legend2DReversed, false);
 			}, delegate(C1.Win.Document.Serialization.C1ReaderBase r, ChartLegend o)
 			{
 				o.legend2DReversed = r.ReadBool();
@@ -114,7 +114,7 @@ public class ChartLegend : ChartRect
 
 	private static readonly ChartLegendPropsTable propsTable = new ChartLegendPropsTable();
 
-	internal ChartField OwnerField => field;
+	internal ChartField OwnerField => this.field;
 
 	[C1Description("ChartLegend.Compass", "Gets or sets the general positioning of the legend.")]
 	[DefaultValue(ChartCompass.East)]
@@ -272,7 +272,7 @@ public class ChartLegend : ChartRect
 		{
 			// This must cover every value the props table writes, using the same defaults given to
 			// the writers, or a legend with a non-default setting is reported as default.
-			if (base.IsDefault && compass == ChartCompass.East && style.ac && text == "" && orientation == ChartLegendOrientation.Auto && !legend2DReversed && legend3DSeparator == Chart3DLegendSeparator.Ellipsis && legend3DType == Chart3DLegendType.Continuous)
+			if (base.IsDefault && compass == ChartCompass.East && style.IsDefault && text == "" && orientation == ChartLegendOrientation.Auto && !legend2DReversed && legend3DSeparator == Chart3DLegendSeparator.Ellipsis && legend3DType == Chart3DLegendType.Continuous)
 			{
 				return legend3DFormatString == "";
 			}
@@ -292,7 +292,7 @@ public class ChartLegend : ChartRect
 	/// </summary>
 	private void Initialize()
 	{
-		a(false);
+		SetVisibleValue(false);
 		style.SetBaseStyle(field.DefaultStyle);
 		// Style has no setter, so edits made inside it reach listeners only through this
 		// forwarding as a "Style" change.
@@ -308,12 +308,12 @@ public class ChartLegend : ChartRect
 	/// </summary>
 	private bool ShouldSerializeStyle()
 	{
-		return !style.ac;
+		return !style.IsDefault;
 	}
 
 	private void ResetStyle()
 	{
-		style.bt();
+		style.Reset();
 	}
 
 	/// <summary>

@@ -235,11 +235,11 @@ namespace C1.Win.FlexReport.Chart
             }
         }
 
-        internal override bool HasDefaultValues
+        internal override bool IsDefault
         {
             get
             {
-                return base.HasDefaultValues
+                return base.IsDefault
                     && !ShouldSerializeColor()
                     && _pattern == _defaultPattern
                     && _thickness == DefaultThickness

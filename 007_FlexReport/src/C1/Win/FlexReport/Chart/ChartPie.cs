@@ -20,7 +20,7 @@ namespace C1.Win.FlexReport.Chart
 
     #region Default values
     /// <summary>
-    /// These constants feed the DefaultValue attributes, IsDefaultValue and the serializer
+    /// These constants feed the DefaultValue attributes, IsDefault and the serializer
     /// defaults, so changing one changes all three together.
     /// </summary>
     private const bool DefaultClockwise = false;
@@ -178,11 +178,11 @@ namespace C1.Win.FlexReport.Chart
     /// True only when the base state and all six pie fields equal their defaults; a new field added
     /// to the class must be added here as well.
     /// </summary>
-    internal override bool IsDefaultValue
+    internal override bool IsDefault
     {
       get
       {
-        return base.IsDefaultValue &&
+        return base.IsDefault &&
          _clockwise == DefaultClockwise &&
          _innerRadius == DefaultInnerRadius &&
          _otherOffset == DefaultOtherOffset &&
@@ -234,7 +234,7 @@ namespace C1.Win.FlexReport.Chart
       public PiePropsTable()
       {
         // Register each new field with the same name as its constant and with the same default
-        // used by IsDefaultValue, so the value written for it and the value read back agree.
+        // used by IsDefault, so the value written for it and the value read back agree.
         RegisterProp(ClockwiseProp,
                       (w, o) => w.WriteBool(ClockwiseProp, o._clockwise, DefaultClockwise),
                       (r, o) => o._clockwise = r.ReadBool());
@@ -255,7 +255,7 @@ namespace C1.Win.FlexReport.Chart
                       (r, o) => o._sliceDetachment = r.ReadEnum<ChartPieSliceDetachment>());
       }
     }
-    internal override C1.Win.Document.Serialization.IC1PropsTable PropsTable()
+    internal override C1.Win.Document.Serialization.IC1PropsTable GetPropsTable()
     {
       return _propsTable;
     }

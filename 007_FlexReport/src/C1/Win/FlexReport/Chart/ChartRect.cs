@@ -1,5 +1,4 @@
 using System.ComponentModel;
-using C1.C1Report.Design;
 using C1.Win.Document.Serialization;
 using C1.Win.FlexReport.Design;
 

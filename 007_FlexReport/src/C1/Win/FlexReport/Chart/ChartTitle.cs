@@ -1,5 +1,4 @@
 using System.ComponentModel;
-using C1.C1Report.Design;
 using C1.Win.Document.Serialization;
 
 namespace C1.Win.FlexReport.Chart
@@ -82,12 +81,12 @@ namespace C1.Win.FlexReport.Chart
 				RegisterProp(PropName_Style, delegate (C1WriterBase w, T0 o)
 				{
 					if (o.ShouldSerializeStyle())
-						w.WriteObject(PropName_Style, o._style, exact: false, pretty: false);
+						w.WriteObject(PropName_Style, o._style, false, false);
 				}, delegate (C1ReaderBase r, T0 o) { r.ReadObject(o._style); });
 				RegisterProp(PropName_Image, delegate (C1WriterBase w, T0 o)
 				{
 					if (o._image != null)
-						w.WriteObject(PropName_Image, o._image, exact: false, pretty: false);
+						w.WriteObject(PropName_Image, o._image, false, false);
 				}, delegate (C1ReaderBase r, T0 o) { PictureHolder img = PictureHolder.FromObject(null, null); r.ReadObject(img); o._image = img; });
 			}
 		}
@@ -196,7 +195,7 @@ namespace C1.Win.FlexReport.Chart
 			{
 				// A new holder is built only when the image differs, using the base path of the
 				// owner's parent report.
-				if (!PictureHolder.IsSame(_image, value))
+				if (!PictureHolder.AreSame(_image, value))
 				{
 					_image = PictureHolder.FromObject(value, BraneLia.GetActualBasePath(_owner.ParentReport));
 					OnPropertyChanged(PropName_Image);

@@ -40,7 +40,7 @@ namespace C1.Win.FlexReport.Chart
                 this._parent = value;
                 // Must run after _parent is assigned, because the base style is read from the new
                 // owner.
-                DataLabel.Style.SetBaseStyle(_parent == null ? null : _parent.Chart.StyleManager.DefaultLabelStyle);
+                DataLabel.Style.SetBaseStyle(_parent == null ? null : _parent.Chart.ChartLabels.DefaultLabelStyle);
             }
         }
 

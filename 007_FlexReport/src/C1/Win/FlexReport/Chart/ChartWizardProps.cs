@@ -151,12 +151,12 @@ namespace C1.Win.FlexReport.Chart
 
     #region ChartObject members
 
-    internal override bool IsDefaultValue
+    internal override bool IsDefault
     {
       get
       {
         return
-          (base.IsDefaultValue && 
+          (base.IsDefault && 
           _type == DefaultType &&
           _lines == DefaultLines && 
           _symbols == DefaultSymbols && 
@@ -216,7 +216,7 @@ namespace C1.Win.FlexReport.Chart
                       (r, o) => o._fit = r.ReadEnum<ChartFitType>());
       }
     }
-    internal override C1.Win.Document.Serialization.IC1PropsTable PropsTable()
+    internal override C1.Win.Document.Serialization.IC1PropsTable GetPropsTable()
     {
       return _propsTable;
     }

@@ -197,7 +197,7 @@ namespace C1.Win.FlexReport.Chart
 			this._piratioannotation = src._piratioannotation;
 		}
 
-		internal override IC1PropsTable GetStaticPropsDictImpl()
+		internal override IC1PropsTable GetPropsTable()
 		{
 			return ms_propDict;
 		}
@@ -418,7 +418,7 @@ namespace C1.Win.FlexReport.Chart
 			this._flatgridlines = src._flatgridlines;
 		}
 
-		internal override IC1PropsTable GetStaticPropsDictImpl()
+		internal override IC1PropsTable GetPropsTable()
 		{
 			return ms_propDict;
 		}
