@@ -95,8 +95,8 @@ internal class GanttChartRenderer : ChartRendererBase
 
 				for (int i = 0; i < maxI; i++)
 				{
-					// With ReverseSeries, both the series order and the category position are
-					// mirrored, so the drawing order in 3D stays correct.
+					// When the 3D view shows its back face, both the series order and the category
+					// position are mirrored, so the drawing order in 3D stays correct.
 					int ii = reverse ? maxI - 1 - i : i;
 					double jj = reverse ? np - 1 - n : n;
 					cds = cd.SeriesList[ii];

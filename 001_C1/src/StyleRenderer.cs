@@ -511,7 +511,7 @@ internal class StyleRenderer
     // indent for the border
     if (border.BorderStyle != BorderStyleEnum.None)
       bounds = border.GetInnerRectangle(bounds);
-    // Reset after GetInterior so the interior is measured with the same border state that
+    // Reset after GetInnerRectangle so the interior is measured with the same border state that
     // PaintCell paints.
     if(changed)
     {

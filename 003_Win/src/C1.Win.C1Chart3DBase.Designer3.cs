@@ -147,7 +147,7 @@ internal class Toolbar
 		for (int i = 0; i < m_List.Count; i++)
 		{
 			ToolbarButton button = m_List[i];
-			// VisibleBounds is the rectangle from the last Render, so clicks only hit buttons that
+			// ButtonBounds is the rectangle from the last Draw, so clicks only hit buttons that
 			// have been painted; hidden ones return an empty rectangle.
 			if (button.ButtonBounds.Contains(point))
 			{

@@ -24,7 +24,7 @@ using RotationEnum = C1.Util.Styles.RotationEnum;
 
 /// <summary>
 /// Mirrors the chart's settings as XML-serializable properties. When bound to a chart, getters read
-/// live chart state for saving; when unbound, setters fill private fields that CopyFrom later
+/// live chart state for saving; when unbound, setters fill private fields that initChart later
 /// pushes onto the target chart.
 /// </summary>
 [Browsable(false)]
@@ -34,7 +34,7 @@ internal class ChartSerializer : SerializableChart
 	// complex chart properties
 	private C1Chart3D _chart = null;
 	/// <summary>
-	/// Holds the X axis read from XML when unbound; CopyFrom sets its AxisType before handing it to
+	/// Holds the X axis read from XML when unbound; initChart sets its AxisType before handing it to
 	/// the chart axes.
 	/// </summary>
 	private Chart3DAxis _dummyAxisX = null;
@@ -77,7 +77,7 @@ internal class ChartSerializer : SerializableChart
 	/// <param name="owner">The owner <see cref="C1Chart3D"/> object.</param>
 	public ChartSerializer(C1Chart3D owner)
 	{
-		// Only the bound form has an owner; CopyFrom dereferences _chart, so it must be called on
+		// Only the bound form has an owner; initChart dereferences _chart, so it must be called on
 		// a bound instance.
 		_chart = owner;
 		_styleCol = new StyleItemCollection(owner);
@@ -257,7 +257,7 @@ internal class ChartSerializer : SerializableChart
 					float w = float.Parse(xywh[2], CultureInfo.InvariantCulture);
 					float h = float.Parse(xywh[3], CultureInfo.InvariantCulture);
 					// The ViewRect element is read after View, so this writes to the view that
-					// CopyFrom later assigns.
+					// initChart later assigns.
 					View.ViewRect = new RectangleF(x, y, w, h);
 				}
 			}
@@ -619,7 +619,7 @@ internal class ChartSerializer : SerializableChart
 
 		// The labels must be in place before ChartLabels.Initialize binds them to the chart.
 		_chart.ChartLabels._coll = typedSource._labelsCol;
-		// ApplyToStyles returns the unbound collection's own StyleSet, so the chart takes
+		// ApplyToStyles returns the unbound collection's own StyleSheet, so the chart takes
 		// ownership of that set.
 		_chart.ChartStyles = typedSource._styleCol.ApplyToStyles();
 		_chart.ChartLabels.Initialize(_chart);

@@ -25,7 +25,7 @@ namespace C1.Win.C1Chart
       {
         // Save originalData state for each action
         originalData = new string[actionCollection.Count];
-        // Each action is captured as its string form; Cancel reads it back with FromString at the
+        // Each action is captured as its string form; Cancel reads it back with LoadState at the
         // same index.
         for (int i = 0; i < originalData.Length; i++)
           originalData[i] = actionCollection[i].ToString();

@@ -446,7 +446,7 @@ namespace C1.Win.C1Chart
 			double serMinX = double.MaxValue;
 			double serMaxY = double.MinValue;
 			double serMinY = double.MaxValue;
-			// Inverted groups take bounds from the merged, fitted first segment of each series
+			// Stacked groups take bounds from the merged, fitted first segment of each series
 			// rather than from the cached ranges.
 			if (m_ChartGroup.Stacked)
 			{
@@ -756,7 +756,7 @@ namespace C1.Win.C1Chart
 		internal double ComputeMaxY(bool useHide)
 		{
 			double res = double.NaN;
-			// In inverted groups useHide is ignored and fitted points are used. With no qualifying
+			// In stacked groups useHide is ignored and fitted points are used. With no qualifying
 			// series the result is double.MinValue, not NaN.
 			if (m_ChartGroup.Stacked)
 			{
@@ -939,7 +939,7 @@ namespace C1.Win.C1Chart
 			int cnt = 0;
 			foreach (ChartDataSeries s in seriesList)
 			{
-				// Only Draw and ExcludeHoles series count. A point is skipped when its X or Y is a
+				// Only Show and ExcludeHoles series count. A point is skipped when its X or Y is a
 				// hole. For Y values 20 and 22 the result is 21. With no points counted it returns
 				// 0.
 				if (s.Display == SeriesDisplayEnum.Show || s.Display == SeriesDisplayEnum.ExcludeHoles)

@@ -306,7 +306,7 @@ namespace C1.Win.C1Chart
 			ChartGroup group1 = owner.Chart.ChartGroups[0];
 			ChartGroup group2 = owner.Chart.ChartGroups[1];
 			double old_x_min, old_x_max, old_y_min, old_y_max, old_z_min, old_z_max;
-			// X and Y limits come from the first group's data. The axisZ limits come from the
+			// X and Y limits come from the first group's data. The AxisY2 limits come from the
 			// second group's Y data.
 			old_x_min = group1.ChartData.ComputeMinX(true);
 			old_x_max = group1.ChartData.ComputeMaxX(true);

@@ -167,8 +167,8 @@ namespace C1.Win.C1Chart
 		}
 
 		/// <summary>
-		/// The changing flag is set before Invalidate so the designer sees it on the repaint this
-		/// triggers.
+		/// The layout is marked changed before Invalidate so the repaint this triggers lays the chart
+		/// out again.
 		/// </summary>
 		internal void NotifyChanges()
 		{
