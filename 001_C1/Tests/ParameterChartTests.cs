@@ -60,16 +60,6 @@ namespace C1.Win.C1Chart.Tests
 			return chart;
 		}
 
-		static int Count(Bitmap bmp, Rectangle r, Func<Color, bool> match)
-		{
-			int n = 0;
-			for (int x = Math.Max(0, r.Left); x < Math.Min(bmp.Width, r.Right); x++)
-				for (int y = Math.Max(0, r.Top); y < Math.Min(bmp.Height, r.Bottom); y++)
-					if (match(bmp.GetPixel(x, y)))
-						n++;
-			return n;
-		}
-
 		static bool Reddish(Color c) { return c.R > 180 && c.G < 90 && c.B < 90; }
 		static bool Bluish(Color c) { return c.B > 180 && c.R < 90 && c.G < 90; }
 
@@ -83,10 +73,10 @@ namespace C1.Win.C1Chart.Tests
 			Rectangle plot = new Rectangle(chart.ChartArea.PlotArea.Location, chart.ChartArea.PlotArea.Size);
 			Assert.True(plot.Width > 300 && plot.Height > 200, "plot area " + plot);
 			// The line is drawn over the band, both inside the plot area and nowhere else.
-			Assert.True(Count(picture, plot, Reddish) > 100, "line pixels");
-			Assert.True(Count(picture, plot, Bluish) > 1000, "band pixels");
+			Assert.True(TestCharts.Count(picture, plot, Reddish) > 100, "line pixels");
+			Assert.True(TestCharts.Count(picture, plot, Bluish) > 1000, "band pixels");
 			Rectangle above = new Rectangle(plot.Left, 0, plot.Width, plot.Top - 30);
-			Assert.Equal(0, Count(picture, above, Bluish));
+			Assert.Equal(0, TestCharts.Count(picture, above, Bluish));
 			// The band lies under the line: its top at x = 4 (15 on Y2) is below the line's
 			// point there (18 on Y).
 			int px = 0, inBand = 0, overBand = 0;
@@ -103,7 +93,7 @@ namespace C1.Win.C1Chart.Tests
 				using (Graphics g = Graphics.FromImage(copy))
 					g.DrawImage(image, 0, 0, image.Width, image.Height);
 				Assert.Equal(picture.Size, copy.Size);
-				Assert.True(Count(copy, plot, Reddish) > 100, "line pixels of GetImage()");
+				Assert.True(TestCharts.Count(copy, plot, Reddish) > 100, "line pixels of GetImage()");
 			}
 		}
 	}
