@@ -1,5 +1,5 @@
-// Stand-in for the licensing library the report engine (007_FlexReport) checks its licence with (C1.Util.Licensing
-// here, GrapeCity.Common in the product). No licence can be found or activated in this build: every check answers
+// Stand-in for the licensing library the report engine (007_FlexReport) and the 3D chart designer (003_Win) check
+// their licence with. No licence can be found or activated in this build: every check answers
 // "not licensed", so the report draws its evaluation watermark and the design-time check fails.
 using System;
 
