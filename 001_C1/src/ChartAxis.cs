@@ -88,11 +88,6 @@ internal class ChartAxis : baseChartRect, iNotifyChanges
 		get { return m_area != null ? m_area.Chart : null; }
 	}
 
-	internal ChartAreaCore Area
-	{
-		get { return m_area; }
-	}
-
 	internal AxisIdEnum AxisIdValue
 	{
 		get { return m_id; }

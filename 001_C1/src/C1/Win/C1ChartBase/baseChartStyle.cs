@@ -351,12 +351,6 @@ namespace C1.Win.C1ChartBase
 			set { Set(StyleAttributesEnum.AlignVert, value); }
 		}
 
-		internal AlignImageEnum AlignImage
-		{
-			get { return (AlignImageEnum)Get(StyleAttributesEnum.AlignImage); }
-			set { Set(StyleAttributesEnum.AlignImage, value); }
-		}
-
 		internal bool VerticalText
 		{
 			get { return (bool)Get(StyleAttributesEnum.VerticalText); }

@@ -122,11 +122,6 @@ namespace C1.Win.C1Chart3D
 		{
 			get { return m_chart != null ? m_chart.fLegend : null; }
 		}
-
-		internal Rectangle PlotRectangle
-		{
-			get { return _plot; }
-		}
 		#endregion
 
 		#region methods

@@ -35,13 +35,6 @@ namespace C1.Win.C1Chart3D
 			_surface = new Chart3DSurface();
 		}
 
-		internal Chart3DGroup(Chart3DGroups groups) : this()
-		{
-			m_chartGroups = groups;
-			_ownerChart = groups.m_c1C3D;
-			Initialize();
-		}
-
 		#region properties
 		/// <summary>
 		/// Gets or sets the name of the group.
