@@ -224,7 +224,6 @@ Public Class ReportTests
                 Ribbon(Of C1.Win.Ribbon.RibbonButton)(f, "RibbonButton1").PerformClick()
             End Using
             Assert.False(IO.File.Exists(IO.Path.Combine(Application.StartupPath, "stampe", "Sondaggio.dot")))
-            Assert.Equal("", report.Template)
             Assert.Empty(report.Parts)
         Finally
             CloseMainForm(f)

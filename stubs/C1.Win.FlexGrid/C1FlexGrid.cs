@@ -18,7 +18,6 @@ namespace C1.Win.FlexGrid
     public enum ShowThemedHeadersEnum { None, Rows, Columns, Both }
     public enum TextAlignEnum { LeftTop, LeftCenter, LeftBottom, CenterTop, CenterCenter, CenterBottom, RightTop, RightCenter, RightBottom, GeneralTop, GeneralCenter, GeneralBottom }
     [Flags] public enum ClearFlags { Content = 1, Style = 2, UserData = 4, All = 7 }
-    public enum AutoSizeFlags { None }
 
     public class RowColEventArgs : EventArgs
     {
@@ -57,7 +56,6 @@ namespace C1.Win.FlexGrid
         public string Format { get; set; } = "";
         /// <summary>The editor list of the column; a column given one without entries shows a button in its cells (CellButtonClick).</summary>
         public string ComboList { get; set; }
-        public object UserData { get; set; }
     }
     public class Row : RowCol { public int Height { get; set; } = -1; }
     public class Column : RowCol { public int Width { get; set; } = -1; }

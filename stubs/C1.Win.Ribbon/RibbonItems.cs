@@ -82,7 +82,6 @@ namespace C1.Win.Ribbon
     public class RibbonItemCollection : Collection<RibbonItem>
     {
         internal event EventHandler Changed;
-        public void AddRange(RibbonItem[] items) { foreach (var i in items) Add(i); }
         protected override void InsertItem(int index, RibbonItem item)
         {
             base.InsertItem(index, item);

@@ -16,8 +16,6 @@ namespace Geostru.Report
         public static bool DEMO { get; set; }
         public static bool TRIAL { get; set; }
         public string SelectedLanguage { get; set; } = "";
-        /// <summary>The template the document was loaded from ("" when none).</summary>
-        public string Template { get; private set; } = "";
         /// <summary>The parts of the report, in order.</summary>
         public List<object> Parts { get; } = new List<object>();
         /// <summary>The bookmarks (text, level) loaded by CaricaTV for the report window's tree.</summary>
@@ -35,7 +33,6 @@ namespace Geostru.Report
         public void LoadDoc(string path)
         {
             Parts.Clear();
-            Template = path;
             foreach (var line in File.ReadAllLines(path))
                 Parts.Add(new Paragraph { Text = line, Align = EnumAlign.LEFT });
         }

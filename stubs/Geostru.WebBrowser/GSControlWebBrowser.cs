@@ -1,4 +1,4 @@
-// Stand-in for the outside map browser control: a plain panel (no browser engine); it keeps the address, the page and the drawn objects, and its picture is the panel as drawn.
+// Stand-in for the outside map browser control: a plain panel (no browser engine); it shows the address, keeps the drawn objects, and its picture is the panel as drawn.
 using System;
 using System.Collections;
 using System.Drawing;
@@ -31,7 +31,6 @@ namespace Geostru.WebBrowser
         public bool ZonaVisualizzata { get; set; }
         /// <summary>The objects drawn on the map.</summary>
         public new ArrayList Container { get; } = new ArrayList();
-        public string Html { get; private set; } = "";
 
         public void Navigate(string address, bool search, object options, bool satellite)
         {
@@ -46,9 +45,9 @@ namespace Geostru.WebBrowser
             InfoCoordinate?.Invoke(this, new EventCoord(latitude, longitude));
         }
 
+        /// <summary>No engine shows the page: the panel is left blank.</summary>
         public void SetHtml(string html)
         {
-            Html = html ?? "";
             _address.Text = "";
         }
 
