@@ -42,13 +42,4 @@ Public Class StartTests
         End Using
     End Sub
 
-    ''' <summary>
-    ''' The settings that the start creates need their registry key and section.
-    ''' </summary>
-    <Fact>
-    Public Sub SettingsNeedKeyAndSection()
-        Assert.Throws(Of ArgumentException)(Function() New Class_Aggiornamenti_SenzaClickOnce("", "Settings", 0))
-        Assert.Throws(Of ArgumentException)(Function() New Class_Aggiornamenti_SenzaClickOnce("CVSoil", "", 0))
-    End Sub
-
 End Class

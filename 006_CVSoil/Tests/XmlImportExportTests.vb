@@ -6,8 +6,7 @@ Imports CVSoil
 ''' XML import and export of project, zone and borehole. Unlicensed the ribbon commands are
 ''' refused; the tests call the code behind that gate, with the files chosen in its dialogs.
 ''' A parameter with two or more measurements is imported with its chart picture, drawn by
-''' ControlParametro with the chart control of 001_C1: until that builds, the parameters here
-''' hold one measurement each.
+''' ControlParametro with the chart control of 001_C1.
 ''' </summary>
 Public Class XmlImportExportTests
 
@@ -20,7 +19,7 @@ Public Class XmlImportExportTests
         Dim f = StartMainForm()
         Dim a = TempFile(".xml"), b = TempFile(".xml")
         Try
-            Dim expected = Describe(SampleProject(1))
+            Dim expected = Describe(SampleProject())
             Dim imported As New ClassProgetto
             Using answers As New DialogAnswers(a, b, "Cancel")
                 Assert.True(Progetto.XmlExport())
@@ -34,6 +33,7 @@ Public Class XmlImportExportTests
             End Using
             Assert.Equal(expected, Describe(imported))
             Assert.Equal(File.ReadAllText(a), File.ReadAllText(b))
+            Assert.NotNull(imported.Zone(1).Sondaggi(0).Stratigrafia(2).Parametri(8).Imm)
         Finally
             CloseMainForm(f)
             File.Delete(a) : File.Delete(b)
@@ -45,7 +45,7 @@ Public Class XmlImportExportTests
         Dim f = StartMainForm()
         Dim a = TempFile(".zo"), b = TempFile(".zo")
         Try
-            Dim zona = SampleProject(1).Zone(0)
+            Dim zona = SampleProject().Zone(0)
             Dim imported As New ClassZona("")
             Using answers As New DialogAnswers(a, a, b)
                 Assert.True(zona.XmlExport())
@@ -66,7 +66,7 @@ Public Class XmlImportExportTests
         Dim f = StartMainForm()
         Dim a = TempFile(".xml"), b = TempFile(".xml")
         Try
-            Dim sondaggio = SampleProject(1).Zone(0).Sondaggi(1)
+            Dim sondaggio = SampleProject().Zone(0).Sondaggi(1)
             Dim imported As New ClassSondaggio
             Using answers As New DialogAnswers(a, b)
                 Assert.True(sondaggio.XmlExport())
