@@ -255,14 +255,12 @@ Public Class StatisticsTests
     End Function
 
     ''' <summary>
-    ''' Closes the windows that the test opened, then the main window; its tray icon is hidden first
-    ''' (on Mono a licence notice left on it breaks the unloading of the tests).
+    ''' Closes the windows that the test opened, then the main window.
     ''' </summary>
     Private Shared Sub Chiudi(f As MDIParent1)
         For Each Fm In Application.OpenForms.Cast(Of Form)().Where(Function(x) x IsNot f).ToList()
             Fm.Close()
         Next
-        f.NotifyIcon1.Visible = False
         CloseMainForm(f)
     End Sub
 
