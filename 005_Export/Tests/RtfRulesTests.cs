@@ -114,6 +114,14 @@ public class RtfRulesTests
 		var doc = new DocumentContext();
 		doc.AddFrame(new System.Drawing.RectangleF(0, 0, 100, 100));
 		doc.DrawEllipse(System.Drawing.Pens.Black, 10, 10, 50, 50);
-		Assert.Contains(@"{\sn shapeType}{\sv 3}", Encoding.ASCII.GetString(TestDocs.Save(doc, DocumentFileType.Rtf)));
+		byte[] saved = TestDocs.Save(doc, DocumentFileType.Rtf);
+		string rtf = Encoding.ASCII.GetString(saved);
+		Assert.Contains(@"{\sn shapeType}{\sv 3}", rtf);
+		Assert.Contains(@"{\shp{\*\shpinst\shplid", rtf);
+		// the drawing group is read back (as \shpgrp) with its shapes
+		var back = new DocumentContext();
+		back.LoadRtfStream(new MemoryStream(saved));
+		Assert.Equal(1, TestDocs.Count<DrawingNode>(back));
+		Assert.Contains(@"{\sn shapeType}{\sv 3}", Encoding.ASCII.GetString(TestDocs.Save(back, DocumentFileType.Rtf)));
 	}
 }

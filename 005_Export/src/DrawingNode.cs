@@ -978,7 +978,7 @@ public class DrawingNode : FieldBase, GroupNode, IRtfWritable
 	internal override void WriteRtf(RtfWriter w)
 	{
 		w.OpenGroup();
-		w.WriteKeyword("shpbx");
+		w.WriteKeyword("shpgrp");
 
 		w.OpenDestination();
 		w.WriteKeyword("shpinst");

@@ -1442,6 +1442,7 @@ public class WordShape : RtfNode, Canvas2{
         writer.a();
         writer.f("shp");
         writer.b();
+        writer.f("shpinst");
         writer.i("shplid", this.shapeId);
         this.Properties.WriteRtf(writer);
         if (this.element is RtfShape)
