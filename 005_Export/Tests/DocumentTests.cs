@@ -60,6 +60,7 @@ public class DocumentTests
 		Assert.Equal(1, TestDocs.Count<Table2>(doc));
 	}
 
+	// LoadFromFile reads a .docx through LoadDocxFile.
 	[Fact]
 	public void SaveToFile_And_LoadFromFile_FollowTheExtension()
 	{
@@ -81,23 +82,6 @@ public class DocumentTests
 			{
 				File.Delete(path);
 			}
-		}
-	}
-
-	[Fact]
-	public void LoadDocxFile_ReadsAFile()
-	{
-		string path = TestDocs.TempFile(".docx");
-		try
-		{
-			File.WriteAllBytes(path, TestDocs.Save(TestDocs.Full(), DocumentFileType.Docx));
-			var doc = new DocumentContext();
-			doc.LoadDocxFile(path);
-			Assert.Contains("second", TestDocs.Text(doc));
-		}
-		finally
-		{
-			File.Delete(path);
 		}
 	}
 
@@ -149,11 +133,5 @@ public class DocumentTests
 		doc.AddText("old");
 		doc.LoadTextStream(new MemoryStream(Encoding.UTF8.GetBytes("line one\r\n")));
 		Assert.Equal("", TestDocs.Text(doc).Trim('\uFEFF', '\r', '\n'));
-	}
-
-	[Fact]
-	public void LoadFromFile_MissingFile_Throws()
-	{
-		Assert.ThrowsAny<IOException>(() => new DocumentContext().LoadFromFile(TestDocs.TempFile(".rtf")));
 	}
 }

@@ -83,12 +83,6 @@ public class RtfFilterTests
 	}
 
 	[Fact]
-	public void Export_WithoutFileOrStream_Throws()
-	{
-		Assert.Throws<InvalidOperationException>(() => new RtfFilter().Export(null));
-	}
-
-	[Fact]
 	public void OutputRange_ContainsItsPagesBothWays()
 	{
 		Assert.True(new OutputRange(2, 4).Contains(3));

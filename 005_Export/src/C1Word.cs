@@ -26,10 +26,7 @@ namespace C1.C1Word
 	{
 		public C1DescriptionAttribute(string key, string description) : base(description)
 		{
-			Key = key;
 		}
-
-		public string Key { get; private set; }
 	}
 }
 

@@ -14,7 +14,6 @@ using System.Text;
 internal class RtfWriter : RtfReaderBase
 {
 	private readonly Stream stream;
-	private readonly bool allowLinksToExternalFiles;
 	private bool afterWord;
 	private bool afterText;
 
@@ -25,18 +24,12 @@ internal class RtfWriter : RtfReaderBase
 	public RtfWriter(DocumentContext context, Stream stream, bool allowLinksToExternalFiles) : base(context)
 	{
 		this.stream = stream;
-		this.allowLinksToExternalFiles = allowLinksToExternalFiles;
 	}
 
 	/// <summary>Flushes the stream; the stream stays open, it belongs to the caller.</summary>
 	public override void Dispose()
 	{
 		stream.Flush();
-	}
-
-	internal bool AllowLinksToExternalFiles
-	{
-		get { return allowLinksToExternalFiles; }
 	}
 
 	private void Put(string s)

@@ -38,10 +38,5 @@ namespace C1.Win.Interop
                 OffsetX * m.M11 + OffsetY * m.M21 + m.OffsetX,
                 OffsetX * m.M12 + OffsetY * m.M22 + m.OffsetY);
         }
-
-        public Point Transform(Point p)
-        {
-            return new Point(p.X * M11 + p.Y * M21 + OffsetX, p.X * M12 + p.Y * M22 + OffsetY);
-        }
     }
 }

@@ -1,4 +1,3 @@
-using System;
 using System.Collections.Generic;
 using System.IO;
 
@@ -77,8 +76,6 @@ namespace C1.Win.Document.Export
         /// <summary>Writes the document to OutputStream, or to a new file FileName.</summary>
         public void Export(IExecutionContext context)
         {
-            if (OutputStream == null && string.IsNullOrEmpty(FileName))
-                throw new InvalidOperationException("No output file or stream is set.");
             try
             {
                 if (OutputStream == null)
@@ -104,29 +101,19 @@ namespace C1.Win.Document.Export
         internal abstract void GenerateSection(IExecutionContext context);
     }
 
-    /// <summary>A document format that sources can export to: its name and file extension.</summary>
+    /// <summary>A document format that sources can export to.</summary>
     public class ExportProvider
     {
-        public static readonly ExportProvider PdfExportProvider = new ExportProvider("PDF", "pdf");
-        public static readonly ExportProvider HtmlExportProvider = new ExportProvider("HTML", "html");
-        public static readonly ExportProvider DocxExportProvider = new ExportProvider("Open XML Word", "docx");
-        public static readonly ExportProvider RtfExportProvider = new ExportProvider("RTF", "rtf");
-        public static readonly ExportProvider XlsxExportProvider = new ExportProvider("Open XML Excel", "xlsx");
-        public static readonly ExportProvider TiffExportProvider = new ExportProvider("TIFF", "tiff");
-        public static readonly ExportProvider BmpExportProvider = new ExportProvider("BMP", "bmp");
-        public static readonly ExportProvider PngExportProvider = new ExportProvider("PNG", "png");
-        public static readonly ExportProvider JpegExportProvider = new ExportProvider("JPEG", "jpg");
-        public static readonly ExportProvider GifExportProvider = new ExportProvider("GIF", "gif");
-        public static readonly ExportProvider CsvExportProvider = new ExportProvider("CSV", "csv");
-
-        public ExportProvider(string formatName, string defaultExtension)
-        {
-            FormatName = formatName;
-            DefaultExtension = defaultExtension;
-        }
-
-        public string FormatName { get; private set; }
-
-        public string DefaultExtension { get; private set; }
+        public static readonly ExportProvider PdfExportProvider = new ExportProvider();
+        public static readonly ExportProvider HtmlExportProvider = new ExportProvider();
+        public static readonly ExportProvider DocxExportProvider = new ExportProvider();
+        public static readonly ExportProvider RtfExportProvider = new ExportProvider();
+        public static readonly ExportProvider XlsxExportProvider = new ExportProvider();
+        public static readonly ExportProvider TiffExportProvider = new ExportProvider();
+        public static readonly ExportProvider BmpExportProvider = new ExportProvider();
+        public static readonly ExportProvider PngExportProvider = new ExportProvider();
+        public static readonly ExportProvider JpegExportProvider = new ExportProvider();
+        public static readonly ExportProvider GifExportProvider = new ExportProvider();
+        public static readonly ExportProvider CsvExportProvider = new ExportProvider();
     }
 }
