@@ -7,15 +7,6 @@ namespace C1.Win.Document
     /// <summary>Colours and underline of a hyperlink; an unset Underline means "as the text is".</summary>
     public class C1HyperlinkAttrs
     {
-        public C1HyperlinkAttrs() { }
-
-        public C1HyperlinkAttrs(Color foreColor, Color backColor, bool? underline)
-        {
-            ForeColor = foreColor;
-            BackColor = backColor;
-            Underline = underline;
-        }
-
         public Color ForeColor { get; set; } = Color.Blue;
         public Color BackColor { get; set; } = Color.Transparent;
         public bool? Underline { get; set; } = true;

@@ -5,16 +5,6 @@ namespace C1.Win.Document
     /// <summary>The box of a placed render object: left, top, width and height.</summary>
     public class C1Position
     {
-        public C1Position() { }
-
-        public C1Position(Unit x, Unit y, Unit width, Unit height)
-        {
-            X = x;
-            Y = y;
-            Width = width;
-            Height = height;
-        }
-
         public Unit X { get; set; }
         public Unit Y { get; set; }
         public Unit Width { get; set; }

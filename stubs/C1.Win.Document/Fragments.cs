@@ -206,15 +206,11 @@ namespace C1.Win.Document
 
         /// <summary>When set, the children are drawn clipped to this rectangle (relative to the fragment).</summary>
         public Rect? ClipRectangle { get; set; }
-
-        public new RenderArea RenderObject => (RenderArea)base.RenderObject;
     }
 
     public class RenderSectionFragment : RenderFragment
     {
         public RenderSectionFragment(RenderSection section) : base(section) { }
-
-        public new RenderSection RenderObject => (RenderSection)base.RenderObject;
     }
 
     /// <summary>A fragment showing the characters from FirstCharIndex (Length -1 for the rest) of a text object.</summary>
@@ -314,8 +310,6 @@ namespace C1.Win.Document
     public class RenderParagraphFragment : RenderTextFragment
     {
         public RenderParagraphFragment(RenderParagraph paragraph) : base(paragraph) { }
-
-        public new RenderParagraph RenderObject => (RenderParagraph)base.RenderObject;
     }
 
     public class RenderImageFragment : RenderFragment

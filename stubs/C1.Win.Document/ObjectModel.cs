@@ -119,8 +119,6 @@ namespace C1.Win.Document
             return i < 0 ? default(TItem) : this[i];
         }
 
-        public TItem this[string name] => FindByName(name);
-
         public void CheckName(INamedObject item, string oldName, string newName)
         {
             int i = IndexByName(newName);
@@ -192,8 +190,6 @@ namespace C1.Win.Document
             }
         }
 
-        private static readonly PropsTable<Parameter> baseProps = new PropsTable<Parameter>();
-
         public object Value
         {
             get => value;
@@ -207,7 +203,6 @@ namespace C1.Win.Document
         }
 
         public ParameterType DataType { get => dataType; set { dataType = value; OnPropertyChanged(); } }
-        public string Prompt { get => prompt; set { prompt = value; OnPropertyChanged(); } }
         public bool AllowBlank { get => allowBlank; set { allowBlank = value; OnPropertyChanged(); } }
         public bool MultiValue { get => multiValue; set { multiValue = value; OnPropertyChanged(); } }
         public bool Nullable { get => nullable; set { nullable = value; OnPropertyChanged(); } }
@@ -222,13 +217,6 @@ namespace C1.Win.Document
 
         protected virtual void OnPropertyChanged()
         {
-        }
-
-        /// <summary>Writes the common properties, then those of the parameter type's own table.</summary>
-        internal void WriteProps(C1WriterBase writer)
-        {
-            baseProps.Serialize(writer, this);
-            GetPropsTable()?.Serialize(writer, this);
         }
 
         public override object CreateSame() => new Parameter();
@@ -366,13 +354,6 @@ namespace C1.Win.Document
     public abstract class C1DocumentAction
     {
         private static readonly Dictionary<string, Type> types = new Dictionary<string, Type>();
-
-        /// <summary>Registers an action type so a saved action can be created from its name.</summary>
-        public static void RegisterType(Type type)
-        {
-            lock (types)
-                types[type.FullName] = type;
-        }
 
         /// <summary>Registers an action type under a short name and a number (used by saved documents).</summary>
         public static void RegisterType(Type type, string shortName, int id)

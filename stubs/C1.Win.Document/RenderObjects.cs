@@ -79,13 +79,6 @@ namespace C1.Win.Document
             ro.Owner = owner;
             base.Add(ro);
         }
-
-        public new bool Remove(RenderObject ro)
-        {
-            if (ro.Owner == owner)
-                ro.Owner = null;
-            return base.Remove(ro);
-        }
     }
 
     public class RenderArea : RenderObject
@@ -151,18 +144,7 @@ namespace C1.Win.Document
 
     public class RenderText : RenderTextBase
     {
-        private string text;
-
-        public RenderText() { }
-
-        public RenderText(string text)
-        {
-            this.text = text;
-        }
-
-        public override string Text => text ?? string.Empty;
-
-        public void SetText(string value) => text = value;
+        public override string Text => string.Empty;
     }
 
     /// <summary>A value shown formatted.</summary>
@@ -248,7 +230,6 @@ namespace C1.Win.Document
         private object value;
         private string formatted;
 
-        public object Value { get => value; set { this.value = value; formatted = null; } }
         public string Format { get; set; }
 
         public void SetValue(object value, string formattedText, string format)

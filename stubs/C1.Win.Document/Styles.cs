@@ -63,7 +63,6 @@ namespace C1.Win.Document
         public double Width { get => width; set { width = value; OnPropertyChanged(); } }
         public Color Color { get => color; set { color = value; OnPropertyChanged(); } }
         public DashStyle Style { get => style; set { style = value; OnPropertyChanged(); } }
-        public DashStyle DashStyle { get => Style; set => Style = value; }
 
         /// <summary>The width actually drawn: zero for an invisible line.</summary>
         public double ActualWidth => style == DashStyle.None || color.A == 0 ? 0 : width;
@@ -96,20 +95,6 @@ namespace C1.Win.Document
                     case "Style": style = reader.ReadEnum<DashStyle>(); break;
                 }
             }
-        }
-
-        /// <summary>A GDI+ pen for this line at a scale (pixels per document unit).</summary>
-        public Pen CreatePen(double scale)
-        {
-            var pen = new Pen(color, (float)Math.Max(1.0, width * scale));
-            switch (style)
-            {
-                case DashStyle.Dash: pen.DashStyle = System.Drawing.Drawing2D.DashStyle.Dash; break;
-                case DashStyle.Dot: pen.DashStyle = System.Drawing.Drawing2D.DashStyle.Dot; break;
-                case DashStyle.DashDot: pen.DashStyle = System.Drawing.Drawing2D.DashStyle.DashDot; break;
-                case DashStyle.DashDotDot: pen.DashStyle = System.Drawing.Drawing2D.DashStyle.DashDotDot; break;
-            }
-            return pen;
         }
     }
 
@@ -448,10 +433,6 @@ namespace C1.Win.Document
         }
 
         private void Set(object value, [CallerMemberName] string name = null) => values[name] = value;
-
-        public bool IsSet(string name) => values.ContainsKey(name);
-
-        public void Clear() => values.Clear();
 
         public Color BackColor { get => Get(System.Drawing.Color.Transparent); set => Set(value); }
         public Color ForeColor { get => Get(System.Drawing.Color.Black); set => Set(value); }

@@ -45,8 +45,6 @@ namespace C1.Win.Document
             return value * TwipsPer(from, dpi) / (1440.0 / dpi);
         }
 
-        public double ToTwips() => Convert(Value, Units, UnitTypeEnum.Twip);
-
         /// <summary>This length in <paramref name="to"/> units.</summary>
         public double Convert(UnitTypeEnum to) => Convert(Value, Units, to);
 

@@ -56,8 +56,6 @@ namespace C1.Win.Interop
     {
         public static Rect Empty { get { return new Rect(); } }
 
-        public bool IsEmpty { get { return Width <= 0 || Height <= 0; } }
-
         public Point Location
         {
             get { return new Point(X, Y); }

@@ -97,7 +97,6 @@ namespace C1.Win.Document.FlexChart
         };
 
         public ChartType ChartType { get; set; }
-        public bool Rotated { get; set; }
         public ChartOptions Options { get; } = new ChartOptions();
         public ChartTitle Header { get; } = new ChartTitle();
         public ChartTitle Footer { get; } = new ChartTitle();

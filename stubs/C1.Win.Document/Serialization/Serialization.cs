@@ -286,12 +286,6 @@ namespace C1.Win.Document.Serialization
                 WriteEnum(name, value);
         }
 
-        public void WriteEnum(string name, Enum value, Enum defaultValue)
-        {
-            if (!value.Equals(defaultValue))
-                WriteEnum(name, value);
-        }
-
         public void WriteNullableEnum<TEnum>(string name, TEnum? value) where TEnum : struct
         {
             if (value.HasValue)

@@ -19,8 +19,6 @@ namespace C1.Win.Document.Util
 
     public struct C1TextFormat : IC1TextFormat
     {
-        public C1TextFormat(Font font) : this(font, Color.Black) { }
-
         public C1TextFormat(Font font, Color foreColor)
         {
             Font = font;
@@ -385,8 +383,6 @@ namespace C1.Win.Document.Util
         private string text = string.Empty;
 
         public bool DetectUrls { get; set; }
-
-        public string Text => text;
 
         public void SetRtf(string rtf)
         {
