@@ -1037,12 +1037,12 @@ namespace C1.Win.FlexReport
 		{
 			get
 			{
-				return BraneLia.defaultRightToLeft;
+				return BraneLia.fontsCleared;
 			}
 			set
 			{
 				// This is a static value shared by every report in the process.
-				BraneLia.defaultRightToLeft = value;
+				BraneLia.fontsCleared = value;
 			}
 		}
 

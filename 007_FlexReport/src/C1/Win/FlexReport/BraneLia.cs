@@ -104,7 +104,7 @@ namespace C1.Win.FlexReport
 
         private static FlexReportPropsTable<BraneLia> propsTable;
 
-        private static bool defaultRightToLeft;
+        private static bool fontsCleared;
         private static string fontFolderPath;
         private static MeasurementDevice defaultMeasurementDevice;
         private static string defaultScriptName;
@@ -184,7 +184,7 @@ namespace C1.Win.FlexReport
         private C1.Win.Document.Style defaultStyle;
         private C1.Win.Document.Style headerStyle;
         private C1.Win.Document.Style errorStyle;
-        private static bool? licensedCache;
+        private static bool? defaultRightToLeft;
 
         private static Dictionary<string, string> customFieldMap;
         private static readonly List<string> customFieldAssemblies;
@@ -205,7 +205,7 @@ namespace C1.Win.FlexReport
         {
             reportFeatures = new();
             defaultSectionNames = new string[] { "Detail", "Header", "Footer", "PageHeader", "PageFooter" };
-            defaultRightToLeft = false;
+            fontsCleared = false;
             defaultMeasurementDevice = MeasurementDevice.Printer;
             customFieldMap = new Dictionary<string, string>();
             // Assembly names are listed in lower case, which suggests lookups compare names

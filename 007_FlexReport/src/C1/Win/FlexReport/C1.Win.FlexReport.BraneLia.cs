@@ -886,11 +886,11 @@ namespace C1.Win.FlexReport
 		internal static bool IsLicensed()
 		{
 			// Computed once per process and cached in a static.
-			if (!BraneLia.licensedCache.HasValue)
+			if (!BraneLia.defaultRightToLeft.HasValue)
 			{
-				BraneLia.licensedCache = new bool?(BraneLia.IsDesignLicensed());
+				BraneLia.defaultRightToLeft = new bool?(BraneLia.IsDesignLicensed());
 			}
-			return BraneLia.licensedCache.Value;
+			return BraneLia.defaultRightToLeft.Value;
 		}
 
 		/// <summary>
