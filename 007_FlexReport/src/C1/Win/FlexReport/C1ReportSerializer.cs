@@ -18,18 +18,6 @@ namespace C1.Win.FlexReport
         /// </summary>
         public delegate XmlNodeWrapperBase SubreportResolver(string name);
 
-        [ThreadStatic]
-        private static C1ReportSerializer current;
-
-        /// <summary>
-        /// The serializer of the save or load in progress on this thread, or null: the objects
-        /// being written or read ask it for the options.
-        /// </summary>
-        public static C1ReportSerializer Current
-        {
-            get { return current; }
-        }
-
         public FontEmbedType EmbedFonts { get; set; }
         public bool EmbedImages { get; set; }
         public bool EmbedSubReports { get; set; }
@@ -45,41 +33,11 @@ namespace C1.Win.FlexReport
         public SubreportResolver Resolver { get; set; }
 
         /// <summary>
-        /// Finds the definition of a subreport: first through the resolver, then among the
-        /// reports of the file being read.
-        /// </summary>
-        public XmlNodeWrapperBase FindSubreport(string name)
-        {
-            if (Resolver != null)
-            {
-                XmlNodeWrapperBase node = Resolver(name);
-                if (node != null)
-                    return node;
-            }
-            if (ReportNodes != null)
-            {
-                foreach (XmlNodeWrapperBase nameNode in ReportNodes)
-                    if (string.Equals(nameNode.GetInnerText(), name, StringComparison.OrdinalIgnoreCase))
-                        return nameNode.GetParent();
-            }
-            return null;
-        }
-
-        /// <summary>
         /// Writes an object as the element <paramref name="rootName"/>.
         /// </summary>
         public void Serialize(XmlWriter writer, IC1Serializable obj, string rootName)
         {
-            C1ReportSerializer saved = current;
-            current = this;
-            try
-            {
-                new C1XmlWriter(writer).WriteRoot(rootName, obj);
-            }
-            finally
-            {
-                current = saved;
-            }
+            new C1XmlWriter(writer).WriteRoot(rootName, obj);
         }
 
         /// <summary>
@@ -87,16 +45,7 @@ namespace C1.Win.FlexReport
         /// </summary>
         public void Deserialize(XmlNodeWrapperBase node, IC1Serializable obj)
         {
-            C1ReportSerializer saved = current;
-            current = this;
-            try
-            {
-                obj.Deserialize(new C1XmlNodeReader(node));
-            }
-            finally
-            {
-                current = saved;
-            }
+            obj.Deserialize(new C1XmlNodeReader(node));
         }
     }
 }

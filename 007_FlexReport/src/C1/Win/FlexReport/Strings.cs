@@ -60,11 +60,6 @@ namespace C1.Win.FlexReport
 			Key = key;
 		}
 
-		public C1DescriptionAttribute(string description)
-			: base(description)
-		{
-		}
-
 		public string Key { get; }
 	}
 
