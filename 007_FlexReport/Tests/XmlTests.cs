@@ -43,7 +43,7 @@ namespace C1.Win.FlexReport.Tests
             Assert.Equal(new[] { "Simple" }, BraneLia.GetReportList(new MemoryStream(stream.ToArray())));
         }
 
-        /// <summary>A definition written by the older C1Report designer: no FormatVersion, fields as flat elements.</summary>
+        /// <summary>A definition written by the older designer: no FormatVersion, fields as flat elements.</summary>
         private const string LegacyXml = @"<Reports>
   <Report version='2.6.20093.53207'>
     <Name>Old</Name>

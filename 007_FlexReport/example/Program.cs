@@ -43,7 +43,8 @@ internal static class Program
         }
 
         string rtf = Path.Combine(folder, "products.rtf");
-        loaded.Export(new RtfFilter { FileName = rtf });
+        // As flowing text: word processors show it (the paged form sets each page as a group of placed text boxes).
+        loaded.Export(new RtfFilter { FileName = rtf, Paged = false });
         Console.WriteLine("exported " + rtf + " (" + new FileInfo(rtf).Length + " bytes)");
         return 0;
     }
