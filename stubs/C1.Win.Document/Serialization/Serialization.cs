@@ -85,11 +85,9 @@ namespace C1.Win.Document.Serialization
         public C1FormatVersion(string version, string minVersion)
         {
             Version = new Version(version);
-            MinVersion = string.IsNullOrEmpty(minVersion) ? Version : new Version(minVersion);
         }
 
         public Version Version { get; }
-        public Version MinVersion { get; }
 
         /// <summary>Returns null for text that is not a version, unless asked to throw.</summary>
         public static C1FormatVersion Parse(string text, bool throwOnError)
