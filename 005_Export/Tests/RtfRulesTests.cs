@@ -81,6 +81,46 @@ public class RtfRulesTests
 		Assert.Contains("Gr\u00fc\u00dfe \u20ac \u4e2d", TestDocs.Text(back));
 	}
 
+	// The table's group ends its rows, and what follows the table is read after it, not into the list before it.
+	[Fact]
+	public void Reader_KeepsWhatFollowsATableAfterIt()
+	{
+		var doc = new DocumentContext();
+		doc.AddListItems(NumberFormat2.Decimal, new KeyValuePair<int, string>(1, "item"));
+		var table = new Table2(1, 1);
+		doc.Add(table);
+		table[0, 0].Paragraphs.Add(new Paragraph2 { new TextRun("cell") });
+		doc.AddText("after");
+		var back = new DocumentContext();
+		back.LoadRtfStream(new MemoryStream(TestDocs.Save(doc, DocumentFileType.Rtf)));
+		List<object> items = TopLevel(back);
+		int t = items.FindIndex(item => item is Table2);
+		Assert.Equal(1, TestDocs.Count<ListItem>(items[t - 1]));
+		Assert.Equal(t + 2, items.Count);
+		Assert.Contains("after", TextOf(items[t + 1]));
+
+		var read = new DocumentContext();
+		read.LoadFromString(@"{\rtf1\ansi\pard B\par{\trowd\cellx1000{\pard\intbl X\cell}\row}\pard C\par}");
+		items = TopLevel(read);
+		Assert.IsType<Table2>(items[1]);
+		Assert.Equal("C", TextOf(items[2]).Trim());
+	}
+
+	private static List<object> TopLevel(DocumentContext doc)
+	{
+		var items = new List<object>();
+		foreach (object item in doc)
+			items.Add(item);
+		return items;
+	}
+
+	private static string TextOf(object node)
+	{
+		var text = new StringWriter();
+		((RtfNode)node).WriteText(text);
+		return text.ToString();
+	}
+
 	[Theory]
 	[InlineData(NumberFormat2.Decimal, 0, "decimal")]
 	[InlineData(NumberFormat2.UpperRoman, 1, "upperRoman")]

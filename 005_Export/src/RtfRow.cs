@@ -441,7 +441,7 @@ public class RtfRow : AlignedItem
                     break;
                 case TokenKind.GroupOpen:
                 case TokenKind.GroupClose:
-                    if (scopeLevel >= reader.Depth)
+                    if (scopeLevel <= reader.Depth)
                         continue;
                     return;
                 case TokenKind.GroupStart:

@@ -391,7 +391,7 @@ public abstract class RtfContentBlock : RtfObjectCollection, C1.C1Word.Objects.I
         }
         else
         {
-            if (c is Paragraph2)
+            if (!(c is Paragraph2))
             {
                 customIndicator = null;
             }
