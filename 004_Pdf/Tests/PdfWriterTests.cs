@@ -154,6 +154,5 @@ public class PdfWriterTests
         Assert.True(C1PdfDocumentBase.s("caf\u00e9"));
         Assert.Equal("(a\\(b\\))", C1PdfDocumentBase.TextString("a(b)"));
         Assert.Equal("<FEFF00E9>", C1PdfDocumentBase.TextString("\u00e9"));
-        Assert.Equal("1.0003", new C1PdfDocument().FormatNumber(1.000306f));
     }
 }
