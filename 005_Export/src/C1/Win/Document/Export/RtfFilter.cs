@@ -8,7 +8,7 @@ using C1.Win.Interop;
 
 namespace C1.Win.Document.Export
 {
-    public class RtfFilter : RtfStructureFilter
+    public partial class RtfFilter : RtfStructureFilter
     {
 
         #region Locals
