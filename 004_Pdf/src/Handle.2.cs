@@ -1,18 +1,6 @@
 using System.Collections.Generic;
 
 internal partial class Handle {
-	/// <summary>
-	/// One table shared by all instances, mapping each text key to its Handle.
-	/// Maps each of the fourteen standard PDF font names to its Handle; keys are case-sensitive
-	/// exact names as written in the static constructor.
-	/// </summary>
-	private static Dictionary<string, Handle> handles;
-
-	/// <summary>
-	/// This instance's own key.
-	/// </summary>
-	private string key;
-
 	private Dictionary<string, Handle.Member> members = new System.Collections.Generic.Dictionary<string, Handle.Member>();
 
 	private Handle()
