@@ -106,7 +106,7 @@ namespace C1.Util
 		{
 			get
 			{
-				int post = FindTable("post");
+				int post = RawFontSubSet.FindTable(data, "post");
 				if (post >= 0 && post + 16 <= data.Length)
 					return ReadInt32(post + 12) != 0;
 				int narrow, wide, height;
@@ -121,7 +121,7 @@ namespace C1.Util
 		{
 			get
 			{
-				int os2 = FindTable("OS/2");
+				int os2 = RawFontSubSet.FindTable(data, "OS/2");
 				return os2 >= 0 && os2 + 32 <= data.Length ? (short)((data[os2 + 30] << 8) | data[os2 + 31]) : 0;
 			}
 		}
@@ -131,7 +131,7 @@ namespace C1.Util
 		{
 			get
 			{
-				int cmap = FindTable("cmap");
+				int cmap = RawFontSubSet.FindTable(data, "cmap");
 				if (cmap < 0 || cmap + 4 > data.Length)
 					return false;
 				int count = (data[cmap + 2] << 8) | data[cmap + 3];
@@ -150,7 +150,7 @@ namespace C1.Util
 		{
 			get
 			{
-				int os2 = FindTable("OS/2");
+				int os2 = RawFontSubSet.FindTable(data, "OS/2");
 				if (os2 < 0 || os2 + 42 > data.Length)
 					return null;
 				byte[] panose = new byte[10];
@@ -186,21 +186,6 @@ namespace C1.Util
 				width = (int)Math.Round(vertical ? size.Height : size.Width);
 				height = (int)Math.Round(font.GetHeight(graphics));
 			}
-		}
-
-		// the offset of a table of the font file, or -1
-		private int FindTable(string tag)
-		{
-			if (data == null || data.Length < 12)
-				return -1;
-			int count = (data[4] << 8) | data[5];
-			for (int i = 0; i < count && 12 + i * 16 + 16 <= data.Length; i++)
-			{
-				int entry = 12 + i * 16;
-				if (data[entry] == tag[0] && data[entry + 1] == tag[1] && data[entry + 2] == tag[2] && data[entry + 3] == tag[3])
-					return ReadInt32(entry + 8);
-			}
-			return -1;
 		}
 
 		private int ReadInt32(int offset)

@@ -27,7 +27,7 @@ namespace C1.Util
 		{
 			get
 			{
-				int os2 = FindTable("OS/2");
+				int os2 = FindTable(Data, "OS/2");
 				if (os2 < 0 || os2 + 10 > Data.Length)
 					return true;
 				int fsType = (Data[os2 + 8] << 8) | Data[os2 + 9];
@@ -35,15 +35,17 @@ namespace C1.Util
 			}
 		}
 
-		// the offset of a table of the font's directory, or -1
-		private int FindTable(string tag)
+		// the offset of a table of the font file's directory, or -1
+		internal static int FindTable(byte[] data, string tag)
 		{
-			int count = (Data[4] << 8) | Data[5];
-			for (int i = 0; i < count && 12 + i * 16 + 16 <= Data.Length; i++)
+			if (data == null || data.Length < 12)
+				return -1;
+			int count = (data[4] << 8) | data[5];
+			for (int i = 0; i < count && 12 + i * 16 + 16 <= data.Length; i++)
 			{
 				int entry = 12 + i * 16;
-				if (Data[entry] == tag[0] && Data[entry + 1] == tag[1] && Data[entry + 2] == tag[2] && Data[entry + 3] == tag[3])
-					return (Data[entry + 8] << 24) | (Data[entry + 9] << 16) | (Data[entry + 10] << 8) | Data[entry + 11];
+				if (data[entry] == tag[0] && data[entry + 1] == tag[1] && data[entry + 2] == tag[2] && data[entry + 3] == tag[3])
+					return (data[entry + 8] << 24) | (data[entry + 9] << 16) | (data[entry + 10] << 8) | data[entry + 11];
 			}
 			return -1;
 		}
