@@ -22,12 +22,10 @@ namespace C1.Pdf.Reader
 			List<object> rect = dictionary.GetArray("/Rect");
 			if (rect == null || rect.Count < 4 || dictionary.GetName("/Subtype") == null)
 				return null;
-			double x1 = ObjectConverter.ToDouble(rect[0]), y1 = ObjectConverter.ToDouble(rect[1]);
-			double x2 = ObjectConverter.ToDouble(rect[2]), y2 = ObjectConverter.ToDouble(rect[3]);
 			return new Annotation
 			{
 				Subtype = dictionary.GetName("/Subtype").TrimStart('/'),
-				Rect = new Rect(System.Math.Min(x1, x2), System.Math.Min(y1, y2), System.Math.Abs(x2 - x1), System.Math.Abs(y2 - y1)),
+				Rect = ObjectConverter.ToRect(rect),
 				Contents = Text(dictionary.GetValue("/Contents") as byte[]),
 				Dictionary = dictionary,
 			};

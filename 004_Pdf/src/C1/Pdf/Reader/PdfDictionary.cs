@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using System.Globalization;
 using System.IO;
 using System.IO.Compression;
+using C1.Win.Interop;
 
 namespace C1.Pdf.Reader
 {
@@ -142,6 +143,14 @@ namespace C1.Pdf.Reader
 		public static int ToInt(object value)
 		{
 			return (int)ToDouble(value);
+		}
+
+		/// <summary>The rectangle of a PDF rectangle array [x1 y1 x2 y2] (any two opposite corners).</summary>
+		public static Rect ToRect(List<object> box)
+		{
+			double x1 = ToDouble(box[0]), y1 = ToDouble(box[1]);
+			double x2 = ToDouble(box[2]), y2 = ToDouble(box[3]);
+			return new Rect(Math.Min(x1, x2), Math.Min(y1, y2), Math.Abs(x2 - x1), Math.Abs(y2 - y1));
 		}
 	}
 }

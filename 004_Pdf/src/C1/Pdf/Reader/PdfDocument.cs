@@ -461,9 +461,7 @@ namespace C1.Pdf.Reader
 				List<object> box = Inherited("/CropBox") as List<object> ?? Inherited("/MediaBox") as List<object>;
 				if (box == null || box.Count < 4)
 					return new Rect(0, 0, 612, 792);
-				double x1 = ObjectConverter.ToDouble(box[0]), y1 = ObjectConverter.ToDouble(box[1]);
-				double x2 = ObjectConverter.ToDouble(box[2]), y2 = ObjectConverter.ToDouble(box[3]);
-				return new Rect(Math.Min(x1, x2), Math.Min(y1, y2), Math.Abs(x2 - x1), Math.Abs(y2 - y1));
+				return ObjectConverter.ToRect(box);
 			}
 		}
 
