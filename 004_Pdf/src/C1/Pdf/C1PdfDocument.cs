@@ -275,22 +275,23 @@ namespace C1.Pdf
 		// writes a note's opacity state, its appearance stream and the annotation; returns the annotation's number
 		private int WriteNote(PdfNoteBase note, RectangleF rect)
 		{
-			RectangleF pdfRect;
+			RectangleF pdfRect, bbox;
 			NoteRenderer renderer;
 			var line = note as PdfLineNote;
 			if (line != null)
 			{
 				pdfRect = NoteRenderer.GetPointRect(PdfPointFromPoint(line.Begin), PdfPointFromPoint(line.End));
 				pdfRect.Inflate(note.Thickness + 1, note.Thickness + 1);
+				bbox = pdfRect;
 				renderer = new NoteRenderer(note);
 			}
 			else
 			{
 				PointF pt = PdfPointFromPoint(new PointF(rect.Left, rect.Bottom));
 				pdfRect = new RectangleF(pt.X, pt.Y, rect.Width, rect.Height);
-				renderer = new NoteBounds(note, new RectangleF(0, 0, rect.Width, rect.Height));
+				bbox = new RectangleF(0, 0, rect.Width, rect.Height);
+				renderer = new NoteBounds(note, bbox);
 			}
-			RectangleF bbox = note is PdfLineNote ? pdfRect : new RectangleF(0, 0, rect.Width, rect.Height);
 
 			NoteAlpha = 255;
 			note.ApplyColors(this);
