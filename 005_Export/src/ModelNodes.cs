@@ -234,7 +234,7 @@ internal class RtfDocumentVariableTable : Dictionary<string, string>
 /// <summary>Tells of a page added to the document, with the content of its section.</summary>
 public class ChangeTracker : EventArgs
 {
-	private readonly object elements;
+	private readonly ParagraphCollection elements;
 
 	internal ChangeTracker(ParagraphCollection elements)
 	{
@@ -243,7 +243,7 @@ public class ChangeTracker : EventArgs
 
 	internal ParagraphCollection Elements
 	{
-		get { return (ParagraphCollection)elements; }
+		get { return elements; }
 	}
 }
 
