@@ -29,24 +29,21 @@ Partial Public Class MDIParent1
     ''' is calculated; one with a chart (two measurements or more) keeps its new picture.
     ''' </summary>
     Friend Shared Sub ApplicaDistribuzione(ByVal IdSondaggio As Long, ByVal D As DialogApplicaLegge)
-        For Each Zona As ClassZona In Progetto.Zone
-            For Each Sondaggio As ClassSondaggio In Zona.Sondaggi
-                If Sondaggio.Id <> IdSondaggio Then Continue For
-                For i As Integer = 1 To UBound(Sondaggio.Stratigrafia)
-                    For Each Parametro As ClassParametroGeotecnico In Sondaggio.Stratigrafia(i).Parametri
-                        D.Applica(Parametro)
-                        Parametro.Calcola()
-                        If UBound(Parametro.Misure) > 1 Then
-                            Using cp As New ControlParametro(Parametro, Sondaggio)
-                                cp.Disegna()
-                                Parametro.Imm = cp.C1Chart1.GetImage(Imaging.ImageFormat.Png).Clone
-                            End Using
-                        End If
-                    Next
-                Next
-                Progetto.FileModificato = True
+        Dim Sondaggio As ClassSondaggio = Progetto.FindSondaggio(IdSondaggio)
+        If Sondaggio Is Nothing Then Exit Sub
+        For i As Integer = 1 To UBound(Sondaggio.Stratigrafia)
+            For Each Parametro As ClassParametroGeotecnico In Sondaggio.Stratigrafia(i).Parametri
+                D.Applica(Parametro)
+                Parametro.Calcola()
+                If UBound(Parametro.Misure) > 1 Then
+                    Using cp As New ControlParametro(Parametro, Sondaggio)
+                        cp.Disegna()
+                        Parametro.Imm = cp.C1Chart1.GetImage(Imaging.ImageFormat.Png).Clone
+                    End Using
+                End If
             Next
         Next
+        Progetto.FileModificato = True
     End Sub
 
 End Class
