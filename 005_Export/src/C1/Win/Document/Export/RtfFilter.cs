@@ -219,14 +219,6 @@ namespace C1.Win.Document.Export
         }
 
         /// <summary>
-        /// A null offset yields the given default. Otherwise the unit is converted to points.
-        /// </summary>
-        private static float Offset2Point(C1.Win.Document.Unit offset, double defOffset)
-        {
-            return offset != null ? (float)(double)offset.Convert(UnitTypeEnum.Point) : (float)defOffset;
-        }
-
-        /// <summary>
         /// Bounds are converted by ToInch with a zero default. A null fragment returns
         /// RectangleF.Empty, which callers test with IsEmpty to fall back to other sizing.
         /// </summary>

@@ -180,9 +180,15 @@ namespace C1.Win.Document.Export
         /// <summary>A length in points; an unset length gives the default.</summary>
         internal float ToInch(Unit value, double defaultValue)
         {
-            if (value == null)
-                return (float)defaultValue;
-            return (float)(double)value.Convert(UnitTypeEnum.Point);
+            return Offset2Point(value, defaultValue);
+        }
+
+        /// <summary>
+        /// A null offset yields the given default. Otherwise the unit is converted to points.
+        /// </summary>
+        internal static float Offset2Point(C1.Win.Document.Unit offset, double defOffset)
+        {
+            return offset != null ? (float)(double)offset.Convert(UnitTypeEnum.Point) : (float)defOffset;
         }
 
         /// <summary>The fragment drawn on a bitmap at the given resolution.</summary>
