@@ -48,14 +48,12 @@ namespace C1.Win.Ribbon
         protected override void OnClick(EventArgs e)
         {
             base.OnClick(e);
-            Control v = Views.Find(x => x.IsHandleCreated && x.Visible);
-            if (v == null) return;
-            var menu = new ContextMenuStrip();
-            AddPane(menu, LeftPaneItems);
-            AddPane(menu, RightPaneItems);
-            AddPane(menu, BottomPaneItems);
-            menu.Closed += (s, a) => v.BeginInvoke(new MethodInvoker(menu.Dispose));
-            menu.Show(v, new Point(0, v.Height));
+            ShowMenu(menu =>
+            {
+                AddPane(menu, LeftPaneItems);
+                AddPane(menu, RightPaneItems);
+                AddPane(menu, BottomPaneItems);
+            });
         }
 
         private static void AddPane(ContextMenuStrip menu, RibbonItemCollection items)

@@ -76,6 +76,17 @@ namespace C1.Win.Ribbon
         }
 
         internal static Image Pick(Image first, Image second) { return first ?? second; }
+
+        /// <summary>Opens a drop-down menu, filled by the caller, below the view of this item that is on screen.</summary>
+        internal void ShowMenu(Action<ContextMenuStrip> fill)
+        {
+            Control v = Views.Find(x => x.IsHandleCreated && x.Visible);
+            if (v == null) return;
+            var menu = new ContextMenuStrip();
+            fill(menu);
+            menu.Closed += (s, a) => v.BeginInvoke(new MethodInvoker(menu.Dispose));
+            menu.Show(v, new Point(0, v.Height));
+        }
     }
 
     /// <summary>The items of a group, a menu, a pane or a toolbar.</summary>
@@ -149,12 +160,7 @@ namespace C1.Win.Ribbon
         protected override void OnClick(EventArgs e)
         {
             base.OnClick(e);
-            Control v = Views.Find(x => x.IsHandleCreated && x.Visible);
-            if (v == null) return;
-            var menu = new ContextMenuStrip();
-            foreach (var i in Items) if (i.Visible) menu.Items.Add(i.CreateMenuItem());
-            menu.Closed += (s, a) => v.BeginInvoke(new MethodInvoker(menu.Dispose));
-            menu.Show(v, new Point(0, v.Height));
+            ShowMenu(menu => { foreach (var i in Items) if (i.Visible) menu.Items.Add(i.CreateMenuItem()); });
         }
 
         internal override ToolStripItem CreateMenuItem()
