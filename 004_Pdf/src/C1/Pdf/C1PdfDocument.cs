@@ -60,14 +60,6 @@ namespace C1.Pdf
 		/// </summary>
 		public SizeF PageSize { get; set; }
 
-		/// <summary>
-		/// Gets the number of pages.
-		/// </summary>
-		public int PageCount
-		{
-			get { return _pages.Count; }
-		}
-
 		private PageData Page
 		{
 			get { return _pages[_pages.Count - 1]; }

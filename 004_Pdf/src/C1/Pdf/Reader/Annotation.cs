@@ -12,7 +12,6 @@ namespace C1.Pdf.Reader
 		public string Subtype;
 		public Rect Rect;
 		public string Contents;
-		public PdfDictionary Dictionary;
 
 		/// <summary>
 		/// The annotation of an /Annot dictionary with a /Rect; null for anything else.
@@ -27,7 +26,6 @@ namespace C1.Pdf.Reader
 				Subtype = dictionary.GetName("/Subtype").TrimStart('/'),
 				Rect = ObjectConverter.ToRect(rect),
 				Contents = Text(dictionary.GetValue("/Contents") as byte[]),
-				Dictionary = dictionary,
 			};
 		}
 
