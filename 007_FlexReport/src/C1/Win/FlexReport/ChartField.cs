@@ -420,7 +420,7 @@ namespace C1.Win.FlexReport
 				SeriesValues series = values.GetSeries(group, t, label, template);
 				for (int k = 0; k < template.DataValues.Count && k < series.Y.Length; k++)
 				{
-					double v = ToDouble(executor, Evaluate(executor, template.DataValues[k].ValueExpression));
+					double v = executor.EvaluateDouble(template.DataValues[k].ValueExpression);
 					if (!double.IsNaN(v))
 						series.Add(k, category, v);
 				}
@@ -443,27 +443,11 @@ namespace C1.Win.FlexReport
 			string key = string.Empty;
 			foreach (ChartDataValue g in groups)
 			{
-				object v = Evaluate(executor, g.ValueExpression);
+				object v = executor.EvaluateText(g.ValueExpression);
 				string text = v == null || v is DBNull ? string.Empty : executor.ValueToString(v);
 				key = key.Length == 0 ? text : key + ", " + text;
 			}
 			return key;
-		}
-
-		private static object Evaluate(ScriptExecutor executor, string expression)
-		{
-			if (string.IsNullOrEmpty(expression))
-				return null;
-			object result;
-			return executor.Evaluate(expression, null, out result) ? result : null;
-		}
-
-		private static double ToDouble(ScriptExecutor executor, object value)
-		{
-			double d;
-			if (value == null || value is DBNull || !executor.TryToDbl(value, false, out d))
-				return double.NaN;
-			return d;
 		}
 
 		#endregion

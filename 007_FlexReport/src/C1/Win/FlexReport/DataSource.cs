@@ -137,7 +137,7 @@ namespace C1.Win.FlexReport
 				for (int g = 0; g < list.Count; g++)
 				{
 					Group group = list[g];
-					object value = string.IsNullOrEmpty(group.GroupBy) ? null : executor.EvaluateText(group.GroupBy);
+					object value = executor.EvaluateText(group.GroupBy);
 					int index;
 					GroupNode node;
 					if (level.FindObjectIndex(executor, value, group.Sort, out index))

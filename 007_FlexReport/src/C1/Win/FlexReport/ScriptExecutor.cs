@@ -150,12 +150,23 @@ namespace C1.Win.FlexReport
 		}
 
 		/// <summary>
-		/// Evaluates an expression given as text in the current scope.
+		/// Evaluates an expression given as text in the current scope; an empty expression, or one that fails,
+		/// gives null.
 		/// </summary>
 		internal object EvaluateText(string expression)
 		{
+			if (string.IsNullOrEmpty(expression))
+				return null;
 			Evaluate(expression, expression, out object result);
 			return result;
+		}
+
+		/// <summary>
+		/// Evaluates an expression given as text to a number; NaN when it is empty, fails or gives no number.
+		/// </summary>
+		internal double EvaluateDouble(string expression)
+		{
+			return TryToDbl(EvaluateText(expression), false, out double d) ? d : double.NaN;
 		}
 
 		/// <summary>

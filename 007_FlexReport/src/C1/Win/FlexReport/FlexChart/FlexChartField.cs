@@ -243,12 +243,11 @@ namespace C1.Win.FlexReport.FlexChart
                     string xExpression = shown.Count > 0 ? shown[0].XExpression : null;
                     for (handler.MoveFirst(); !handler.EOF(); handler.MoveNext())
                     {
-                        object x = Evaluate(executor, xExpression);
+                        object x = executor.EvaluateText(xExpression);
                         model.Categories.Add(x == null ? string.Empty : executor.ValueToString(x));
                         for (int k = 0; k < shown.Count; k++)
                         {
-                            object y = Evaluate(executor, shown[k].YExpression);
-                            model.Series[k].Values.Add(ToDouble(executor, y));
+                            model.Series[k].Values.Add(executor.EvaluateDouble(shown[k].YExpression));
                         }
                     }
                 }
@@ -262,22 +261,6 @@ namespace C1.Win.FlexReport.FlexChart
                         own.Close();
                 }
             }
-        }
-
-        private static object Evaluate(ScriptExecutor executor, string expression)
-        {
-            if (string.IsNullOrEmpty(expression))
-                return null;
-            object result;
-            return executor.Evaluate(expression, null, out result) ? result : null;
-        }
-
-        private static double ToDouble(ScriptExecutor executor, object value)
-        {
-            double d;
-            if (value == null || value is DBNull || !executor.TryToDbl(value, false, out d))
-                return double.NaN;
-            return d;
         }
 
         #endregion
