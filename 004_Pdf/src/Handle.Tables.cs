@@ -1,3 +1,4 @@
+using System.Collections.Generic;
 using System.Globalization;
 
 /// <summary>
@@ -17,16 +18,11 @@ internal partial class Handle
     }
 
     /// <summary>
-    /// The width of the glyph of a character code, 0 when the font has none.
+    /// The glyphs of the font, one a character code.
     /// </summary>
-    internal int GetWidth(byte code)
+    internal IEnumerable<Member> Members
     {
-        foreach (Member member in members.Values)
-        {
-            if (member.Code == code)
-                return member.Width;
-        }
-        return 0;
+        get { return members.Values; }
     }
 
     // the characters of WinAnsiEncoding's codes 128..159 (codes 32..127 and 160..255 are the same Unicode values)

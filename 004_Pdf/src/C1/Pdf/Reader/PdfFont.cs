@@ -54,12 +54,8 @@ namespace C1.Pdf.Reader
 			}
 			else if (font.BaseFont != null && Handle.FindTable(font.BaseFont) is Handle table)
 			{
-				for (int code = 32; code < 256; code++)
-				{
-					int width = table.GetWidth((byte)code);
-					if (width > 0)
-						font.widths[code] = width;
-				}
+				foreach (Handle.Member member in table.Members)
+					font.widths[member.Code] = member.Width;
 			}
 			return font;
 		}
