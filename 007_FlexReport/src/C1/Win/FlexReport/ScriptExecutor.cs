@@ -98,15 +98,21 @@ namespace C1.Win.FlexReport
 		public override ExpressionInfo Parse(string expression)
 		{
 			Expression e = ScriptEngine.ParseExpression(expression);
-			bool twoPass = false;
-			e.Walk(n =>
+			return new ExpressionInfo(e, ReadsPageNames(e));
+		}
+
+		/// <summary>
+		/// True when the expression reads Page or Pages (as a name or a call).
+		/// </summary>
+		private static bool ReadsPageNames(Expression expression)
+		{
+			bool found = false;
+			expression.Walk(n =>
 			{
-				if (n is NameExpr name && IsPageName(name.Name))
-					twoPass = true;
-				else if (n is CallExpr c && c.Target == null && IsPageName(c.Name))
-					twoPass = true;
+				if ((n is NameExpr name && IsPageName(name.Name)) || (n is CallExpr c && c.Target == null && IsPageName(c.Name)))
+					found = true;
 			});
-			return new ExpressionInfo(e, twoPass);
+			return found;
 		}
 
 		private static bool IsPageName(string name)
@@ -263,13 +269,7 @@ namespace C1.Win.FlexReport
 		public bool PrepareForSecondPass(Expression expression, CalculationContext context, ScriptEngine.ScriptEngine engine, out string numberFormat)
 		{
 			numberFormat = null;
-			bool needed = false;
-			expression.Walk(n =>
-			{
-				if ((n is NameExpr name && IsPageName(name.Name)) || (n is CallExpr c && c.Target == null && IsPageName(c.Name)))
-					needed = true;
-			});
-			if (!needed)
+			if (!ReadsPageNames(expression))
 				return false;
 			if (!secondPass.TryGetValue(expression, out Queue<CalculationContext> queue))
 				secondPass[expression] = queue = new Queue<CalculationContext>();
