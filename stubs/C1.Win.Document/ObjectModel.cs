@@ -237,71 +237,9 @@ namespace C1.Win.Document
     }
 
     /// <summary>The parameters of a document source.</summary>
-    public class ParameterCollection : Collection<Parameter>, INamedObjectOwner
+    public class ParameterCollection : NamedCollection<Parameter>
     {
-        public object Owner { get; set; }
-
-        public int IndexByName(string name)
-        {
-            for (int i = 0; i < Count; i++)
-                if (string.Equals(this[i].Name, name, StringComparison.OrdinalIgnoreCase))
-                    return i;
-            return -1;
-        }
-
-        public Parameter FindByName(string name)
-        {
-            int i = IndexByName(name);
-            return i < 0 ? null : this[i];
-        }
-
         public Parameter this[string name] => FindByName(name);
-
-        public void CheckName(INamedObject item, string oldName, string newName)
-        {
-            int i = IndexByName(newName);
-            if (i >= 0 && !ReferenceEquals(this[i], item))
-                throw new ArgumentException(string.Format(Strings.NameAlreadyExists, nameof(Parameter), newName));
-        }
-
-        protected override void InsertItem(int index, Parameter item)
-        {
-            if (!string.IsNullOrEmpty(item.Name))
-                CheckName(item, null, item.Name);
-            base.InsertItem(index, item);
-            item.Owner = this;
-        }
-
-        protected override void SetItem(int index, Parameter item)
-        {
-            this[index].Owner = null;
-            base.SetItem(index, item);
-            item.Owner = this;
-        }
-
-        protected override void RemoveItem(int index)
-        {
-            this[index].Owner = null;
-            base.RemoveItem(index);
-        }
-
-        protected override void ClearItems()
-        {
-            foreach (Parameter p in this)
-                p.Owner = null;
-            base.ClearItems();
-        }
-
-        public void AssignFrom(ParameterCollection source)
-        {
-            Clear();
-            foreach (Parameter p in source)
-            {
-                var copy = (Parameter)p.CreateSame();
-                copy.AssignFrom(p);
-                Add(copy);
-            }
-        }
     }
 
     public class ParameterValidationError
