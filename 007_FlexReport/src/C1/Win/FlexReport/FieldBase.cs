@@ -559,8 +559,7 @@ namespace C1.Win.FlexReport
 		internal void ApplyAutoSize()
 		{
 			double w = width, h = height;
-			bool autoW = (autoWidth & AutoSizeBehavior.GrowAndShrink) != 0;
-			bool autoH = (autoHeight & AutoSizeBehavior.GrowAndShrink) != 0;
+			bool autoW = ActualAutoWidth, autoH = ActualAutoHeight;
 			if (autoW || autoH)
 			{
 				Thickness t = GetInsets();
