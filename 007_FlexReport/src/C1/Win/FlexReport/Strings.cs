@@ -57,10 +57,7 @@ namespace C1.Win.FlexReport
 		public C1DescriptionAttribute(string key, string description)
 			: base(description)
 		{
-			Key = key;
 		}
-
-		public string Key { get; }
 	}
 
 	/// <summary>
