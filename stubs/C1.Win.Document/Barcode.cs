@@ -218,7 +218,6 @@ namespace C1.Win.Document
         }
     }
 
-    /// <summary>Draws a barcode in a box: ZXing.Net encodes the text, and the modules are scaled into the box.</summary>
     /// <summary>The size of a barcode symbol in modules (the narrowest bar or cell).</summary>
     public static class BarCodeMeasure
     {
@@ -234,6 +233,7 @@ namespace C1.Win.Document
         }
     }
 
+    /// <summary>Draws a barcode in a box: ZXing.Net encodes the text, and the modules are scaled into the box.</summary>
     internal static class BarCodePainter
     {
         private static BarcodeFormat? ToZXing(BarCodeEnum type)
