@@ -5,62 +5,80 @@ Imports System.Reflection
 Imports CVSoil
 
 ''' <summary>
-''' Answers, in order, the modal windows that a job opens on Mono: a file dialog gets the given
-''' path (or Cancel when the answer is ""), a message box gets the named DialogResult. What the
-''' dialogs showed is kept for the asserts.
+''' Answers, in order, the modal windows that a job opens, from a timer that ticks inside their
+''' loops; a window with no answer left is closed. An answer is an action on the window (of the
+''' window's type) or a text: a file dialog takes it as the chosen path ("" cancels it), another
+''' window as the name of its DialogResult. The titles, the texts of the message boxes (read from
+''' Mono's box) and the folders the file dialogs start in are kept; an answer that fails closes its
+''' window and fails the test when the answers are disposed.
 ''' </summary>
-Friend Class DialogAnswers
+Friend NotInheritable Class Risposte
     Implements IDisposable
 
-    Private ReadOnly answers As Queue(Of String)
-    Private WithEvents timer As New Timer With {.Interval = 50}
-    Friend ReadOnly Messages As New List(Of String)
-    Friend ReadOnly Folders As New List(Of String)
+    Private ReadOnly _risposte As New Queue(Of [Delegate])
+    Private ReadOnly _visti As New List(Of Form)
+    Private ReadOnly _timer As New Timer With {.Interval = 50}
+    Private _errore As Exception
+    Public ReadOnly Titoli As New List(Of String)
+    Public ReadOnly Testi As New List(Of String)
+    Public ReadOnly Cartelle As New List(Of String)
 
-    Friend Sub New(ParamArray answers() As String)
-        Me.answers = New Queue(Of String)(answers)
-        timer.Start()
+    Public Sub New(ParamArray risposte() As Object)
+        For Each a In risposte
+            Dim testo = TryCast(a, String)
+            _risposte.Enqueue(If(testo Is Nothing, CType(a, [Delegate]), New Action(Of Form)(Sub(w) Rispondi(w, testo))))
+        Next
+        AddHandler _timer.Tick, AddressOf Tick
+        _timer.Start()
     End Sub
 
-    Friend ReadOnly Property Left As Integer
+    ''' <summary>The answers not used yet.</summary>
+    Public ReadOnly Property Rimaste As Integer
         Get
-            Return answers.Count
+            Return _risposte.Count
         End Get
     End Property
 
-    Private Shared Function Field(o As Object, name As String) As Object
-        Dim t As Type = o.GetType()
-        While t IsNot Nothing
-            Dim f = t.GetField(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public)
-            If f IsNot Nothing Then Return f.GetValue(o)
-            t = t.BaseType
-        End While
-        Return Nothing
-    End Function
+    ''' <summary>A text answer: the path in Mono's file dialog (or its Cancel), else the DialogResult of that name.</summary>
+    Friend Shared Sub Rispondi(w As Form, testo As String)
+        If w.GetType().Name <> "DialogForm" Then
+            w.DialogResult = CType([Enum].Parse(GetType(DialogResult), testo), DialogResult)
+            Return
+        End If
+        Dim dialog = Campo(w, "owner")
+        If testo.Length = 0 Then
+            CType(Campo(dialog, "cancelButton"), Button).PerformClick()
+        Else
+            CType(Campo(dialog, "fileNameComboBox"), ComboBox).Text = testo
+            CType(Campo(dialog, "openSaveButton"), Button).PerformClick()
+        End If
+    End Sub
 
-    Private Sub Tick(sender As Object, e As EventArgs) Handles timer.Tick
-        For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
-            If Not f.Visible OrElse answers.Count = 0 Then Continue For
-            Select Case f.GetType().Name
-                Case "DialogForm"
-                    Dim dialog = CType(Field(f, "owner"), FileDialog)
-                    Folders.Add(dialog.InitialDirectory)
-                    Dim answer = answers.Dequeue()
-                    If answer.Length = 0 Then
-                        CType(Field(dialog, "cancelButton"), Button).PerformClick()
-                    Else
-                        CType(Field(dialog, "fileNameComboBox"), ComboBox).Text = answer
-                        CType(Field(dialog, "openSaveButton"), Button).PerformClick()
-                    End If
-                Case "MessageBoxForm"
-                    Messages.Add(CStr(Field(f, "msgbox_text")))
-                    f.DialogResult = CType([Enum].Parse(GetType(DialogResult), answers.Dequeue()), DialogResult)
+    Private Sub Tick(sender As Object, e As EventArgs)
+        For Each w As Form In Application.OpenForms.Cast(Of Form)().ToArray()
+            If Not w.Modal OrElse Not w.Visible OrElse _visti.Contains(w) Then Continue For
+            _visti.Add(w)
+            Titoli.Add(w.Text)
+            Select Case w.GetType().Name
+                Case "MessageBoxForm" : Testi.Add(CStr(Campo(w, "msgbox_text")))
+                Case "DialogForm" : Cartelle.Add(CType(Campo(w, "owner"), FileDialog).InitialDirectory)
             End Select
+            If _risposte.Count = 0 Then
+                w.Close()
+                Continue For
+            End If
+            Try
+                _risposte.Dequeue().DynamicInvoke(w)
+            Catch ex As Exception
+                If _errore Is Nothing Then _errore = If(TypeOf ex Is TargetInvocationException, ex.InnerException, ex)
+                w.Close()
+            End Try
         Next
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        timer.Dispose()
+        _timer.Dispose()
+        If _errore IsNot Nothing Then Throw New Exception(_errore.Message, _errore)
     End Sub
 
 End Class
@@ -82,6 +100,17 @@ Friend Module FileJobHelpers
         Progetto.FileModificato = False
         f.Close()
     End Sub
+
+    ''' <summary>The field of that name (private ones too, also of a base class), or Nothing.</summary>
+    Friend Function Campo(o As Object, nome As String) As Object
+        Dim t As Type = o.GetType()
+        While t IsNot Nothing
+            Dim f = t.GetField(nome, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public)
+            If f IsNot Nothing Then Return f.GetValue(o)
+            t = t.BaseType
+        End While
+        Return Nothing
+    End Function
 
     Friend Function TempFile(extension As String) As String
         Return IO.Path.Combine(IO.Path.GetTempPath(), "cvsoil-" & Guid.NewGuid().ToString("N") & extension)

@@ -489,59 +489,6 @@ Friend NotInheritable Class ServerHttp
 
 End Class
 
-
-''' <summary>
-''' Answers, in order, the modal windows that a job opens, from a timer that ticks inside their
-''' loops; a window with no answer left is closed. The titles seen are kept; an answer that fails
-''' closes its window and fails the test when the answers are disposed.
-''' </summary>
-Friend NotInheritable Class Risposte
-    Implements IDisposable
-
-    Private ReadOnly _risposte As New Queue(Of [Delegate])
-    Private ReadOnly _visti As New List(Of Form)
-    Private ReadOnly _timer As New System.Windows.Forms.Timer With {.Interval = 50}
-    Private _errore As Exception
-    Public ReadOnly Titoli As New List(Of String)
-    ''' <summary>The message of each message box (read from Mono's box), else "".</summary>
-    Public ReadOnly Testi As New List(Of String)
-
-    Public Sub New(ParamArray risposte() As [Delegate])
-        For Each a In risposte
-            _risposte.Enqueue(a)
-        Next
-        AddHandler _timer.Tick, AddressOf Tick
-        _timer.Start()
-    End Sub
-
-    Private Sub Tick(sender As Object, e As EventArgs)
-        For Each w As Form In Application.OpenForms.Cast(Of Form)().ToArray()
-            If w.Modal AndAlso w.Visible AndAlso Not _visti.Contains(w) Then
-                _visti.Add(w)
-                Titoli.Add(w.Text)
-                Dim messaggio = w.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic)
-                Testi.Add(If(messaggio Is Nothing, "", CStr(messaggio.GetValue(w))))
-                If _risposte.Count = 0 Then
-                    w.Close()
-                    Continue For
-                End If
-                Try
-                    _risposte.Dequeue().DynamicInvoke(w)
-                Catch ex As TargetInvocationException
-                    If _errore Is Nothing Then _errore = ex.InnerException
-                    w.Close()
-                End Try
-            End If
-        Next
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        _timer.Dispose()
-        If _errore IsNot Nothing Then Throw New Exception(_errore.Message, _errore)
-    End Sub
-
-End Class
-
 Friend Module Finestre
 
     ''' <summary>Presses a ribbon item of the window, as a click of the user does.</summary>

@@ -40,7 +40,7 @@ Public Class ProjectFileTests
             Dim p = SampleProject()
             p.FileName = file
             p.FileModificato = True
-            Using answers As New DialogAnswers("Cancel", "Yes", "No")
+            Using answers As New Risposte("Cancel", "Yes", "No")
                 f.RibbonButtonNuovo.PerformClick()
                 Assert.Same(p, Progetto)
                 f.RibbonButtonNuovo.PerformClick()
@@ -50,7 +50,7 @@ Public Class ProjectFileTests
                 f.RibbonButtonNuovo.PerformClick()
                 Assert.NotSame(p, Progetto)
                 Assert.Equal(1, Progetto.Zone.Count)
-                Assert.Equal(3, answers.Messages.Count)
+                Assert.Equal(3, answers.Testi.Count)
             End Using
         Finally
             CloseMainForm(f)
@@ -63,10 +63,10 @@ Public Class ProjectFileTests
         Dim file = TempFile(".CVSoil")
         Try
             SampleProject().FileName = file
-            Using answers As New DialogAnswers("")
+            Using answers As New Risposte("")
                 f.RibbonButtonSave.PerformClick()
                 f.RibbonButtonSaveAs.PerformClick()
-                Assert.Equal(1, answers.Left)
+                Assert.Equal(1, answers.Rimaste)
             End Using
             Assert.False(IO.File.Exists(file))
             Assert.Equal("DEMO", f.NotifyIcon1.BalloonTipTitle)
@@ -88,7 +88,7 @@ Public Class ProjectFileTests
             p.Zone(0).Imm = New Drawing.Bitmap(8, 6)
             p.ImmagineCoperina = New Drawing.Bitmap(5, 4)
             Dim expected = Describe(p)
-            Using answers As New DialogAnswers(file, file)
+            Using answers As New Risposte(file, file)
                 Module_PreClickOnce.SalvaProgetto(True)
                 Assert.True(IO.File.Exists(file))
                 f.RibbonButtonNuovo.PerformClick()
@@ -151,9 +151,9 @@ Public Class ProjectFileTests
             Progetto.FileName = file
             Module_PreClickOnce.SalvaProgetto()
             f.RibbonButtonNuovo.PerformClick()
-            Using answers As New DialogAnswers(file)
+            Using answers As New Risposte(file)
                 f.RibbonButtonApriCartellaPrincipale.PerformClick()
-                Assert.StartsWith(Application.StartupPath, answers.Folders.Single())
+                Assert.StartsWith(Application.StartupPath, answers.Cartelle.Single())
             End Using
             Assert.Equal(expected, Describe(Progetto))
         Finally
@@ -173,12 +173,12 @@ Public Class ProjectFileTests
         Try
             IO.File.WriteAllText(file, "not a project")
             Dim p = Progetto
-            Using answers As New DialogAnswers(file, "OK")
+            Using answers As New Risposte(file, "OK")
                 Assert.Throws(Of Runtime.Serialization.SerializationException)(Sub() f.RibbonButtonOpen.PerformClick())
                 Assert.Same(p, Progetto)
                 Drag(f, "OnDragDrop", file)
                 Assert.Same(p, Progetto)
-                Assert.Single(answers.Messages)
+                Assert.Single(answers.Testi)
             End Using
         Finally
             CloseMainForm(f)
@@ -194,13 +194,13 @@ Public Class ProjectFileTests
         Dim f = StartMainForm()
         Try
             Progetto.FileModificato = True
-            Using answers As New DialogAnswers("Cancel", "No")
+            Using answers As New Risposte("Cancel", "No")
                 f.Close()
                 Assert.False(f.IsDisposed)
                 Assert.True(f.Visible)
                 f.Close()
                 Assert.True(f.IsDisposed)
-                Assert.Equal(2, answers.Messages.Count)
+                Assert.Equal(2, answers.Testi.Count)
             End Using
         Finally
             If Not f.IsDisposed Then CloseMainForm(f)

@@ -1,47 +1,9 @@
-Imports System.Collections.Generic
 Imports System.Drawing
 Imports System.IO.Compression
 Imports System.Linq
 Imports System.Reflection
 Imports CVSoil
 Imports Geostru.Report
-
-''' <summary>
-''' Runs, in order, an action on each form of the given type as soon as it shows (the modal windows
-''' that a job opens).
-''' </summary>
-Friend Class ModalForms
-    Implements IDisposable
-
-    Private ReadOnly steps As New Queue(Of KeyValuePair(Of Type, Action(Of Form)))
-    Private WithEvents timer As New Timer With {.Interval = 50}
-
-    Friend Sub New()
-        timer.Start()
-    End Sub
-
-    Friend Function [On](Of T As Form)(action As Action(Of T)) As ModalForms
-        steps.Enqueue(New KeyValuePair(Of Type, Action(Of Form))(GetType(T), Sub(f) action(CType(f, T))))
-        Return Me
-    End Function
-
-    Friend ReadOnly Property Left As Integer
-        Get
-            Return steps.Count
-        End Get
-    End Property
-
-    Private Sub Tick(sender As Object, e As EventArgs) Handles timer.Tick
-        If steps.Count = 0 Then Return
-        Dim f = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(x) x.Visible AndAlso x.GetType() Is steps.Peek().Key)
-        If f IsNot Nothing Then steps.Dequeue().Value.Invoke(f)
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        timer.Dispose()
-    End Sub
-
-End Class
 
 ''' <summary>
 ''' The report: the print button with its choice of what to print, the cover and its picture, the
@@ -73,12 +35,11 @@ Public Class ReportTests
     ''' <summary>Prints through the ribbon button; the dialog's choice is made by the given action.</summary>
     Private Shared Function Print(f As MDIParent1, choose As Action(Of DialogSelezionaStampa)) As ClassPrintReport
         Dim report As ClassPrintReport = Nothing
-        Using modal As New ModalForms()
-            modal.On(Of DialogSelezionaStampa)(Sub(d)
-                                                   choose(d)
-                                                   d.C1ButtonOk.PerformClick()
-                                               End Sub)
-            modal.On(Of ReportForm)(Sub(r)
+        Using modal As New Risposte(Sub(d As DialogSelezionaStampa)
+                                        choose(d)
+                                        d.C1ButtonOk.PerformClick()
+                                    End Sub,
+                                    Sub(r As ReportForm)
                                         report = r.Report
                                         r.Close()
                                     End Sub)
@@ -155,11 +116,9 @@ Public Class ReportTests
             Assert.Equal({"0 OS-Zones"}, Headings(report))
             Assert.Empty(report.Parts.OfType(Of ClassPrintReport.Table))
 
-            Using modal As New ModalForms()
-                modal.On(Of DialogSelezionaStampa)(Sub(d) d.C1ButtonAnnulla.PerformClick())
-                modal.On(Of ReportForm)(Sub(r) r.Close())
+            Using modal As New Risposte(Sub(d As DialogSelezionaStampa) d.C1ButtonAnnulla.PerformClick(), Sub(r As ReportForm) r.Close())
                 Ribbon(Of C1.Win.Ribbon.RibbonButton)(f, "RibbonButton7").PerformClick()
-                Assert.Equal(1, modal.Left)
+                Assert.Equal(1, modal.Rimaste)
             End Using
         Finally
             CloseMainForm(f)
@@ -216,8 +175,7 @@ Public Class ReportTests
         Dim f = StartMainForm()
         Try
             Dim report As ClassPrintReport = Nothing
-            Using modal As New ModalForms()
-                modal.On(Of ReportForm)(Sub(r)
+            Using modal As New Risposte(Sub(r As ReportForm)
                                             report = r.Report
                                             r.Close()
                                         End Sub)
@@ -241,17 +199,16 @@ Public Class ReportTests
             Progetto.DatiStudioTecnico.Via = "Old street"
             Progetto.FileModificato = False
             Dim shown As String = Nothing
-            Using modal As New ModalForms()
-                modal.On(Of DialogDatiStudioTecnico)(Sub(d)
-                                                         shown = d.TxtVia.Text
-                                                         d.TxtDatiIntestazione.Text = "Studio"
-                                                         d.PictureBox1.Image = New Bitmap(6, 9)
-                                                         d.C1Button3.PerformClick()
-                                                     End Sub)
-                modal.On(Of DialogDatiStudioTecnico)(Sub(d)
-                                                         d.TxtDatiIntestazione.Text = "Other"
-                                                         d.C1Button4.PerformClick()
-                                                     End Sub)
+            Using modal As New Risposte(Sub(d As DialogDatiStudioTecnico)
+                                            shown = d.TxtVia.Text
+                                            d.TxtDatiIntestazione.Text = "Studio"
+                                            d.PictureBox1.Image = New Bitmap(6, 9)
+                                            d.C1Button3.PerformClick()
+                                        End Sub,
+                                        Sub(d As DialogDatiStudioTecnico)
+                                            d.TxtDatiIntestazione.Text = "Other"
+                                            d.C1Button4.PerformClick()
+                                        End Sub)
                 Dim button = Ribbon(Of C1.Win.Ribbon.RibbonButton)(f, "RibbonButtonDatiStudioTecnico")
                 button.PerformClick()
                 Assert.Equal("Old street", shown)
@@ -259,7 +216,7 @@ Public Class ReportTests
                 Assert.Equal(New Size(6, 9), Progetto.DatiStudioTecnico.getImage().Size)
                 Assert.True(Progetto.FileModificato)
                 button.PerformClick()
-                Assert.Equal(0, modal.Left)
+                Assert.Equal(0, modal.Rimaste)
             End Using
             Assert.Equal("Studio", Progetto.DatiStudioTecnico.DatiIntestazione)
         Finally
@@ -277,16 +234,15 @@ Public Class ReportTests
         Try
             Progetto.ImmagineCoperina = New Bitmap(5, 4)
             Dim shown As Size
-            Using modal As New ModalForms()
-                modal.On(Of DialogImmagineCopertina)(Sub(d)
-                                                         shown = d.PictureBox1.Image.Size
-                                                         d.PictureBox1.Image = New Bitmap(7, 3)
-                                                         d.C1Button2.PerformClick()
-                                                     End Sub)
-                modal.On(Of DialogImmagineCopertina)(Sub(d)
-                                                         d.PictureBox1.Image = New Bitmap(2, 2)
-                                                         d.C1Button3.PerformClick()
-                                                     End Sub)
+            Using modal As New Risposte(Sub(d As DialogImmagineCopertina)
+                                            shown = d.PictureBox1.Image.Size
+                                            d.PictureBox1.Image = New Bitmap(7, 3)
+                                            d.C1Button2.PerformClick()
+                                        End Sub,
+                                        Sub(d As DialogImmagineCopertina)
+                                            d.PictureBox1.Image = New Bitmap(2, 2)
+                                            d.C1Button3.PerformClick()
+                                        End Sub)
                 Dim button = Ribbon(Of C1.Win.Ribbon.RibbonButton)(f, "RibbonButton3")
                 button.PerformClick()
                 Assert.Equal(New Size(5, 4), shown)

@@ -300,18 +300,14 @@ Public Class StatisticsTests
             R.IsRiepilogo = True
             Dim cp = ApriParametro(R, 1, Nothing)
             Assert.True(cp.C1ButtonImportaMisure.Visible)
-            Using T As New Timer With {.Interval = 50}
-                AddHandler T.Tick, Sub()
-                                       For Each D In Application.OpenForms.OfType(Of DialogSelezionaDati)().ToList()
-                                           For Each Ip In D.FlowLayoutPanel1.Controls.OfType(Of C1.Win.InputPanel.C1InputPanel)()
-                                               For Each Cb In Ip.Items.OfType(Of C1.Win.InputPanel.InputCheckBox)()
-                                                   Cb.Checked = True
-                                               Next
-                                           Next
-                                           D.C1Button1.PerformClick()
-                                       Next
-                                   End Sub
-                T.Start()
+            Using R1 As New Risposte(Sub(D As DialogSelezionaDati)
+                                         For Each Ip In D.FlowLayoutPanel1.Controls.OfType(Of C1.Win.InputPanel.C1InputPanel)()
+                                             For Each Cb In Ip.Items.OfType(Of C1.Win.InputPanel.InputCheckBox)()
+                                                 Cb.Checked = True
+                                             Next
+                                         Next
+                                         D.C1Button1.PerformClick()
+                                     End Sub)
                 cp.C1ButtonImportaMisure.PerformClick()
             End Using
             Assert.Equal(New Single() {0, 10, 11, 30, 31, 32}, cp._ParametroSel.Misure)
@@ -322,17 +318,6 @@ Public Class StatisticsTests
             Chiudi(f)
         End Try
     End Sub
-
-    Private Shared Function Campo(o As Object, Nome As String) As Object
-        Dim t As Type = o.GetType()
-        While t IsNot Nothing
-            Dim fi = t.GetField(Nome, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public)
-            If fi IsNot Nothing Then Return fi.GetValue(o)
-            t = t.BaseType
-        End While
-        Return Nothing
-    End Function
-
 
     ''' <summary>
     ''' Calculate: refused unlicensed (nothing changes); behind the check the value is the normal
@@ -412,14 +397,10 @@ Public Class StatisticsTests
             Progetto.ToTreeView(f.TreeView1)
             f.TreeView1.SelectedNode = f.TreeView1.Nodes(1).Nodes(0).Nodes(1)
             Dim Aperti As Integer = 0
-            Using T As New Timer With {.Interval = 50}
-                AddHandler T.Tick, Sub()
-                                       For Each D In Application.OpenForms.OfType(Of DialogApplicaLegge)().ToList()
-                                           Aperti += 1
-                                           D.DialogResult = DialogResult.Cancel
-                                       Next
-                                   End Sub
-                T.Start()
+            Using R1 As New Risposte(Sub(D As DialogApplicaLegge)
+                                         Aperti += 1
+                                         D.DialogResult = DialogResult.Cancel
+                                     End Sub)
                 CType(Membro(f, "RibbonButtonApplicaDistribuzione"), C1.Win.Ribbon.RibbonButton).PerformClick()
             End Using
             Assert.Equal(0, Aperti)
@@ -463,12 +444,12 @@ Public Class StatisticsTests
             cp.MnuCopiaImmagine.PerformClick()
             Assert.True(Clipboard.ContainsImage())
 
-            Using Risposte As New DialogAnswers(File)
+            Using R1 As New Risposte(File)
                 cp.MnuSaveAs.PerformClick()
             End Using
             Assert.Equal(New Byte() {&H42, &H4D}, IO.File.ReadAllBytes(File).Take(2).ToArray())
 
-            Using Risposte As New DialogAnswers("OK", "OK")
+            Using R1 As New Risposte("OK", "OK")
                 cp.MnuPrintPreview.PerformClick()
                 Dim Anteprima = Application.OpenForms.OfType(Of FormPreview)().Single()
                 Application.DoEvents()
@@ -490,17 +471,10 @@ Public Class StatisticsTests
     Public Sub SavedPictureTakesTheChosenFormat()
         Dim File = TempFile(".jpeg")
         Try
-            Using T As New Timer With {.Interval = 50}
-                AddHandler T.Tick, Sub()
-                                       For Each Fm As Form In Application.OpenForms.Cast(Of Form)().ToList()
-                                           If Fm.GetType().Name <> "DialogForm" OrElse Not Fm.Visible Then Continue For
-                                           Dim Dlg = CType(Campo(Fm, "owner"), FileDialog)
-                                           CType(Campo(Dlg, "fileTypeComboBox"), ComboBox).SelectedIndex = 1
-                                           CType(Campo(Dlg, "fileNameComboBox"), ComboBox).Text = File
-                                           CType(Campo(Dlg, "openSaveButton"), Button).PerformClick()
-                                       Next
-                                   End Sub
-                T.Start()
+            Using R1 As New Risposte(Sub(Fm As Form)
+                                         CType(Campo(Campo(Fm, "owner"), "fileTypeComboBox"), ComboBox).SelectedIndex = 1
+                                         Risposte.Rispondi(Fm, File)
+                                     End Sub)
                 Module_PreClickOnce.SaveBitmap(New Bitmap(20, 10))
             End Using
             Assert.Equal(New Byte() {&HFF, &HD8}, IO.File.ReadAllBytes(File).Take(2).ToArray())

@@ -32,29 +32,14 @@ Public Class TreeEditorsTests
     End Sub
 
     ''' <summary>
-    ''' Answers the next modal window (message box, input box or dialog) with the given action.
+    ''' The answer to an input box: the text, then OK.
     ''' </summary>
-    Private Shared Sub Rispondi(Azione As Action(Of Form))
-        Dim t As New Timer With {.Interval = 50}
-        AddHandler t.Tick, Sub()
-                               Dim d As Form = Application.OpenForms.Cast(Of Form)().LastOrDefault(Function(x) x.Modal)
-                               If d Is Nothing Then Exit Sub
-                               t.Stop()
-                               Azione(d)
-                           End Sub
-        t.Start()
-    End Sub
-
-    Private Shared Sub Scrivi(Testo As String)
-        Rispondi(Sub(d)
-                     d.Controls.OfType(Of TextBox)().First().Text = Testo
-                     d.DialogResult = DialogResult.OK
-                 End Sub)
-    End Sub
-
-    Private Shared Sub Premi(Risposta As DialogResult)
-        Rispondi(Sub(d) d.DialogResult = Risposta)
-    End Sub
+    Private Shared Function Scrivi(Testo As String) As Action(Of Form)
+        Return Sub(d)
+                   d.Controls.OfType(Of TextBox)().First().Text = Testo
+                   d.DialogResult = DialogResult.OK
+               End Sub
+    End Function
 
     Private Shared Function Nodo(f As MDIParent1, ParamArray Testi() As String) As TreeNode
         Dim Nodi As TreeNodeCollection = f.TreeView1.Nodes
@@ -68,8 +53,9 @@ Public Class TreeEditorsTests
 
     Private Shared Sub AggiungiSondaggio(f As MDIParent1, Nome As String)
         f.TreeView1.SelectedNode = f.TreeView1.Nodes(0)
-        Scrivi(Nome)
-        f.RoutineAggiungiSondaggio()
+        Using r As New Risposte(Scrivi(Nome))
+            f.RoutineAggiungiSondaggio()
+        End Using
     End Sub
 
     ''' <summary>
@@ -89,8 +75,9 @@ Public Class TreeEditorsTests
         Dim Dati = CType(Module_PreClickOnce.OpenedControl, ControlSondaggioDatiGen)
         Scegli(Dati, 0)
         Scegli(Dati, 1)
-        Premi(DialogResult.Yes)
-        f.TreeView1.SelectedNode = Nodo(f, "New Area", "S1", "STRATIGRAFIA")
+        Using r As New Risposte("Yes")
+            f.TreeView1.SelectedNode = Nodo(f, "New Area", "S1", "STRATIGRAFIA")
+        End Using
         Return CType(Module_PreClickOnce.OpenedControl, ControlSondaggio)
     End Function
 
@@ -118,14 +105,16 @@ Public Class TreeEditorsTests
     Public Sub AddZoneAndRefuseAnEmptyName()
         Dim f = ApriFinestra()
         Try
-            Scrivi("Z2")
-            f.RoutineAggiungiZona()
+            Using r As New Risposte(Scrivi("Z2"))
+                f.RoutineAggiungiZona()
+            End Using
             Assert.Equal(2, Progetto.Zone.Count)
             Assert.Equal("Z2", f.TreeView1.SelectedNode.Text)
             Assert.Equal("Z2", CType(Module_PreClickOnce.OpenedControl, ControlZona)._ZonaSel.Nome)
 
-            Scrivi("")
-            f.RoutineAggiungiZona()
+            Using r As New Risposte(Scrivi(""))
+                f.RoutineAggiungiZona()
+            End Using
             Assert.Equal(2, Progetto.Zone.Count)
             Assert.Equal(2, f.TreeView1.Nodes.Count)
         Finally
@@ -144,8 +133,9 @@ Public Class TreeEditorsTests
             Assert.Equal("S2", f.TreeView1.SelectedNode.Text)
 
             f.TreeView1.SelectedNode = Nodo(f, "New Area")
-            Scrivi("R")
-            f.RoutineAggiungiSondaggioriepiolo(Nothing, Nothing)
+            Using r As New Risposte(Scrivi("R"))
+                f.RoutineAggiungiSondaggioriepiolo(Nothing, Nothing)
+            End Using
             Assert.True(Progetto.Zone(0).Sondaggi.Last().IsRiepilogo)
             Assert.Equal(EnumNodeType.SondaggioRiepilogo, CType(f.TreeView1.SelectedNode.Tag, ClassNodeTag).NodeType)
         Finally
@@ -160,12 +150,14 @@ Public Class TreeEditorsTests
             AggiungiSondaggio(f, "S1")
             AggiungiSondaggio(f, "S2")
             f.TreeView1.SelectedNode = Nodo(f, "New Area", "S2")
-            Premi(DialogResult.No)
-            f.ToolElimina.PerformClick()
+            Using r As New Risposte("No")
+                f.ToolElimina.PerformClick()
+            End Using
             Assert.Equal(2, Progetto.Zone(0).Sondaggi.Count)
 
-            Premi(DialogResult.Yes)
-            f.ToolElimina.PerformClick()
+            Using r As New Risposte("Yes")
+                f.ToolElimina.PerformClick()
+            End Using
             Assert.Equal({"S1"}, Progetto.Zone(0).Sondaggi.Select(Function(s) s.Nome))
             Assert.Equal(1, Nodo(f, "New Area").Nodes.Count)
             Assert.Empty(f.SplitContainer1.Panel2.Controls)
@@ -186,8 +178,9 @@ Public Class TreeEditorsTests
             Dim Dati = CType(Module_PreClickOnce.OpenedControl, ControlSondaggioDatiGen)
             Dati.TextBoxNome.Text = "S1b"
             Scegli(Dati, 8)
-            Premi(DialogResult.Yes)
-            f.TreeView1.SelectedNode = Nodo(f, "New Area", "S1", "STRATIGRAFIA")
+            Using r As New Risposte("Yes")
+                f.TreeView1.SelectedNode = Nodo(f, "New Area", "S1", "STRATIGRAFIA")
+            End Using
 
             Dim S = Progetto.Zone(0).Sondaggi(0)
             Assert.Equal("S1b", S.Nome)
@@ -209,17 +202,19 @@ Public Class TreeEditorsTests
             AggiungiSondaggio(f, "S1")
             Dim Dati = CType(Module_PreClickOnce.OpenedControl, ControlSondaggioDatiGen)
             Dim Rifiutato As Boolean
-            Rispondi(Sub(d)
-                         Dim D1 = CType(d, DialogParametroPersonalizzato)
-                         D1.TextBoxNome.Text = "Rp"
-                         D1.TextBoxSimbolo.Text = "r"
-                         Premi(DialogResult.OK)
-                         D1.C1ButtonOk.PerformClick()
-                         Rifiutato = D1.Visible
-                         D1.TextBoxUnitaMisura.Text = "kPa"
-                         D1.C1ButtonOk.PerformClick()
-                     End Sub)
-            Dati.CheckedListBoxPamateri.SelectedIndex = Dati.CheckedListBoxPamateri.Items.Count - 1
+            Using r As New Risposte(Sub(D1 As DialogParametroPersonalizzato)
+                                        D1.TextBoxNome.Text = "Rp"
+                                        D1.TextBoxSimbolo.Text = "r"
+                                        ' The refusal's message box opens inside this answer.
+                                        Using Avviso As New Risposte("OK")
+                                            D1.C1ButtonOk.PerformClick()
+                                        End Using
+                                        Rifiutato = D1.Visible
+                                        D1.TextBoxUnitaMisura.Text = "kPa"
+                                        D1.C1ButtonOk.PerformClick()
+                                    End Sub)
+                Dati.CheckedListBoxPamateri.SelectedIndex = Dati.CheckedListBoxPamateri.Items.Count - 1
+            End Using
             Assert.True(Rifiutato)
             Dim Nuovo = CType(Module_PreClickOnce.OpenedControl, ControlSondaggioDatiGen).CheckedListBoxPamateri
             Assert.Equal(19, Nuovo.Items.Count)
@@ -249,8 +244,9 @@ Public Class TreeEditorsTests
             Assert.Equal("", G(3, 1))
 
             ' Confirming the colour dialog unchanged keeps the layer's colour.
-            Premi(DialogResult.OK)
-            G.PerformCellButtonClick(1, G.Cols.Count - 1)
+            Using r As New Risposte("OK")
+                G.PerformCellButtonClick(1, G.Cols.Count - 1)
+            End Using
             Assert.Equal(System.Drawing.Color.White.ToArgb(), CInt(Strati(1).colore))
 
             Ed.ChiediSalvataggio(True)

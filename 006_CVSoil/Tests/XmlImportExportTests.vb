@@ -21,7 +21,7 @@ Public Class XmlImportExportTests
         Try
             Dim expected = Describe(SampleProject())
             Dim imported As New ClassProgetto
-            Using answers As New DialogAnswers(a, b, "Cancel")
+            Using answers As New Risposte(a, b, "Cancel")
                 Assert.True(Progetto.XmlExport())
                 Assert.True(imported.XMLImport(a))
                 Assert.True(imported.XmlExport())
@@ -47,7 +47,7 @@ Public Class XmlImportExportTests
         Try
             Dim zona = SampleProject().Zone(0)
             Dim imported As New ClassZona("")
-            Using answers As New DialogAnswers(a, a, b)
+            Using answers As New Risposte(a, a, b)
                 Assert.True(zona.XmlExport())
                 Assert.True(imported.XmlImport())
                 Assert.True(imported.XmlExport())
@@ -68,7 +68,7 @@ Public Class XmlImportExportTests
         Try
             Dim sondaggio = SampleProject().Zone(0).Sondaggi(1)
             Dim imported As New ClassSondaggio
-            Using answers As New DialogAnswers(a, b)
+            Using answers As New Risposte(a, b)
                 Assert.True(sondaggio.XmlExport())
                 Assert.True(imported.XMLImportFile(a))
                 Assert.True(imported.XmlExport())
@@ -105,7 +105,7 @@ Public Class XmlImportExportTests
                 p.Misure = New Single() {0, 10 * l}
                 s.AddStrato(st)
             Next
-            Using answers As New DialogAnswers(a)
+            Using answers As New Risposte(a)
                 Assert.True(s.XmlExport())
             End Using
             Dim doc As New Xml.XmlDocument
@@ -137,7 +137,7 @@ Public Class XmlImportExportTests
         Dim a = TempFile(".xml")
         Try
             Dim sondaggio = SampleProject(1).Zone(0).Sondaggi(0)
-            Using answers As New DialogAnswers(a, "OK")
+            Using answers As New Risposte(a, "OK")
                 Assert.True(sondaggio.XmlExport())
                 Dim doc As New Xml.XmlDocument
                 doc.Load(a)
@@ -149,7 +149,7 @@ Public Class XmlImportExportTests
                 Assert.True(imported.XMLImportFile(a))
                 Assert.Equal(sondaggio.Nome, imported.Nome)
                 Assert.Equal(2, UBound(imported.Stratigrafia))
-                Assert.Single(answers.Messages)
+                Assert.Single(answers.Testi)
             End Using
         Finally
             CloseMainForm(f)
@@ -167,11 +167,11 @@ Public Class XmlImportExportTests
         Try
             File.WriteAllText(projectFile, "<PROGETTO></PROGETTO>")
             File.WriteAllText(zoneFile, "<sounding></sounding>")
-            Using answers As New DialogAnswers("OK", projectFile, "OK", "OK")
+            Using answers As New Risposte("OK", projectFile, "OK", "OK")
                 Assert.False(New ClassProgetto().XMLImport(zoneFile))
                 Assert.False(New ClassZona("").XmlImport())
                 Assert.False(New ClassSondaggio().XMLImportFile(projectFile))
-                Assert.Equal(3, answers.Messages.Count)
+                Assert.Equal(3, answers.Testi.Count)
             End Using
         Finally
             CloseMainForm(f)
