@@ -84,6 +84,30 @@ Friend NotInheritable Class Risposte
 End Class
 
 ''' <summary>
+''' Tests that each run in the main window as the program starts it (StartMainForm); after each test
+''' the window is closed (CloseMainForm) and the temporary files that the test took are deleted.
+''' </summary>
+Public MustInherit Class MainFormTests
+    Implements IDisposable
+
+    Protected ReadOnly f As MDIParent1 = StartMainForm()
+    Private ReadOnly files As New List(Of String)
+
+    ''' <summary>A temporary file name (TempFile), deleted after the test.</summary>
+    Protected Function Temp(extension As String) As String
+        Dim file = TempFile(extension)
+        files.Add(file)
+        Return file
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If Not f.IsDisposed Then CloseMainForm(f)
+        files.ForEach(AddressOf IO.File.Delete)
+    End Sub
+
+End Class
+
+''' <summary>
 ''' The main window as the program starts it, and a project built the way the program builds one.
 ''' </summary>
 Friend Module FileJobHelpers
@@ -96,9 +120,18 @@ Friend Module FileJobHelpers
         Return f
     End Function
 
+    ''' <summary>
+    ''' Closes the windows that the test left open, then the main window without the save prompts of
+    ''' the open editor and of the project, and drops the errors collected meanwhile.
+    ''' </summary>
     Friend Sub CloseMainForm(f As MDIParent1)
+        For Each w In Application.OpenForms.Cast(Of Form)().Where(Function(x) x IsNot f).ToList()
+            w.Close()
+        Next
+        Module_PreClickOnce.OpenedControl = Nothing
         Progetto.FileModificato = False
         f.Close()
+        ClassPub.ElencoErrori.Clear()
     End Sub
 
     ''' <summary>The field of that name (private ones too, also of a base class), or Nothing.</summary>

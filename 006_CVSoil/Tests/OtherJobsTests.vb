@@ -27,9 +27,7 @@ Public Class OtherJobsTests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        Module_PreClickOnce.OpenedControl = Nothing
-        Progetto.FileModificato = False
-        f.Close()
+        CloseMainForm(f)
         Application.DoEvents()
         SynchronizationContext.SetSynchronizationContext(contesto)
     End Sub

@@ -8,24 +8,20 @@ Imports CVSoil
 ''' behind that gate.
 ''' </summary>
 Public Class ProjectFileTests
+    Inherits MainFormTests
 
     <Fact>
     Public Sub NewProjectStartsWithOneZone()
-        Dim f = StartMainForm()
-        Try
-            SampleProject()
-            Progetto.ToTreeView(f.TreeView1)
-            ' An editor is open: the new project closes it.
-            Module_PreClickOnce.OpenedControl = New UserControl
-            f.RibbonButtonNuovo.PerformClick()
-            Assert.Equal(1, Progetto.Zone.Count)
-            Assert.Equal(1, f.TreeView1.Nodes.Count)
-            ' The old editor is gone: the tree selects the new zone and shows its editor.
-            Assert.IsType(Of ControlZona)(Module_PreClickOnce.OpenedControl)
-            Assert.Empty(ClassPub.ElencoErrori)
-        Finally
-            CloseMainForm(f)
-        End Try
+        SampleProject()
+        Progetto.ToTreeView(f.TreeView1)
+        ' An editor is open: the new project closes it.
+        Module_PreClickOnce.OpenedControl = New UserControl
+        f.RibbonButtonNuovo.PerformClick()
+        Assert.Equal(1, Progetto.Zone.Count)
+        Assert.Equal(1, f.TreeView1.Nodes.Count)
+        ' The old editor is gone: the tree selects the new zone and shows its editor.
+        Assert.IsType(Of ControlZona)(Module_PreClickOnce.OpenedControl)
+        Assert.Empty(ClassPub.ElencoErrori)
     End Sub
 
     ''' <summary>
@@ -34,45 +30,35 @@ Public Class ProjectFileTests
     ''' </summary>
     <Fact>
     Public Sub SavePromptBeforeNewProject()
-        Dim f = StartMainForm()
-        Dim file = TempFile(".CVSoil")
-        Try
-            Dim p = SampleProject()
-            p.FileName = file
-            p.FileModificato = True
-            Using answers As New Risposte("Cancel", "Yes", "No")
-                f.RibbonButtonNuovo.PerformClick()
-                Assert.Same(p, Progetto)
-                f.RibbonButtonNuovo.PerformClick()
-                Assert.Same(p, Progetto)
-                Assert.False(IO.File.Exists(file))
-                Assert.Equal("DEMO", f.NotifyIcon1.BalloonTipTitle)
-                f.RibbonButtonNuovo.PerformClick()
-                Assert.NotSame(p, Progetto)
-                Assert.Equal(1, Progetto.Zone.Count)
-                Assert.Equal(3, answers.Testi.Count)
-            End Using
-        Finally
-            CloseMainForm(f)
-        End Try
+        Dim file = Temp(".CVSoil")
+        Dim p = SampleProject()
+        p.FileName = file
+        p.FileModificato = True
+        Using answers As New Risposte("Cancel", "Yes", "No")
+            f.RibbonButtonNuovo.PerformClick()
+            Assert.Same(p, Progetto)
+            f.RibbonButtonNuovo.PerformClick()
+            Assert.Same(p, Progetto)
+            Assert.False(IO.File.Exists(file))
+            Assert.Equal("DEMO", f.NotifyIcon1.BalloonTipTitle)
+            f.RibbonButtonNuovo.PerformClick()
+            Assert.NotSame(p, Progetto)
+            Assert.Equal(1, Progetto.Zone.Count)
+            Assert.Equal(3, answers.Testi.Count)
+        End Using
     End Sub
 
     <Fact>
     Public Sub SaveAndSaveAsAreRefusedUnlicensed()
-        Dim f = StartMainForm()
-        Dim file = TempFile(".CVSoil")
-        Try
-            SampleProject().FileName = file
-            Using answers As New Risposte("")
-                f.RibbonButtonSave.PerformClick()
-                f.RibbonButtonSaveAs.PerformClick()
-                Assert.Equal(1, answers.Rimaste)
-            End Using
-            Assert.False(IO.File.Exists(file))
-            Assert.Equal("DEMO", f.NotifyIcon1.BalloonTipTitle)
-        Finally
-            CloseMainForm(f)
-        End Try
+        Dim file = Temp(".CVSoil")
+        SampleProject().FileName = file
+        Using answers As New Risposte("")
+            f.RibbonButtonSave.PerformClick()
+            f.RibbonButtonSaveAs.PerformClick()
+            Assert.Equal(1, answers.Rimaste)
+        End Using
+        Assert.False(IO.File.Exists(file))
+        Assert.Equal("DEMO", f.NotifyIcon1.BalloonTipTitle)
     End Sub
 
     ''' <summary>
@@ -81,32 +67,26 @@ Public Class ProjectFileTests
     ''' </summary>
     <Fact>
     Public Sub SavedProjectOpensWhole()
-        Dim f = StartMainForm()
-        Dim file = TempFile(".CVSoil")
-        Try
-            Dim p = SampleProject()
-            p.Zone(0).Imm = New Drawing.Bitmap(8, 6)
-            p.ImmagineCoperina = New Drawing.Bitmap(5, 4)
-            Dim expected = Describe(p)
-            Using answers As New Risposte(file, file)
-                Module_PreClickOnce.SalvaProgetto(True)
-                Assert.True(IO.File.Exists(file))
-                f.RibbonButtonNuovo.PerformClick()
-                Assert.Equal(1, Progetto.Zone.Count)
-                f.RibbonButtonOpen.PerformClick()
-            End Using
-            Assert.Equal(expected, Describe(Progetto))
-            Assert.Equal(New Drawing.Size(8, 6), Progetto.Zone(0).Imm.Size)
-            Assert.Equal(New Drawing.Size(5, 4), Progetto.ImmagineCoperina.Size)
-            Assert.Equal(file, Progetto.FileName)
-            Assert.False(Progetto.FileModificato)
-            Assert.Equal(2, f.TreeView1.Nodes.Count)
-            Assert.Equal(2, f.TreeView1.Nodes(0).Nodes.Count)
-            Assert.Equal(file, Module_PreClickOnce.RecentFile(0))
-        Finally
-            CloseMainForm(f)
-            IO.File.Delete(file)
-        End Try
+        Dim file = Temp(".CVSoil")
+        Dim p = SampleProject()
+        p.Zone(0).Imm = New Drawing.Bitmap(8, 6)
+        p.ImmagineCoperina = New Drawing.Bitmap(5, 4)
+        Dim expected = Describe(p)
+        Using answers As New Risposte(file, file)
+            Module_PreClickOnce.SalvaProgetto(True)
+            Assert.True(IO.File.Exists(file))
+            f.RibbonButtonNuovo.PerformClick()
+            Assert.Equal(1, Progetto.Zone.Count)
+            f.RibbonButtonOpen.PerformClick()
+        End Using
+        Assert.Equal(expected, Describe(Progetto))
+        Assert.Equal(New Drawing.Size(8, 6), Progetto.Zone(0).Imm.Size)
+        Assert.Equal(New Drawing.Size(5, 4), Progetto.ImmagineCoperina.Size)
+        Assert.Equal(file, Progetto.FileName)
+        Assert.False(Progetto.FileModificato)
+        Assert.Equal(2, f.TreeView1.Nodes.Count)
+        Assert.Equal(2, f.TreeView1.Nodes(0).Nodes.Count)
+        Assert.Equal(file, Module_PreClickOnce.RecentFile(0))
     End Sub
 
     ''' <summary>
@@ -115,51 +95,39 @@ Public Class ProjectFileTests
     ''' </summary>
     <Fact>
     Public Sub RecentListAndDropOpenTheProject()
-        Dim f = StartMainForm()
-        Dim file = TempFile(".CVSoil")
-        Try
-            Dim expected = Describe(SampleProject())
-            Progetto.FileName = file
-            Module_PreClickOnce.SalvaProgetto()
-            Module_PreClickOnce.recentDocuments.Update(file)
-            f.InizializzaDocumentiRecenti()
-            Dim item = f.C1Ribbon1.ApplicationMenu.RightPaneItems.OfType(Of RecentDocumentItem).First()
-            Assert.Equal(file, item.FullFileName)
+        Dim file = Temp(".CVSoil")
+        Dim expected = Describe(SampleProject())
+        Progetto.FileName = file
+        Module_PreClickOnce.SalvaProgetto()
+        Module_PreClickOnce.recentDocuments.Update(file)
+        f.InizializzaDocumentiRecenti()
+        Dim item = f.C1Ribbon1.ApplicationMenu.RightPaneItems.OfType(Of RecentDocumentItem).First()
+        Assert.Equal(file, item.FullFileName)
 
-            f.RibbonButtonNuovo.PerformClick()
-            item.PerformClick()
-            Assert.Equal(expected, Describe(Progetto))
+        f.RibbonButtonNuovo.PerformClick()
+        item.PerformClick()
+        Assert.Equal(expected, Describe(Progetto))
 
-            f.RibbonButtonNuovo.PerformClick()
-            Assert.Equal(DragDropEffects.Copy, Drag(f, "OnDragEnter", file))
-            Assert.Equal(DragDropEffects.None, Drag(f, "OnDragEnter", IO.Path.ChangeExtension(file, ".prx")))
-            Drag(f, "OnDragDrop", file)
-            Assert.Equal(expected, Describe(Progetto))
-            Assert.Equal(2, f.TreeView1.Nodes.Count)
-        Finally
-            CloseMainForm(f)
-            IO.File.Delete(file)
-        End Try
+        f.RibbonButtonNuovo.PerformClick()
+        Assert.Equal(DragDropEffects.Copy, Drag(f, "OnDragEnter", file))
+        Assert.Equal(DragDropEffects.None, Drag(f, "OnDragEnter", IO.Path.ChangeExtension(file, ".prx")))
+        Drag(f, "OnDragDrop", file)
+        Assert.Equal(expected, Describe(Progetto))
+        Assert.Equal(2, f.TreeView1.Nodes.Count)
     End Sub
 
     <Fact>
     Public Sub OpenMainFolderStartsInTheProgramFolder()
-        Dim f = StartMainForm()
-        Dim file = TempFile(".CVSoil")
-        Try
-            Dim expected = Describe(SampleProject())
-            Progetto.FileName = file
-            Module_PreClickOnce.SalvaProgetto()
-            f.RibbonButtonNuovo.PerformClick()
-            Using answers As New Risposte(file)
-                f.RibbonButtonApriCartellaPrincipale.PerformClick()
-                Assert.StartsWith(Application.StartupPath, answers.Cartelle.Single())
-            End Using
-            Assert.Equal(expected, Describe(Progetto))
-        Finally
-            CloseMainForm(f)
-            IO.File.Delete(file)
-        End Try
+        Dim file = Temp(".CVSoil")
+        Dim expected = Describe(SampleProject())
+        Progetto.FileName = file
+        Module_PreClickOnce.SalvaProgetto()
+        f.RibbonButtonNuovo.PerformClick()
+        Using answers As New Risposte(file)
+            f.RibbonButtonApriCartellaPrincipale.PerformClick()
+            Assert.StartsWith(Application.StartupPath, answers.Cartelle.Single())
+        End Using
+        Assert.Equal(expected, Describe(Progetto))
     End Sub
 
     ''' <summary>
@@ -168,22 +136,16 @@ Public Class ProjectFileTests
     ''' </summary>
     <Fact>
     Public Sub NotAProjectIsRefused()
-        Dim f = StartMainForm()
-        Dim file = TempFile(".CVSoil")
-        Try
-            IO.File.WriteAllText(file, "not a project")
-            Dim p = Progetto
-            Using answers As New Risposte(file, "OK")
-                Assert.Throws(Of Runtime.Serialization.SerializationException)(Sub() f.RibbonButtonOpen.PerformClick())
-                Assert.Same(p, Progetto)
-                Drag(f, "OnDragDrop", file)
-                Assert.Same(p, Progetto)
-                Assert.Single(answers.Testi)
-            End Using
-        Finally
-            CloseMainForm(f)
-            IO.File.Delete(file)
-        End Try
+        Dim file = Temp(".CVSoil")
+        IO.File.WriteAllText(file, "not a project")
+        Dim p = Progetto
+        Using answers As New Risposte(file, "OK")
+            Assert.Throws(Of Runtime.Serialization.SerializationException)(Sub() f.RibbonButtonOpen.PerformClick())
+            Assert.Same(p, Progetto)
+            Drag(f, "OnDragDrop", file)
+            Assert.Same(p, Progetto)
+            Assert.Single(answers.Testi)
+        End Using
     End Sub
 
     ''' <summary>
@@ -191,20 +153,15 @@ Public Class ProjectFileTests
     ''' </summary>
     <Fact>
     Public Sub ClosePromptCanKeepTheWindow()
-        Dim f = StartMainForm()
-        Try
-            Progetto.FileModificato = True
-            Using answers As New Risposte("Cancel", "No")
-                f.Close()
-                Assert.False(f.IsDisposed)
-                Assert.True(f.Visible)
-                f.Close()
-                Assert.True(f.IsDisposed)
-                Assert.Equal(2, answers.Testi.Count)
-            End Using
-        Finally
-            If Not f.IsDisposed Then CloseMainForm(f)
-        End Try
+        Progetto.FileModificato = True
+        Using answers As New Risposte("Cancel", "No")
+            f.Close()
+            Assert.False(f.IsDisposed)
+            Assert.True(f.Visible)
+            f.Close()
+            Assert.True(f.IsDisposed)
+            Assert.Equal(2, answers.Testi.Count)
+        End Using
     End Sub
 
     Private Shared Function Drag(f As MDIParent1, handler As String, file As String) As DragDropEffects

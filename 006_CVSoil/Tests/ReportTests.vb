@@ -10,6 +10,7 @@ Imports Geostru.Report
 ''' technical office data, the table colours.
 ''' </summary>
 Public Class ReportTests
+    Inherits MainFormTests
 
     Private Shared Function Ribbon(Of T)(f As MDIParent1, name As String) As T
         Return CType(GetType(MDIParent1).GetProperty(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).GetValue(f), T)
@@ -59,46 +60,40 @@ Public Class ReportTests
     ''' </summary>
     <Fact>
     Public Sub PrintButtonReportsTheChosenZonesBoreholesLayersAndParameters()
-        Dim f = StartMainForm()
-        Dim file = TempFile(".docx")
-        Try
-            ReportProject()
-            Progetto.Zone(0).Nazione = "Italia"
-            Progetto.Zone(0).email = "zona@cvsoil.example"
-            Ribbon(Of C1.Win.Ribbon.RibbonColorPicker)(f, "RibbonColorPicker1").Color = Color.Red
-            Dim report = Print(f, Sub(d) d.TreeView1.Nodes(1).Checked = False)
+        Dim file = Temp(".docx")
+        ReportProject()
+        Progetto.Zone(0).Nazione = "Italia"
+        Progetto.Zone(0).email = "zona@cvsoil.example"
+        Ribbon(Of C1.Win.Ribbon.RibbonColorPicker)(f, "RibbonColorPicker1").Color = Color.Red
+        Dim report = Print(f, Sub(d) d.TreeView1.Nodes(1).Checked = False)
 
-            Assert.Equal({"0 OS-Zones", "0 MD-Zone 1", "1 Sounding 1", "2 1.1 Layer 1", "2 1.2 Layer 2",
-                          "1 Sounding 2", "2 2.1 Layer 1", "2 2.2 Layer 2"}, Headings(report))
-            Assert.Single(report.Parts.OfType(Of ClassPrintReport.Index))
-            Dim par = Progetto.Zone(0).Sondaggi(1).Stratigrafia(2).Parametri(8)
-            Dim tables = report.Parts.OfType(Of ClassPrintReport.Table).ToList()
-            Dim zone = tables.First(Function(t) t.Cells(0, 0) = "MD-Name")
-            Assert.Equal({"Italia", "zona@cvsoil.example"}, {zone.Cells(5, 1), zone.Cells(7, 1)})
-            Dim results = tables.Where(Function(t) t.Cells(0, 0) = "5100").ToList()
-            Assert.Equal(8, results.Count)
-            Assert.Equal(par.ValoreCaratteristico, Double.Parse(results.Last().Cells(0, 1).Replace(" " & par.UnitMeasure, "")), 2)
-            Assert.Equal(CStr(UBound(par.Misure)), results.Last().Cells(1, 1))
-            Dim layer = tables(tables.IndexOf(results.Last()) - 2)
-            Assert.Equal({"2563", par.Name & vbCrLf & par.UnitMeasure}, {layer.Cells(0, 0), layer.Cells(0, 2)})
-            Assert.Equal(CSng(par.ValoreCaratteristico).ToString(), layer.Cells(1, 2))
-            Assert.Equal({41, 41, 42, 42, 41, 41, 42, 42}, report.Parts.OfType(Of ClassPrintReport.Picture).SelectMany(Function(p) If(p.Image.Width > 40, {p.Image.Width}, {})).ToArray())
-            Assert.All(tables.Skip(1), Sub(t) Assert.Equal(Color.Red, t.Header))
-            Assert.True(ClassPrintReport.DEMO)
-            Assert.Equal("Creating_report...", f.RibbonStatusDescription.Text)
-            Assert.False(Ribbon(Of C1.Win.Ribbon.RibbonProgressBar)(f, "RibbonMDIProgressBar1").Visible)
+        Assert.Equal({"0 OS-Zones", "0 MD-Zone 1", "1 Sounding 1", "2 1.1 Layer 1", "2 1.2 Layer 2",
+                      "1 Sounding 2", "2 2.1 Layer 1", "2 2.2 Layer 2"}, Headings(report))
+        Assert.Single(report.Parts.OfType(Of ClassPrintReport.Index))
+        Dim par = Progetto.Zone(0).Sondaggi(1).Stratigrafia(2).Parametri(8)
+        Dim tables = report.Parts.OfType(Of ClassPrintReport.Table).ToList()
+        Dim zone = tables.First(Function(t) t.Cells(0, 0) = "MD-Name")
+        Assert.Equal({"Italia", "zona@cvsoil.example"}, {zone.Cells(5, 1), zone.Cells(7, 1)})
+        Dim results = tables.Where(Function(t) t.Cells(0, 0) = "5100").ToList()
+        Assert.Equal(8, results.Count)
+        Assert.Equal(par.ValoreCaratteristico, Double.Parse(results.Last().Cells(0, 1).Replace(" " & par.UnitMeasure, "")), 2)
+        Assert.Equal(CStr(UBound(par.Misure)), results.Last().Cells(1, 1))
+        Dim layer = tables(tables.IndexOf(results.Last()) - 2)
+        Assert.Equal({"2563", par.Name & vbCrLf & par.UnitMeasure}, {layer.Cells(0, 0), layer.Cells(0, 2)})
+        Assert.Equal(CSng(par.ValoreCaratteristico).ToString(), layer.Cells(1, 2))
+        Assert.Equal({41, 41, 42, 42, 41, 41, 42, 42}, report.Parts.OfType(Of ClassPrintReport.Picture).SelectMany(Function(p) If(p.Image.Width > 40, {p.Image.Width}, {})).ToArray())
+        Assert.All(tables.Skip(1), Sub(t) Assert.Equal(Color.Red, t.Header))
+        Assert.True(ClassPrintReport.DEMO)
+        Assert.Equal("Creating_report...", f.RibbonStatusDescription.Text)
+        Assert.False(Ribbon(Of C1.Win.Ribbon.RibbonProgressBar)(f, "RibbonMDIProgressBar1").Visible)
 
-            report.Save(file)
-            Using zip = ZipFile.OpenRead(file)
-                Dim xml = New IO.StreamReader(zip.GetEntry("word/document.xml").Open()).ReadToEnd()
-                Assert.Contains("2.2 Layer 2", xml)
-                Assert.Contains("DEMO", xml)
-                Assert.Contains(zip.Entries, Function(e) e.FullName.StartsWith("word/media/"))
-            End Using
-        Finally
-            CloseMainForm(f)
-            IO.File.Delete(file)
-        End Try
+        report.Save(file)
+        Using zip = ZipFile.OpenRead(file)
+            Dim xml = New IO.StreamReader(zip.GetEntry("word/document.xml").Open()).ReadToEnd()
+            Assert.Contains("2.2 Layer 2", xml)
+            Assert.Contains("DEMO", xml)
+            Assert.Contains(zip.Entries, Function(e) e.FullName.StartsWith("word/media/"))
+        End Using
     End Sub
 
     ''' <summary>
@@ -106,23 +101,18 @@ Public Class ReportTests
     ''' </summary>
     <Fact>
     Public Sub NothingTickedGivesTheEmptyReportAndCancelNone()
-        Dim f = StartMainForm()
-        Try
-            ReportProject()
-            Dim report = Print(f, Sub(d)
-                                      d.TreeView1.Nodes(0).Checked = False
-                                      d.TreeView1.Nodes(1).Checked = False
-                                  End Sub)
-            Assert.Equal({"0 OS-Zones"}, Headings(report))
-            Assert.Empty(report.Parts.OfType(Of ClassPrintReport.Table))
+        ReportProject()
+        Dim report = Print(f, Sub(d)
+                                  d.TreeView1.Nodes(0).Checked = False
+                                  d.TreeView1.Nodes(1).Checked = False
+                              End Sub)
+        Assert.Equal({"0 OS-Zones"}, Headings(report))
+        Assert.Empty(report.Parts.OfType(Of ClassPrintReport.Table))
 
-            Using modal As New Risposte(Sub(d As DialogSelezionaStampa) d.C1ButtonAnnulla.PerformClick(), Sub(r As ReportForm) r.Close())
-                Ribbon(Of C1.Win.Ribbon.RibbonButton)(f, "RibbonButton7").PerformClick()
-                Assert.Equal(1, modal.Rimaste)
-            End Using
-        Finally
-            CloseMainForm(f)
-        End Try
+        Using modal As New Risposte(Sub(d As DialogSelezionaStampa) d.C1ButtonAnnulla.PerformClick(), Sub(r As ReportForm) r.Close())
+            Ribbon(Of C1.Win.Ribbon.RibbonButton)(f, "RibbonButton7").PerformClick()
+            Assert.Equal(1, modal.Rimaste)
+        End Using
     End Sub
 
     ''' <summary>
@@ -131,27 +121,22 @@ Public Class ReportTests
     ''' </summary>
     <Fact>
     Public Sub MinimalPrintAndParameterChoice()
-        Dim f = StartMainForm()
-        Try
-            ReportProject()
-            Dim report = Print(f, Sub(d) d.CheckBoxMinimale.Checked = True)
-            Assert.Equal(6, report.Parts.OfType(Of ClassPrintReport.Table).Count(Function(t) t.Cells(0, 0) = "2563"))
-            Assert.DoesNotContain(report.Parts.OfType(Of ClassPrintReport.Table), Function(t) t.Cells(0, 0) = "5100")
-            Assert.Empty(report.Parts.OfType(Of ClassPrintReport.Picture))
+        ReportProject()
+        Dim report = Print(f, Sub(d) d.CheckBoxMinimale.Checked = True)
+        Assert.Equal(6, report.Parts.OfType(Of ClassPrintReport.Table).Count(Function(t) t.Cells(0, 0) = "2563"))
+        Assert.DoesNotContain(report.Parts.OfType(Of ClassPrintReport.Table), Function(t) t.Cells(0, 0) = "5100")
+        Assert.Empty(report.Parts.OfType(Of ClassPrintReport.Picture))
 
-            For Each s In Progetto.Zone.SelectMany(Function(z) z.Sondaggi)
-                s.StampaMinimale = False
-                s.Stratigrafia(0).Parametri(8).Stampa = False
-                ReDim s.Stratigrafia(1).Parametri(0).Misure(0)
-            Next
-            report = Print(f, Sub(d) Assert.False(d.CheckBoxMinimale.Checked))
-            Dim layers = report.Parts.OfType(Of ClassPrintReport.Table).Where(Function(t) t.Cells(0, 0) = "2563").ToList()
-            Assert.All(layers, Sub(t) Assert.Equal(2, t.Cells.GetLength(1)))
-            Assert.Equal("", layers(0).Cells(1, 1))
-            Assert.Equal(3, report.Parts.OfType(Of ClassPrintReport.Table).Count(Function(t) t.Cells(0, 0) = "5100"))
-        Finally
-            CloseMainForm(f)
-        End Try
+        For Each s In Progetto.Zone.SelectMany(Function(z) z.Sondaggi)
+            s.StampaMinimale = False
+            s.Stratigrafia(0).Parametri(8).Stampa = False
+            ReDim s.Stratigrafia(1).Parametri(0).Misure(0)
+        Next
+        report = Print(f, Sub(d) Assert.False(d.CheckBoxMinimale.Checked))
+        Dim layers = report.Parts.OfType(Of ClassPrintReport.Table).Where(Function(t) t.Cells(0, 0) = "2563").ToList()
+        Assert.All(layers, Sub(t) Assert.Equal(2, t.Cells.GetLength(1)))
+        Assert.Equal("", layers(0).Cells(1, 1))
+        Assert.Equal(3, report.Parts.OfType(Of ClassPrintReport.Table).Count(Function(t) t.Cells(0, 0) = "5100"))
     End Sub
 
     ''' <summary>
@@ -172,20 +157,15 @@ Public Class ReportTests
     ''' </summary>
     <Fact>
     Public Sub CoverButtonLeavesTheCoverOutWithoutItsTemplate()
-        Dim f = StartMainForm()
-        Try
-            Dim report As ClassPrintReport = Nothing
-            Using modal As New Risposte(Sub(r As ReportForm)
-                                            report = r.Report
-                                            r.Close()
-                                        End Sub)
-                Ribbon(Of C1.Win.Ribbon.RibbonButton)(f, "RibbonButton1").PerformClick()
-            End Using
-            Assert.False(IO.File.Exists(IO.Path.Combine(Application.StartupPath, "stampe", "Sondaggio.dot")))
-            Assert.Empty(report.Parts)
-        Finally
-            CloseMainForm(f)
-        End Try
+        Dim report As ClassPrintReport = Nothing
+        Using modal As New Risposte(Sub(r As ReportForm)
+                                        report = r.Report
+                                        r.Close()
+                                    End Sub)
+            Ribbon(Of C1.Win.Ribbon.RibbonButton)(f, "RibbonButton1").PerformClick()
+        End Using
+        Assert.False(IO.File.Exists(IO.Path.Combine(Application.StartupPath, "stampe", "Sondaggio.dot")))
+        Assert.Empty(report.Parts)
     End Sub
 
     ''' <summary>
@@ -194,34 +174,29 @@ Public Class ReportTests
     ''' </summary>
     <Fact>
     Public Sub TechnicalOfficeDataGoToTheProject()
-        Dim f = StartMainForm()
-        Try
-            Progetto.DatiStudioTecnico.Via = "Old street"
-            Progetto.FileModificato = False
-            Dim shown As String = Nothing
-            Using modal As New Risposte(Sub(d As DialogDatiStudioTecnico)
-                                            shown = d.TxtVia.Text
-                                            d.TxtDatiIntestazione.Text = "Studio"
-                                            d.PictureBox1.Image = New Bitmap(6, 9)
-                                            d.C1Button3.PerformClick()
-                                        End Sub,
-                                        Sub(d As DialogDatiStudioTecnico)
-                                            d.TxtDatiIntestazione.Text = "Other"
-                                            d.C1Button4.PerformClick()
-                                        End Sub)
-                Dim button = Ribbon(Of C1.Win.Ribbon.RibbonButton)(f, "RibbonButtonDatiStudioTecnico")
-                button.PerformClick()
-                Assert.Equal("Old street", shown)
-                Assert.Equal("Studio", Progetto.DatiStudioTecnico.DatiIntestazione)
-                Assert.Equal(New Size(6, 9), Progetto.DatiStudioTecnico.getImage().Size)
-                Assert.True(Progetto.FileModificato)
-                button.PerformClick()
-                Assert.Equal(0, modal.Rimaste)
-            End Using
+        Progetto.DatiStudioTecnico.Via = "Old street"
+        Progetto.FileModificato = False
+        Dim shown As String = Nothing
+        Using modal As New Risposte(Sub(d As DialogDatiStudioTecnico)
+                                        shown = d.TxtVia.Text
+                                        d.TxtDatiIntestazione.Text = "Studio"
+                                        d.PictureBox1.Image = New Bitmap(6, 9)
+                                        d.C1Button3.PerformClick()
+                                    End Sub,
+                                    Sub(d As DialogDatiStudioTecnico)
+                                        d.TxtDatiIntestazione.Text = "Other"
+                                        d.C1Button4.PerformClick()
+                                    End Sub)
+            Dim button = Ribbon(Of C1.Win.Ribbon.RibbonButton)(f, "RibbonButtonDatiStudioTecnico")
+            button.PerformClick()
+            Assert.Equal("Old street", shown)
             Assert.Equal("Studio", Progetto.DatiStudioTecnico.DatiIntestazione)
-        Finally
-            CloseMainForm(f)
-        End Try
+            Assert.Equal(New Size(6, 9), Progetto.DatiStudioTecnico.getImage().Size)
+            Assert.True(Progetto.FileModificato)
+            button.PerformClick()
+            Assert.Equal(0, modal.Rimaste)
+        End Using
+        Assert.Equal("Studio", Progetto.DatiStudioTecnico.DatiIntestazione)
     End Sub
 
     ''' <summary>
@@ -230,29 +205,24 @@ Public Class ReportTests
     ''' </summary>
     <Fact>
     Public Sub CoverPictureGoesToTheProject()
-        Dim f = StartMainForm()
-        Try
-            Progetto.ImmagineCoperina = New Bitmap(5, 4)
-            Dim shown As Size
-            Using modal As New Risposte(Sub(d As DialogImmagineCopertina)
-                                            shown = d.PictureBox1.Image.Size
-                                            d.PictureBox1.Image = New Bitmap(7, 3)
-                                            d.C1Button2.PerformClick()
-                                        End Sub,
-                                        Sub(d As DialogImmagineCopertina)
-                                            d.PictureBox1.Image = New Bitmap(2, 2)
-                                            d.C1Button3.PerformClick()
-                                        End Sub)
-                Dim button = Ribbon(Of C1.Win.Ribbon.RibbonButton)(f, "RibbonButton3")
-                button.PerformClick()
-                Assert.Equal(New Size(5, 4), shown)
-                Assert.Equal(New Size(7, 3), Progetto.ImmagineCoperina.Size)
-                button.PerformClick()
-            End Using
+        Progetto.ImmagineCoperina = New Bitmap(5, 4)
+        Dim shown As Size
+        Using modal As New Risposte(Sub(d As DialogImmagineCopertina)
+                                        shown = d.PictureBox1.Image.Size
+                                        d.PictureBox1.Image = New Bitmap(7, 3)
+                                        d.C1Button2.PerformClick()
+                                    End Sub,
+                                    Sub(d As DialogImmagineCopertina)
+                                        d.PictureBox1.Image = New Bitmap(2, 2)
+                                        d.C1Button3.PerformClick()
+                                    End Sub)
+            Dim button = Ribbon(Of C1.Win.Ribbon.RibbonButton)(f, "RibbonButton3")
+            button.PerformClick()
+            Assert.Equal(New Size(5, 4), shown)
             Assert.Equal(New Size(7, 3), Progetto.ImmagineCoperina.Size)
-        Finally
-            CloseMainForm(f)
-        End Try
+            button.PerformClick()
+        End Using
+        Assert.Equal(New Size(7, 3), Progetto.ImmagineCoperina.Size)
     End Sub
 
 End Class

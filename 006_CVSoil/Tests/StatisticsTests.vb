@@ -254,16 +254,6 @@ Public Class StatisticsTests
         Return CType(Editor.SplitContainer1.Panel2.Controls(0), ControlParametro)
     End Function
 
-    ''' <summary>
-    ''' Closes the windows that the test opened, then the main window.
-    ''' </summary>
-    Private Shared Sub Chiudi(f As MDIParent1)
-        For Each Fm In Application.OpenForms.Cast(Of Form)().Where(Function(x) x IsNot f).ToList()
-            Fm.Close()
-        Next
-        CloseMainForm(f)
-    End Sub
-
     Private Shared Function Membro(o As Object, Nome As String) As Object
         Return o.GetType().GetProperty(Nome, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public).GetValue(o)
     End Function
@@ -315,7 +305,7 @@ Public Class StatisticsTests
             Assert.Equal((31.0).ToString("0.0000"), CStr(cp.C1FlexGridMisure(4, 1)))
             Assert.Equal(2, cp._ParametroSel.IDStratiRiepilogo.Count)
         Finally
-            Chiudi(f)
+            CloseMainForm(f)
         End Try
     End Sub
 
@@ -356,7 +346,7 @@ Public Class StatisticsTests
             Assert.True(Pixel(cp._ParametroSel.Imm, Color.Blue) > 100)
             Assert.Equal(0, Pixel(cp._ParametroSel.Imm, Color.Red) \ 1000)
         Finally
-            Chiudi(f)
+            CloseMainForm(f)
         End Try
     End Sub
 
@@ -380,7 +370,7 @@ Public Class StatisticsTests
                 Assert.Equal(Caso(2) = 1, Sigma.Enabled)
             Next
         Finally
-            Chiudi(f)
+            CloseMainForm(f)
         End Try
     End Sub
 
@@ -423,7 +413,7 @@ Public Class StatisticsTests
             Assert.Null(S.Stratigrafia(1).Parametri(0).Imm)
             Assert.True(Progetto.FileModificato)
         Finally
-            Chiudi(f)
+            CloseMainForm(f)
         End Try
     End Sub
 
@@ -458,7 +448,7 @@ Public Class StatisticsTests
                 Anteprima.Close()
             End Using
         Finally
-            Chiudi(f)
+            CloseMainForm(f)
             If IO.File.Exists(File) Then IO.File.Delete(File)
         End Try
     End Sub

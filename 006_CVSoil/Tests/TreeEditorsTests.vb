@@ -9,27 +9,7 @@ Imports CVSoil.ClassEnumType
 ''' so the tests look behind the save gate of the layer editor.
 ''' </summary>
 Public Class TreeEditorsTests
-
-    ''' <summary>
-    ''' The main window with a new project (one zone), as the program starts it.
-    ''' </summary>
-    Private Shared Function ApriFinestra() As MDIParent1
-        Dim f As MDIParent1 = CVSoil.My.MyProject.Forms.MDIParent1
-        f.Show()
-        Application.DoEvents()
-        Return f
-    End Function
-
-    ''' <summary>
-    ''' Closes the window without the save prompts of the editor and of the project, and drops the
-    ''' errors collected meanwhile, as a new project does.
-    ''' </summary>
-    Private Shared Sub Chiudi(f As MDIParent1)
-        Module_PreClickOnce.OpenedControl = Nothing
-        Progetto.FileModificato = False
-        f.Close()
-        ClassPub.ElencoErrori = New List(Of Threading.ThreadExceptionEventArgs)
-    End Sub
+    Inherits MainFormTests
 
     ''' <summary>
     ''' The answer to an input box: the text, then OK.
@@ -83,87 +63,67 @@ Public Class TreeEditorsTests
 
     <Fact>
     Public Sub EachNodeOpensItsEditor()
-        Dim f = ApriFinestra()
-        Try
-            AggiungiSondaggio(f, "S1")
-            Dim Attesi As New Dictionary(Of TreeNode, Type) From {
-                {Nodo(f, "New Area"), GetType(ControlZona)},
-                {Nodo(f, "New Area", "S1"), GetType(ControlSondaggioDatiGen)},
-                {Nodo(f, "New Area", "S1", "DATI_GENERALI"), GetType(ControlSondaggioDatiGen)},
-                {Nodo(f, "New Area", "S1", "STRATIGRAFIA"), GetType(ControlSondaggio)}}
-            For Each a In Attesi
-                f.TreeView1.SelectedNode = a.Key
-                Assert.IsType(a.Value, Module_PreClickOnce.OpenedControl)
-                Assert.Same(Module_PreClickOnce.OpenedControl, f.SplitContainer1.Panel2.Controls.Cast(Of Control)().Single())
-            Next
-        Finally
-            Chiudi(f)
-        End Try
+        AggiungiSondaggio(f, "S1")
+        Dim Attesi As New Dictionary(Of TreeNode, Type) From {
+            {Nodo(f, "New Area"), GetType(ControlZona)},
+            {Nodo(f, "New Area", "S1"), GetType(ControlSondaggioDatiGen)},
+            {Nodo(f, "New Area", "S1", "DATI_GENERALI"), GetType(ControlSondaggioDatiGen)},
+            {Nodo(f, "New Area", "S1", "STRATIGRAFIA"), GetType(ControlSondaggio)}}
+        For Each a In Attesi
+            f.TreeView1.SelectedNode = a.Key
+            Assert.IsType(a.Value, Module_PreClickOnce.OpenedControl)
+            Assert.Same(Module_PreClickOnce.OpenedControl, f.SplitContainer1.Panel2.Controls.Cast(Of Control)().Single())
+        Next
     End Sub
 
     <Fact>
     Public Sub AddZoneAndRefuseAnEmptyName()
-        Dim f = ApriFinestra()
-        Try
-            Using r As New Risposte(Scrivi("Z2"))
-                f.RoutineAggiungiZona()
-            End Using
-            Assert.Equal(2, Progetto.Zone.Count)
-            Assert.Equal("Z2", f.TreeView1.SelectedNode.Text)
-            Assert.Equal("Z2", CType(Module_PreClickOnce.OpenedControl, ControlZona)._ZonaSel.Nome)
+        Using r As New Risposte(Scrivi("Z2"))
+            f.RoutineAggiungiZona()
+        End Using
+        Assert.Equal(2, Progetto.Zone.Count)
+        Assert.Equal("Z2", f.TreeView1.SelectedNode.Text)
+        Assert.Equal("Z2", CType(Module_PreClickOnce.OpenedControl, ControlZona)._ZonaSel.Nome)
 
-            Using r As New Risposte(Scrivi(""))
-                f.RoutineAggiungiZona()
-            End Using
-            Assert.Equal(2, Progetto.Zone.Count)
-            Assert.Equal(2, f.TreeView1.Nodes.Count)
-        Finally
-            Chiudi(f)
-        End Try
+        Using r As New Risposte(Scrivi(""))
+            f.RoutineAggiungiZona()
+        End Using
+        Assert.Equal(2, Progetto.Zone.Count)
+        Assert.Equal(2, f.TreeView1.Nodes.Count)
     End Sub
 
     <Fact>
     Public Sub AddTwoBoreholesAndASummary()
-        Dim f = ApriFinestra()
-        Try
-            AggiungiSondaggio(f, "S1")
-            AggiungiSondaggio(f, "S2")
-            Assert.Equal({"S1", "S2"}, Progetto.Zone(0).Sondaggi.Select(Function(s) s.Nome))
-            Assert.All(Progetto.Zone(0).Sondaggi, Sub(s) Assert.Equal(17, s.Stratigrafia(0).Parametri.Count))
-            Assert.Equal("S2", f.TreeView1.SelectedNode.Text)
+        AggiungiSondaggio(f, "S1")
+        AggiungiSondaggio(f, "S2")
+        Assert.Equal({"S1", "S2"}, Progetto.Zone(0).Sondaggi.Select(Function(s) s.Nome))
+        Assert.All(Progetto.Zone(0).Sondaggi, Sub(s) Assert.Equal(17, s.Stratigrafia(0).Parametri.Count))
+        Assert.Equal("S2", f.TreeView1.SelectedNode.Text)
 
-            f.TreeView1.SelectedNode = Nodo(f, "New Area")
-            Using r As New Risposte(Scrivi("R"))
-                f.RoutineAggiungiSondaggioriepiolo(Nothing, Nothing)
-            End Using
-            Assert.True(Progetto.Zone(0).Sondaggi.Last().IsRiepilogo)
-            Assert.Equal(EnumNodeType.SondaggioRiepilogo, CType(f.TreeView1.SelectedNode.Tag, ClassNodeTag).NodeType)
-        Finally
-            Chiudi(f)
-        End Try
+        f.TreeView1.SelectedNode = Nodo(f, "New Area")
+        Using r As New Risposte(Scrivi("R"))
+            f.RoutineAggiungiSondaggioriepiolo(Nothing, Nothing)
+        End Using
+        Assert.True(Progetto.Zone(0).Sondaggi.Last().IsRiepilogo)
+        Assert.Equal(EnumNodeType.SondaggioRiepilogo, CType(f.TreeView1.SelectedNode.Tag, ClassNodeTag).NodeType)
     End Sub
 
     <Fact>
     Public Sub DeleteABoreholeOnlyWhenConfirmed()
-        Dim f = ApriFinestra()
-        Try
-            AggiungiSondaggio(f, "S1")
-            AggiungiSondaggio(f, "S2")
-            f.TreeView1.SelectedNode = Nodo(f, "New Area", "S2")
-            Using r As New Risposte("No")
-                f.ToolElimina.PerformClick()
-            End Using
-            Assert.Equal(2, Progetto.Zone(0).Sondaggi.Count)
+        AggiungiSondaggio(f, "S1")
+        AggiungiSondaggio(f, "S2")
+        f.TreeView1.SelectedNode = Nodo(f, "New Area", "S2")
+        Using r As New Risposte("No")
+            f.ToolElimina.PerformClick()
+        End Using
+        Assert.Equal(2, Progetto.Zone(0).Sondaggi.Count)
 
-            Using r As New Risposte("Yes")
-                f.ToolElimina.PerformClick()
-            End Using
-            Assert.Equal({"S1"}, Progetto.Zone(0).Sondaggi.Select(Function(s) s.Nome))
-            Assert.Equal(1, Nodo(f, "New Area").Nodes.Count)
-            Assert.Empty(f.SplitContainer1.Panel2.Controls)
-        Finally
-            Chiudi(f)
-        End Try
+        Using r As New Risposte("Yes")
+            f.ToolElimina.PerformClick()
+        End Using
+        Assert.Equal({"S1"}, Progetto.Zone(0).Sondaggi.Select(Function(s) s.Nome))
+        Assert.Equal(1, Nodo(f, "New Area").Nodes.Count)
+        Assert.Empty(f.SplitContainer1.Panel2.Controls)
     End Sub
 
     ''' <summary>
@@ -172,24 +132,19 @@ Public Class TreeEditorsTests
     ''' </summary>
     <Fact>
     Public Sub GeneralDataAreSavedWhenLeavingTheEditor()
-        Dim f = ApriFinestra()
-        Try
-            AggiungiSondaggio(f, "S1")
-            Dim Dati = CType(Module_PreClickOnce.OpenedControl, ControlSondaggioDatiGen)
-            Dati.TextBoxNome.Text = "S1b"
-            Scegli(Dati, 8)
-            Using r As New Risposte("Yes")
-                f.TreeView1.SelectedNode = Nodo(f, "New Area", "S1", "STRATIGRAFIA")
-            End Using
+        AggiungiSondaggio(f, "S1")
+        Dim Dati = CType(Module_PreClickOnce.OpenedControl, ControlSondaggioDatiGen)
+        Dati.TextBoxNome.Text = "S1b"
+        Scegli(Dati, 8)
+        Using r As New Risposte("Yes")
+            f.TreeView1.SelectedNode = Nodo(f, "New Area", "S1", "STRATIGRAFIA")
+        End Using
 
-            Dim S = Progetto.Zone(0).Sondaggi(0)
-            Assert.Equal("S1b", S.Nome)
-            Assert.Equal("S1b", Nodo(f, "New Area").Nodes(0).Text)
-            Assert.Equal(EnumNomeParametro.NSPT, S.Stratigrafia(0).Parametri.Single(Function(p) p.Selected).Type)
-            Assert.Equal(5, CType(Module_PreClickOnce.OpenedControl, ControlSondaggio).C1FlexGridStratigrafia.Cols.Count)
-        Finally
-            Chiudi(f)
-        End Try
+        Dim S = Progetto.Zone(0).Sondaggi(0)
+        Assert.Equal("S1b", S.Nome)
+        Assert.Equal("S1b", Nodo(f, "New Area").Nodes(0).Text)
+        Assert.Equal(EnumNomeParametro.NSPT, S.Stratigrafia(0).Parametri.Single(Function(p) p.Selected).Type)
+        Assert.Equal(5, CType(Module_PreClickOnce.OpenedControl, ControlSondaggio).C1FlexGridStratigrafia.Cols.Count)
     End Sub
 
     ''' <summary>
@@ -197,31 +152,26 @@ Public Class TreeEditorsTests
     ''' </summary>
     <Fact>
     Public Sub CustomParameterNeedsEveryField()
-        Dim f = ApriFinestra()
-        Try
-            AggiungiSondaggio(f, "S1")
-            Dim Dati = CType(Module_PreClickOnce.OpenedControl, ControlSondaggioDatiGen)
-            Dim Rifiutato As Boolean
-            Using r As New Risposte(Sub(D1 As DialogParametroPersonalizzato)
-                                        D1.TextBoxNome.Text = "Rp"
-                                        D1.TextBoxSimbolo.Text = "r"
-                                        ' The refusal's message box opens inside this answer.
-                                        Using Avviso As New Risposte("OK")
-                                            D1.C1ButtonOk.PerformClick()
-                                        End Using
-                                        Rifiutato = D1.Visible
-                                        D1.TextBoxUnitaMisura.Text = "kPa"
+        AggiungiSondaggio(f, "S1")
+        Dim Dati = CType(Module_PreClickOnce.OpenedControl, ControlSondaggioDatiGen)
+        Dim Rifiutato As Boolean
+        Using r As New Risposte(Sub(D1 As DialogParametroPersonalizzato)
+                                    D1.TextBoxNome.Text = "Rp"
+                                    D1.TextBoxSimbolo.Text = "r"
+                                    ' The refusal's message box opens inside this answer.
+                                    Using Avviso As New Risposte("OK")
                                         D1.C1ButtonOk.PerformClick()
-                                    End Sub)
-                Dati.CheckedListBoxPamateri.SelectedIndex = Dati.CheckedListBoxPamateri.Items.Count - 1
-            End Using
-            Assert.True(Rifiutato)
-            Dim Nuovo = CType(Module_PreClickOnce.OpenedControl, ControlSondaggioDatiGen).CheckedListBoxPamateri
-            Assert.Equal(19, Nuovo.Items.Count)
-            Assert.True(Nuovo.GetItemChecked(17))
-        Finally
-            Chiudi(f)
-        End Try
+                                    End Using
+                                    Rifiutato = D1.Visible
+                                    D1.TextBoxUnitaMisura.Text = "kPa"
+                                    D1.C1ButtonOk.PerformClick()
+                                End Sub)
+            Dati.CheckedListBoxPamateri.SelectedIndex = Dati.CheckedListBoxPamateri.Items.Count - 1
+        End Using
+        Assert.True(Rifiutato)
+        Dim Nuovo = CType(Module_PreClickOnce.OpenedControl, ControlSondaggioDatiGen).CheckedListBoxPamateri
+        Assert.Equal(19, Nuovo.Items.Count)
+        Assert.True(Nuovo.GetItemChecked(17))
     End Sub
 
     ''' <summary>
@@ -230,30 +180,25 @@ Public Class TreeEditorsTests
     ''' </summary>
     <Fact>
     Public Sub LayersAreEditedButNotSavedInDemo()
-        Dim f = ApriFinestra()
-        Try
-            Dim Ed = ApriStratigrafia(f)
-            Dim G = Ed.C1FlexGridStratigrafia
-            G.EditCell(1, 1, "2.5")
-            G.EditCell(1, G.Cols.Count - 2, "Sabbia")
-            G.EditCell(3, 1, "1")
-            Dim Strati = Ed._SondaggioSel.Stratigrafia
-            Assert.Equal(1, UBound(Strati))
-            Assert.Equal(2.5F, Strati(1).Spessore)
-            Assert.Equal("Sabbia", Strati(1).Nome)
-            Assert.Equal("", G(3, 1))
+        Dim Ed = ApriStratigrafia(f)
+        Dim G = Ed.C1FlexGridStratigrafia
+        G.EditCell(1, 1, "2.5")
+        G.EditCell(1, G.Cols.Count - 2, "Sabbia")
+        G.EditCell(3, 1, "1")
+        Dim Strati = Ed._SondaggioSel.Stratigrafia
+        Assert.Equal(1, UBound(Strati))
+        Assert.Equal(2.5F, Strati(1).Spessore)
+        Assert.Equal("Sabbia", Strati(1).Nome)
+        Assert.Equal("", G(3, 1))
 
-            ' Confirming the colour dialog unchanged keeps the layer's colour.
-            Using r As New Risposte("OK")
-                G.PerformCellButtonClick(1, G.Cols.Count - 1)
-            End Using
-            Assert.Equal(System.Drawing.Color.White.ToArgb(), CInt(Strati(1).colore))
+        ' Confirming the colour dialog unchanged keeps the layer's colour.
+        Using r As New Risposte("OK")
+            G.PerformCellButtonClick(1, G.Cols.Count - 1)
+        End Using
+        Assert.Equal(System.Drawing.Color.White.ToArgb(), CInt(Strati(1).colore))
 
-            Ed.ChiediSalvataggio(True)
-            Assert.Equal(0, UBound(Progetto.Zone(0).Sondaggi(0).Stratigrafia))
-        Finally
-            Chiudi(f)
-        End Try
+        Ed.ChiediSalvataggio(True)
+        Assert.Equal(0, UBound(Progetto.Zone(0).Sondaggi(0).Stratigrafia))
     End Sub
 
     ''' <summary>
@@ -262,25 +207,20 @@ Public Class TreeEditorsTests
     ''' </summary>
     <Fact>
     Public Sub ParameterOpensFromTheLayerGridAndTakesMeasurements()
-        Dim f = ApriFinestra()
-        Try
-            Dim Ed = ApriStratigrafia(f)
-            Dim G = Ed.C1FlexGridStratigrafia
-            G.EditCell(1, 1, "2")
-            G.PerformCellButtonClick(1, 3)
-            Dim P = CType(Ed.SplitContainer1.Panel2.Controls.Cast(Of Control)().Single(), ControlParametro)
-            Assert.True(P.Enabled)
-            Assert.Equal(Ed._SondaggioSel.Stratigrafia(1).Parametri(1).ID, P._ParametroSel.ID)
+        Dim Ed = ApriStratigrafia(f)
+        Dim G = Ed.C1FlexGridStratigrafia
+        G.EditCell(1, 1, "2")
+        G.PerformCellButtonClick(1, 3)
+        Dim P = CType(Ed.SplitContainer1.Panel2.Controls.Cast(Of Control)().Single(), ControlParametro)
+        Assert.True(P.Enabled)
+        Assert.Equal(Ed._SondaggioSel.Stratigrafia(1).Parametri(1).ID, P._ParametroSel.ID)
 
-            P.TextBoxNumeroMisure.Text = "3"
-            P.AggiornaDimensione()
-            P.C1FlexGridMisure.EditCell(1, 1, "30")
-            P.C1FlexGridMisure.EditCell(2, 1, "32.5")
-            Assert.Equal(4, P.C1FlexGridMisure.Rows.Count)
-            Assert.Equal({0F, 30.0F, 32.5F, 0F}, P._ParametroSel.Misure)
-        Finally
-            Chiudi(f)
-        End Try
+        P.TextBoxNumeroMisure.Text = "3"
+        P.AggiornaDimensione()
+        P.C1FlexGridMisure.EditCell(1, 1, "30")
+        P.C1FlexGridMisure.EditCell(2, 1, "32.5")
+        Assert.Equal(4, P.C1FlexGridMisure.Rows.Count)
+        Assert.Equal({0F, 30.0F, 32.5F, 0F}, P._ParametroSel.Misure)
     End Sub
 
     ''' <summary>
@@ -289,23 +229,18 @@ Public Class TreeEditorsTests
     ''' </summary>
     <Fact>
     Public Sub ZoneEditorOpensWithoutWininetAndSavesItsData()
-        Dim f = ApriFinestra()
-        Try
-            Progetto.Zone(0).Indirizzo = "Via Roma 1"
-            Progetto.Zone(0).Nazione = "Italia"
-            AggiungiSondaggio(f, "S1")
-            f.TreeView1.SelectedNode = Nodo(f, "New Area")
-            Dim Z = CType(Module_PreClickOnce.OpenedControl, ControlZona)
-            Assert.False(Z.ControlWebBrowser1.ZonaVisualizzata)
+        Progetto.Zone(0).Indirizzo = "Via Roma 1"
+        Progetto.Zone(0).Nazione = "Italia"
+        AggiungiSondaggio(f, "S1")
+        f.TreeView1.SelectedNode = Nodo(f, "New Area")
+        Dim Z = CType(Module_PreClickOnce.OpenedControl, ControlZona)
+        Assert.False(Z.ControlWebBrowser1.ZonaVisualizzata)
 
-            Z.TextBoxNome.Text = "Cantiere nord"
-            f.TreeView1.SelectedNode = Nodo(f, "New Area", "S1")
-            Assert.Equal("Cantiere nord", Progetto.Zone(0).Nome)
-            Assert.Equal("Cantiere nord", f.TreeView1.Nodes(0).Text)
-            Assert.True(Progetto.FileModificato)
-        Finally
-            Chiudi(f)
-        End Try
+        Z.TextBoxNome.Text = "Cantiere nord"
+        f.TreeView1.SelectedNode = Nodo(f, "New Area", "S1")
+        Assert.Equal("Cantiere nord", Progetto.Zone(0).Nome)
+        Assert.Equal("Cantiere nord", f.TreeView1.Nodes(0).Text)
+        Assert.True(Progetto.FileModificato)
     End Sub
 
     ''' <summary>
@@ -314,27 +249,22 @@ Public Class TreeEditorsTests
     ''' </summary>
     <Fact>
     Public Sub CommandsFollowTheSelectedNode()
-        Dim f = ApriFinestra()
-        Try
-            Dim Tick = Sub() f.GetType().GetMethod("Timer1_Tick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, {f, EventArgs.Empty})
-            Dim Attivo = Function(Nome As String) CType(f.GetType().GetProperty(Nome, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f), C1.Win.Ribbon.RibbonButton).Enabled
-            AggiungiSondaggio(f, "S1")
-            f.TreeView1.SelectedNode = Nodo(f, "New Area")
-            Tick()
-            Assert.False(Attivo("RibbonButtonAggiungiSondaggioRiepilogo"))
+        Dim Tick = Sub() f.GetType().GetMethod("Timer1_Tick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, {f, EventArgs.Empty})
+        Dim Attivo = Function(Nome As String) CType(f.GetType().GetProperty(Nome, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f), C1.Win.Ribbon.RibbonButton).Enabled
+        AggiungiSondaggio(f, "S1")
+        f.TreeView1.SelectedNode = Nodo(f, "New Area")
+        Tick()
+        Assert.False(Attivo("RibbonButtonAggiungiSondaggioRiepilogo"))
 
-            AggiungiSondaggio(f, "S2")
-            f.TreeView1.SelectedNode = Nodo(f, "New Area")
-            Tick()
-            Assert.True(Attivo("RibbonButtonAggiungiSondaggioRiepilogo"))
+        AggiungiSondaggio(f, "S2")
+        f.TreeView1.SelectedNode = Nodo(f, "New Area")
+        Tick()
+        Assert.True(Attivo("RibbonButtonAggiungiSondaggioRiepilogo"))
 
-            f.TreeView1.SelectedNode = Nodo(f, "New Area", "S2")
-            Tick()
-            Assert.True(Attivo("RibbonButtonEliminaSondaggio"))
-            Assert.False(Attivo("RibbonButtonAggiungiZona"))
-        Finally
-            Chiudi(f)
-        End Try
+        f.TreeView1.SelectedNode = Nodo(f, "New Area", "S2")
+        Tick()
+        Assert.True(Attivo("RibbonButtonEliminaSondaggio"))
+        Assert.False(Attivo("RibbonButtonAggiungiZona"))
     End Sub
 
 End Class
