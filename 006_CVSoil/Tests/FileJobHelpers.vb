@@ -145,6 +145,11 @@ Friend Module FileJobHelpers
         Return Nothing
     End Function
 
+    ''' <summary>The property of that name (private ones too: the form's WithEvents controls).</summary>
+    Friend Function Membro(o As Object, nome As String) As Object
+        Return o.GetType().GetProperty(nome, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).GetValue(o)
+    End Function
+
     Friend Function TempFile(extension As String) As String
         Return IO.Path.Combine(IO.Path.GetTempPath(), "cvsoil-" & Guid.NewGuid().ToString("N") & extension)
     End Function

@@ -148,7 +148,7 @@ Public Class OtherJobsTests
     ''' </summary>
     <Fact>
     Public Sub StatusBarBoxNamesUnitsComputesAndTakesTheSecretCommand()
-        Dim box = CType(GetType(MDIParent1).GetProperty("RibbonTextBox1", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(f), C1.Win.Ribbon.RibbonTextBox)
+        Dim box = CType(Membro(f, "RibbonTextBox1"), C1.Win.Ribbon.RibbonTextBox)
         box.Text = "kPa"
         Assert.Equal("Pressure, stress", box.Text)
 
@@ -491,14 +491,13 @@ Friend Module Finestre
 
     ''' <summary>Presses a ribbon item of the window, as a click of the user does.</summary>
     Friend Sub Premi(f As Form, nome As String)
-        Dim p = GetType(MDIParent1).GetProperty(nome, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public)
-        CType(p.GetValue(f), C1.Win.Ribbon.RibbonItem).PerformClick()
+        CType(Membro(f, nome), C1.Win.Ribbon.RibbonItem).PerformClick()
         Application.DoEvents()
     End Sub
 
     ''' <summary>Enter in a ribbon text box, as the user presses it.</summary>
     Friend Sub Invio(box As C1.Win.Ribbon.RibbonTextBox)
-        Dim evento = CType(GetType(C1.Win.Ribbon.RibbonTextBox).GetField("KeyPress", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(box), [Delegate])
+        Dim evento = CType(Campo(box, "KeyPress"), [Delegate])
         evento.DynamicInvoke(box, New KeyPressEventArgs(ChrW(13)))
         Application.DoEvents()
     End Sub

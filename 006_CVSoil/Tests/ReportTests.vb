@@ -1,7 +1,6 @@
 Imports System.Drawing
 Imports System.IO.Compression
 Imports System.Linq
-Imports System.Reflection
 Imports CVSoil
 Imports Geostru.Report
 
@@ -11,10 +10,6 @@ Imports Geostru.Report
 ''' </summary>
 Public Class ReportTests
     Inherits MainFormTests
-
-    Private Shared Function Ribbon(Of T)(f As MDIParent1, name As String) As T
-        Return CType(GetType(MDIParent1).GetProperty(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).GetValue(f), T)
-    End Function
 
     ''' <summary>
     ''' SampleProject (zone 1 with two boreholes, zone 2 with one; two layers each) whose friction
@@ -44,7 +39,7 @@ Public Class ReportTests
                                         report = r.Report
                                         r.Close()
                                     End Sub)
-            Ribbon(Of C1.Win.Ribbon.RibbonButton)(f, "RibbonButton7").PerformClick()
+            CType(Membro(f, "RibbonButton7"), C1.Win.Ribbon.RibbonButton).PerformClick()
         End Using
         Return report
     End Function
@@ -64,7 +59,7 @@ Public Class ReportTests
         ReportProject()
         Progetto.Zone(0).Nazione = "Italia"
         Progetto.Zone(0).email = "zona@cvsoil.example"
-        Ribbon(Of C1.Win.Ribbon.RibbonColorPicker)(f, "RibbonColorPicker1").Color = Color.Red
+        CType(Membro(f, "RibbonColorPicker1"), C1.Win.Ribbon.RibbonColorPicker).Color = Color.Red
         Dim report = Print(f, Sub(d) d.TreeView1.Nodes(1).Checked = False)
 
         Assert.Equal({"0 OS-Zones", "0 MD-Zone 1", "1 Sounding 1", "2 1.1 Layer 1", "2 1.2 Layer 2",
@@ -85,7 +80,7 @@ Public Class ReportTests
         Assert.All(tables.Skip(1), Sub(t) Assert.Equal(Color.Red, t.Header))
         Assert.True(ClassPrintReport.DEMO)
         Assert.Equal("Creating_report...", f.RibbonStatusDescription.Text)
-        Assert.False(Ribbon(Of C1.Win.Ribbon.RibbonProgressBar)(f, "RibbonMDIProgressBar1").Visible)
+        Assert.False(CType(Membro(f, "RibbonMDIProgressBar1"), C1.Win.Ribbon.RibbonProgressBar).Visible)
 
         report.Save(file)
         Using zip = ZipFile.OpenRead(file)
@@ -110,7 +105,7 @@ Public Class ReportTests
         Assert.Empty(report.Parts.OfType(Of ClassPrintReport.Table))
 
         Using modal As New Risposte(Sub(d As DialogSelezionaStampa) d.C1ButtonAnnulla.PerformClick(), Sub(r As ReportForm) r.Close())
-            Ribbon(Of C1.Win.Ribbon.RibbonButton)(f, "RibbonButton7").PerformClick()
+            CType(Membro(f, "RibbonButton7"), C1.Win.Ribbon.RibbonButton).PerformClick()
             Assert.Equal(1, modal.Rimaste)
         End Using
     End Sub
@@ -162,7 +157,7 @@ Public Class ReportTests
                                         report = r.Report
                                         r.Close()
                                     End Sub)
-            Ribbon(Of C1.Win.Ribbon.RibbonButton)(f, "RibbonButton1").PerformClick()
+            CType(Membro(f, "RibbonButton1"), C1.Win.Ribbon.RibbonButton).PerformClick()
         End Using
         Assert.False(IO.File.Exists(IO.Path.Combine(Application.StartupPath, "stampe", "Sondaggio.dot")))
         Assert.Empty(report.Parts)
@@ -187,7 +182,7 @@ Public Class ReportTests
                                         d.TxtDatiIntestazione.Text = "Other"
                                         d.C1Button4.PerformClick()
                                     End Sub)
-            Dim button = Ribbon(Of C1.Win.Ribbon.RibbonButton)(f, "RibbonButtonDatiStudioTecnico")
+            Dim button = CType(Membro(f, "RibbonButtonDatiStudioTecnico"), C1.Win.Ribbon.RibbonButton)
             button.PerformClick()
             Assert.Equal("Old street", shown)
             Assert.Equal("Studio", Progetto.DatiStudioTecnico.DatiIntestazione)
@@ -216,7 +211,7 @@ Public Class ReportTests
                                         d.PictureBox1.Image = New Bitmap(2, 2)
                                         d.C1Button3.PerformClick()
                                     End Sub)
-            Dim button = Ribbon(Of C1.Win.Ribbon.RibbonButton)(f, "RibbonButton3")
+            Dim button = CType(Membro(f, "RibbonButton3"), C1.Win.Ribbon.RibbonButton)
             button.PerformClick()
             Assert.Equal(New Size(5, 4), shown)
             Assert.Equal(New Size(7, 3), Progetto.ImmagineCoperina.Size)

@@ -254,10 +254,6 @@ Public Class StatisticsTests
         Return CType(Editor.SplitContainer1.Panel2.Controls(0), ControlParametro)
     End Function
 
-    Private Shared Function Membro(o As Object, Nome As String) As Object
-        Return o.GetType().GetProperty(Nome, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public).GetValue(o)
-    End Function
-
     ''' <summary>
     ''' Pixels of the picture near the colour (the chart's curves are drawn in plain colours).
     ''' </summary>

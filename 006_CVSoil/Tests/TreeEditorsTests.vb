@@ -250,7 +250,7 @@ Public Class TreeEditorsTests
     <Fact>
     Public Sub CommandsFollowTheSelectedNode()
         Dim Tick = Sub() f.GetType().GetMethod("Timer1_Tick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, {f, EventArgs.Empty})
-        Dim Attivo = Function(Nome As String) CType(f.GetType().GetProperty(Nome, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f), C1.Win.Ribbon.RibbonButton).Enabled
+        Dim Attivo = Function(Nome As String) CType(Membro(f, Nome), C1.Win.Ribbon.RibbonButton).Enabled
         AggiungiSondaggio(f, "S1")
         f.TreeView1.SelectedNode = Nodo(f, "New Area")
         Tick()
