@@ -46,7 +46,6 @@ internal class BarRenderer : ChartRendererBase
 		double barWidth = stacked ? cluster : cluster / (visible - (visible - 1) * group.Bar.ClusterOverlap / 100.0);
 		double step = barWidth * (1 - group.Bar.ClusterOverlap / 100.0);
 
-		ChartAxis xAxis = ChartLayout.AxisX;
 		ChartAxis yAxis = ValueAxis;
 		double origin = yAxis.LogScale ? yAxis.Minimum : Math.Max(yAxis.Minimum, Math.Min(0, yAxis.Maximum));
 
@@ -84,7 +83,7 @@ internal class BarRenderer : ChartRendererBase
 					high = point.Value;
 				}
 				double left = xGroup.XValue - cluster / 2 + (stacked ? 0 : place[point.SeriesIndex] * step);
-				RectangleF box = ToPixels(xAxis, yAxis, left, left + barWidth, low, high);
+				RectangleF box = ChartLayout.ValueToPixel(yAxis, left, low, left + barWidth, high);
 				point.Bounds = box;
 				if (series.Display == SeriesDisplayEnum.Hide || box.Width <= 0 || box.Height < 0)
 					continue;
@@ -130,16 +129,6 @@ internal class BarRenderer : ChartRendererBase
 				foreach (XValueIndex.GroupPoint point in xGroup.ToArray())
 					point.Value = point.Value * 100 / total;
 		}
-	}
-
-	/// <summary>The pixel box of the bar from x1 to x2 and from y1 to y2 in data values.</summary>
-	RectangleF ToPixels(ChartAxis xAxis, ChartAxis yAxis, double x1, double x2, double y1, double y2)
-	{
-		float px1 = xAxis.ValueToPixel(x1), px2 = xAxis.ValueToPixel(x2);
-		float py1 = yAxis.ValueToPixel(y1), py2 = yAxis.ValueToPixel(y2);
-		if (IsInverted)
-			return RectangleF.FromLTRB(Math.Min(py1, py2), Math.Min(px1, px2), Math.Max(py1, py2), Math.Max(px1, px2));
-		return RectangleF.FromLTRB(Math.Min(px1, px2), Math.Min(py1, py2), Math.Max(px1, px2), Math.Max(py1, py2));
 	}
 
 	/// <summary>The outline of a cone or pyramid bar: its tip at the value end of the box.</summary>

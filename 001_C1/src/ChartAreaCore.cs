@@ -85,6 +85,25 @@ internal class ChartAreaCore : baseChartArea
 		}
 	}
 
+	/// <summary>
+	/// The pixel of the data point (x, y) on the X axis and the given Y axis; on an inverted area
+	/// the X axis runs down the screen and the Y axis across it.
+	/// </summary>
+	internal PointF ValueToPixel(ChartAxis yAxis, double x, double y)
+	{
+		float px = AxisX.ValueToPixel(x), py = yAxis.ValueToPixel(y);
+		return m_inverted ? new PointF(py, px) : new PointF(px, py);
+	}
+
+	/// <summary>
+	/// The pixel box spanned by the data points (x1, y1) and (x2, y2).
+	/// </summary>
+	internal RectangleF ValueToPixel(ChartAxis yAxis, double x1, double y1, double x2, double y2)
+	{
+		PointF a = ValueToPixel(yAxis, x1, y1), b = ValueToPixel(yAxis, x2, y2);
+		return RectangleF.FromLTRB(Math.Min(a.X, b.X), Math.Min(a.Y, b.Y), Math.Max(a.X, b.X), Math.Max(a.Y, b.Y));
+	}
+
 	internal RectangleF ToPixelRectangle(Rectangle r)
 	{
 		return new RectangleF(r.X, r.Y, r.Width, r.Height);

@@ -187,6 +187,12 @@ internal abstract class ChartRendererBase : IDisposable
 		return new CoordinateMapper2(xScale, 0, 0, yScale, xOffset, yOffset);
 	}
 
+	/// <summary>The pixel of a data point of the group.</summary>
+	internal PointF ToPixel(double x, double y)
+	{
+		return ChartLayout.ValueToPixel(ValueAxis, x, y);
+	}
+
 	internal static int IntegerDivide(int a, int b)
 	{
 		return ChartMath.IntegerDivide(a, b);

@@ -28,8 +28,6 @@ internal class HiLoRenderer : ChartRendererBase
 
 		Chart2DTypeEnum type = group.ChartType;
 		HiLoData settings = group.HiLoData;
-		ChartAxis xAxis = ChartLayout.AxisX;
-		ChartAxis yAxis = ValueAxis;
 
 		GraphicsState state = g.Save();
 		g.SetClip(PlotBounds);
@@ -51,20 +49,20 @@ internal class HiLoRenderer : ChartRendererBase
 				double[] v = series.GetValueArray(i);
 				if (v.Length < 3 || series.IsHole(v[0]) || series.IsHole(v[1]) || series.IsHole(v[2]))
 					continue;
-				PointF high = ToPixel(xAxis, yAxis, v[0], v[1]);
-				PointF low = ToPixel(xAxis, yAxis, v[0], v[2]);
+				PointF high = ToPixel(v[0], v[1]);
+				PointF low = ToPixel(v[0], v[2]);
 				bool ohlc = type != Chart2DTypeEnum.HiLo && v.Length >= 5 && !series.IsHole(v[3]) && !series.IsHole(v[4]);
 				int size = series.SymbolStyle.Size;
 				if (type == Chart2DTypeEnum.Candle && ohlc)
 				{
-					DrawCandle(g, e, linePen, series, settings, xAxis, yAxis, v, size);
+					DrawCandle(g, e, linePen, series, settings, v, size);
 					continue;
 				}
 				g.DrawLine(linePen, high, low);
 				if (type == Chart2DTypeEnum.HiLoOpenClose && ohlc)
 				{
-					g.DrawLine(linePen, Across(ToPixel(xAxis, yAxis, v[0], v[3]), -size), ToPixel(xAxis, yAxis, v[0], v[3]));
-					g.DrawLine(linePen, ToPixel(xAxis, yAxis, v[0], v[4]), Across(ToPixel(xAxis, yAxis, v[0], v[4]), size));
+					g.DrawLine(linePen, Across(ToPixel(v[0], v[3]), -size), ToPixel(v[0], v[3]));
+					g.DrawLine(linePen, ToPixel(v[0], v[4]), Across(ToPixel(v[0], v[4]), size));
 				}
 			}
 			if (pen != null)
@@ -74,16 +72,15 @@ internal class HiLoRenderer : ChartRendererBase
 		g.Restore(state);
 	}
 
-	void DrawCandle(Graphics g, DrawDataSeriesEventArgs e, Pen pen, ChartDataSeries series, HiLoData settings,
-		ChartAxis xAxis, ChartAxis yAxis, double[] v, int size)
+	void DrawCandle(Graphics g, DrawDataSeriesEventArgs e, Pen pen, ChartDataSeries series, HiLoData settings, double[] v, int size)
 	{
 		double open = v[3], close = v[4];
 		double top = Math.Max(open, close), bottom = Math.Min(open, close);
 		// the wicks above and below the body
-		g.DrawLine(pen, ToPixel(xAxis, yAxis, v[0], v[1]), ToPixel(xAxis, yAxis, v[0], top));
-		g.DrawLine(pen, ToPixel(xAxis, yAxis, v[0], bottom), ToPixel(xAxis, yAxis, v[0], v[2]));
-		PointF a = Across(ToPixel(xAxis, yAxis, v[0], top), -size / 2f);
-		PointF b = Across(ToPixel(xAxis, yAxis, v[0], bottom), size / 2f);
+		g.DrawLine(pen, ToPixel(v[0], v[1]), ToPixel(v[0], top));
+		g.DrawLine(pen, ToPixel(v[0], bottom), ToPixel(v[0], v[2]));
+		PointF a = Across(ToPixel(v[0], top), -size / 2f);
+		PointF b = Across(ToPixel(v[0], bottom), size / 2f);
 		RectangleF body = RectangleF.FromLTRB(Math.Min(a.X, b.X), Math.Min(a.Y, b.Y), Math.Max(a.X, b.X), Math.Max(a.Y, b.Y));
 		Color rising = settings.FillTransparent ? ChartPlotArea.ChartStyle.BackColor : series.SymbolStyle.Color;
 		Color falling = series.LineStyle.Color;
@@ -105,11 +102,5 @@ internal class HiLoRenderer : ChartRendererBase
 	PointF Across(PointF p, float pixels)
 	{
 		return IsInverted ? new PointF(p.X, p.Y - pixels) : new PointF(p.X + pixels, p.Y);
-	}
-
-	PointF ToPixel(ChartAxis xAxis, ChartAxis yAxis, double x, double y)
-	{
-		float px = xAxis.ValueToPixel(x), py = yAxis.ValueToPixel(y);
-		return IsInverted ? new PointF(py, px) : new PointF(px, py);
 	}
 }

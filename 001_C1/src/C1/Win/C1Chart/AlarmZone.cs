@@ -528,9 +528,7 @@ namespace C1.Win.C1Chart
 			if (!m_visible || m_owner == null || m_GroupIndex < 0 || m_GroupIndex > 1)
 				return;
 			ChartAreaCore area = m_owner.Chart.ChartObject;
-			ChartAxis xAxis = area.AxisX;
 			ChartAxis yAxis = m_GroupIndex == 0 ? area.AxisY : area.AxisY2;
-			bool inverted = area.IsInverted;
 			using (Brush brush = CreateBrush())
 			{
 				if (m_zoneShape == AlarmZoneShapeEnum.Polygon)
@@ -541,15 +539,13 @@ namespace C1.Win.C1Chart
 						return;
 					PointF[] pixels = new PointF[points.Length];
 					for (int i = 0; i < points.Length; i++)
-						pixels[i] = ToPixel(xAxis, yAxis, inverted, points[i].X, points[i].Y);
+						pixels[i] = area.ValueToPixel(yAxis, points[i].X, points[i].Y);
 					if (brush != null)
 						g.FillPolygon(brush, pixels);
 					SetGeometry(pixels);
 					return;
 				}
-				PointF p1 = ToPixel(xAxis, yAxis, inverted, m_zone.MinX, m_zone.MinY);
-				PointF p2 = ToPixel(xAxis, yAxis, inverted, m_zone.MaxX, m_zone.MaxY);
-				RectangleF rect = RectangleF.FromLTRB(Math.Min(p1.X, p2.X), Math.Min(p1.Y, p2.Y), Math.Max(p1.X, p2.X), Math.Max(p1.Y, p2.Y));
+				RectangleF rect = area.ValueToPixel(yAxis, m_zone.MinX, m_zone.MinY, m_zone.MaxX, m_zone.MaxY);
 				if (rect.Width < m_minWidth)
 					rect.Inflate((m_minWidth - rect.Width) / 2f, 0);
 				if (rect.Height < m_minHeight)
@@ -563,13 +559,6 @@ namespace C1.Win.C1Chart
 				}
 				SetGeometry(rect);
 			}
-		}
-
-		static PointF ToPixel(ChartAxis xAxis, ChartAxis yAxis, bool inverted, double x, double y)
-		{
-			float px = xAxis.ValueToPixel(x);
-			float py = yAxis.ValueToPixel(y);
-			return inverted ? new PointF(py, px) : new PointF(px, py);
 		}
 
 		/// <summary>
