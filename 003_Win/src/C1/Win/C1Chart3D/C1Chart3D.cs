@@ -25,7 +25,8 @@ namespace C1.Win.C1Chart3D
 		private Chart3DTitle _footer;
 		private Chart3DLabels _labels;
 		private bool _repaint = true;
-		// Set when the whole chart must be drawn again (after a drag, for example).
+		// Set by the interaction when a drag ends; the chart draws everything anew on each paint,
+		// so nothing reads it.
 		internal bool bv_ = true;
 		// Suspends the mouse and key interaction.
 		internal bool s;
@@ -216,7 +217,6 @@ namespace C1.Win.C1Chart3D
 		{
 			if (_deserializing > 0)
 				return;
-			_view._renderFull = true;
 			if (_repaint)
 				Invalidate();
 			if (ChartChanged != null)
@@ -234,8 +234,6 @@ namespace C1.Win.C1Chart3D
 		/// </summary>
 		public void ForceInvalidate()
 		{
-			bv_ = true;
-			_view._renderFull = true;
 			Invalidate();
 		}
 		#endregion

@@ -23,7 +23,8 @@ namespace C1.Win.C1Chart3D
 		internal BarRenderer BarRenderer;
 		internal ScatterRenderer ScatterRenderer;
 		internal Hashtable PointSizes = new Hashtable();
-		// Set when the drawing caches must be rebuilt.
+		// Set by the contours when they change; the area draws everything anew on each paint, so
+		// nothing reads it.
 		internal bool _renderFull = true;
 		private Rectangle _plot;
 		#endregion
@@ -275,7 +276,6 @@ namespace C1.Win.C1Chart3D
 			if (m_chart.ChartLabels != null)
 				m_chart.ChartLabels.Draw(g, this);
 			_view.Interaction.DrawZoomRectangle(g);
-			_renderFull = false;
 		}
 
 		// The edges of the plot cube: the walls facing away from the viewer (with their grid
@@ -345,7 +345,6 @@ namespace C1.Win.C1Chart3D
 		/// </summary>
 		public override void Invalidate()
 		{
-			_renderFull = true;
 			if (m_chart != null && m_chart.m_PreventChartAreaInvalidation > 0)
 				return;
 			if (m_chart != null)

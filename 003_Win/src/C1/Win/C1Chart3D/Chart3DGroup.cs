@@ -63,7 +63,6 @@ namespace C1.Win.C1Chart3D
 				if (_chartType != value)
 				{
 					_chartType = value;
-					SetChanged();
 					NotifyLegendEntryChanges();
 					NotifyChanges();
 				}
@@ -184,7 +183,6 @@ namespace C1.Win.C1Chart3D
 			if (_ownerChart != null)
 				_contour.Group = this;
 			_contour.Levels.Owner = _contour;
-			SetChanged();
 		}
 
 		/// <summary>
@@ -203,16 +201,14 @@ namespace C1.Win.C1Chart3D
 				_ownerChart.fLegend.Sync();
 		}
 
-		// Marks the cached drawing of the group as stale.
+		// Called when the bars' origin or the contour method changes. The chart keeps no drawing
+		// of the group: the next paint draws it anew, so there is nothing to mark.
 		internal void SetChanged()
 		{
-			if (_ownerChart != null && _ownerChart._view != null)
-				_ownerChart._view._renderFull = true;
 		}
 
 		internal void _initializeTriangleStrip()
 		{
-			SetChanged();
 		}
 
 		/// <summary>

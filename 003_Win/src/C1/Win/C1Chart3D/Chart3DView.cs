@@ -441,10 +441,7 @@ namespace C1.Win.C1Chart3D
 		private void Changed()
 		{
 			if (m_chartGroups != null && m_chartGroups.m_c1C3D != null)
-			{
-				m_chartGroups.m_c1C3D.bv_ = true;
 				m_chartGroups.m_c1C3D.Invalidate();
-			}
 		}
 		#endregion
 
