@@ -36,10 +36,7 @@ internal class C1ChartDataConverter
 		{
 			if (m_value is DateTime)
 				return (DateTime)m_value;
-			double d = DoubleVal;
-			if (double.IsNaN(d) || d >= Hole || d < -657434 || d > 2958465)
-				return DateTime.MaxValue;
-			return DateTime.FromOADate(d);
+			return (DateTime)FromDouble(DoubleVal, typeof(DateTime));
 		}
 	}
 
