@@ -1,5 +1,4 @@
 using System;
-using System.Drawing;
 using System.Drawing.Imaging;
 using C1.Win.C1Chart;
 using Xunit;
@@ -14,11 +13,8 @@ namespace C1.Win.C1Chart.Tests
 	{
 		static C1Chart XYChart(double[] x, double[] y, Action<C1Chart> setup)
 		{
-			C1Chart chart = new C1Chart();
-			chart.Size = new Size(600, 400);
-			ChartDataSeries s = chart.ChartGroups[0].ChartData.SeriesList.AddNewSeries();
-			s.X.CopyDataIn(x);
-			s.Y.CopyDataIn(y);
+			C1Chart chart = TestCharts.New();
+			TestCharts.AddSeries(chart, 0, x, y);
 			if (setup != null)
 				setup(chart);
 			chart.GetImage(ImageFormat.Png).Dispose();
