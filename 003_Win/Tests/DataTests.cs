@@ -87,6 +87,19 @@ namespace C1.Win.C1Chart3D.Tests
 		}
 
 		[Fact]
+		public void IrregularGridDataFileKeepsItsFirstPositions()
+		{
+			Chart3DData data = new C1Chart3D().ChartGroups[0].ChartData;
+			data.Set = new Chart3DDataSetIrGrid(new double[] { 5, 6, 9 }, new double[] { 10, 30 }, new double[3, 2]);
+			string path = Path.Combine(_dir, "irgrid.dat");
+			data.SaveDataToFile(path);
+			Chart3DData loaded = new C1Chart3D().ChartGroups[0].ChartData;
+			loaded.LoadDataFromFile(path);
+			Chart3DDataSetIrGrid ir = loaded.SetIrGrid;
+			Assert.Equal(new double[] { 5, 6, 9, 10, 30 }, new double[] { ir.GetColumnValue(0), ir.GetColumnValue(1), ir.GetColumnValue(2), ir.GetRowValue(0), ir.GetRowValue(1) });
+		}
+
+		[Fact]
 		public void IrregularGridSortsItsCoordinatesAndRejectsRepeats()
 		{
 			Chart3DDataSetIrGrid ir = new Chart3DDataSetIrGrid(new double[] { 7, 1, 3 }, new double[] { 2, 0 }, new double[3, 2]);

@@ -1483,7 +1483,7 @@ namespace C1.Win.C1Chart3D
 
 				int i, j;
 
-				double sum1 = 0f;
+				double sum1 = dat.ColumnOrigin;
 				for (i = 0 ; i < dat.CountX; i++)
 				{
 					sum1 += dat.ColumnDeltaArray[i];
@@ -1492,7 +1492,7 @@ namespace C1.Win.C1Chart3D
 				
 				ConvertStringsToStream(sw);
 							
-				double sum2 = 0f;
+				double sum2 = dat.RowOrigin;
 				for (j = 0 ; j < dat.CountY; j++)
 				{
 					sum2 += dat.RowDeltaArray[j];
