@@ -275,6 +275,30 @@ namespace C1.Win.C1Chart3D.Tests
 		}
 
 		[Fact]
+		public void TemplateFromAZonedChartZonesTheDataOfTheChartItIsLoadedInto()
+		{
+			string path = Path.Combine(Path.GetTempPath(), "c1chart3d-" + Guid.NewGuid().ToString("N") + ".chart3dxml");
+			try
+			{
+				C1Chart3D chart = NewChart();
+				chart.ChartGroups[0].Contour.IsZoned = true;
+				chart.ChartGroups[0].Contour.NumLevels = 3;
+				chart.SaveChartTemplateToFile(path);
+
+				C1Chart3D target = NewChart();
+				target.ChartGroups[0].ChartData.Set = new Chart3DDataSetGrid(0, 0, 1, 1, new double[,] { { 10, 20 }, { 30, 40 } });
+				target.LoadChartTemplateFromFile(path);
+				Chart3DContour contour = target.ChartGroups[0].Contour;
+				Assert.True(contour.IsZoned);
+				Assert.Equal(new double[] { 10, 25, 40 }, LevelValues(contour));
+			}
+			finally
+			{
+				File.Delete(path);
+			}
+		}
+
+		[Fact]
 		public void DesignerOffersItsVerbsAndThePropertyGridFindsTheEditors()
 		{
 			DesignSurface surface = new DesignSurface();

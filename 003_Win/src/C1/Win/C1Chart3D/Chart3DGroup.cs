@@ -83,6 +83,7 @@ namespace C1.Win.C1Chart3D
 					return;
 				_data = value;
 				Initialize();
+				_contour.NotifyChanges();
 				NotifyChanges();
 			}
 		}
