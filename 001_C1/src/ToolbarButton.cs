@@ -59,6 +59,13 @@ internal class ToolbarButton
             enabled = value;
         }
     }
+    // The name the 3D designer hides a button by: the same flag as Enabled, so a hidden button is
+    // left out of the toolbar's layout, painting and hit tests (ButtonBounds).
+    public bool Visible
+    {
+        get { return enabled; }
+        set { enabled = value; }
+    }
     private System.Drawing.Image CurrentImage
     {
         get

@@ -320,6 +320,60 @@ namespace C1.Win.C1Chart3D.Tests
 			surface.Dispose();
 		}
 
+		// Calls a method, or reads a property or field, of the designer's internal types.
+		private static object Call(object o, string name, params object[] args)
+		{
+			BindingFlags all = BindingFlags.Instance | BindingFlags.Public | BindingFlags.NonPublic;
+			for (Type t = o.GetType(); t != null; t = t.BaseType)
+			{
+				MethodInfo m = t.GetMethod(name, all);
+				if (m != null)
+					return m.Invoke(o, args);
+				PropertyInfo p = t.GetProperty(name, all);
+				if (p != null)
+					return p.GetValue(o, null);
+				FieldInfo f = t.GetField(name, all);
+				if (f != null)
+					return f.GetValue(o);
+			}
+			throw new MissingMemberException(o.GetType().Name, name);
+		}
+
+		// The tool tips of the buttons a toolbar shows, after laying it out and painting it.
+		private static string[] ShownButtons(object toolbar, Graphics g)
+		{
+			Call(toolbar, "Measure", g);
+			Call(toolbar, "Paint", g, Point.Empty);
+			Rectangle r = (Rectangle)Call(toolbar, "Bounds");
+			return Enumerable.Range(r.Left, r.Width).Select(x => (string)Call(toolbar, "ToolTipAt", x, r.Top + r.Height / 2)).Where(t => t.Length > 0).Distinct().ToArray();
+		}
+
+		[Fact]
+		public void DesignerToolbarHidesTheButtonsItShowsOnlyWhenOpenedOrWhereTheyApply()
+		{
+			DesignSurface surface = new DesignSurface();
+			surface.BeginLoad(typeof(Form));
+			IDesignerHost host = (IDesignerHost)surface.GetService(typeof(IDesignerHost));
+			C1Chart3D chart = (C1Chart3D)host.CreateComponent(typeof(C1Chart3D));
+			object ui = Call(host.GetDesigner(chart), "DesignerUI");
+			object main = Call(ui, "MainToolbar");
+			using (Bitmap bmp = new Bitmap(ImageSize.Width, ImageSize.Height))
+			using (Graphics g = Graphics.FromImage(bmp))
+			{
+				Assert.Equal(new[] { "Open toolbar" }, ShownButtons(main, g));
+				Rectangle r = (Rectangle)Call(main, "Bounds");
+				Call(main, "HandleClick", new Point(r.Left + r.Width / 2, r.Top + r.Height / 2));
+				Assert.Equal(new[] { "Close toolbar", "Chart type", "Chart sub-type", "Layout" }, ShownButtons(main, g));
+
+				// The chart area has no font and no docking.
+				FieldInfo where = ui.GetType().GetField("m_where", BindingFlags.Instance | BindingFlags.NonPublic);
+				where.SetValue(ui, Enum.Parse(where.FieldType, "ChartArea"));
+				Call(ui, "PaintInternalToolStripRect", g, SystemPens.ControlText, new Rectangle(chart.ChartArea.Location, chart.ChartArea.Size));
+				Assert.Equal(new[] { "Background", "Border" }, ShownButtons(Call(ui, "SecondaryToolbar"), g));
+			}
+			surface.Dispose();
+		}
+
 		private static string EditorName(object owner, string property)
 		{
 			object editor = TypeDescriptor.GetProperties(owner)[property].GetEditor(typeof(UITypeEditor));

@@ -239,20 +239,20 @@ namespace C1.Win.C1Chart3D.Designer
 			wnd.DropDownMenu = shape; 
 			wnd.ImageSize = new Size(32, 32);
 			// Hidden until the open button runs ShowToolbar(true).
-			wnd.Enabled = false;
+			wnd.Visible = false;
 
 			MainToolbar.Items.Add(wnd);
 			wnd = new ToolbarButton(ChartImages.Bar32x32Images, true);
 			wnd.ToolTip = LocalizationManager.GetString("Chart sub-type");
 			wnd.DropDownMenu = get_gallery; 
 			wnd.ImageSize = new Size(32, 32);
-			wnd.Enabled = false;
+			wnd.Visible = false;
 			MainToolbar.Items.Add(wnd);
 			wnd = new ToolbarButton(ChartImages.ToolbarImages, true);
 			wnd.ImageIndex = 5;
 			wnd.ImageSize = new Size(24, 24);
 			wnd.ToolTip = LocalizationManager.GetString("Layout");
-			wnd.Enabled = false;
+			wnd.Visible = false;
 			wnd.DropDownMenu = tip;
 			MainToolbar.Items.Add(wnd);
 			MainToolbar.BeforePaint2 += new EventHandler(ChangeToolImageIndex);
@@ -844,16 +844,16 @@ namespace C1.Win.C1Chart3D.Designer
 				case ChartElement.Header:
 				case ChartElement.Footer:
 				case ChartElement.Legend:
-					SecondaryToolbar.Items[0].Enabled = true;
-					SecondaryToolbar.Items[1].Enabled = true;
-					SecondaryToolbar.Items[2].Enabled = true;
-					SecondaryToolbar.Items[3].Enabled = true;
+					SecondaryToolbar.Items[0].Visible = true;
+					SecondaryToolbar.Items[1].Visible = true;
+					SecondaryToolbar.Items[2].Visible = true;
+					SecondaryToolbar.Items[3].Visible = true;
 					break;
 				case ChartElement.ChartArea:
-					SecondaryToolbar.Items[0].Enabled = false;
-					SecondaryToolbar.Items[1].Enabled = true;
-					SecondaryToolbar.Items[2].Enabled = true;
-					SecondaryToolbar.Items[3].Enabled = false;
+					SecondaryToolbar.Items[0].Visible = false;
+					SecondaryToolbar.Items[1].Visible = true;
+					SecondaryToolbar.Items[2].Visible = true;
+					SecondaryToolbar.Items[3].Visible = false;
 					break;
 			}
 			m_handles.Paint(g, text);
