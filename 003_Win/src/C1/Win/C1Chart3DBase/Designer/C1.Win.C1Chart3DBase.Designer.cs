@@ -266,7 +266,7 @@ namespace C1.Win.C1Chart3DBase.Designer
 		{
 			for (int i = 1; i < MainToolbar.Items.Count; i++)
 			{
-				MainToolbar.Items[i].Enabled = show;
+				MainToolbar.Items[i].Visible = show;
 			}
 			InvalidateNotFireChanged();
 		}
