@@ -61,6 +61,19 @@ Public Class TreeEditorsTests
         Return CType(Module_PreClickOnce.OpenedControl, ControlSondaggio)
     End Function
 
+    ''' <summary>
+    ''' The splitter between the tree and the editor is drawn in the container's colours.
+    ''' </summary>
+    <Fact>
+    Public Sub SplitterIsDrawnInTheContainersColours()
+        Dim s = f.SplitContainer1
+        Using b As New Drawing.Bitmap(s.Width, s.Height)
+            s.DrawToBitmap(b, s.ClientRectangle)
+            Dim r = s.SplitterRectangle
+            Assert.Equal(s.ForeColor.ToArgb(), b.GetPixel(r.Left, r.Top + r.Height \ 2).ToArgb())
+        End Using
+    End Sub
+
     <Fact>
     Public Sub EachNodeOpensItsEditor()
         AggiungiSondaggio(f, "S1")

@@ -202,6 +202,17 @@ LabelAA:            '-----Eliminazione oggetto clsProgetto
         MDIParent1_Resize(sender, e)
     End Sub
 
+    ''' <summary>
+    ''' Disegna il separatore tra l'albero e l'editor nei colori del contenitore.
+    ''' </summary>
+    Private Sub SplitContainer1_Paint(ByVal sender As Object, ByVal e As PaintEventArgs) Handles SplitContainer1.Paint
+        Dim r As Rectangle = SplitContainer1.SplitterRectangle
+        Using b As New SolidBrush(SplitContainer1.BackColor), p As New Pen(SplitContainer1.ForeColor)
+            e.Graphics.FillRectangle(b, r)
+            e.Graphics.DrawLine(p, r.Left, r.Top, r.Left, r.Bottom)
+        End Using
+    End Sub
+
     Private Sub InitWith_ClassProgetto()
         Dim lZona As ClassZona
         ' The form stays hidden while the project and tree are built, so partial states are not
