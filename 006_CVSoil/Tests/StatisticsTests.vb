@@ -347,6 +347,26 @@ Public Class StatisticsTests
     End Sub
 
     ''' <summary>
+    ''' The chart-kind combo redraws a calculated parameter's chart at once: the population entry
+    ''' draws its three series, the first entry the four of the standardized distribution.
+    ''' </summary>
+    <Fact>
+    Public Sub ChartKindComboSwitchesTheChart()
+        Dim f = StartMainForm()
+        Try
+            Dim cp = ApriParametro(Sondaggio(Zona(), "S", {28.0F, 30.0F, 32.0F}), 1, Nothing)
+            cp.Calcola()
+            Dim Serie = Function() cp.C1Chart1.ChartGroups(0).ChartData.SeriesList.Count + cp.C1Chart1.ChartGroups(1).ChartData.SeriesList.Count
+            cp.ComboBox1.SelectedIndex = 1
+            Assert.Equal(3, Serie())
+            cp.ComboBox1.SelectedIndex = 0
+            Assert.Equal(4, Serie())
+        Finally
+            CloseMainForm(f)
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' The measurement count: Student and 3-sigma are offered below 30 measurements, 3-sigma from
     ''' two on.
     ''' </summary>

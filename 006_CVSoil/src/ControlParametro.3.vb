@@ -298,6 +298,14 @@ Partial Public Class ControlParametro
         C1CommandCalcola_Click(sender, CType(e, C1.Win.Command.ClickEventArgs))
     End Sub
 
+    ''' <summary>
+    ''' The chart kind chosen in the combo is drawn at once; with no measurements the empty chart of
+    ''' New stays.
+    ''' </summary>
+    Private Sub ComboBox1_SelectedIndexChanged(sender As Object, e As EventArgs) Handles ComboBox1.SelectedIndexChanged
+        If _ParametroSel.Misure.Count > 1 Then Disegna()
+    End Sub
+
     Public Sub Disegna()
         Dim XMisure() As Double, YMisure() As Double
         Dim XPercentile() As Double, YPercentile() As Double
