@@ -112,10 +112,16 @@ End Class
 ''' </summary>
 Friend Module FileJobHelpers
 
-    Friend Function StartMainForm() As MDIParent1
+    ''' <summary>
+    ''' The main window, started; the windows of the start (the activation window of the unlicensed
+    ''' copy, its DEMO message) take the answers given, else they are closed.
+    ''' </summary>
+    Friend Function StartMainForm(ParamArray risposte() As Object) As MDIParent1
         Dim f As MDIParent1 = CVSoil.My.MyProject.Forms.MDIParent1
-        f.Show()
-        Application.DoEvents()
+        Using New Risposte(risposte)
+            f.Show()
+            Application.DoEvents()
+        End Using
         ClassPub.ElencoErrori.Clear()
         Return f
     End Function

@@ -22,8 +22,10 @@ Public Class OtherJobsTests
         SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
         ClassRegistrazione.LicenzaGPA_WP = New GeostruLicenseWP.Class_WPActivation()
         f = New MDIParent1()
-        f.Show()
-        Application.DoEvents()
+        Using New Risposte()
+            f.Show()
+            Application.DoEvents()
+        End Using
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
@@ -114,7 +116,7 @@ Public Class OtherJobsTests
             Assert.Equal(ClassRegistrazione.EVersion.DEMO, ClassRegistrazione.VersioneGPA_WP())
             Finestre.Premi(f, "RibbonLabelVersione")
             Assert.Equal(2, r.Titoli.Count)
-            Assert.Contains("DEMO", r.Testi(1))
+            Assert.Contains("DEMO", r.Testi.Single())
         End Using
     End Sub
 
@@ -220,6 +222,37 @@ Public Class SupportEmailTests
         Assert.Contains("Subject: CVSoil 1.0", server.Dati)
         Assert.Contains("corpo del messaggio", server.Dati)
         Assert.Contains("vbmisc-prova.CVSoil", server.Dati)
+    End Sub
+
+    ''' <summary>
+    ''' A fresh start: the activation window asks for the e-mail and refuses the key, the copy stays
+    ''' DEMO; the support e-mail of the main window then goes out from that address.
+    ''' </summary>
+    <Fact>
+    Public Sub FreshStartTakesTheSenderOfTheSupportEmail()
+        SaveSetting("CVSoil", "Settings", "Email", "")
+        Dim f = StartMainForm(Sub(w As Form)
+                                  Assert.Equal("", w.Controls.Find("Email", True)(0).Text)
+                                  w.Controls.Find("Email", True)(0).Text = "user@cvsoil.example"
+                                  w.Controls.Find("Key", True)(0).Text = "AAAA-BBBB-CCCC"
+                                  CType(w.Controls.Find("Activate", True)(0), Button).PerformClick()
+                                  Assert.Contains("refused", w.Controls.Find("Result", True)(0).Text)
+                                  w.Close()
+                              End Sub)
+        Try
+            Assert.Equal(ClassRegistrazione.EVersion.DEMO, ClassRegistrazione.VersioneGPA_WP())
+            Using r As New Risposte("No", Sub(d As DialogSendEmail) d.BeginInvoke(Sub()
+                                                                                  d.C1ButtonInvia.PerformClick()
+                                                                                  d.Close()
+                                                                              End Sub))
+                Finestre.Premi(f, "RibbonButtonInviaEmail")
+                Assert.Equal("Message sent succesfuly", r.Testi.Last())
+            End Using
+        Finally
+            CloseMainForm(f)
+        End Try
+        Assert.True(server.Ricevuto.Wait(10000))
+        Assert.Matches("(?m)^From: .*user@cvsoil\.example", server.Dati)
     End Sub
 
     ''' <summary>
@@ -333,8 +366,8 @@ Public Class OtherRulesTests
         Assert.Equal(ClassRegistrazione.EVersion.DEMO, ClassRegistrazione.VersioneGPA_WP())
         Using r As New Risposte()
             ClassRegistrazione.MostraFinestraAttivazioneGPA_WP("en")
-            Assert.Equal(2, r.Testi.Count)
-            Assert.StartsWith("Demo Period Ended", r.Testi(1))
+            Assert.Equal(2, r.Titoli.Count)
+            Assert.StartsWith("Demo Period Ended", r.Testi.Single())
         End Using
         Assert.True(ClassRegistrazione.DEMO)
         Assert.Equal(ClassRegistrazione.EVersion.DEMO, ClassRegistrazione.VersioneGPA_WP())

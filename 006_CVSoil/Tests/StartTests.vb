@@ -13,8 +13,10 @@ Public Class StartTests
     <Fact>
     Public Sub MainFormStartsAndLoadsAsDemo()
         Dim f As MDIParent1 = CVSoil.My.MyProject.Forms.MDIParent1
-        f.Show()
-        Application.DoEvents()
+        Using New Risposte()
+            f.Show()
+            Application.DoEvents()
+        End Using
         Try
             Assert.True(f.Visible)
             Assert.Empty(ClassPub.ElencoErrori)

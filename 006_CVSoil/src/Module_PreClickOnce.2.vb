@@ -15,11 +15,17 @@ Partial Module Module_PreClickOnce
     End Sub
 
     ''' <summary>
-    ''' Legge le impostazioni salvate; a caricamento finito la splash si chiude.
+    ''' Legge le impostazioni salvate; a caricamento finito la splash si chiude e una versione DEMO
+    ''' o TRIAL apre la finestra di attivazione (benvenuto, giorni di prova, fine demo), che salva
+    ''' l'e-mail dell'utente.
     ''' </summary>
     Public Sub CaricaImpostazioni()
         ClassRegistrazione.LicenzaGPA_WP.Email = GetSetting(ClassPub.Aggiornamenti.KeyReg, ClassPub.Aggiornamenti.KeySectionSettings, "Email", "")
         ChiudiSplash()
+        Dim Versione As ClassRegistrazione.EVersion = ClassRegistrazione.VersioneGPA_WP()
+        If Versione = ClassRegistrazione.EVersion.DEMO Or Versione = ClassRegistrazione.EVersion.TRIAL Then
+            ClassRegistrazione.MostraFinestraAttivazioneGPA_WP("")
+        End If
     End Sub
 
     Public Sub CaricaDocumentiRecenti()

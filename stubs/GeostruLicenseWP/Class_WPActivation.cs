@@ -45,10 +45,32 @@ namespace GeostruLicenseWP
 
         public bool DeActivate() { return false; }
 
-        /// <summary>The activation window: the server refuses every key.</summary>
+        /// <summary>The activation window: it asks for the user's e-mail, kept in Email when it closes; the server refuses every key.</summary>
         public void ShowWindowActivation(string productName, Class_WPActivation licence)
         {
-            MessageBox.Show("No licence server: activation refused.", productName, MessageBoxButtons.OK, MessageBoxIcon.Warning);
+            using (var w = new Form { Text = productName, FormBorderStyle = FormBorderStyle.FixedDialog, MaximizeBox = false, MinimizeBox = false, StartPosition = FormStartPosition.CenterScreen, AutoSize = true, AutoSizeMode = AutoSizeMode.GrowAndShrink })
+            {
+                var email = new TextBox { Name = "Email", Text = licence.Email, Width = 240 };
+                var key = new TextBox { Name = "Key", Width = 240 };
+                var result = new Label { Name = "Result", AutoSize = true };
+                var activate = new Button { Name = "Activate", Text = "Activate", AutoSize = true };
+                var close = new Button { Name = "Close", Text = "Close", AutoSize = true, DialogResult = DialogResult.Cancel };
+                var table = new TableLayoutPanel { ColumnCount = 2, AutoSize = true, Padding = new Padding(8) };
+                table.Controls.Add(new Label { Text = "E-mail", AutoSize = true, Anchor = AnchorStyles.Left });
+                table.Controls.Add(email);
+                table.Controls.Add(new Label { Text = "Activation key", AutoSize = true, Anchor = AnchorStyles.Left });
+                table.Controls.Add(key);
+                table.Controls.Add(result);
+                table.SetColumnSpan(result, 2);
+                table.Controls.Add(activate);
+                table.Controls.Add(close);
+                w.Controls.Add(table);
+                w.AcceptButton = activate;
+                w.CancelButton = close;
+                activate.Click += (s, e) => result.Text = "No licence server: activation refused.";
+                w.FormClosed += (s, e) => licence.Email = email.Text.Trim();
+                w.ShowDialog();
+            }
         }
 
         public void ShowAbout(Class_WPActivation licence, int mode)
