@@ -145,6 +145,21 @@ Public Class OtherJobsTests
     End Sub
 
     ''' <summary>
+    ''' A double click on the application button (the mouse messages that X sends for one: down, up,
+    ''' double click, up) does what its handler does: the window closes.
+    ''' </summary>
+    <Fact>
+    Public Sub DoubleClickOnTheApplicationButtonClosesTheWindow()
+        Dim b = CType(Campo(f.RibbonApplicationMenu1, "Views"), IEnumerable).Cast(Of Control)().Single()
+        Dim wndProc = GetType(Control).GetMethod("WndProc", BindingFlags.Instance Or BindingFlags.NonPublic)
+        For Each m In {&H201, &H202, &H203, &H202}
+            wndProc.Invoke(b, {Message.Create(b.Handle, m, New IntPtr(If(m = &H202, 0, 1)), New IntPtr(&H50005))})
+        Next
+        Application.DoEvents()
+        Assert.True(f.IsDisposed)
+    End Sub
+
+    ''' <summary>
     ''' Status-bar box: a unit typed in it is named; Enter on an expression shows its value; the
     ''' secret command brings the AI promo bar back.
     ''' </summary>

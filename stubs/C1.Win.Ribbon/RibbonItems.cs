@@ -118,7 +118,7 @@ namespace C1.Win.Ribbon
     {
         internal override Control CreateView(bool large)
         {
-            var b = new Button { FlatStyle = FlatStyle.Flat, AutoSize = true, AutoSizeMode = AutoSizeMode.GrowAndShrink, Margin = new Padding(1), Padding = new Padding(2) };
+            var b = new ButtonView { FlatStyle = FlatStyle.Flat, AutoSize = true, AutoSizeMode = AutoSizeMode.GrowAndShrink, Margin = new Padding(1), Padding = new Padding(2) };
             b.FlatAppearance.BorderSize = 0;
             b.TextImageRelation = large ? TextImageRelation.ImageAboveText : TextImageRelation.ImageBeforeText;
             b.MinimumSize = large ? new Size(40, 66) : new Size(22, 22);
@@ -132,6 +132,19 @@ namespace C1.Win.Ribbon
             base.UpdateView(v);
             bool large = v.Tag is bool && (bool)v.Tag;
             ((Button)v).Image = large ? Pick(LargeImage, SmallImage) : Pick(SmallImage, LargeImage);
+        }
+    }
+
+    /// <summary>A button's view: as a WinForms control with a standard double click, the second click of a double click raises DoubleClick instead of a second Click.</summary>
+    internal class ButtonView : Button
+    {
+        private bool _double;
+        protected override void OnMouseDown(MouseEventArgs e) { _double = e.Clicks > 1; base.OnMouseDown(e); }
+        protected override void OnClick(EventArgs e)
+        {
+            if (!_double) { base.OnClick(e); return; }
+            _double = false;
+            OnDoubleClick(e);
         }
     }
 
