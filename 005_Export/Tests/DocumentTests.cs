@@ -96,6 +96,20 @@ public class DocumentTests
 		Assert.Contains(@"\b", Encoding.ASCII.GetString(TestDocs.Save(doc, DocumentFileType.Rtf)));
 	}
 
+	// A paragraph holding a list label ({\listtext}) ends at its \par: each list item and each plain
+	// paragraph after the list reads back as its own paragraph. The label takes the list its paragraph
+	// names (\ls after it, \ls before it, or the label before the paragraph's \pard).
+	[Fact]
+	public void LoadFromString_ListItemsAndTheParagraphsAfterThemStaySeparate()
+	{
+		var doc = new DocumentContext();
+		doc.LoadFromString(@"{\rtf1\ansi{\*\listtable{\list\listtemplateid1{\listlevel\levelnfc0\leveljc0\levelfollow0\levelstartat1{\leveltext\'02\'00.;}{\levelnumbers\'01;}}\listid1}}"
+			+ @"{\*\listoverridetable{\listoverride\listid1\listoverridecount0\ls1}}\pard {\listtext 1.\tab}\ls1\ilvl0 one\par"
+			+ @"\pard\ls1\ilvl0 {\listtext\pard\plain 2.\tab}two\par{\listtext 3.\tab}\pard\ls1\ilvl0 three\par\pard four\par\pard five\par}");
+		string[] lines = TestDocs.Text(doc).Trim('\uFEFF').Split(new[] { Environment.NewLine }, StringSplitOptions.RemoveEmptyEntries);
+		Assert.Equal(new[] { "1.\tone", "2.\ttwo", "3.\tthree", "four", "five" }, lines);
+	}
+
 	// Word 2003 XML: the document properties and fonts are written; the section is written
 	// empty and reading stores nothing (ReadXml only passes over the nodes).
 	[Fact]

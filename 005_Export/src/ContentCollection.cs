@@ -63,7 +63,7 @@ public class ContentCollection: ParagraphCollection
     {
         if (item is ListItem)
         {
-            return true;
+            return base.ValidateItem(item);
         }
         else if (item is Paragraph2)
         {

@@ -316,6 +316,11 @@ public abstract class RtfContentBlock : RtfObjectCollection, C1.C1Word.Objects.I
 
         while (reader.Read(false, false))
         {
+            // A paragraph whose \par was read (its last run is the empty one) takes nothing more: what follows starts the next one.
+            if ((indicator?.Current as TextRun)?.Parent == "")
+            {
+                indicator = null;
+            }
             if (ReadElement(reader, content, ref indicator))
             {
                 if (depth > ((RtfReaderBase)reader).Depth)
@@ -383,7 +388,15 @@ public abstract class RtfContentBlock : RtfObjectCollection, C1.C1Word.Objects.I
                 customIndicator = p.Contents;
             }
             customIndicator.Add(c);
-            ((RtfNode)customIndicator).ContainingRow.ReadRtf(r);
+            Paragraph2 row = ((RtfNode)customIndicator).ContainingRow;
+            int listId = row.ListId, level = row.ListLevel;
+            row.ReadRtf(r);
+            // The label takes the list and level that its paragraph names before or after it (\ls, \ilvl).
+            if (row.ListId != -1 || listId != -1)
+            {
+                ((ListItem)c).Parent = row.ListId != -1 ? row.ListId : listId;
+                ((ListItem)c).LeftWidth = Math.Max(0, row.ListId != -1 ? row.ListLevel : level);
+            }
         }
         else if (customIndicator != null && c is ILayoutable)
         {
