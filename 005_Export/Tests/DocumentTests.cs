@@ -43,10 +43,11 @@ public class DocumentTests
 	}
 
 	[Theory]
-	[InlineData(DocumentFileType.Rtf)]   // LoadRtfStream
-	[InlineData(DocumentFileType.Docx)]  // LoadDocxStream
-	public void LoadStream_ReadsBackWhatWasSaved(DocumentFileType type)
+	[InlineData((int)DocumentFileType.Rtf)]   // LoadRtfStream
+	[InlineData((int)DocumentFileType.Docx)]  // LoadDocxStream
+	public void LoadStream_ReadsBackWhatWasSaved(int format)
 	{
+		var type = (DocumentFileType)format; // the test's signature is public, the enum internal
 		var doc = new DocumentContext();
 		var saved = new MemoryStream(TestDocs.Save(TestDocs.Full(), type));
 		if (type == DocumentFileType.Rtf)

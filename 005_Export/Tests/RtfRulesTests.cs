@@ -122,12 +122,13 @@ public class RtfRulesTests
 	}
 
 	[Theory]
-	[InlineData(NumberFormat2.Decimal, 0, "decimal")]
-	[InlineData(NumberFormat2.UpperRoman, 1, "upperRoman")]
-	[InlineData(NumberFormat2.LowerLetter, 4, "lowerLetter")]
-	[InlineData(NumberFormat2.Bullet, 23, null)] // DOCX: the writer gives bullets numFmt "none" with the bullet as level text
-	public void Numbering_WritesTheLevelFormat(NumberFormat2 format, int levelnfc, string docxFormat)
+	[InlineData((int)NumberFormat2.Decimal, 0, "decimal")]
+	[InlineData((int)NumberFormat2.UpperRoman, 1, "upperRoman")]
+	[InlineData((int)NumberFormat2.LowerLetter, 4, "lowerLetter")]
+	[InlineData((int)NumberFormat2.Bullet, 23, null)] // DOCX: the writer gives bullets numFmt "none" with the bullet as level text
+	public void Numbering_WritesTheLevelFormat(int value, int levelnfc, string docxFormat)
 	{
+		var format = (NumberFormat2)value; // the test's signature is public, the enum internal
 		Assert.Equal(levelnfc, (int)format);
 		var doc = new DocumentContext();
 		doc.AddListItems(format, new KeyValuePair<int, string>(1, "item"));

@@ -5,7 +5,7 @@ using System.Xml;
 /// <summary>
 /// Column format description
 /// </summary>
-public class RtfColumns : RtfObjectCollection
+class RtfColumns : RtfObjectCollection
 {
     float _columnSpace = 35.45f;
 
@@ -246,7 +246,7 @@ public class RtfColumns : RtfObjectCollection
 /// <summary>
 /// Column description
 /// </summary>
-public class RtfColumn : RtfNode
+class RtfColumn : RtfNode
 {
     #region ** fields
     float _space;

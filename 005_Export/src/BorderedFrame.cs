@@ -1,4 +1,4 @@
-public abstract class BorderedFrame: RtfShading
+abstract class BorderedFrame: RtfShading
 {
     float glWidth;
     float grWidth;

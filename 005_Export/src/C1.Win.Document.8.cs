@@ -12,7 +12,7 @@ using System.IO.Compression;
 using System.Text;
 using System.Xml;
 
-public partial class DocumentContext : C1.C1Word.Objects.IRtfContent, IEnumerable
+internal partial class DocumentContext : C1.C1Word.Objects.IRtfContent, IEnumerable
 {
 	internal EmfPlusRecordHandler metafileHandler;
 	private string documentText;

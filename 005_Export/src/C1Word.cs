@@ -33,7 +33,7 @@ namespace C1.C1Word
 namespace C1.C1Word.Objects
 {
 	/// <summary>A node that holds other nodes: paragraphs, runs, cells, shapes.</summary>
-	public interface IRtfContent : IEnumerable
+	internal interface IRtfContent : IEnumerable
 	{
 		RtfNode Current { get; }
 		int Count { get; }

@@ -4,7 +4,7 @@ using C1.C1Word.Objects;
 /// <summary>
 /// Block of paragraphs, the base of header and footer sections.
 /// </summary>
-public abstract class ContentBlock : RtfNode, IFieldHost, IRtfContent, IEnumerable, GroupNode, IRtfWritable
+internal abstract class ContentBlock : RtfNode, IFieldHost, IRtfContent, IEnumerable, GroupNode, IRtfWritable
 {
   private ParagraphCollection _paragraphs;
 
@@ -81,7 +81,7 @@ public abstract class ContentBlock : RtfNode, IFieldHost, IRtfContent, IEnumerab
 /// <summary>
 /// Page header of the document.
 /// </summary>
-public class HeaderSection : ContentBlock
+internal class HeaderSection : ContentBlock
 {
   internal HeaderSection(RtfNode owner)
     : base(owner)
@@ -116,7 +116,7 @@ public class HeaderSection : ContentBlock
 /// <summary>
 /// Page footer of the document.
 /// </summary>
-public class FooterSection : ContentBlock
+internal class FooterSection : ContentBlock
 {
   internal FooterSection(RtfNode owner)
     : base(owner)

@@ -1,4 +1,4 @@
-public class ContentCollection: ParagraphCollection
+class ContentCollection: ParagraphCollection
 {
     internal ContentCollection(RtfNode parent):
             base(parent)

@@ -3,7 +3,7 @@
 /// frame that shapes are drawn into, the change notice of the document, and the output step of
 /// the export filter.
 /// </summary>
-public partial class DocumentContext
+internal partial class DocumentContext
 {
 	private DrawingNode currentFrame;
 

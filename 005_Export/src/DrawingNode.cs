@@ -7,7 +7,7 @@ using System.IO;
 using System.Text;
 using System.Xml;
 
-public class DrawingNode : FieldBase, GroupNode, IRtfWritable
+internal class DrawingNode : FieldBase, GroupNode, IRtfWritable
 {
 	internal static int _id = 1024;
 

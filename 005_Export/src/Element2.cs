@@ -5,7 +5,7 @@ using System.Drawing;
 /// Base for every canvas shape. It holds geometry, line style, effects and flags. Index starts at
 /// -1, and the line colour starts as opaque black.
 /// </summary>
-public abstract class Element2
+internal abstract class Element2
 {
   private Canvas2 owner;
   private int index;

@@ -14,13 +14,13 @@ internal enum ElementCategory
 }
 
 /// <summary>Paragraph and level alignment; the values are RTF \leveljc numbers.</summary>
-public enum Alignment
+internal enum Alignment
 {
 	Default2 = -1, None2 = 0, Center2 = 1, Right2 = 2, Justified = 3
 }
 
 /// <summary>Border line style; a is unset, aa is an explicit "none".</summary>
-public enum BorderStyle
+internal enum BorderStyle
 {
 	a, b, c, d, e, f, g, h, i, j, k, l, m, n, o, p, q, r, s, t, u, v, w, x, y, z, aa,
 	SingleHeavy,
@@ -34,7 +34,7 @@ public enum BorderStyle
 	None = aa, None2 = aa
 }
 
-public enum UnderlineStyle
+internal enum UnderlineStyle
 {
 	a, b, c, d, e, f, g, h, i, j, l = 11, m, n, o, p, q, r, s, t,
 	None = a, Single = b, Word = c, Double = d, Dotted = e, DotHeavy = f, Hidden = g, ThickSingle = h,
@@ -43,7 +43,7 @@ public enum UnderlineStyle
 }
 
 /// <summary>List level number format; the values are RTF \levelnfc numbers where RTF has one.</summary>
-public enum NumberFormat2
+internal enum NumberFormat2
 {
 	a = 0, b = 1, c = 2, d = 3, e = 4, f = 5, g = 6, h = 7, i = 18, j = 20, k = 22, l = 23, p = 255,
 	Decimal = a, UpperRoman = b, RomanUpper = b, LowerRoman = c, RomanLower = c,
@@ -58,7 +58,7 @@ public enum NumberFormat2
 }
 
 /// <summary>Text flow of a shape (the txflTextFlow numbers) and of a table cell.</summary>
-public enum RtfTextDirection
+internal enum RtfTextDirection
 {
 	a, b, c,
 	Horizontal = a, LeftToRight = a, LeftToRightTopToBottom = a,
@@ -68,31 +68,31 @@ public enum RtfTextDirection
 }
 
 /// <summary>Layering of a shape against the text (RTF dhgt).</summary>
-public enum DashStyle3
+internal enum DashStyle3
 {
 	Default, Solid, d, Fixed
 }
 
 /// <summary>How text wraps around a floating shape (the WrapText shape property).</summary>
-public enum WrapType2
+internal enum WrapType2
 {
 	a, b, c, d,
 	Inline = a, Square = b, Tight = c, Through = d, None, Behind
 }
 
 /// <summary>Wrapping of a drawing group; the values are RTF \shpwr numbers.</summary>
-public enum WrapType
+internal enum WrapType
 {
 	Square = 2, Through = 5
 }
 
-public enum RelativePosition
+internal enum RelativePosition
 {
 	a, b, c, d,
 	Margin = a, Page = b, Paragraph = c, Column = d
 }
 
-public enum RtfPatternType
+internal enum RtfPatternType
 {
 	Automatic, Solid, Background,
 	Percent2_5, Percent5, Percent7_5, Percent10, Percent12_5, Percent15, Percent17_5, Percent20,
@@ -105,7 +105,7 @@ public enum RtfPatternType
 }
 
 /// <summary>Line dash of a shape; the values are the lineDashing shape property numbers.</summary>
-public enum DashStyle2
+internal enum DashStyle2
 {
 	a, b, c, d, e, f, g, h, i, j, k,
 	Solid = a, Dash = b, Dot = c, DashDot = d, DashDotDot = e, Dot_Thin = f, Dash_Med = g,
@@ -113,7 +113,7 @@ public enum DashStyle2
 }
 
 /// <summary>Compound line of a shape outline (the lineStyle shape property numbers).</summary>
-public enum CompoundBorderType
+internal enum CompoundBorderType
 {
 	a, b, c, d, e,
 	Single = a, Double = b, ThickThin = c, ThinThick = d, Triple = e
@@ -126,7 +126,7 @@ internal enum FieldCharKind
 	Begin = a, Instruction = b, Separate = c, End = d
 }
 
-public enum CellMergeType
+internal enum CellMergeType
 {
 	None, HorizontalFirst, VerticalFirst, BothFirst, HorizontalMerged, VerticalMerged, BothMerged,
 	HorizontalStart = HorizontalFirst, VerticalStart = VerticalFirst, BothStart = BothFirst,
@@ -141,13 +141,13 @@ internal enum StyleFlags
 }
 
 /// <summary>How a section starts (RTF \sbk*); Default is a section that starts no new page.</summary>
-public enum RtfBorderSide
+internal enum RtfBorderSide
 {
 	a, b, c, d,
 	Page = a, OddPage = b, EvenPage = c, Continuous = d, Default = d, All = a
 }
 
-public enum LinkMode
+internal enum LinkMode
 {
 	a, b
 }
@@ -163,7 +163,7 @@ internal enum ImageSizeMode
 	Normal, Zoom, Crop
 }
 
-public enum DocumentFileType
+internal enum DocumentFileType
 {
 	Rtf, Docx, Text2
 }

@@ -3,7 +3,7 @@ using System.Drawing;
 /// <summary>
 /// Glow settings for one element. Every value starts at zero or the empty Point.
 /// </summary>
-public class GlowEffect
+internal class GlowEffect
 {
   private Element2 owner;
   private Point startPoint;

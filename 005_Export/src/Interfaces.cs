@@ -1,7 +1,7 @@
 using System.Drawing;
 
 /// <summary>What draws elements: the shape an element belongs to.</summary>
-public interface Canvas2
+internal interface Canvas2
 {
 }
 
@@ -49,7 +49,7 @@ internal interface ArgumentedField
 }
 
 /// <summary>The summary information of a document.</summary>
-public interface DocumentProperties
+internal interface DocumentProperties
 {
 	string Title { get; set; }
 	string Subject { get; set; }

@@ -19,7 +19,7 @@ internal abstract class BreakNode : RtfNode
 /// One end of a bookmark. RTF writes it as {\*\bkmkstart name} or {\*\bkmkend name}, Word 2003
 /// XML as an annotation; DOCX is written by DocxPackageWriter.
 /// </summary>
-public abstract class BookmarkMarker : RtfNode, ILayoutable, IRtfWritable
+internal abstract class BookmarkMarker : RtfNode, ILayoutable, IRtfWritable
 {
 	private string name;
 	private int id;
@@ -93,7 +93,7 @@ public abstract class BookmarkMarker : RtfNode, ILayoutable, IRtfWritable
 	}
 }
 
-public class BookmarkStart : BookmarkMarker
+internal class BookmarkStart : BookmarkMarker
 {
 	public BookmarkStart(string name) : base(name)
 	{
@@ -109,7 +109,7 @@ public class BookmarkStart : BookmarkMarker
 	}
 }
 
-public class BookmarkEnd : BookmarkMarker
+internal class BookmarkEnd : BookmarkMarker
 {
 	public BookmarkEnd(string name) : base(name)
 	{
@@ -142,7 +142,7 @@ internal class BookmarkTable
 }
 
 /// <summary>The shapes of a drawing group (\shpgrp).</summary>
-public class ShapeCollection : RtfObjectCollection
+internal class ShapeCollection : RtfObjectCollection
 {
 	internal ShapeCollection(RtfNode owner) : base(owner)
 	{
@@ -232,7 +232,7 @@ internal class RtfDocumentVariableTable : Dictionary<string, string>
 }
 
 /// <summary>Tells of a page added to the document, with the content of its section.</summary>
-public class ChangeTracker : EventArgs
+internal class ChangeTracker : EventArgs
 {
 	private readonly ParagraphCollection elements;
 
@@ -247,4 +247,4 @@ public class ChangeTracker : EventArgs
 	}
 }
 
-public delegate void PageAddedHandler(object sender, ChangeTracker e);
+internal delegate void PageAddedHandler(object sender, ChangeTracker e);

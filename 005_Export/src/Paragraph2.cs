@@ -1,6 +1,6 @@
 using System.Linq;
 
-public class Paragraph2: RtfShading, C1.C1Word.Objects.IRtfContent, System.Collections.IEnumerable, GroupNode, IRtfWritable
+class Paragraph2: RtfShading, C1.C1Word.Objects.IRtfContent, System.Collections.IEnumerable, GroupNode, IRtfWritable
 {
     public const float DefaultFontSize = 12;
     ContentCollection content;

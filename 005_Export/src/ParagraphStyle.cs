@@ -1,7 +1,7 @@
 using System.IO;
 using System.Xml;
 
-public class ParagraphStyle : Style2 {
+internal class ParagraphStyle : Style2 {
 	internal Paragraph2 Paragraph { get; private set; }
 
 	public ParagraphStyle() {

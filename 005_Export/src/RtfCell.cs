@@ -4,7 +4,7 @@ using System.Xml;
 using System.IO;
 using C1.C1Word;
 
-public class RtfCell : AlignedItem
+internal class RtfCell : AlignedItem
 {
 	private CellFlags m_flags;
 	private ParagraphCollection m_paragraphs;

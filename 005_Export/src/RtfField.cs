@@ -493,7 +493,7 @@ internal class PageRefField : FieldWithCode, ArgumentedField
 /// <summary>
 /// Represents the RTF TOC structures.
 /// </summary>
-public class TocField : ParagraphFieldBase, ArgumentedField
+internal class TocField : ParagraphFieldBase, ArgumentedField
 {
   private Dictionary<string, string> _switches;
 
@@ -645,7 +645,7 @@ public class TocField : ParagraphFieldBase, ArgumentedField
 /// <summary>
 /// Represents the RTF HYPERLINK structures.
 /// </summary>
-public class HyperlinkField : FieldBase, IFieldHost, IRtfContent, IEnumerable, GroupNode, IRtfWritable, ILayoutable
+internal class HyperlinkField : FieldBase, IFieldHost, IRtfContent, IEnumerable, GroupNode, IRtfWritable, ILayoutable
 {
   private bool _isProcessed;
   private bool _isRelative;

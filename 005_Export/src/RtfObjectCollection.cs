@@ -1,7 +1,7 @@
 using System;
 using System.Collections.Generic;
 
-public abstract class RtfObjectCollection : RtfNode, System.Collections.IEnumerable
+internal abstract class RtfObjectCollection : RtfNode, System.Collections.IEnumerable
 {
 	private readonly List<RtfNode> m_list;
 	internal RtfNode currentItem;

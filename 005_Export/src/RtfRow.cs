@@ -6,7 +6,7 @@ using System.Drawing;
 /// <summary>
 /// Represents rtf table's row.
 /// </summary>
-public class RtfRow : AlignedItem
+class RtfRow : AlignedItem
 {
     #region ** fields
 

@@ -2,7 +2,7 @@ using System;
 using System.Xml;
 using System.IO;
 
-public class RtfRowCollection : RtfObjectCollection
+internal class RtfRowCollection : RtfObjectCollection
 {
 	internal RtfRowCollection(RtfRow row)
 		: base(row)

@@ -732,7 +732,7 @@ internal class ListOverride : RtfNode
 
 	#endregion Cloning
 }
-public class ListItem : Paragraph2, ILayoutable, IRtfWritable
+internal class ListItem : Paragraph2, ILayoutable, IRtfWritable
 {
 	private string text;
 	private NumberFormat2 list_Format = NumberFormat2.None;

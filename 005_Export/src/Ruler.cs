@@ -220,7 +220,7 @@ internal class StyleSheet : RtfObjectCollection {
     }
 }
 
-public abstract class Style2 : RtfNode {
+internal abstract class Style2 : RtfNode {
     private System.Globalization.CultureInfo culture;
     private Style2 parentStyle;
     private string displayName;
@@ -309,7 +309,7 @@ public abstract class Style2 : RtfNode {
 /// Adds a content alignment to a bordered frame. Reset restores the base state, and this class's
 /// Initialize sets nothing itself.
 /// </summary>
-public abstract class AlignedItem : BorderedFrame {
+internal abstract class AlignedItem : BorderedFrame {
     private System.Drawing.ContentAlignment alignment;
     internal AlignedItem(RtfNode owner) : base(owner) {
         Initialize();
@@ -336,7 +336,7 @@ public abstract class AlignedItem : BorderedFrame {
 /// <summary>
 ///  Table object.
 ///</summary>
-public class Table2 : BorderedFrame, GroupNode, IRtfWritable {
+internal class Table2 : BorderedFrame, GroupNode, IRtfWritable {
     private TableRowCollection rows;
     private System.Drawing.ContentAlignment alignment;
     private bool isHeaderRepeated;

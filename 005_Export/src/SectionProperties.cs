@@ -8,7 +8,7 @@ using Drawing = System.Drawing;
 using C1.C1Word.Objects;
 
 // Represents a section element.
-public class SectionProperties : RtfBorders, IFieldHost, IRtfContent, IEnumerable, GroupNode, IRtfWritable, FieldHost
+internal class SectionProperties : RtfBorders, IFieldHost, IRtfContent, IEnumerable, GroupNode, IRtfWritable, FieldHost
 {
 	private SizeF pageSize;
 	private float leftMargin;

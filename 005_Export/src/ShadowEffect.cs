@@ -5,7 +5,7 @@ using System.Drawing;
 /// Shadow settings attached to one element. The default colour has alpha 0, a transparent white,
 /// and the opacity is 0.5.
 /// </summary>
-public class ShadowEffect
+internal class ShadowEffect
 {
   private Element2 owner;
   private LinkMode mode;

@@ -1,6 +1,6 @@
 using System.Xml;
 
-public class TableStyle : ParagraphStyle {
+internal class TableStyle : ParagraphStyle {
 	private Table2 grid;
 
 	public TableStyle() {

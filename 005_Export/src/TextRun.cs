@@ -6,7 +6,7 @@ using System.Xml;
 using System.Drawing;
 using System.IO;
 
-public class TextRun : RtfNode, ILayoutable, IRtfWritable
+internal class TextRun : RtfNode, ILayoutable, IRtfWritable
 {
 
 	#region fields

@@ -7,7 +7,7 @@ using System.Text;
 using System.Xml;
 using C1.C1Word.Shared;
 
-public class WordShape : RtfNode, Canvas2{
+internal class WordShape : RtfNode, Canvas2{
     private Element2 element;
     private Picture2 picture;
     private int shapeId;

@@ -9,7 +9,7 @@ using C1.C1Word;
 #nullable disable
 #pragma warning disable 1591
 
-public abstract class RtfNode : ICloneable
+internal abstract class RtfNode : ICloneable
 {
 	private RtfNode parent;
 
@@ -233,7 +233,7 @@ internal class RtfEmptyNode : RtfNode
 	}
 }
 
-public abstract class RtfBorders : RtfNode
+internal abstract class RtfBorders : RtfNode
 {
 	#region Native/binary/text/xml i/o methods
 
@@ -540,7 +540,7 @@ public abstract class RtfBorders : RtfNode
 	#endregion
 }
 
-public abstract class RtfShading : RtfBorders
+internal abstract class RtfShading : RtfBorders
 {
 	#region Native/binary/text/xml i/o methods
 

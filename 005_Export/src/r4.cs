@@ -190,7 +190,7 @@ internal class ThemeColor : RtfNode
     }
 }
 
-public abstract class RtfContentBlock : RtfObjectCollection, C1.C1Word.Objects.IRtfContent, IEnumerable
+internal abstract class RtfContentBlock : RtfObjectCollection, C1.C1Word.Objects.IRtfContent, IEnumerable
 {
     internal RtfContentBlock(RtfNode owner)
         : base(owner)
@@ -590,7 +590,7 @@ public abstract class RtfContentBlock : RtfObjectCollection, C1.C1Word.Objects.I
     }
 }
 
-public class ParagraphCollection : RtfContentBlock
+internal class ParagraphCollection : RtfContentBlock
 {
     internal ParagraphCollection(RtfNode owner)
         : base(owner)
@@ -724,7 +724,7 @@ public class ParagraphCollection : RtfContentBlock
     }
 }
 
-public class SectionBreak : ParagraphCollection, GroupNode, IRtfWritable, FieldHost
+internal class SectionBreak : ParagraphCollection, GroupNode, IRtfWritable, FieldHost
 {
     private Alignment _alignment;
     private Paragraph2 _headerParagraph;
@@ -1008,7 +1008,7 @@ internal class DateValue : RtfNode
     }
 }
 
-public abstract class FieldBase : RtfNode
+internal abstract class FieldBase : RtfNode
 {
     private string m_DisplayText;
     private bool m_HasMergeFormat;
@@ -1282,7 +1282,7 @@ public abstract class FieldBase : RtfNode
     }
 }
 
-public abstract class FieldWithCode : FieldBase, GroupNode, IRtfWritable, ILayoutable
+internal abstract class FieldWithCode : FieldBase, GroupNode, IRtfWritable, ILayoutable
 {
     private System.Globalization.CultureInfo _culture;
     private Boolean _proofEnabled;
@@ -1509,7 +1509,7 @@ public abstract class FieldWithCode : FieldBase, GroupNode, IRtfWritable, ILayou
     }
 }
 
-public abstract class ParagraphFieldBase : FieldWithCode
+internal abstract class ParagraphFieldBase : FieldWithCode
 {
     internal ParagraphFieldBase()
         : base()

@@ -1,9 +1,8 @@
-extern alias export;
 using System.IO;
 using System.IO.Compression;
 using System.Text;
 using C1.Win.FlexReport;
-using export::C1.Win.Document.Export;
+using C1.Win.Document.Export;
 using Xunit;
 
 namespace C1.Win.FlexReport.Tests

@@ -1,4 +1,3 @@
-extern alias export;
 using System;
 using System.Data;
 using System.Drawing;
@@ -7,7 +6,7 @@ using System.IO;
 using C1.Win.Document;
 using C1.Win.FlexReport;
 using C1.Win.FlexReport.Chart;
-using export::C1.Win.Document.Export;
+using C1.Win.Document.Export;
 
 /// <summary>
 /// Defines a report over a few rows (page header, a bar chart of the prices by category in the report header, a

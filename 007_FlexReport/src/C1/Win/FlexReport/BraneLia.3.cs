@@ -1,5 +1,3 @@
-extern alias export;
-using export::C1.Win.Document.Export;
 using System;
 using System.Collections.Generic;
 using System.ComponentModel;
@@ -14,6 +12,7 @@ using System.Threading.Tasks;
 using System.Xml;
 using System.Xml.Linq;
 using C1.Win.Document;
+using C1.Win.Document.Export;
 using C1.Win.Document.Serialization;
 using C1.Win.FlexReport.ScriptEngine;
 namespace C1.Win.FlexReport

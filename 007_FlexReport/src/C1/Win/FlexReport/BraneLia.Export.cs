@@ -1,5 +1,4 @@
-extern alias export;
-using export::C1.Win.Document.Export;
+using C1.Win.Document.Export;
 using System.Threading;
 using C1.Win.Document;
 

@@ -1,5 +1,3 @@
-extern alias export;
-using export::C1.Win.Document.Export;
 using System;
 using System.Collections.Generic;
 using System.ComponentModel;
@@ -10,6 +8,7 @@ using System.Net;
 using System.Text;
 using System.Xml;
 using C1.Win.Document;
+using C1.Win.Document.Export;
 using C1.Win.Document.Serialization;
 
 namespace C1.Win.FlexReport
