@@ -43,10 +43,11 @@ public class DocumentTests
 	}
 
 	[Theory]
-	[InlineData(DocumentFileType.Rtf)]   // LoadRtfStream
-	[InlineData(DocumentFileType.Docx)]  // LoadDocxStream
-	public void LoadStream_ReadsBackWhatWasSaved(DocumentFileType type)
+	[InlineData((int)DocumentFileType.Rtf)]   // LoadRtfStream
+	[InlineData((int)DocumentFileType.Docx)]  // LoadDocxStream
+	public void LoadStream_ReadsBackWhatWasSaved(int format)
 	{
+		var type = (DocumentFileType)format; // the test's signature is public, the enum internal
 		var doc = new DocumentContext();
 		var saved = new MemoryStream(TestDocs.Save(TestDocs.Full(), type));
 		if (type == DocumentFileType.Rtf)
@@ -94,6 +95,20 @@ public class DocumentTests
 		Assert.Contains("Hello bold world", text);
 		Assert.Contains("second line", text);
 		Assert.Contains(@"\b", Encoding.ASCII.GetString(TestDocs.Save(doc, DocumentFileType.Rtf)));
+	}
+
+	// A paragraph holding a list label ({\listtext}) ends at its \par: each list item and each plain
+	// paragraph after the list reads back as its own paragraph. The label takes the list its paragraph
+	// names (\ls after it, \ls before it, or the label before the paragraph's \pard).
+	[Fact]
+	public void LoadFromString_ListItemsAndTheParagraphsAfterThemStaySeparate()
+	{
+		var doc = new DocumentContext();
+		doc.LoadFromString(@"{\rtf1\ansi{\*\listtable{\list\listtemplateid1{\listlevel\levelnfc0\leveljc0\levelfollow0\levelstartat1{\leveltext\'02\'00.;}{\levelnumbers\'01;}}\listid1}}"
+			+ @"{\*\listoverridetable{\listoverride\listid1\listoverridecount0\ls1}}\pard {\listtext 1.\tab}\ls1\ilvl0 one\par"
+			+ @"\pard\ls1\ilvl0 {\listtext\pard\plain 2.\tab}two\par{\listtext 3.\tab}\pard\ls1\ilvl0 three\par\pard four\par\pard five\par}");
+		string[] lines = TestDocs.Text(doc).Trim('\uFEFF').Split(new[] { Environment.NewLine }, StringSplitOptions.RemoveEmptyEntries);
+		Assert.Equal(new[] { "1.\tone", "2.\ttwo", "3.\tthree", "four", "five" }, lines);
 	}
 
 	// Word 2003 XML: the document properties and fonts are written; the section is written

@@ -1,4 +1,4 @@
-public class ContentCollection: ParagraphCollection
+class ContentCollection: ParagraphCollection
 {
     internal ContentCollection(RtfNode parent):
             base(parent)
@@ -63,7 +63,7 @@ public class ContentCollection: ParagraphCollection
     {
         if (item is ListItem)
         {
-            return true;
+            return base.ValidateItem(item);
         }
         else if (item is Paragraph2)
         {

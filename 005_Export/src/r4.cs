@@ -190,7 +190,7 @@ internal class ThemeColor : RtfNode
     }
 }
 
-public abstract class RtfContentBlock : RtfObjectCollection, C1.C1Word.Objects.IRtfContent, IEnumerable
+internal abstract class RtfContentBlock : RtfObjectCollection, C1.C1Word.Objects.IRtfContent, IEnumerable
 {
     internal RtfContentBlock(RtfNode owner)
         : base(owner)
@@ -316,6 +316,11 @@ public abstract class RtfContentBlock : RtfObjectCollection, C1.C1Word.Objects.I
 
         while (reader.Read(false, false))
         {
+            // A paragraph whose \par was read (its last run is the empty one) takes nothing more: what follows starts the next one.
+            if ((indicator?.Current as TextRun)?.Parent == "")
+            {
+                indicator = null;
+            }
             if (ReadElement(reader, content, ref indicator))
             {
                 if (depth > ((RtfReaderBase)reader).Depth)
@@ -383,7 +388,15 @@ public abstract class RtfContentBlock : RtfObjectCollection, C1.C1Word.Objects.I
                 customIndicator = p.Contents;
             }
             customIndicator.Add(c);
-            ((RtfNode)customIndicator).ContainingRow.ReadRtf(r);
+            Paragraph2 row = ((RtfNode)customIndicator).ContainingRow;
+            int listId = row.ListId, level = row.ListLevel;
+            row.ReadRtf(r);
+            // The label takes the list and level that its paragraph names before or after it (\ls, \ilvl).
+            if (row.ListId != -1 || listId != -1)
+            {
+                ((ListItem)c).Parent = row.ListId != -1 ? row.ListId : listId;
+                ((ListItem)c).LeftWidth = Math.Max(0, row.ListId != -1 ? row.ListLevel : level);
+            }
         }
         else if (customIndicator != null && c is ILayoutable)
         {
@@ -577,7 +590,7 @@ public abstract class RtfContentBlock : RtfObjectCollection, C1.C1Word.Objects.I
     }
 }
 
-public class ParagraphCollection : RtfContentBlock
+internal class ParagraphCollection : RtfContentBlock
 {
     internal ParagraphCollection(RtfNode owner)
         : base(owner)
@@ -711,7 +724,7 @@ public class ParagraphCollection : RtfContentBlock
     }
 }
 
-public class SectionBreak : ParagraphCollection, GroupNode, IRtfWritable, FieldHost
+internal class SectionBreak : ParagraphCollection, GroupNode, IRtfWritable, FieldHost
 {
     private Alignment _alignment;
     private Paragraph2 _headerParagraph;
@@ -995,7 +1008,7 @@ internal class DateValue : RtfNode
     }
 }
 
-public abstract class FieldBase : RtfNode
+internal abstract class FieldBase : RtfNode
 {
     private string m_DisplayText;
     private bool m_HasMergeFormat;
@@ -1269,7 +1282,7 @@ public abstract class FieldBase : RtfNode
     }
 }
 
-public abstract class FieldWithCode : FieldBase, GroupNode, IRtfWritable, ILayoutable
+internal abstract class FieldWithCode : FieldBase, GroupNode, IRtfWritable, ILayoutable
 {
     private System.Globalization.CultureInfo _culture;
     private Boolean _proofEnabled;
@@ -1496,7 +1509,7 @@ public abstract class FieldWithCode : FieldBase, GroupNode, IRtfWritable, ILayou
     }
 }
 
-public abstract class ParagraphFieldBase : FieldWithCode
+internal abstract class ParagraphFieldBase : FieldWithCode
 {
     internal ParagraphFieldBase()
         : base()
