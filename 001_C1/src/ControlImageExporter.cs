@@ -381,8 +381,8 @@ internal class ControlImageExporter
         }
         else
         {
-            // get the image
-            Image img = CreateImage(callback);
+            // get the image as a bitmap (a metafile saved as a raster format fails on libgdiplus)
+            Image img = CreateImageWithFormat(callback, format);
             if (null != img)
             {
                 // render to the stream
