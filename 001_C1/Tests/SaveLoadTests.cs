@@ -40,5 +40,50 @@ namespace C1.Win.C1Chart.Tests
 				File.Delete(file);
 			}
 		}
+
+		static C1Chart ChartWithTrendFunctionAndLabel()
+		{
+			C1Chart chart = TestCharts.New();
+			ChartDataSeries s = TestCharts.AddSeries(chart, 0, new double[] { 0, 1, 2, 3, 4 }, new double[] { 1, 4, 2, 5, 3 });
+			s.LineStyle.Color = Color.Black;
+			ChartData data = chart.ChartGroups[0].ChartData;
+			TrendLine trend = data.TrendsList.AddNewTrendLine();
+			trend.LineStyle.Color = Color.Red;
+			trend.LineStyle.Thickness = 3;
+			YFunction f = new YFunction();
+			f.CodeText = "x*x/4";
+			f.LineStyle.Color = Color.Blue;
+			f.LineStyle.Thickness = 3;
+			data.FunctionsList.Add(f);
+			PointStyle point = data.PointStylesList.AddNewPointStyle();
+			point.SeriesIndex = 0;
+			point.PointIndex = 3;
+			point.SymbolStyle.Color = Color.Lime;
+			point.SymbolStyle.Size = 15;
+			C1.Win.C1Chart.Label label = chart.ChartLabels.LabelsCollection.AddNewLabel();
+			label.Text = "note";
+			label.Style.BackColor = Color.Yellow;
+			label.AttachMethod = AttachMethodEnum.Coordinate;
+			label.AttachMethodData.X = 300;
+			label.AttachMethodData.Y = 100;
+			label.Visible = true;
+			return chart;
+		}
+
+		[Fact]
+		public void AChartWithATrendAFunctionPointStylesAndLabelsLoadsBackToTheSamePicture()
+		{
+			C1Chart chart = ChartWithTrendFunctionAndLabel();
+			C1Chart loaded = TestCharts.New();
+			loaded.LoadChartFromString(chart.SaveChartToString());
+			Bitmap before = TestCharts.Picture(chart), after = TestCharts.Picture(loaded);
+			int differ = 0;
+			for (int x = 0; x < before.Width; x++)
+				for (int y = 0; y < before.Height; y++)
+					if (before.GetPixel(x, y) != after.GetPixel(x, y))
+						differ++;
+			Assert.Equal(0, differ);
+			Assert.True(TestCharts.Count(after, TestCharts.Plot(loaded), c => c.R > 200 && c.G > 200 && c.B < 60) > 100, "label back colour");
+		}
 	}
 }

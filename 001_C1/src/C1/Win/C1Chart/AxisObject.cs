@@ -134,6 +134,16 @@ namespace C1.Win.C1Chart
 			set { m_axis.AutoMinor = value; }
 		}
 
+		// An automatic range or unit is not written: read back, it would turn its Auto* flag off.
+		/// <exclude/>
+		public bool ShouldSerializeMin() { return !AutoMin; }
+		/// <exclude/>
+		public bool ShouldSerializeMax() { return !AutoMax; }
+		/// <exclude/>
+		public bool ShouldSerializeUnitMajor() { return !AutoMajor; }
+		/// <exclude/>
+		public bool ShouldSerializeUnitMinor() { return !AutoMinor; }
+
 		/// <summary>
 		/// Gets or sets whether the values run the other way.
 		/// </summary>

@@ -127,6 +127,31 @@ namespace C1.Win.C1Chart
 		}
 
 		/// <summary>
+		/// The trend lines, functions and point styles of the group as the chart's XML holds them;
+		/// a loaded group fills them in place.
+		/// </summary>
+		[DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
+		[SerializedType(typeof(TrendLine))]
+		internal TrendLinesCollection TrendsList
+		{
+			get { return m_data.TrendsList; }
+		}
+
+		[DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
+		[SerializedType(typeof(FunctionBase))]
+		internal FunctionsCollection FunctionsList
+		{
+			get { return m_data.FunctionsList; }
+		}
+
+		[DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
+		[SerializedType(typeof(PointStyle))]
+		internal PointStylesCollection PointStylesList
+		{
+			get { return m_data.PointStylesList; }
+		}
+
+		/// <summary>
 		/// Gets the data of the group.
 		/// </summary>
 		[LocalizedDescription("Gets the ChartData object of the group.")]
@@ -512,14 +537,13 @@ namespace C1.Win.C1Chart
 			m_hiLo.CopyFrom(source.m_hiLo);
 			m_histogram.CopyFrom(source.m_histogram);
 			m_radar.CopyFrom(source.m_radar);
+			m_data.CopyFrom(source.m_data);
 			if (source.m_loadedSeries != null)
 			{
 				m_data.SeriesList.Clear();
 				foreach (ChartDataSeries series in source.m_loadedSeries)
 					m_data.SeriesList.Add(series);
 			}
-			else
-				m_data.CopyFrom(source.m_data);
 			NotifyChanges();
 		}
 	}

@@ -359,14 +359,9 @@ internal class NamedStyleCollection : CollectionBase
 	public void Reload()
 	{
 		Clear();
+		// Every style is written, also the leaf styles named "Style..." that labels name.
 		foreach (Style2 style in ActiveSheet.Styles.Values)
-		{
-			// Only styles that are parents, or that have names not starting with "Style", are
-			// written out. Leaf styles named "Style..." are left out.
-			if (style.Children.Count > 0 ||
-				!style.Name.StartsWith("Style"))
-				List.Add(new C1.Win.C1Chart.NamedStyle(style.Name, style));
-		}
+			List.Add(new C1.Win.C1Chart.NamedStyle(style.Name, style));
 	}
 
 	[IndexerName("NamedStyleItem")]
