@@ -85,5 +85,27 @@ namespace C1.Win.C1Chart.Tests
 			Assert.Equal(0, differ);
 			Assert.True(TestCharts.Count(after, TestCharts.Plot(loaded), c => c.R > 200 && c.G > 200 && c.B < 60) > 100, "label back colour");
 		}
+
+		[Fact]
+		public void ATemplateAppliedKeepsTheChartsDataAndTakesTheTemplatesSettings()
+		{
+			C1Chart look = ChartWithTrendFunctionAndLabel();
+			look.ChartGroups[0].ChartType = Chart2DTypeEnum.Bar;
+			look.Header.Text = "Template";
+			look.ChartArea.AxisY.GridMajor.Visible = true;
+			string template = look.SaveChartTemplateToString();
+
+			C1Chart chart = TestCharts.New();
+			TestCharts.AddSeries(chart, 0, new double[] { 1, 2, 3 }, new double[] { 10, 20, 30 });
+			chart.LoadChartTemplateFromString(template);
+			Assert.Equal(Chart2DTypeEnum.Bar, chart.ChartGroups[0].ChartType);
+			Assert.Equal("Template", chart.Header.Text);
+			Assert.True(chart.ChartArea.AxisY.GridMajor.Visible);
+			ChartData data = chart.ChartGroups[0].ChartData;
+			Assert.Equal(1, data.SeriesList.Count);
+			Assert.Equal(new double[] { 10, 20, 30 }, (double[])data.SeriesList[0].Y.CopyDataOut(typeof(double[])));
+			Assert.Equal(0, data.TrendsList.Count + data.FunctionsList.Count + data.PointStylesList.Count);
+			Assert.Equal(Color.Yellow.ToArgb(), chart.ChartLabels.LabelsCollection[0].Style.BackColor.ToArgb());
+		}
 	}
 }

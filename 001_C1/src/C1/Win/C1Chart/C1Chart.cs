@@ -62,7 +62,9 @@ namespace C1.Win.C1Chart
 			cs_Footer = null;
 			cs_ChartArea = null;
 			cs_Legend = null;
-			cs_Groups = new ChartGroups(this);
+			// loading a template keeps the groups, whose data the template does not carry
+			if (cs_Groups == null || !template)
+				cs_Groups = new ChartGroups(this);
 			// On a repeated init the trackers of the old area's three axes are cleared before that
 			// area is replaced, so the discarded area does not keep tracked state.
 			if (m_chartarea != null)
@@ -654,10 +656,10 @@ namespace C1.Win.C1Chart
 			// Data bindings are suspended around the reset and the load, so the template replaces
 			// only appearance. The saved bindings are then restored before template is cleared.
 			object temp = this.ChartGroups.SuspendDataBindings();
+			this.template = true;
 			this.SetDefaultOnLoadChart = true;
 			this.Reset();
 			this.SetDefaultOnLoadChart = false;
-			this.template = true;
 			// This calls LoadChartFromString, which resets the chart again. The bindings suspended
 			// above are restored only after that.
 			this.LoadChartAndImagesFromFile(Filename);
@@ -676,10 +678,10 @@ namespace C1.Win.C1Chart
 		{
 			InvalidateCanvas();
 			object temp = this.ChartGroups.SuspendDataBindings();
+			this.template = true;
 			this.SetDefaultOnLoadChart = true;
 			this.Reset();
 			this.SetDefaultOnLoadChart = false;
-			this.template = true;
 			this.LoadChartAndImagesFromString(str);
 			this.ChartGroups.RestoreDataBindings(temp);
 			this.template = false;

@@ -112,6 +112,15 @@ namespace C1.Win.C1Chart
 		private ChartDataSeries[] m_loadedSeries;
 
 		/// <summary>
+		/// Whether the chart saves or loads a template, which carries the group's settings but not
+		/// its data (series, trend lines, functions, point styles).
+		/// </summary>
+		private bool Template
+		{
+			get { return Chart != null && Chart.template; }
+		}
+
+		/// <summary>
 		/// The series of the group as the chart's XML holds them.
 		/// </summary>
 		[DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
@@ -119,6 +128,8 @@ namespace C1.Win.C1Chart
 		{
 			get
 			{
+				if (Template)
+					return null;
 				ChartDataSeries[] series = new ChartDataSeries[m_data.SeriesList.Count];
 				((System.Collections.ICollection)m_data.SeriesList).CopyTo(series, 0);
 				return series;
@@ -134,21 +145,21 @@ namespace C1.Win.C1Chart
 		[SerializedType(typeof(TrendLine))]
 		internal TrendLinesCollection TrendsList
 		{
-			get { return m_data.TrendsList; }
+			get { return Template ? null : m_data.TrendsList; }
 		}
 
 		[DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
 		[SerializedType(typeof(FunctionBase))]
 		internal FunctionsCollection FunctionsList
 		{
-			get { return m_data.FunctionsList; }
+			get { return Template ? null : m_data.FunctionsList; }
 		}
 
 		[DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
 		[SerializedType(typeof(PointStyle))]
 		internal PointStylesCollection PointStylesList
 		{
-			get { return m_data.PointStylesList; }
+			get { return Template ? null : m_data.PointStylesList; }
 		}
 
 		/// <summary>
@@ -537,12 +548,15 @@ namespace C1.Win.C1Chart
 			m_hiLo.CopyFrom(source.m_hiLo);
 			m_histogram.CopyFrom(source.m_histogram);
 			m_radar.CopyFrom(source.m_radar);
-			m_data.CopyFrom(source.m_data);
-			if (source.m_loadedSeries != null)
+			if (!Template)
 			{
-				m_data.SeriesList.Clear();
-				foreach (ChartDataSeries series in source.m_loadedSeries)
-					m_data.SeriesList.Add(series);
+				m_data.CopyFrom(source.m_data);
+				if (source.m_loadedSeries != null)
+				{
+					m_data.SeriesList.Clear();
+					foreach (ChartDataSeries series in source.m_loadedSeries)
+						m_data.SeriesList.Add(series);
+				}
 			}
 			NotifyChanges();
 		}
