@@ -107,5 +107,17 @@ namespace C1.Win.C1Chart.Tests
 			Assert.Equal(0, data.TrendsList.Count + data.FunctionsList.Count + data.PointStylesList.Count);
 			Assert.Equal(Color.Yellow.ToArgb(), chart.ChartLabels.LabelsCollection[0].Style.BackColor.ToArgb());
 		}
+
+		[Fact]
+		public void AFunctionThatDoesNotCompileReportsItsErrors()
+		{
+			YFunction f = new YFunction();
+			f.CodeText = "x*";
+			Assert.False(f.CodeValid);
+			Assert.NotEmpty(f.CodeErrors);
+			f.CodeText = "x*2";
+			Assert.True(f.CodeValid);
+			Assert.Null(f.CodeErrors);
+		}
 	}
 }

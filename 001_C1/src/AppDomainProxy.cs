@@ -274,6 +274,7 @@ internal class FunctionCompiler: MarshalByRefObject
 		// through the proxy.
 		cpa.GenerateInMemory = true; // we will run it, get return value and assembly out..
 		
+		_cr = null;
 		try
 		{
 			if (p != null)
@@ -330,9 +331,9 @@ internal class FunctionCompiler: MarshalByRefObject
 	{
 		get
 		{
-			// This reads the results of the last compile. It throws if nothing has been compiled
-			// yet or if the last compile threw.
-			int n = _cr.Errors.Count;
+			// This reads the results of the last compile; none if nothing was compiled or the
+			// last compile threw.
+			int n = _cr == null ? 0 : _cr.Errors.Count;
 			string[] sa = new string[n];
 			for (int i=0; i<n; i++)
 			{
@@ -379,7 +380,12 @@ internal class FunctionCompilerProxy : AppDomainProxy<FunctionCompiler>
 		{
 			int iCL = (int)iCodeLanguage;
 			int iCT = (int)iCodeType;
-			return Processor.CompileById(iCL, iCT, st, r, le, fun_k, bExistingInterface);
+			object o = Processor.CompileById(iCL, iCT, st, r, le, fun_k, bExistingInterface);
+			// le reached the other domain as a copy: the errors are read back from there
+			if (o == null && le != null)
+				foreach (string error in CompileErrors)
+					le.Add(string.Format("{0} {1}", fun_k, error));
+			return o;
 		}
 		return null;
 	}
