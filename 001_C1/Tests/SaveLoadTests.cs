@@ -94,6 +94,9 @@ namespace C1.Win.C1Chart.Tests
 			look.Header.Text = "Template";
 			look.ChartArea.AxisY.GridMajor.Visible = true;
 			string template = look.SaveChartTemplateToString();
+			C1Chart bare = TestCharts.New();
+			bare.LoadChartFromString(template);
+			Assert.Equal(0, bare.ChartGroups[0].ChartData.SeriesList.Count + bare.ChartGroups[0].ChartData.TrendsList.Count);
 
 			C1Chart chart = TestCharts.New();
 			TestCharts.AddSeries(chart, 0, new double[] { 1, 2, 3 }, new double[] { 10, 20, 30 });
