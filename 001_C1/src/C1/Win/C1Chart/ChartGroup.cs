@@ -112,6 +112,15 @@ namespace C1.Win.C1Chart
 		private ChartDataSeries[] m_loadedSeries;
 
 		/// <summary>
+		/// Whether the chart saves or loads a template, which carries the group's settings but not
+		/// its data (series, trend lines, functions, point styles).
+		/// </summary>
+		private bool Template
+		{
+			get { return Chart != null && Chart.template; }
+		}
+
+		/// <summary>
 		/// The series of the group as the chart's XML holds them.
 		/// </summary>
 		[DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
@@ -119,11 +128,38 @@ namespace C1.Win.C1Chart
 		{
 			get
 			{
+				if (Template)
+					return null;
 				ChartDataSeries[] series = new ChartDataSeries[m_data.SeriesList.Count];
 				((System.Collections.ICollection)m_data.SeriesList).CopyTo(series, 0);
 				return series;
 			}
 			set { m_loadedSeries = value; }
+		}
+
+		/// <summary>
+		/// The trend lines, functions and point styles of the group as the chart's XML holds them;
+		/// a loaded group fills them in place.
+		/// </summary>
+		[DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
+		[SerializedType(typeof(TrendLine))]
+		internal TrendLinesCollection TrendsList
+		{
+			get { return Template ? null : m_data.TrendsList; }
+		}
+
+		[DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
+		[SerializedType(typeof(FunctionBase))]
+		internal FunctionsCollection FunctionsList
+		{
+			get { return Template ? null : m_data.FunctionsList; }
+		}
+
+		[DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
+		[SerializedType(typeof(PointStyle))]
+		internal PointStylesCollection PointStylesList
+		{
+			get { return Template ? null : m_data.PointStylesList; }
 		}
 
 		/// <summary>
@@ -512,14 +548,16 @@ namespace C1.Win.C1Chart
 			m_hiLo.CopyFrom(source.m_hiLo);
 			m_histogram.CopyFrom(source.m_histogram);
 			m_radar.CopyFrom(source.m_radar);
-			if (source.m_loadedSeries != null)
+			if (!Template)
 			{
-				m_data.SeriesList.Clear();
-				foreach (ChartDataSeries series in source.m_loadedSeries)
-					m_data.SeriesList.Add(series);
-			}
-			else
 				m_data.CopyFrom(source.m_data);
+				if (source.m_loadedSeries != null)
+				{
+					m_data.SeriesList.Clear();
+					foreach (ChartDataSeries series in source.m_loadedSeries)
+						m_data.SeriesList.Add(series);
+				}
+			}
 			NotifyChanges();
 		}
 	}
