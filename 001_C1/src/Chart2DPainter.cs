@@ -825,7 +825,7 @@ internal class Chart2DPainter : ChartRendererBase
 				{
 					#region 3D
 					int drawnGroups = ChartPlotArea.drawnGroupCount;
-					int depth = ChartPlotArea.view3D.Depth;
+					int depth = ChartPlotArea.view3D.GroupCount;
 					int serCountShown = 0;
 					float width = 0;
 					float height = 0;

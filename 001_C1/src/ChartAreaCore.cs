@@ -117,6 +117,19 @@ internal class ChartAreaCore : baseChartArea
 		return plotBounds;
 	}
 
+	/// <summary>
+	/// The front face of the plot area in the 3D view, where the axes lie: the plot area less the
+	/// view's offsets, on the side away from them; the back face is the front moved by the offsets.
+	/// Without depth the offsets are zero and it is the plot area.
+	/// </summary>
+	internal Rectangle FrontFace(Rectangle plot)
+	{
+		if (!AxisX.IsCartesian)
+			return plot;
+		int o = (int)PlotArea.view3D.OffsetX, n = (int)PlotArea.view3D.OffsetY;
+		return new Rectangle(plot.X + Math.Max(0, -o), plot.Y + Math.Max(0, -n), plot.Width - Math.Abs(o), plot.Height - Math.Abs(n));
+	}
+
 	#region data ranges
 
 	private bool GroupShown(ChartGroup g)
@@ -261,7 +274,9 @@ internal class ChartAreaCore : baseChartArea
 		}
 
 		PlotArea.AutoPosition(g, plot);
-		plot = PlotArea.Bounds;
+		// the 3D view's depth follows the size of the plot area; the axes lie along its front face
+		PlotArea.view3D.UpdateLayout();
+		plot = FrontFace(PlotArea.Bounds);
 
 		if (circular)
 		{
@@ -314,7 +329,7 @@ internal class ChartAreaCore : baseChartArea
 		if (!Visible)
 			return;
 		base.Draw(g, r);
-		Rectangle plot = PlotArea.Bounds;
+		Rectangle plot = FrontFace(PlotArea.Bounds);
 		bool cartesian = AxisX.IsCartesian;
 
 		// the plot area's background, the owner-drawn background and the normal curves behind
@@ -322,6 +337,8 @@ internal class ChartAreaCore : baseChartArea
 		if (cartesian)
 		{
 			GraphicsState state = g.Save();
+			// the grid lies on the back face, in the 3D view the front face moved by the offsets
+			g.TranslateTransform(PlotArea.view3D.OffsetX, PlotArea.view3D.OffsetY);
 			g.SetClip(plot);
 			foreach (ChartAxis axis in new ChartAxis[] { AxisX, AxisY, AxisY2 })
 			{
