@@ -49,16 +49,25 @@ internal class BarRenderer : ChartRendererBase
 		ChartAxis yAxis = ValueAxis;
 		double origin = yAxis.LogScale ? yAxis.Minimum : Math.Max(yAxis.Minimum, Math.Min(0, yAxis.Maximum));
 
+		// In the 3D view the group lies at its depth, and the bars further back are drawn first:
+		// from the last X value on when the view shows the back face.
+		PointF shift = DepthShift;
+		bool backwards = group.Is3DView && ChartPlotArea.view3D.ShowsBackFace;
+		ClipBatch batch = UseClipBatch ? new ClipBatch() : null;
+
 		GraphicsState state = g.Save();
 		g.SetClip(PlotBounds);
 		if (ChartLayout.Chart.UseAntiAliasedGraphics)
 			g.SmoothingMode = SmoothingMode.AntiAlias;
 		Pen pen = null;
-		for (int k = 0; k < layout.Count; k++)
+		for (int n = 0; n < layout.Count; n++)
 		{
-			XValueIndex.XValueGroup xGroup = layout.GetGroup(k);
+			XValueIndex.XValueGroup xGroup = layout.GetGroup(backwards ? layout.Count - 1 - n : n);
 			double below = 0, above = 0;
-			foreach (XValueIndex.GroupPoint point in xGroup.ToArray())
+			XValueIndex.GroupPoint[] points = xGroup.ToArray();
+			if (backwards && !stacked)
+				Array.Reverse(points);
+			foreach (XValueIndex.GroupPoint point in points)
 			{
 				ChartDataSeries series = data.SeriesList[point.SeriesIndex];
 				double low, high;
@@ -84,6 +93,7 @@ internal class BarRenderer : ChartRendererBase
 				}
 				double left = xGroup.XValue - cluster / 2 + (stacked ? 0 : place[point.SeriesIndex] * step);
 				RectangleF box = ChartLayout.ValueToPixel(yAxis, left, low, left + barWidth, high);
+				box.Offset(shift);
 				point.Bounds = box;
 				if (series.Display == SeriesDisplayEnum.Hide || box.Width <= 0 || box.Height < 0)
 					continue;
@@ -93,26 +103,51 @@ internal class BarRenderer : ChartRendererBase
 				DrawDataSeriesEventArgs e = new DrawDataSeriesEventArgs(ChartSender, point.SeriesIndex, box);
 				ChartDrawer.OnDrawDataSeries(series, e);
 				Brush brush = e.Brush != null ? e.Brush : fill.GetFillBrush(box);
-				if (brush != null)
-				{
-					if (group.Bar.Appearance == BarAppearanceEnum.Bar)
-						g.FillRectangle(brush, box);
-					else
-						g.FillPolygon(brush, Triangle(box, high < low));
-				}
 				if (HasOutlineColor)
-				{
 					CreatePen(ref pen, fill);
-					if (group.Bar.Appearance == BarAppearanceEnum.Bar)
-						g.DrawRectangle(pen, box.X, box.Y, box.Width, box.Height);
+				bool bar = group.Bar.Appearance == BarAppearanceEnum.Bar;
+				// in depth the 3D view draws the top and side of a box, or a cone or pyramid whole
+				bool whole = group.Is3DView && DrawDepth(g, batch, HasOutlineColor ? pen : null, fill.EffectivePrimaryColor, box, group.Bar.Appearance, (high < low) != IsYReversed) && !bar;
+				if (!whole && batch != null)
+				{
+					PaintItem item;
+					if (bar)
+						item = new RectItem(fill.EffectivePrimaryColor, box);
 					else
-						g.DrawPolygon(pen, Triangle(box, high < low));
+					{
+						GraphicsPath path = new GraphicsPath();
+						path.AddPolygon(Triangle(box, high < low));
+						item = new ColoredPath(fill.EffectivePrimaryColor, path);
+					}
+					AddToBatch(batch, item);
+				}
+				else if (!whole)
+				{
+					if (brush != null)
+					{
+						if (bar)
+							g.FillRectangle(brush, box);
+						else
+							g.FillPolygon(brush, Triangle(box, high < low));
+					}
+					if (HasOutlineColor)
+					{
+						if (bar)
+							g.DrawRectangle(pen, box.X, box.Y, box.Width, box.Height);
+						else
+							g.DrawPolygon(pen, Triangle(box, high < low));
+					}
 				}
 				e.DisposeOwnedObjects();
 			}
 		}
 		if (pen != null)
 			pen.Dispose();
+		if (batch != null)
+		{
+			ChartOverlay.Draw(g, batch);
+			batch.Dispose();
+		}
 		g.Restore(state);
 	}
 

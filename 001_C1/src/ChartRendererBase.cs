@@ -187,10 +187,11 @@ internal abstract class ChartRendererBase : IDisposable
 		return new CoordinateMapper2(xScale, 0, 0, yScale, xOffset, yOffset);
 	}
 
-	/// <summary>The pixel of a data point of the group.</summary>
+	/// <summary>The pixel of a data point of the group, at the group's front in the 3D view.</summary>
 	internal PointF ToPixel(double x, double y)
 	{
-		return ChartLayout.ValueToPixel(ValueAxis, x, y);
+		PointF p = ChartLayout.ValueToPixel(ValueAxis, x, y), shift = DepthShift;
+		return new PointF(p.X + shift.X, p.Y + shift.Y);
 	}
 
 	internal static int IntegerDivide(int a, int b)
@@ -429,6 +430,22 @@ internal abstract class ChartRendererBase : IDisposable
 	}
 
 	/// <summary>
+	/// The shift of the group's front in the 3D view: the groups drawn later lie in front, each
+	/// one step of the view deep, as the extruded curves do. Empty when the group has no depth.
+	/// </summary>
+	internal PointF DepthShift
+	{
+		get
+		{
+			if (!m_group.Is3DView)
+				return PointF.Empty;
+			View3D view = m_panel.view3D;
+			int slot = view.GroupCount - m_panel.drawnGroupCount - 1;
+			return new PointF(view.StepX * slot, view.StepY * slot);
+		}
+	}
+
+	/// <summary>
 	/// Whether the extruded curves must be drawn from their last point to their first, so that
 	/// the faces further back are painted first. The depth runs by (dx, dy) per series.
 	/// </summary>
@@ -474,6 +491,37 @@ internal abstract class ChartRendererBase : IDisposable
 			}
 		}
 		XFacePoints = new PointF[] { front[0], front[n - 1], back[n - 1], back[0] };
+	}
+
+	/// <summary>
+	/// Draws a box in depth in the 3D view, one step of the view deep and shaded from the colour:
+	/// the top and side of a bar, or a whole cone or pyramid (with its base at the far end when
+	/// baseAtEnd). Through the visual effects the faces go to the batch. Returns whether the view
+	/// could shape the box.
+	/// </summary>
+	internal bool DrawDepth(Graphics g, ClipBatch batch, Pen pen, Color color, RectangleF box, BarAppearanceEnum look, bool baseAtEnd)
+	{
+		View3D view = m_panel.view3D;
+		if (batch != null)
+			pen = null;
+		using (SolidBrush brush = batch == null ? new SolidBrush(color) : null)
+		{
+			PolygonShape[] faces = look == BarAppearanceEnum.Bar ? view.BuildFaces(g, pen, brush, box, true, 1f)
+				: view.BuildBars(g, pen, brush, box, 1f, 0, 0, look == BarAppearanceEnum.Pyramid, baseAtEnd);
+			if (faces != null && batch != null)
+			{
+				foreach (PolygonShape face in faces)
+					AddToBatch(batch, new ColoredPath(color, face.GetPath()));
+			}
+			return faces != null;
+		}
+	}
+
+	/// <summary>Adds an item to the visual effects batch, clipped to the plot area.</summary>
+	internal void AddToBatch(ClipBatch batch, PaintItem item)
+	{
+		item.bound = PlotBounds;
+		batch.Add(item);
 	}
 
 	#endregion

@@ -13,6 +13,9 @@ using C1.Win.C1Chart;
 /// </summary>
 internal class HiLoRenderer : ChartRendererBase
 {
+	// the items drawn through the visual effects, or null
+	ClipBatch batch;
+
 	public HiLoRenderer(ChartPanel panel, ChartGroup group) : base(panel, group)
 	{
 	}
@@ -29,6 +32,7 @@ internal class HiLoRenderer : ChartRendererBase
 		Chart2DTypeEnum type = group.ChartType;
 		HiLoData settings = group.HiLoData;
 
+		batch = UseClipBatch ? new ClipBatch() : null;
 		GraphicsState state = g.Save();
 		g.SetClip(PlotBounds);
 		if (ChartLayout.Chart.UseAntiAliasedGraphics)
@@ -52,33 +56,39 @@ internal class HiLoRenderer : ChartRendererBase
 				PointF high = ToPixel(v[0], v[1]);
 				PointF low = ToPixel(v[0], v[2]);
 				bool ohlc = type != Chart2DTypeEnum.HiLo && v.Length >= 5 && !series.IsHole(v[3]) && !series.IsHole(v[4]);
-				int size = series.SymbolStyle.Size;
+				// the visual effects may scale the width as they scale symbols
+				float size = ChartOverlay.ScaleIfEnabled(series.SymbolStyle.Size);
 				if (type == Chart2DTypeEnum.Candle && ohlc)
 				{
 					DrawCandle(g, e, linePen, series, settings, v, size);
 					continue;
 				}
-				g.DrawLine(linePen, high, low);
+				DrawLine(g, linePen, high, low);
 				if (type == Chart2DTypeEnum.HiLoOpenClose && ohlc)
 				{
-					g.DrawLine(linePen, Across(ToPixel(v[0], v[3]), -size), ToPixel(v[0], v[3]));
-					g.DrawLine(linePen, ToPixel(v[0], v[4]), Across(ToPixel(v[0], v[4]), size));
+					DrawLine(g, linePen, Across(ToPixel(v[0], v[3]), -size), ToPixel(v[0], v[3]));
+					DrawLine(g, linePen, ToPixel(v[0], v[4]), Across(ToPixel(v[0], v[4]), size));
 				}
 			}
 			if (pen != null)
 				pen.Dispose();
 			e.DisposeOwnedObjects();
 		}
+		if (batch != null)
+		{
+			ChartOverlay.Draw(g, batch);
+			batch.Dispose();
+		}
 		g.Restore(state);
 	}
 
-	void DrawCandle(Graphics g, DrawDataSeriesEventArgs e, Pen pen, ChartDataSeries series, HiLoData settings, double[] v, int size)
+	void DrawCandle(Graphics g, DrawDataSeriesEventArgs e, Pen pen, ChartDataSeries series, HiLoData settings, double[] v, float size)
 	{
 		double open = v[3], close = v[4];
 		double top = Math.Max(open, close), bottom = Math.Min(open, close);
 		// the wicks above and below the body
-		g.DrawLine(pen, ToPixel(v[0], v[1]), ToPixel(v[0], top));
-		g.DrawLine(pen, ToPixel(v[0], bottom), ToPixel(v[0], v[2]));
+		DrawLine(g, pen, ToPixel(v[0], v[1]), ToPixel(v[0], top));
+		DrawLine(g, pen, ToPixel(v[0], bottom), ToPixel(v[0], v[2]));
 		PointF a = Across(ToPixel(v[0], top), -size / 2f);
 		PointF b = Across(ToPixel(v[0], bottom), size / 2f);
 		RectangleF body = RectangleF.FromLTRB(Math.Min(a.X, b.X), Math.Min(a.Y, b.Y), Math.Max(a.X, b.X), Math.Max(a.Y, b.Y));
@@ -90,12 +100,56 @@ internal class HiLoRenderer : ChartRendererBase
 			rising = falling;
 			falling = c;
 		}
-		if (e.Brush != null)
-			g.FillRectangle(e.Brush, body);
+		Color color = close < open ? falling : rising;
+		if (ChartCore.Is3DView)
+			DrawDepth(g, batch, pen, color, body, BarAppearanceEnum.Bar, false);
+		if (batch != null)
+			AddToBatch(batch, new RectItem(color, body));
 		else
-			using (Brush brush = new SolidBrush(close < open ? falling : rising))
-				g.FillRectangle(brush, body);
-		g.DrawRectangle(pen, body.X, body.Y, body.Width, body.Height);
+		{
+			if (e.Brush != null)
+				g.FillRectangle(e.Brush, body);
+			else
+				using (Brush brush = new SolidBrush(color))
+					g.FillRectangle(brush, body);
+			g.DrawRectangle(pen, body.X, body.Y, body.Width, body.Height);
+		}
+	}
+
+	/// <summary>
+	/// Draws a line of a point: in the 3D view as a face one step of the view deep, shaded from
+	/// the line's colour; through the visual effects as a face of the line's width in the batch.
+	/// </summary>
+	void DrawLine(Graphics g, Pen pen, PointF a, PointF b)
+	{
+		View3D view = ChartPlotArea.view3D;
+		bool depth = ChartCore.Is3DView;
+		if (!depth && batch == null)
+		{
+			g.DrawLine(pen, a, b);
+			return;
+		}
+		// the face runs from the line moved by near to the line moved by far
+		PointF near = PointF.Empty, far = new PointF(view.StepX, view.StepY);
+		if (!depth)
+		{
+			float dx = b.X - a.X, dy = b.Y - a.Y;
+			float k = ChartOverlay.ScaleIfEnabled(pen.Width) / 2 / Math.Max(0.001f, (float)Math.Sqrt(dx * dx + dy * dy));
+			far = new PointF(-dy * k, dx * k);
+			near = new PointF(dy * k, -dx * k);
+		}
+		PointF[] face = { new PointF(a.X + near.X, a.Y + near.Y), new PointF(b.X + near.X, b.Y + near.Y),
+			new PointF(b.X + far.X, b.Y + far.Y), new PointF(a.X + far.X, a.Y + far.Y) };
+		if (batch != null)
+		{
+			GraphicsPath path = new GraphicsPath();
+			path.AddPolygon(face);
+			AddToBatch(batch, new ColoredPath(pen.Color, path));
+			return;
+		}
+		using (Brush brush = new SolidBrush(view.GetShadedColor(pen.Color, ColorSlot.Horizontal2)))
+			g.FillPolygon(brush, face);
+		g.DrawPolygon(pen, face);
 	}
 
 	/// <summary>A point moved across the X direction by the given pixels (to the right, or up when inverted).</summary>
