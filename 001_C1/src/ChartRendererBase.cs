@@ -121,14 +121,15 @@ internal abstract class ChartRendererBase : IDisposable
 
 	/// <summary>
 	/// Whether the group is drawn through the visual effects painter, which is the case when the
-	/// effects of its group preset are enabled.
+	/// effects of its group preset are enabled, else when the default effects are (as the legend
+	/// keys draw).
 	/// </summary>
 	internal bool UseClipBatch
 	{
 		get
 		{
 			ChartItem preset = ChartOverlay.GetPreset("Group" + m_group.DrawingOrder.ToString());
-			return preset != null && preset.Enabled;
+			return preset != null && preset.Enabled || ChartOverlay.PathOutliner;
 		}
 	}
 
