@@ -111,6 +111,7 @@ namespace C1.Win.C1Chart
         /// </summary>
         [LocalizedDescription("Gets the axes collection. This collection contains the X, Y and Y2 axes")]
         [RefreshProperties(RefreshProperties.Repaint)]
+        [Editor(typeof(AxesCollectionEditor), typeof(System.Drawing.Design.UITypeEditor))]
         public AxesCollection Axes
         {
             get

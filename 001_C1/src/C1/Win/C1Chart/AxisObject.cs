@@ -213,6 +213,7 @@ namespace C1.Win.C1Chart
 		/// </summary>
 		[LocalizedDescription("Gets the value labels of the axis.")]
 		[DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
+		[Editor(typeof(ValueLabelsCollectionEditor), typeof(System.Drawing.Design.UITypeEditor))]
 		public ValueLabelsCollection ValueLabels
 		{
 			get { return m_axis.ValueLabels; }

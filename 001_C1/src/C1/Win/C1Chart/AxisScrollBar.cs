@@ -525,6 +525,7 @@ namespace C1.Win.C1Chart
         [DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
         [SerializedType(typeof(AxisScrollBar.ScaleMenuItem))]
         [LocalizedDescription("Gets the collection of scale menu items.")]
+        [Editor(typeof(ScaleMenuItemCollectionEditor), typeof(System.Drawing.Design.UITypeEditor))]
         public ScaleMenuItemCollection ScaleMenuItems
         {
             get

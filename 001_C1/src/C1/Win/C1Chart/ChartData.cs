@@ -70,6 +70,7 @@ namespace C1.Win.C1Chart
 		/// Used to access the group of Trend objects for this ChartGroup
 		/// </summary>
 		[LocalizedDescription("Gets the TrendLinesCollection object for the current ChartGroup")]
+		[Editor(typeof(TrendLinesCollectionEditor), typeof(System.Drawing.Design.UITypeEditor))]
 		public TrendLinesCollection TrendsList
 		{
 			get {	return TrendLinesStore;}
@@ -78,6 +79,7 @@ namespace C1.Win.C1Chart
 		/// Used to access the ChartFunction objects for this ChartGroup
 		/// </summary>
 		[LocalizedDescription("Gets the FunctionsCollection object for the current ChartGroup")]
+		[Editor(typeof(FunctionsCollectionEditor), typeof(System.Drawing.Design.UITypeEditor))]
 		public FunctionsCollection FunctionsList
 		{
 			get {	return FunctionsStore;}
@@ -86,6 +88,7 @@ namespace C1.Win.C1Chart
 		/// Used to access the PointStyle objects for this ChartGroup
 		/// </summary>
 		[LocalizedDescription("Gets the PointStylesCollection object for the current ChartGroup")]
+		[Editor(typeof(PointStylesCollectionEditor), typeof(System.Drawing.Design.UITypeEditor))]
 		public PointStylesCollection PointStylesList
 		{
 			get {	return PointStylesStore;}
@@ -435,6 +438,7 @@ namespace C1.Win.C1Chart
 		[LocalizedDescription("Gets the ChartDataSeriesCollection object for the current ChartGroup"),
 		DesignerSerializationVisibility(DesignerSerializationVisibility.Content),
 		SerializedType(typeof(ChartDataSeries))]
+		[Editor(typeof(ChartDataSeriesCollectionEditor), typeof(System.Drawing.Design.UITypeEditor))]
 		public ChartDataSeriesCollection SeriesList
 		{
 			get {	return seriesList;}

@@ -583,6 +583,7 @@ namespace C1.Win.C1Chart
 		/// Gets the collection of the groups.
 		/// </summary>
 		[DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
+		[Editor(typeof(ChartGroupsCollectionEditor), typeof(System.Drawing.Design.UITypeEditor))]
 		public ChartGroupsCollection ChartGroupsCollection
 		{
 			get { return m_groups; }

@@ -269,6 +269,7 @@ namespace C1.Win.C1Chart
 		/// </summary>
 		[LocalizedDescription("Gets the LabelsCollection")]
 		[RefreshProperties(RefreshProperties.Repaint)]
+		[Editor(typeof(LabelsCollectionEditor), typeof(System.Drawing.Design.UITypeEditor))]
 		public LabelsCollection LabelsCollection
 		{
 			get { return m_labels; }

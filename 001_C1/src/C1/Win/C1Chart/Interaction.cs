@@ -51,6 +51,7 @@ namespace C1.Win.C1Chart
 		/// Gets a collection that contains transformation actions.
 		/// </summary>
 		[LocalizedDescription("Gets the collection of actions."), DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
+		[Editor(typeof(ActionCollectionEditor), typeof(System.Drawing.Design.UITypeEditor))]
 		public ActionCollection Actions
 		{
 			get

@@ -237,6 +237,7 @@ namespace C1.Win.C1Chart
 		/// </summary>
 		[LocalizedDescription("Gets the AlarmZonesCollection")]
 		[RefreshProperties(RefreshProperties.Repaint)]
+		[Editor(typeof(AlarmZonesCollectionEditor), typeof(System.Drawing.Design.UITypeEditor))]
 		public AlarmZonesCollection AlarmZones
 		{
 			get {return core.AlarmZones;}

@@ -53,6 +53,7 @@ namespace C1.Win.C1Chart
 		/// Gets the collection of the VisualEffectsStyle.
 		/// </summary>
 		[LocalizedDescription("Gets the collection of the VisualEffectsStyle.")]
+		[Editor(typeof(VisualEffectsStyleCollectionEditor), typeof(System.Drawing.Design.UITypeEditor))]
 		public VisualEffectsStyleCollection Styles
 		{
 			get{return _styles;}
