@@ -66,15 +66,15 @@ namespace C1.Win.C1ChartBase
 			// Controls are looked up by the names the base CollectionForm gives them, so every
 			// step here depends on those names staying the same.
 			Control[] ctrls = cf.Controls.Find("addButton", true);
-			if(null != ctrls)
+			if(ctrls.Length > 0)
 				ctrls[0].Visible = false;
 
 			ctrls = cf.Controls.Find("removeButton", true);
-			if(null != ctrls)
+			if(ctrls.Length > 0)
 				ctrls[0].Visible = false;
 
 			ctrls = cf.Controls.Find("upButton", true);
-			if(null != ctrls)
+			if(ctrls.Length > 0)
 			{
 				m_upButton = ctrls[0];
 				ctrls[0].EnabledChanged += new EventHandler(OnEnabledChanged);
@@ -82,7 +82,7 @@ namespace C1.Win.C1ChartBase
 			}
 
 			ctrls = cf.Controls.Find("downButton", true);
-			if(null != ctrls)
+			if(ctrls.Length > 0)
 			{
 				m_downButton = ctrls[0];
 				ctrls[0].EnabledChanged += new EventHandler(OnEnabledChanged);
@@ -90,7 +90,7 @@ namespace C1.Win.C1ChartBase
 			}
 
 			ctrls = cf.Controls.Find("propertyBrowser", true);
-			if(null != ctrls)
+			if(ctrls.Length > 0)
 			{
 				m_propGrid = (PropertyGrid)ctrls[0];
 				m_propGrid.HelpVisible = true;
@@ -98,11 +98,11 @@ namespace C1.Win.C1ChartBase
 			}
 			
 			ctrls = cf.Controls.Find("cancelButton", true);
-			if(null != ctrls)
+			if(ctrls.Length > 0)
 				ctrls[0].Click += new EventHandler(OnCancelButtonClick);
 
 			ctrls = cf.Controls.Find("okButton", true);
-			if(null != ctrls)
+			if(ctrls.Length > 0)
 				ctrls[0].Click += new EventHandler(OnOkButtonClick);
 
 			return cf;
@@ -233,31 +233,31 @@ namespace C1.Win.C1ChartBase
 				cf.Text = frmCaption;
 
 			Control[] ctrls = cf.Controls.Find("addButton", true);
-			if(null != ctrls)
+			if(ctrls.Length > 0)
 				ctrls[0].Visible = false;
 
 			ctrls = cf.Controls.Find("removeButton", true);
-			if(null != ctrls)
+			if(ctrls.Length > 0)
 				ctrls[0].Visible = false;
 
 			ctrls = cf.Controls.Find("upButton", true);
-			if(null != ctrls)
+			if(ctrls.Length > 0)
 				ctrls[0].Visible = false;
 
 			ctrls = cf.Controls.Find("downButton", true);
-			if(null != ctrls)
+			if(ctrls.Length > 0)
 				ctrls[0].Visible = false;
 
 			ctrls = cf.Controls.Find("propertyBrowser", true);
-			if(null != ctrls)
+			if(ctrls.Length > 0)
 				((PropertyGrid)ctrls[0]).HelpVisible = true;
 
 			ctrls = cf.Controls.Find("cancelButton", true);
-			if(null != ctrls)
+			if(ctrls.Length > 0)
 				ctrls[0].Click += new EventHandler(OnCancelButtonClick);
 			
 			ctrls = cf.Controls.Find("okButton", true);
-			if(null != ctrls)
+			if(ctrls.Length > 0)
 				ctrls[0].Click += new EventHandler(OnOkButtonClick);
 
 			return cf;

@@ -53,22 +53,22 @@ namespace C1.Win.C1ChartBase
             {
                 m_collectionForm = form;
             }
-            // The standard form's controls are found by their internal names. Each lookup expects
-            // at least one match, since element 0 is read without checking the length.
+            // The standard form's controls are found by their internal names, where the form has
+            // them (not on Mono, whose form names none of them).
             Control[] c = form.Controls.Find("cancelButton", true);
-            if (c != null)
+            if (c.Length > 0)
             {
                 c[0].Click += OnCancelButtonClick;
             }
             c = form.Controls.Find("propertyBrowser", true);
-            if (c != null)
+            if (c.Length > 0)
             {
                 ((PropertyGrid)c[0]).HelpVisible = true;
             }
             if (m_removeOldItems)
             {
                 c = form.Controls.Find("removeButton", true);
-                if (c != null)
+                if (c.Length > 0)
                 {
                     c[0].Click += new EventHandler(removeButton_Click);
                 }
