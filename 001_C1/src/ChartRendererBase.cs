@@ -496,11 +496,11 @@ internal abstract class ChartRendererBase : IDisposable
 
 	/// <summary>
 	/// Draws a box in depth in the 3D view, one step of the view deep and shaded from the colour:
-	/// the top and side of a bar, or a whole cone or pyramid (with its base at the far end when
-	/// baseAtEnd). Through the visual effects the faces go to the batch. Returns whether the view
-	/// could shape the box.
+	/// the top and side of a bar, or a whole cone or pyramid, its tip toward the low end of the
+	/// value axis when tipAtStart (a bar below zero on an axis not reversed). Through the visual
+	/// effects the faces go to the batch. Returns whether the view could shape the box.
 	/// </summary>
-	internal bool DrawDepth(Graphics g, ClipBatch batch, Pen pen, Color color, RectangleF box, BarAppearanceEnum look, bool baseAtEnd)
+	internal bool DrawDepth(Graphics g, ClipBatch batch, Pen pen, Color color, RectangleF box, BarAppearanceEnum look, bool tipAtStart)
 	{
 		View3D view = m_panel.view3D;
 		if (batch != null)
@@ -508,7 +508,7 @@ internal abstract class ChartRendererBase : IDisposable
 		using (SolidBrush brush = batch == null ? new SolidBrush(color) : null)
 		{
 			PolygonShape[] faces = look == BarAppearanceEnum.Bar ? view.BuildFaces(g, pen, brush, box, true, 1f)
-				: view.BuildBars(g, pen, brush, box, 1f, 0, 0, look == BarAppearanceEnum.Pyramid, baseAtEnd);
+				: view.BuildBars(g, pen, brush, box, 1f, 0, 0, look == BarAppearanceEnum.Pyramid, tipAtStart);
 			if (faces != null && batch != null)
 			{
 				foreach (PolygonShape face in faces)
