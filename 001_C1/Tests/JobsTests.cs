@@ -33,16 +33,7 @@ namespace C1.Win.C1Chart.Tests
 		[InlineData(Chart2DTypeEnum.Gantt)]
 		public void EachChartTypeDrawsItsSeriesInThePlotArea(Chart2DTypeEnum type)
 		{
-			C1Chart chart = TestCharts.New();
-			chart.ChartGroups[0].ChartType = type;
-			ChartDataSeries s = TestCharts.AddSeries(chart, 0, new double[] { 1, 2, 3, 4, 5 }, new double[] { 20, 22, 19, 24, 25 });
-			s.Y1.CopyDataIn(new double[] { 8, 12, 10, 12, 15 });
-			s.Y2.CopyDataIn(new double[] { 10, 16, 17, 15, 23 });
-			s.Y3.CopyDataIn(new double[] { 16, 19, 15, 22, 18 });
-			s.LineStyle.Color = Color.Red;
-			s.LineStyle.Thickness = 3;
-			s.SymbolStyle.Color = Color.Red;
-			s.FillStyle.Color1 = Color.Red;
+			C1Chart chart = TestCharts.OfType(type);
 			Bitmap picture = TestCharts.Picture(chart);
 			Assert.True(TestCharts.Count(picture, TestCharts.Plot(chart), TestCharts.Red) > 150, type + " draws no series");
 		}

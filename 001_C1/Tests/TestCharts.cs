@@ -25,6 +25,22 @@ namespace C1.Win.C1Chart.Tests
 			return s;
 		}
 
+		/// <summary>A chart of the type with one red series of five points and their Y1..Y3 values.</summary>
+		internal static C1Chart OfType(Chart2DTypeEnum type)
+		{
+			C1Chart chart = New();
+			chart.ChartGroups[0].ChartType = type;
+			ChartDataSeries s = AddSeries(chart, 0, new double[] { 1, 2, 3, 4, 5 }, new double[] { 20, 22, 19, 24, 25 });
+			s.Y1.CopyDataIn(new double[] { 8, 12, 10, 12, 15 });
+			s.Y2.CopyDataIn(new double[] { 10, 16, 17, 15, 23 });
+			s.Y3.CopyDataIn(new double[] { 16, 19, 15, 22, 18 });
+			s.LineStyle.Color = Color.Red;
+			s.LineStyle.Thickness = 3;
+			s.SymbolStyle.Color = Color.Red;
+			s.FillStyle.Color1 = Color.Red;
+			return chart;
+		}
+
 		internal static Bitmap Picture(C1Chart chart)
 		{
 			return new Bitmap(chart.GetImage(ImageFormat.Png));

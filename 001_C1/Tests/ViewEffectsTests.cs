@@ -19,21 +19,6 @@ namespace C1.Win.C1Chart.Tests
 		// the series' red and the shaded reds of its faces in depth
 		static bool Reddish(Color c) { return c.R > 120 && c.G < 60 && c.B < 60; }
 
-		static C1Chart Chart(Chart2DTypeEnum type)
-		{
-			C1Chart chart = TestCharts.New();
-			chart.ChartGroups[0].ChartType = type;
-			ChartDataSeries s = TestCharts.AddSeries(chart, 0, new double[] { 1, 2, 3, 4, 5 }, new double[] { 20, 22, 19, 24, 25 });
-			s.Y1.CopyDataIn(new double[] { 8, 12, 10, 12, 15 });
-			s.Y2.CopyDataIn(new double[] { 10, 18, 17, 15, 23 });
-			s.Y3.CopyDataIn(new double[] { 16, 14, 15, 22, 18 });
-			s.LineStyle.Color = Color.Red;
-			s.LineStyle.Thickness = 3;
-			s.SymbolStyle.Color = Color.Red;
-			s.FillStyle.Color1 = Color.Red;
-			return chart;
-		}
-
 		static int CountDiff(Bitmap a, Bitmap b, Rectangle r)
 		{
 			int n = 0;
@@ -55,7 +40,7 @@ namespace C1.Win.C1Chart.Tests
 		[InlineData(Chart2DTypeEnum.XYPlot)]
 		public void AChartWithUse3DShowsDepthAndTurnsWithTheRotateAction(Chart2DTypeEnum type)
 		{
-			C1Chart chart = Chart(type);
+			C1Chart chart = TestCharts.OfType(type);
 			View3D view = chart.ChartArea.PlotArea.View3D;
 			view.Depth = 30;
 			view.Elevation = 20;
@@ -81,7 +66,7 @@ namespace C1.Win.C1Chart.Tests
 		[InlineData(Chart2DTypeEnum.Candle)]
 		public void BarsAndCandlesTakeTheVisualEffectsOfTheirGroupAndOfTheDefault(Chart2DTypeEnum type)
 		{
-			C1Chart chart = Chart(type);
+			C1Chart chart = TestCharts.OfType(type);
 			Bitmap plain = TestCharts.Picture(chart);
 			Rectangle plot = TestCharts.Plot(chart);
 			int data = TestCharts.Count(plain, plot, Reddish);
