@@ -58,7 +58,7 @@ namespace C1.Win.C1Chart
         newStyles = new System.Collections.Generic.List<string>();	// Created with this instance of the editor
         m_cds = (ChartDataSeriesCollection)value;
         StyleRenderer styles = m_cds.ParentChartData.ChartControl.m_ctrlStyle.GetChartStyle().Context;
-        if (m_cds.Count > 0)
+        if (m_cds != null)
         {
           originalData = new string[m_cds.Count];
           for (int i = 0; i < m_cds.Count; i++)
