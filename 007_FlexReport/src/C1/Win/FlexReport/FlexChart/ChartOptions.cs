@@ -158,9 +158,8 @@ namespace C1.Win.FlexReport.FlexChart
 			this._bubbleMinSize = co._bubbleMinSize;
 			this._bubbleMaxSize = co._bubbleMaxSize;
 			this._interpolateNulls = co._interpolateNulls;
-			// The ElementSize instance is shared, not copied, so changing it through one object
-			// also changes the other.
-			this._clusterSize = co._clusterSize;
+			// The ElementSize is copied into a new instance, so the two objects do not share it.
+			this._clusterSize = co._clusterSize == null ? null : new ElementSize() { SizeType = co._clusterSize.SizeType, Value = co._clusterSize.Value };
 			this._HistogramNormalCurve = co._HistogramNormalCurve;
 			this.m_HistogramBinWidth = co.m_HistogramBinWidth;
 			this._HistogramAppearance = co._HistogramAppearance;
