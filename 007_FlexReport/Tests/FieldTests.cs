@@ -37,6 +37,16 @@ namespace C1.Win.FlexReport.Tests
         }
 
         [Fact]
+        public void CopiedChartFieldHasItsOwnClusterSize()
+        {
+            var chart = new FlexChartField { Name = "Chart" };
+            var copy = new FlexChartField();
+            copy.AssignFrom(chart, true);
+            copy.Options.ClusterSize.Value = 30;
+            Assert.Equal(70, chart.Options.ClusterSize.Value);
+        }
+
+        [Fact]
         public void BarCodeFieldDrawsItsSymbol()
         {
             BraneLia rep = TestReports.Simple(TestReports.Products());
