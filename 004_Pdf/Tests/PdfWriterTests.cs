@@ -150,8 +150,8 @@ public class PdfWriterTests
     [Fact]
     public void UnicodeCheckAndTextStrings()
     {
-        Assert.False(C1PdfDocumentBase.s("plain ~ text"));
-        Assert.True(C1PdfDocumentBase.s("caf\u00e9"));
+        Assert.False(C1PdfDocumentBase.NeedsUnicode("plain ~ text"));
+        Assert.True(C1PdfDocumentBase.NeedsUnicode("caf\u00e9"));
         Assert.Equal("(a\\(b\\))", C1PdfDocumentBase.TextString("a(b)"));
         Assert.Equal("<FEFF00E9>", C1PdfDocumentBase.TextString("\u00e9"));
     }

@@ -168,10 +168,10 @@ internal class GraphicsState2
   {
     // ObjectNumber is only assigned here, so BuildResourceEntries must run after WriteTo, or the
     // references point to object 0.
-    ObjectNumber = pdf.aj("Graphics state");
-    pdf.al();
-    pdf.an("Type", "/ExtGState");
-    pdf.an("BM", string.Format("/{0}", BlendModeName(BlendMode)));
+    ObjectNumber = pdf.BeginNewObject("Graphics state");
+    pdf.BeginDictionary();
+    pdf.WriteEntry("Type", "/ExtGState");
+    pdf.WriteEntry("BM", string.Format("/{0}", BlendModeName(BlendMode)));
     // If the document has a conformance level, ca is always written. Otherwise it is left out when
     // only the blend mode or stroke differs from the default.
     if (IsDefault || FillOpacity != 0f ||
@@ -179,14 +179,14 @@ internal class GraphicsState2
     {
       // This converts transparency to PDF alpha: FillOpacity 25 gives "0.75", with two decimals in
       // the invariant culture.
-      pdf.an("ca", ((100f - FillOpacity) / 100f).ToString("F", System.Globalization.CultureInfo.InvariantCulture));
+      pdf.WriteEntry("ca", ((100f - FillOpacity) / 100f).ToString("F", System.Globalization.CultureInfo.InvariantCulture));
     }
     if (IsDefault || StrokeOpacity != 0f ||
               pdf.ConformanceLevel != C1.Pdf.ConformanceLevel.None)
     {
-      pdf.an("CA", ((100f - StrokeOpacity) / 100f).ToString("F", System.Globalization.CultureInfo.InvariantCulture));
+      pdf.WriteEntry("CA", ((100f - StrokeOpacity) / 100f).ToString("F", System.Globalization.CultureInfo.InvariantCulture));
     }
-    pdf.@as();
-    pdf.ak();
+    pdf.EndDictionary();
+    pdf.EndObject();
   }
 }

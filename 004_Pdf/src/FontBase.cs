@@ -144,14 +144,14 @@ internal class FontBase
   /// </summary>
   internal void WriteTo(C1PdfDocumentBase pdf)
   {
-    ObjectNumber = pdf.aj("Font");
-    pdf.al();
-    pdf.an("Type", "/Font");
-    pdf.an("Subtype", "/Type1");
-    pdf.an("BaseFont", BuildFontName());
+    ObjectNumber = pdf.BeginNewObject("Font");
+    pdf.BeginDictionary();
+    pdf.WriteEntry("Type", "/Font");
+    pdf.WriteEntry("Subtype", "/Type1");
+    pdf.WriteEntry("BaseFont", BuildFontName());
     if (!symbolic)
-      pdf.an("Encoding", "/WinAnsiEncoding");
-    pdf.@as();
-    pdf.ak();
+      pdf.WriteEntry("Encoding", "/WinAnsiEncoding");
+    pdf.EndDictionary();
+    pdf.EndObject();
   }
 }

@@ -171,7 +171,7 @@ class RtfTextBox : System.Windows.Forms.RichTextBox
     private static string EscapeUnicode(string text)
     {
         // When this check fails, the text is used unchanged with no escaping.
-        if (!C1PdfDocumentBase.s(text))
+        if (!C1PdfDocumentBase.NeedsUnicode(text))
         {
             return text;
         }

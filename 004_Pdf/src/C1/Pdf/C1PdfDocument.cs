@@ -216,14 +216,14 @@ namespace C1.Pdf
 				foreach (var note in page.Notes)
 					annots.AppendFormat("{0} 0 R ", WriteNote(note.Key, note.Value));
 				int content = WriteStream("Page content", null, page.Content.ToString());
-				int n = aj("Page");
-				al();
-				an("Type", "/Page");
-				an("Parent", pagesNumber + " 0 R");
-				an("MediaBox", string.Format("[0 0 {0} {1}]", FormatNumber(PageSize.Width), FormatNumber(PageSize.Height)));
-				an("Contents", content + " 0 R");
+				int n = BeginNewObject("Page");
+				BeginDictionary();
+				WriteEntry("Type", "/Page");
+				WriteEntry("Parent", pagesNumber + " 0 R");
+				WriteEntry("MediaBox", string.Format("[0 0 {0} {1}]", FormatNumber(PageSize.Width), FormatNumber(PageSize.Height)));
+				WriteEntry("Contents", content + " 0 R");
 				if (annots.Length > 0)
-					an("Annots", "[" + annots.ToString().TrimEnd() + "]");
+					WriteEntry("Annots", "[" + annots.ToString().TrimEnd() + "]");
 				Write("/Resources <<\r\n");
 				WriteFontResources();
 				States.WriteResources();
@@ -233,24 +233,24 @@ namespace C1.Pdf
 					page.Images.WriteReferences();
 					Write(">>\r\n");
 				}
-				@as();
-				@as();
-				ak();
+				EndDictionary();
+				EndDictionary();
+				EndObject();
 				kids.AppendFormat("{0} 0 R ", n);
 			}
 			BeginObject(pagesNumber, "Pages");
-			al();
-			an("Type", "/Pages");
-			an("Kids", "[" + kids.ToString().TrimEnd() + "]");
-			an("Count", _pages.Count.ToString(CultureInfo.InvariantCulture));
-			@as();
-			ak();
-			int root = aj("Catalog");
-			al();
-			an("Type", "/Catalog");
-			an("Pages", pagesNumber + " 0 R");
-			@as();
-			ak();
+			BeginDictionary();
+			WriteEntry("Type", "/Pages");
+			WriteEntry("Kids", "[" + kids.ToString().TrimEnd() + "]");
+			WriteEntry("Count", _pages.Count.ToString(CultureInfo.InvariantCulture));
+			EndDictionary();
+			EndObject();
+			int root = BeginNewObject("Catalog");
+			BeginDictionary();
+			WriteEntry("Type", "/Catalog");
+			WriteEntry("Pages", pagesNumber + " 0 R");
+			EndDictionary();
+			EndObject();
 			return root;
 		}
 
@@ -303,29 +303,29 @@ namespace C1.Pdf
 			}));
 			int ap = WriteStream("Note appearance", entries.ToString(), appearance);
 
-			int n = aj("Note");
-			al();
-			an("Type", "/Annot");
-			an("Subtype", "/" + note.SubtypeName);
-			an("Rect", "[" + FormatRect(pdfRect) + "]");
-			an("Contents", TextString(note.Contents));
-			an("Subj", TextString(note.DisplayName));
-			an("F", "4");
-			an("AP", string.Format("<< /N {0} 0 R >>", ap));
+			int n = BeginNewObject("Note");
+			BeginDictionary();
+			WriteEntry("Type", "/Annot");
+			WriteEntry("Subtype", "/" + note.SubtypeName);
+			WriteEntry("Rect", "[" + FormatRect(pdfRect) + "]");
+			WriteEntry("Contents", TextString(note.Contents));
+			WriteEntry("Subj", TextString(note.DisplayName));
+			WriteEntry("F", "4");
+			WriteEntry("AP", string.Format("<< /N {0} 0 R >>", ap));
 			if (line != null)
 			{
 				PointF b = PdfPointFromPoint(line.Begin), e = PdfPointFromPoint(line.End);
-				an("L", string.Format("[{0} {1} {2} {3}]", FormatNumber(b.X), FormatNumber(b.Y), FormatNumber(e.X), FormatNumber(e.Y)));
-				an("C", string.Format("[{0} {1} {2}]", FormatNumber(line.ForeColor.R / 255f), FormatNumber(line.ForeColor.G / 255f), FormatNumber(line.ForeColor.B / 255f)));
-				an("BS", string.Format("<< /W {0} >>", note.Thickness));
+				WriteEntry("L", string.Format("[{0} {1} {2} {3}]", FormatNumber(b.X), FormatNumber(b.Y), FormatNumber(e.X), FormatNumber(e.Y)));
+				WriteEntry("C", string.Format("[{0} {1} {2}]", FormatNumber(line.ForeColor.R / 255f), FormatNumber(line.ForeColor.G / 255f), FormatNumber(line.ForeColor.B / 255f)));
+				WriteEntry("BS", string.Format("<< /W {0} >>", note.Thickness));
 			}
 			else if (note is PdfTextNote textNote)
 			{
 				Font font = textNote.Font ?? NoteRenderer.DefaultFont;
-				an("DA", LiteralString(string.Format("/{0} {1} Tf 0 g", GetFont(font).ResourceName, FormatNumber(font.SizeInPoints))));
+				WriteEntry("DA", LiteralString(string.Format("/{0} {1} Tf 0 g", GetFont(font).ResourceName, FormatNumber(font.SizeInPoints))));
 			}
-			@as();
-			ak();
+			EndDictionary();
+			EndObject();
 			return n;
 		}
 

@@ -49,7 +49,7 @@ namespace C1.Pdf
 		}
 
 		// begins an object with a new number (the comment goes before it)
-		internal int aj(string comment)
+		internal int BeginNewObject(string comment)
 		{
 			int n = Reserve();
 			BeginObject(n, comment);
@@ -65,25 +65,25 @@ namespace C1.Pdf
 		}
 
 		// ends the object
-		internal void ak()
+		internal void EndObject()
 		{
 			Write("endobj\r\n");
 		}
 
 		// begins a dictionary
-		internal void al()
+		internal void BeginDictionary()
 		{
 			Write("<<\r\n");
 		}
 
 		// writes one dictionary entry
-		internal void an(string key, string value)
+		internal void WriteEntry(string key, string value)
 		{
 			Write("/{0} {1}\r\n", key, value);
 		}
 
 		// ends a dictionary
-		internal void @as()
+		internal void EndDictionary()
 		{
 			Write(">>\r\n");
 		}
@@ -91,16 +91,16 @@ namespace C1.Pdf
 		// writes a whole stream object: the entries go into its dictionary before /Length
 		internal int WriteStream(string comment, string entries, string data)
 		{
-			int n = aj(comment);
-			al();
+			int n = BeginNewObject(comment);
+			BeginDictionary();
 			if (!string.IsNullOrEmpty(entries))
 				Write(entries);
-			an("Length", data.Length.ToString(CultureInfo.InvariantCulture));
-			@as();
+			WriteEntry("Length", data.Length.ToString(CultureInfo.InvariantCulture));
+			EndDictionary();
 			Write("stream\r\n");
 			Write(data);
 			Write("\r\nendstream\r\n");
-			ak();
+			EndObject();
 			return n;
 		}
 
@@ -142,7 +142,7 @@ namespace C1.Pdf
 		/// <summary>
 		/// Returns true when the text holds characters beyond 7-bit ASCII (it needs Unicode).
 		/// </summary>
-		internal static bool s(string text)
+		internal static bool NeedsUnicode(string text)
 		{
 			if (text != null)
 			{
@@ -158,7 +158,7 @@ namespace C1.Pdf
 		// a PDF text string: literal when ASCII, else UTF-16BE with a byte order mark in hex
 		internal static string TextString(string text)
 		{
-			if (s(text))
+			if (NeedsUnicode(text))
 			{
 				var sb = new StringBuilder("<FEFF");
 				foreach (char ch in text)
