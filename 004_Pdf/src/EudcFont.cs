@@ -10,9 +10,9 @@ internal class EudcFont : FontBase
     : base(string.Empty, false, null)
   {
     // The outline text metrics are sizeof() == 212 bytes on x64.
-    aa_ = font;
-    ba = BuildFontName();
-    adm.otmSize = 212;  // TFS 179220, $OUT-2016-03-11 #12.
+    GdiFont = font;
+    FontName = BuildFontName();
+    OutlineMetrics.otmSize = 212;  // TFS 179220, $OUT-2016-03-11 #12.
     using (Bitmap bmp = new Bitmap(1, 1))
     {
       // TFS 202840.  $PDF-2017-01-08 #2.
@@ -30,13 +30,13 @@ internal class EudcFont : FontBase
         }
 
         IntPtr hdc = gfx.GetHdc();
-        IntPtr hfont = FontBase.y(fontGdi);  // TFS 202840.  $PDF-2017-01-08 #2.
+        IntPtr hfont = FontBase.CreateHfont(fontGdi);  // TFS 202840.  $PDF-2017-01-08 #2.
         IntPtr oldFont = Win32.SelectObject(hdc, hfont);
 
         // Get metrics
-        if (Win32.GetOutlineTextMetrics(hdc, 212, ref adm) != 0)
+        if (Win32.GetOutlineTextMetrics(hdc, 212, ref OutlineMetrics) != 0)
         {
-          Win32.TEXTMETRIC tm = adm.otmTextMetrics;
+          Win32.TEXTMETRIC tm = OutlineMetrics.otmTextMetrics;
           // Widths cover only single-byte codes, so a range of 32..0xFFFF shrinks to 32..255 and
           // gives 224 entries.
           tm.tmLastChar = (char)Math.Min(255, tm.tmLastChar);
@@ -58,19 +58,19 @@ internal class EudcFont : FontBase
             }
           }
 
-          c(charWidths);
+          SetWidths(charWidths);
         }
 
         // Attempt to embed raw wrapper
-        if (adm.otmfsType != 2 &&
-            (adm.otmfsType & (1 << 9)) == 0)
+        if (OutlineMetrics.otmfsType != 2 &&
+            (OutlineMetrics.otmfsType & (1 << 9)) == 0)
         {
-          // acu is set even when the subset is then dropped as invalid or not embeddable.
-          acy = RawFontSubSet.GetFontSubSet(name);
-          acu = true;
-          if (acy.IsInvalid || !acy.CanEmbed)
+          // EmbedRequested is set even when the subset is then dropped as invalid or not embeddable.
+          RawFont = RawFontSubSet.GetFontSubSet(name);
+          EmbedRequested = true;
+          if (RawFont.IsInvalid || !RawFont.CanEmbed)
           {
-            acy = null;
+            RawFont = null;
           }
         }
 
@@ -92,17 +92,17 @@ internal class EudcFont : FontBase
   internal override string BuildFontName()
   {
     var buf = new System.Text.StringBuilder("/");
-    buf.Append(FontBase.v(aa_.Name));
+    buf.Append(FontBase.ToPdfName(GdiFont.Name));
     buf.Append("-EUDC");
-    if (aa_.Bold && aa_.Italic)
+    if (GdiFont.Bold && GdiFont.Italic)
     {
       buf.Append(",BoldItalic");
     }
-    else if (aa_.Bold)
+    else if (GdiFont.Bold)
     {
       buf.Append(",Bold");
     }
-    else if (aa_.Italic)
+    else if (GdiFont.Italic)
     {
       buf.Append(",Italic");
     }

@@ -16,14 +16,14 @@ internal class FontBase
   internal const float LineSpacingRatio = 1.2f;
 
   // the GDI font
-  internal Font aa_;
+  internal Font GdiFont;
   // the PDF font name, with its leading slash
-  internal string ba;
+  internal string FontName;
   // outline text metrics read from GDI
-  internal Win32.OUTLINETEXTMETRIC adm;
+  internal Win32.OUTLINETEXTMETRIC OutlineMetrics;
   // the raw font data to embed, and whether it was asked for
-  internal RawFontSubSet acy;
-  internal bool acu;
+  internal RawFontSubSet RawFont;
+  internal bool EmbedRequested;
 
   internal string ResourceName;
   internal int ObjectNumber;
@@ -37,29 +37,29 @@ internal class FontBase
   {
     this.symbolic = symbolic;
     this.table = table;
-    ba = string.IsNullOrEmpty(name) ? string.Empty : "/" + v(name);
+    FontName = string.IsNullOrEmpty(name) ? string.Empty : "/" + ToPdfName(name);
   }
 
   internal virtual string BuildFontName()
   {
-    return ba;
+    return FontName;
   }
 
-  // sets the glyph widths (1000 units per em) of the characters from the first char of adm on
-  internal void c(int[] charWidths)
+  // sets the glyph widths (1000 units per em) of the characters from the first char of OutlineMetrics on
+  internal void SetWidths(int[] charWidths)
   {
-    firstChar = adm.otmTextMetrics.tmFirstChar;
+    firstChar = OutlineMetrics.otmTextMetrics.tmFirstChar;
     widths = charWidths;
   }
 
   // a GDI font handle for the font; the caller deletes it
-  internal static IntPtr y(Font font)
+  internal static IntPtr CreateHfont(Font font)
   {
     return font.ToHfont();
   }
 
   // a PDF name from a family name: no spaces, other delimiters as #xx
-  internal static string v(string name)
+  internal static string ToPdfName(string name)
   {
     var sb = new StringBuilder();
     foreach (char ch in name)

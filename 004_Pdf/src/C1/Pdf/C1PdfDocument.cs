@@ -152,7 +152,7 @@ namespace C1.Pdf
 			string name = FontBase.StandardName(font);
 			foreach (FontBase f in _fonts)
 			{
-				if (f.ba == "/" + name)
+				if (f.FontName == "/" + name)
 					return f;
 			}
 			var pdfFont = new FontBase(name, name == "Symbol" || name == "ZapfDingbats", Handle.FindTable(name));
