@@ -19,9 +19,9 @@ internal class ImageResourceList : System.Collections.Generic.List<ImageItem>
     for (int i = 0; i < Count; i++)
     {
       ImageItem info = this[i];
-      if (info.adx != 0)
+      if (info.ObjectNumber != 0)
       {
-        pdf.Write(" /I{0} {1} 0 R", IndexOf(info), info.adx);
+        pdf.Write(" /I{0} {1} 0 R", IndexOf(info), info.ObjectNumber);
       }
     }
   }

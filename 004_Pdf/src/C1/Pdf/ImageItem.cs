@@ -14,7 +14,7 @@ namespace C1.Pdf
 	{
 		internal Image Image;
 		// the object number of the written image, 0 until it is written
-		internal int adx;
+		internal int ObjectNumber;
 
 		internal ImageItem(Image image)
 		{
@@ -44,7 +44,7 @@ namespace C1.Pdf
 				}
 			}
 			string entries = string.Format("/Type /XObject\r\n/Subtype /Image\r\n/Width {0}\r\n/Height {1}\r\n/ColorSpace /DeviceRGB\r\n/BitsPerComponent 8\r\n/Filter /FlateDecode\r\n", width, height);
-			adx = pdf.WriteStream("Image", entries, Latin1(Compress(rgb)));
+			ObjectNumber = pdf.WriteStream("Image", entries, Latin1(Compress(rgb)));
 		}
 
 		// zlib format: header, deflate data, Adler-32 checksum
