@@ -60,7 +60,7 @@ public class PdfWriterTests
     {
         var pdf = new C1PdfDocument();
         var list = new GraphicsStateList(pdf);
-        list.Add(new GraphicsState2 { BlendMode = BlendMode.b, FillOpacity = 25 });
+        list.Add(new GraphicsState2 { BlendMode = BlendMode.Multiply, FillOpacity = 25 });
         var inactive = new GraphicsState2 { StrokeOpacity = 40, IsActive = false };
         list.Add(inactive);
         string output = pdf.Capture(() =>
@@ -75,7 +75,7 @@ public class PdfWriterTests
         Assert.Contains("/CA 0.60", output);
         Assert.Equal(1, CountOf(output, "/ca "));
         Assert.Contains("/ExtGState <</GS0 " + list[0].ObjectNumber + " 0 R>>", output);
-        Assert.Equal(0, list.IndexOf(new GraphicsState2 { BlendMode = BlendMode.b, FillOpacity = 25 }));
+        Assert.Equal(0, list.IndexOf(new GraphicsState2 { BlendMode = BlendMode.Multiply, FillOpacity = 25 }));
         // opacity is a clamped transparency percentage
         Assert.Equal(100f, new GraphicsState2 { FillOpacity = 150 }.FillOpacity);
         Assert.Equal(0f, new GraphicsState2 { StrokeOpacity = -5 }.StrokeOpacity);
@@ -93,10 +93,10 @@ public class PdfWriterTests
     public void BlendModeNames()
     {
         var gs = new GraphicsState2();
-        Assert.Equal("Normal", gs.BlendModeName(BlendMode.a));
-        Assert.Equal("Screen", gs.BlendModeName(BlendMode.c));
-        Assert.Equal("ColorBurn", gs.BlendModeName(BlendMode.h));
-        Assert.Equal("Exclusion", gs.BlendModeName(BlendMode.l));
+        Assert.Equal("Normal", gs.BlendModeName(BlendMode.Normal));
+        Assert.Equal("Screen", gs.BlendModeName(BlendMode.Screen));
+        Assert.Equal("ColorBurn", gs.BlendModeName(BlendMode.ColorBurn));
+        Assert.Equal("Exclusion", gs.BlendModeName(BlendMode.Exclusion));
         Assert.Equal("Normal", gs.BlendModeName((BlendMode)99));
     }
 

@@ -1,19 +1,18 @@
 /// <summary>
-/// The blend modes of a transparency state (see GraphicsState2.BlendModeName): a Normal, b Multiply, c Screen,
-/// d Overlay, e Darken, f Lighten, g ColorDodge, h ColorBurn, i HardLight, j SoftLight, k Difference, l Exclusion.
+/// The blend modes of a transparency state, written by their PDF names (see GraphicsState2.BlendModeName).
 /// </summary>
 internal enum BlendMode
 {
-  a,
-  b,
-  c,
-  d,
-  e,
-  f,
-  g,
-  h,
-  i,
-  j,
-  k,
-  l,
+  Normal,
+  Multiply,
+  Screen,
+  Overlay,
+  Darken,
+  Lighten,
+  ColorDodge,
+  ColorBurn,
+  HardLight,
+  SoftLight,
+  Difference,
+  Exclusion,
 }

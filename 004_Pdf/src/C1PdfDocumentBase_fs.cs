@@ -47,22 +47,22 @@ internal class GraphicsState2
   internal bool IsActive = true;
 
   // blend mode values
-  BlendMode c = BlendMode.a;
+  BlendMode blendMode = BlendMode.Normal;
   // alpha value of stroke operation in percents
-  float d = 0f;
+  float strokeOpacity = 0f;
   // alpha value of fill operation in percents
-  float e = 0f;
+  float fillOpacity = 0f;
 
   // Blend mode
   internal BlendMode BlendMode
   {
     get
     {
-      return c;
+      return blendMode;
     }
     set
     {
-      c = value;
+      blendMode = value;
     }
   }
 
@@ -71,12 +71,12 @@ internal class GraphicsState2
   {
     get
     {
-      return d;
+      return strokeOpacity;
     }
     set
     {
       // Opacity is a transparency percentage: 0 is opaque and 100 is fully transparent.
-      d = Math.Max(0f, Math.Min(100f, value));
+      strokeOpacity = Math.Max(0f, Math.Min(100f, value));
     }
   }
 
@@ -85,11 +85,11 @@ internal class GraphicsState2
   {
     get
     {
-      return e;
+      return fillOpacity;
     }
     set
     {
-      e = Math.Max(0f, Math.Min(100f, value));
+      fillOpacity = Math.Max(0f, Math.Min(100f, value));
     }
   }
 
@@ -98,15 +98,15 @@ internal class GraphicsState2
   {
     get
     {
-      if (c != BlendMode.a)
+      if (blendMode != BlendMode.Normal)
       {
         return false;
       }
-      if (d != 0f)
+      if (strokeOpacity != 0f)
       {
         return false;
       }
-      if (e != 0f)
+      if (fillOpacity != 0f)
       {
         return false;
       }
@@ -136,29 +136,29 @@ internal class GraphicsState2
   {
     switch (mode)
     {
-      case BlendMode.h:
+      case BlendMode.ColorBurn:
         return "ColorBurn";
-      case BlendMode.g:
+      case BlendMode.ColorDodge:
         return "ColorDodge";
-      case BlendMode.e:
+      case BlendMode.Darken:
         return "Darken";
-      case BlendMode.k:
+      case BlendMode.Difference:
         return "Difference";
-      case BlendMode.l:
+      case BlendMode.Exclusion:
         return "Exclusion";
-      case BlendMode.i:
+      case BlendMode.HardLight:
         return "HardLight";
-      case BlendMode.f:
+      case BlendMode.Lighten:
         return "Lighten";
-      case BlendMode.b:
+      case BlendMode.Multiply:
         return "Multiply";
-      case BlendMode.d:
+      case BlendMode.Overlay:
         return "Overlay";
-      case BlendMode.c:
+      case BlendMode.Screen:
         return "Screen";
-      case BlendMode.j:
+      case BlendMode.SoftLight:
         return "SoftLight";
-      case BlendMode.a:
+      case BlendMode.Normal:
       default:
         return "Normal";
     }
