@@ -12,10 +12,9 @@ internal class EudcFont : FontBase
     // The outline text metrics are sizeof() == 212 bytes on x64.
     GdiFont = font;
     FontName = BuildFontName();
-    OutlineMetrics.otmSize = 212;  // TFS 179220, $OUT-2016-03-11 #12.
+    OutlineMetrics.otmSize = 212;
     using (Bitmap bmp = new Bitmap(1, 1))
     {
-      // TFS 202840.  $PDF-2017-01-08 #2.
       using (Graphics gfx = Graphics.FromImage(bmp))
       {
         // At 96 DPI this is 72000/96 = 750 pt, so the em is 1000 pixels and GDI widths come back
@@ -30,7 +29,7 @@ internal class EudcFont : FontBase
         }
 
         IntPtr hdc = gfx.GetHdc();
-        IntPtr hfont = FontBase.CreateHfont(fontGdi);  // TFS 202840.  $PDF-2017-01-08 #2.
+        IntPtr hfont = FontBase.CreateHfont(fontGdi);
         IntPtr oldFont = Win32.SelectObject(hdc, hfont);
 
         // Get metrics
@@ -48,7 +47,7 @@ internal class EudcFont : FontBase
           }
           else
           {
-            // TFS 193881.  HowTo :: Get glyph widths (TFS 269725, $OUT-2017-01-05 #6)
+            // Get glyph widths one character at a time
             Size size = Size.Empty;
             for (int i = 0; i < charWidths.Length; i++)
             {
@@ -79,7 +78,6 @@ internal class EudcFont : FontBase
         Win32.SelectObject(hdc, oldFont);
         gfx.ReleaseHdc(hdc);
         fontGdi.Dispose();
-        // TFS 201041.  $OUT-2016-03-11 #12.
         Win32.DeleteObject(hfont);
 
       }

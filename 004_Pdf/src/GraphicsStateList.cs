@@ -42,7 +42,6 @@ internal class GraphicsStateList : System.Collections.ObjectModel.Collection<Gra
 }
 internal class GraphicsState2
 {
-  // TFS 278163, $PDF-2017-09-08 #2: PdfA 3b validation failure (2/2).
   internal int ObjectNumber;
   internal bool IsActive = true;
 

@@ -102,7 +102,6 @@ internal class HtmlTextRenderer
           sizePixel.Height = nextStart - start;
         }
 
-        // 155081
         IntPtr hdc = tempGraphics.GetHdc();
         image = new Metafile(hdc, rectImage, MetafileFrameUnit.Pixel, EmfType.EmfOnly);
         using (Graphics g = Graphics.FromImage(image))
@@ -148,7 +147,6 @@ internal class HtmlTextRenderer
     return nextStart;
   }
 
-  // TFS 278791, $PDF-2017-09-11 #10: Allow to create its own HTML Tags.
   /// <summary>
   /// Creates the style with the default font and brush.
   /// </summary>
