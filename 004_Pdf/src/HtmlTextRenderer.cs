@@ -35,7 +35,7 @@ internal class HtmlTextRenderer
       // This converts points to pixels at 96 DPI, rounded: 12 pt gives 16 px. A size of 0 or less
       // passes -1.
       int heightPixel = size > 0 ? (int)((size * 96 / 72) + 0.5) : -1;
-      var style = this.eUseDefaultFondAndFontSize(font, brush);
+      var style = this.CreateDefaultStyle(font, brush);
       // create element
       el = new HtmlElement(style, html, false, heightPixel);
       el.GeneratePdfTags = true;
@@ -150,13 +150,12 @@ internal class HtmlTextRenderer
   /// <summary>
   /// Creates the style with the default font and brush.
   /// </summary>
-  private Style eUseDefaultFondAndFontSize(Font font, Brush brush)
+  private Style CreateDefaultStyle(Font font, Brush brush)
   {
-    var style = new Style()
+    return new Style()
     {
       Font = font,
       ForeBrush = brush,
     };
-    return style;
   }
 }
