@@ -31,7 +31,7 @@ class RtfTextBox : System.Windows.Forms.RichTextBox
     /// <summary>
     /// If true then the RichEdit 5.0 control could not be used and the default control is used instead.
     /// </summary>
-    static bool _useRichEdit = false;
+    static bool _useDefaultControl = false;
 
     const int WM_USER = 0x0400;
     const int WS_EX_TRANSPARENT = 0x0020;
@@ -78,8 +78,8 @@ class RtfTextBox : System.Windows.Forms.RichTextBox
         get
         {
             CreateParams createParams = base.CreateParams;
-            createParams.ExStyle |= 0x00000020; //WS_EX_TRANSPARENT
-            if (!_useRichEdit)
+            createParams.ExStyle |= WS_EX_TRANSPARENT;
+            if (!_useDefaultControl)
             {
                 hLibrary = LoadLibrary("msftedit.dll");
                 if (hLibrary != IntPtr.Zero)
@@ -125,7 +125,7 @@ class RtfTextBox : System.Windows.Forms.RichTextBox
         try
         {
             // Check that the RichEdit 5.0 control can be used.
-            if(!_useRichEdit)
+            if(!_useDefaultControl)
             {
                 rtb.SelectAll();
             }
@@ -134,7 +134,7 @@ class RtfTextBox : System.Windows.Forms.RichTextBox
         {
             // The RichEdit 5.0 control failed.
             // Create a new RtfTextBox using the default control.
-            _useRichEdit = true;
+            _useDefaultControl = true;
             rtb = new RtfTextBox();
         }
 
