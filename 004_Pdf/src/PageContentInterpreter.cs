@@ -217,15 +217,15 @@ internal abstract class PageContentInterpreter
 		{
 			double size = p.PopDouble();
 			string name = p.PopString();
-			PdfDictionary fontDictionary = PdfDocument.FindFont(((PdfObjectWrapper)p.Page).ObjectDictionary, name);
+			PdfDictionary fontDictionary = PdfDocument.FindFont(p.Page.ObjectDictionary, name);
 			if (fontDictionary != null)
 			{
 				// Fonts are cached per document by dictionary, so pages that share a font parse it
 				// once. An unknown font name leaves the current font as it is.
-				if (!((PdfObjectWrapper)p.Page).Document.FontCache.TryGetValue(fontDictionary, out var font))
+				if (!p.Page.Document.FontCache.TryGetValue(fontDictionary, out var font))
 				{
 					font = PdfFont.Create(fontDictionary);
-					((PdfObjectWrapper)p.Page).Document.FontCache.Add(fontDictionary, font);
+					p.Page.Document.FontCache.Add(fontDictionary, font);
 				}
 				p.SetFont(font, size);
 			}
@@ -303,12 +303,12 @@ internal abstract class PageContentInterpreter
 		Operators.Add("CS", delegate(PageContentInterpreter p)
 		{
 			string objectName = p.PopString();
-			p.ImageDecoder(objectName, stroke: true, ref p.GraphicsState.StrokeColor);
+			p.SetColorSpace(objectName, stroke: true, ref p.GraphicsState.StrokeColor);
 		});
 		Operators.Add("cs", delegate(PageContentInterpreter p)
 		{
 			string objectName = p.PopString();
-			p.ImageDecoder(objectName, stroke: false, ref p.GraphicsState.FillColor);
+			p.SetColorSpace(objectName, stroke: false, ref p.GraphicsState.FillColor);
 		});
 		Operators.Add("SC", delegate(PageContentInterpreter p)
 		{
@@ -433,7 +433,7 @@ internal abstract class PageContentInterpreter
 
 	private void Interpret()
 	{
-		PdfDocument document = ((PdfObjectWrapper)Page).Document;
+		PdfDocument document = Page.Document;
 		while (true)
 		{
 			// Operators are matched only when a bare token names a known handler; every other
@@ -473,7 +473,7 @@ internal abstract class PageContentInterpreter
 		case "/DeviceCMYK":
 			return ColorSpaceKind.Cmyk;
 		default:
-			colorSpaces = ((PdfObjectWrapper)Page).ObjectDictionary.GetDictionary("/ColorSpace");
+			colorSpaces = Page.ObjectDictionary.GetDictionary("/ColorSpace");
 			if (colorSpaces == null)
 			{
 				return ColorSpaceKind.Unknown;
@@ -734,7 +734,7 @@ internal abstract class PageContentInterpreter
 
 	protected virtual void ApplyExtGState(string name)
 	{
-		if (((PdfObjectWrapper)Page).ObjectDictionary.GetDictionary("/ExtGState") == null || !((PdfObjectWrapper)Page).ObjectDictionary.GetDictionary("/ExtGState").TryGetValue(name, out var value))
+		if (Page.ObjectDictionary.GetDictionary("/ExtGState") == null || !Page.ObjectDictionary.GetDictionary("/ExtGState").TryGetValue(name, out var value))
 		{
 			return;
 		}
@@ -1038,7 +1038,7 @@ internal abstract class PageContentInterpreter
 		}
 	}
 
-	protected virtual void ImageDecoder(string name, bool stroke, ref ColorState colorState)
+	protected virtual void SetColorSpace(string name, bool stroke, ref ColorState colorState)
 	{
 		colorState.Kind = ResolveColorSpace(name);
 		switch (colorState.Kind)
@@ -1092,7 +1092,7 @@ internal abstract class PageContentInterpreter
 
 	protected virtual void DrawInlineImage()
 	{
-		PdfDictionary image = ((PdfObjectWrapper)Page).Document.ReadInlineImage(contentReader, ((PdfObjectWrapper)Page).ObjectDictionary);
+		PdfDictionary image = Page.Document.ReadInlineImage(contentReader, Page.ObjectDictionary);
 		if (image != null)
 		{
 			DrawImage(image);
@@ -1101,7 +1101,7 @@ internal abstract class PageContentInterpreter
 
 	protected virtual void PaintXObject()
 	{
-		if (((PdfObjectWrapper)Page).ObjectDictionary.GetDictionary("/XObject") == null)
+		if (Page.ObjectDictionary.GetDictionary("/XObject") == null)
 		{
 			return;
 		}
@@ -1111,7 +1111,7 @@ internal abstract class PageContentInterpreter
 		}
 		PdfDictionary xObject = null;
 		string key = Operands.Pop() as string;
-		if (((PdfObjectWrapper)Page).ObjectDictionary.GetDictionary("/XObject").TryGetValue(key, out var value))
+		if (Page.ObjectDictionary.GetDictionary("/XObject").TryGetValue(key, out var value))
 		{
 			xObject = value as PdfDictionary;
 		}
@@ -1161,10 +1161,10 @@ internal abstract class PageContentInterpreter
 		// The form stands in as the page's resource dictionary while it runs, with the old
 		// dictionary as its parent, so names not found in the form can still resolve from the
 		// page. Both links are restored after the form has been read.
-		PdfDictionary resources = ((PdfObjectWrapper)Page).ObjectDictionary;
+		PdfDictionary resources = Page.ObjectDictionary;
 		PdfDictionary parent = form.Parent;
 		BinaryReader reader = contentReader;
-		((PdfObjectWrapper)Page).ObjectDictionary = form;
+		Page.ObjectDictionary = form;
 		form.Parent = resources;
 		int clipCount = GraphicsState.ClipCount;
 		// The form is read from its own stream by the same Interpret loop, and the page reader is
@@ -1177,7 +1177,7 @@ internal abstract class PageContentInterpreter
 		}
 		contentReader = reader;
 		form.Parent = parent;
-		((PdfObjectWrapper)Page).ObjectDictionary = resources;
+		Page.ObjectDictionary = resources;
 		// Clips opened inside the form are closed before the caller's state is popped, so
 		// FinishClipping is called once for each clip the form added.
 		while (GraphicsState.ClipCount > clipCount)
@@ -1207,7 +1207,7 @@ internal abstract class PageContentInterpreter
 		{
 			return null;
 		}
-		if (!ImageDataReader.Decode(result, ((PdfObjectWrapper)Page).ObjectDictionary.GetDictionary("/ColorSpace"), image))
+		if (!ImageDataReader.Decode(result, Page.ObjectDictionary.GetDictionary("/ColorSpace"), image))
 		{
 			result.Dispose();
 			return null;
@@ -1238,7 +1238,7 @@ internal abstract class PageContentInterpreter
 			{
 				using (mask)
 				{
-					if (ImageDataReader.Decode(mask, ((PdfObjectWrapper)Page).ObjectDictionary.GetDictionary("/ColorSpace"), maskDictionary))
+					if (ImageDataReader.Decode(mask, Page.ObjectDictionary.GetDictionary("/ColorSpace"), maskDictionary))
 					{
 						result.ApplyMask(mask);
 					}
@@ -1290,7 +1290,7 @@ internal abstract class PageContentInterpreter
 		GraphicsState.Transform = InitialMatrix;
 		try
 		{
-			contentReader = ((PdfObjectWrapper)Page).Document.OpenContentReader(((PdfObjectWrapper)Page).ObjectDictionary);
+			contentReader = Page.Document.OpenContentReader(Page.ObjectDictionary);
 			Interpret();
 		}
 		finally
@@ -1308,7 +1308,7 @@ internal abstract class PageContentInterpreter
 
 	public AnnotationList GetAnnotations()
 	{
-		if (((PdfObjectWrapper)Page).ObjectDictionary.GetArray("/Annots") is List<object> { Count: >0 } list)
+		if (Page.ObjectDictionary.GetArray("/Annots") is List<object> { Count: >0 } list)
 		{
 			AnnotationList annotations = new AnnotationList();
 			foreach (object item in list)
