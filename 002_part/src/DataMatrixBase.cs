@@ -35,11 +35,11 @@ abstract class DataMatrixBase : BarCodeBase
     protected override void ApplyMargins()
     {
         // Quiet zone is four modules wide on each side; a module size of 2 gives margins of 8.
-        double moduleSize = this.m * quietZoneModuleCount;
-        this.af.Left = moduleSize;
-        this.af.Top = moduleSize;
-        this.af.Right = moduleSize;
-        this.af.Bottom = moduleSize;
+        double margin = this.m * quietZoneModuleCount;
+        this.af.Left = margin;
+        this.af.Top = margin;
+        this.af.Right = margin;
+        this.af.Bottom = margin;
     }
 
     public bool IsActive = false;
