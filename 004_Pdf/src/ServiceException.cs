@@ -5,6 +5,6 @@ using System;
 /// </summary>
 internal class ServiceException : Exception
 {
-    public ServiceException(string s) : base(s)
+    public ServiceException(string message) : base(message)
     { }
 }

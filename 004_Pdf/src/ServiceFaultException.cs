@@ -3,6 +3,6 @@
 /// </summary>
 internal class ServiceFaultException : ServiceException
 {
-    public ServiceFaultException(string s) : base(s)
+    public ServiceFaultException(string message) : base(message)
     { }
 }
