@@ -77,31 +77,30 @@ internal enum PaintOptions
 }
 
 /// <summary>
-/// Parts of an axis scroll bar a point can hit: a nothing, b the increment button, c the
-/// decrement button, d the scale button, e the thumb, f the track before the thumb, g the track
-/// after it, h the first position, i the last position.
+/// Parts of an axis scroll bar a point can hit, and the first and last positions a scroll can
+/// go to.
 /// </summary>
 internal enum ScrollHitPart
 {
-	a,
-	b,
-	c,
-	d,
-	e,
-	f,
-	g,
-	h,
-	i,
+	None,
+	IncreaseButton,
+	DecreaseButton,
+	ScaleButton,
+	Thumb,
+	TrackBeforeThumb,
+	TrackAfterThumb,
+	First,
+	Last,
 }
 
 /// <summary>
-/// Visual state of a scroll bar button: a normal, b hot, c pressed.
+/// Visual state of a scroll bar button.
 /// </summary>
 internal enum ButtonVisualStyle
 {
-	a,
-	b,
-	c,
+	Normal,
+	Hot,
+	Pressed,
 }
 
 /// <summary>

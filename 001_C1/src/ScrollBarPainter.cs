@@ -11,8 +11,8 @@ internal class ScrollBarPainter
 	{
 		switch (style)
 		{
-			case ButtonVisualStyle.b: return ScrollBarState.Hot;
-			case ButtonVisualStyle.c: return ScrollBarState.Pressed;
+			case ButtonVisualStyle.Hot: return ScrollBarState.Hot;
+			case ButtonVisualStyle.Pressed: return ScrollBarState.Pressed;
 			default: return ScrollBarState.Normal;
 		}
 	}

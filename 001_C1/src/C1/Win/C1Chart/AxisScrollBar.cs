@@ -80,10 +80,10 @@ namespace C1.Win.C1Chart
             if (_list.Reversed)
                 switch (bp)
                 {
-                    case ScrollHitPart.c: bp = ScrollHitPart.b; break;
-                    case ScrollHitPart.b: bp = ScrollHitPart.c; break;
-                    case ScrollHitPart.f: bp = ScrollHitPart.g; break;
-                    case ScrollHitPart.g: bp = ScrollHitPart.f; break;
+                    case ScrollHitPart.DecreaseButton: bp = ScrollHitPart.IncreaseButton; break;
+                    case ScrollHitPart.IncreaseButton: bp = ScrollHitPart.DecreaseButton; break;
+                    case ScrollHitPart.TrackBeforeThumb: bp = ScrollHitPart.TrackAfterThumb; break;
+                    case ScrollHitPart.TrackAfterThumb: bp = ScrollHitPart.TrackBeforeThumb; break;
                     default: return bp;
                 }
             return bp;
@@ -98,24 +98,24 @@ namespace C1.Win.C1Chart
             switch (type)
             {
                 case ScrollEventType.SmallDecrement:
-                    ScrollChart(FlipVert(ScrollHitPart.c));
+                    ScrollChart(FlipVert(ScrollHitPart.DecreaseButton));
                     break;
                 case ScrollEventType.SmallIncrement:
-                    ScrollChart(FlipVert(ScrollHitPart.b));
+                    ScrollChart(FlipVert(ScrollHitPart.IncreaseButton));
                     break;
                 case ScrollEventType.LargeDecrement:
-                    ScrollChart(FlipVert(ScrollHitPart.f), true);
+                    ScrollChart(FlipVert(ScrollHitPart.TrackBeforeThumb), true);
                     break;
                 case ScrollEventType.LargeIncrement:
-                    ScrollChart(FlipVert(ScrollHitPart.g), true);
+                    ScrollChart(FlipVert(ScrollHitPart.TrackAfterThumb), true);
                     break;
                 case ScrollEventType.First:
                     // Adding -Value as the delta lands on 0.
-                    Value = PerformScroll(-Value, ScrollHitPart.h, true);
+                    Value = PerformScroll(-Value, ScrollHitPart.First, true);
                     break;
                 case ScrollEventType.Last:
                     // Adding 1 - Value as the delta lands on 1.
-                    Value = PerformScroll(1 - Value, ScrollHitPart.h, true);
+                    Value = PerformScroll(1 - Value, ScrollHitPart.First, true);
                     break;
                 default:
                     break;
@@ -149,16 +149,16 @@ namespace C1.Win.C1Chart
                     ScrollEventType t = ScrollEventType.EndScroll;
                     switch (buttonClicked)
                     {
-                        case ScrollHitPart.a:
+                        case ScrollHitPart.None:
                             t = ScrollEventType.ThumbPosition;
                             break;
-                        case ScrollHitPart.c: t = ScrollEventType.SmallDecrement; break;
-                        case ScrollHitPart.b: t = ScrollEventType.SmallIncrement; break;
-                        case ScrollHitPart.f: t = ScrollEventType.LargeDecrement; break;
-                        case ScrollHitPart.g: t = ScrollEventType.LargeIncrement; break;
-                        case ScrollHitPart.e: t = ScrollEventType.ThumbTrack; break;
-                        case ScrollHitPart.i: t = ScrollEventType.Last; break;
-                        case ScrollHitPart.h: t = ScrollEventType.First; break;
+                        case ScrollHitPart.DecreaseButton: t = ScrollEventType.SmallDecrement; break;
+                        case ScrollHitPart.IncreaseButton: t = ScrollEventType.SmallIncrement; break;
+                        case ScrollHitPart.TrackBeforeThumb: t = ScrollEventType.LargeDecrement; break;
+                        case ScrollHitPart.TrackAfterThumb: t = ScrollEventType.LargeIncrement; break;
+                        case ScrollHitPart.Thumb: t = ScrollEventType.ThumbTrack; break;
+                        case ScrollHitPart.Last: t = ScrollEventType.Last; break;
+                        case ScrollHitPart.First: t = ScrollEventType.First; break;
                     }
                     if (t != ScrollEventType.EndScroll)
                     {
@@ -858,7 +858,7 @@ namespace C1.Win.C1Chart
         {
             // The scroll repeats every tick while the left button stays down over the same part.
             // Moving off that part, or releasing the button, stops the timer.
-            if (System.Windows.Forms.Control.MouseButtons == MouseButtons.Left && _timerButtonClicked != ScrollHitPart.a)
+            if (System.Windows.Forms.Control.MouseButtons == MouseButtons.Left && _timerButtonClicked != ScrollHitPart.None)
             {
                 Point p = System.Windows.Forms.Control.MousePosition;
                 p = _scrollBar.PointToClient(p);
@@ -873,7 +873,7 @@ namespace C1.Win.C1Chart
         }
 
         internal System.Windows.Forms.Timer RepaintTimer;
-        private ScrollHitPart _timerButtonClicked = ScrollHitPart.a;
+        private ScrollHitPart _timerButtonClicked = ScrollHitPart.None;
         #endregion
 
         #region Private Methods
@@ -887,14 +887,14 @@ namespace C1.Win.C1Chart
             double d = 0;
             switch (pressed)
             {
-                case ScrollHitPart.c:
+                case ScrollHitPart.DecreaseButton:
                     // On a reversed axis the arrow steps move the other way, so the screen
                     // direction stays the same.
                     d = _list.Reversed ? _step : -_step; break;
-                case ScrollHitPart.b:
+                case ScrollHitPart.IncreaseButton:
                     d = _list.Reversed ? -_step : _step; break;
-                case ScrollHitPart.f:
-                case ScrollHitPart.g:
+                case ScrollHitPart.TrackBeforeThumb:
+                case ScrollHitPart.TrackAfterThumb:
                     {
                         // A page step in Value units is one visible window: the thumb travels over
                         // (1 - Scale), so Scale / (1 - Scale) of that travel equals Scale of the
@@ -903,7 +903,7 @@ namespace C1.Win.C1Chart
                         // Mouse page clicks on a vertical bar invert the sign. Calls coming
                         // through Scroll pass allowChange as true and keep it.
                         if (IsVertical && !allowChange) ft = -ft;
-                        if (pressed == ScrollHitPart.f)
+                        if (pressed == ScrollHitPart.TrackBeforeThumb)
                             d = _list.Reversed ? ft : -ft;
                         else
                             d = _list.Reversed ? -ft : ft;
@@ -977,11 +977,11 @@ namespace C1.Win.C1Chart
             {
                 if ((int)hit == (int)part && mbt == MouseButtons.None)
                     bs = _nRbtn1; // under mouse flat
-                ButtonVisualStyle bb2 = ButtonVisualStyle.a;
+                ButtonVisualStyle bb2 = ButtonVisualStyle.Normal;
                 if (bs == _nRbtn2)
-                    bb2 = ButtonVisualStyle.c;
+                    bb2 = ButtonVisualStyle.Pressed;
                 else if (bs == _nRbtn1)
-                    bb2 = ButtonVisualStyle.b;
+                    bb2 = ButtonVisualStyle.Hot;
                 if (part == ScrollPart.Thumb)
                 {
                     _scrollBar.ScrollBarPainter.DrawThumb(g, r2, IsVertical ? Orientation.Vertical : Orientation.Horizontal, bb2);
@@ -1294,7 +1294,7 @@ namespace C1.Win.C1Chart
             // A bar of 1 pixel or less is not painted.
             if (_r.Width <= 1 || _r.Height <= 1) return;
             MouseButtons mbt = MouseButtons.None;
-            ScrollHitPart b = ScrollHitPart.a;
+            ScrollHitPart b = ScrollHitPart.None;
             if (!_scrollBar.m_isWeb)
             {
                 Point p = System.Windows.Forms.Control.MousePosition;
@@ -1310,7 +1310,7 @@ namespace C1.Win.C1Chart
             if (!_visible2)
                 _usefulStyle = false;
             if (_usefulStyle)
-                _scrollBar.ScrollBarPainter.DrawTrack(g, _r2, IsVertical ? Orientation.Vertical : Orientation.Horizontal, ButtonVisualStyle.a, true);
+                _scrollBar.ScrollBarPainter.DrawTrack(g, _r2, IsVertical ? Orientation.Vertical : Orientation.Horizontal, ButtonVisualStyle.Normal, true);
             else
                 if (FlatAppearance)
                     g.FillRectangle(SystemBrushes.ControlDark, _r2); // Bk color for Flat appearance
@@ -1384,26 +1384,26 @@ namespace C1.Win.C1Chart
             // Test order matters: the buttons and the thumb are checked before the track, which
             // contains the thumb's area.
             if (_arw1.Contains(x, y))
-                return ScrollHitPart.c;
+                return ScrollHitPart.DecreaseButton;
             if (_arw2.Contains(x, y))
-                return ScrollHitPart.b;
+                return ScrollHitPart.IncreaseButton;
             if (_r3.Contains(x, y))
-                return ScrollHitPart.e;
+                return ScrollHitPart.Thumb;
             if (_rbtn.Contains(x, y))
-                return ScrollHitPart.d;
+                return ScrollHitPart.ScaleButton;
             if (_r2.Contains(x, y))
             {
                 if (IsVertical)
                 {
                     // The track splits at the thumb: the vertical case splits at the thumb's
                     // bottom, the horizontal case at its left edge.
-                    if (y < _r3.Bottom) return ScrollHitPart.f;
-                    return ScrollHitPart.g;
+                    if (y < _r3.Bottom) return ScrollHitPart.TrackBeforeThumb;
+                    return ScrollHitPart.TrackAfterThumb;
                 }
-                if (x < _r3.Left) return ScrollHitPart.f;
-                return ScrollHitPart.g;
+                if (x < _r3.Left) return ScrollHitPart.TrackBeforeThumb;
+                return ScrollHitPart.TrackAfterThumb;
             }
-            return ScrollHitPart.a;
+            return ScrollHitPart.None;
         }
 
 
@@ -1434,7 +1434,7 @@ namespace C1.Win.C1Chart
                         _l = vl;
                     }
                     // With a zero delta this returns early without raising an event.
-                    PerformScroll(0, ScrollHitPart.a, false);
+                    PerformScroll(0, ScrollHitPart.None, false);
                 }
             }
 
@@ -1459,7 +1459,7 @@ namespace C1.Win.C1Chart
                     else
                         v = d;
 
-                    Value = PerformScroll(v, ScrollHitPart.e, false);
+                    Value = PerformScroll(v, ScrollHitPart.Thumb, false);
                     // The anchor moves to the current point so the next move event adds only its
                     // own increment.
                     _mdp.X = e.X;
@@ -1483,7 +1483,7 @@ namespace C1.Win.C1Chart
             ScrollHitPart i = HitTest(e.X, e.Y);
             // The drag anchor is set only when the press lands on the thumb; any other press or
             // any release clears it and stops MouseOver dragging.
-            if (!up && i == ScrollHitPart.e)
+            if (!up && i == ScrollHitPart.Thumb)
                 _mdp = new Point(e.X, e.Y);
             else
                 _mdp = Point.Empty;
@@ -1510,7 +1510,7 @@ namespace C1.Win.C1Chart
                     _timerButtonClicked = i;
                     Repainter.Start();
                 }
-                else _timerButtonClicked = ScrollHitPart.a;
+                else _timerButtonClicked = ScrollHitPart.None;
             }
         }
 
@@ -1538,7 +1538,7 @@ namespace C1.Win.C1Chart
             p = _scrollBar.PointToClient(p);
             ScrollHitPart b = HitTest(p.X, p.Y);
             // user click on the scrollbar - UI hit tester
-            if (b == ScrollHitPart.d)
+            if (b == ScrollHitPart.ScaleButton)
             {
                 ContextMenuStrip cm = GetScaleMenu();
                 if (cm != null) // invoke ContextMenu
