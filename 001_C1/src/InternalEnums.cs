@@ -24,21 +24,21 @@ internal enum LabelPosition
 }
 
 /// <summary>
-/// Groups of label positions the arranger may use (a to h); i marks the arrangement of data and
-/// other labels together and is no position.
+/// Groups of label positions the arranger may use; DataAndOtherLabels marks the arrangement of
+/// data and other labels together and is no position.
 /// </summary>
 [Flags]
 internal enum ArrangeFlags
 {
-	a = 0x1,
-	b = 0x2,
-	c = 0x4,
-	d = 0x8,
-	e = 0x10,
-	f = 0x20,
-	g = 0x40,
-	h = 0x80,
-	i = 0x100,
+	TopCorners = 0x1,
+	BottomCorners = 0x2,
+	Sides = 0x4,
+	SidesAboveAnchor = 0x8,
+	AboveBelowFromAnchor = 0x10,
+	AboveBelow = 0x20,
+	SidesFar = 0x40,
+	OnAnchor = 0x80,
+	DataAndOtherLabels = 0x100,
 }
 
 /// <summary>

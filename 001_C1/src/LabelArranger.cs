@@ -306,9 +306,9 @@ internal class LabelArranger {
 
     private LabelPosition[] GetCandidatePositions()
     {
-        // If no flag other than i is set, every position is a candidate. The order of this list
+        // If no flag other than DataAndOtherLabels is set, every position is a candidate. The order of this list
         // sets which position greedy picks when scores tie.
-        if ((relativeLocation & ~ArrangeFlags.i) == 0)
+        if ((relativeLocation & ~ArrangeFlags.DataAndOtherLabels) == 0)
         {
             return new LabelPosition[]
             {
@@ -332,42 +332,42 @@ internal class LabelArranger {
         }
         ArrayList al = new ArrayList();
 
-        if (((int)relativeLocation & (int)ArrangeFlags.a) > 0)
+        if (((int)relativeLocation & (int)ArrangeFlags.TopCorners) > 0)
         {
             al.Add(LabelPosition.TopLeft);
             al.Add(LabelPosition.TopRight);
         }
-        if (((int)relativeLocation & (int)ArrangeFlags.b) > 0)
+        if (((int)relativeLocation & (int)ArrangeFlags.BottomCorners) > 0)
         {
             al.Add(LabelPosition.BottomLeft);
             al.Add(LabelPosition.BottomRight);
         }
-        if (((int)relativeLocation & (int)ArrangeFlags.d) > 0)
+        if (((int)relativeLocation & (int)ArrangeFlags.SidesAboveAnchor) > 0)
         {
             al.Add(LabelPosition.Left2);
             al.Add(LabelPosition.Right2);
         }
-        if (((int)relativeLocation & (int)ArrangeFlags.c) > 0)
+        if (((int)relativeLocation & (int)ArrangeFlags.Sides) > 0)
         {
             al.Add(LabelPosition.MiddleLeft);
             al.Add(LabelPosition.MiddleRight);
         }
-        if (((int)relativeLocation & (int)ArrangeFlags.g) > 0)
+        if (((int)relativeLocation & (int)ArrangeFlags.SidesFar) > 0)
         {
             al.Add(LabelPosition.LeftOf);
             al.Add(LabelPosition.RightOf);
         }
-        if (((int)relativeLocation & (int)ArrangeFlags.f) > 0)
+        if (((int)relativeLocation & (int)ArrangeFlags.AboveBelow) > 0)
         {
             al.Add(LabelPosition.Above);
             al.Add(LabelPosition.Below);
         }
-        if (((int)relativeLocation & (int)ArrangeFlags.h) > 0)
+        if (((int)relativeLocation & (int)ArrangeFlags.OnAnchor) > 0)
         {
             al.Add(LabelPosition.Center2);
             al.Add(LabelPosition.Overlap);
         }
-        if (((int)relativeLocation & (int)ArrangeFlags.e) > 0)
+        if (((int)relativeLocation & (int)ArrangeFlags.AboveBelowFromAnchor) > 0)
         {
             al.Add(LabelPosition.Top2);
             al.Add(LabelPosition.Bottom2);
