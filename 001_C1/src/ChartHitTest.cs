@@ -14,7 +14,7 @@ internal class ChartHitTest
         {
             // The tolerance depends on chart type. Line-like charts allow the scaled symbol size,
             // while solid shapes need an exact hit (dy == 0).
-            SmartPainter2 r = chartGroup.Chart.SmartPainter;
+            SmartPainterCore r = chartGroup.Chart.SmartPainter;
 
             ChartDataSeries cds = null;
 
@@ -132,7 +132,7 @@ internal class ChartHitTest
         }
 		else if (chartGroup.CoordToSeriesIndex(x, y, PlotElementEnum.Series, ref seriesIndex, ref dy))
 		{
-			SmartPainter2 r = chartGroup.Chart.SmartPainter;
+			SmartPainterCore r = chartGroup.Chart.SmartPainter;
 
 			switch (chartGroup.ChartType)
 			{

@@ -494,7 +494,7 @@ internal class ChartPanel : baseChartRect
                         {
                             h = h + 2;
                         }
-                        Histogram2.DrawDensity(l, m, a, b, f.UseAntiAlias, h);
+                        HistogramBins.DrawDensity(l, m, a, b, f.UseAntiAlias, h);
                     }
                 }
             }

@@ -86,7 +86,7 @@ internal abstract class ChartRendererBase : IDisposable
 	}
 
 	/// <summary>The visual effects painter of the chart.</summary>
-	internal SmartPainter2 ChartOverlay
+	internal SmartPainterCore ChartOverlay
 	{
 		get { return m_panel.Chart.SmartPainter; }
 	}

@@ -13,19 +13,19 @@ class VisualEffectsDialog : Form, IDisposable
 {
 	C1Chart _chart;
 	ITypeDescriptorContext _ctx;
-    SmartPainter2 _res;
+    SmartPainterCore _res;
 	string _svgXML;
 	SmartPainterEditorCtrl propGrid;
 
-	public VisualEffectsDialog(SmartPainter2 res, ITypeDescriptorContext ctx)
+	public VisualEffectsDialog(SmartPainterCore res, ITypeDescriptorContext ctx)
         : this(res, ctx, null)
 	{
 	}
-	public VisualEffectsDialog(SmartPainter2 res, C1Chart chart)
+	public VisualEffectsDialog(SmartPainterCore res, C1Chart chart)
         : this(res, null, chart)
 	{
 	}
-	public VisualEffectsDialog(SmartPainter2 res, C1Chart chart, ref Rectangle rect)
+	public VisualEffectsDialog(SmartPainterCore res, C1Chart chart, ref Rectangle rect)
         : this(res, null, chart)
 	{
 		if (!rect.IsEmpty)
@@ -39,7 +39,7 @@ class VisualEffectsDialog : Form, IDisposable
         a.Graphics.DrawPath(SystemPens.ControlDark, gp);
         gp.Dispose();
     }
-	public VisualEffectsDialog(SmartPainter2 res, ITypeDescriptorContext ctx, C1Chart chart)
+	public VisualEffectsDialog(SmartPainterCore res, ITypeDescriptorContext ctx, C1Chart chart)
 	{
 		Font = new Font("Tahoma", 8.25f, FontStyle.Regular, GraphicsUnit.Point, (byte)(0));
 		_ctx = ctx;

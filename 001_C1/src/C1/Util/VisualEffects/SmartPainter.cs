@@ -10,11 +10,11 @@ namespace C1.Util.VisualEffects
 	/// </summary>
 	public class SmartPainter
 	{
-		SmartPainter2 _res;
+		SmartPainterCore _res;
 		string _selected;
 		bool _fromBaseElement;
 
-		internal SmartPainter(SmartPainter2 res)
+		internal SmartPainter(SmartPainterCore res)
 		{
 			_res = res;
 		}
@@ -27,7 +27,7 @@ namespace C1.Util.VisualEffects
 
 		/// <summary>The painter the settings are kept in.</summary>
 		[Browsable(false)]
-		internal SmartPainter2 Res
+		internal SmartPainterCore Res
 		{
 			get { return _res; }
 		}

@@ -54,9 +54,9 @@ namespace C1.Util.VisualEffects
         }
 
         #region DesignerSerializationVisibility
-        private SmartPainter2 _info = null;
+        private SmartPainterCore _info = null;
         [System.ComponentModel.DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)]
-        internal SmartPainter2 Document
+        internal SmartPainterCore Document
         {
             get { return _info; }
             set
@@ -997,7 +997,7 @@ namespace C1.Util.VisualEffects
 			};
 
 			for (int i = 0; i < cb.Colors.Length; ++i)
-				cb.Colors[i] = SmartPainter2.AdjustColor(cb.Colors[i], 0, -75, 0);
+				cb.Colors[i] = SmartPainterCore.AdjustColor(cb.Colors[i], 0, -75, 0);
 			
 			// Repeated positions make hard edges, so the swatch shows three flat bands instead of
 			// a blend.

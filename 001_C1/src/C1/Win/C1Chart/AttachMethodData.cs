@@ -12,7 +12,7 @@ namespace C1.Win.C1Chart
 		/// Back reference to the label that owns this data; null for a free-standing instance, in
 		/// which case changes notify no one.
 		/// </summary>
-		ChartLabel2 m_label = null;
+		ChartLabelCore m_label = null;
 
 		internal void NotifyChanges()
 		{
@@ -52,12 +52,12 @@ namespace C1.Win.C1Chart
 		/// <summary>
 		/// Sets the owner so that property changes made through this object reach the label.
 		/// </summary>
-		internal AttachMethodData(ChartLabel2 tag)
+		internal AttachMethodData(ChartLabelCore tag)
 		{
 			m_label = tag;
 		}
 
-		internal void SetOwner(ChartLabel2 tag)
+		internal void SetOwner(ChartLabelCore tag)
 		{
 			m_label = tag;
 		}

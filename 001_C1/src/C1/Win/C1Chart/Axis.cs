@@ -55,10 +55,10 @@ namespace C1.Win.C1Chart {
     /// <summary>
     /// Returns a copy of the collection of axes.
     /// </summary>
-    internal AxesCollection2 ToAxisList() {
+    internal AxisList ToAxisList() {
       // The new list holds the same items in the same order. Later changes to this collection do
       // not affect it.
-      return new AxesCollection2(this);
+      return new AxisList(this);
     }
   }
 

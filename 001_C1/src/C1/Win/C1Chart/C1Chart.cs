@@ -47,7 +47,7 @@ namespace C1.Win.C1Chart
 		internal bool auxFlag2;
 		private C1ChartCanvasRenderer viewManager;
 		private ColorGeneration colorGeneration;
-		private SmartPainter2 smartPainter;
+		private SmartPainterCore smartPainter;
 		private VisualEffects visualEffects;
 		private Font themeFont;
 
@@ -1009,9 +1009,9 @@ namespace C1.Win.C1Chart
 			{
 				throw new System.ArgumentException(LocalizationManager.GetString("Array is too short to be meaningful."), "IntervalBounds");
 			}
-			// Histogram2 returns counts at index 0, bounds at index 1 and midpoints at index 2. A
+			// HistogramBins returns counts at index 0, bounds at index 1 and midpoints at index 2. A
 			// null result gives false and leaves the ref arrays unchanged.
-			double[][] hd = Histogram2.ComputeByBoundaries(RawData, Boundaries, NormalizationWidth);
+			double[][] hd = HistogramBins.ComputeByBoundaries(RawData, Boundaries, NormalizationWidth);
 			if (hd == null)
 			{
 				return false;
@@ -1052,7 +1052,7 @@ namespace C1.Win.C1Chart
 			}
 			// Unlike the Boundaries overload, this one does not check IntervalBounds before it is
 			// overwritten.
-			double[][] hd = Histogram2.ComputeByWidth(RawData, Start, IncrementalWidth, Count,
+			double[][] hd = HistogramBins.ComputeByWidth(RawData, Start, IncrementalWidth, Count,
 				NormalizationWidth);
 			if (hd == null)
 			{
@@ -1762,13 +1762,13 @@ namespace C1.Win.C1Chart
         }
 		#endregion locale
 		#region VisualEffects
-		internal SmartPainter2 SmartPainter
+		internal SmartPainterCore SmartPainter
 		{
 			get
 			{
 				if (smartPainter == null)
 				{
-					smartPainter = new SmartPainter2();
+					smartPainter = new SmartPainterCore();
 					// The group, header and footer presets are added only if the new painter lacks
 					// them. The groups get an empty array, the titles get null.
 					if (smartPainter.GetPreset("Group0") == null)

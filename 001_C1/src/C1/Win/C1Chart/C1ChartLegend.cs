@@ -222,7 +222,7 @@ internal class SeriesLegend : baseChartLegend
         // The sample bounds are stored on the series so other code can find where its legend image
         // was drawn.
         sr.BoundsValue = bounds;
-        SmartPainter2 painter = sr.OwnerGroup.Chart.SmartPainter;
+        SmartPainterCore painter = sr.OwnerGroup.Chart.SmartPainter;
         bool scrambledColors = false;
         string groupID = null;
         if (painter != null)

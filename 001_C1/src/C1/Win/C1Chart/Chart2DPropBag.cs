@@ -32,8 +32,8 @@ namespace C1.Win.C1Chart
 		private Legend m_legend;
 		private ChartAreaBase m_chartArea;
 		private AlarmZonesCollection m_alarmZones;
-		private AxesCollection2 m_axes;
-		private ChartGroupsCollection2 m_groups;
+		private AxisList m_axes;
+		private ChartGroupList m_groups;
 		private LabelsCollection m_labels;
 		private NamedStyleCollection m_namedStyles;
 		private AutoLabelArrangement m_arrangement;
@@ -58,8 +58,8 @@ namespace C1.Win.C1Chart
 			m_legend = new Legend();
 			m_chartArea = new ChartAreaBase();
 			m_alarmZones = new AlarmZonesCollection();
-			m_axes = new AxesCollection2();
-			m_groups = new ChartGroupsCollection2();
+			m_axes = new AxisList();
+			m_groups = new ChartGroupList();
 			m_labels = new LabelsCollection();
 			m_namedStyles = new NamedStyleCollection();
 			m_arrangement = new AutoLabelArrangement();
@@ -100,7 +100,7 @@ namespace C1.Win.C1Chart
 
         [DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
 		[SerializedType(typeof(ChartGroup))]
-		public ChartGroupsCollection2 ChartGroupsCollection
+		public ChartGroupList ChartGroupsCollection
 		{
 			get 
 			{
@@ -143,7 +143,7 @@ namespace C1.Win.C1Chart
 
 		[DesignerSerializationVisibility(DesignerSerializationVisibility.Content)]
 		[SerializedType(typeof(Axis))]
-		public AxesCollection2 Axes
+		public AxisList Axes
 		{
 			get 
 			{

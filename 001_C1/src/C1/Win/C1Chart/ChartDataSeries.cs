@@ -31,7 +31,7 @@ namespace C1.Win.C1Chart
 		internal PlotFilterMethodEnum PlotFilterMethodValue;
 		internal DataLabel DataLabelValue = new DataLabel();
 		internal ChartHistogram HistogramValue;
-		internal Histogram2 BinsValue;
+		internal HistogramBins BinsValue;
 		internal Rectangle BoundsValue = Rectangle.Empty;
 		internal string TooltipTextValue = string.Empty;
 		internal string TooltipTextLegendValue = string.Empty;
@@ -76,7 +76,7 @@ namespace C1.Win.C1Chart
 			if (DataLabelValue.Text.Length > 0 &&
 				DataLabelValue.Visible)
 			{
-				ChartLabel2 l = DataLabelValue.LabelState;
+				ChartLabelCore l = DataLabelValue.LabelState;
 				l.ChartGeometry = AttachMethodEnum.DataIndex;
 
 				l.AttachData.GroupIndex = groupIndex;
@@ -404,7 +404,7 @@ namespace C1.Win.C1Chart
 				// An unknown interval method means the series reports no bins.
 				if (res && BinsValue == null)
 				{
-					// -1 tells Histogram2 that there is no normalization.
+					// -1 tells HistogramBins that there is no normalization.
 					double normInt = (OwnerGroup.Histogram.Normalized ? OwnerGroup.Histogram.NormalizationInterval : -1);
 
 					ChartHistogram hist = this.Histogram;
@@ -416,13 +416,13 @@ namespace C1.Win.C1Chart
 							double width;
 
 							hist.CalculateIntervalRange(out start, out width);
-							BinsValue = new Histogram2(DataStore.yValues, start, width, hist.IntervalNumber, normInt);
+							BinsValue = new HistogramBins(DataStore.yValues, start, width, hist.IntervalNumber, normInt);
 							break;
 						case IntervalMethodEnum.SemiAutomatic:
-							BinsValue = new Histogram2(DataStore.yValues, hist.IntervalStart, hist.IntervalWidth, hist.IntervalNumber, normInt);
+							BinsValue = new HistogramBins(DataStore.yValues, hist.IntervalStart, hist.IntervalWidth, hist.IntervalNumber, normInt);
 							break;
 						case IntervalMethodEnum.XDataBoundaries:
-							BinsValue = new Histogram2(DataStore.yValues, DataStore.xValues, normInt);
+							BinsValue = new HistogramBins(DataStore.yValues, DataStore.xValues, normInt);
 							break;
 						default:
 							res = false;

@@ -811,9 +811,9 @@ namespace C1.Win.C1Chart
 		/// <summary>
 		/// The groups as the list a saved chart holds.
 		/// </summary>
-		internal ChartGroupsCollection2 LoadChartGroups()
+		internal ChartGroupList LoadChartGroups()
 		{
-			ChartGroupsCollection2 list = new ChartGroupsCollection2();
+			ChartGroupList list = new ChartGroupList();
 			foreach (ChartGroup g in InnerList)
 				list.Add(g);
 			return list;

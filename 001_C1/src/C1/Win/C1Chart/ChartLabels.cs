@@ -133,7 +133,7 @@ namespace C1.Win.C1Chart
 				// code that label.HitTest returns is passed back through the out parameter.
 				for (int pos = count-1; pos >= 0; pos--)
 				{
-					ChartLabel2 label = this[pos].LabelState;
+					ChartLabelCore label = this[pos].LabelState;
 					if (label != null && label.Visible)
 					{
 						int result = label.HitTest(XCoord, YCoord);
@@ -178,7 +178,7 @@ namespace C1.Win.C1Chart
 
 				for (int pos = 0; pos < count; pos++)
 				{
-					ChartLabel2 label = this[pos].LabelState;
+					ChartLabelCore label = this[pos].LabelState;
 					if (label.Visible) label.Draw(g, r);
 				}
 			}
@@ -189,7 +189,7 @@ namespace C1.Win.C1Chart
 			for (int pos = 0, count = m_labels.Count; pos < count; pos++)
 			{
 				Label label = this[pos];
-				ChartLabel2 blabel = label.LabelState;
+				ChartLabelCore blabel = label.LabelState;
 				// Auto-compass labels are skipped here because the arranger has already placed
 				// them.
 				if (blabel.Visible && blabel.Compass2 != LabelCompassEnum.Auto)
@@ -212,7 +212,7 @@ namespace C1.Win.C1Chart
 				for (int pos = 0; pos < count; pos++)
 				{
 					Label label = this[pos];
-					ChartLabel2 blabel = label.LabelState;
+					ChartLabelCore blabel = label.LabelState;
 					if (blabel.Visible)
 					{
 						if (label.sizeSet)
@@ -384,7 +384,7 @@ namespace C1.Win.C1Chart
 				int count = this.m_labels.Count;
 				for (int i = 0; i < count; i++)
 				{
-					ChartLabel2 label = this[i].LabelState;
+					ChartLabelCore label = this[i].LabelState;
 					if (label.Visible)
 					{
 						if (updateAll || label.Compass2 == LabelCompassEnum.Auto)
@@ -465,7 +465,7 @@ namespace C1.Win.C1Chart
 			{
 				foreach (ArrangeItem lbItem in m_arrangedDataLabels)
 				{
-					ChartLabel2 blbl = lbItem.Tag as ChartLabel2;
+					ChartLabelCore blbl = lbItem.Tag as ChartLabelCore;
 					if (blbl != null)
 					{
 						if (lbItem.hidden)
@@ -646,7 +646,7 @@ namespace C1.Win.C1Chart
 	[TypeConverter(typeof(C1.Win.C1ChartBase.c1ChartTypeConverter))]
 	public class DataLabel
 	{
-		private ChartLabel2 m_label;
+		private ChartLabelCore m_label;
 		private Style m_chartStyle = null;
 		/// <summary>
 		/// Starts at 1; the setter rejects values below 1 and keeps the old value.
@@ -661,10 +661,10 @@ namespace C1.Win.C1Chart
 		[EditorBrowsable(EditorBrowsableState.Never)]
 		public DataLabel()
 		{
-			m_label = new ChartLabel2();
+			m_label = new ChartLabelCore();
 		}
 
-		internal ChartLabel2 LabelState
+		internal ChartLabelCore LabelState
 		{
 			get { return m_label; }
 		}

@@ -19,21 +19,21 @@ namespace C1.Win.C1Chart
 		{
 			// The wrapper always owns a state object, so the accessors below dereference m_label
 			// without a null check.
-			m_label = new ChartLabel2();
+			m_label = new ChartLabelCore();
 		}
 
 		/// <summary>
 		/// Wraps existing state without copying it, so changes made through this wrapper show up in
 		/// the state the caller passed in.
 		/// </summary>
-		internal Label(ChartLabel2 label)
+		internal Label(ChartLabelCore label)
 		{
 			m_label = label;
 		}
 
 		// INTERNAL METHODS ---------------------------------------------------
 
-		internal ChartLabel2 LabelState
+		internal ChartLabelCore LabelState
 		{
 			get { return m_label; }
 		}
@@ -52,7 +52,7 @@ namespace C1.Win.C1Chart
 			if(m_label != null)m_label.NotifyChanges();
 		}
 
-		private ChartLabel2 m_label;
+		private ChartLabelCore m_label;
 
 		/// <summary>
 		/// Set when Size is assigned directly; LayoutLabels re-runs AutoPosition for such labels

@@ -22,7 +22,7 @@ namespace C1.Win.C1Chart
 			{
 				// Each label is cloned into this collection's chart and default style, then its
 				// settings are copied, so the copy shares no state object with the source.
-				ChartLabel2 blabel = l.LabelState.CloneFor(m_labels.Chart, m_labels.StyleBase);
+				ChartLabelCore blabel = l.LabelState.CloneFor(m_labels.Chart, m_labels.StyleBase);
 				blabel.CopyFrom(l.LabelState);
 				Label label = new Label(blabel);
 				AddLabel(label);
@@ -85,7 +85,7 @@ namespace C1.Win.C1Chart
 
 		#region Internal Methods
 
-		internal void InitializeLabel(ChartLabel2 label)
+		internal void InitializeLabel(ChartLabelCore label)
 		{
 			// Without an owner collection nothing is initialized, so the label keeps no chart,
 			// style or generated name.
@@ -153,7 +153,7 @@ namespace C1.Win.C1Chart
 		{
 			// Initializes the label explicitly because InnerList.Add bypasses the OnInsert hooks.
 			// For the same reason no change notification is raised.
-			Label label = new Label(new ChartLabel2());
+			Label label = new Label(new ChartLabelCore());
 			InitializeLabel(label.LabelState);
 			InnerList.Add(label);
 			return label;
@@ -170,7 +170,7 @@ namespace C1.Win.C1Chart
 		/// </exception>
 		public Label InsertNewLabel(int index)
 		{
-			Label label = new Label(new ChartLabel2());
+			Label label = new Label(new ChartLabelCore());
 			InitializeLabel(label.LabelState);
 			// InnerList.Insert throws ArgumentOutOfRangeException for an index below 0 or above
 			// Count, after the label has already been initialized.

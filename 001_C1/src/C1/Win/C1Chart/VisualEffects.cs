@@ -32,7 +32,7 @@ namespace C1.Win.C1Chart
 			_styles.AddStyle(new VisualEffectsStyle(this, "Footer.Text"));
 		}
 
-		internal VisualEffects(SmartPainter2 res, C1Chart chart) : base(res)
+		internal VisualEffects(SmartPainterCore res, C1Chart chart) : base(res)
 		{
 			OwnerChart = chart;
 			Populate();

@@ -7,7 +7,7 @@ using System.Drawing.Drawing2D;
 /// The bins are given either by an array of boundaries or by a start value,
 /// a bin width and a number of bins.
 /// </summary>
-internal class Histogram2
+internal class HistogramBins
 {
 	/// <summary>
 	/// This array is kept as given, not copied, so later changes by the caller affect counts that
@@ -26,10 +26,10 @@ internal class Histogram2
 	private double mMin = Double.MaxValue;
 	private double mMax = Double.MinValue;
 
-	private Histogram2() {}
+	private HistogramBins() {}
 	
 	// two different ways of calling this constructor
-	internal Histogram2(double[] data, double[] ranges, double stepsize)
+	internal HistogramBins(double[] data, double[] ranges, double stepsize)
 	{			
 		mData = data;
 		// The boundaries are copied, sorted and stripped of duplicates, so the caller's array is
@@ -39,7 +39,7 @@ internal class Histogram2
 		this.btype = BinMode.ExplicitBounds;
 	}
 
-	internal Histogram2(double[] data, double start, double delta, int width, double stepsize)
+	internal HistogramBins(double[] data, double start, double delta, int width, double stepsize)
 	{
 		mData = data;
 		base_ = start;
@@ -52,7 +52,7 @@ internal class Histogram2
 	// counts, boundaries and out of range counts for explicit boundaries
 	public static double[][] ComputeByBoundaries(double[] data, double[] ranges, double step)
 	{
-		Histogram2 b = new Histogram2(data, ranges, step);
+		HistogramBins b = new HistogramBins(data, ranges, step);
 		return new double[][]{b.GetCounts(), b.GetBounds(), b.GetOutOfRange()};
 	}
 
@@ -60,7 +60,7 @@ internal class Histogram2
 	public static double[][] ComputeByWidth(double[] data, double start, double delta, int width, 
 		double step)
 	{
-		Histogram2 b = new Histogram2(data, start, delta, width, step);
+		HistogramBins b = new HistogramBins(data, start, delta, width, step);
 		return new double[][]{b.GetCounts(), b.GetBounds(), b.GetOutOfRange()};
 	}
 

@@ -9,7 +9,7 @@ using C1.Win.C1ChartBase;
 /// optional rotation and an optional connector line from anchorPoints[0] to anchorPoints[1].
 /// </summary>
 [TypeConverter(typeof(c1ChartTypeConverter))]
-internal class ChartLabel2 : baseChartRect, IDisposable, iNotifyChanges
+internal class ChartLabelCore : baseChartRect, IDisposable, iNotifyChanges
 {
 	/// <summary>
 	/// attachment method of the label
@@ -61,7 +61,7 @@ internal class ChartLabel2 : baseChartRect, IDisposable, iNotifyChanges
 		HitValue = 10;
 	}
 
-	public ChartLabel2()
+	public ChartLabelCore()
 		: base(null)
 	{
 		m_attachMethodData = new AttachMethodData();
@@ -82,7 +82,7 @@ internal class ChartLabel2 : baseChartRect, IDisposable, iNotifyChanges
 	/// </summary>
 	/// <param name="style">Style of the label.</param>
 	/// <param name="chart">Chart object that owns the label.</param>
-	internal ChartLabel2(baseChartStyle style, C1Chart chart)
+	internal ChartLabelCore(baseChartStyle style, C1Chart chart)
 		: base(style, chart)
 	{
 		m_attachMethodData = new AttachMethodData();
@@ -102,16 +102,16 @@ internal class ChartLabel2 : baseChartRect, IDisposable, iNotifyChanges
 	}
 
 	// creates a label with this label's style attached to the chart object provided.
-	internal ChartLabel2 CloneFor(C1Chart chart, baseChartStyle styles)
+	internal ChartLabelCore CloneFor(C1Chart chart, baseChartStyle styles)
 	{
 		// Only the style and chart are carried over; the caller must still call CopyFrom to copy
 		// position and attachment values.
-		ChartLabel2 ret = new ChartLabel2(styles.GetStyleByName(m_styleName), chart);
+		ChartLabelCore ret = new ChartLabelCore(styles.GetStyleByName(m_styleName), chart);
 		return ret;
 	}
 
 	// copies the values of the given label into this one
-	internal void CopyFrom(ChartLabel2 a)
+	internal void CopyFrom(ChartLabelCore a)
 	{
 		// baseChartRect values
 		base.CopyFrom(a);

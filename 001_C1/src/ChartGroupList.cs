@@ -5,8 +5,8 @@ using C1.Win.C1Chart;
 /// The list of chart groups a saved chart holds. Saving reads the chart's groups into it; loading
 /// fills it with new groups, which are then copied into the chart's own.
 /// </summary>
-internal class ChartGroupsCollection2 : CollectionBase {
-  public ChartGroupsCollection2() {
+internal class ChartGroupList : CollectionBase {
+  public ChartGroupList() {
   }
 
   public void Add(ChartGroup group) {

@@ -6,8 +6,8 @@ using System.Text;
 using System.Drawing.Drawing2D;
 using System.Windows.Forms;
 
-#region ** class SmartPainter2
-internal class SmartPainter2
+#region ** class SmartPainterCore
+internal class SmartPainterCore
 {
 	#region ** fields
 	private float _angle = 45;
@@ -690,7 +690,7 @@ internal class SmartPainter2
 	#endregion
 
 	#region ** constractor
-	public SmartPainter2()
+	public SmartPainterCore()
 	{
 		// Defaults are captured once, from the first instance's initial field values, and shared
 		// by all instances.
@@ -734,7 +734,7 @@ internal class SmartPainter2
 	
 	private Color GetBlendedColor(Color clr)
 	{
-		return SmartPainter2.AdjustColor(clr, this._brightness, this._saturation, this._hue);
+		return SmartPainterCore.AdjustColor(clr, this._brightness, this._saturation, this._hue);
 	}
 
 	internal static Color AdjustColor(Color clr, int lightness, int saturation, int hue)
@@ -742,8 +742,8 @@ internal class SmartPainter2
 		double h = clr.GetHue();    // 0... 360
 		double b = clr.GetBrightness();   // 0.0 ... 1.0
 		double s = clr.GetSaturation();   // 0.0 ... 1.0
-		b = SmartPainter2.AppendToRatio(b, lightness);
-		s = SmartPainter2.AppendToRatio(s, saturation);
+		b = SmartPainterCore.AppendToRatio(b, lightness);
+		s = SmartPainterCore.AppendToRatio(s, saturation);
 		// Hue shift is added without wrapping. h = 300 with hue = 100 passes 400.
 		return ColorUtil.FromAhsb(h + hue, s, b);
 	}

@@ -1,14 +1,14 @@
 using System.Collections;
 using C1.Win.C1Chart;
 
-internal class AxesCollection2 : CollectionBase {
-  public AxesCollection2() {
+internal class AxisList : CollectionBase {
+  public AxisList() {
   }
 
   /// <summary>
   /// Copies the axes in the order the source enumerates them.
   /// </summary>
-  public AxesCollection2(AxesCollection a) {
+  public AxisList(AxesCollection a) {
     foreach (Axis b in a) {
       base.InnerList.Add(b);
     }
