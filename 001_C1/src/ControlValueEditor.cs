@@ -97,20 +97,20 @@ internal class ControlValueEditor : UITypeEditor
 internal class PercentageAttribute : Attribute
 {
 	/// <summary>
-	/// Despite the field name, true means the property is edited as a fraction of its range in 1%
+	/// True means the property is edited as a fraction of its range in 1%
 	/// steps, not in whole units.
 	/// </summary>
-	private bool doublePrecision = true;
+	private bool isPercentage = true;
 
-	public PercentageAttribute(bool doublePrecision)
+	public PercentageAttribute(bool isPercentage)
 	{
-		this.doublePrecision = doublePrecision;
+		this.isPercentage = isPercentage;
 	}
 
 	public bool IsPercentage
 	{
-		get { return doublePrecision; }
-		set { doublePrecision = value; }
+		get { return isPercentage; }
+		set { isPercentage = value; }
 	}
 }
 

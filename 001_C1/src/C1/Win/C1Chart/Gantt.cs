@@ -685,15 +685,15 @@ namespace C1.Win.C1Chart
 
 		/// <summary>
 		/// These are sentinels meaning "not yet computed". The _maxY and _minY properties fill them
-		/// in lazily, and _setFastXY resets them. Despite the names, they cache Y extremes.
+		/// in lazily, and _resetCachedY resets them.
 		/// </summary>
-		private double _maxX = Double.MinValue;
-		private double _minX = Double.MaxValue;
+		private double _cachedMaxY = Double.MinValue;
+		private double _cachedMinY = Double.MaxValue;
 
-		private void _setFastXY()
+		private void _resetCachedY()
 		{
-			_maxX = Double.MinValue;
-			_minX = Double.MaxValue;
+			_cachedMaxY = Double.MinValue;
+			_cachedMinY = Double.MaxValue;
 		}
 
 		private double _maxY
@@ -703,7 +703,7 @@ namespace C1.Win.C1Chart
 				// Only series that are neither Excluded nor Hidden count. Hole values are skipped.
 				// If every value is a hole, the sentinel stays and the scan repeats on the next
 				// read.
-				if (_maxX == Double.MinValue &&
+				if (_cachedMaxY == Double.MinValue &&
 					this._parent != null)
 				{
 					foreach (ChartDataSeries ds in this._parent.SeriesList)
@@ -713,12 +713,12 @@ namespace C1.Win.C1Chart
 						{
 							double y = ds.CachedMaxY;
 							if (!_parent.IsHole(y))
-								if (y > _maxX)
-									_maxX = y;
+								if (y > _cachedMaxY)
+									_cachedMaxY = y;
 						}
 					}
 				}
-				return _maxX;
+				return _cachedMaxY;
 			}
 		}
 
@@ -726,7 +726,7 @@ namespace C1.Win.C1Chart
 		{
 			get
 			{
-				if (_minX == Double.MaxValue &&
+				if (_cachedMinY == Double.MaxValue &&
 					this._parent != null)
 				{
 					foreach (ChartDataSeries ds in this._parent.SeriesList)
@@ -736,12 +736,12 @@ namespace C1.Win.C1Chart
 						{
 							double y = ds.CachedMinY;
 							if (!_parent.IsHole(y))
-								if (y < _minX)
-									_minX = y;
+								if (y < _cachedMinY)
+									_cachedMinY = y;
 						}
 					}
 				}
-				return _minX;
+				return _cachedMinY;
 			}
 		}
 
@@ -780,7 +780,7 @@ namespace C1.Win.C1Chart
 					return null;
 
 				// The Y extremes are recomputed on each call, so they reflect the current data.
-				_setFastXY();
+				_resetCachedY();
 				for (int i = 0; i < this.Count; i++)
 				{
 					PointStyle ps = this[i];
