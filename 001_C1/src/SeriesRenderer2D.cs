@@ -34,152 +34,152 @@ internal class SeriesRenderer2D : ChartRendererBase
 	/// Scales a bubble value linearly from the data range onto the configured size range, as a
 	/// percentage of the plot's shorter side.
 	/// </summary>
-	private int GetBubbleSize(double a_)
+	private int GetBubbleSize(double value)
 	{
-		a_ -= bubbleMin;
+		value -= bubbleMin;
 		// A zero data range, with all bubble values equal, would divide by zero, so every bubble
 		// gets the middle of the size range.
 		if (bubbleRange < 1e-323)
-			a_ = 0.5;
-		else a_ /= bubbleRange;
-		a_ *= BubbleRange;
-		a_ += BubbleMinSize;
-		Size a = ChartPlotArea.Size;
-		double b;
-		if (a.Width < a.Height)
-			b = a.Width;
-		else b = a.Height;
+			value = 0.5;
+		else value /= bubbleRange;
+		value *= BubbleRange;
+		value += BubbleMinSize;
+		Size plotSize = ChartPlotArea.Size;
+		double shortSide;
+		if (plotSize.Width < plotSize.Height)
+			shortSide = plotSize.Width;
+		else shortSide = plotSize.Height;
 		// Example: value 5 in data range 0..10 with Range 20 and MinimumSize 5 gives 0.5 * 20 + 5
 		// = 15; on a 400x300 plot that is 15 * 3 = 45 pixels.
-		a_ *= b / 100.0;
-		return (int)Math.Round(a_);
+		value *= shortSide / 100.0;
+		return (int)Math.Round(value);
 	}
 
-	internal static DataPoint[] ExpandStepPoints(DataPoint[] a_, ChartDataSeries b_)
+	internal static DataPoint[] ExpandStepPoints(DataPoint[] points, ChartDataSeries series)
 	{
-		int[] a = null;
-		return ExpandStepPoints(a_, b_, ref a);
+		int[] rowIndexes = null;
+		return ExpandStepPoints(points, series, ref rowIndexes);
 	}
 
-	internal static DataPoint[] ExpandStepPoints(DataPoint[] a_, ChartDataSeries b_, ref int[] c_)
+	internal static DataPoint[] ExpandStepPoints(DataPoint[] points, ChartDataSeries series, ref int[] rowIndexes)
 	{
-		// Null or single-point input has no steps to insert and comes back as is; c_ is then left
-		// unchanged.
-		if (a_ == null || a_.Length < 2)
-			return a_;
-		int a = 0;
-		int b = 0;
-		int[] c = null;
-		if (b_.Display.Equals(SeriesDisplayEnum.ExcludeHoles))
+		// Null or single-point input has no steps to insert and comes back as is; rowIndexes is then
+		// left unchanged.
+		if (points == null || points.Length < 2)
+			return points;
+		int i = 0;
+		int j = 0;
+		int[] sourceRows = null;
+		if (series.Display.Equals(SeriesDisplayEnum.ExcludeHoles))
 		{
-			for (a = 0; a < a_.Length; a++)
+			for (i = 0; i < points.Length; i++)
 			{
-				if (b_.IsHole(a_[a].X) || b_.IsHole(a_[a].Y))
-					b++;
+				if (series.IsHole(points[i].X) || series.IsHole(points[i].Y))
+					j++;
 			}
-			if (b > 0)
+			if (j > 0)
 			{
 				// If fewer than two points survive once holes are dropped, no steps can be built
 				// and the input is returned unexpanded.
-				if (a_.Length - b < 2) return a_;
-				DataPoint[] d = new DataPoint[a_.Length - b];
-				c = new int[a_.Length - b];
-				a = 0;
-				b = 0;
-				for (; a < a_.Length; a++)
+				if (points.Length - j < 2) return points;
+				DataPoint[] kept = new DataPoint[points.Length - j];
+				sourceRows = new int[points.Length - j];
+				i = 0;
+				j = 0;
+				for (; i < points.Length; i++)
 				{
-					if (!b_.IsHole(a_[a].X) && !b_.IsHole(a_[a].Y))
+					if (!series.IsHole(points[i].X) && !series.IsHole(points[i].Y))
 					{
-						c[b] = a;
-						d[b++] = a_[a];
+						sourceRows[j] = i;
+						kept[j++] = points[i];
 					}
 				}
-				a_ = d;
+				points = kept;
 			}
 		}
 		// Each point except the last is followed by one corner point, so n points become 2n - 1;
 		// for example 4 points give 7.
-		DataPoint[] e = new DataPoint[a_.Length * 2 - 1];
-		c_ = new int[e.Length];
-		a = 0;
-		b = 0;
-		for (; a < a_.Length - 1; a++)
+		DataPoint[] expanded = new DataPoint[points.Length * 2 - 1];
+		rowIndexes = new int[expanded.Length];
+		i = 0;
+		j = 0;
+		for (; i < points.Length - 1; i++)
 		{
-			// When holes were dropped, c maps each compacted index back to its original row, so
-			// styles still refer to source rows.
-			c_[b] = (c == null) ? a : c[a];
-			e[b++] = a_[a];
+			// When holes were dropped, sourceRows maps each compacted index back to its original
+			// row, so styles still refer to source rows.
+			rowIndexes[j] = (sourceRows == null) ? i : sourceRows[i];
+			expanded[j++] = points[i];
 			// Inserted corner points get row index -1 because they have no source row; style
 			// lookups skip -1.
-			c_[b] = -1;
+			rowIndexes[j] = -1;
 			// A hole in X carries into the corner as a hole in Y, so the step is broken there and
 			// not drawn to a wrong level.
-			if (b_.IsHole(a_[a].X))
-				e[b++] = new DataPoint(a_[a + 1].X, b_.DataHole);
-			else e[b++] = new DataPoint(a_[a + 1].X, a_[a].Y);
+			if (series.IsHole(points[i].X))
+				expanded[j++] = new DataPoint(points[i + 1].X, series.DataHole);
+			else expanded[j++] = new DataPoint(points[i + 1].X, points[i].Y);
 		}
-		c_[b] = (c == null) ? (a_.Length - 1) : c[a_.Length - 1];
-		e[b] = a_[a_.Length - 1];
-		return e;
+		rowIndexes[j] = (sourceRows == null) ? (points.Length - 1) : sourceRows[points.Length - 1];
+		expanded[j] = points[points.Length - 1];
+		return expanded;
 	}
 
 	/// <summary>
 	/// Finds the minimum and maximum bubble size value over all series, looking at row 2 of each
 	/// raw matrix. Returns false when the group is not a bubble chart or every point has a hole.
 	/// </summary>
-	bool ComputeBubbleRange(ChartData a_)
+	bool ComputeBubbleRange(ChartData data)
 	{
-		bool a = false;
+		bool found = false;
 		bubbleMax = 0;
 		bubbleMin = 0;
 		if (!IsBubble)
-			return a;
-		double b = double.MaxValue;
-		double c = double.MinValue;
-		foreach (ChartDataSeries d_ in a_.SeriesList)
+			return found;
+		double min = double.MaxValue;
+		double max = double.MinValue;
+		foreach (ChartDataSeries series in data.SeriesList)
 		{
-			double[,] e = d_.GetRawMatrix();
-			int f = e.GetLength(0);
-			int g = e.GetLength(1);
-			for (int h = 0; h < g; h++)
+			double[,] matrix = series.GetRawMatrix();
+			int rowCount = matrix.GetLength(0);
+			int pointCount = matrix.GetLength(1);
+			for (int point = 0; point < pointCount; point++)
 			{
 				// A point is skipped when any of its rows is a hole, so a missing X or Y never
 				// widens the size range.
-				bool i = false;
-				for (int j = 0; j < f; j++)
+				bool hasHole = false;
+				for (int row = 0; row < rowCount; row++)
 				{
-					if (a_.IsHole(e[j, h]))
+					if (data.IsHole(matrix[row, point]))
 					{
-						i = true;
+						hasHole = true;
 						break;
 					}
 				}
-				if (!i)
+				if (!hasHole)
 				{
-					if (e[2, h] > c)
-						c = e[2, h];
-					if (e[2, h] < b)
-						b = e[2, h];
+					if (matrix[2, point] > max)
+						max = matrix[2, point];
+					if (matrix[2, point] < min)
+						min = matrix[2, point];
 				}
 			}
 		}
-		if (b < double.MaxValue && c > double.MinValue)
+		if (min < double.MaxValue && max > double.MinValue)
 		{
-			bubbleMax = c;
-			bubbleMin = b;
+			bubbleMax = max;
+			bubbleMin = min;
 			bubbleRange = bubbleMax - bubbleMin;
-			a = true;
+			found = true;
 		}
-		return a;
+		return found;
 	}
 
 	/// <summary>
 	/// Returns false only when the series' cached extent lies wholly outside the axis limits on X
 	/// or Y, so such a series can be skipped.
 	/// </summary>
-	bool IsSeriesInRange(ChartDataSeries a_, ChartAxis b_, ChartAxis c_)
+	bool IsSeriesInRange(ChartDataSeries series, ChartAxis axisX, ChartAxis axisY)
 	{
-		return !(a_.CachedMinX > b_.Maximum || a_.CachedMaxX < b_.Minimum || a_.CachedMinY > c_.Maximum || a_.CachedMaxY < c_.Minimum);
+		return !(series.CachedMinX > axisX.Maximum || series.CachedMaxX < axisX.Minimum || series.CachedMinY > axisY.Maximum || series.CachedMaxY < axisY.Minimum);
 	}
 
 	public override void Render(System.Drawing.Graphics gr, System.Drawing.Rectangle r)
@@ -189,678 +189,678 @@ internal class SeriesRenderer2D : ChartRendererBase
 		if (ChartPlotArea.Visible)
 		{
 
-			bool cb_ = ChartPlotArea.view3D.Has3DDepth && !IsBubble && ChartCore.Use3D;
-			GraphicsState k = gr.Save();
-			RectangleF l = (RectangleF)ChartLayout.ToPixelRectangle(ChartPlotArea.Bounds);
+			bool is3D = ChartPlotArea.view3D.Has3DDepth && !IsBubble && ChartCore.Use3D;
+			GraphicsState savedState = gr.Save();
+			RectangleF plotRect = (RectangleF)ChartLayout.ToPixelRectangle(ChartPlotArea.Bounds);
 
 			// The clip is widened by about a pixel across the value axis so lines lying exactly on
 			// the min or max edge are not cut off.
 			if (IsInverted)
-				l.Inflate(1.1f, 0f);
-			else l.Inflate(0f, 1.1f);
+				plotRect.Inflate(1.1f, 0f);
+			else plotRect.Inflate(0f, 1.1f);
 
-			gr.SetClip(l);
-			ChartData m = ChartCore.ChartData;
-			ChartAxis n = ChartLayout.AxisX;
-			ChartAxis o;
+			gr.SetClip(plotRect);
+			ChartData data = ChartCore.ChartData;
+			ChartAxis axisX = ChartLayout.AxisX;
+			ChartAxis axisY;
 			if (ChartCore.DrawingOrder == 0)
-				o = ChartLayout.AxisY;
-			else o = ChartLayout.AxisY2;
-			bool p = n.LogScale;
-			bool q = o.LogScale;
-			double an_, ap_;
-			if (p)
+				axisY = ChartLayout.AxisY;
+			else axisY = ChartLayout.AxisY2;
+			bool logX = axisX.LogScale;
+			bool logY = axisY.LogScale;
+			double minX, maxX;
+			if (logX)
 			{
-				an_ = n.ToLogScale(n.Minimum);
-				ap_ = n.ToLogScale(n.Maximum);
+				minX = axisX.ToLogScale(axisX.Minimum);
+				maxX = axisX.ToLogScale(axisX.Maximum);
 			}
 			else
 			{
-				an_ = n.Minimum;
-				ap_ = n.Maximum;
+				minX = axisX.Minimum;
+				maxX = axisX.Maximum;
 			}
-			double aq_, au_;
-			if (q)
+			double minY, maxY;
+			if (logY)
 			{
-				aq_ = o.ToLogScale(o.Minimum);
-				au_ = o.ToLogScale(o.Maximum);
+				minY = axisY.ToLogScale(axisY.Minimum);
+				maxY = axisY.ToLogScale(axisY.Maximum);
 			}
 			else
 			{
-				aq_ = o.Minimum;
-				au_ = o.Maximum;
+				minY = axisY.Minimum;
+				maxY = axisY.Maximum;
 			}
-			CoordinateMapper cf_ = new CoordinateMapper(ChartPlotArea, ChartCore);
-			ChartCore.Mapper = cf_;
-			double cg_ = n.PixelsPerUnit;
-			double ch_ = o.PixelsPerUnit;
-			double ci_ = n.PixelOffset;
-			double cj_ = o.PixelOffset;
-			cf_.SetScaling(IsInverted, cg_, ch_, ci_, cj_);
-			m.FunctionsList.DrawFiltered(gr, false);
-			m.TrendsList.DrawFiltered(gr, ChartCore, false);
+			CoordinateMapper mapper = new CoordinateMapper(ChartPlotArea, ChartCore);
+			ChartCore.Mapper = mapper;
+			double scaleX = axisX.PixelsPerUnit;
+			double scaleY = axisY.PixelsPerUnit;
+			double offsetX = axisX.PixelOffset;
+			double offsetY = axisY.PixelOffset;
+			mapper.SetScaling(IsInverted, scaleX, scaleY, offsetX, offsetY);
+			data.FunctionsList.DrawFiltered(gr, false);
+			data.TrendsList.DrawFiltered(gr, ChartCore, false);
 
-			bool cm_ = m.PointStylesList.Count > 0 || m.HighLight.IsActive;
-			ClipBatch cn_ = (UseClipBatch) ? new ClipBatch() : null;
-			int co_ = m.SeriesList.Count;
-			if (co_ > 0)
+			bool usePointStyles = data.PointStylesList.Count > 0 || data.HighLight.IsActive;
+			ClipBatch clipBatch = (UseClipBatch) ? new ClipBatch() : null;
+			int seriesCount = data.SeriesList.Count;
+			if (seriesCount > 0)
 			{
-				CoordinateMapper2 cp_ = CreateCoordinateMapper(cg_, ch_, ci_, cj_);
-				int[][] cq_ = null;
-				if (ComputeBubbleRange(m))
+				CoordinateMapper2 pixelMapper = CreateCoordinateMapper(scaleX, scaleY, offsetX, offsetY);
+				int[][] pointSizes = null;
+				if (ComputeBubbleRange(data))
 				{
-					cq_ = (int[][])Array.CreateInstance(typeof(int[]), co_);
-					cq_.Initialize();
-					cf_.SetPointSizes(cq_);
+					pointSizes = (int[][])Array.CreateInstance(typeof(int[]), seriesCount);
+					pointSizes.Initialize();
+					mapper.SetPointSizes(pointSizes);
 				}
 
-				SeriesMerger cr_ = null;
+				SeriesMerger merger = null;
 				if (ChartCore.Stacked && !IsBubble)
-					cr_ = new SeriesMerger();
+					merger = new SeriesMerger();
 
 
-				int cs_ = m.SeriesList.Count;
-				PointSegments[] ct_ = null;
-				if (cb_)
-					ct_ = (PointSegments[])Array.CreateInstance(typeof(PointSegments), cs_);
-				int cu_ = -1;
-				int cv_ = 0;
-				int cw_ = 0;
+				int seriesTotal = data.SeriesList.Count;
+				PointSegments[] segments3D = null;
+				if (is3D)
+					segments3D = (PointSegments[])Array.CreateInstance(typeof(PointSegments), seriesTotal);
+				int seriesIndex = -1;
+				int i = 0;
+				int j = 0;
 				// Cached filtered points are only valid while the layout and scale stay unchanged;
 				// either change forces a rebuild.
-				bool cx_ = ChartDrawer.IsLayoutChanged || m.UpdateLayoutCache(cf_);
-				foreach (ChartDataSeries cy_ in m.SeriesList)
+				bool pointsRebuilt = ChartDrawer.IsLayoutChanged || data.UpdateLayoutCache(mapper);
+				foreach (ChartDataSeries series in data.SeriesList)
 				{
-					bool cz_ = false;
-					if (!cb_ && cy_.HasDrawHandlers)
-						cz_ = cy_.RaiseDraw(new DrawSeriesEventArgs(cy_, gr));
-					cu_++;
-					if (cy_.PointData.Length > 0)
+					bool handled = false;
+					if (!is3D && series.HasDrawHandlers)
+						handled = series.RaiseDraw(new DrawSeriesEventArgs(series, gr));
+					seriesIndex++;
+					if (series.PointData.Length > 0)
 					{
-						if ((cy_.Display == SeriesDisplayEnum.Show) || (cy_.Display == SeriesDisplayEnum.ExcludeHoles))
+						if ((series.Display == SeriesDisplayEnum.Show) || (series.Display == SeriesDisplayEnum.ExcludeHoles))
 						{
-							FitTypeEnum da_ = cy_.FitType;
+							FitTypeEnum fitType = series.FitType;
 							// Bézier series are skipped when stacking, because merged stacked
 							// points cannot keep Bézier control-point groups.
-							if (!(cr_ != null && da_ == FitTypeEnum.Beziers))
+							if (!(merger != null && fitType == FitTypeEnum.Beziers))
 							{
 								// Stacked series are always processed, even out of range, because
 								// later series are stacked onto this one.
-								if (cr_ != null || IsSeriesInRange(cy_, n, o))
+								if (merger != null || IsSeriesInRange(series, axisX, axisY))
 								{
-									Pen db_ = null;
-									bool dc_ = true;
-									bool dd_ = NeedsClipping(n, o, cy_);
+									Pen pen = null;
+									bool ownsPen = true;
+									bool needsClipping = NeedsClipping(axisX, axisY, series);
 
-									DrawDataSeriesEventArgs de_ = null;
+									DrawDataSeriesEventArgs drawArgs = null;
 
-									PointMarker df_;
-									DataPoint[] dg_;
-									int[] dh_;
-									PointSegments di_;
+									PointMarker marker;
+									DataPoint[] points;
+									int[] stepRows;
+									PointSegments segments;
 
-									if (!cb_)
+									if (!is3D)
 									{
-										RectangleF dj_ = GetSeriesBounds(cy_);
-										if (dj_.IsEmpty)
-											dj_ = PlotBounds;
-										else dj_.Inflate(cy_.LineStyle.Thickness, cy_.LineStyle.Thickness);
-										de_ = new DrawDataSeriesEventArgs(ChartSender, cu_, dj_);
-										ChartDrawer.OnDrawDataSeries(cy_, de_);
-										if (de_.Brush != null)
-											db_ = new Pen(de_.Brush, cy_.LineStyle.Thickness);
-										else if (de_.Pen != null)
+										RectangleF seriesBounds = GetSeriesBounds(series);
+										if (seriesBounds.IsEmpty)
+											seriesBounds = PlotBounds;
+										else seriesBounds.Inflate(series.LineStyle.Thickness, series.LineStyle.Thickness);
+										drawArgs = new DrawDataSeriesEventArgs(ChartSender, seriesIndex, seriesBounds);
+										ChartDrawer.OnDrawDataSeries(series, drawArgs);
+										if (drawArgs.Brush != null)
+											pen = new Pen(drawArgs.Brush, series.LineStyle.Thickness);
+										else if (drawArgs.Pen != null)
 										{
-											db_ = de_.Pen;
-											dc_ = false;
+											pen = drawArgs.Pen;
+											ownsPen = false;
 										}
 										else
 										{
-											PointStyle dk_ = m.PointStylesList.FindSelectedPointStyle(cu_);
-											if (dk_ != null)
-												db_ = dk_.LineStyle.CreatePen();
-											else db_ = cy_.LineStyle.CreatePen();
+											PointStyle pointStyle = data.PointStylesList.FindSelectedPointStyle(seriesIndex);
+											if (pointStyle != null)
+												pen = pointStyle.LineStyle.CreatePen();
+											else pen = series.LineStyle.CreatePen();
 										}
 									}
 
-									df_ = null;
-									if ((cy_.SymbolStyle.Shape != global::C1.Win.C1Chart.SymbolShapeEnum.None) && !cb_)
+									marker = null;
+									if ((series.SymbolStyle.Shape != global::C1.Win.C1Chart.SymbolShapeEnum.None) && !is3D)
 									{
-										df_ = new PointMarker((SymbolShape)cy_.SymbolStyle.Shape, cy_.SymbolStyle.Color, cy_.SymbolStyle.Size, null);
-										Color dl_ = cy_.SymbolStyle.OutlineColor;
-										if (!dl_.IsEmpty)
+										marker = new PointMarker((SymbolShape)series.SymbolStyle.Shape, series.SymbolStyle.Color, series.SymbolStyle.Size, null);
+										Color outlineColor = series.SymbolStyle.OutlineColor;
+										if (!outlineColor.IsEmpty)
 										{
-											df_.OutlineColor = cy_.SymbolStyle.OutlineColor;
-											df_.OutlineWidth = cy_.SymbolStyle.OutlineWidth;
+											marker.OutlineColor = series.SymbolStyle.OutlineColor;
+											marker.OutlineWidth = series.SymbolStyle.OutlineWidth;
 										}
 									}
 
-									dg_ = null;
-									if ((cy_.PlotFilterMethod != PlotFilterMethodEnum.None) && IsXYPlot && !cb_ && !ChartCore.Stacked)
+									points = null;
+									if ((series.PlotFilterMethod != PlotFilterMethodEnum.None) && IsXYPlot && !is3D && !ChartCore.Stacked)
 									{
-										if (cx_ || cy_.PlotFilterMethod == PlotFilterMethodEnum.Alternative)
-											cy_.ResetPointCache();
-										dg_ = cy_.RenderSeries(gr, db_, cf_);
+										if (pointsRebuilt || series.PlotFilterMethod == PlotFilterMethodEnum.Alternative)
+											series.ResetPointCache();
+										points = series.RenderSeries(gr, pen, mapper);
 									}
 									else
 									{
-										dg_ = cy_.PointData.GetPoints();
+										points = series.PointData.GetPoints();
 										// Points taken straight from the data are in data units,
 										// so they need log scaling whenever an axis is
 										// logarithmic.
-										cx_ = p | q;
+										pointsRebuilt = logX | logY;
 									}
 
-									dh_ = null;
+									stepRows = null;
 									if (IsStep)
 									{
-										dg_ = ExpandStepPoints(dg_, cy_, ref dh_);
+										points = ExpandStepPoints(points, series, ref stepRows);
 										// Expanded step points are drawn as straight lines
 										// whatever fit type is set.
-										da_ = FitTypeEnum.Line;
+										fitType = FitTypeEnum.Line;
 									}
 
-									if ((p | q) & cx_)
+									if ((logX | logY) & pointsRebuilt)
 									{
-										if (cr_ == null)
-											dg_ = ApplyLogScale(dg_, m.Hole, n, o);
-										else dg_ = ApplyStackedLogScale(dg_, m.Hole, p, q);
+										if (merger == null)
+											points = ApplyLogScale(points, data.Hole, axisX, axisY);
+										else points = ApplyStackedLogScale(points, data.Hole, logX, logY);
 									}
 
-									di_ = new PointSegments(m.Hole, dg_);
+									segments = new PointSegments(data.Hole, points);
 
-									di_.IgnoreXInvalid = cy_.Display == SeriesDisplayEnum.ExcludeHoles;
-									di_.HasRowIndexes = (IsBubble || cb_ || cm_);
+									segments.IgnoreXInvalid = series.Display == SeriesDisplayEnum.ExcludeHoles;
+									segments.HasRowIndexes = (IsBubble || is3D || usePointStyles);
 									// For stacking, the first segment is merged into the running
 									// sum and then rebuilt from the merged points, which are log
 									// scaled only after summing.
-									if (cr_ != null)
+									if (merger != null)
 									{
-										bool dm_ = di_.IgnoreXInvalid;
-										di_.IgnoreYInvalid = !dm_;
-										di_.HasSectionFlags = true;
-										di_.SplitSegments();
-										cr_.MergeWith(di_[0], da_ == FitTypeEnum.Spline, di_.GetSectionFlags(0));
+										bool ignoreXInvalid = segments.IgnoreXInvalid;
+										segments.IgnoreYInvalid = !ignoreXInvalid;
+										segments.HasSectionFlags = true;
+										segments.SplitSegments();
+										merger.MergeWith(segments[0], fitType == FitTypeEnum.Spline, segments.GetSectionFlags(0));
 										// Merging may add points that spline control would
 										// misplace, so a modified merge falls back to straight
 										// lines.
-										if (cr_.Modified)
-											da_ = FitTypeEnum.Line;
-										if ((p | q) & cx_)
-											dg_ = ApplyLogScale(cr_.Points, m.Hole, n, o);
-										else dg_ = cr_.Points;
-										di_ = new PointSegments(m.Hole, dg_);
+										if (merger.Modified)
+											fitType = FitTypeEnum.Line;
+										if ((logX | logY) & pointsRebuilt)
+											points = ApplyLogScale(merger.Points, data.Hole, axisX, axisY);
+										else points = merger.Points;
+										segments = new PointSegments(data.Hole, points);
 
-										di_.IgnoreXInvalid = dm_;
-										di_.HasRowIndexes = (IsBubble || cb_ || cm_);
+										segments.IgnoreXInvalid = ignoreXInvalid;
+										segments.HasRowIndexes = (IsBubble || is3D || usePointStyles);
 									}
 
-									di_.SplitSegments();
-									if (cb_)
-										ct_[cu_] = di_;
+									segments.SplitSegments();
+									if (is3D)
+										segments3D[seriesIndex] = segments;
 
-									foreach (DataPoint[] dn_ in di_)
+									foreach (DataPoint[] segment in segments)
 									{
-										PointF[] do_ = null;
-										if (!cb_ && !cz_)
+										PointF[] pixels = null;
+										if (!is3D && !handled)
 										{
-											do_ = cp_.TransformToPointFArray(dn_);
-											int dp_ = do_.Length;
-											if ((dp_ > 1) && (db_ != null))
+											pixels = pixelMapper.TransformToPointFArray(segment);
+											int pixelCount = pixels.Length;
+											if ((pixelCount > 1) && (pen != null))
 											{
 												// Splines need at least 3 points and Béziers at
 												// least 4, so shorter segments are drawn as plain
 												// lines.
-												bool dq_ = (da_ == FitTypeEnum.Spline && dp_ < 3) ||
-															(da_ == FitTypeEnum.Beziers && dp_ < 4);
-												if ((da_ == FitTypeEnum.Line) || (dq_) || dd_)
+												bool tooFewForCurve = (fitType == FitTypeEnum.Spline && pixelCount < 3) ||
+															(fitType == FitTypeEnum.Beziers && pixelCount < 4);
+												if ((fitType == FitTypeEnum.Line) || (tooFewForCurve) || needsClipping)
 												{
-													if (cm_)
+													if (usePointStyles)
 													{
-														int[] dr_ = di_.GetRowIndexes(dn_);
-														PointStyle[] ds_ = null;
-														if (dh_ != null)
-															ds_ = m.PointStylesList.GetVisiblePointStyles(cu_, dh_[dr_[0]], dh_[dr_[dr_.Length - 1]]);
-														else ds_ = m.PointStylesList.GetVisiblePointStyles(cu_, dr_[0], dr_[dr_.Length - 1]);
-														int dt_ = (m.PointStylesList.FindSelectedPointStyle(cu_) != null) ? cu_ : -1;
+														int[] rows = segments.GetRowIndexes(segment);
+														PointStyle[] visibleStyles = null;
+														if (stepRows != null)
+															visibleStyles = data.PointStylesList.GetVisiblePointStyles(seriesIndex, stepRows[rows[0]], stepRows[rows[rows.Length - 1]]);
+														else visibleStyles = data.PointStylesList.GetVisiblePointStyles(seriesIndex, rows[0], rows[rows.Length - 1]);
+														int selectedSeries = (data.PointStylesList.FindSelectedPointStyle(seriesIndex) != null) ? seriesIndex : -1;
 
-														if (dd_)
-															DrawStyledClippedLines(gr, db_, cp_, dt_, dn_, dr_, ds_, dh_);
-														else if (ds_ != null)
-															DrawStyledLines(gr, db_, dt_, do_, dr_, ds_, dh_);
-														else if (cn_ != null)
+														if (needsClipping)
+															DrawStyledClippedLines(gr, pen, pixelMapper, selectedSeries, segment, rows, visibleStyles, stepRows);
+														else if (visibleStyles != null)
+															DrawStyledLines(gr, pen, selectedSeries, pixels, rows, visibleStyles, stepRows);
+														else if (clipBatch != null)
 														{
-															CurvePainter du_ = new CurvePainter(db_.Color, do_, ChartOverlay.ScaleIfEnabled(cy_.LineStyle.Thickness), da_, l);
-															du_.bound = l;
-															cn_.Add(du_);
+															CurvePainter curve = new CurvePainter(pen.Color, pixels, ChartOverlay.ScaleIfEnabled(series.LineStyle.Thickness), fitType, plotRect);
+															curve.bound = plotRect;
+															clipBatch.Add(curve);
 														}
-														else DrawPolyline(gr, db_, do_);
+														else DrawPolyline(gr, pen, pixels);
 													}
-													else if (dd_)
-														this.DrawClippedLines(gr, db_, cp_, dn_);
-													else if (cn_ != null)
+													else if (needsClipping)
+														this.DrawClippedLines(gr, pen, pixelMapper, segment);
+													else if (clipBatch != null)
 													{
-														CurvePainter dv_ = new CurvePainter(db_.Color, do_, ChartOverlay.ScaleIfEnabled(cy_.LineStyle.Thickness), da_, l);
-														dv_.bound = l;
-														cn_.Add(dv_);
+														CurvePainter curve = new CurvePainter(pen.Color, pixels, ChartOverlay.ScaleIfEnabled(series.LineStyle.Thickness), fitType, plotRect);
+														curve.bound = plotRect;
+														clipBatch.Add(curve);
 													}
-													else DrawPolyline(gr, db_, do_);
+													else DrawPolyline(gr, pen, pixels);
 												}
-												else if (da_ == FitTypeEnum.Spline)
+												else if (fitType == FitTypeEnum.Spline)
 												{
-													if (cn_ != null)
+													if (clipBatch != null)
 													{
-														CurvePainter dw_ = new CurvePainter(db_.Color, do_, ChartOverlay.ScaleIfEnabled(cy_.LineStyle.Thickness), da_, l);
-														dw_.bound = l;
-														cn_.Add(dw_);
+														CurvePainter curve = new CurvePainter(pen.Color, pixels, ChartOverlay.ScaleIfEnabled(series.LineStyle.Thickness), fitType, plotRect);
+														curve.bound = plotRect;
+														clipBatch.Add(curve);
 													}
-													else DrawSpline(gr, db_, do_);
+													else DrawSpline(gr, pen, pixels);
 												}
-												else if (da_ == FitTypeEnum.Beziers)
+												else if (fitType == FitTypeEnum.Beziers)
 												{
-													int dx_ = do_.Length;
+													int total = pixels.Length;
 													// DrawBeziers takes 3k + 1 points; with 9 points, (9
 													// - 4) / 3 * 3 + 4 = 7 go to curves and the last 3
 													// go to lines that start at the shared point 6.
-													int dy_ = IntegerDivide(dx_ - 4, 3) * 3 + 4;
-													int dz_ = dx_ - dy_;
+													int curvePoints = IntegerDivide(total - 4, 3) * 3 + 4;
+													int linePoints = total - curvePoints;
 
-													if (dy_ > 0)
+													if (curvePoints > 0)
 													{
-														PointF[] ea_ = (PointF[])Array.CreateInstance(typeof(PointF), dy_);
-														cv_ = 0;
-														for (; cv_ < dy_; cv_++)
-															ea_[cv_] = do_[cv_];
+														PointF[] part = (PointF[])Array.CreateInstance(typeof(PointF), curvePoints);
+														i = 0;
+														for (; i < curvePoints; i++)
+															part[i] = pixels[i];
 
-														if (cn_ != null)
+														if (clipBatch != null)
 														{
-															CurvePainter eb_ = new CurvePainter(db_.Color, ea_, ChartOverlay.ScaleIfEnabled(cy_.LineStyle.Thickness), da_, l);
-															eb_.bound = l;
-															cn_.Add(eb_);
+															CurvePainter curve = new CurvePainter(pen.Color, part, ChartOverlay.ScaleIfEnabled(series.LineStyle.Thickness), fitType, plotRect);
+															curve.bound = plotRect;
+															clipBatch.Add(curve);
 														}
 														else
 														{
 															try
 															{
-																gr.DrawBeziers(db_, ea_);
+																gr.DrawBeziers(pen, part);
 															}
 															catch
 															{
-																gr.DrawLines(db_, ea_);
+																gr.DrawLines(pen, part);
 															}
 														}
 
-														if (dz_ > 0)
+														if (linePoints > 0)
 														{
-															ea_ = (PointF[])Array.CreateInstance(typeof(PointF), dz_ + 1);
-															cw_ = 0;
-															cv_ = dy_ - 1;
-															for (; cv_ < dx_; cv_++)
+															part = (PointF[])Array.CreateInstance(typeof(PointF), linePoints + 1);
+															j = 0;
+															i = curvePoints - 1;
+															for (; i < total; i++)
 															{
-																ea_[cw_] = do_[cv_];
-																cw_++;
+																part[j] = pixels[i];
+																j++;
 															}
 
-															if (cn_ != null)
+															if (clipBatch != null)
 															{
-																CurvePainter ec_ = new CurvePainter(db_.Color, ea_, ChartOverlay.ScaleIfEnabled(cy_.LineStyle.Thickness), FitTypeEnum.Line, l);
-																ec_.bound = l;
-																cn_.Add(ec_);
+																CurvePainter curve = new CurvePainter(pen.Color, part, ChartOverlay.ScaleIfEnabled(series.LineStyle.Thickness), FitTypeEnum.Line, plotRect);
+																curve.bound = plotRect;
+																clipBatch.Add(curve);
 															}
 															else
-																gr.DrawLines(db_, ea_);
+																gr.DrawLines(pen, part);
 														}
 													}
 												}
 											}
-											cv_ = 0;
-											if (df_ != null)
+											i = 0;
+											if (marker != null)
 											{
 												if (IsBubble)
 												{
-													int[] ed_ = di_.GetRowIndexes(dn_);
-													double[] ee_ = null;
-													if (cy_.Y1.Length > 0)
-														ee_ = (double[])cy_.Y1.CopyDataOut(typeof(double));
+													int[] bubbleRows = segments.GetRowIndexes(segment);
+													double[] sizes = null;
+													if (series.Y1.Length > 0)
+														sizes = (double[])series.Y1.CopyDataOut(typeof(double));
 
-													if (ee_ != null)
+													if (sizes != null)
 													{
-														int[] ef_ = null;
-														if ((cq_ != null) && (cq_[cu_] != null))
-															ef_ = cq_[cu_];
+														int[] boundingSizes = null;
+														if ((pointSizes != null) && (pointSizes[seriesIndex] != null))
+															boundingSizes = pointSizes[seriesIndex];
 														else
 														{
-															ef_ = (int[])Array.CreateInstance(typeof(int), ee_.Length);
-															ef_.Initialize();
+															boundingSizes = (int[])Array.CreateInstance(typeof(int), sizes.Length);
+															boundingSizes.Initialize();
 														}
-														cw_ = 0;
-														foreach (PointF eg_ in do_)
+														j = 0;
+														foreach (PointF pixel in pixels)
 														{
-															cv_ = ed_[cw_];
-															cw_++;
+															i = bubbleRows[j];
+															j++;
 															// Row indexes past the end of Y1 or a hole size
 															// value draw no bubble.
-															if (cv_ < ee_.Length && !cy_.IsHole(ee_[cv_]))
+															if (i < sizes.Length && !series.IsHole(sizes[i]))
 															{
-																PointStyle eh_ = null;
-																if (cm_)
-																	eh_ = m.PointStylesList.GetPointStyleAt(cu_, cv_);
-																if ((eh_ != null) && (eh_.SymbolStyle.Shape != global::C1.Win.C1Chart.SymbolShapeEnum.None))
+																PointStyle style = null;
+																if (usePointStyles)
+																	style = data.PointStylesList.GetPointStyleAt(seriesIndex, i);
+																if ((style != null) && (style.SymbolStyle.Shape != global::C1.Win.C1Chart.SymbolShapeEnum.None))
 																{
-																	PointMarker ei_ = new PointMarker((SymbolShape)eh_.SymbolStyle.Shape, eh_.SymbolStyle.Color, eh_.SymbolStyle.Size, null);
-																	Color ej_ = eh_.SymbolStyle.OutlineColor;
-																	if (!ej_.IsEmpty)
+																	PointMarker styleMarker = new PointMarker((SymbolShape)style.SymbolStyle.Shape, style.SymbolStyle.Color, style.SymbolStyle.Size, null);
+																	Color styleOutline = style.SymbolStyle.OutlineColor;
+																	if (!styleOutline.IsEmpty)
 																	{
-																		ei_.OutlineColor = eh_.SymbolStyle.OutlineColor;
-																		ei_.OutlineWidth = eh_.SymbolStyle.OutlineWidth;
+																		styleMarker.OutlineColor = style.SymbolStyle.OutlineColor;
+																		styleMarker.OutlineWidth = style.SymbolStyle.OutlineWidth;
 																	}
-																	ei_.MarkerSize = this.GetBubbleSize(ee_[cv_]);
+																	styleMarker.MarkerSize = this.GetBubbleSize(sizes[i]);
 
-																	if (cn_ != null)
+																	if (clipBatch != null)
 																	{
-																		RectangleF ek_ = RectangleF.Inflate(PlotBounds, ei_.MarkerSize / 2, ei_.MarkerSize / 2);
-																		if (ek_.Contains(eg_))
+																		RectangleF markerBounds = RectangleF.Inflate(PlotBounds, styleMarker.MarkerSize / 2, styleMarker.MarkerSize / 2);
+																		if (markerBounds.Contains(pixel))
 																		{
-																			SymbolPainter el_ = new SymbolPainter(ei_.MarkerColor, eg_, eh_.SymbolStyle.Shape, ei_.MarkerSize);
-																			el_.bound = PlotBounds;
-																			cn_.Add(el_);
+																			SymbolPainter symbol = new SymbolPainter(styleMarker.MarkerColor, pixel, style.SymbolStyle.Shape, styleMarker.MarkerSize);
+																			symbol.bound = PlotBounds;
+																			clipBatch.Add(symbol);
 																		}
 																	}
 																	else
-																		ei_.DrawMarker(gr, eg_);
+																		styleMarker.DrawMarker(gr, pixel);
 
 																	// Bounding sizes are saved per row so hit testing
 																	// can use the size that was actually drawn.
-																	ef_[cv_] = ei_.BoundingSize;
-																	ei_.ReleaseResources();
+																	boundingSizes[i] = styleMarker.BoundingSize;
+																	styleMarker.ReleaseResources();
 																}
 																else
 																{
-																	df_.MarkerSize = this.GetBubbleSize(ee_[cv_]);
-																	if (cn_ != null)
+																	marker.MarkerSize = this.GetBubbleSize(sizes[i]);
+																	if (clipBatch != null)
 																	{
-																		RectangleF em_ = RectangleF.Inflate(PlotBounds, df_.MarkerSize / 2, df_.MarkerSize / 2);
-																		if (em_.Contains(eg_))
+																		RectangleF markerBounds = RectangleF.Inflate(PlotBounds, marker.MarkerSize / 2, marker.MarkerSize / 2);
+																		if (markerBounds.Contains(pixel))
 																		{
-																			SymbolPainter en_ = new SymbolPainter(df_.MarkerColor, eg_, cy_.SymbolStyle.Shape, df_.MarkerSize);
-																			en_.bound = PlotBounds;
-																			cn_.Add(en_);
+																			SymbolPainter symbol = new SymbolPainter(marker.MarkerColor, pixel, series.SymbolStyle.Shape, marker.MarkerSize);
+																			symbol.bound = PlotBounds;
+																			clipBatch.Add(symbol);
 																		}
 																	}
 																	else
-																		df_.DrawMarker(gr, eg_);
-																	ef_[cv_] = df_.BoundingSize;
+																		marker.DrawMarker(gr, pixel);
+																	boundingSizes[i] = marker.BoundingSize;
 																}
 															}
 
 														}
-														if (cq_ != null)
-															cq_[cu_] = ef_;
+														if (pointSizes != null)
+															pointSizes[seriesIndex] = boundingSizes;
 													}
 												}
 												else
 												{
-													int eo_ = do_.Length;
-													bool[] ep_ = null;
-													bool eq_ = IsStep;
-													double[] er_ = null;
-													int es_ = -1;
-													if (cr_ != null)
-														ep_ = cr_.GetVisibility();
-													int[] et_ = (cm_) ? di_.GetRowIndexes(dn_) : null;
+													int symbolCount = pixels.Length;
+													bool[] visible = null;
+													bool isStep = IsStep;
+													double[] sortedX = null;
+													int filterIndex = -1;
+													if (merger != null)
+														visible = merger.GetVisibility();
+													int[] symbolRows = (usePointStyles) ? segments.GetRowIndexes(segment) : null;
 													// Symbols are clipped to the whole chart instead of
 													// the plot, so markers on the edge are drawn whole;
 													// the plot clip comes back afterwards.
 													gr.SetClip(ChartLayout.Bounds);
 
-													cv_ = 0;
-													for (; cv_ < eo_; cv_++)
+													i = 0;
+													for (; i < symbolCount; i++)
 													{
-														bool eu_ = true;
+														bool showSymbol = true;
 														// In step charts the odd indexes are inserted
 														// corners and get no symbol.
-														if (eq_ && (cv_ & 1) != 0)
-															eu_ = false;
-														if (ep_ != null)
-															eu_ = ep_[cv_];
+														if (isStep && (i & 1) != 0)
+															showSymbol = false;
+														if (visible != null)
+															showSymbol = visible[i];
 														// Symbols are drawn only when the point is inside
 														// the axis range, compared in log-scaled units when
 														// an axis is logarithmic.
-														if (eu_ && (dn_[cv_].X >= an_) && (dn_[cv_].X <= ap_) && (dn_[cv_].Y >= aq_) && (dn_[cv_].Y <= au_))
+														if (showSymbol && (segment[i].X >= minX) && (segment[i].X <= maxX) && (segment[i].Y >= minY) && (segment[i].Y <= maxY))
 														{
-															PointStyle ev_ = null;
-															if (cm_)
+															PointStyle style = null;
+															if (usePointStyles)
 															{
-																if (eq_)
+																if (isStep)
 																{
 																	// Halving maps an expanded step index to its source
 																	// row when no compacting map is present.
-																	int ew_ = et_[cv_] >> 1;
-																	if (dh_ != null)
-																		ew_ = dh_[et_[cv_]];
-																	if (ew_ != -1)
-																		ev_ = m.PointStylesList.GetPointStyleAt(cu_, ew_);
+																	int row = symbolRows[i] >> 1;
+																	if (stepRows != null)
+																		row = stepRows[symbolRows[i]];
+																	if (row != -1)
+																		style = data.PointStylesList.GetPointStyleAt(seriesIndex, row);
 																}
 																else
 																{
-																	int ex_ = MapFilteredIndex(cu_, et_[cv_], dn_, ref er_, ref es_);
-																	ev_ = m.PointStylesList.GetPointStyleAt(cu_, ex_);
+																	int row = MapFilteredIndex(seriesIndex, symbolRows[i], segment, ref sortedX, ref filterIndex);
+																	style = data.PointStylesList.GetPointStyleAt(seriesIndex, row);
 																}
 															}
 
-															if (ev_ != null)
+															if (style != null)
 															{
-																if (cn_ != null)
+																if (clipBatch != null)
 																{
-																	SymbolPainter ey_ = new SymbolPainter(ev_.SymbolStyle.Color, do_[cv_], ev_.SymbolStyle.Shape, ChartOverlay.ScaleIfEnabled(ev_.SymbolStyle.Size));
-																	ey_.bound = PlotBounds;
-																	cn_.Add(ey_);
+																	SymbolPainter symbol = new SymbolPainter(style.SymbolStyle.Color, pixels[i], style.SymbolStyle.Shape, ChartOverlay.ScaleIfEnabled(style.SymbolStyle.Size));
+																	symbol.bound = PlotBounds;
+																	clipBatch.Add(symbol);
 																}
 																else
-																	ev_.DrawSymbol(gr, do_[cv_]);
+																	style.DrawSymbol(gr, pixels[i]);
 															}
-															else if (cn_ != null)
+															else if (clipBatch != null)
 															{
-																SymbolPainter ez_ = new SymbolPainter(df_.MarkerColor, do_[cv_], cy_.SymbolStyle.Shape, ChartOverlay.ScaleIfEnabled(df_.MarkerSize));
-																ez_.bound = PlotBounds;
-																cn_.Add(ez_);
+																SymbolPainter symbol = new SymbolPainter(marker.MarkerColor, pixels[i], series.SymbolStyle.Shape, ChartOverlay.ScaleIfEnabled(marker.MarkerSize));
+																symbol.bound = PlotBounds;
+																clipBatch.Add(symbol);
 															}
 															else
-																df_.DrawMarker(gr, do_[cv_]);
+																marker.DrawMarker(gr, pixels[i]);
 														}
 													}
 
-													gr.SetClip(l);
+													gr.SetClip(plotRect);
 												}
 											}
 										}
 
 										// Only points visible after stacking are registered for
 										// hit testing.
-										if (cr_ != null)
+										if (merger != null)
 										{
-											int fa_ = dn_.Length;
-											bool[] fb_ = cr_.GetVisibility();
-											cv_ = 0;
-											for (; cv_ < fa_; cv_++)
+											int pointTotal = segment.Length;
+											bool[] visibleStacked = merger.GetVisibility();
+											i = 0;
+											for (; i < pointTotal; i++)
 											{
-												if (fb_[cv_])
-													cf_.AddPoint(cu_, dn_[cv_]);
+												if (visibleStacked[i])
+													mapper.AddPoint(seriesIndex, segment[i]);
 											}
 										}
 									}
-									if (df_ != null)
+									if (marker != null)
 									{
-										df_.ReleaseResources();
-										df_ = null;
+										marker.ReleaseResources();
+										marker = null;
 									}
 									// A pen handed in by the event handler stays with the handler
 									// and is not disposed here.
-									if (db_ != null & dc_)
-										db_.Dispose();
+									if (pen != null & ownsPen)
+										pen.Dispose();
 
-									if (de_ != null)
-										de_.DisposeOwnedObjects();
+									if (drawArgs != null)
+										drawArgs.DisposeOwnedObjects();
 								}
 							}
 						}
 					}
 
-					if (!cb_ && !cz_ && cy_.HasPostDrawHandlers)
+					if (!is3D && !handled && series.HasPostDrawHandlers)
 
-						cy_.RaisePostDraw(new PostDrawSeriesEventArgs(cy_, gr));
+						series.RaisePostDraw(new PostDrawSeriesEventArgs(series, gr));
 				}
 
-				if (cb_)
+				if (is3D)
 				{
-					int fc_ = ChartPlotArea.drawnGroupCount;
-					int fd_ = ChartPlotArea.view3D.GroupCount;
+					int drawnGroups = ChartPlotArea.drawnGroupCount;
+					int groupCount = ChartPlotArea.view3D.GroupCount;
 
-					int fe_ = 0;
-					float ff_ = 0;
-					float fg_ = 0;
-					float fh_ = 0;
-					float fi_ = 0;
-					Pen fj_ = null;
-					SolidBrush fk_ = null;
-					int fl_ = 0;
-					float fm_ = 1;
+					int includedCount = 0;
+					float depthStepX = 0;
+					float depthStepY = 0;
+					float depthX = 0;
+					float depthY = 0;
+					Pen outlinePen = null;
+					SolidBrush fillBrush = null;
+					int totalPoints = 0;
+					float widthShare = 1;
 					// Series width is read as a percentage of the depth slot and clamped to
 					// 10..100 %.
-					if (m.SeriesWidth != 100)
+					if (data.SeriesWidth != 100)
 					{
-						fm_ = 0.01f * m.SeriesWidth;
-						if (fm_ < 0.1f)
-							fm_ = 0.1f;
-						if (fm_ > 1.0f)
-							fm_ = 1.0f;
+						widthShare = 0.01f * data.SeriesWidth;
+						if (widthShare < 0.1f)
+							widthShare = 0.1f;
+						if (widthShare > 1.0f)
+							widthShare = 1.0f;
 					}
-					// fn_ is the unused share of each slot, which offsets the ribbon inside its
-					// slot.
-					float fn_ = 1.0f - fm_;
+					// offsetShare is the unused share of each slot, which offsets the ribbon inside
+					// its slot.
+					float offsetShare = 1.0f - widthShare;
 
-					this.CalcOrdinates(an_, aq_, ap_, au_, cp_);
+					this.CalcOrdinates(minX, minY, maxX, maxY, pixelMapper);
 
-					foreach (ChartDataSeries fo_ in m.SeriesList)
+					foreach (ChartDataSeries series in data.SeriesList)
 					{
-						if (fo_.Display != SeriesDisplayEnum.Exclude)
+						if (series.Display != SeriesDisplayEnum.Exclude)
 						{
-							fe_++;
-							fl_ += fo_.Length;
+							includedCount++;
+							totalPoints += series.Length;
 						}
 					}
 
-					if (cf_.pointList == null)
-						cf_.pointList = new PolygonShapeList(fl_);
+					if (mapper.pointList == null)
+						mapper.pointList = new PolygonShapeList(totalPoints);
 
-					// Depth is shared evenly among the included series; fe_ counts only series
-					// that are not excluded.
-					ff_ = ChartPlotArea.view3D.StepX / fe_;
-					fg_ = ChartPlotArea.view3D.StepY / fe_;
-					fh_ = ChartPlotArea.view3D.StepX * (fd_ - fc_);
-					fi_ = ChartPlotArea.view3D.StepY * (fd_ - fc_);
+					// Depth is shared evenly among the included series; includedCount counts only
+					// series that are not excluded.
+					depthStepX = ChartPlotArea.view3D.StepX / includedCount;
+					depthStepY = ChartPlotArea.view3D.StepY / includedCount;
+					depthX = ChartPlotArea.view3D.StepX * (groupCount - drawnGroups);
+					depthY = ChartPlotArea.view3D.StepY * (groupCount - drawnGroups);
 
 					if (HasOutlineColor)
-						fj_ = new Pen(OutlineColor);
-					else fj_ = new Pen(Color.Empty);
-					fk_ = new System.Drawing.SolidBrush(Color.Empty);
+						outlinePen = new Pen(OutlineColor);
+					else outlinePen = new Pen(Color.Empty);
+					fillBrush = new System.Drawing.SolidBrush(Color.Empty);
 					{
-						bool fp_ = this.IsDepthReversed(-ff_, -fg_);
-						int fq_ = -1;
+						bool depthReversed = this.IsDepthReversed(-depthStepX, -depthStepY);
+						int slot = -1;
 
-						for (cu_ = 0; cu_ < cs_; cu_++)
+						for (seriesIndex = 0; seriesIndex < seriesTotal; seriesIndex++)
 						{
-							int fr_ = cu_;
+							int index = seriesIndex;
 							// Stacked series are drawn last to first so the front ribbons overlay
 							// the back ones.
 							if (ChartCore.Stacked)
-								fr_ = cs_ - 1 - cu_;
+								index = seriesTotal - 1 - seriesIndex;
 
-							ChartDataSeries fs_ = m.SeriesList[fr_];
+							ChartDataSeries series = data.SeriesList[index];
 
-							if (fs_.HasDrawHandlers && fs_.RaiseDraw(new DrawSeriesEventArgs(fs_, gr)))
+							if (series.HasDrawHandlers && series.RaiseDraw(new DrawSeriesEventArgs(series, gr)))
 								continue;
 
-							if (fs_.Display != SeriesDisplayEnum.Exclude)
-								fq_++;
+							if (series.Display != SeriesDisplayEnum.Exclude)
+								slot++;
 
-							if (ct_[fr_] != null)
+							if (segments3D[index] != null)
 							{
 
-								Brush ft_ = null;
-								fk_.Color = fs_.LineStyle.Color;
+								Brush fill = null;
+								fillBrush.Color = series.LineStyle.Color;
 
-								DrawDataSeriesEventArgs fu_ = new DrawDataSeriesEventArgs(ChartSender, fr_, PlotBounds);
-								ChartDrawer.OnDrawDataSeries(fs_, fu_);
-								if (fu_.Brush != null)
-									ft_ = fu_.Brush;
+								DrawDataSeriesEventArgs drawArgs = new DrawDataSeriesEventArgs(ChartSender, index, PlotBounds);
+								ChartDrawer.OnDrawDataSeries(series, drawArgs);
+								if (drawArgs.Brush != null)
+									fill = drawArgs.Brush;
 								else
 								{
-									PointStyle fv_ = m.PointStylesList.GetPointStyleAt(fr_, -1);
-									if (fv_ != null)
+									PointStyle pointStyle = data.PointStylesList.GetPointStyleAt(index, -1);
+									if (pointStyle != null)
 									{
-										fk_.Color = fv_.LineStyle.Color;
-										ft_ = fv_.FillStyle.GetFillBrush(PlotBounds);
+										fillBrush.Color = pointStyle.LineStyle.Color;
+										fill = pointStyle.FillStyle.GetFillBrush(PlotBounds);
 									}
-									else ft_ = fk_;
+									else fill = fillBrush;
 								}
 								if (!HasOutlineColor)
-									fj_.Color = fs_.LineStyle.Color;
+									outlinePen.Color = series.LineStyle.Color;
 
 								// When the view shows the back side, segments are reversed so the
 								// painting order still runs back to front.
-								if (fp_)
-									ct_[fr_].Reverse();
+								if (depthReversed)
+									segments3D[index].Reverse();
 
-								foreach (DataPoint[] fw_ in ct_[fr_])
+								foreach (DataPoint[] segment in segments3D[index])
 								{
-									PointF[] fx_ = cp_.TransformToPointFArray(fw_);
-									int[] fy_ = ct_[fr_].GetRowIndexes(fw_);
-									DrawArea3D(gr, ft_, fj_, fx_, fh_ - ff_ * fq_ - ff_ * fn_, fi_ - fg_ * fq_ - fg_ * fn_,
-									-ff_ * fm_, -fg_ * fm_, fp_, fr_, fy_, cf_.pointList, false);
+									PointF[] pixels = pixelMapper.TransformToPointFArray(segment);
+									int[] rows = segments3D[index].GetRowIndexes(segment);
+									DrawArea3D(gr, fill, outlinePen, pixels, depthX - depthStepX * slot - depthStepX * offsetShare, depthY - depthStepY * slot - depthStepY * offsetShare,
+									-depthStepX * widthShare, -depthStepY * widthShare, depthReversed, index, rows, mapper.pointList, false);
 								}
 
-								fu_.DisposeOwnedObjects();
+								drawArgs.DisposeOwnedObjects();
 							}
-							if (fs_.HasPostDrawHandlers)
-								fs_.RaisePostDraw(new PostDrawSeriesEventArgs(fs_, gr));
+							if (series.HasPostDrawHandlers)
+								series.RaisePostDraw(new PostDrawSeriesEventArgs(series, gr));
 						}
 
-						if (cn_ != null)
+						if (clipBatch != null)
 						{
-							foreach (PolygonShape fz_ in cf_.pointList)
+							foreach (PolygonShape shape in mapper.pointList)
 							{
-								ColoredPath ga_ = new ColoredPath(m.SeriesList[fz_.AnchorX].FillStyle.EffectivePrimaryColor, fz_.GetPath());
-								ga_.bound = PlotBounds;
-								cn_.Add(ga_);
+								ColoredPath path = new ColoredPath(data.SeriesList[shape.AnchorX].FillStyle.EffectivePrimaryColor, shape.GetPath());
+								path.bound = PlotBounds;
+								clipBatch.Add(path);
 							}
 						}
 
-						if (fj_ != null)
-							fj_.Dispose();
-						if (fk_ != null)
-							fk_.Dispose();
+						if (outlinePen != null)
+							outlinePen.Dispose();
+						if (fillBrush != null)
+							fillBrush.Dispose();
 
 						// The shape list is reversed so hit testing checks the front-most shapes
 						// first.
-						cf_.pointList.Reverse();
+						mapper.pointList.Reverse();
 					}
 				}
 
-				cp_.Reset();
+				pixelMapper.Reset();
 			}
-			if (cn_ != null)
+			if (clipBatch != null)
 			{
-				if (cb_)
-					ChartOverlay.DrawItems(gr, cn_, ChartOverlay.Bounds, PaintOptions.Depth);
+				if (is3D)
+					ChartOverlay.DrawItems(gr, clipBatch, ChartOverlay.Bounds, PaintOptions.Depth);
 				else
-					ChartOverlay.Draw(gr, cn_);
-				cn_.Dispose();
+					ChartOverlay.Draw(gr, clipBatch);
+				clipBatch.Dispose();
 			}
-			gr.SetClip(l);
-			m.TrendsList.DrawFiltered(gr, ChartCore, true);
-			m.FunctionsList.DrawFiltered(gr, true);
-			gr.Restore(k);
+			gr.SetClip(plotRect);
+			data.TrendsList.DrawFiltered(gr, ChartCore, true);
+			data.FunctionsList.DrawFiltered(gr, true);
+			gr.Restore(savedState);
 		}
 	}
 
