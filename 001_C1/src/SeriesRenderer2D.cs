@@ -865,289 +865,289 @@ internal class SeriesRenderer2D : ChartRendererBase
 	}
 
 
-	int FindStyleIndex(int a_, PointStyle[] b_)
+	int FindStyleIndex(int pointIndex, PointStyle[] styles)
 	{
-		for (int a = 0; a < b_.Length; a++)
+		for (int i = 0; i < styles.Length; i++)
 		{
-			if (b_[a].PointIndex == a_)
-				return a;
+			if (styles[i].PointIndex == pointIndex)
+				return i;
 		}
 		return -1;
 	}
 
-	int FindLineStyleIndex(int a_, int b_, PointStyle[] c_)
+	int FindLineStyleIndex(int seriesIndex, int pointIndex, PointStyle[] styles)
 	{
-		int a = 0;
-		if (c_ == null || c_.Length == 0)
+		int i = 0;
+		if (styles == null || styles.Length == 0)
 			return -1;
-		if (a_ >= 0)
+		if (seriesIndex >= 0)
 		{
-			a = 0;
-			for (; a < c_.Length; a++)
+			i = 0;
+			for (; i < styles.Length; i++)
 			{
-				if ((c_[a].Selection == PointStyleSelectionEnum.Custom) &&
-					(c_[a].LineStyle.Pattern != LinePatternEnum.None) &&
-					c_[a].HasSelectHandlers && c_[a].TrySelect(a_, b_))
-					return a;
+				if ((styles[i].Selection == PointStyleSelectionEnum.Custom) &&
+					(styles[i].LineStyle.Pattern != LinePatternEnum.None) &&
+					styles[i].HasSelectHandlers && styles[i].TrySelect(seriesIndex, pointIndex))
+					return i;
 			}
 		}
-		a = 0;
-		for (; a < c_.Length; a++)
+		i = 0;
+		for (; i < styles.Length; i++)
 		{
-			if (c_[a].PointIndex == b_)
-				return a;
+			if (styles[i].PointIndex == pointIndex)
+				return i;
 		}
 		return -1;
 	}
 
-	int MapFilteredIndex(int a_, int b_, System.Drawing.PointF[] c_, ref double[] d_, ref int e_)
+	int MapFilteredIndex(int seriesIndex, int pointIndex, System.Drawing.PointF[] pixels, ref double[] sortedX, ref int filterIndex)
 	{
-		// int.MinValue in e_ marks that no filtering applies; after that the index is passed
-		// through unchanged for the rest of the segment.
-		if (e_ == int.MinValue)
-			return b_;
-		int a = b_;
+		// int.MinValue in filterIndex marks that no filtering applies; after that the index is
+		// passed through unchanged for the rest of the segment.
+		if (filterIndex == int.MinValue)
+			return pointIndex;
+		int result = pointIndex;
 
-		bool b = false;
-		if (a_ >= 0 && b_ >= 0 && IsXYPlot && c_ != null && c_.Length > b_)
+		bool filtered = false;
+		if (seriesIndex >= 0 && pointIndex >= 0 && IsXYPlot && pixels != null && pixels.Length > pointIndex)
 		{
-			ChartDataSeriesCollection c = ChartCore.ChartData.SeriesList;
-			if (a_ < c.Count)
+			ChartDataSeriesCollection seriesList = ChartCore.ChartData.SeriesList;
+			if (seriesIndex < seriesList.Count)
 			{
-				ChartDataSeries d = c[a_];
-				if (d.PlotFilterMethod != PlotFilterMethodEnum.None)
+				ChartDataSeries series = seriesList[seriesIndex];
+				if (series.PlotFilterMethod != PlotFilterMethodEnum.None)
 				{
-					b = true;
+					filtered = true;
 
-					float e = c_[b_].X;
-					double f = 0.0;
-					double g = 0.0;
-					if (ChartCore.CoordToDataCoord((int)Math.Round(e), ChartPlotArea.CenterY, ref f, ref g))
+					float pixelX = pixels[pointIndex].X;
+					double dataX = 0.0;
+					double dataY = 0.0;
+					if (ChartCore.CoordToDataCoord((int)Math.Round(pixelX), ChartPlotArea.CenterY, ref dataX, ref dataY))
 					{
 
-						if (d_ == null)
+						if (sortedX == null)
 						{
-							d_ = d.X.CopyDataOut(typeof(double)) as double[];
-							if (d_ != null)
-								Array.Sort(d_);
+							sortedX = series.X.CopyDataOut(typeof(double)) as double[];
+							if (sortedX != null)
+								Array.Sort(sortedX);
 						}
-						double[] h = d_;
+						double[] xs = sortedX;
 
-						if (h != null && h.Length > 0)
+						if (xs != null && xs.Length > 0)
 						{
-							// e_ moves forward only, so indexes have to be looked up in rising X
-							// order; the sorted X values are cached in d_ across calls.
-							while (e_ < h.Length - 1)
+							// filterIndex moves forward only, so indexes have to be looked up in rising
+							// X order; the sorted X values are cached in sortedX across calls.
+							while (filterIndex < xs.Length - 1)
 							{
-								if (e_ < 0)
+								if (filterIndex < 0)
 								{
-									if (f < h[0])
+									if (dataX < xs[0])
 										break;
 								}
-								else if (f >= h[e_] && f < h[e_ + 1])
+								else if (dataX >= xs[filterIndex] && dataX < xs[filterIndex + 1])
 									break;
 
-								e_++;
+								filterIndex++;
 							}
-							a = e_;
+							result = filterIndex;
 						}
 					}
 				}
 			}
 		}
-		if (!b)
-			e_ = int.MinValue;
-		return a;
+		if (!filtered)
+			filterIndex = int.MinValue;
+		return result;
 	}
 
-	int MapFilteredIndex(int a_, int b_, DataPoint[] c_, ref double[] d_, ref int e_)
+	int MapFilteredIndex(int seriesIndex, int pointIndex, DataPoint[] points, ref double[] sortedX, ref int filterIndex)
 	{
-		if (e_ == int.MinValue)
-			return b_;
-		int a = b_;
+		if (filterIndex == int.MinValue)
+			return pointIndex;
+		int result = pointIndex;
 
-		bool b = false;
-		if (a_ >= 0 && b_ >= 0 && IsXYPlot && c_ != null && c_.Length > b_)
+		bool filtered = false;
+		if (seriesIndex >= 0 && pointIndex >= 0 && IsXYPlot && points != null && points.Length > pointIndex)
 		{
-			ChartDataSeriesCollection c = ChartCore.ChartData.SeriesList;
-			if (a_ < c.Count)
+			ChartDataSeriesCollection seriesList = ChartCore.ChartData.SeriesList;
+			if (seriesIndex < seriesList.Count)
 			{
-				ChartDataSeries d = c[a_];
-				if (d.PlotFilterMethod != PlotFilterMethodEnum.None)
+				ChartDataSeries series = seriesList[seriesIndex];
+				if (series.PlotFilterMethod != PlotFilterMethodEnum.None)
 				{
-					b = true;
+					filtered = true;
 
-					double e = c_[b_].X;
-					if (!ChartCore.ChartData.IsHole(e))
+					double x = points[pointIndex].X;
+					if (!ChartCore.ChartData.IsHole(x))
 					{
-						if (d_ == null)
+						if (sortedX == null)
 						{
-							d_ = d.X.CopyDataOut(typeof(double)) as double[];
-							if (d_ != null)
-								Array.Sort(d_);
+							sortedX = series.X.CopyDataOut(typeof(double)) as double[];
+							if (sortedX != null)
+								Array.Sort(sortedX);
 						}
-						double[] f = d_;
+						double[] xs = sortedX;
 
-						if (f != null && f.Length > 0)
+						if (xs != null && xs.Length > 0)
 						{
-							while (e_ < f.Length - 1)
+							while (filterIndex < xs.Length - 1)
 							{
-								if (e_ < 0)
+								if (filterIndex < 0)
 								{
-									if (e < f[0])
+									if (x < xs[0])
 										break;
 								}
-								else if (e >= f[e_] && e < f[e_ + 1])
+								else if (x >= xs[filterIndex] && x < xs[filterIndex + 1])
 									break;
 
-								e_++;
+								filterIndex++;
 							}
-							a = e_;
+							result = filterIndex;
 						}
 					}
 				}
 			}
 		}
-		if (!b)
-			e_ = int.MinValue;
-		return a;
+		if (!filtered)
+			filterIndex = int.MinValue;
+		return result;
 	}
 
-	void DrawStyledLines(System.Drawing.Graphics a_, System.Drawing.Pen b_, int c_, PointF[] d_, int[] e_, PointStyle[] f_, int[] g_)
+	void DrawStyledLines(System.Drawing.Graphics gr, System.Drawing.Pen pen, int seriesIndex, PointF[] pixels, int[] rows, PointStyle[] styles, int[] stepRows)
 	{
-		if (f_ != null)
+		if (styles != null)
 		{
-			ArrayList a = new ArrayList();
+			ArrayList run = new ArrayList();
 
-			double[] b = null;
-			int c = -1;
+			double[] sortedX = null;
+			int filterIndex = -1;
 
-			for (int d = 0; d < d_.Length; d++)
+			for (int i = 0; i < pixels.Length; i++)
 			{
 				// Points are collected until the style changes; each run is drawn with the pen of
 				// the previous style, and the boundary point begins the next run.
-				a.Add(d_[d]);
-				int h = -1;
+				run.Add(pixels[i]);
+				int styleIndex = -1;
 				if (IsStep)
 				{
-					if (g_ != null)
+					if (stepRows != null)
 					{
-						int e = g_[e_[d]];
-						if (e != -1)
-							h = FindLineStyleIndex(c_, e, f_);
+						int row = stepRows[rows[i]];
+						if (row != -1)
+							styleIndex = FindLineStyleIndex(seriesIndex, row, styles);
 					}
 				}
 				else
 				{
-					int f = this.MapFilteredIndex(c_, e_[d], d_, ref b, ref c);
-					h = FindLineStyleIndex(c_, f, f_);
+					int row = this.MapFilteredIndex(seriesIndex, rows[i], pixels, ref sortedX, ref filterIndex);
+					styleIndex = FindLineStyleIndex(seriesIndex, row, styles);
 				}
-				if (h != -1)
+				if (styleIndex != -1)
 				{
-					if (f_[h].Selection == PointStyleSelectionEnum.Custom)
+					if (styles[styleIndex].Selection == PointStyleSelectionEnum.Custom)
 					{
-						PointStyle i = f_[h];
+						PointStyle style = styles[styleIndex];
 						// A custom style that matches the current pen exactly causes no break in
 						// the polyline.
-						if (b_.Color == i.LineStyle.Color &&
-						   b_.Width == i.LineStyle.Thickness &&
-						   (global::C1.Win.C1Chart.LinePatternEnum)b_.DashStyle == (global::C1.Win.C1Chart.LinePatternEnum)i.LineStyle.Pattern &&
-						   b_.MiterLimit == i.LineStyle.MiterLimit &&
-						   b_.LineJoin == i.LineStyle.LineJoin)
+						if (pen.Color == style.LineStyle.Color &&
+						   pen.Width == style.LineStyle.Thickness &&
+						   (global::C1.Win.C1Chart.LinePatternEnum)pen.DashStyle == (global::C1.Win.C1Chart.LinePatternEnum)style.LineStyle.Pattern &&
+						   pen.MiterLimit == style.LineStyle.MiterLimit &&
+						   pen.LineJoin == style.LineStyle.LineJoin)
 							continue;
 					}
 
-					if (a.Count > 1)
+					if (run.Count > 1)
 					{
-						PointF[] j = (PointF[])a.ToArray(typeof(PointF));
-						DrawPolyline(a_, b_, j);
-						a.Clear();
-						a.Add(d_[d]);
+						PointF[] runPoints = (PointF[])run.ToArray(typeof(PointF));
+						DrawPolyline(gr, pen, runPoints);
+						run.Clear();
+						run.Add(pixels[i]);
 					}
 
 					// The pen passed in is changed in place, so its final style stays set on it
 					// once the call returns.
-					b_.Color = f_[h].LineStyle.Color;
-					b_.Width = f_[h].LineStyle.Thickness;
-					b_.DashStyle = (global::System.Drawing.Drawing2D.DashStyle)f_[h].LineStyle.Pattern;
-					b_.MiterLimit = f_[h].LineStyle.MiterLimit;
-					b_.LineJoin = f_[h].LineStyle.LineJoin;
+					pen.Color = styles[styleIndex].LineStyle.Color;
+					pen.Width = styles[styleIndex].LineStyle.Thickness;
+					pen.DashStyle = (global::System.Drawing.Drawing2D.DashStyle)styles[styleIndex].LineStyle.Pattern;
+					pen.MiterLimit = styles[styleIndex].LineStyle.MiterLimit;
+					pen.LineJoin = styles[styleIndex].LineStyle.LineJoin;
 				}
 			}
-			if (a.Count > 1)
+			if (run.Count > 1)
 			{
-				PointF[] k = (PointF[])a.ToArray(typeof(PointF));
-				DrawPolyline(a_, b_, k);
+				PointF[] runPoints = (PointF[])run.ToArray(typeof(PointF));
+				DrawPolyline(gr, pen, runPoints);
 			}
 		}
 		else
-			DrawPolyline(a_, b_, d_);
+			DrawPolyline(gr, pen, pixels);
 	}
 
-	void DrawClippedLines(System.Drawing.Graphics a_, System.Drawing.Pen b_, CoordinateMapper2 c_, DataPoint[] d_)
+	void DrawClippedLines(System.Drawing.Graphics gr, System.Drawing.Pen pen, CoordinateMapper2 pixelMapper, DataPoint[] segment)
 	{
-		DataPoint[] a = c_.TransformToDoublePoints(d_);
+		DataPoint[] pixels = pixelMapper.TransformToDoublePoints(segment);
 
-		PointF[] b = ClipSegments(ChartPlotArea.Bounds, a);
+		PointF[] ends = ClipSegments(ChartPlotArea.Bounds, pixels);
 
-		if (b != null)
+		if (ends != null)
 		{
 			// ClipSegments returns pairs of endpoints, one pair for each visible piece.
-			for (int c = 0; c < b.Length; c += 2)
-				a_.DrawLine(b_, b[c], b[c + 1]);
+			for (int i = 0; i < ends.Length; i += 2)
+				gr.DrawLine(pen, ends[i], ends[i + 1]);
 		}
 	}
 
-	void DrawStyledClippedLines(System.Drawing.Graphics a_, System.Drawing.Pen b_, CoordinateMapper2 c_, int d_, DataPoint[] e_, int[] f_, PointStyle[] g_, int[] h_)
+	void DrawStyledClippedLines(System.Drawing.Graphics gr, System.Drawing.Pen pen, CoordinateMapper2 pixelMapper, int seriesIndex, DataPoint[] segment, int[] rows, PointStyle[] styles, int[] stepRows)
 	{
-		if (e_.Length <= 1)
+		if (segment.Length <= 1)
 			return;
-		if (g_ == null)
+		if (styles == null)
 		{
-			DrawClippedLines(a_, b_, c_, e_);
+			DrawClippedLines(gr, pen, pixelMapper, segment);
 			return;
 		}
-		DataPoint[] a = c_.TransformToDoublePoints(e_);
-		Rectangle b = ChartPlotArea.Bounds;
+		DataPoint[] pixels = pixelMapper.TransformToDoublePoints(segment);
+		Rectangle bounds = ChartPlotArea.Bounds;
 
-		double[] c = null;
-		int d = -1;
+		double[] sortedX = null;
+		int filterIndex = -1;
 
-		for (int e = 0; e < a.Length - 1; e++)
+		for (int i = 0; i < pixels.Length - 1; i++)
 		{
-			int f = -1;
-			if (h_ != null)
+			int styleIndex = -1;
+			if (stepRows != null)
 			{
-				int g = h_[f_[e]];
-				if (g != -1)
-					f = FindLineStyleIndex(d_, g, g_);
+				int row = stepRows[rows[i]];
+				if (row != -1)
+					styleIndex = FindLineStyleIndex(seriesIndex, row, styles);
 			}
 			else
 			{
-				MapFilteredIndex(d_, f_[e], e_, ref c, ref d);
-				f = FindLineStyleIndex(d_, f_[e], g_);
+				MapFilteredIndex(seriesIndex, rows[i], segment, ref sortedX, ref filterIndex);
+				styleIndex = FindLineStyleIndex(seriesIndex, rows[i], styles);
 			}
 
-			if (f != -1)
+			if (styleIndex != -1)
 			{
-				b_.Color = g_[f].LineStyle.Color;
-				b_.Width = g_[f].LineStyle.Thickness;
-				b_.DashStyle = (global::System.Drawing.Drawing2D.DashStyle)g_[f].LineStyle.Pattern;
-				b_.MiterLimit = g_[f].LineStyle.MiterLimit;
-				b_.LineJoin = g_[f].LineStyle.LineJoin;
+				pen.Color = styles[styleIndex].LineStyle.Color;
+				pen.Width = styles[styleIndex].LineStyle.Thickness;
+				pen.DashStyle = (global::System.Drawing.Drawing2D.DashStyle)styles[styleIndex].LineStyle.Pattern;
+				pen.MiterLimit = styles[styleIndex].LineStyle.MiterLimit;
+				pen.LineJoin = styles[styleIndex].LineStyle.LineJoin;
 			}
 
-			DataPoint h = a[e];
-			DataPoint i = a[e + 1];
-			double j = h.X;
-			double k = h.Y;
-			double l = i.X;
-			double m = i.Y;
+			DataPoint start = pixels[i];
+			DataPoint end = pixels[i + 1];
+			double x1 = start.X;
+			double y1 = start.Y;
+			double x2 = end.X;
+			double y2 = end.Y;
 
 			// Each segment is clipped on its own, so a segment that falls wholly outside the plot
 			// is skipped.
-			if (ChartMath.ClipLineSegmentInPlace(b, ref j, ref k, ref l, ref m))
-				a_.DrawLine(b_, (float)j, (float)k, (float)l, (float)m);
+			if (ChartMath.ClipLineSegmentInPlace(bounds, ref x1, ref y1, ref x2, ref y2))
+				gr.DrawLine(pen, (float)x1, (float)y1, (float)x2, (float)y2);
 		}
 	}
 }
