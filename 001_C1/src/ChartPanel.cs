@@ -23,12 +23,12 @@ internal class ChartPanel : baseChartRect
     private AlarmZonesCollection alarmZones = null;
     internal int drawnGroupCount;
 
-    public ChartPanel(baseChartStyle a, ChartAreaCore b, C1Chart c) : 
-        base(a, b)
+    public ChartPanel(baseChartStyle style, ChartAreaCore layout, C1Chart owner) : 
+        base(style, layout)
     {
         m_visible = true;
-        chart = c;
-        chartLayout = b;
+        chart = owner;
+        chartLayout = layout;
         HitValue = 9;
         view3D = new View3D(this);
     }
@@ -86,80 +86,80 @@ internal class ChartPanel : baseChartRect
     }
 
     public override void AutoPosition(
-        Graphics a, 
-        Rectangle b)
+        Graphics g, 
+        Rectangle bounds)
     {
-        int i = b.Width;
-        int j = b.Height;
-        int k = b.Left;
-        int l = b.Top;
+        int width = bounds.Width;
+        int height = bounds.Height;
+        int left = bounds.Left;
+        int top = bounds.Top;
         // An explicit origin inside the offered rectangle shrinks the size by the shift, so the
         // right and bottom edges stay put.
-        if (m_locationDefault.X >= k)
+        if (m_locationDefault.X >= left)
         {
-            i -= (m_locationDefault.X - k);
-            k = m_locationDefault.X;
+            width -= (m_locationDefault.X - left);
+            left = m_locationDefault.X;
         }
-        if (m_locationDefault.Y >= l)
+        if (m_locationDefault.Y >= top)
         {
-            j -= (m_locationDefault.Y - l);
-            l = m_locationDefault.Y;
+            height -= (m_locationDefault.Y - top);
+            top = m_locationDefault.Y;
         }
         if (m_sizeDefault.Width != -1)
         {
-            i = m_sizeDefault.Width;
+            width = m_sizeDefault.Width;
         }
         if (m_sizeDefault.Height != -1)
         {
-            j = m_sizeDefault.Height;
+            height = m_sizeDefault.Height;
         }
-        m_location.X = k;
-        m_location.Y = l;
-        m_size.Width = i;
-        m_size.Height = j;
+        m_location.X = left;
+        m_location.Y = top;
+        m_size.Width = width;
+        m_size.Height = height;
     }
 
 
     internal override int HitTest(
-        int a, 
-        int b)
+        int x, 
+        int y)
     {
-        int i = 0;
+        int hit = 0;
         if (Visible)
         {
             if (chartLayout.AxisX.IsCircular)
             {
-                ChartAxis f = chartLayout.AxisX;
-                Rectangle g = f.AxisRectangle;
-                if (g.Contains(a, b))
+                ChartAxis axis = chartLayout.AxisX;
+                Rectangle axisRect = axis.AxisRectangle;
+                if (axisRect.Contains(x, y))
                 {
-                    Point dp = f.CenterPoint;
-                    double dx = dp.X - a;
-                    double dy = dp.Y - b;
+                    Point dp = axis.CenterPoint;
+                    double dx = dp.X - x;
+                    double dy = dp.Y - y;
                     double d2 = dx * dx + dy * dy;
                     // The hit radius is compared squared; (Width+1)^2 over 4 is the squared
                     // half-width, so a 101-pixel-wide axis accepts points closer than 51 pixels to
                     // the center.
-                    dy = ToPixelPair((g.Width + 1) * (g.Width + 1), 4);
+                    dy = ToPixelPair((axisRect.Width + 1) * (axisRect.Width + 1), 4);
                     if (d2 < dy)
                     {
-                        i = HitValue;
+                        hit = HitValue;
                     }
                 }
             }
             else
             {
-                i = base.HitTest(a, b);
+                hit = base.HitTest(x, y);
             }
         }
-        return i;
+        return hit;
     }
 
 
     internal void SetVisible(
-        bool a)
+        bool visible)
     {
-        m_visible = a;
+        m_visible = visible;
     }
 
 
@@ -177,433 +177,433 @@ internal class ChartPanel : baseChartRect
 
 
     private ChartRendererBase CreateRenderer(
-        ChartGroup a)
+        ChartGroup group)
     {
-        ChartRendererBase c = null;
-        if (a != null && a.Visible)
+        ChartRendererBase renderer = null;
+        if (group != null && group.Visible)
         {
-            if (a.ChartData.SeriesList.Count > 0 || 
-                a.ChartData.FunctionsList.Count > 0)
+            if (group.ChartData.SeriesList.Count > 0 || 
+                group.ChartData.FunctionsList.Count > 0)
             {
-                switch (a.ChartType)
+                switch (group.ChartType)
                 {
                     case Chart2DTypeEnum.XYPlot:
                     case Chart2DTypeEnum.Bubble:
                     case Chart2DTypeEnum.Step:
                     {
-                        c = new SeriesRenderer2D(this, a);
+                        renderer = new SeriesRenderer2D(this, group);
                         break;
                     }
                     case Chart2DTypeEnum.Area:
                     case Chart2DTypeEnum.Histogram:
                     {
-                        c = new Chart2DPainter(this, a);
+                        renderer = new Chart2DPainter(this, group);
                         break;
                     }
                     case Chart2DTypeEnum.Pie:
                     {
-                        c = new PieChartRenderer(this, a);
+                        renderer = new PieChartRenderer(this, group);
                         break;
                     }
                     case Chart2DTypeEnum.Bar:
                     {
-                        c = new BarRenderer(this, a);
+                        renderer = new BarRenderer(this, group);
                         break;
                     }
                     case Chart2DTypeEnum.HiLo:
                     case Chart2DTypeEnum.HiLoOpenClose:
                     case Chart2DTypeEnum.Candle:
                     {
-                        c = new HiLoRenderer(this, a);
+                        renderer = new HiLoRenderer(this, group);
                         break;
                     }
                     case Chart2DTypeEnum.Polar:
                     {
-                        c = new PolarRenderer(this, a);
+                        renderer = new PolarRenderer(this, group);
                         break;
                     }
                     case Chart2DTypeEnum.Radar:
                     {
-                        c = new RadarRenderer(this, a);
+                        renderer = new RadarRenderer(this, group);
                         break;
                     }
                     case Chart2DTypeEnum.Gantt:
                     {
-                        c = new GanttChartRenderer(this, a);
+                        renderer = new GanttChartRenderer(this, group);
                         break;
                     }
                     default:
                     {
-                        c = null;
+                        renderer = null;
                         break;
                     }
                 }
             }
         }
-        return c;
+        return renderer;
     }
 
 
     private void RenderGroupOverlays(
-        Graphics a, 
-        Rectangle b)
+        Graphics g, 
+        Rectangle bounds)
     {
         // The second group is drawn before the first, so the first group's overlay ends on top.
-        ChartGroup f = Chart.ChartGroups[1];
-        using (ChartRendererBase c = CreateRenderer(f))
+        ChartGroup group = Chart.ChartGroups[1];
+        using (ChartRendererBase renderer = CreateRenderer(group))
         {
-            if (c != null)
+            if (renderer != null)
             {
-                c.PostRender(a, b);
+                renderer.PostRender(g, bounds);
             }
         }
-        f = Chart.ChartGroups[0];
-        using (ChartRendererBase e = CreateRenderer(f))
+        group = Chart.ChartGroups[0];
+        using (ChartRendererBase renderer = CreateRenderer(group))
         {
-            if (e != null)
+            if (renderer != null)
             {
-                e.PostRender(a, b);
+                renderer.PostRender(g, bounds);
             }
         }
     }
 
 
     private void DrawShadowSides(
-        Graphics a, 
-        int b, 
-        int c, 
-        int d, 
-        int e, 
-        int f, 
-        int g, 
-        SolidBrush h, 
-        Pen i)
+        Graphics g, 
+        int x, 
+        int y, 
+        int offsetX, 
+        int offsetY, 
+        int width, 
+        int height, 
+        SolidBrush brush, 
+        Pen pen)
     {
         // The point at index 4 repeats index 0 to close the polygon. The first pass fills the side
         // face and the second reuses the same corners for the top face, each with its own shading.
-        Point[] k = (Point[])Array.CreateInstance(typeof(Point), 5);
-        k[0].X = b;
-        k[0].Y = c;
-        k[4].X = b;
-        k[4].Y = c;
-        k[1].X = b;
-        k[1].Y = c - g;
-        k[2].X = b - d;
-        k[2].Y = c - g - e;
-        k[3].X = b - d;
-        k[3].Y = c - e;
-        Color l = h.Color;
-        h.Color = view3D.GetShadedColor(l, ColorSlot.Vertical2);
-        a.FillPolygon(h, k);
-        a.DrawPolygon(i, k);
-        k[1].X = b + f;
-        k[1].Y = c;
-        k[2].X = b + f - d;
-        k[2].Y = c - e;
-        h.Color = view3D.GetShadedColor(l, ColorSlot.Horizontal2);
-        a.FillPolygon(h, k);
-        a.DrawPolygon(i, k);
+        Point[] corners = (Point[])Array.CreateInstance(typeof(Point), 5);
+        corners[0].X = x;
+        corners[0].Y = y;
+        corners[4].X = x;
+        corners[4].Y = y;
+        corners[1].X = x;
+        corners[1].Y = y - height;
+        corners[2].X = x - offsetX;
+        corners[2].Y = y - height - offsetY;
+        corners[3].X = x - offsetX;
+        corners[3].Y = y - offsetY;
+        Color color = brush.Color;
+        brush.Color = view3D.GetShadedColor(color, ColorSlot.Vertical2);
+        g.FillPolygon(brush, corners);
+        g.DrawPolygon(pen, corners);
+        corners[1].X = x + width;
+        corners[1].Y = y;
+        corners[2].X = x + width - offsetX;
+        corners[2].Y = y - offsetY;
+        brush.Color = view3D.GetShadedColor(color, ColorSlot.Horizontal2);
+        g.FillPolygon(brush, corners);
+        g.DrawPolygon(pen, corners);
         // The caller's brush color is restored so the shared brush can be used again.
-        h.Color = l;
+        brush.Color = color;
     }
 
 
     private Rectangle DrawShadowFrame(
-        Graphics a, 
-        Rectangle b)
+        Graphics g, 
+        Rectangle bounds)
     {
         if (!HasShadow)
         {
-            return b;
+            return bounds;
         }
-        int i = b.Left;
-        int l = b.Right;
-        int j = b.Top;
-        int k = b.Bottom;
-        baseChartRect f;
-        // Layout.o swaps which axis sets the horizontal extent and which sets the vertical one, so
-        // the frame spans both axis areas either way.
+        int left = bounds.Left;
+        int right = bounds.Right;
+        int top = bounds.Top;
+        int bottom = bounds.Bottom;
+        baseChartRect axis;
+        // Layout.IsInverted swaps which axis sets the horizontal extent and which sets the
+        // vertical one, so the frame spans both axis areas either way.
         if (Layout.IsInverted)
         {
-            f = (baseChartRect) Layout.AxisY;
-            i = Math.Min(i, f.Bounds.Left);
-            l = Math.Max(l, f.Bounds.Right);
-            f = (baseChartRect) Layout.AxisX;
-            j = Math.Min(j, f.Bounds.Top);
-            k = Math.Max(k, f.Bounds.Bottom);
+            axis = Layout.AxisY;
+            left = Math.Min(left, axis.Bounds.Left);
+            right = Math.Max(right, axis.Bounds.Right);
+            axis = Layout.AxisX;
+            top = Math.Min(top, axis.Bounds.Top);
+            bottom = Math.Max(bottom, axis.Bounds.Bottom);
         }
         else
         {
-            f = (baseChartRect) Layout.AxisX;
-            i = Math.Min(i, f.Bounds.Left);
-            l = Math.Max(l, f.Bounds.Right);
-            f = (baseChartRect) Layout.AxisY;
-            j = Math.Min(j, f.Bounds.Top);
-            k = Math.Max(k, f.Bounds.Bottom);
+            axis = Layout.AxisX;
+            left = Math.Min(left, axis.Bounds.Left);
+            right = Math.Max(right, axis.Bounds.Right);
+            axis = Layout.AxisY;
+            top = Math.Min(top, axis.Bounds.Top);
+            bottom = Math.Max(bottom, axis.Bounds.Bottom);
         }
-        b = new Rectangle(i, j, l - i, k - j);
-        Rectangle g = Rectangle.Empty;
+        bounds = new Rectangle(left, top, right - left, bottom - top);
+        Rectangle front = Rectangle.Empty;
         // The front face shrinks by the depth offset and moves away from the side the depth
         // extends toward; the corner that still matches the outer box decides which sides the
         // shadow draws.
-        int o = (int)view3D.OffsetX;
-        int n = (int)view3D.OffsetY;
-        g.Size = 
-            new Size(b.Size.Width - Math.Abs(o), 
-                     b.Size.Height - Math.Abs(n));
-        int x;
-        if (o > 0)
+        int offsetX = (int)view3D.OffsetX;
+        int offsetY = (int)view3D.OffsetY;
+        front.Size = 
+            new Size(bounds.Size.Width - Math.Abs(offsetX), 
+                     bounds.Size.Height - Math.Abs(offsetY));
+        int frontX;
+        if (offsetX > 0)
         {
-            x = o + b.Location.X;
+            frontX = offsetX + bounds.Location.X;
         }
         else
         {
-            x = b.Location.X;
+            frontX = bounds.Location.X;
         }
-        int q;
-        if (n < 0)
+        int frontY;
+        if (offsetY < 0)
         {
-            q = b.Location.Y;
+            frontY = bounds.Location.Y;
         }
         else
         {
-            q = n + b.Location.Y;
+            frontY = offsetY + bounds.Location.Y;
         }
-        g.Location = new Point(x, q);
-        SolidBrush p = new SolidBrush(ChartStyle.BackColor);
-        Pen m = new Pen(ChartStyle.ForeColor);
-        if (b.Left == g.Left && b.Top == g.Top)
+        front.Location = new Point(frontX, frontY);
+        SolidBrush brush = new SolidBrush(ChartStyle.BackColor);
+        Pen pen = new Pen(ChartStyle.ForeColor);
+        if (bounds.Left == front.Left && bounds.Top == front.Top)
         {
-            DrawShadowSides(a, g.Right, g.Bottom, o, n, -g.Width, g.Height, p, m);
+            DrawShadowSides(g, front.Right, front.Bottom, offsetX, offsetY, -front.Width, front.Height, brush, pen);
         }
-        else if (b.Right == g.Right && b.Top == g.Top)
+        else if (bounds.Right == front.Right && bounds.Top == front.Top)
         {
-            DrawShadowSides(a, g.Left, g.Bottom, o, n, g.Width, g.Height, p, m);
+            DrawShadowSides(g, front.Left, front.Bottom, offsetX, offsetY, front.Width, front.Height, brush, pen);
         }
-        else if (b.Right == g.Right && b.Bottom == g.Bottom)
+        else if (bounds.Right == front.Right && bounds.Bottom == front.Bottom)
         {
-            DrawShadowSides(a, g.Left, g.Top, o, n, g.Width, -g.Height, p, m);
+            DrawShadowSides(g, front.Left, front.Top, offsetX, offsetY, front.Width, -front.Height, brush, pen);
         }
-        else if (b.Left == g.Left && b.Bottom == g.Bottom)
+        else if (bounds.Left == front.Left && bounds.Bottom == front.Bottom)
         {
-            DrawShadowSides(a, g.Right, g.Top, o, n, -g.Width, -g.Height, p, m);
+            DrawShadowSides(g, front.Right, front.Top, offsetX, offsetY, -front.Width, -front.Height, brush, pen);
         }
-        if (p != null)
+        if (brush != null)
         {
-            p.Dispose();
+            brush.Dispose();
         }
-        if (m != null)
+        if (pen != null)
         {
-            m.Dispose();
+            pen.Dispose();
         }
-        return g;
+        return front;
     }
 
 
     public virtual void DrawTextContent(
-        Graphics a, 
-        Rectangle b)
+        Graphics g, 
+        Rectangle bounds)
     {
         if (Visible)
         {
-            Rectangle c = new Rectangle(
+            Rectangle rect = new Rectangle(
                 m_location, m_size);
-            SmoothingMode d = a.SmoothingMode;
+            SmoothingMode smoothing = g.SmoothingMode;
             if (useSmoothing)
             {
-                a.SmoothingMode = SmoothingMode.AntiAlias;
+                g.SmoothingMode = SmoothingMode.AntiAlias;
             } 
             if (chartLayout.AxisX.IsCircular)
             {
                 // The clip is saved and restored so the ellipse limits only the background of a
                 // round plot.
-                Region e = a.Clip;
-                GraphicsPath f = new GraphicsPath();
-                f.AddEllipse(chartLayout.AxisX.AxisRectangle);
-                a.SetClip(f);
-                base.Draw(a, b);
-                a.SetClip(e, CombineMode.Replace);
-                f.Dispose();
+                Region clip = g.Clip;
+                GraphicsPath path = new GraphicsPath();
+                path.AddEllipse(chartLayout.AxisX.AxisRectangle);
+                g.SetClip(path);
+                base.Draw(g, bounds);
+                g.SetClip(clip, CombineMode.Replace);
+                path.Dispose();
             }
             else if (m_ChartStyle.Border.BorderStyle != 
                 C1.Win.C1ChartBase.BorderStyleEnum.None)
             {
                 // Grown by one pixel so the border lies just outside the plot rectangle.
-                c.Inflate(1, 1);
-                c = DrawShadowFrame(a, c);
+                rect.Inflate(1, 1);
+                rect = DrawShadowFrame(g, rect);
                 m_ChartStyle.Border.Color = ChartStyle.ForeColor;
-                m_ChartStyle.Draw(a, c, m_text, null);
+                m_ChartStyle.Draw(g, rect, m_text, null);
             }
             else if (HasShadow)
             {
-                c = DrawShadowFrame(a, c);
-                m_ChartStyle.Draw(a, c, m_text, null);
+                rect = DrawShadowFrame(g, rect);
+                m_ChartStyle.Draw(g, rect, m_text, null);
             }
             else
             {
-                base.Draw(a, b);
+                base.Draw(g, bounds);
             } 
             if (chart.isHandlePaintPlotArea)
             {
                 chart.OnPaintPlotArea(chart.ChartArea.PlotArea, 
-                     new PaintEventArgs(a, c));
+                     new PaintEventArgs(g, rect));
             }
             // Overlays and foreground normal curves come after the background so they are drawn
             // over it.
-            RenderGroupOverlays(a, b);
-            DrawNormalCurves(a, b, false);
-            if (a.SmoothingMode != d)
+            RenderGroupOverlays(g, bounds);
+            DrawNormalCurves(g, bounds, false);
+            if (g.SmoothingMode != smoothing)
             {
-                a.SmoothingMode = d;
+                g.SmoothingMode = smoothing;
             }
         }
     }
 
 
     private void DrawNormalCurves(
-        Graphics a, 
-        Rectangle b, 
-        bool c)
+        Graphics g, 
+        Rectangle bounds, 
+        bool foreground)
     {
-        ChartGroups e = Chart.ChartGroups;
-        int i = 0;
-        foreach (ChartGroup g in e.ChartGroupsCollection)
+        ChartGroups groups = Chart.ChartGroups;
+        int index = 0;
+        foreach (ChartGroup group in groups.ChartGroupsCollection)
         {
-            if (g.IsHistogram)
+            if (group.IsHistogram)
             {
-                NormalCurve f = g.Histogram.NormalDisplay;
-                if (f != null && f.Visible)
+                NormalCurve curve = group.Histogram.NormalDisplay;
+                if (curve != null && curve.Visible)
                 {
-                    if (f.ForegroundDisplay.Equals(c))
+                    if (curve.ForegroundDisplay.Equals(foreground))
                     {
-                        Pen l = f.LineStyle.CreatePen();
-                        Brush m = null;
-                        if (!f.FillStyle.Color1.Equals(Color.Empty))
+                        Pen pen = curve.LineStyle.CreatePen();
+                        Brush fill = null;
+                        if (!curve.FillStyle.Color1.Equals(Color.Empty))
                         {
-                            if (!f.FillStyle.Color1.Equals(
+                            if (!curve.FillStyle.Color1.Equals(
                                     Color.Transparent))
                             {
-                                m = f.FillStyle.GetFillBrush(b);
+                                fill = curve.FillStyle.GetFillBrush(bounds);
                             }
                         }
-                        int h = Chart.ChartObject.IsInverted ? 1 : 0;
-                        // The bit values passed to DrawDensity are 1 when Layout.o is set and 2
+                        int flags = Chart.ChartObject.IsInverted ? 1 : 0;
+                        // The bit values passed to DrawDensity are 1 when the chart is inverted and 2
                         // when the group's axis is reversed; the axis is taken by position from
                         // index 1 upward.
-                        if (g.IsHistogram && Chart.ChartObject.Axes[1 + i].Reversed)
+                        if (group.IsHistogram && Chart.ChartObject.Axes[1 + index].Reversed)
                         {
-                            h = h + 2;
+                            flags = flags + 2;
                         }
-                        HistogramBins.DrawDensity(l, m, a, b, f.UseAntiAlias, h);
+                        HistogramBins.DrawDensity(pen, fill, g, bounds, curve.UseAntiAlias, flags);
                     }
                 }
             }
-            i++;
+            index++;
         }
     }
 
 
     public override void Draw(
-        Graphics a, 
-        Rectangle b)
+        Graphics g, 
+        Rectangle bounds)
     {
         if (Visible)
         {
-            ChartGroups c = Chart.ChartGroups;
+            ChartGroups groups = Chart.ChartGroups;
             drawnGroupCount = 0;
-            Chart2DTypeEnum d = c[0].ChartType;
-            ArrayList e = Chart.ChartLabels.extraItems;
-            ArrayList f = Chart.ChartLabels.extraRects;
-            SmoothingMode s = a.SmoothingMode;
+            Chart2DTypeEnum firstType = groups[0].ChartType;
+            ArrayList labelItems = Chart.ChartLabels.extraItems;
+            ArrayList labelRects = Chart.ChartLabels.extraRects;
+            SmoothingMode smoothing = g.SmoothingMode;
             if (useSmoothing)
             {
-                a.SmoothingMode = SmoothingMode.AntiAlias;
+                g.SmoothingMode = SmoothingMode.AntiAlias;
             } 
-            int g = c.Count - 1;
-            int h = -1;
-            int i = c.Count;
+            int start = groups.Count - 1;
+            int step = -1;
+            int remaining = groups.Count;
             // Groups draw from last to first by default, so group 0 ends on top; ReversedDraw
             // turns this order around.
-            if (c.ReversedDraw)
+            if (groups.ReversedDraw)
             {
-                g = 0;
-                h = 1;
+                start = 0;
+                step = 1;
             }
-            int j = g;
-            while (i > 0)
+            int index = start;
+            while (remaining > 0)
             {
-                i--;
-                using (ChartRendererBase k = CreateRenderer(c[j]))
+                remaining--;
+                using (ChartRendererBase renderer = CreateRenderer(groups[index]))
                 {
                     // A group whose type clashes with the first group is skipped, but its normal
                     // curves and series extras still draw.
-                    bool l = j == 0 || AreTypesCompatible(d, c[j].ChartType);                        
-                    if (k != null & l)
+                    bool compatible = index == 0 || AreTypesCompatible(firstType, groups[index].ChartType);                        
+                    if (renderer != null & compatible)
                     {
-                        k.Render(a, b);
+                        renderer.Render(g, bounds);
                     }
                     // Background normal curves draw once for each group pass, not once for all
                     // groups.
-                    DrawNormalCurves(a, b, true);
-                    if (c[j].Is3DView)
+                    DrawNormalCurves(g, bounds, true);
+                    if (groups[index].Is3DView)
                     {
                         drawnGroupCount++;
                     }
-                    ChartDataSeriesCollection m = 
-                        c[j].ChartData.SeriesList;
-                    Rectangle n = Chart.ChartObject.Bounds;
-                    for (int o = 0; o < m.Count; o++)
+                    ChartDataSeriesCollection seriesList = 
+                        groups[index].ChartData.SeriesList;
+                    Rectangle chartBounds = Chart.ChartObject.Bounds;
+                    for (int seriesIndex = 0; seriesIndex < seriesList.Count; seriesIndex++)
                     {
-                        m[o].LayoutDataLabels(a, n, j, o, e, f);
+                        seriesList[seriesIndex].LayoutDataLabels(g, chartBounds, index, seriesIndex, labelItems, labelRects);
                     }
                 }
-                j += h;
+                index += step;
             }
-            if (a.SmoothingMode != s)
+            if (g.SmoothingMode != smoothing)
             {
-                a.SmoothingMode = s;
+                g.SmoothingMode = smoothing;
             }
         }
     }
 
 
     internal bool IsCartesianType(
-        Chart2DTypeEnum a)
+        Chart2DTypeEnum type)
     {
-        return a == Chart2DTypeEnum.XYPlot || 
-               a == Chart2DTypeEnum.Bar || 
-               a == Chart2DTypeEnum.Bubble || 
-               a == Chart2DTypeEnum.Candle || 
-               a == Chart2DTypeEnum.HiLo || 
-               a == Chart2DTypeEnum.HiLoOpenClose || 
-               a == Chart2DTypeEnum.Area || 
-               a == Chart2DTypeEnum.Step || 
-               a == Chart2DTypeEnum.Histogram;
+        return type == Chart2DTypeEnum.XYPlot || 
+               type == Chart2DTypeEnum.Bar || 
+               type == Chart2DTypeEnum.Bubble || 
+               type == Chart2DTypeEnum.Candle || 
+               type == Chart2DTypeEnum.HiLo || 
+               type == Chart2DTypeEnum.HiLoOpenClose || 
+               type == Chart2DTypeEnum.Area || 
+               type == Chart2DTypeEnum.Step || 
+               type == Chart2DTypeEnum.Histogram;
     }
 
 
     internal bool IsPolarType(
-        Chart2DTypeEnum a)
+        Chart2DTypeEnum type)
     {
-        return a == Chart2DTypeEnum.Polar || 
-               a == Chart2DTypeEnum.Radar;
+        return type == Chart2DTypeEnum.Polar || 
+               type == Chart2DTypeEnum.Radar;
     }
 
 
     internal bool AreTypesCompatible(
-        Chart2DTypeEnum a, 
-        Chart2DTypeEnum b)
+        Chart2DTypeEnum first, 
+        Chart2DTypeEnum second)
     {
-        if (IsCartesianType(a) && IsCartesianType(b))
+        if (IsCartesianType(first) && IsCartesianType(second))
         {
             return true;
         }
         // A pie counts as compatible with any type, including polar types.
-        if (a == Chart2DTypeEnum.Pie || b == Chart2DTypeEnum.Pie)
+        if (first == Chart2DTypeEnum.Pie || second == Chart2DTypeEnum.Pie)
         {
             return true;
         }
-        if (IsPolarType(a) && IsPolarType(b))
+        if (IsPolarType(first) && IsPolarType(second))
         {
             return true;
         }
@@ -613,8 +613,8 @@ internal class ChartPanel : baseChartRect
 
     internal bool AreFirstTwoGroupsCompatible()
     {
-        ChartGroups a = Chart.ChartGroups;
-        return AreTypesCompatible(a[0].ChartType, a[1].ChartType);
+        ChartGroups groups = Chart.ChartGroups;
+        return AreTypesCompatible(groups[0].ChartType, groups[1].ChartType);
     }
 
 
@@ -628,21 +628,21 @@ internal class ChartPanel : baseChartRect
 
 
     internal int GetDrawOrderIndex(
-        ChartGroup a)
+        ChartGroup group)
     {
-        ChartGroups b = Chart.ChartGroups;
-        int c = 0;
-        // Counts only groups with aa set, walking in the default draw order; a group not found
+        ChartGroups groups = Chart.ChartGroups;
+        int count = 0;
+        // Counts only 3D-view groups, walking in the default draw order; a group not found
         // yields 0.
-        for (int i = b.Count - 1; i >= 0; i--)
+        for (int i = groups.Count - 1; i >= 0; i--)
         {
-            if (b[i].Equals(a))
+            if (groups[i].Equals(group))
             {
-                return c;
+                return count;
             }
-            if (b[i].Is3DView)
+            if (groups[i].Is3DView)
             {
-                c++;
+                count++;
             }
         }
         return 0;
