@@ -46,8 +46,8 @@ internal class CategoryCircularSeries:CircularSeries
 			return result;
 		}
 		x = this.circular.FullCircle;
-		// The first category sits at a quarter of circular.c, and each next one is c/count
-		// further. With 4 categories, category 2 is at 0.75 c.
+		// The first category sits at a quarter of circular.FullCircle, and each next one is
+		// FullCircle/count further. With 4 categories, category 2 is at 0.75 FullCircle.
 		x = 0.25 * x + (double)i * x / (double)count;
 		double angle = this.circular.ToRadians(x + this.angleOffset);
 		double length;

@@ -75,8 +75,8 @@ internal class CoordinateMapper : GroupRenderer
 		minX = Context.Layout.AxisX.Minimum;
 		maxX = Context.Layout.AxisX.Maximum;
 		xIsLogarithmic = Context.Layout.AxisX.LogScale;
-		// When the data source's be_ is Group1 of its ChartGroups, the Y bounds and log flag come
-		// from Layout.z instead of Layout.y.
+		// When the data source's Group is Group1 of its ChartGroups, the Y bounds and log flag
+		// come from Layout.AxisY2 instead of Layout.AxisY.
 		if (ChartDataSource.Group.Equals(ChartDataSource.ChartControl.ChartGroups.Group1))
 		{
 			minY = Context.Layout.AxisY2.Minimum;
@@ -244,7 +244,7 @@ internal class CoordinateMapper : GroupRenderer
 		{
 			return OriginPoint;
 		}
-		// Points outside the axis bounds map to OriginPoint unless ChartGroup.s is set.
+		// Points outside the axis bounds map to OriginPoint unless ChartGroup.AllowOutOfRange is set.
 		if (!ChartGroup.AllowOutOfRange && !ContainsPoint(value.X, value.Y))
 		{
 			return OriginPoint;

@@ -101,8 +101,8 @@ internal abstract class GroupRenderer
 		Context = panel;
 		ChartGroup = group;
 		XScale = panel.Layout.AxisX;
-		// Group1 is plotted against panel.Layout.z and every other group against panel.Layout.y,
-		// so the two groups can use separate vertical axes.
+		// Group1 is plotted against panel.Layout.AxisY2 and every other group against
+		// panel.Layout.AxisY, so the two groups can use separate vertical axes.
 		if (ChartGroup.Equals(ChartGroup.Chart.ChartGroups.Group1))
 		{
 			YScale = panel.Layout.AxisY2;

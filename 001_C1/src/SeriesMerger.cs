@@ -306,7 +306,7 @@ internal class SeriesMerger
                 // Cleared so the flag does not leak into the next merge.
                 extendStart = false;
             }
-            // Each slot starts as a copy of DataPoint.d, so Y keeps its default and is filled in
+            // Each slot starts as a copy of DataPoint.Empty, so Y keeps its default and is filled in
             // by the final pass where that default is NaN.
             DataPoint ds = DataPoint.Empty;
             while (i < l && j < m)

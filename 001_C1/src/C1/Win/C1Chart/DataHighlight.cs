@@ -559,7 +559,8 @@ namespace C1.Win.C1Chart
             }
             UpdatePointStyle();
             ((baseChart)chart).BeginUpdate();
-            // The notification to the chart is raised between b and c, after the style is rebuilt.
+            // The notification to the chart is raised between BeginUpdate and EndUpdate, after the style
+            // is rebuilt.
             HighlightChangedEventArgs args = new HighlightChangedEventArgs(group, seriesIndex, pointIndex);
             chart.OnHighlightChanged(this, args);
             chart.IsLayoutChanged = true;

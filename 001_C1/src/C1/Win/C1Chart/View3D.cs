@@ -45,7 +45,7 @@ namespace C1.Win.C1Chart
 				// Without depth there is no back face to show, whatever the offsets are.
 				if (!Has3DDepth)
 					return false;
-				// When Layout.o is set, the roles of the X and Y offsets are swapped. A reversed x
+				// When the layout is inverted, the roles of the X and Y offsets are swapped. A reversed x
 				// axis flips which sign of the offset exposes the back face.
 				if (Context.Layout.IsInverted) 
 				{
@@ -382,7 +382,7 @@ namespace C1.Win.C1Chart
 			points[4].Y = vertex.Y;
 			points[1].X = vertex.X+xDepth;
 			points[1].Y = vertex.Y+yDepth;
-			// When Layout.o is set and axes are hidden, only the horizontal plane is drawn, and
+			// When the layout is inverted and axes are hidden, only the horizontal plane is drawn, and
 			// only the vertical plane otherwise.
 			if (showAxes || Context.Layout.IsInverted)
 			{
@@ -450,7 +450,7 @@ namespace C1.Win.C1Chart
 			// callers must allow for a null result.
 			if (rect.Width <= 1 || rect.Height <= 1)
 				return null;
-			// Quadrant 1 or 3 is chosen by the sign of offsetX when Layout.o is set. Otherwise
+			// Quadrant 1 or 3 is chosen by the sign of offsetX when the layout is inverted. Otherwise
 			// quadrant 0 or 2 is chosen by the sign of offsetY.
 			if (Context.Layout.IsInverted) 
 			{
@@ -930,8 +930,8 @@ namespace C1.Win.C1Chart
 			/*-------------- cube's YZ plane ---------------*/
 			if (isCube)
 			{
-				// The face index comes from the signs of the step. Four is added when Layout.o is
-				// set. Each entry in pointSubset gives the corner pairs of the two visible side
+				// The face index comes from the signs of the step. Four is added when the layout is
+				// inverted. Each entry in pointSubset gives the corner pairs of the two visible side
 				// faces. A zero step in either direction keeps index 0.
 				int cubeFace_nFace = 0;
 
