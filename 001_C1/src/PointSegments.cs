@@ -73,76 +73,77 @@ internal class PointSegments : ArrayList
 
 
     /// <summary>
-    /// Copies source points [a, b) into a new segment; b equal to a yields an empty segment.
+    /// Copies source points [start, end) into a new segment; end equal to start yields an empty
+    /// segment.
     /// </summary>
     internal void AddSegment(
-        int a, 
-        int b, 
-        DataPoint[] c)
+        int start, 
+        int end, 
+        DataPoint[] source)
     {
-        int length = b - a;
-        DataPoint[] d = (DataPoint[])Array.CreateInstance(typeof(DataPoint), length);
-        bool[] f = null;
+        int length = end - start;
+        DataPoint[] segment = (DataPoint[])Array.CreateInstance(typeof(DataPoint), length);
+        bool[] flags = null;
         if (sectionFlags != null)
         {
-            f = (bool[])Array.CreateInstance(typeof(bool), 
+            flags = (bool[])Array.CreateInstance(typeof(bool), 
                 length);
-            f.Initialize();
+            flags.Initialize();
         }
         if (HasRowIndexes)
         {
-            int[] e = (int[])Array.CreateInstance(typeof(int), 
+            int[] rows = (int[])Array.CreateInstance(typeof(int), 
                 length);
             for (int i = 0; i < length; i++)
             {
-                e[i] = a + i;
-                d[i] = c[a + i];
+                rows[i] = start + i;
+                segment[i] = source[start + i];
                 // Zeroed Y values are flagged so the drawing can still tell them apart from real
                 // zeros.
-                if (zeroInvalidValues && IsInvalid(d[i].Y))
+                if (zeroInvalidValues && IsInvalid(segment[i].Y))
                 {
-                    d[i].Y = 0;
-                    if (f != null)
+                    segment[i].Y = 0;
+                    if (flags != null)
                     {
-                        f[i] = true;
+                        flags[i] = true;
                     }
                 }
             }
-            rowIndexes.Add(e);
+            rowIndexes.Add(rows);
         }
         else
         {
             for (int j = 0; j < length; j++)
             {
-                d[j] = c[a + j];
-                if (zeroInvalidValues && IsInvalid(d[j].Y))
+                segment[j] = source[start + j];
+                if (zeroInvalidValues && IsInvalid(segment[j].Y))
                 {
-                    d[j].Y = 0;
-                    if (f != null)
+                    segment[j].Y = 0;
+                    if (flags != null)
                     {
-                        f[j] = true;
+                        flags[j] = true;
                     }
                 }
             }
         }
-        Add(d);
+        Add(segment);
         if (sectionFlags != null)
         {
-            sectionFlags.Add(f);
+            sectionFlags.Add(flags);
         }
     }
 
 
     internal void SplitSegments()
     {
-        DataPoint[] a = points;
-        if (a == null)
+        DataPoint[] source = points;
+        if (source == null)
         {
             return;
         }
-        int b = a.Length;
-        int k = 0;
-        if (b == 0)
+        int count = source.Length;
+        int runStart = 0;
+        if (count == 0)
         {
             return;
         }
@@ -153,99 +154,99 @@ internal class PointSegments : ArrayList
         if (ignoreXInvalid || ignoreYInvalid)
         {
             // First pass sizes the output exactly, so the second pass fills every slot.
-            int p = b;
-            for (i = 0; i < b; i++)
+            int validCount = count;
+            for (i = 0; i < count; i++)
             {
-                if (IsInvalid(a[i].X) || !ignoreYInvalid && IsInvalid(a[i].Y))
+                if (IsInvalid(source[i].X) || !ignoreYInvalid && IsInvalid(source[i].Y))
                 {
-                    p--;
+                    validCount--;
                 }
             }
-            int s = 0;
-            DataPoint[] d = (DataPoint[])Array.CreateInstance(typeof(DataPoint), p);
-            bool[] r = null;
+            int filled = 0;
+            DataPoint[] segment = (DataPoint[])Array.CreateInstance(typeof(DataPoint), validCount);
+            bool[] flags = null;
             if (sectionFlags != null)
             {
-                r = (bool[])Array.CreateInstance(typeof(bool), p);
-                r.Initialize();
+                flags = (bool[])Array.CreateInstance(typeof(bool), validCount);
+                flags.Initialize();
             }
             if (HasRowIndexes)
             {
-                int[] e = (int[])Array.CreateInstance(typeof(int), p);
-                for (i = 0; i < b; i++)
+                int[] rows = (int[])Array.CreateInstance(typeof(int), validCount);
+                for (i = 0; i < count; i++)
                 {
-                    if (!IsInvalid(a[i].X))
+                    if (!IsInvalid(source[i].X))
                     {
-                        if (ignoreYInvalid || !IsInvalid(a[i].Y))
+                        if (ignoreYInvalid || !IsInvalid(source[i].Y))
                         {
-                            e[s] = i;
-                            d[s] = a[i];
-                            if (ignoreYInvalid && IsInvalid(d[s].Y))
+                            rows[filled] = i;
+                            segment[filled] = source[i];
+                            if (ignoreYInvalid && IsInvalid(segment[filled].Y))
                             {
-                                d[s].Y = 0;
-                                if (r != null)
+                                segment[filled].Y = 0;
+                                if (flags != null)
                                 {
-                                    r[s] = true;
+                                    flags[filled] = true;
                                 }
                             }
-                            s++;
+                            filled++;
                         }
                     }
                 }
-                rowIndexes.Add(e);
+                rowIndexes.Add(rows);
             }
             else
             {
-                for (i = 0; i < b; i++)
+                for (i = 0; i < count; i++)
                 {
-                    if (!IsInvalid(a[i].X))
+                    if (!IsInvalid(source[i].X))
                     {
-                        if (ignoreYInvalid || !IsInvalid(a[i].Y))
+                        if (ignoreYInvalid || !IsInvalid(source[i].Y))
                         {
-                            d[s] = a[i];
-                            if (ignoreYInvalid && IsInvalid(d[s].Y))
+                            segment[filled] = source[i];
+                            if (ignoreYInvalid && IsInvalid(segment[filled].Y))
                             {
-                                d[s].Y = 0;
-                                if (r != null)
+                                segment[filled].Y = 0;
+                                if (flags != null)
                                 {
-                                    r[s] = true;
+                                    flags[filled] = true;
                                 }
                             }
-                            s++;
+                            filled++;
                         }
                     }
                 }
             }
-            Add(d);
+            Add(segment);
             if (sectionFlags != null)
             {
-                sectionFlags.Add(r);
+                sectionFlags.Add(flags);
             }
         }
         else
         {
-            for (i = 0; i < b; i++)
+            for (i = 0; i < count; i++)
             {
-                if (IsInvalid(a[i].X) || IsInvalid(a[i].Y) && !zeroInvalidValues)
+                if (IsInvalid(source[i].X) || IsInvalid(source[i].Y) && !zeroInvalidValues)
                 {
                     // Consecutive invalid points, or one at the very start, only move the start of
                     // the next run forward and never create an empty segment.
-                    if (i <= k)
+                    if (i <= runStart)
                     {
-                        k++;
+                        runStart++;
                     }
-                    else if (i > k)
+                    else if (i > runStart)
                     {
-                        AddSegment(k, i, a);
-                        k = i + 1;
+                        AddSegment(runStart, i, source);
+                        runStart = i + 1;
                     }
                 }
             }
-            // Flushes the final run; when the array ends in invalid points, k has reached b and
-            // nothing is added.
-            if (i > k && k < b)
+            // Flushes the final run; when the array ends in invalid points, runStart has reached count
+            // and nothing is added.
+            if (i > runStart && runStart < count)
             {
-                AddSegment(k, i, a);
+                AddSegment(runStart, i, source);
             }
         }
     }
@@ -253,11 +254,11 @@ internal class PointSegments : ArrayList
     private double invalidValue = double.NaN;
 
     internal PointSegments(
-        double a, 
-        DataPoint[] b)
+        double invalid, 
+        DataPoint[] source)
     {
-        invalidValue = a;
-        points = b;
+        invalidValue = invalid;
+        points = source;
     }
 
 
@@ -266,27 +267,27 @@ internal class PointSegments : ArrayList
     /// SplitSegments is called again.
     /// </summary>
     internal PointSegments(
-        double a, 
-        DataPoint[] b, 
-        bool c)
+        double invalid, 
+        DataPoint[] source, 
+        bool ignoreX)
     {
-        invalidValue = a;
-        points = b;
-        ignoreXInvalid = c;
+        invalidValue = invalid;
+        points = source;
+        ignoreXInvalid = ignoreX;
         SplitSegments();
     }
 
 
     internal PointSegments(
-        double a, 
-        DataPoint[] b, 
-        bool c, 
-        bool d)
+        double invalid, 
+        DataPoint[] source, 
+        bool ignoreX, 
+        bool keepRowIndexes)
     {
-        invalidValue = a;
-        points = b;
-        ignoreXInvalid = c;
-        if (d)
+        invalidValue = invalid;
+        points = source;
+        ignoreXInvalid = ignoreX;
+        if (keepRowIndexes)
         {
             rowIndexes = new ArrayList();
         }
@@ -302,27 +303,27 @@ internal class PointSegments : ArrayList
     /// The lookup goes by the identity of the segment array; passing a copy finds no entry.
     /// </summary>
     internal int[] GetRowIndexes(
-        DataPoint[] a)
+        DataPoint[] segment)
     {
-        int b = IndexOf(a);
-        return (int[])rowIndexes[b];
+        int index = IndexOf(segment);
+        return (int[])rowIndexes[index];
     }
 
 
     internal int GetRowIndex(
-        DataPoint[] a, 
-        int b)
+        DataPoint[] segment, 
+        int index)
     {
-        int[] c = GetRowIndexes(a);
-        return c[b];
+        int[] rows = GetRowIndexes(segment);
+        return rows[index];
     }
 
     internal bool[] GetSectionFlags(
-        int a)
+        int index)
     {
         if (sectionFlags != null)
         {
-            return (bool[])sectionFlags[a];
+            return (bool[])sectionFlags[index];
         }
         return null;
     }
