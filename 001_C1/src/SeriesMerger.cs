@@ -23,10 +23,10 @@ internal class SeriesMerger
 
 
     public SeriesMerger(
-        DataPoint[] a, 
-        bool b)
+        DataPoint[] data, 
+        bool spline)
     {
-        interpolator = new Interpolator(a, b);
+        interpolator = new Interpolator(data, spline);
         modified = interpolator.IsMonotonicSeries;
         ordered = interpolator.IsSpline;
     }
@@ -81,10 +81,10 @@ internal class SeriesMerger
     {
         if (visibility == null)
         {
-            DataPoint[] df = Points;
-            if (df != null)
+            DataPoint[] merged = Points;
+            if (merged != null)
             {
-                int length = df.Length;
+                int length = merged.Length;
                 visibility = (bool[])Array.CreateInstance(typeof(bool), length);
                 for (int i = 0; i < length; i++)
                 {
@@ -97,14 +97,14 @@ internal class SeriesMerger
 
 
     public bool IsPointVisible(
-        int a)
+        int index)
     {
         // With no mask yet, every index counts as visible, so callers need not build one first.
         if (visibility == null)
         {
             return true;
         }
-        return visibility[a];
+        return visibility[index];
     }
 
 
@@ -126,9 +126,9 @@ internal class SeriesMerger
         int length = points.Length;
         for (int i = 0, j = length - 1; j > i; i++, j--)
         {
-            DataPoint a = points[i];
+            DataPoint swap = points[i];
             points[i] = points[j];
-            points[j] = a;
+            points[j] = swap;
         }
     }
 
@@ -144,56 +144,56 @@ internal class SeriesMerger
 
 
     public void Update(
-        DataPoint[] a, 
-        bool b)
+        DataPoint[] data, 
+        bool spline)
     {
-        MergeWith(a, b, null);
+        MergeWith(data, spline, null);
     }
 
 
     /// <summary>
-    /// A set flag at index c in the hidden mask wins over the proposed visibility; a null mask
+    /// A set flag at the given index in the hidden mask wins over the proposed visibility; a null mask
     /// leaves it unchanged.
     /// </summary>
     private bool ApplyHidden(
-        bool a, 
-        bool[] b, 
-        int c)
+        bool visible, 
+        bool[] hidden, 
+        int index)
     {
-        if (b != null && b[c])
+        if (hidden != null && hidden[index])
         {
             return false;
         }
-        return a;
+        return visible;
     }
 
 
     public void MergeWith(
-        DataPoint[] a, 
-        bool b, 
-        bool[] c)
+        DataPoint[] data, 
+        bool spline, 
+        bool[] hidden)
     {
         if (interpolator != null)
         {
             points = null;
             visibility = null;
-            Interpolator added = new Interpolator(a, b);
-            double[] t = added.GetYValues();
-            double[] x = interpolator.GetYValues();
-            int i = 0, j = 0, k = 0, l = t.Length, m = x.Length;
-            if (m > 0 && l > 0)
+            Interpolator added = new Interpolator(data, spline);
+            double[] newX = added.GetYValues();
+            double[] oldX = interpolator.GetYValues();
+            int i = 0, j = 0, k = 0, newCount = newX.Length, oldCount = oldX.Length;
+            if (oldCount > 0 && newCount > 0)
             {
                 // Extend the start when one series begins before the other and the other's first Y
                 // is nonzero; a one-point new series never triggers the second case.
-                extendStart = t[0] < x[0] && interpolator.points[0].Y != 0 || x[0] < t[0] && added.points[0].Y != 0 && l != 1;
+                extendStart = newX[0] < oldX[0] && interpolator.points[0].Y != 0 || oldX[0] < newX[0] && added.points[0].Y != 0 && newCount != 1;
             }
             else
             {
                 extendStart = false;
             }
-            if (m > 0 && l > 0)
+            if (oldCount > 0 && newCount > 0)
             {
-                extendEnd = t[l - 1] > x[m - 1] && interpolator.points[m - 1].Y != 0 || x[m - 1] > t[l - 1] && added.points[l - 1].Y != 0 && l != 1;
+                extendEnd = newX[newCount - 1] > oldX[oldCount - 1] && interpolator.points[oldCount - 1].Y != 0 || oldX[oldCount - 1] > newX[newCount - 1] && added.points[newCount - 1].Y != 0 && newCount != 1;
             }
             else
             {
@@ -202,18 +202,18 @@ internal class SeriesMerger
             modified = modified || extendStart || extendEnd || added.IsMonotonicSeries;
             // Once the data has been marked modified, the merged series is never treated as
             // ordered.
-            b = b && !modified;
-            ordered = b;
-            // First pass only counts X values present in both series, so the merged length is l +
-            // m - shared. For example, new X {1,2,3} and old X {2,4} share one value, giving 4
-            // slots plus any extension points.
-            while (i < l && j < m)
+            spline = spline && !modified;
+            ordered = spline;
+            // First pass only counts X values present in both series, so the merged length is
+            // newCount + oldCount - shared. For example, new X {1,2,3} and old X {2,4} share one
+            // value, giving 4 slots plus any extension points.
+            while (i < newCount && j < oldCount)
             {
-                if (t[i] < x[j])
+                if (newX[i] < oldX[j])
                 {
                     i++;
                 }
-                else if (t[i] > x[j])
+                else if (newX[i] > oldX[j])
                 {
                     j++;
                 }
@@ -224,7 +224,7 @@ internal class SeriesMerger
                     k++;
                 }
             }
-            k = l + m - k;
+            k = newCount + oldCount - k;
             if (extendStart)
             {
                 k++;
@@ -235,29 +235,29 @@ internal class SeriesMerger
             }
             // Visibility starts all false; only points taken from the new series are later
             // switched on.
-            a = (DataPoint[])Array.CreateInstance(typeof(DataPoint), k);
-            visibility = (bool[])Array.CreateInstance(typeof(bool), a.Length);
+            data = (DataPoint[])Array.CreateInstance(typeof(DataPoint), k);
+            visibility = (bool[])Array.CreateInstance(typeof(bool), data.Length);
             visibility.Initialize();
             j = 0;
             i = 0;
             k = 0;
             if (extendStart)
             {
-                if (t[0] < x[0])
+                if (newX[0] < oldX[0])
                 {
-                    while (i < l)
+                    while (i < newCount)
                     {
-                        if (t[i] < x[0])
+                        if (newX[i] < oldX[0])
                         {
-                            visibility[k] = ApplyHidden(true, c, i);
-                            a[k] = new DataPoint(t[i], added.points[i].Y);
+                            visibility[k] = ApplyHidden(true, hidden, i);
+                            data[k] = new DataPoint(newX[i], added.points[i].Y);
                             k++;
                             i++;
                         }
-                        else if (t[i] == x[0])
+                        else if (newX[i] == oldX[0])
                         {
                             visibility[k] = false;
-                            a[k] = new DataPoint(t[i], added.points[i].Y);
+                            data[k] = new DataPoint(newX[i], added.points[i].Y);
                             k++;
                             break;
                         }
@@ -266,7 +266,7 @@ internal class SeriesMerger
                             visibility[k] = false;
                             // The new series jumps past the old start, so a hidden point is
                             // interpolated at the old first X to close the stack edge.
-                            a[k] = new DataPoint(x[0], added.Evaluate(x[0]));
+                            data[k] = new DataPoint(oldX[0], added.Evaluate(oldX[0]));
                             k++;
                             // Evaluate may advance an internal cursor; resetting lets the fill-in
                             // pass below evaluate from the start again.
@@ -277,26 +277,26 @@ internal class SeriesMerger
                 }
                 else
                 {
-                    while (j < m)
+                    while (j < oldCount)
                     {
-                        if (x[j] < t[0])
+                        if (oldX[j] < newX[0])
                         {
                             visibility[k] = false;
-                            a[k] = new DataPoint(x[j], interpolator.points[j].Y);
+                            data[k] = new DataPoint(oldX[j], interpolator.points[j].Y);
                             k++;
                             j++;
                         }
-                        else if (x[j] == t[0])
+                        else if (oldX[j] == newX[0])
                         {
                             visibility[k] = false;
-                            a[k] = new DataPoint(x[j], interpolator.points[j].Y);
+                            data[k] = new DataPoint(oldX[j], interpolator.points[j].Y);
                             k++;
                             break;
                         }
                         else
                         {
                             visibility[k] = false;
-                            a[k] = new DataPoint(t[0], interpolator.Evaluate(t[0]));
+                            data[k] = new DataPoint(newX[0], interpolator.Evaluate(newX[0]));
                             k++;
                             interpolator.ResetCursor();
                             break;
@@ -308,96 +308,96 @@ internal class SeriesMerger
             }
             // Each slot starts as a copy of DataPoint.Empty, so Y keeps its default and is filled in
             // by the final pass where that default is NaN.
-            DataPoint ds = DataPoint.Empty;
-            while (i < l && j < m)
+            DataPoint blank = DataPoint.Empty;
+            while (i < newCount && j < oldCount)
             {
-                DataPoint o = ds;
-                bool p = true;
-                if (t[i] < x[j])
+                DataPoint point = blank;
+                bool visible = true;
+                if (newX[i] < oldX[j])
                 {
-                    p = ApplyHidden(true, c, i);
-                    o.X = t[i];
+                    visible = ApplyHidden(true, hidden, i);
+                    point.X = newX[i];
                     i++;
                 }
-                else if (t[i] > x[j])
+                else if (newX[i] > oldX[j])
                 {
-                    o.X = x[j];
+                    point.X = oldX[j];
                     // Points only in the old series stay hidden, except the upper of two duplicate
                     // X entries in modified data.
-                    p = modified && j > 0 && x[j - 1] == x[j] && interpolator.points[j - 1].Y < interpolator.points[j].Y;
+                    visible = modified && j > 0 && oldX[j - 1] == oldX[j] && interpolator.points[j - 1].Y < interpolator.points[j].Y;
                     j++;
                 }
                 else
                 {
-                    o.X = t[i];
-                    p = ApplyHidden(true, c, i);
+                    point.X = newX[i];
+                    visible = ApplyHidden(true, hidden, i);
                     // On a shared X with a duplicate that rises next, this entry is hidden and the
                     // following one is shown instead.
-                    if (p && modified && j < m - 1 && x[j] == x[j + 1] && interpolator.points[j].Y < interpolator.points[j + 1].Y)
+                    if (visible && modified && j < oldCount - 1 && oldX[j] == oldX[j + 1] && interpolator.points[j].Y < interpolator.points[j + 1].Y)
                     {
-                        p = false;
+                        visible = false;
                     }
                     i++;
                     j++;
                 }
-                visibility[k] = p;
-                a[k] = o;
+                visibility[k] = visible;
+                data[k] = point;
                 k++;
             }
-            if (i < l)
+            if (i < newCount)
             {
                 if (extendEnd)
                 {
-                    double t5 = x[m - 1];
+                    double lastOldX = oldX[oldCount - 1];
                     visibility[k] = false;
-                    a[k] = new DataPoint(t5, added.Evaluate(t5));
+                    data[k] = new DataPoint(lastOldX, added.Evaluate(lastOldX));
                     k++;
                     added.ResetCursor();
                     extendEnd = false;
                 }
-                while (i < l)
+                while (i < newCount)
                 {
-                    visibility[k] = ApplyHidden(true, c, i);
-                    a[k] = added.points[i].ToPoint();
+                    visibility[k] = ApplyHidden(true, hidden, i);
+                    data[k] = added.points[i].ToPoint();
                     k++;
                     i++;
                 }
             }
-            if (j < m)
+            if (j < oldCount)
             {
                 if (extendEnd)
                 {
-                    double t6 = t[l - 1];
+                    double lastNewX = newX[newCount - 1];
                     visibility[k] = false;
-                    a[k] = new DataPoint(t6, interpolator.Evaluate(t6));
+                    data[k] = new DataPoint(lastNewX, interpolator.Evaluate(lastNewX));
                     k++;
                     interpolator.ResetCursor();
                     extendEnd = false;
                 }
-                while (j < m)
+                while (j < oldCount)
                 {
                     // Trailing points from the old series are always hidden.
                     visibility[k] = false;
-                    a[k] = interpolator.points[j].ToPoint();
+                    data[k] = interpolator.points[j].ToPoint();
                     k++;
                     j++;
                 }
             }
-            k = a.Length;
+            k = data.Length;
             // Any Y left as NaN becomes the sum of both series interpolated at that X, which
             // stacks the new series on the old.
             for (i = 0; i < k; i++)
             {
-                double filler = a[i].X;
-                if (double.IsNaN(a[i].Y))
+                double filler = data[i].X;
+                if (double.IsNaN(data[i].Y))
                 {
-                    a[i].Y = interpolator.Evaluate(filler) + added.Evaluate(filler);
+                    data[i].Y = interpolator.Evaluate(filler) + added.Evaluate(filler);
                 }
             }
         }
         // Without a previous interpolator the incoming data is used as is; otherwise the merged
         // array replaces it.
-        interpolator = new Interpolator(a, b);
+        interpolator = new Interpolator(data, spline);
         ordered = interpolator.IsSpline;
         modified = modified || interpolator.IsMonotonicSeries;
     }
