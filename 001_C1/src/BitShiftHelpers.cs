@@ -6,26 +6,26 @@ internal class BitShiftHelpers
         /// Each step divides by two and truncates toward zero, so negative values round up; e.g.
         /// (-5, 1) gives -2, not -3 as -5 &gt;&gt; 1 does.
         /// </summary>
-        public static int DivideByPowerOfTwo(int a, int b)
+        public static int DivideByPowerOfTwo(int value, int power)
         {
-            while (b > 0)
+            while (power > 0)
             {
-                a /= 2;
-                b--;
+                value /= 2;
+                power--;
             }
-            return a;
+            return value;
         }
 
-        public static int MultiplyByPowerOfTwo(int a, int b)
+        public static int MultiplyByPowerOfTwo(int value, int power)
         {
-            // Products beyond int range wrap without a check; b of zero or less returns a
+            // Products beyond int range wrap without a check; power of zero or less returns value
             // unchanged.
-            while (b > 0)
+            while (power > 0)
             {
-                a *= 2;
-                b--;
+                value *= 2;
+                power--;
             }
-            return a;
+            return value;
         }
     }
 }

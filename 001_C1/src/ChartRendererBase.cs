@@ -195,9 +195,9 @@ internal abstract class ChartRendererBase : IDisposable
 		return new PointF(p.X + shift.X, p.Y + shift.Y);
 	}
 
-	internal static int IntegerDivide(int a, int b)
+	internal static int IntegerDivide(int dividend, int divisor)
 	{
-		return ChartMath.IntegerDivide(a, b);
+		return ChartMath.IntegerDivide(dividend, divisor);
 	}
 
 	/// <summary>Half of a length in pixels, rounded down.</summary>

@@ -162,9 +162,9 @@ internal abstract class GroupRenderer
 		}
 	}
 
-	internal int SnapIndex(int a,int b)
+	internal int SnapIndex(int dividend,int divisor)
 	{
-		return ChartMath.IntegerDivide(a,b);
+		return ChartMath.IntegerDivide(dividend,divisor);
 	}
 
 	internal int SnapSingle(float value)
@@ -329,9 +329,9 @@ internal abstract class GroupRenderer
 	{
 		return new DataPoint(this.GetScreenPoint(series, index));
 	}
-	public double ComputeSegment(double a, double b, double c, double d, double e, double f)
+	public double ComputeSegment(double x1, double y1, double x2, double y2, double px, double py)
 	{
-		return ChartMath.DistanceToSegment(a, b, c, d, e, f);
+		return ChartMath.DistanceToSegment(x1, y1, x2, y2, px, py);
 	}
 
 	public virtual int GetCount()

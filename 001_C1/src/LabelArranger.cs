@@ -646,14 +646,14 @@ internal class LabelArranger {
     /// Test helper. Each call uses a new unseeded Random, so results differ from run to run, unlike
     /// the fixed seed 42 used for annealing.
     /// </summary>
-    public static ArrangeItem[] CreateRandomLabels(int a, System.Drawing.Rectangle b, System.Drawing.Size c)
+    public static ArrangeItem[] CreateRandomLabels(int count, System.Drawing.Rectangle area, System.Drawing.Size size)
     {
         System.Random rand = new System.Random();
-        ArrangeItem[] lp = new ArrangeItem[a];
-        for (int i = 0; i < a; i++)
+        ArrangeItem[] lp = new ArrangeItem[count];
+        for (int i = 0; i < count; i++)
         {
-            System.Drawing.Point p = new System.Drawing.Point(rand.Next(b.Left, b.Right), rand.Next(b.Top, b.Bottom));
-            lp[i] = new ArrangeItem(p, c, 10);
+            System.Drawing.Point p = new System.Drawing.Point(rand.Next(area.Left, area.Right), rand.Next(area.Top, area.Bottom));
+            lp[i] = new ArrangeItem(p, size, 10);
         }
         return lp;
     }

@@ -20,19 +20,19 @@ internal class ToolbarButton
     private System.Drawing.Point location = System.Drawing.Point.Empty;
     private System.Windows.Forms.ContextMenuStrip dropDownMenu;
 
-    public ToolbarButton(string a)
+    public ToolbarButton(string caption)
     {
-        text = a;
+        text = caption;
     }
-    public ToolbarButton(string a, bool b)
+    public ToolbarButton(string caption, bool hasDropDown)
     {
-        text = a;
-        dropDown = b;
+        text = caption;
+        dropDown = hasDropDown;
     }
-    public ToolbarButton(System.Drawing.Image[] a, bool b)
+    public ToolbarButton(System.Drawing.Image[] buttonImages, bool hasDropDown)
     {
-        images = a;
-        dropDown = b;
+        images = buttonImages;
+        dropDown = hasDropDown;
     }
     /// <summary>
     /// ToolTip文字列
