@@ -101,8 +101,8 @@ internal abstract class GroupRenderer
 		Context = panel;
 		ChartGroup = group;
 		XScale = panel.Layout.AxisX;
-		// Group1 is plotted against panel.Layout.z and every other group against panel.Layout.y,
-		// so the two groups can use separate vertical axes.
+		// Group1 is plotted against panel.Layout.AxisY2 and every other group against
+		// panel.Layout.AxisY, so the two groups can use separate vertical axes.
 		if (ChartGroup.Equals(ChartGroup.Chart.ChartGroups.Group1))
 		{
 			YScale = panel.Layout.AxisY2;
@@ -162,9 +162,9 @@ internal abstract class GroupRenderer
 		}
 	}
 
-	internal int SnapIndex(int a,int b)
+	internal int SnapIndex(int dividend,int divisor)
 	{
-		return ChartMath.IntegerDivide(a,b);
+		return ChartMath.IntegerDivide(dividend,divisor);
 	}
 
 	internal int SnapSingle(float value)
@@ -329,9 +329,9 @@ internal abstract class GroupRenderer
 	{
 		return new DataPoint(this.GetScreenPoint(series, index));
 	}
-	public double ComputeSegment(double a, double b, double c, double d, double e, double f)
+	public double ComputeSegment(double x1, double y1, double x2, double y2, double px, double py)
 	{
-		return ChartMath.DistanceToSegment(a, b, c, d, e, f);
+		return ChartMath.DistanceToSegment(x1, y1, x2, y2, px, py);
 	}
 
 	public virtual int GetCount()
