@@ -286,9 +286,9 @@ namespace C1.Win.C1Chart3D
 					difY =  args.Y - DragOrigin.Y;
 					if( difX != 0f || difY != 0f)
 					{
-						View.aa(difX,difY,ActiveAxis,ref rotationX,ref rotationY,ref rotationZ);
+						View.RotationForDrag(difX,difY,ActiveAxis,ref rotationX,ref rotationY,ref rotationZ);
 
-						View.af(new RotateEventArgs(rotationX, rotationY, rotationZ));
+						View.Rotate(new RotateEventArgs(rotationX, rotationY, rotationZ));
 
 						// DragOrigin moves to the current point after each step, so every rotation
 						// is incremental from the last move rather than from where the drag began.
@@ -328,9 +328,9 @@ namespace C1.Win.C1Chart3D
 
 					difX =  args.X - DragOrigin.X;
 					difY =  args.Y - DragOrigin.Y;
-					// The pixel drag is divided by ch_ and ci_ to become a fraction of the
+					// The pixel drag is divided by the area width and height to become a fraction of the
 					// viewport, and it is subtracted so the content follows the pointer.
-					View.ag(new ViewportState(View.ViewportHorizontalShift - difX / Area.Width,
+					View.SetViewport(new ViewportState(View.ViewportHorizontalShift - difX / Area.Width,
 						View.ViewportVerticalShift - difY / Area.Height,
 						View.ViewportScale ));
 
@@ -357,8 +357,8 @@ namespace C1.Win.C1Chart3D
 					float deltaY;
 
 					deltaY = args.Y - DragOrigin.Y;
-					// Scale changes exponentially with vertical drag. Moving up by one ci_ unit
-					// (deltaY = -ci_) multiplies the current scale by 10, and moving down by the
+					// Scale changes exponentially with vertical drag. Moving up by one area height
+					// (deltaY = -Height) multiplies the current scale by 10, and moving down by the
 					// same amount divides it by 10.
 					factor = Math.Pow(10,-deltaY  / Area.Height )* View.ViewportScale;
 
@@ -366,17 +366,17 @@ namespace C1.Win.C1Chart3D
 					RectangleF tempRect;
 					RectangleF refreshedTempRect;
 
-					originalRect = View.bb;
+					originalRect = View.ViewRect;
 
 					tempRect = new RectangleF(originalRect.X, originalRect.Y, originalRect.Width, originalRect.Height);
-					tempRect.X += (float)(tempRect.Width * View.ViewportHorizontalShift);
-					tempRect.Y += (float)(tempRect.Height* View.ViewportVerticalShift);
-					tempRect.Width /= (float)View.ViewportScale;
-					tempRect.Height /= (float)View.ViewportScale;
+					tempRect.X += tempRect.Width * View.ViewportHorizontalShift;
+					tempRect.Y += tempRect.Height* View.ViewportVerticalShift;
+					tempRect.Width /= View.ViewportScale;
+					tempRect.Height /= View.ViewportScale;
 
 					refreshedTempRect = new RectangleF(originalRect.X, originalRect.Y, originalRect.Width, originalRect.Height);
-					refreshedTempRect.X += (float)(refreshedTempRect.Width * View.ViewportHorizontalShift);
-					refreshedTempRect.Y += (float)(refreshedTempRect.Height* View.ViewportVerticalShift);
+					refreshedTempRect.X += refreshedTempRect.Width * View.ViewportHorizontalShift;
+					refreshedTempRect.Y += refreshedTempRect.Height* View.ViewportVerticalShift;
 					refreshedTempRect.Width /= (float)factor;
 					refreshedTempRect.Height /= (float)factor;
 					// Adjusts the shift so the viewport's center stays fixed while its size
@@ -388,7 +388,7 @@ namespace C1.Win.C1Chart3D
 					float newHorizShifter = (refreshedTempRect.X  - originalRect.X)/originalRect.Width;
 					float newVertiShifter = (refreshedTempRect.Y  - originalRect.Y)/originalRect.Height;
 
-					View.ag(new ViewportState( newHorizShifter,
+					View.SetViewport(new ViewportState( newHorizShifter,
 						newVertiShifter,
 						(float)factor ));
 
@@ -413,7 +413,7 @@ namespace C1.Win.C1Chart3D
 					DragPoint.X = args.X;
 					DragPoint.Y = args.Y;
 
-					// Clamps the rubber-band corner to the cb_..cc_-1 and cd_..ce_-1 bounds, so
+					// Clamps the rubber-band corner to the LeftEdge..RightEdge-1 and TopEdge..BottomEdge-1 bounds, so
 					// the drawn rectangle and the zoom computed from it stay inside that area.
 					if (DragPoint.X > Area.RightEdge - 1)
 						DragPoint.X = Area.RightEdge-1;
@@ -441,7 +441,7 @@ namespace C1.Win.C1Chart3D
 			this.ActiveAction = ActionEnum.None;
 			if (this.DragPoint.X == this.DragOrigin.X && this.DragPoint.Y == this.DragOrigin.Y)
 				return;
-			Matrix m = View.aq;
+			Matrix m = View.InverseScreenMatrix;
 			Rectangle r1;
 			r1 = Rectangle.Empty;
 			RectangleF rmin = RectangleF.Empty;
@@ -459,17 +459,17 @@ namespace C1.Win.C1Chart3D
 			rmin.Width = r1.Width*m.Elements[0];
 			rmin.Height = -r1.Height*m.Elements[3];
 
-			float factorX = this.View.bb.Width /rmin.Width;
-			float factorY = this.View.bb.Height/rmin.Height;
+			float factorX = this.View.ViewRect.Width /rmin.Width;
+			float factorY = this.View.ViewRect.Height/rmin.Height;
 			// The smaller of the two ratios is used so the whole selected area fits. For example,
-			// a bb of 100×100 and an rmin of 20×50 give factors 5 and 2, so the scale is 2.
+			// a ViewRect of 100×100 and an rmin of 20×50 give factors 5 and 2, so the scale is 2.
 			float newfactor = Math.Min(factorX, factorY);
-			float horizShifter = (rmin.X - this.View.bb.X) / this.View.bb.Width;
-			float vertiShifter = (rmin.Y - this.View.bb.Y) / this.View.bb.Height;
+			float horizShifter = (rmin.X - this.View.ViewRect.X) / this.View.ViewRect.Width;
+			float vertiShifter = (rmin.Y - this.View.ViewRect.Y) / this.View.ViewRect.Height;
 
-			View.ag(new ViewportState( horizShifter,
+			View.SetViewport(new ViewportState( horizShifter,
 				vertiShifter,
-				(float)newfactor));
+				newfactor));
 
 			DragOrigin.X = DragPoint.X;
 			DragOrigin.Y = DragPoint.Y;

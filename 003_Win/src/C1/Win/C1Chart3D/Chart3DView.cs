@@ -243,18 +243,6 @@ namespace C1.Win.C1Chart3D
 			get { return _inverse; }
 		}
 
-		// The inverse screen matrix, from device to view coordinates.
-		internal Matrix aq
-		{
-			get { return _inverse; }
-		}
-
-		// The view rectangle before zoom and shift.
-		internal RectangleF bb
-		{
-			get { return ViewRect; }
-		}
-
 		/// <summary>
 		/// Unit vector from the plot toward the viewer, in world coordinates.
 		/// </summary>
@@ -380,7 +368,7 @@ namespace C1.Win.C1Chart3D
 
 		// Rotation in degrees for a mouse move: free rotation turns about Z with horizontal
 		// moves and about X with vertical moves; a chosen axis takes the larger move.
-		internal void aa(float difX, float difY, AxisTypeEnum axis, ref float rotationX, ref float rotationY, ref float rotationZ)
+		internal void RotationForDrag(float difX, float difY, AxisTypeEnum axis, ref float rotationX, ref float rotationY, ref float rotationZ)
 		{
 			const float degreesPerPixel = 0.5f;
 			float d = Math.Abs(difX) > Math.Abs(difY) ? difX : difY;
@@ -403,7 +391,7 @@ namespace C1.Win.C1Chart3D
 		}
 
 		// Applies a rotation step.
-		internal void af(RotateEventArgs e)
+		internal void Rotate(RotateEventArgs e)
 		{
 			_rotationX = (_rotationX + e.RotationX) % 360;
 			_rotationY = (_rotationY + e.RotationY) % 360;
@@ -412,7 +400,7 @@ namespace C1.Win.C1Chart3D
 		}
 
 		// Applies a new shift and scale.
-		internal void ag(ViewportState state)
+		internal void SetViewport(ViewportState state)
 		{
 			_hShift = state.HorizontalShift;
 			_vShift = state.VerticalShift;
