@@ -1198,7 +1198,7 @@ namespace C1.Win.C1Chart3D
 					NotifyChanges();
 					if(m_collection != null)
 					{
-						m_collection.a();
+						m_collection.OnBindingChanged();
 					}
 				}
 			}
@@ -1223,7 +1223,7 @@ namespace C1.Win.C1Chart3D
 					NotifyChanges();
 					if(m_collection != null)
 					{
-						m_collection.a();
+						m_collection.OnBindingChanged();
 					}
 				}
 			}
@@ -1250,7 +1250,7 @@ namespace C1.Win.C1Chart3D
 					NotifyChanges();
 					if(m_collection != null)
 					{
-						m_collection.a();
+						m_collection.OnBindingChanged();
 					}
 				}
 			}
@@ -1264,13 +1264,13 @@ namespace C1.Win.C1Chart3D
 		/// <summary>
 		/// With isReset true, values are copied from the first event map that has the same action
 		/// into this Action. Otherwise this Action's values are written to that map. Nothing
-		/// happens until the collection's pz is set.
+		/// happens until the collection's HasInteraction is true.
 		/// </summary>
 		internal void SyncWithMap(bool isReset)
 		{
-			if(m_collection != null && m_collection.pz)
+			if(m_collection != null && m_collection.HasInteraction)
 			{
-				Chart3DView view = m_collection.t_;
+				Chart3DView view = m_collection.View;
 				if(view != null)
 				{
 					EventMap map = null;

@@ -44,13 +44,13 @@ namespace C1.Win.C1Chart3D
 		}
 
 		// The view whose interaction the actions drive.
-		internal Chart3DView t_
+		internal Chart3DView View
 		{
 			get { return _view; }
 		}
 
 		// True once the view has an interaction to pass the bindings to.
-		internal bool pz
+		internal bool HasInteraction
 		{
 			get { return _view != null && _view.Interaction != null; }
 		}
@@ -85,7 +85,7 @@ namespace C1.Win.C1Chart3D
 		}
 
 		// A binding changed: the chart is told so that the new bindings are kept.
-		internal void a()
+		internal void OnBindingChanged()
 		{
 			if (_view != null && _view.m_chartGroups != null)
 				_view.m_chartGroups.NotifyChanges(new ChangeArgs());
