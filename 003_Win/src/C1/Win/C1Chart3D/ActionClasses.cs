@@ -116,24 +116,24 @@ namespace C1.Win.C1Chart3D
 		{
 			if( enable)
 			{
-				Area.r.KeyPress += new KeyPressEventHandler( m_area_KeyPress );
-				Area.r.KeyDown += new KeyEventHandler( m_area_KeyDown );
-				Area.r.KeyUp += new KeyEventHandler( m_area_KeyUp );
+				Area.Chart.KeyPress += new KeyPressEventHandler( m_area_KeyPress );
+				Area.Chart.KeyDown += new KeyEventHandler( m_area_KeyDown );
+				Area.Chart.KeyUp += new KeyEventHandler( m_area_KeyUp );
 
-				Area.r.MouseDown += new MouseEventHandler( m_area_MouseDown );
-				Area.r.MouseUp += new MouseEventHandler( m_area_MouseUp );
-				Area.r.MouseMove += new MouseEventHandler( m_area_MouseMove );
+				Area.Chart.MouseDown += new MouseEventHandler( m_area_MouseDown );
+				Area.Chart.MouseUp += new MouseEventHandler( m_area_MouseUp );
+				Area.Chart.MouseMove += new MouseEventHandler( m_area_MouseMove );
 			}
 			else
 			{
-				Area.r.KeyPress -= new KeyPressEventHandler( m_area_KeyPress );
-				Area.r.KeyDown -= new KeyEventHandler( m_area_KeyDown );
-				Area.r.KeyUp -= new KeyEventHandler( m_area_KeyUp );
+				Area.Chart.KeyPress -= new KeyPressEventHandler( m_area_KeyPress );
+				Area.Chart.KeyDown -= new KeyEventHandler( m_area_KeyDown );
+				Area.Chart.KeyUp -= new KeyEventHandler( m_area_KeyUp );
 
 
-				Area.r.MouseDown -= new MouseEventHandler( m_area_MouseDown );
-				Area.r.MouseUp -= new MouseEventHandler( m_area_MouseUp );
-				Area.r.MouseMove -= new MouseEventHandler( m_area_MouseMove );
+				Area.Chart.MouseDown -= new MouseEventHandler( m_area_MouseDown );
+				Area.Chart.MouseUp -= new MouseEventHandler( m_area_MouseUp );
+				Area.Chart.MouseMove -= new MouseEventHandler( m_area_MouseMove );
 			}
 		}
 
@@ -152,8 +152,8 @@ namespace C1.Win.C1Chart3D
 
 		private void DoAction( ActionEnum action, EventArgs e)
 		{
-			// All actions are ignored while kg.s is set, including ending a drag.
-			if ( Area.kg.s )
+			// All actions are ignored while the chart suspends the interaction, including ending a drag.
+			if ( Area.Chart.interactionSuspended )
 				return;
 
 			// Any action other than a further ZoomUpdate ends a rubber-band zoom, and this applies
@@ -259,11 +259,11 @@ namespace C1.Win.C1Chart3D
 				}
 				Dragging = false;
 				ActiveAxis = AxisTypeEnum.None;
-				// Only the Normal preview method sets bv_ when a drag ends, before the final
+				// Only the Normal preview method sets fullRedraw when a drag ends, before the final
 				// repaint.
 				if( Area.View.PreviewMethod == PreviewMethodEnum.Normal )
-					Area.r.bv_ = true;
-				Area.r.Invalidate();
+					Area.Chart.fullRedraw = true;
+				Area.Chart.Invalidate();
 			}
 		}
 

@@ -27,9 +27,9 @@ namespace C1.Win.C1Chart3D
 		private bool _repaint = true;
 		// Set by the interaction when a drag ends; the chart draws everything anew on each paint,
 		// so nothing reads it.
-		internal bool bv_ = true;
+		internal bool fullRedraw = true;
 		// Suspends the mouse and key interaction.
-		internal bool s;
+		internal bool interactionSuspended;
 		internal int _deserializing;
 		// While above zero (a collection editor is open), the chart area does not invalidate.
 		internal int m_PreventChartAreaInvalidation;

@@ -107,18 +107,6 @@ namespace C1.Win.C1Chart3D
 			get { return m_chart; }
 		}
 
-		// The control that receives the mouse and key events.
-		internal C1Chart3D r
-		{
-			get { return m_chart; }
-		}
-
-		// Holds the flag that suspends the interaction.
-		internal C1Chart3D kg
-		{
-			get { return m_chart; }
-		}
-
 		internal Chart3DLegend Legend
 		{
 			get { return m_chart != null ? m_chart.fLegend : null; }
