@@ -211,16 +211,16 @@ namespace C1.Win.C1Chart3D
 	[TypeConverter(typeof(ExpandableObjectConverter))]
 	public class Chart3DTitle
 	{
-		internal baseChartTitle c;
+		private baseChartTitle _title;
 
 		internal Chart3DTitle(baseChartTitle title)
 		{
-			c = title;
+			_title = title;
 		}
 
 		internal baseChartTitle Label
 		{
-			get { return c; }
+			get { return _title; }
 		}
 
 		/// <summary>
@@ -229,8 +229,8 @@ namespace C1.Win.C1Chart3D
 		[LocalizedDescription("Gets or sets the text of the title.")]
 		public string Text
 		{
-			get { return c.Text; }
-			set { c.Text = value; }
+			get { return _title.Text; }
+			set { _title.Text = value; }
 		}
 
 		/// <summary>
@@ -239,8 +239,8 @@ namespace C1.Win.C1Chart3D
 		[LocalizedDescription("Gets or sets whether the title is shown.")]
 		public bool Visible
 		{
-			get { return c.Visible; }
-			set { c.Visible = value; }
+			get { return _title.Visible; }
+			set { _title.Visible = value; }
 		}
 
 		/// <summary>
@@ -249,8 +249,8 @@ namespace C1.Win.C1Chart3D
 		[LocalizedDescription("Gets or sets the side of the chart the title is attached to.")]
 		public CompassEnum Compass
 		{
-			get { return c.Compass; }
-			set { c.Compass = value; }
+			get { return _title.Compass; }
+			set { _title.Compass = value; }
 		}
 
 		/// <summary>
@@ -259,8 +259,8 @@ namespace C1.Win.C1Chart3D
 		[LocalizedDescription("Gets or sets the location of the title.")]
 		public Point LocationDefault
 		{
-			get { return c.LocationDefault; }
-			set { c.LocationDefault = value; }
+			get { return _title.LocationDefault; }
+			set { _title.LocationDefault = value; }
 		}
 
 		/// <summary>
@@ -269,8 +269,8 @@ namespace C1.Win.C1Chart3D
 		[LocalizedDescription("Gets or sets the size of the title.")]
 		public Size SizeDefault
 		{
-			get { return c.SizeDefault; }
-			set { c.SizeDefault = value; }
+			get { return _title.SizeDefault; }
+			set { _title.SizeDefault = value; }
 		}
 
 		/// <summary>
@@ -278,7 +278,7 @@ namespace C1.Win.C1Chart3D
 		/// </summary>
 		public override string ToString()
 		{
-			return c.Text;
+			return _title.Text;
 		}
 	}
 }

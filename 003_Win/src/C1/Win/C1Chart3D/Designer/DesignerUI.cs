@@ -950,11 +950,11 @@ namespace C1.Win.C1Chart3D.Designer
 			switch (m_where)
 			{
 				case ChartElement.Header:
-					backup_where = control.Header.c.Bounds;
+					backup_where = control.Header.Label.Bounds;
 					mouseover = true;
 					break;
 				case ChartElement.Footer:
-					backup_where = control.Footer.c.Bounds;
+					backup_where = control.Footer.Label.Bounds;
 					mouseover = true;
 					break;
 				case ChartElement.Legend:
@@ -1044,9 +1044,9 @@ namespace C1.Win.C1Chart3D.Designer
 			C1Chart3D c = control;
 			// Tested in z-order: header, footer, legend, then chart area. The first visible part
 			// containing the point wins.
-			if (c.Header.c.Bounds.Contains(x, y) && c.Header.Visible)
+			if (c.Header.Label.Bounds.Contains(x, y) && c.Header.Visible)
 				return ChartElement.Header;
-			if (c.Footer.c.Bounds.Contains(x, y) && c.Footer.Visible)
+			if (c.Footer.Label.Bounds.Contains(x, y) && c.Footer.Visible)
 				return ChartElement.Footer;
 			if (c.Legend.Bounds.Contains(x, y) && c.Legend.Visible)
 				return ChartElement.Legend;
