@@ -145,7 +145,7 @@ internal class Style2
 	public object GetAttribute(string attributename)
 	{
 
-		object val = (object)Attributes[attributename];
+		object val = Attributes[attributename];
 
 		if (val != null)
 			return val;

@@ -301,7 +301,7 @@ namespace C1.Win.C1Chart3D
 						g.DrawPolygon(pen, poly);
 						foreach (int ga in new int[] { a1, a2 })
 						{
-							Chart3DAxis gaxis = (Chart3DAxis)_axes[ga];
+							Chart3DAxis gaxis = _axes[ga];
 							if (!gaxis.MajorGrid)
 								continue;
 							int other = ga == a1 ? a2 : a1;

@@ -152,7 +152,7 @@ namespace C1.Win.C1Chart3D
 			{
 				values[i] = this[i].Level;
 			}
-			return (double[])values;
+			return values;
 		}
 
 		internal double[] GetLevels()

@@ -155,7 +155,7 @@ internal class Chart3DDesigner : C1.Win.C1ChartBase.baseChartDesigner
     {
         C1.Win.C1Chart3D.Chart3DWizard wizard = new C1.Win.C1Chart3D.Chart3DWizard();
 
-        C1.Win.C1Chart3D.C1Chart3D c = (chart as C1.Win.C1Chart3D.C1Chart3D);
+        C1.Win.C1Chart3D.C1Chart3D c = chart;
         wizard.m_baseChartHandler = new ChartTypeApplier(c);
         wizard.m_iStart = tabindex;
         return wizard;
