@@ -182,7 +182,7 @@ internal class FillPickerForm : PopupForm
 
 		((CaptionedForm)this).ApplyToolWindowStyle();
 
-		Localizer.Localize(this, this.components);
+		LocalizationManager.ApplyLocalization(this, this.components);
 		_btnSwap.FlatStyle = FlatStyle.System;
 	}
 	#endregion

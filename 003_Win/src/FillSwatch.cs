@@ -74,8 +74,8 @@ internal class FillSwatch : SwatchBase
 		// The shown text follows the opaque state, so setting it also relabels the swatch.
 		set{ _opaque = value;
 			if (_opaque)
-				this.Text = Localizer.GetString("Fill");
-			else this.Text = Localizer.GetString("No fill");
+				this.Text = LocalizationManager.GetString("Fill");
+			else this.Text = LocalizationManager.GetString("No fill");
 		}
 	}
 

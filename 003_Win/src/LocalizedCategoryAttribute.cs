@@ -14,7 +14,7 @@ internal class LocalizedCategoryAttribute : CategoryAttribute
 	/// </summary>
 	protected override string GetLocalizedString(string value)
 	{
-		string text = Localizer.n(value);
+		string text = LocalizationManager.GetCategory(value);
 		// With no translation, the category name itself is shown.
 		if (text == null)
 		{

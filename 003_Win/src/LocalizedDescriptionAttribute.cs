@@ -29,7 +29,7 @@ internal class LocalizedDescriptionAttribute : DescriptionAttribute
 			// DescriptionValue, even if no translation was found.
 			if (this.resourceKey != null)
 			{
-				string text = Localizer.m(this.resourceKey);
+				string text = LocalizationManager.GetDescription(this.resourceKey);
 				if (text != null)
 				{
 					DescriptionValue = text;
