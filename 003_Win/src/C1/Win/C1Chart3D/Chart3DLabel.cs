@@ -232,7 +232,7 @@ namespace C1.Win.C1Chart3D
 	[Editor(typeof(Chart3DLabelsCollectionEditor), typeof(UITypeEditor))]
 	public class Chart3DLabelsCollection : CollectionBase
 	{
-		internal baseChart m_c;
+		internal baseChart m_chart;
 		// Set while the collection is edited in the designer's collection editor.
 		internal bool m_aeIsMasterChart;
 
@@ -297,8 +297,8 @@ namespace C1.Win.C1Chart3D
 
 		internal void NotifyChanges()
 		{
-			if (m_c != null)
-				m_c.Invalidate();
+			if (m_chart != null)
+				m_chart.Invalidate();
 		}
 
 		/// <exclude/>
@@ -346,7 +346,7 @@ namespace C1.Win.C1Chart3D
 			_chart = chart;
 			if (_coll == null)
 				_coll = new Chart3DLabelsCollection();
-			_coll.m_c = chart;
+			_coll.m_chart = chart;
 			foreach (Chart3DLabel l in _coll)
 				l.owner = _coll;
 		}

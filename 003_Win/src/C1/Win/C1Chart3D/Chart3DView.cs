@@ -44,7 +44,7 @@ namespace C1.Win.C1Chart3D
 		private double[] _max = new double[] { 1, 1, 1 };
 		private Matrix3D _perspective = new Matrix3D();
 		private Matrix3D _perspectiveZRange = new Matrix3D();
-		private RectangleF _bb = new RectangleF(-1, -1, 2, 2);
+		private RectangleF _autoViewRect = new RectangleF(-1, -1, 2, 2);
 		private Matrix _screen = new Matrix();
 		private Matrix _inverse = new Matrix();
 		#endregion
@@ -151,7 +151,7 @@ namespace C1.Win.C1Chart3D
 		[DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)]
 		public RectangleF ViewRect
 		{
-			get { return _userRect ? _viewRect : _bb; }
+			get { return _userRect ? _viewRect : _autoViewRect; }
 			set
 			{
 				_viewRect = value;
@@ -306,7 +306,7 @@ namespace C1.Win.C1Chart3D
 				y0 = Math.Min(y0, p.Y); y1 = Math.Max(y1, p.Y);
 			}
 			float mx = (x1 - x0) * 0.15f, my = (y1 - y0) * 0.15f;
-			_bb = new RectangleF(x0 - mx, y0 - my, x1 - x0 + 2 * mx, y1 - y0 + 2 * my);
+			_autoViewRect = new RectangleF(x0 - mx, y0 - my, x1 - x0 + 2 * mx, y1 - y0 + 2 * my);
 
 			RectangleF v = ViewRect;
 			v = new RectangleF(v.X + _hShift * v.Width, v.Y + _vShift * v.Height, v.Width / _scale, v.Height / _scale);

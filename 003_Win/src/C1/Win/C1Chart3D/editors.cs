@@ -294,7 +294,7 @@ namespace C1.Win.C1Chart3D
                 // The collection is flagged as the master chart both when the dialog opens and
                 // whenever the edited object changes.
                 c.m_aeIsMasterChart = true;
-                m_chart = c.m_c;
+                m_chart = c.m_chart;
             }
             return base.EditValue(context, provider, value);
         }
