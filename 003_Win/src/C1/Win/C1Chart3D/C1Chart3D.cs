@@ -19,7 +19,7 @@ namespace C1.Win.C1Chart3D
 	{
 		#region fields
 		private Chart3DGroups _groups;
-		internal Chart3DArea _view;
+		internal Chart3DArea _area;
 		internal Chart3DLegend fLegend;
 		private Chart3DTitle _header;
 		private Chart3DTitle _footer;
@@ -48,7 +48,7 @@ namespace C1.Win.C1Chart3D
 		{
 			init();
 			SetDefaultChart(false);
-			_view.View.Interaction.AttachHandlers(true);
+			_area.View.Interaction.AttachHandlers(true);
 			isLoaded = true;
 		}
 
@@ -56,8 +56,8 @@ namespace C1.Win.C1Chart3D
 		{
 			_deserializing++;
 			_groups = new Chart3DGroups(this);
-			_view = new Chart3DArea(m_areaStyle, this);
-			m_chartarea = _view;
+			_area = new Chart3DArea(m_areaStyle, this);
+			m_chartarea = _area;
 			fLegend = new Chart3DLegend(m_legendStyle, this);
 			m_legend = fLegend;
 			_header = new Chart3DTitle(m_header);
@@ -75,7 +75,7 @@ namespace C1.Win.C1Chart3D
 		[DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)]
 		public new Chart3DArea ChartArea
 		{
-			get { return _view; }
+			get { return _area; }
 		}
 
 		/// <summary>
@@ -145,13 +145,13 @@ namespace C1.Win.C1Chart3D
 		[DefaultValue("")]
 		public string InteractionData
 		{
-			get { return _view.View.Actions.Save(); }
+			get { return _area.View.Actions.Save(); }
 			set
 			{
 				if (value == null || value.Length == 0)
 					return;
-				_view.View.Actions.Clear();
-				_view.View.Actions.Load(value);
+				_area.View.Actions.Clear();
+				_area.View.Actions.Load(value);
 			}
 		}
 
@@ -206,7 +206,7 @@ namespace C1.Win.C1Chart3D
 				return HitTestSection.Footer;
 			if (fLegend.Visible && fLegend.Bounds.Contains(x, y))
 				return HitTestSection.Legend;
-			if (_view.PlotContains(x, y))
+			if (_area.PlotContains(x, y))
 				return HitTestSection.ChartArea;
 			return HitTestSection.None;
 		}
@@ -265,10 +265,10 @@ namespace C1.Win.C1Chart3D
 		/// </summary>
 		public override void Reset()
 		{
-			_view.View.Interaction.AttachHandlers(false);
+			_area.View.Interaction.AttachHandlers(false);
 			base.Reset();
 			init();
-			_view.View.Interaction.AttachHandlers(true);
+			_area.View.Interaction.AttachHandlers(true);
 			ForceInvalidate();
 		}
 

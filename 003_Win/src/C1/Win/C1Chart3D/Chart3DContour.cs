@@ -1011,13 +1011,13 @@ namespace C1.Win.C1Chart3D
 
         internal void InvalidateOwner()
         {
-            if (_groupContainer != null && _groupContainer._ownerChart != null && _groupContainer._ownerChart._view != null)
+            if (_groupContainer != null && _groupContainer._ownerChart != null && _groupContainer._ownerChart._area != null)
             {
                 // Forces a full redraw, because contour changes affect every surface piece.
-                _groupContainer._ownerChart._view._renderFull = true;
-                if (_groupContainer._ownerChart._view.Legend != null)
+                _groupContainer._ownerChart._area._renderFull = true;
+                if (_groupContainer._ownerChart._area.Legend != null)
                 {
-                    _groupContainer._ownerChart._view.Invalidate();
+                    _groupContainer._ownerChart._area.Invalidate();
                 }
             }
         }
