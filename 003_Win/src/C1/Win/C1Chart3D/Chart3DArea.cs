@@ -107,18 +107,6 @@ namespace C1.Win.C1Chart3D
 			get { return m_chart; }
 		}
 
-		// The control that receives the mouse and key events.
-		internal C1Chart3D r
-		{
-			get { return m_chart; }
-		}
-
-		// Holds the flag that suspends the interaction.
-		internal C1Chart3D kg
-		{
-			get { return m_chart; }
-		}
-
 		internal Chart3DLegend Legend
 		{
 			get { return m_chart != null ? m_chart.fLegend : null; }
@@ -313,7 +301,7 @@ namespace C1.Win.C1Chart3D
 						g.DrawPolygon(pen, poly);
 						foreach (int ga in new int[] { a1, a2 })
 						{
-							Chart3DAxis gaxis = (Chart3DAxis)_axes[ga];
+							Chart3DAxis gaxis = _axes[ga];
 							if (!gaxis.MajorGrid)
 								continue;
 							int other = ga == a1 ? a2 : a1;

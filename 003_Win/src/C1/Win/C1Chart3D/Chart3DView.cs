@@ -44,7 +44,7 @@ namespace C1.Win.C1Chart3D
 		private double[] _max = new double[] { 1, 1, 1 };
 		private Matrix3D _perspective = new Matrix3D();
 		private Matrix3D _perspectiveZRange = new Matrix3D();
-		private RectangleF _bb = new RectangleF(-1, -1, 2, 2);
+		private RectangleF _autoViewRect = new RectangleF(-1, -1, 2, 2);
 		private Matrix _screen = new Matrix();
 		private Matrix _inverse = new Matrix();
 		#endregion
@@ -151,7 +151,7 @@ namespace C1.Win.C1Chart3D
 		[DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)]
 		public RectangleF ViewRect
 		{
-			get { return _userRect ? _viewRect : _bb; }
+			get { return _userRect ? _viewRect : _autoViewRect; }
 			set
 			{
 				_viewRect = value;
@@ -243,18 +243,6 @@ namespace C1.Win.C1Chart3D
 			get { return _inverse; }
 		}
 
-		// The inverse screen matrix, from device to view coordinates.
-		internal Matrix aq
-		{
-			get { return _inverse; }
-		}
-
-		// The view rectangle before zoom and shift.
-		internal RectangleF bb
-		{
-			get { return ViewRect; }
-		}
-
 		/// <summary>
 		/// Unit vector from the plot toward the viewer, in world coordinates.
 		/// </summary>
@@ -318,7 +306,7 @@ namespace C1.Win.C1Chart3D
 				y0 = Math.Min(y0, p.Y); y1 = Math.Max(y1, p.Y);
 			}
 			float mx = (x1 - x0) * 0.15f, my = (y1 - y0) * 0.15f;
-			_bb = new RectangleF(x0 - mx, y0 - my, x1 - x0 + 2 * mx, y1 - y0 + 2 * my);
+			_autoViewRect = new RectangleF(x0 - mx, y0 - my, x1 - x0 + 2 * mx, y1 - y0 + 2 * my);
 
 			RectangleF v = ViewRect;
 			v = new RectangleF(v.X + _hShift * v.Width, v.Y + _vShift * v.Height, v.Width / _scale, v.Height / _scale);
@@ -380,7 +368,7 @@ namespace C1.Win.C1Chart3D
 
 		// Rotation in degrees for a mouse move: free rotation turns about Z with horizontal
 		// moves and about X with vertical moves; a chosen axis takes the larger move.
-		internal void aa(float difX, float difY, AxisTypeEnum axis, ref float rotationX, ref float rotationY, ref float rotationZ)
+		internal void RotationForDrag(float difX, float difY, AxisTypeEnum axis, ref float rotationX, ref float rotationY, ref float rotationZ)
 		{
 			const float degreesPerPixel = 0.5f;
 			float d = Math.Abs(difX) > Math.Abs(difY) ? difX : difY;
@@ -403,7 +391,7 @@ namespace C1.Win.C1Chart3D
 		}
 
 		// Applies a rotation step.
-		internal void af(RotateEventArgs e)
+		internal void Rotate(RotateEventArgs e)
 		{
 			_rotationX = (_rotationX + e.RotationX) % 360;
 			_rotationY = (_rotationY + e.RotationY) % 360;
@@ -412,7 +400,7 @@ namespace C1.Win.C1Chart3D
 		}
 
 		// Applies a new shift and scale.
-		internal void ag(ViewportState state)
+		internal void SetViewport(ViewportState state)
 		{
 			_hShift = state.HorizontalShift;
 			_vShift = state.VerticalShift;
