@@ -247,7 +247,7 @@ namespace C1.Win.FlexReport
 				styleHelper.FontBytes = this.Font.FontData?.Data;
 				styleHelper.FontValue = this.Font.Font;
 
-				// SB#0036812. Check whether the font can be selected
+				// Check whether the font can be selected
 				try
 				{
 					string fontName = styleHelper.FontValue.Name;

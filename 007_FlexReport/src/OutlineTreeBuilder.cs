@@ -7,17 +7,17 @@ using C1.Win.FlexReport;
 /// order when ParentName names another node. Previous is the node that was current before the push,
 /// and PopElement returns to it.
 /// </summary>
-internal class RenderControl1Node
+internal class OutlineTreeNode
 {
-    public RenderControl1Node Parent;
-    public RenderControl1Node Previous;
+    public OutlineTreeNode Parent;
+    public OutlineTreeNode Previous;
     public OutlineNode OutlineNode;
     public NestedElement Element;
     public C1LinkTargetBase LinkTarget;
-    public RenderControl1NodeList Children = new RenderControl1NodeList();
+    public OutlineTreeNodeList Children = new OutlineTreeNodeList();
 }
 
-internal class RenderControl1NodeList : List<RenderControl1Node>
+internal class OutlineTreeNodeList : List<OutlineTreeNode>
 {
 }
 
@@ -25,17 +25,17 @@ internal class RenderControl1NodeList : List<RenderControl1Node>
 /// Builds a tree of nested elements while walking layout items. Subclasses decide how outline
 /// entries are made and how bookmarks are named.
 /// </summary>
-internal abstract class RenderControlList1
+internal abstract class OutlineTreeBuilder
 {
-    public RenderControl1Node Root;
-    public RenderControl1Node Current;
+    public OutlineTreeNode Root;
+    public OutlineTreeNode Current;
 
-    protected abstract void DoGenerateOutline(RenderControl1Node node, C1LinkTargetBase defaultTarget);
+    protected abstract void DoGenerateOutline(OutlineTreeNode node, C1LinkTargetBase defaultTarget);
     protected abstract string GetBookmarkPrefix();
 
-    public RenderControlList1()
+    public OutlineTreeBuilder()
     {
-        Root = new RenderControl1Node();
+        Root = new OutlineTreeNode();
         Current = Root;
     }
 
@@ -58,9 +58,9 @@ internal abstract class RenderControlList1
     /// are only walked. Outlines are generated parent first, because DoGenerateOutline reads the
     /// parent's OutlineNode.
     /// </summary>
-    private void MyEndCrawlingTree(RenderControl1Node node, RenderControl1NodeList children, bool addChildren)
+    private void AttachSubtree(OutlineTreeNode node, OutlineTreeNodeList children, bool addChildren)
     {
-        foreach (RenderControl1Node child in children)
+        foreach (OutlineTreeNode child in children)
         {
             if (addChildren)
             {
@@ -71,7 +71,7 @@ internal abstract class RenderControlList1
             DoGenerateOutline(child, child.LinkTarget);
 
             if (child.Children.Count > 0)
-                MyEndCrawlingTree(child, child.Children, false);
+                AttachSubtree(child, child.Children, false);
         }
     }
 
@@ -95,7 +95,7 @@ internal abstract class RenderControlList1
         {
             // A container's measured tree is grafted under Current, and its metrics are then
             // released.
-            MyEndCrawlingTree(Current, container.Metrics.Root.Children, true);
+            AttachSubtree(Current, container.Metrics.Root.Children, true);
             container.Metrics = null;
         }
 
@@ -108,7 +108,7 @@ internal abstract class RenderControlList1
     /// When nothing matches, the topmost ancestor is returned, so an unknown parent name attaches
     /// to that ancestor.
     /// </summary>
-    protected RenderControl1Node FindNode(RenderControl1Node node, string name)
+    protected OutlineTreeNode FindNode(OutlineTreeNode node, string name)
     {
         if (node.Element != null && node.Element.Name == name)
             return node;
@@ -119,7 +119,7 @@ internal abstract class RenderControlList1
                 return node.Children[i];
         }
 
-        RenderControl1Node found = node;
+        OutlineTreeNode found = node;
         for (; found.Parent != null; found = found.Parent)
         {
             if (found.Element.Name == name)
@@ -130,13 +130,13 @@ internal abstract class RenderControlList1
 
     public void PushElement(NestedElement element, C1LinkTargetBase target)
     {
-        RenderControl1Node parent;
+        OutlineTreeNode parent;
         if (!string.IsNullOrEmpty(element.ParentName))
             parent = FindNode(Current, element.ParentName);
         else
             parent = Current;
 
-        RenderControl1Node node = new RenderControl1Node();
+        OutlineTreeNode node = new OutlineTreeNode();
         node.Element = element;
         node.Parent = parent;
         parent.Children.Add(node);
@@ -158,7 +158,7 @@ internal abstract class RenderControlList1
         if (Current != Root)
         {
             C1LinkTargetBase defaultTargetBase = null;
-            for (RenderControl1Node node = Current; node != null && node.LinkTarget == null; node = node.Parent)
+            for (OutlineTreeNode node = Current; node != null && node.LinkTarget == null; node = node.Parent)
             {
                 if (defaultTargetBase == null)
                     defaultTargetBase = new C1.Win.Document.C1LinkTarget(null, GetBookmark(item));
@@ -173,7 +173,7 @@ internal abstract class RenderControlList1
     }
 }
 
-internal class PageState : RenderControlList1
+internal class PageState : OutlineTreeBuilder
 {
     public BraneLia Report;
     protected override string GetBookmarkPrefix()
@@ -186,7 +186,7 @@ internal class PageState : RenderControlList1
     /// children attach to the nearest captioned ancestor, or to the document outlines at the top.
     /// node.Parent must be set.
     /// </summary>
-    protected override void DoGenerateOutline(RenderControl1Node node, C1LinkTargetBase defaultTarget)
+    protected override void DoGenerateOutline(OutlineTreeNode node, C1LinkTargetBase defaultTarget)
     {
         OutlineNode c1oln = null;
         if (node.Element.Caption != null)
@@ -214,7 +214,7 @@ internal class PageState : RenderControlList1
 /// <summary>
 /// Records link targets only; no outline entries are made while measuring.
 /// </summary>
-internal class ColumnMetrics : RenderControlList1
+internal class ColumnMetrics : OutlineTreeBuilder
 {
     public BraneLia ReportInstance;
     public ColumnMetrics(BraneLia report)
@@ -226,7 +226,7 @@ internal class ColumnMetrics : RenderControlList1
     {
         return this.ReportInstance.NextFieldTag();
     }
-    protected override void DoGenerateOutline(RenderControl1Node node, C1LinkTargetBase defaultTarget)
+    protected override void DoGenerateOutline(OutlineTreeNode node, C1LinkTargetBase defaultTarget)
     {
         node.LinkTarget = defaultTarget;
     }
