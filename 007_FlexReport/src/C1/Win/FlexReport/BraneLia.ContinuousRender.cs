@@ -84,7 +84,7 @@ namespace C1.Win.FlexReport
 			pageLayout.PageIndex = gPageIndex;
 			pageLayout.InitializeFromLayout(layout);
 
-			currentPage = new ColumnState2();
+			currentPage = new ColumnLayoutState();
 			currentPage.ColumnIndex = 0;
 			currentPage.ColumnCount = gPageNumber;
 			currentPage.Number = pageEndIndex;
@@ -218,7 +218,7 @@ namespace C1.Win.FlexReport
 			++pageEndIndex;
 
 			int gColumnIndex = currentPage.ColumnIndex + 1;
-			currentPage = new ColumnState2();
+			currentPage = new ColumnLayoutState();
 			currentPage.InitializeFromLayout(layout);
 			currentPage.ColumnIndex = gColumnIndex;
 
@@ -290,7 +290,7 @@ namespace C1.Win.FlexReport
 			}
 		}
 
-		private void PlaceSection(SectionBand s, ColumnState2 column, double x1, double y0, double x2, double defaultY1)
+		private void PlaceSection(SectionBand s, ColumnLayoutState column, double x1, double y0, double x2, double defaultY1)
 		{
 			if(s.PrintAtPageBottom)
 			{
@@ -1062,7 +1062,7 @@ namespace C1.Win.FlexReport
 		{
 			lock(lockObject)
 			{
-				ColumnState2 gPageLayout = pageLayout.ColumnSets[0];
+				ColumnLayoutState gPageLayout = pageLayout.ColumnSets[0];
 				C1Page gCurPage;
 				RenderSection section;
 				RenderSectionFragment fragment;
@@ -1080,7 +1080,7 @@ namespace C1.Win.FlexReport
 					gCurPage.Margins = new Thickness(0, 0, 0, 0);
 
 					section = new RenderSection();
-					activeState.Document2.Body.Sections.Add(section);
+					activeState.Document.Body.Sections.Add(section);
 
 					fragment = new RenderSectionFragment(section);
 					gCurPage.Fragments.Add(fragment);
@@ -1088,7 +1088,7 @@ namespace C1.Win.FlexReport
 				else
 				{
 					gCurPage = activeState.Pages[0];
-					section = activeState.Document2.Body.Sections[0];
+					section = activeState.Document.Body.Sections[0];
 					fragment = (RenderSectionFragment) gCurPage.Fragments[0];
 				}
 				gCurPage.FullWidth = Math.Max(paperSize.Width, currentPage.Width);
@@ -1137,7 +1137,7 @@ namespace C1.Win.FlexReport
 				pageLayout = new PageLayoutState();
 				pageLayout.PageIndex = 0;
 				pageLayout.InitializeEmpty(layout);
-				currentPage = new ColumnState2();
+				currentPage = new ColumnLayoutState();
 				currentPage.ColumnIndex = 0;
 				currentPage.ColumnCount = 1;
 				currentPage.Number = pageEndIndex;
@@ -1286,8 +1286,8 @@ namespace C1.Win.FlexReport
 				// Entries recorded before more scope levels were open can carry a stamp above the
 				// current scope count, so the depth is capped at the collection size.
 				scopeCollection.Depth = Math.Min(item.Stamp, scopeCollection.Count);
-				if(item.Fields2 != null)
-					foreach(Tuple<FieldBase, object> fs in item.Fields2)
+				if(item.FieldValues != null)
+					foreach(Tuple<FieldBase, object> fs in item.FieldValues)
 						fs.Item1.SetRenderValue(fs.Item2);
 
 				ProcessSectionLayout(item.Section);

@@ -191,9 +191,9 @@ namespace C1.Win.FlexReport
 		[EditorBrowsable(EditorBrowsableState.Never)]
 		public override void InternalGenerate(IExecutionContext context)
 		{
-			// Paginated output renders into headerPageInfo and continuous output into
-			// footerPageInfo. Each mode keeps its own buffer.
-			PageBuffer buffer = (base.Paginated ? headerPageInfo : footerPageInfo);
+			// Paginated output renders into paginatedBuffer and continuous output into
+			// continuousBuffer. Each mode keeps its own buffer.
+			PageBuffer buffer = (base.Paginated ? paginatedBuffer : continuousBuffer);
 			object syncRoot = lockObject;
 			lock (syncRoot)
 			{
@@ -236,9 +236,9 @@ namespace C1.Win.FlexReport
 			ExportFilter exportFilter = exporter;
 			// The page count is known only after a paginated buffer has been generated. Otherwise
 			// it is left null.
-			if (headerPageInfo != null && !headerPageInfo.IsFresh)
+			if (paginatedBuffer != null && !paginatedBuffer.IsFresh)
 			{
-				exportFilter.MaxPageNumber = headerPageInfo.Pages.Count;
+				exportFilter.MaxPageNumber = paginatedBuffer.Pages.Count;
 			}
 			else
 			{
@@ -258,7 +258,7 @@ namespace C1.Win.FlexReport
 				End = 0.5
 			};
 			bool paginated = exportFilter.IsPaginated();
-			PageBuffer buffer = (paginated ? headerPageInfo : footerPageInfo);
+			PageBuffer buffer = (paginated ? paginatedBuffer : continuousBuffer);
 			// If the buffer for the export's mode has not been generated, a temporary buffer is
 			// rendered without page events. It is used for this export only and never stored in
 			// the header or footer buffer.
@@ -284,7 +284,7 @@ namespace C1.Win.FlexReport
 				}
 			}
 			exportFilter.Pages = buffer.Pages;
-			exportFilter.Document = buffer.Document2;
+			exportFilter.Document = buffer.Document;
 			exportFilter.PageSettings = PageSettings;
 			try
 			{
@@ -653,7 +653,7 @@ namespace C1.Win.FlexReport
 			{
 				lock (lockObject)
 				{
-					return currentState?.Document2;
+					return currentState?.Document;
 				}
 			}
 		}

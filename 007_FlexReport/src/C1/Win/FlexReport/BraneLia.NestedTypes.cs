@@ -383,7 +383,7 @@ namespace C1.Win.FlexReport
 		private class ColumnState
 		{
 			public int Level;
-			public LayoutItemList<SectionBand> Sections2;
+			public LayoutItemList<SectionBand> Sections;
 			public ColumnCarrier Top;
 			public DataHandler Handler;
 			public readonly List<ForcePageEntry> Entries = new List<ForcePageEntry>();
@@ -445,7 +445,7 @@ namespace C1.Win.FlexReport
 				public int Bookmark;
 				public DocumentContext Options;
 				public int Stamp;
-				public List<Tuple<FieldBase, object>> Fields2;
+				public List<Tuple<FieldBase, object>> FieldValues;
 
 				/// <summary>
 				/// Snapshots the data scope, bookmark, document context and scope depth at the
@@ -459,7 +459,7 @@ namespace C1.Win.FlexReport
 					this.Bookmark = this.Handler.GetBookmark();
 					this.Options = report.documentContext;
 					this.Stamp = report.scopeCollection.Depth;
-					this.Fields2 = fields;
+					this.FieldValues = fields;
 					this.Section = section;
 					this.IsVisible = this.Section.Visible;
 					// A hidden section gets height 0 and no print-at-bottom flags.
@@ -515,15 +515,15 @@ namespace C1.Win.FlexReport
 
 		private class PageBuffer
 		{
-			public C1Document Document2;
+			public C1Document Document;
 			public List<C1Page> Pages;
 			public bool IsFresh;
 
 			public PageBuffer()
 			{
-				Document2 = new C1Document();
-				Document2.MeasurementUnits = (UnitTypeEnum)5;
-				Document2.CompatibilityOptions.BordersMode = (BordersModeEnum)1;
+				Document = new C1Document();
+				Document.MeasurementUnits = MeasurementUnits;
+				Document.CompatibilityOptions.BordersMode = BordersModeEnum.Outside;
 				Pages = new List<C1Page>();
 				IsFresh = true;
 			}
@@ -534,9 +534,9 @@ namespace C1.Win.FlexReport
 			/// </summary>
 			public void Reset()
 			{
-				Document2.Clear();
-				Document2.MeasurementUnits = (UnitTypeEnum)5;
-				Document2.CompatibilityOptions.BordersMode = (BordersModeEnum)1;
+				Document.Clear();
+				Document.MeasurementUnits = MeasurementUnits;
+				Document.CompatibilityOptions.BordersMode = BordersModeEnum.Outside;
 				Pages.Clear();
 				IsFresh = true;
 			}
@@ -610,10 +610,10 @@ namespace C1.Win.FlexReport
 				CursorY = BodyBottom = PageHeight - MarginBottom;
 			}
 
-			public List<ColumnState2> ColumnSets = new List<ColumnState2>();
+			public List<ColumnLayoutState> ColumnSets = new List<ColumnLayoutState>();
 		}
 
-		internal class ColumnState2
+		internal class ColumnLayoutState
 		{
 			public int ColumnIndex;
 			public int ColumnCount;
@@ -706,7 +706,7 @@ namespace C1.Win.FlexReport
 			/// Compares component by component, most significant first. Neither argument may be
 			/// null.
 			/// </summary>
-			public static int Compare2(ReportVersion a, ReportVersion b)
+			public static int Compare(ReportVersion a, ReportVersion b)
 			{
 				int cmp = a.major - b.major;
 				if (cmp != 0)

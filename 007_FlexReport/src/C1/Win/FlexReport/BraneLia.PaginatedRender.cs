@@ -387,23 +387,23 @@ namespace C1.Win.FlexReport
 				// ones.
 				if (this.Layout.Columns > 1 && rendered.Style == ColumnLayoutMode.Across)
 				{
-					state.Sections2.Add(rendered);
-					if (state.Sections2.Count >= this.Layout.Columns)
+					state.Sections.Add(rendered);
+					if (state.Sections.Count >= this.Layout.Columns)
 					{
-						this.renderState.AddChildFragment(SectionLayoutItem.CreateFromRows(state.Sections2, this.Layout.Width));
+						this.renderState.AddChildFragment(SectionLayoutItem.CreateFromRows(state.Sections, this.Layout.Width));
 						state.Level++;
-						state.Sections2 = new LayoutItemList<SectionBand>();
+						state.Sections = new LayoutItemList<SectionBand>();
 					}
 				}
 				else
 				{
 					// A non-column section first flushes any partial row, so column output is
 					// never reordered after it.
-					if (state.Sections2.Count > 0)
+					if (state.Sections.Count > 0)
 					{
-						this.renderState.AddChildFragment(SectionLayoutItem.CreateFromRows(state.Sections2, this.Layout.Width));
+						this.renderState.AddChildFragment(SectionLayoutItem.CreateFromRows(state.Sections, this.Layout.Width));
 						state.Level++;
-						state.Sections2 = new LayoutItemList<SectionBand>();
+						state.Sections = new LayoutItemList<SectionBand>();
 					}
 					this.renderState.AddChildFragment(rendered);
 					state.Level++;
@@ -668,7 +668,7 @@ namespace C1.Win.FlexReport
 				ColumnState state = new ColumnState
 				{
 					Handler = this.currentData,
-					Sections2 = new LayoutItemList<SectionBand>()
+					Sections = new LayoutItemList<SectionBand>()
 				};
 				this.CollectSection(this.sectionCollection.PageHeader, state);
 				this.CollectSection(this.sectionCollection.Header, state);
@@ -691,9 +691,9 @@ namespace C1.Win.FlexReport
 				this.CollectSection(this.sectionCollection.PageFooter, state);
 				this.CollectSection(this.sectionCollection.Footer, state);
 				// Flushes a final partial row of column sections.
-				if (state.Sections2.Count > 0)
+				if (state.Sections.Count > 0)
 				{
-					this.renderState.AddChildFragment(SectionLayoutItem.CreateFromRows(state.Sections2, this.Layout.Width));
+					this.renderState.AddChildFragment(SectionLayoutItem.CreateFromRows(state.Sections, this.Layout.Width));
 				}
 			}
 			finally
@@ -829,7 +829,7 @@ namespace C1.Win.FlexReport
 		{
 			get
 			{
-				return this.RootReport.activeState.Document2;
+				return this.RootReport.activeState.Document;
 			}
 		}
 
@@ -1175,8 +1175,8 @@ namespace C1.Win.FlexReport
 			this.overlayValue = new Watermark(this);
 			this.reportInfo = new ReportInfo();
 			this.reportInfo.PropertyChanged += new PropertyChangedEventHandler(this.OnOwnerPropertyChanged);
-			this.headerPageInfo = new PageBuffer();
-			this.footerPageInfo = new PageBuffer();
+			this.paginatedBuffer = new PageBuffer();
+			this.continuousBuffer = new PageBuffer();
 			this.doEvents = true;
 			this.exposeScriptObjects = false;
 			this.allowEvents = true;

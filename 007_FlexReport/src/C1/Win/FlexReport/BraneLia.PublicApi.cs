@@ -446,8 +446,8 @@ namespace C1.Win.FlexReport
 			// take the same lock.
 			lock (this.lockObject)
 			{
-				this.headerPageInfo.Reset();
-				this.footerPageInfo.Reset();
+				this.paginatedBuffer.Reset();
+				this.continuousBuffer.Reset();
 			}
 			this.fields.ClearItems();
 			this.sectionCollection.ClearItems();
@@ -1268,7 +1268,7 @@ namespace C1.Win.FlexReport
 			BraneLia.ReportVersion parsedVersion = BraneLia.ReportVersion.Parse(version);
 			// When the version is missing, cannot be parsed, or is lower than assemblyVersion,
 			// LineSpacing is forced to 100.0.
-			if (parsedVersion == null || BraneLia.ReportVersion.Compare2(parsedVersion, BraneLia.assemblyVersion) < 0)
+			if (parsedVersion == null || BraneLia.ReportVersion.Compare(parsedVersion, BraneLia.assemblyVersion) < 0)
 			{
 				field.LineSpacing = 100.0;
 			}

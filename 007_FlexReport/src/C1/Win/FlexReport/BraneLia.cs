@@ -155,12 +155,12 @@ namespace C1.Win.FlexReport
         private DocumentContext documentContext;
         private IFieldRenderHost renderState;
         private object lockObject;
-        private PageBuffer headerPageInfo;
-        private PageBuffer footerPageInfo;
+        private PageBuffer paginatedBuffer;
+        private PageBuffer continuousBuffer;
         private PageBuffer currentState;
         private PageBuffer activeState;
         private PageLayoutState pageLayout;
-        private ColumnState2 currentPage;
+        private ColumnLayoutState currentPage;
         private int labelIndex;
         private int pageEndIndex;
         private ColumnLayoutMode columnLayoutMode;
@@ -608,14 +608,14 @@ namespace C1.Win.FlexReport
             lock (lockObject)
             {
                 RenderSection renderSection;
-                if (activeState.Document2.Body.Sections.Count > 0)
+                if (activeState.Document.Body.Sections.Count > 0)
                 {
-                    renderSection = activeState.Document2.Body.Sections[0];
+                    renderSection = activeState.Document.Body.Sections[0];
                 }
                 else
                 {
                     renderSection = new RenderSection();
-                    activeState.Document2.Body.Sections.Add(renderSection);
+                    activeState.Document.Body.Sections.Add(renderSection);
                 }
                 // The page count before adding is captured so that OnPagesLoaded reports the index
                 // of the first new page.
