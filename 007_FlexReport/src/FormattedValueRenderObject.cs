@@ -8,8 +8,8 @@ using C1.Win.Document.Util;
 /// </summary>
 internal class FormattedValueRenderObject : FieldLayoutItem
 {
-    private const int BitVerticalLines1 = 4;
-    private const int BitVerticalLines2 = 8;
+    private const int BitOwnVerticalLines = 4;
+    private const int BitOwnHorizontalLines = 8;
     protected const int BitIsOwnVerticalLines = 16;
 
     /// <summary>
@@ -38,16 +38,16 @@ internal class FormattedValueRenderObject : FieldLayoutItem
     /// </summary>
     public bool IsOwnVerticalLines
     {
-        get { return GetFlag(BitVerticalLines1); }
-        set { SetFlag(BitVerticalLines1, value); }
+        get { return GetFlag(BitOwnVerticalLines); }
+        set { SetFlag(BitOwnVerticalLines, value); }
     }
     /// <summary>
     /// Own-lines flag for the across split, read by the horizontal engine.
     /// </summary>
-    public bool IsOwnVerticalLines2
+    public bool IsOwnHorizontalLines
     {
-        get { return GetFlag(BitVerticalLines2); }
-        set { SetFlag(BitVerticalLines2, value); }
+        get { return GetFlag(BitOwnHorizontalLines); }
+        set { SetFlag(BitOwnHorizontalLines, value); }
     }
     public bool? VerticalLines
     {
@@ -60,10 +60,10 @@ internal class FormattedValueRenderObject : FieldLayoutItem
     #region Split Text
     public class TextSplitInfo : FieldSplitResult
     {
-        public int Before1;
-        public int Count1;
-        public int After1;
-        public int Count2;
+        public int BeforeStart;
+        public int BeforeLength;
+        public int AfterStart;
+        public int AfterLength;
     }
     #endregion
 
@@ -130,10 +130,10 @@ internal class FormattedValueRenderObject : FieldLayoutItem
         // absolute in the source text.
         tsi = new TextSplitInfo
         {
-            Before1 = sp.Before.FirstCharIndex + textFragment.FirstCharIndex,
-            Count1 = sp.Before.Length,
-            After1 = sp.After.FirstCharIndex + textFragment.FirstCharIndex,
-            Count2 = sp.After.Length,
+            BeforeStart = sp.Before.FirstCharIndex + textFragment.FirstCharIndex,
+            BeforeLength = sp.Before.Length,
+            AfterStart = sp.After.FirstCharIndex + textFragment.FirstCharIndex,
+            AfterLength = sp.After.Length,
         };
 
         // A Before length of -1 marks an empty position, so the whole remain is used. Otherwise
@@ -160,7 +160,7 @@ internal class FormattedValueRenderObject : FieldLayoutItem
         res.FragmentDefaultMode = (RenderTextFragment)this.FragmentDefaultMode.CreateSame();
 
         res.VerticalLines = this.VerticalLines;
-        res.IsOwnVerticalLines2 = this.IsOwnVerticalLines2;
+        res.IsOwnHorizontalLines = this.IsOwnHorizontalLines;
         res.IsOwnVerticalLines = this.IsOwnVerticalLines;
 
         // Here "first" is the own-lines flag, and in that case tsi has no character ranges. The
@@ -181,10 +181,10 @@ internal class FormattedValueRenderObject : FieldLayoutItem
 
             // The new part takes the text before the break, and this object keeps the text after
             // it.
-            res.FragmentDefaultMode.FirstCharIndex = tsi.Before1;
-            res.FragmentDefaultMode.Length = tsi.Count1;
-            this.FragmentDefaultMode.FirstCharIndex = tsi.After1;
-            this.FragmentDefaultMode.Length = tsi.Count2;
+            res.FragmentDefaultMode.FirstCharIndex = tsi.BeforeStart;
+            res.FragmentDefaultMode.Length = tsi.BeforeLength;
+            this.FragmentDefaultMode.FirstCharIndex = tsi.AfterStart;
+            this.FragmentDefaultMode.Length = tsi.AfterLength;
         }
 
         return res;
@@ -202,12 +202,12 @@ internal class FormattedValueRenderObject : FieldLayoutItem
 
     protected internal override FieldLayoutItem ApplyTrailingSplit(FieldSplitResult info)
     {
-        return CreateSplitPart(info, IsOwnVerticalLines2, LayoutEngine.Horizontal);
+        return CreateSplitPart(info, IsOwnHorizontalLines, LayoutEngine.Horizontal);
     }
 
     protected internal override FieldSplitResult BeginTrailingSplit(double remain, SplitRequest request, MeasureContext context)
     {
-        return SplitText(remain, request, context, IsOwnVerticalLines2, LayoutEngine.Horizontal);
+        return SplitText(remain, request, context, IsOwnHorizontalLines, LayoutEngine.Horizontal);
     }
 
     // }} Text Splitting
@@ -233,7 +233,7 @@ internal class FormattedValueRenderObject : FieldLayoutItem
     /// Vertical writing modes always keep lines whole for the down split, and inherited alignment
     /// never does. Otherwise only General or top alignments allow cutting between lines.
     /// </summary>
-    public void SetVerticalLines1(C1.Win.FlexReport.FieldAlignEnum align, bool inherited, WritingMode writingMode)
+    public void SetOwnVerticalLines(C1.Win.FlexReport.FieldAlignEnum align, bool inherited, WritingMode writingMode)
     {
         if (writingMode != WritingMode.LeftRight)
         {
@@ -259,23 +259,23 @@ internal class FormattedValueRenderObject : FieldLayoutItem
     /// does. RightLeft keeps them for General or top alignments; other modes keep them for bottom
     /// alignments.
     /// </summary>
-    public void SetVerticalLines2(C1.Win.FlexReport.FieldAlignEnum align, bool inherited, WritingMode writingMode)
+    public void SetOwnHorizontalLines(C1.Win.FlexReport.FieldAlignEnum align, bool inherited, WritingMode writingMode)
     {
         if (writingMode == WritingMode.LeftRight)
         {
-            IsOwnVerticalLines2 = true;
+            IsOwnHorizontalLines = true;
             return;
         }
 
         if (inherited)
         {
-            IsOwnVerticalLines2 = false;
+            IsOwnHorizontalLines = false;
             return;
         }
 
         if (writingMode == WritingMode.RightLeft)
         {
-            IsOwnVerticalLines2 =
+            IsOwnHorizontalLines =
                 align == C1.Win.FlexReport.FieldAlignEnum.General
                 || align == C1.Win.FlexReport.FieldAlignEnum.LeftTop
                 || align == C1.Win.FlexReport.FieldAlignEnum.CenterTop
@@ -283,7 +283,7 @@ internal class FormattedValueRenderObject : FieldLayoutItem
             return;
         }
 
-        IsOwnVerticalLines2 =
+        IsOwnHorizontalLines =
             align == C1.Win.FlexReport.FieldAlignEnum.LeftBottom
             || align == C1.Win.FlexReport.FieldAlignEnum.CenterBottom
             || align == C1.Win.FlexReport.FieldAlignEnum.RightBottom;

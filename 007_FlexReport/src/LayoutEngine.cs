@@ -66,7 +66,7 @@ internal class HorizontalLayoutEngine : LayoutEngine
 {
     public override void SetOwnLines(FormattedValueRenderObject item, bool value)
     {
-        item.IsOwnVerticalLines2 = value;
+        item.IsOwnHorizontalLines = value;
     }
     public override void SetBreakFlag(LayoutItem item, bool value)
     {

@@ -650,7 +650,7 @@ namespace C1.Win.FlexReport
 			public bool IsHidden;
 
 			Section IGroupContext.FooterSection { get { return Group.SectionFooter; } }
-			DataScope IGroupContext.DataScope2 { get { return Scope; } }
+			DataScope IGroupContext.FooterDataScope { get { return Scope; } }
 		}
 
 		private class GroupList : List<GroupEntry>

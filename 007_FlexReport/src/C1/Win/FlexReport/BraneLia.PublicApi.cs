@@ -1249,7 +1249,7 @@ namespace C1.Win.FlexReport
 			}
 		}
 
-		DataScope IGroupContext.DataScope2
+		DataScope IGroupContext.FooterDataScope
 		{
 			get
 			{

@@ -883,9 +883,9 @@ namespace C1.Win.FlexReport
             int gi = groups.Count - 1;
             for (; gi >= 0 && groups[gi].FooterSection.PrintAtPageBottom; gi--)
             {
-                IGroupContext currentFreable = groups[gi];
-                Section objSection = currentFreable.FooterSection;
-                DataScope scopeBackup = dataScopeManager.SetDataScope(currentFreable.DataScope2);
+                IGroupContext currentFreeable = groups[gi];
+                Section objSection = currentFreeable.FooterSection;
+                DataScope scopeBackup = dataScopeManager.SetDataScope(currentFreeable.FooterDataScope);
                 if (behaviorOptions.FireOnFormatForEachInstanceOfRepeatedGroupSection)
                 {
                     objSection.CalcSize(false, true);
@@ -908,7 +908,7 @@ namespace C1.Win.FlexReport
             {
                 IGroupContext currentFreeable = groups[gj];
                 Section section = currentFreeable.FooterSection;
-                DataScope scopeBackup = dataScopeManager.SetDataScope(currentFreeable.DataScope2);
+                DataScope scopeBackup = dataScopeManager.SetDataScope(currentFreeable.FooterDataScope);
                 if (behaviorOptions.FireOnFormatForEachInstanceOfRepeatedGroupSection)
                 {
                     section.CalcSize(false, true);

@@ -315,8 +315,8 @@ namespace C1.Win.FlexReport
             section.AreaFragment.ChildFragments.Add(item.FragmentDefaultMode);
             item.VerticalSplit = SplitHorzBehavior;
             item.HorizontalSplit = SplitVertBehavior;
-            item.SetVerticalLines2(Align, ActualAutoWidth, WritingMode);
-            item.SetVerticalLines1(Align, ActualAutoHeight, WritingMode);
+            item.SetOwnHorizontalLines(Align, ActualAutoWidth, WritingMode);
+            item.SetOwnVerticalLines(Align, ActualAutoHeight, WritingMode);
             renderValue.SetValue(fieldValue, displayText, Format);
             UpdateTextStyle(item, fieldValue, true, isCheckBox);
             return item;

@@ -14,12 +14,12 @@ namespace C1.Win.FlexReport
 
     /// <summary>
     /// A level whose footer is printed when the page ends inside it: the report itself or one
-    /// open group. DataScope2 is the data scope the footer is printed in.
+    /// open group. FooterDataScope is the data scope the footer is printed in.
     /// </summary>
     internal interface IGroupContext
     {
         Section FooterSection { get; }
-        DataScope DataScope2 { get; }
+        DataScope FooterDataScope { get; }
     }
 
     /// <summary>

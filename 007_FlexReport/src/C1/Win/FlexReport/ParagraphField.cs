@@ -94,8 +94,8 @@ namespace C1.Win.FlexReport
             section.AreaFragment.ChildFragments.Add(fragment);
             item.VerticalSplit = SplitHorzBehavior;
             item.HorizontalSplit = SplitVertBehavior;
-            item.SetVerticalLines2(Align, false, WritingMode);
-            item.SetVerticalLines1(Align, false, WritingMode);
+            item.SetOwnHorizontalLines(Align, false, WritingMode);
+            item.SetOwnVerticalLines(Align, false, WritingMode);
             foreach (ParagraphItem pi in content)
                 paragraph.Content.Add(pi.CreateLinkedRenderObject(fragment));
             ApplyParagraphStyle(paragraph);

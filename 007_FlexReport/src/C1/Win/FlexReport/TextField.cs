@@ -289,8 +289,8 @@ namespace C1.Win.FlexReport
 			newContext.VerticalSplit = this.SplitHorzBehavior;
 			newContext.HorizontalSplit = this.SplitVertBehavior;
 
-			newContext.SetVerticalLines2( Align, false, WritingMode);
-			newContext.SetVerticalLines1( Align, false, WritingMode);
+			newContext.SetOwnHorizontalLines( Align, false, WritingMode);
+			newContext.SetOwnVerticalLines( Align, false, WritingMode);
 
 			string formattedText;
 			object currentValue;
