@@ -235,7 +235,7 @@ internal class AreaContainer : FieldLayoutItem
 }
 internal class AreaBody : SplitContainerItem
 {
-	public readonly LayoutItemList<LayoutItem> Children2 = new LayoutItemList<LayoutItem>();
+	public readonly LayoutItemList<LayoutItem> ChildItems = new LayoutItemList<LayoutItem>();
 	protected AreaBody() { }
 	public override SplitBehavior SplitBehavior
 	{
@@ -245,11 +245,11 @@ internal class AreaBody : SplitContainerItem
 	}
 	public override bool HasChildren
 	{
-		get { return Children2.Count > 0; }
+		get { return ChildItems.Count > 0; }
 	}
 	public override IList<LayoutItem> Children
 	{
-		get { return Children2; }
+		get { return ChildItems; }
 	}
 
 	public override LayoutItem CloneEmpty()
@@ -262,7 +262,7 @@ internal class AreaBody : SplitContainerItem
 		AreaBody f_ = fragment as AreaBody;
 		if (f_ != null)
 		{
-			Children2.CopyChildren(f_.Children2, this);
+			ChildItems.CopyChildren(f_.ChildItems, this);
 		}
 	}
 

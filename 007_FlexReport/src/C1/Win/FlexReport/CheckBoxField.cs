@@ -163,7 +163,7 @@ namespace C1.Win.FlexReport {
 
 		// Style of the check mark drawn as a symbol
 		private class SymbolStyleOverride : StyleApplier {
-			public PictureAlignEnum CheckAlign2;
+			public PictureAlignEnum CheckAlign;
 			public System.Drawing.Color ForeColor;
 			public byte[] FontData;
 			public System.Drawing.Font TextFont;
@@ -172,7 +172,7 @@ namespace C1.Win.FlexReport {
 				// Any alignment not listed below falls back to left and top.
 				AlignHorzEnum horz = AlignHorzEnum.Left;
 				AlignVertEnum vert = AlignVertEnum.Top;
-				switch (CheckAlign2) {
+				switch (CheckAlign) {
 					case PictureAlignEnum.CenterBottom:
 						horz = AlignHorzEnum.Center;
 						vert = AlignVertEnum.Bottom;
@@ -222,23 +222,23 @@ namespace C1.Win.FlexReport {
 					return false;
 				// FontData is not compared, so overrides differing only in font bytes count as
 				// equal.
-				return base.Equals(obj) && CheckAlign2 == other.CheckAlign2
+				return base.Equals(obj) && CheckAlign == other.CheckAlign
 					&& C1Colors.AreColorsEqual(ForeColor, other.ForeColor) && TextFont.Equals(other.TextFont);
 			}
 
 			public override int GetHashCode() {
-				return (int)CheckAlign2 ^ ForeColor.ToArgb() ^ TextFont.GetHashCode();
+				return (int)CheckAlign ^ ForeColor.ToArgb() ^ TextFont.GetHashCode();
 			}
 		}
 
 		// Style of the check mark drawn as an image
 		private class ImageStyleOverride : StyleApplier {
-			public PictureAlignEnum CheckAlign3;
+			public PictureAlignEnum CheckAlign;
 
 			public override void SetAttributesInto(C1.Win.Document.Style style) {
 				// The image is clipped, never scaled, so the measured size must match the drawn
 				// size.
-				ImageAlign align = Utils.PicturePropsToImageAlign(PictureScaleEnum.Clip, CheckAlign3);
+				ImageAlign align = Utils.PicturePropsToImageAlign(PictureScaleEnum.Clip, CheckAlign);
 				style.ImageAlign = align;
 			}
 
@@ -246,11 +246,11 @@ namespace C1.Win.FlexReport {
 				var other = obj as ImageStyleOverride;
 				if (other == null)
 					return false;
-				return base.Equals(obj) && CheckAlign3 == other.CheckAlign3;
+				return base.Equals(obj) && CheckAlign == other.CheckAlign;
 			}
 
 			public override int GetHashCode() {
-				return (int)CheckAlign3;
+				return (int)CheckAlign;
 			}
 		}
 
@@ -621,7 +621,7 @@ namespace C1.Win.FlexReport {
 			if (_CheckMarkStyle.Style == null)
 			{
 				var s = new SymbolStyleOverride();
-				s.CheckAlign2 = CheckAlign;
+				s.CheckAlign = CheckAlign;
 				s.ForeColor = ForeColor;
 				s.TextFont = this.CheckMark.Font.Font;
 				// The font family clone is made before FontData is read, since the clone may
@@ -678,7 +678,7 @@ namespace C1.Win.FlexReport {
 			if (_CheckMarkStyle.Style == null)
 			{
 				var s = new ImageStyleOverride();
-				s.CheckAlign3 = CheckAlign;
+				s.CheckAlign = CheckAlign;
 				_CheckMarkStyle.SetRelevantStyle(s);
 			}
 			raf.Image.Style.Parents = _CheckMarkStyle.Style;

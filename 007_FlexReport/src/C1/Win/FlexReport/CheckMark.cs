@@ -29,7 +29,7 @@ namespace C1.Win.FlexReport
         /// One table is shared by all instances, since it only holds per-property read and write
         /// delegates.
         /// </summary>
-        private static readonly CheckMark.PropsTable2 _propsTable = new CheckMark.PropsTable2();
+        private static readonly CheckMark.CheckMarkPropsTable _propsTable = new CheckMark.CheckMarkPropsTable();
         internal CheckMark(CheckBoxField field)
         {
             this._field = field;
@@ -383,7 +383,7 @@ namespace C1.Win.FlexReport
             this._field.OnPropertyChanged();
         }
 
-        internal class PropsTable2 : C1PropsTable<CheckMark>
+        internal class CheckMarkPropsTable : C1PropsTable<CheckMark>
         {
             private const string StyleName = "Style";
             private const string CheckedSymbolName = "CheckedSymbol";
@@ -394,23 +394,23 @@ namespace C1.Win.FlexReport
             private const string IndeterminateImageName = "IndeterminateImage";
             private const string FontName = "Font";
 
-            public PropsTable2()
+            public CheckMarkPropsTable()
             {
                 // Each property is written with its default value, such as CheckBox or '\x0000',
                 // so the writer can decide whether to omit it. On reading, a property that is
                 // absent keeps its current field value.
-                base.RegisterProp(CheckMark.PropsTable2.StyleName, (C1PropsTable<CheckMark>.WriteDelegate)((w, o) => w.WriteEnum<CheckMarkStyle>(CheckMark.PropsTable2.StyleName, o._style, CheckMarkStyle.CheckBox)), (C1PropsTable<CheckMark>.ReadDelegate)((r, o) => o._style = r.ReadEnum<CheckMarkStyle>()));
-                base.RegisterProp(CheckMark.PropsTable2.CheckedSymbolName, (C1PropsTable<CheckMark>.WriteDelegate)((w, o) => w.WriteChar(CheckMark.PropsTable2.CheckedSymbolName, o._checkedSymbol, '\x0000')), (C1PropsTable<CheckMark>.ReadDelegate)((r, o) => o._checkedSymbol = r.ReadChar()));
-                base.RegisterProp(CheckMark.PropsTable2.UncheckedSymbolName, (C1PropsTable<CheckMark>.WriteDelegate)((w, o) => w.WriteChar(CheckMark.PropsTable2.UncheckedSymbolName, o._uncheckedSymbol, '\x0000')), (C1PropsTable<CheckMark>.ReadDelegate)((r, o) => o._uncheckedSymbol = r.ReadChar()));
-                base.RegisterProp(CheckMark.PropsTable2.IndeterminateSymbolName, (C1PropsTable<CheckMark>.WriteDelegate)((w, o) => w.WriteChar(CheckMark.PropsTable2.IndeterminateSymbolName, o._indeterminateSymbol, '\x0000')), (C1PropsTable<CheckMark>.ReadDelegate)((r, o) => o._indeterminateSymbol = r.ReadChar()));
-                base.RegisterProp(CheckMark.PropsTable2.CheckedImageName, (C1PropsTable<CheckMark>.WriteDelegate)((w, o) =>
+                base.RegisterProp(CheckMark.CheckMarkPropsTable.StyleName, (C1PropsTable<CheckMark>.WriteDelegate)((w, o) => w.WriteEnum<CheckMarkStyle>(CheckMark.CheckMarkPropsTable.StyleName, o._style, CheckMarkStyle.CheckBox)), (C1PropsTable<CheckMark>.ReadDelegate)((r, o) => o._style = r.ReadEnum<CheckMarkStyle>()));
+                base.RegisterProp(CheckMark.CheckMarkPropsTable.CheckedSymbolName, (C1PropsTable<CheckMark>.WriteDelegate)((w, o) => w.WriteChar(CheckMark.CheckMarkPropsTable.CheckedSymbolName, o._checkedSymbol, '\x0000')), (C1PropsTable<CheckMark>.ReadDelegate)((r, o) => o._checkedSymbol = r.ReadChar()));
+                base.RegisterProp(CheckMark.CheckMarkPropsTable.UncheckedSymbolName, (C1PropsTable<CheckMark>.WriteDelegate)((w, o) => w.WriteChar(CheckMark.CheckMarkPropsTable.UncheckedSymbolName, o._uncheckedSymbol, '\x0000')), (C1PropsTable<CheckMark>.ReadDelegate)((r, o) => o._uncheckedSymbol = r.ReadChar()));
+                base.RegisterProp(CheckMark.CheckMarkPropsTable.IndeterminateSymbolName, (C1PropsTable<CheckMark>.WriteDelegate)((w, o) => w.WriteChar(CheckMark.CheckMarkPropsTable.IndeterminateSymbolName, o._indeterminateSymbol, '\x0000')), (C1PropsTable<CheckMark>.ReadDelegate)((r, o) => o._indeterminateSymbol = r.ReadChar()));
+                base.RegisterProp(CheckMark.CheckMarkPropsTable.CheckedImageName, (C1PropsTable<CheckMark>.WriteDelegate)((w, o) =>
                 {
                     // A null image is not written, so on loading the field stays null. Any holder
                     // that is present is always written here, even when ShouldSerialize would
                     // report false for it.
                     if (o._checkedImage == null)
                         return;
-                    w.WriteObject(CheckMark.PropsTable2.CheckedImageName, (IC1Serializable)o._checkedImage);
+                    w.WriteObject(CheckMark.CheckMarkPropsTable.CheckedImageName, (IC1Serializable)o._checkedImage);
                 }), (C1PropsTable<CheckMark>.ReadDelegate)((r, o) =>
                 {
                     // A fresh holder is created before reading, so a loaded image never shares
@@ -418,33 +418,33 @@ namespace C1.Win.FlexReport
                     o._checkedImage = new PictureHolder();
                     r.ReadObject((object)o._checkedImage);
                 }));
-                base.RegisterProp(CheckMark.PropsTable2.UncheckedImageName, (C1PropsTable<CheckMark>.WriteDelegate)((w, o) =>
+                base.RegisterProp(CheckMark.CheckMarkPropsTable.UncheckedImageName, (C1PropsTable<CheckMark>.WriteDelegate)((w, o) =>
                 {
                     if (o._uncheckedImage == null)
                         return;
-                    w.WriteObject(CheckMark.PropsTable2.UncheckedImageName, (IC1Serializable)o._uncheckedImage);
+                    w.WriteObject(CheckMark.CheckMarkPropsTable.UncheckedImageName, (IC1Serializable)o._uncheckedImage);
                 }), (C1PropsTable<CheckMark>.ReadDelegate)((r, o) =>
                 {
                     o._uncheckedImage = new PictureHolder();
                     r.ReadObject((object)o._uncheckedImage);
                 }));
-                base.RegisterProp(CheckMark.PropsTable2.IndeterminateImageName, (C1PropsTable<CheckMark>.WriteDelegate)((w, o) =>
+                base.RegisterProp(CheckMark.CheckMarkPropsTable.IndeterminateImageName, (C1PropsTable<CheckMark>.WriteDelegate)((w, o) =>
                 {
                     if (o._indeterminateImage == null)
                         return;
-                    w.WriteObject(CheckMark.PropsTable2.IndeterminateImageName, (IC1Serializable)o._indeterminateImage);
+                    w.WriteObject(CheckMark.CheckMarkPropsTable.IndeterminateImageName, (IC1Serializable)o._indeterminateImage);
                 }), (C1PropsTable<CheckMark>.ReadDelegate)((r, o) =>
                 {
                     o._indeterminateImage = new PictureHolder();
                     r.ReadObject((object)o._indeterminateImage);
                 }));
 
-                base.RegisterProp(CheckMark.PropsTable2.FontName, (C1PropsTable<CheckMark>.WriteDelegate)((w, o) =>
+                base.RegisterProp(CheckMark.CheckMarkPropsTable.FontName, (C1PropsTable<CheckMark>.WriteDelegate)((w, o) =>
                 {
                     // The font is written only when it differs from the default font, which keeps
                     // unchanged definitions small.
                     if (o.ShouldSerializeFont())
-                        FontSerializer.Write(w, CheckMark.PropsTable2.FontName, o._font);
+                        FontSerializer.Write(w, CheckMark.CheckMarkPropsTable.FontName, o._font);
                 }), (C1PropsTable<CheckMark>.ReadDelegate)((r, o) => FontSerializer.Read(r, o._font)));
             }
         }

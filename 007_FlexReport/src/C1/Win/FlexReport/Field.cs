@@ -1632,7 +1632,7 @@ namespace C1.Win.FlexReport
         {
             AreaContainer container = subreportContainer;
             AreaBody body = container.Body;
-            body.Children2.Add(a);
+            body.ChildItems.Add(a);
             a.Parent = body;
             container.Metrics.ProcessControlList(a);
             // A child is placed at the current body height with zero width, so items never
