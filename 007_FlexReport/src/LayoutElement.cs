@@ -72,32 +72,32 @@ internal abstract class LayoutElement : ContainerItem
         item.HasBottomEdge = this.HasBottomEdge;
 
         double nextPos = 0.0;
-        IList<LayoutItem> clClient = Children;
-        IList<LayoutItem> itemClient = item.Children;
+        IList<LayoutItem> children = Children;
+        IList<LayoutItem> itemChildren = item.Children;
 
         // Always takes the head, because each move removes it from this list.
         for (int idx = 0; idx < pos.UserPos || idx == pos.UserPos && pos.InternalPos == null; idx++)
         {
-            LayoutItem c1f = clClient[0];
-            clClient.RemoveAt(0);
+            LayoutItem head = children[0];
+            children.RemoveAt(0);
 
             // Moves the fragment as well, so the fragment tree matches the item tree.
-            c1f.Fragment.ParentFragment.ChildFragments.Remove(c1f.Fragment);
-            itemClient.Add(c1f);
-            c1f.Parent = item;
-            item.AreaFragment.ChildFragments.Add(c1f.Fragment);
-            c1f.Top = nextPos;
-            nextPos += c1f.Height;
+            head.Fragment.ParentFragment.ChildFragments.Remove(head.Fragment);
+            itemChildren.Add(head);
+            head.Parent = item;
+            item.AreaFragment.ChildFragments.Add(head.Fragment);
+            head.Top = nextPos;
+            nextPos += head.Height;
         }
 
         if (pos.InternalPos != null)
         {
-            LayoutItem cktRestField1 = clClient[0].InsertPart(pos.InternalPos);
-            itemClient.Add(cktRestField1);
-            cktRestField1.Parent = item;
-            item.AreaFragment.ChildFragments.Add(cktRestField1.Fragment);
-            cktRestField1.Top = nextPos;
-            nextPos += cktRestField1.Height;
+            LayoutItem upperPiece = children[0].InsertPart(pos.InternalPos);
+            itemChildren.Add(upperPiece);
+            upperPiece.Parent = item;
+            item.AreaFragment.ChildFragments.Add(upperPiece.Fragment);
+            upperPiece.Top = nextPos;
+            nextPos += upperPiece.Height;
         }
 
         // Bottom spacing is counted for the upper part, and top spacing for this lower part, only
@@ -109,10 +109,10 @@ internal abstract class LayoutElement : ContainerItem
 
         nextPos = 0.0;
         // The remaining children are restacked from 0.
-        foreach (LayoutItem client2 in clClient)
+        foreach (LayoutItem child in children)
         {
-            client2.Top = nextPos;
-            nextPos += client2.Height;
+            child.Top = nextPos;
+            nextPos += child.Height;
         }
 
         if (Area.BordersSplitVertMode != BordersSplitMode.Hide)
@@ -146,20 +146,20 @@ internal abstract class LayoutElement : ContainerItem
         if (!HasChildren)
             return null;
 
-        IList<LayoutItem> clClient = Children;
+        IList<LayoutItem> children = Children;
         int currentIdx = -1;
-        if (!MoveToNextVisible(clClient, ref currentIdx))
+        if (!MoveToNextVisible(children, ref currentIdx))
             return null;
 
-        LayoutItem clClient0 = null;
-        while (currentIdx < clClient.Count)
+        LayoutItem child = null;
+        while (currentIdx < children.Count)
         {
-            clClient0 = clClient[currentIdx];
-            if (DoubleExtensions.IsEqual(clClient0.Bottom, contentPos))
+            child = children[currentIdx];
+            if (DoubleExtensions.IsEqual(child.Bottom, contentPos))
             {
                 // A break needs a visible child after it; a break after the last child is not a
                 // split.
-                if (!MoveToNextVisible(clClient, ref currentIdx))
+                if (!MoveToNextVisible(children, ref currentIdx))
                     return null;
                 return new SplitPositionOutput
                 {
@@ -167,18 +167,18 @@ internal abstract class LayoutElement : ContainerItem
                     UserPos = currentIdx - 1,
                 };
             }
-            if (DoubleExtensions.IsGreater(clClient0.Bottom, contentPos))
+            if (DoubleExtensions.IsGreater(child.Bottom, contentPos))
                 break;
 
-            MoveToNextVisible(clClient, ref currentIdx);
+            MoveToNextVisible(children, ref currentIdx);
         }
 
-        if (currentIdx >= clClient.Count)
+        if (currentIdx >= children.Count)
             return null;
 
         SplitRequest inner = default(SplitRequest);
         // The inner request is in the child's coordinates.
-        inner.D = contentPos - clClient0.Top;
+        inner.D = contentPos - child.Top;
         inner.portion = request.portion;
         inner.W = request.W;
         // When borders repeat, the bottom spacing must also fit, so less extent is offered to the
@@ -186,7 +186,7 @@ internal abstract class LayoutElement : ContainerItem
         if (Area.BordersSplitVertMode != BordersSplitMode.Hide)
             inner.W -= BottomSpacing;
 
-        BreakPoint innerPos = clClient0.TrySplit(inner, context);
+        BreakPoint innerPos = child.TrySplit(inner, context);
         // If the child cannot split, a portion request fails. It also fails if the child starts
         // within the top spacing, since nothing would go above it. Otherwise the break goes before
         // the child.
@@ -194,11 +194,11 @@ internal abstract class LayoutElement : ContainerItem
         {
             if (request.portion != null)
                 return null;
-            if (DoubleExtensions.IsLessOrEqual(clClient0.Top, TopSpacing))
+            if (DoubleExtensions.IsLessOrEqual(child.Top, TopSpacing))
                 return null;
             return new SplitPositionOutput
             {
-                Position = clClient0.Top + TopSpacing,
+                Position = child.Top + TopSpacing,
                 UserPos = currentIdx - 1,
             };
         }
@@ -206,7 +206,7 @@ internal abstract class LayoutElement : ContainerItem
         // Maps the child's break into this element's coordinates: child top plus top spacing.
         return new SplitPositionOutput
         {
-            Position = innerPos.Position + clClient0.Top + TopSpacing,
+            Position = innerPos.Position + child.Top + TopSpacing,
             UserPos = currentIdx,
             InternalPos = innerPos,
         };
