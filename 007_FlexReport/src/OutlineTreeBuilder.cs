@@ -188,23 +188,23 @@ internal class PageState : OutlineTreeBuilder
     /// </summary>
     protected override void DoGenerateOutline(OutlineTreeNode node, C1LinkTargetBase defaultTarget)
     {
-        OutlineNode c1oln = null;
+        OutlineNode outline = null;
         if (node.Element.Caption != null)
         {
-            c1oln = new C1.Win.Document.OutlineNode();
-            c1oln.Caption = node.Element.Caption;
+            outline = new C1.Win.Document.OutlineNode();
+            outline.Caption = node.Element.Caption;
 
             node.LinkTarget = defaultTarget;
-            c1oln.LinkTarget = defaultTarget;
+            outline.LinkTarget = defaultTarget;
         }
 
-        if (c1oln != null)
+        if (outline != null)
         {
-            node.OutlineNode = c1oln;
+            node.OutlineNode = outline;
             if (node.Parent.OutlineNode == null)
-                this.Report.InternalDocument.Outlines.Add(c1oln);
+                this.Report.InternalDocument.Outlines.Add(outline);
             else
-                node.Parent.OutlineNode.Children.Add(c1oln);
+                node.Parent.OutlineNode.Children.Add(outline);
         }
         else
             node.OutlineNode = node.Parent.OutlineNode;

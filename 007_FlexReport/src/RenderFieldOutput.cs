@@ -3,12 +3,12 @@ using C1.Win.Document;
 using C1.Win.FlexReport;
 
 /// <summary>
-/// Element whose children live in cntRestField. CreateRenderField sets up the list, the area and
+/// Element whose children live in ChildItems. CreateRenderField sets up the list, the area and
 /// the fragment together.
 /// </summary>
 internal class RenderFieldOutput : LayoutElement
 {
-    public LayoutItemList<LayoutItem> cntRestField;
+    public LayoutItemList<LayoutItem> ChildItems;
 
     protected RenderFieldOutput() : base() { }
 
@@ -20,11 +20,11 @@ internal class RenderFieldOutput : LayoutElement
     public override void CopyFrom(LayoutItem item)
     {
         base.CopyFrom(item);
-        RenderFieldOutput c1f = item as RenderFieldOutput;
+        RenderFieldOutput other = item as RenderFieldOutput;
         // Children are cloned with this object as owner, so the source and the copy do not share a
         // list.
-        if (c1f != null)
-            cntRestField = (c1f.cntRestField == null ? null : c1f.cntRestField.CloneChildren(this));
+        if (other != null)
+            ChildItems = (other.ChildItems == null ? null : other.ChildItems.CloneChildren(this));
     }
 
     public override void CollectBreaks(BraneLia report, PageBreakList breaks, double offsetX, double offsetY, double clipTop, double clipBottom)
@@ -42,20 +42,20 @@ internal class RenderFieldOutput : LayoutElement
 
     public override bool HasChildren
     {
-        // cntRestField must be set, as CreateRenderField does, before this is read.
-        get { return cntRestField.Count > 0; }
+        // ChildItems must be set, as CreateRenderField does, before this is read.
+        get { return ChildItems.Count > 0; }
     }
 
     public override IList<LayoutItem> Children
     {
-        get { return cntRestField; }
+        get { return ChildItems; }
     }
 
     public static RenderFieldOutput CreateRenderField()
     {
         RenderFieldOutput result = new RenderFieldOutput
         {
-            cntRestField = new LayoutItemList<LayoutItem>(),
+            ChildItems = new LayoutItemList<LayoutItem>(),
         };
         result.Area = new RenderArea();
         result.AreaFragment = new RenderAreaFragment(result.Area);

@@ -243,12 +243,12 @@ namespace C1.Win.FlexReport
 					this.reportPhase = DrawMode.None;
 				}
 				this.isPreparing = false;
-				bool flag2 = true;
+				bool headerFits = true;
 				// If the page header does not fit above the cursor on the first column set,
 				// nothing is placed and the body is not shifted down.
 				if (!flag || this.layout.PageHeader == HdrFtrEnum.AllPages || this.layout.PageHeader == HdrFtrEnum.NotWithReportFtr)
 				{
-					double num = 0d;
+					double headerHeight = 0d;
 					for (int i = 0; i < this.pageLayout.ColumnSets.Count; i++)
 					{
 						this.currentPage = this.pageLayout.ColumnSets[i];
@@ -260,7 +260,7 @@ namespace C1.Win.FlexReport
 							// the height already accepted.
 							if (i == 0 && DoubleExtensions.IsLess(this.pageLayout.CursorY - this.currentY, renderHeight))
 							{
-								flag2 = false;
+								headerFits = false;
 								break;
 							}
 							// With horizontal splitting the header spans the full page width less
@@ -273,22 +273,22 @@ namespace C1.Win.FlexReport
 							{
 								this.RenderSectionAt(this.sectionCollection.PageHeader, this.currentPage.MarginLeft, this.currentY, this.currentPage.MarginLeft + this.pageLayout.Width * this.pageLayout.Columns, this.currentY + renderHeight);
 							}
-							num = Math.Max(num, renderHeight);
+							headerHeight = Math.Max(headerHeight, renderHeight);
 						}
 					}
-					if (flag2)
+					if (headerFits)
 					{
 						// Body space starts below the tallest header placed across all column
 						// sets.
-						this.currentY += num;
+						this.currentY += headerHeight;
 						this.bottomSpaceLeft = this.currentY;
 						this.maxY = this.currentY;
-						this.pageLayout.BodyTop += num;
+						this.pageLayout.BodyTop += headerHeight;
 					}
 				}
 				context.LongOperationThrowIfCancelled(0.1);
 				this.currentPage = this.pageLayout.ColumnSets[0];
-				this.isRendering = flag2;
+				this.isRendering = headerFits;
 				// With no data the detail section is laid out once on its own, with no record
 				// loop.
 				if (this.currentData == EmptyDataHandler.Instance)

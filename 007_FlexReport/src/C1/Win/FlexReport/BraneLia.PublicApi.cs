@@ -442,7 +442,7 @@ namespace C1.Win.FlexReport
 
 		private void ResetDefinition()
 		{
-			// The header and footer page info are reset under the page lock, because other readers
+			// The paginated and continuous buffers are reset under the page lock, because other readers
 			// take the same lock.
 			lock (this.lockObject)
 			{
@@ -1385,17 +1385,17 @@ namespace C1.Win.FlexReport
 					DesignerSerializationVisibilityAttribute designerSerializationVisibilityAttribute = (DesignerSerializationVisibilityAttribute)propertyInfo.GetCustomAttributes(typeof(DesignerSerializationVisibilityAttribute), false).FirstOrDefault<object>();
 					if (designerSerializationVisibilityAttribute == null || designerSerializationVisibilityAttribute.Visibility != DesignerSerializationVisibility.Hidden)
 					{
-						object obj2 = propertyInfo.GetValue(obj, null);
-						if (obj2 != null)
+						object propertyValue = propertyInfo.GetValue(obj, null);
+						if (propertyValue != null)
 						{
-							object obj3 = null;
+							object defaultValue = null;
 							DefaultValueAttribute defaultValueAttribute = (DefaultValueAttribute)propertyInfo.GetCustomAttributes(typeof(DefaultValueAttribute), false).FirstOrDefault<object>();
 							if (defaultValueAttribute != null)
 							{
 								// The default is compared with object.Equals, so its type must
 								// match the property's type. With DefaultValue(0) on a double
 								// property, Equals(0.0, 0) is false, so 0.0 is still written.
-								obj3 = defaultValueAttribute.Value;
+								defaultValue = defaultValueAttribute.Value;
 							}
 							else
 							{
@@ -1412,15 +1412,15 @@ namespace C1.Win.FlexReport
 							// string is also skipped when there is no default value to compare
 							// with. For example, "" with no DefaultValue writes nothing, while ""
 							// with DefaultValue("x") writes an empty element.
-							if (!object.Equals(obj2, obj3) && (!object.Equals(obj2, string.Empty) || obj3 != null))
+							if (!object.Equals(propertyValue, defaultValue) && (!object.Equals(propertyValue, string.Empty) || defaultValue != null))
 							{
-								if (obj2 is bool)
+								if (propertyValue is bool)
 								{
 									// Booleans are written as "-1" or "0".
 									// SetPropertyByStringValue reads any non-zero integer back as
 									// true. Text such as "True" would fail its integer parse and
 									// leave the property unchanged.
-									writer.WriteElementString(propertyInfo.Name, ((bool)obj2) ? "-1" : "0");
+									writer.WriteElementString(propertyInfo.Name, ((bool)propertyValue) ? "-1" : "0");
 								}
 								else if (propertyInfo.PropertyType.IsEnum)
 								{
@@ -1428,22 +1428,22 @@ namespace C1.Win.FlexReport
 									// enum with any other underlying type writes nothing here.
 									if (propertyInfo.PropertyType.GetEnumUnderlyingType() == typeof(int))
 									{
-										writer.WriteElementString(propertyInfo.Name, ((int)obj2).ToString(CultureInfo.InvariantCulture));
+										writer.WriteElementString(propertyInfo.Name, ((int)propertyValue).ToString(CultureInfo.InvariantCulture));
 									}
 									if (propertyInfo.PropertyType.GetEnumUnderlyingType() == typeof(short))
 									{
-										writer.WriteElementString(propertyInfo.Name, ((short)obj2).ToString(CultureInfo.InvariantCulture));
+										writer.WriteElementString(propertyInfo.Name, ((short)propertyValue).ToString(CultureInfo.InvariantCulture));
 									}
 								}
-								else if (obj2 is Color)
+								else if (propertyValue is Color)
 								{
-									Color c = (Color)obj2;
+									Color c = (Color)propertyValue;
 									// When the default is given as a color name, the ARGB
 									// components are compared, so a value equal to the named color
 									// is skipped.
-									if (obj3 is string)
+									if (defaultValue is string)
 									{
-										Color color = Color.FromName((string)obj3);
+										Color color = Color.FromName((string)defaultValue);
 										if (c.R == color.R && c.G == color.G && c.B == color.B && c.A == color.A)
 										{
 											continue;
@@ -1458,8 +1458,8 @@ namespace C1.Win.FlexReport
 									// Invariant conversion keeps the text independent of the
 									// current culture. ConvertFromInvariantString reads it back
 									// the same way.
-									TypeConverter converter = TypeDescriptor.GetConverter(obj2.GetType());
-									writer.WriteElementString(propertyInfo.Name, converter.ConvertToInvariantString(obj2));
+									TypeConverter converter = TypeDescriptor.GetConverter(propertyValue.GetType());
+									writer.WriteElementString(propertyInfo.Name, converter.ConvertToInvariantString(propertyValue));
 								}
 							}
 						}
