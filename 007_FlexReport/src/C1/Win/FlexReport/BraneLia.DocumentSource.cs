@@ -702,7 +702,7 @@ namespace C1.Win.FlexReport
 
 		[DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)]
 		[Browsable(false)]
-		public ReportParameterCollection Parameters => (ReportParameterCollection)(object)base.Parameters;
+		public ReportParameterCollection Parameters => (ReportParameterCollection)base.Parameters;
 
 		[DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)]
 		[Browsable(false)]

@@ -154,7 +154,7 @@ namespace C1.Win.FlexReport
 				{
 					if (rep.reportInfo.ShouldSerialize())
 					{
-						w.WriteObject("ReportInfo", (IC1Serializable)rep.reportInfo, false, false);
+						w.WriteObject("ReportInfo", rep.reportInfo, false, false);
 					}
 				}
 
@@ -164,7 +164,7 @@ namespace C1.Win.FlexReport
 				{
 					if (rep.behaviorOptions.ShouldSerialize())
 					{
-						w.WriteObject("BehaviorOptions", (IC1Serializable)rep.behaviorOptions, false, false);
+						w.WriteObject("BehaviorOptions", rep.behaviorOptions, false, false);
 					}
 				}
 
@@ -173,7 +173,7 @@ namespace C1.Win.FlexReport
 				/// Layout is always written, unlike the other nested objects, so every saved report
 				/// carries a Layout entry.
 				/// </summary>
-				internal void WriteLayout(C1WriterBase w, T rep) { w.WriteObject("Layout", (IC1Serializable)rep.layout, false, false); }
+				internal void WriteLayout(C1WriterBase w, T rep) { w.WriteObject("Layout", rep.layout, false, false); }
 				internal void ReadLayout(C1ReaderBase r, T rep) { r.ReadObject(rep.layout, null); }
 				/// <summary>
 				/// Font is never written, yet ReadFont still accepts a Font entry so input that
@@ -258,7 +258,7 @@ namespace C1.Win.FlexReport
 				{
 					if (rep.primaryWatermark.ShouldSerialize())
 					{
-						w.WriteObject("Watermark", (IC1Serializable)rep.primaryWatermark, false, false);
+						w.WriteObject("Watermark", rep.primaryWatermark, false, false);
 					}
 				}
 
@@ -268,7 +268,7 @@ namespace C1.Win.FlexReport
 				{
 					if (rep.overlayValue.ShouldSerialize())
 					{
-						w.WriteObject("Overlay", (IC1Serializable)rep.overlayValue, false, false);
+						w.WriteObject("Overlay", rep.overlayValue, false, false);
 					}
 				}
 

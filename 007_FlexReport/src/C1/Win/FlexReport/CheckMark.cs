@@ -399,53 +399,53 @@ namespace C1.Win.FlexReport
                 // Each property is written with its default value, such as CheckBox or '\x0000',
                 // so the writer can decide whether to omit it. On reading, a property that is
                 // absent keeps its current field value.
-                base.RegisterProp(CheckMark.CheckMarkPropsTable.StyleName, (C1PropsTable<CheckMark>.WriteDelegate)((w, o) => w.WriteEnum<CheckMarkStyle>(CheckMark.CheckMarkPropsTable.StyleName, o._style, CheckMarkStyle.CheckBox)), (C1PropsTable<CheckMark>.ReadDelegate)((r, o) => o._style = r.ReadEnum<CheckMarkStyle>()));
-                base.RegisterProp(CheckMark.CheckMarkPropsTable.CheckedSymbolName, (C1PropsTable<CheckMark>.WriteDelegate)((w, o) => w.WriteChar(CheckMark.CheckMarkPropsTable.CheckedSymbolName, o._checkedSymbol, '\x0000')), (C1PropsTable<CheckMark>.ReadDelegate)((r, o) => o._checkedSymbol = r.ReadChar()));
-                base.RegisterProp(CheckMark.CheckMarkPropsTable.UncheckedSymbolName, (C1PropsTable<CheckMark>.WriteDelegate)((w, o) => w.WriteChar(CheckMark.CheckMarkPropsTable.UncheckedSymbolName, o._uncheckedSymbol, '\x0000')), (C1PropsTable<CheckMark>.ReadDelegate)((r, o) => o._uncheckedSymbol = r.ReadChar()));
-                base.RegisterProp(CheckMark.CheckMarkPropsTable.IndeterminateSymbolName, (C1PropsTable<CheckMark>.WriteDelegate)((w, o) => w.WriteChar(CheckMark.CheckMarkPropsTable.IndeterminateSymbolName, o._indeterminateSymbol, '\x0000')), (C1PropsTable<CheckMark>.ReadDelegate)((r, o) => o._indeterminateSymbol = r.ReadChar()));
-                base.RegisterProp(CheckMark.CheckMarkPropsTable.CheckedImageName, (C1PropsTable<CheckMark>.WriteDelegate)((w, o) =>
+                base.RegisterProp(CheckMark.CheckMarkPropsTable.StyleName, (w, o) => w.WriteEnum<CheckMarkStyle>(CheckMark.CheckMarkPropsTable.StyleName, o._style, CheckMarkStyle.CheckBox), (r, o) => o._style = r.ReadEnum<CheckMarkStyle>());
+                base.RegisterProp(CheckMark.CheckMarkPropsTable.CheckedSymbolName, (w, o) => w.WriteChar(CheckMark.CheckMarkPropsTable.CheckedSymbolName, o._checkedSymbol, '\x0000'), (r, o) => o._checkedSymbol = r.ReadChar());
+                base.RegisterProp(CheckMark.CheckMarkPropsTable.UncheckedSymbolName, (w, o) => w.WriteChar(CheckMark.CheckMarkPropsTable.UncheckedSymbolName, o._uncheckedSymbol, '\x0000'), (r, o) => o._uncheckedSymbol = r.ReadChar());
+                base.RegisterProp(CheckMark.CheckMarkPropsTable.IndeterminateSymbolName, (w, o) => w.WriteChar(CheckMark.CheckMarkPropsTable.IndeterminateSymbolName, o._indeterminateSymbol, '\x0000'), (r, o) => o._indeterminateSymbol = r.ReadChar());
+                base.RegisterProp(CheckMark.CheckMarkPropsTable.CheckedImageName, (w, o) =>
                 {
                     // A null image is not written, so on loading the field stays null. Any holder
                     // that is present is always written here, even when ShouldSerialize would
                     // report false for it.
                     if (o._checkedImage == null)
                         return;
-                    w.WriteObject(CheckMark.CheckMarkPropsTable.CheckedImageName, (IC1Serializable)o._checkedImage);
-                }), (C1PropsTable<CheckMark>.ReadDelegate)((r, o) =>
+                    w.WriteObject(CheckMark.CheckMarkPropsTable.CheckedImageName, o._checkedImage);
+                }, (r, o) =>
                 {
                     // A fresh holder is created before reading, so a loaded image never shares
                     // state with a holder that was assigned earlier.
                     o._checkedImage = new PictureHolder();
-                    r.ReadObject((object)o._checkedImage);
-                }));
-                base.RegisterProp(CheckMark.CheckMarkPropsTable.UncheckedImageName, (C1PropsTable<CheckMark>.WriteDelegate)((w, o) =>
+                    r.ReadObject(o._checkedImage);
+                });
+                base.RegisterProp(CheckMark.CheckMarkPropsTable.UncheckedImageName, (w, o) =>
                 {
                     if (o._uncheckedImage == null)
                         return;
-                    w.WriteObject(CheckMark.CheckMarkPropsTable.UncheckedImageName, (IC1Serializable)o._uncheckedImage);
-                }), (C1PropsTable<CheckMark>.ReadDelegate)((r, o) =>
+                    w.WriteObject(CheckMark.CheckMarkPropsTable.UncheckedImageName, o._uncheckedImage);
+                }, (r, o) =>
                 {
                     o._uncheckedImage = new PictureHolder();
-                    r.ReadObject((object)o._uncheckedImage);
-                }));
-                base.RegisterProp(CheckMark.CheckMarkPropsTable.IndeterminateImageName, (C1PropsTable<CheckMark>.WriteDelegate)((w, o) =>
+                    r.ReadObject(o._uncheckedImage);
+                });
+                base.RegisterProp(CheckMark.CheckMarkPropsTable.IndeterminateImageName, (w, o) =>
                 {
                     if (o._indeterminateImage == null)
                         return;
-                    w.WriteObject(CheckMark.CheckMarkPropsTable.IndeterminateImageName, (IC1Serializable)o._indeterminateImage);
-                }), (C1PropsTable<CheckMark>.ReadDelegate)((r, o) =>
+                    w.WriteObject(CheckMark.CheckMarkPropsTable.IndeterminateImageName, o._indeterminateImage);
+                }, (r, o) =>
                 {
                     o._indeterminateImage = new PictureHolder();
-                    r.ReadObject((object)o._indeterminateImage);
-                }));
+                    r.ReadObject(o._indeterminateImage);
+                });
 
-                base.RegisterProp(CheckMark.CheckMarkPropsTable.FontName, (C1PropsTable<CheckMark>.WriteDelegate)((w, o) =>
+                base.RegisterProp(CheckMark.CheckMarkPropsTable.FontName, (w, o) =>
                 {
                     // The font is written only when it differs from the default font, which keeps
                     // unchanged definitions small.
                     if (o.ShouldSerializeFont())
                         FontSerializer.Write(w, CheckMark.CheckMarkPropsTable.FontName, o._font);
-                }), (C1PropsTable<CheckMark>.ReadDelegate)((r, o) => FontSerializer.Read(r, o._font)));
+                }, (r, o) => FontSerializer.Read(r, o._font));
             }
         }
 

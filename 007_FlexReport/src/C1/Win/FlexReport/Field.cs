@@ -815,7 +815,7 @@ namespace C1.Win.FlexReport
                 }
                 else
                 {
-                    ParentReport.ScopeStack.Evaluate(info.Expression, (object)text, out value);
+                    ParentReport.ScopeStack.Evaluate(info.Expression, text, out value);
                     // Expressions that depend on second-pass identifiers are kept, so
                     // CreateRenderObject can register a deferred update once those identifiers are
                     // known.

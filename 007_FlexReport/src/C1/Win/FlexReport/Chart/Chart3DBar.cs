@@ -244,7 +244,7 @@ namespace C1.Win.FlexReport.Chart
 		public override void AssignFrom(ChartObject source)
 		{
 			base.AssignFrom(source);
-			Chart3DBar bar = (object)source as Chart3DBar;
+			Chart3DBar bar = source as Chart3DBar;
 			if (bar == null)
 				return;
 			// Colours are copied into the existing collection, so the instance wired up in

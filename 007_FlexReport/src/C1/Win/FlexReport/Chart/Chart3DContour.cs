@@ -229,7 +229,7 @@ namespace C1.Win.FlexReport.Chart
 			base.AssignFrom(source);
 			// A source of another ChartObject type copies only the base part. Fields are assigned
 			// directly, so no change notices are raised.
-			Chart3DContour contour = (object)source as Chart3DContour;
+			Chart3DContour contour = source as Chart3DContour;
 			if (contour == null)
 				return;
 			_AutoDist = contour._AutoDist;

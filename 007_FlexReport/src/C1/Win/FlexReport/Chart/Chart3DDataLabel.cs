@@ -109,7 +109,7 @@ namespace C1.Win.FlexReport.Chart
 			base.AssignFrom(source);
 			// A source of another ChartObject type copies only the base part. Fields are assigned
 			// directly, so no change notice is raised for Index or Text.
-			Chart3DDataLabel label = (object)source as Chart3DDataLabel;
+			Chart3DDataLabel label = source as Chart3DDataLabel;
 			if (label == null)
 				return;
 			_Index = label._Index;

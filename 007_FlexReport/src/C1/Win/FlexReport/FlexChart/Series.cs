@@ -164,7 +164,7 @@ namespace C1.Win.FlexReport.FlexChart
 
                 // Label and the style and hyperlink objects below are read into the instances this
                 // series already owns, which keeps their Host or Owner links.
-                RegisterProp("Label", (C1WriterBase w, T o) => { if (o._label.ShouldSerialize(null)) { w.WriteObject("Label", (IC1Serializable)o._label, false, false); } }, (C1ReaderBase r, T o) => { r.ReadObject((object)o._label, (Type)null); });
+                RegisterProp("Label", (C1WriterBase w, T o) => { if (o._label.ShouldSerialize(null)) { w.WriteObject("Label", o._label, false, false); } }, (C1ReaderBase r, T o) => { r.ReadObject(o._label, null); });
 
                 // A null chart type is the default and is never written.
                 RegisterProp("ChartType", (C1WriterBase w, T o) => { if (o.ShouldSerializeChartType()) { w.WriteNullableEnum<C1.Chart.ChartType>("ChartType", o._chartType); } }, (C1ReaderBase r, T o) => { o._chartType = r.ReadNullableEnum<C1.Chart.ChartType>(); });
@@ -176,13 +176,13 @@ namespace C1.Win.FlexReport.FlexChart
 
                 RegisterProp("SymbolMarker", (C1WriterBase w, T o) => { w.WriteEnum("SymbolMarker", o._symbolMarker, DefaultSymbolMarker); }, (C1ReaderBase r, T o) => { o._symbolMarker = r.ReadEnum<SymbolMarker>(); });
 
-                RegisterProp("Style", (C1WriterBase w, T o) => { if (o.ShouldSerializeStyle()) { w.WriteObject("Style", (IC1Serializable)o._style, false, false); } }, (C1ReaderBase r, T o) => { r.ReadObject((object)o._style, (Type)null); });
+                RegisterProp("Style", (C1WriterBase w, T o) => { if (o.ShouldSerializeStyle()) { w.WriteObject("Style", o._style, false, false); } }, (C1ReaderBase r, T o) => { r.ReadObject(o._style, null); });
 
-                RegisterProp("AltStyle", (C1WriterBase w, T o) => { if (o.ShouldSerializeAltStyle()) { w.WriteObject("AltStyle", (IC1Serializable)o._altStyle, false, false); } }, (C1ReaderBase r, T o) => { r.ReadObject((object)o._altStyle, (Type)null); });
+                RegisterProp("AltStyle", (C1WriterBase w, T o) => { if (o.ShouldSerializeAltStyle()) { w.WriteObject("AltStyle", o._altStyle, false, false); } }, (C1ReaderBase r, T o) => { r.ReadObject(o._altStyle, null); });
 
-                RegisterProp("SymbolStyle", (C1WriterBase w, T o) => { if (o.ShouldSerializeSymbolStyle()) { w.WriteObject("SymbolStyle", (IC1Serializable)o._symbolStyle, false, false); } }, (C1ReaderBase r, T o) => { r.ReadObject((object)o._symbolStyle, (Type)null); });
+                RegisterProp("SymbolStyle", (C1WriterBase w, T o) => { if (o.ShouldSerializeSymbolStyle()) { w.WriteObject("SymbolStyle", o._symbolStyle, false, false); } }, (C1ReaderBase r, T o) => { r.ReadObject(o._symbolStyle, null); });
 
-                RegisterProp("Hyperlink", (C1WriterBase w, T o) => { if (o.ShouldSerializeHyperlink()) { w.WriteObject("Hyperlink", (IC1Serializable)o._hyperlink, false, false); } }, (C1ReaderBase r, T o) => { r.ReadObject((object)o._hyperlink, (Type)null); });
+                RegisterProp("Hyperlink", (C1WriterBase w, T o) => { if (o.ShouldSerializeHyperlink()) { w.WriteObject("Hyperlink", o._hyperlink, false, false); } }, (C1ReaderBase r, T o) => { r.ReadObject(o._hyperlink, null); });
             }
         }
 
