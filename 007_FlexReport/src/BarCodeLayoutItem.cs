@@ -39,8 +39,7 @@ internal class BarCodeLayoutItem : FieldLayoutItem
 	/// </summary>
 	protected internal override FieldLayoutItem.FieldSplitResult BeginSplit(double extent, SplitRequest request, MeasureContext context)
 	{
-		var result = new FieldLayoutItem.FieldSplitResult { Extent = extent };
-		return result;
+		return new FieldLayoutItem.FieldSplitResult { Extent = extent };
 	}
 
 	/// <summary>
@@ -58,8 +57,7 @@ internal class BarCodeLayoutItem : FieldLayoutItem
 
 	protected internal override FieldLayoutItem.FieldSplitResult BeginTrailingSplit(double extent, SplitRequest request, MeasureContext context)
 	{
-		var result = new FieldLayoutItem.FieldSplitResult { Extent = extent };
-		return result;
+		return new FieldLayoutItem.FieldSplitResult { Extent = extent };
 	}
 
 	/// <summary>

@@ -56,8 +56,7 @@ internal class FlexChartLayoutItem : FieldLayoutItem
 
 	protected internal override FieldLayoutItem.FieldSplitResult BeginTrailingSplit(double extent, SplitRequest request, MeasureContext context)
 	{
-		var result = new FieldLayoutItem.FieldSplitResult { Extent = extent };
-		return result;
+		return new FieldLayoutItem.FieldSplitResult { Extent = extent };
 	}
 
 	protected internal override FieldLayoutItem ApplyTrailingSplit(FieldLayoutItem.FieldSplitResult result)

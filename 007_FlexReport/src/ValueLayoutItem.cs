@@ -36,8 +36,7 @@ internal class ValueLayoutItem : FieldLayoutItem
 
 	protected internal override FieldLayoutItem.FieldSplitResult BeginSplit(double extent, SplitRequest request, MeasureContext context)
 	{
-		var result = new FieldLayoutItem.FieldSplitResult { Extent = extent };
-		return result;
+		return new FieldLayoutItem.FieldSplitResult { Extent = extent };
 	}
 
 	protected internal override FieldLayoutItem ApplyLeadingSplit(FieldLayoutItem.FieldSplitResult result)
