@@ -78,7 +78,7 @@ internal class SectionBand : LayoutElement, ILayoutRow
 			SubSectionLayout child = (SubSectionLayout)Rows[i].AppendPart(childMeasure);
 			rv.Rows.Add(child);
 			child.Parent = rv;
-			((RenderFragment)rv.AreaFragment).ChildFragments.Add((RenderFragment)((ContainerItem)child).AreaFragment);
+			rv.AreaFragment.ChildFragments.Add(child.AreaFragment);
 		}
 
 		// For example, a width of 8000 split at 3000 gives the left part a width of 3000 and
@@ -428,8 +428,8 @@ internal class SubSectionLayout : ContainerItem
 	{
 		SubSectionMeasure clone_info = (SubSectionMeasure)measure_info;
 		SubSectionLayout rv = new SubSectionLayout(Source);
-		((ContainerItem)rv).Area = base.Area;
-		((ContainerItem)rv).AreaFragment = new RenderAreaFragment(((ContainerItem)rv).Area);
+		rv.Area = base.Area;
+		rv.AreaFragment = new RenderAreaFragment(rv.Area);
 
 		rv.GrowShrinkMode = this.GrowShrinkMode;
 		rv.SplitMode = SplitMode;
@@ -506,7 +506,7 @@ internal class SubSectionLayout : ContainerItem
 					ff.Fragment.ParentFragment.ChildFragments.Remove(ff.Fragment);
 					rv.FieldItems.Add(ff);
 					ff.Parent = rv;
-					((RenderFragment)((ContainerItem)rv).AreaFragment).ChildFragments.Add(ff.Fragment);
+					rv.AreaFragment.ChildFragments.Add(ff.Fragment);
 				}
 				else if (C1.Win.FlexReport.Rendering.DoubleExtensions.IsGreaterOrEqual(childtop_21, compareToSize))
 				{
@@ -522,7 +522,7 @@ internal class SubSectionLayout : ContainerItem
 						FieldLayoutItem ff_ = (FieldLayoutItem)pvc.SplitPart(ff, part_measure);
 						rv.FieldItems.Add(ff_);
 						ff_.Parent = rv;
-						((RenderFragment)((ContainerItem)rv).AreaFragment).ChildFragments.Add(ff_.Fragment);
+						rv.AreaFragment.ChildFragments.Add(ff_.Fragment);
 						// The leading part keeps the original top on this page, and the rest
 						// starts at 0 on the next page.
 						pvc.SetStart(ff_, childtop_21);

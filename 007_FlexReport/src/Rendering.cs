@@ -90,7 +90,7 @@ internal class RtfLayoutItem : FieldLayoutItem
 		RtfLayoutItem.RtfMeasure rtfclone = (RtfLayoutItem.RtfMeasure)clone_info;
 		RtfLayoutItem clone = new RtfLayoutItem(Field);
 		clone.Rtf = this.Rtf;
-		clone.RtfFragment = (C1.Win.Document.RenderRtfFragment)((RenderFragment)this.RtfFragment).CreateSame();
+		clone.RtfFragment = (C1.Win.Document.RenderRtfFragment)this.RtfFragment.CreateSame();
 		clone.RtfFragment.FirstCharIndex = this.RtfFragment.FirstCharIndex;
 		// A continued fragment is not split by characters. The clone takes the same range, and
 		// both pieces are marked as broken.

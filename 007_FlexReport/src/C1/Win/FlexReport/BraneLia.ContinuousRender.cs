@@ -280,7 +280,7 @@ namespace C1.Win.FlexReport
 
 		private void ArrangeRows(SectionBand s, int beginIndex, int endIndex, ref double curYPos)
 		{
-			double gWidth = ((LayoutItem)s).ContentWidth;
+			double gWidth = s.ContentWidth;
 
 			for(int i = beginIndex; i < endIndex; ++i)
 			{
@@ -874,13 +874,13 @@ namespace C1.Win.FlexReport
 				return;
 
 			if(documentContext.FirstFragment == null)
-				documentContext.FirstFragment = ((ContainerItem)macroSection).AreaFragment;
+				documentContext.FirstFragment = macroSection.AreaFragment;
 
-			documentContext.LastFragment = ((ContainerItem)macroSection).AreaFragment;
+			documentContext.LastFragment = macroSection.AreaFragment;
 			// Every enclosing group context is extended to this fragment, so outer group ranges
 			// cover nested content.
 			for(DocumentContext g = documentContext.Next; g != null; g = g.Next)
-				g.LastFragment = ((ContainerItem)macroSection).AreaFragment;
+				g.LastFragment = macroSection.AreaFragment;
 		}
 
 		private void PlaceSectionInLayout(SectionBand report, double x1, double y1, double xSize)
@@ -912,7 +912,7 @@ namespace C1.Win.FlexReport
 
 			if(columnLayoutMode == ColumnLayoutMode.None)
 				PlaceSectionInLayout(report, columnLeft, currentY,
-					Math.Max(pageLayout.Width * pageLayout.Columns, ((LayoutItem)report).Width));
+					Math.Max(pageLayout.Width * pageLayout.Columns, report.Width));
 			else
 				PlaceSectionInLayout(report, columnLeft, currentY, pageLayout.Width);
 
@@ -1017,12 +1017,12 @@ namespace C1.Win.FlexReport
 				PrintRecords(context, s.DataHandler, layoutingContext);
 			}
 
-			// Fields in this group's level or deeper, plus section 0, reset their running sums
+			// Fields in this group's level or deeper, plus the detail section, reset their running sums
 			// after the group, e.g. index 1 gives sections 8 and up.
 			int gIndex = index * 2 + 6;
 			foreach(FieldBase field in fields)
 			{
-				if((int)field.Section >= gIndex || (int)field.Section == 0)
+				if((int)field.Section >= gIndex || field.Section == SectionTypeEnum.Detail)
 					field.ResetRunningSum();
 			}
 
@@ -1097,7 +1097,7 @@ namespace C1.Win.FlexReport
 
 				foreach(SectionBand report in gPageLayout.Elements)
 				{
-					RenderObject gArea = (RenderObject) ((ContainerItem)report).Area;
+					RenderObject gArea = report.Area;
 					// Areas that already have an owner were attached by an earlier commit, so they
 					// are not added a second time.
 					if(gArea.Owner == null)
@@ -1109,7 +1109,7 @@ namespace C1.Win.FlexReport
 						else
 							section.ChildObjects.Add(gArea);
 					}
-					fragment.ChildFragments.Add((RenderFragment) ((ContainerItem)report).AreaFragment);
+					fragment.ChildFragments.Add(report.AreaFragment);
 				}
 
 				RenderFragment bgFragment = primaryWatermark.GetRenderFragment(gCurPage, "Watermark");

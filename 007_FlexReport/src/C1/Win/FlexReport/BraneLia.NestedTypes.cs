@@ -242,7 +242,7 @@ namespace C1.Win.FlexReport
 					{
 						// Fields are written with explicit type-name encoding modes, because each
 						// item can be a different FieldBase subtype.
-						w.WriteCollection("Fields", rep.fields, false, (C1TypeNameEncodingMode)0, false, (C1TypeNameEncodingMode)2, true);
+						w.WriteCollection("Fields", rep.fields, false, C1TypeNameEncodingMode.None, false, C1TypeNameEncodingMode.Full, true);
 					}
 				}
 

@@ -623,7 +623,7 @@ namespace C1.Win.FlexReport
                 foreach (var column in layoutState.ColumnSets)
                 {
                     C1Page page = new C1Page(InternalDocument);
-                    page.Owner = (IC1PageOwner)this;
+                    page.Owner = this;
                     page.PageIndex = activeState.Pages.Count;
                     page.X = column.ColumnIndex;
                     page.Y = layoutState.PageIndex;

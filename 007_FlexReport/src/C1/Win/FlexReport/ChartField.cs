@@ -157,7 +157,7 @@ namespace C1.Win.FlexReport
 		/// Gets the chart group the field shows: a <see cref="Chart2DGroup"/> or a <see cref="Chart3DGroup"/>.
 		/// </summary>
 		[Browsable(false)]
-		public ChartObject ChartGroup => is3D ? (ChartObject)chartGroup3D : chartGroup2D;
+		public ChartObject ChartGroup => is3D ? chartGroup3D : chartGroup2D;
 
 		/// <summary>Gets the expressions the values of the chart are computed from.</summary>
 		[C1Category("Data")]

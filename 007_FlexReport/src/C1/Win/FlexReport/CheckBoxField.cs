@@ -560,8 +560,8 @@ namespace C1.Win.FlexReport {
 				ref Size textSize, float textAngle, double lineSpacing) {
 			var layout = measurementContext.TextLayout;
 			layout.Clear();
-			layout.MaxWidth = width.HasValue ? measurementContext.ToPixelsX(width.Value, UnitTypeEnum.Twip) : (double?)null;
-			layout.MaxHeight = height.HasValue ? measurementContext.ToPixelsY(height.Value, UnitTypeEnum.Twip) : (double?)null;
+			layout.MaxWidth = width.HasValue ? measurementContext.ToPixelsX(width.Value, UnitTypeEnum.Twip) : null;
+			layout.MaxHeight = height.HasValue ? measurementContext.ToPixelsY(height.Value, UnitTypeEnum.Twip) : null;
 			layout.GdiCompatible = false;
 			layout.WordWrap = WordWrap;
 			layout.RightToLeft = ActualRightToLeft;
@@ -845,8 +845,8 @@ namespace C1.Win.FlexReport {
 			AreaLayoutItem ard = new AreaLayoutItem(this);
 			ard.Area = new RenderArea();
 			ard.AreaFragment = new RenderAreaFragment(ard.Area);
-			((ContainerItem)rd).Area.ChildObjects.Add(ard.Area);
-			((ContainerItem)rd).AreaFragment.ChildFragments.Add(ard.AreaFragment);
+			rd.Area.ChildObjects.Add(ard.Area);
+			rd.AreaFragment.ChildFragments.Add(ard.AreaFragment);
 			ard.VerticalSplit = SplitBehavior.Never;
 			ard.HorizontalSplit = SplitBehavior.Never;
 			// set style

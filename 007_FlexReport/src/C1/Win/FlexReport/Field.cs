@@ -606,8 +606,8 @@ namespace C1.Win.FlexReport
             IC1TextMeasurementContext context = ParentReport.TextMeasurement;
             C1TextLayout layout = context.TextLayout;
             layout.Clear();
-            layout.MaxWidth = width.HasValue ? (double?)C1TextMeasurementContextExt.ToPixelsX(context, width.Value, UnitTypeEnum.Twip) : null;
-            layout.MaxHeight = height.HasValue ? (double?)C1TextMeasurementContextExt.ToPixelsY(context, height.Value, UnitTypeEnum.Twip) : null;
+            layout.MaxWidth = width.HasValue ? C1TextMeasurementContextExt.ToPixelsX(context, width.Value, UnitTypeEnum.Twip) : null;
+            layout.MaxHeight = height.HasValue ? C1TextMeasurementContextExt.ToPixelsY(context, height.Value, UnitTypeEnum.Twip) : null;
             layout.GdiCompatible = false;
             layout.WordWrap = WordWrap;
             layout.RightToLeft = ActualRightToLeft;
@@ -1092,7 +1092,7 @@ namespace C1.Win.FlexReport
             }
         }
 
-        [DefaultValue((string)null)]
+        [DefaultValue(null)]
         [C1Category("Data")]
         [C1Description("Field.Text", "Specifies the field's text.")]
         public string Text
@@ -1116,7 +1116,7 @@ namespace C1.Win.FlexReport
             }
         }
 
-        [DefaultValue((string)null)]
+        [DefaultValue(null)]
         [C1Category("Special")]
         [C1Description("SubreportField.Subreport", "Specifies another BraneLia object to be rendered within this field.")]
         public BraneLia Subreport
@@ -1365,7 +1365,7 @@ namespace C1.Win.FlexReport
             }
         }
 
-        [DefaultValue((string)null)]
+        [DefaultValue(null)]
         [C1Category("Appearance")]
         [C1Description("Field.Format", "Specifies a string used to format the field value.")]
         public string Format
@@ -1451,7 +1451,7 @@ namespace C1.Win.FlexReport
             }
         }
 
-        [DefaultValue((string)null)]
+        [DefaultValue(null)]
         [C1Category("Image")]
         [C1Description("Field.Picture", "The static or databound picture to display in the field.")]
         public object Picture

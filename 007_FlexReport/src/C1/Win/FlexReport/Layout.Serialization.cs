@@ -152,8 +152,8 @@ namespace C1.Win.FlexReport
                                       var paper = C1PaperSizeConverter.PaperByPaperSize(paperSize);
                                       if (paper != null)
                                       {
-                                          o._customWidth = (double)paper.Width.Convert(UnitTypeEnum.Twip);
-                                          o._customHeight = (double)paper.Height.Convert(UnitTypeEnum.Twip);
+                                          o._customWidth = paper.Width.Convert(UnitTypeEnum.Twip);
+                                          o._customHeight = paper.Height.Convert(UnitTypeEnum.Twip);
                                       }
                                   }
                               } );

@@ -143,8 +143,8 @@ namespace C1.Win.FlexReport
             c1.IC1TextMeasurementContext tmc = ParentReport.TextMeasurement;
             c1.C1TextLayout layout = tmc.TextLayout;
             layout.Clear();
-            layout.MaxWidth = layoutW.HasValue ? (double?)tmc.ToPixelsX(layoutW.Value, UnitTypeEnum.Document) : null;
-            layout.MaxHeight = layoutH.HasValue ? (double?)tmc.ToPixelsY(layoutH.Value, UnitTypeEnum.Document) : null;
+            layout.MaxWidth = layoutW.HasValue ? tmc.ToPixelsX(layoutW.Value, UnitTypeEnum.Document) : null;
+            layout.MaxHeight = layoutH.HasValue ? tmc.ToPixelsY(layoutH.Value, UnitTypeEnum.Document) : null;
             layout.WordWrap = WordWrap;
             layout.RightToLeft = ActualRightToLeft;
             layout.LineSpacing = LineSpacing / 100d;

@@ -105,8 +105,8 @@ namespace C1.Win.FlexReport
 			{
 				RegisterProp(
 					C1SubSections,
-					(w, o) => { w.WriteCollection(C1SubSections, (ICollection)o._subsections, false, false, false, true); },
-					(r, o) => { r.ReadCollection((IList)o._subsections, (System.Type)null); });
+					(w, o) => { w.WriteCollection(C1SubSections, o._subsections, false, false, false, true); },
+					(r, o) => { r.ReadCollection(o._subsections, null); });
 
 				RegisterProp(
 					C1Type, 
@@ -380,7 +380,7 @@ namespace C1.Win.FlexReport
 				rTyle.Brush = Background;
 				styleObserver.SetRelevantStyle(rTyle);
 			}
-			((DocumentObject)renderSection.Area).Style.Parents = styleObserver.Style;
+			renderSection.Area.Style.Parents = styleObserver.Style;
 
 			foreach (SubSectionLayout rb in renderSection.Rows)
 			{

@@ -527,13 +527,13 @@ namespace C1.Win.FlexReport
             res.IsContinued = PrintAtPageBottom;
             res.Parent = section;
             
-            ((ContainerItem)res).Area = new RenderArea();
-            ((ContainerItem)res).AreaFragment = new RenderAreaFragment(((ContainerItem)res).Area);
-            ((ContainerItem)section).Area.ChildObjects.Add(((ContainerItem)res).Area);
-            ((ContainerItem)section).AreaFragment.ChildFragments.Add(((ContainerItem)res).AreaFragment);
+            res.Area = new RenderArea();
+            res.AreaFragment = new RenderAreaFragment(res.Area);
+            section.Area.ChildObjects.Add(res.Area);
+            section.AreaFragment.ChildFragments.Add(res.AreaFragment);
 
-            ((ContainerItem)res).Area.BordersSplitVertMode = this.BordersSplitVertMode;
-            ((ContainerItem)res).Area.BordersSplitHorzMode = this.BordersSplitHorzMode;
+            res.Area.BordersSplitVertMode = this.BordersSplitVertMode;
+            res.Area.BordersSplitHorzMode = this.BordersSplitHorzMode;
             
             res.SetBorderThickness(Border);
 
@@ -553,7 +553,7 @@ namespace C1.Win.FlexReport
             res.Bounds = new Rect(0, 0, max_fld_right, RenderHeight);
 
             res.Page = NestedElement.Create(OutlineLabel, Name, OutlineParent);
-            ((ContainerItem)res).Area.Bookmark = Bookmark.Value;
+            res.Area.Bookmark = Bookmark.Value;
            
             return res;
         }
@@ -568,7 +568,7 @@ namespace C1.Win.FlexReport
                 sssi.Brush = Background;
                 styleObserver.SetRelevantStyle(sssi);
             }
-            ((ContainerItem)info).Area.Style.Parents = styleObserver.Style;
+            info.Area.Style.Parents = styleObserver.Style;
 
             foreach (FieldLayoutItem fri in info.FieldItems)
                 fri.Field.IterInit(fri);

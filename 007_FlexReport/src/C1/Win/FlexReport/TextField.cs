@@ -355,8 +355,8 @@ namespace C1.Win.FlexReport
 			textLayout.Clear();
 			// A null limit leaves that side unconstrained. Limits are converted from document
 			// units to pixels, and results are converted back.
-			textLayout.MaxWidth = layoutW.HasValue ? (double?)tmc.ToPixelsX(layoutW.Value, UnitTypeEnum.Document) : null;
-			textLayout.MaxHeight = layoutH.HasValue ? (double?)tmc.ToPixelsY(layoutH.Value, UnitTypeEnum.Document) : null;
+			textLayout.MaxWidth = layoutW.HasValue ? tmc.ToPixelsX(layoutW.Value, UnitTypeEnum.Document) : null;
+			textLayout.MaxHeight = layoutH.HasValue ? tmc.ToPixelsY(layoutH.Value, UnitTypeEnum.Document) : null;
 			textLayout.GdiCompatible = false;
 			textLayout.WordWrap = this.WordWrap;
 			textLayout.RightToLeft = this.ActualRightToLeft;

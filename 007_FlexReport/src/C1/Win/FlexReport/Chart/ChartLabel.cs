@@ -425,7 +425,7 @@ namespace C1.Win.FlexReport.Chart
     /// The label's image
     /// </summary>
     [C1Description("ChartLabel.Image", "The label's image")]
-    [DefaultValue((string)null)]
+    [DefaultValue(null)]
     [RefreshProperties(RefreshProperties.All)]
     [NotifyParentProperty(true)]
     public object Image

@@ -78,7 +78,7 @@ namespace C1.Win.FlexReport.Chart
       {
         // Each step blends further toward white, and the first color is always the base color.
         // With count 4, index 2 gives shade 0.5, so R 100 becomes 177 (the cast truncates 177.5).
-        float shadeSize = (float)i / (float)count;
+        float shadeSize = (float)i / count;
         byte r = (byte)(255f * shadeSize + (1f - shadeSize) * _pointColor.R);
         byte g = (byte)(255f * shadeSize + (1f - shadeSize) * _pointColor.G);
         byte b = (byte)(255f * shadeSize + (1f - shadeSize) * _pointColor.B);

@@ -146,7 +146,7 @@ namespace C1.Win.FlexReport.FlexChart
 					delegate(C1WriterBase w, ChartStyle o) { w.WriteStruct(FontProp, o._font); },
 					delegate(C1ReaderBase r, ChartStyle o) { r.ReadStruct(o._font); });
 				RegisterProp(StrokePatternProp,
-					delegate(C1WriterBase w, ChartStyle o) { if (o._strokePattern != null) w.WriteCollection(StrokePatternProp, (System.Collections.ICollection)o._strokePattern, false, false, false, true); },
+					delegate(C1WriterBase w, ChartStyle o) { if (o._strokePattern != null) w.WriteCollection(StrokePatternProp, o._strokePattern, false, false, false, true); },
 					delegate(C1ReaderBase r, ChartStyle o) { o._strokePattern = (r.ReadCollection(null, typeof(System.Collections.Generic.List<double>)) as System.Collections.Generic.List<double>).ToArray(); });
 			}
 		}

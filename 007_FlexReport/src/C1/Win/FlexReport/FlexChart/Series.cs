@@ -156,7 +156,7 @@ namespace C1.Win.FlexReport.FlexChart
                 // Writing skips a null or empty array. Reading always replaces the array with a
                 // new one, so a stored empty collection loads as a zero-length array rather than
                 // null.
-                RegisterProp("YExpressions", (C1WriterBase w, T o) => { if (o._yExpressions != null && o._yExpressions.Length > 0) { w.WriteCollection("YExpressions", (ICollection)o._yExpressions, false, false, false, true); } }, (C1ReaderBase r, T o) => { var expressions = new List<string>(); r.ReadCollection((IList)expressions, (Type)null); o._yExpressions = expressions.ToArray(); });
+                RegisterProp("YExpressions", (C1WriterBase w, T o) => { if (o._yExpressions != null && o._yExpressions.Length > 0) { w.WriteCollection("YExpressions", o._yExpressions, false, false, false, true); } }, (C1ReaderBase r, T o) => { var expressions = new List<string>(); r.ReadCollection(expressions, null); o._yExpressions = expressions.ToArray(); });
 
                 RegisterProp("DataSourceName", (C1WriterBase w, T o) => { w.WriteIfNotNullOrEmpty("DataSourceName", o._dataSourceName); }, (C1ReaderBase r, T o) => { o._dataSourceName = r.ReadString(); });
 

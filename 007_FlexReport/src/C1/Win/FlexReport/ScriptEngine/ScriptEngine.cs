@@ -109,7 +109,7 @@ namespace C1.Win.FlexReport.ScriptEngine
 			{
 				case "-": return ScriptRuntime.Arith("-", 0d, v, rt.Culture);
 				case "+": return v;
-				default: return v is bool b ? !b : (object)~ScriptRuntime.ToLong(v, rt.Culture);
+				default: return v is bool b ? !b : ~ScriptRuntime.ToLong(v, rt.Culture);
 			}
 		}
 
@@ -493,7 +493,7 @@ namespace C1.Win.FlexReport.ScriptEngine
 			if (a is DateTime dt && IsNumber(b))
 			{
 				double days = ToDouble(b, culture);
-				return op == "+" ? dt.AddDays(days) : op == "-" ? dt.AddDays(-days) : (object)null;
+				return op == "+" ? dt.AddDays(days) : op == "-" ? dt.AddDays(-days) : null;
 			}
 			if (a is DateTime d1 && b is DateTime d2 && op == "-")
 				return (d1 - d2).TotalDays;
@@ -1302,7 +1302,7 @@ namespace C1.Win.FlexReport.ScriptEngine
 				}
 				while (IsOp(",") && pos++ >= 0);
 				EndOfStatement();
-				return isConst || block.Items.Count > 1 ? (Statement)block : dim;
+				return isConst || block.Items.Count > 1 ? block : dim;
 			}
 			if (IsWord("sub") || IsWord("function"))
 				return ParseProcedure();

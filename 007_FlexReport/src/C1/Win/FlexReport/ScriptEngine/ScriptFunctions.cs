@@ -15,8 +15,8 @@ namespace C1.Win.FlexReport.ScriptEngine
 		private static readonly Dictionary<string, Function> functions = new Dictionary<string, Function>(StringComparer.OrdinalIgnoreCase)
 		{
 			{ "Abs", (a, c) => Math.Abs(D(a, 0, c)) },
-			{ "Asc", (a, c) => { string s = S(a, 0, c); return s.Length == 0 ? 0d : (double)s[0]; } },
-			{ "AscW", (a, c) => { string s = S(a, 0, c); return s.Length == 0 ? 0d : (double)s[0]; } },
+			{ "Asc", (a, c) => { string s = S(a, 0, c); return s.Length == 0 ? 0d : s[0]; } },
+			{ "AscW", (a, c) => { string s = S(a, 0, c); return s.Length == 0 ? 0d : s[0]; } },
 			{ "Atn", (a, c) => Math.Atan(D(a, 0, c)) },
 			{ "CBool", (a, c) => ScriptRuntime.ToBool(A(a, 0), c) },
 			{ "CByte", (a, c) => (double)(byte)ScriptRuntime.ToLong(A(a, 0), c) },
@@ -62,7 +62,7 @@ namespace C1.Win.FlexReport.ScriptEngine
 			{ "Month", (a, c) => (double)ToDate(A(a, 0), c).Month },
 			{ "MonthName", (a, c) => c.DateTimeFormat.GetMonthName((int)D(a, 0, c)) },
 			{ "Now", (a, c) => DateTime.Now },
-			{ "Nz", (a, c) => A(a, 0) ?? (a.Length > 1 ? A(a, 1) : (object)0d) },
+			{ "Nz", (a, c) => A(a, 0) ?? (a.Length > 1 ? A(a, 1) : 0d) },
 			{ "Oct", (a, c) => Convert.ToString(ScriptRuntime.ToLong(A(a, 0), c), 8) },
 			{ "Replace", (a, c) => S(a, 0, c).Replace(S(a, 1, c), S(a, 2, c)) },
 			{ "Right", (a, c) => { string s = S(a, 0, c); int n = Math.Max(0, Math.Min((int)D(a, 1, c), s.Length)); return s.Substring(s.Length - n); } },
