@@ -155,12 +155,12 @@ namespace C1.Win.FlexReport
         private DocumentContext documentContext;
         private IFieldRenderHost renderState;
         private object lockObject;
-        private PageBuffer headerPageInfo;
-        private PageBuffer footerPageInfo;
+        private PageBuffer paginatedBuffer;
+        private PageBuffer continuousBuffer;
         private PageBuffer currentState;
         private PageBuffer activeState;
         private PageLayoutState pageLayout;
-        private ColumnState2 currentPage;
+        private ColumnLayoutState currentPage;
         private int labelIndex;
         private int pageEndIndex;
         private ColumnLayoutMode columnLayoutMode;
@@ -608,14 +608,14 @@ namespace C1.Win.FlexReport
             lock (lockObject)
             {
                 RenderSection renderSection;
-                if (activeState.Document2.Body.Sections.Count > 0)
+                if (activeState.Document.Body.Sections.Count > 0)
                 {
-                    renderSection = activeState.Document2.Body.Sections[0];
+                    renderSection = activeState.Document.Body.Sections[0];
                 }
                 else
                 {
                     renderSection = new RenderSection();
-                    activeState.Document2.Body.Sections.Add(renderSection);
+                    activeState.Document.Body.Sections.Add(renderSection);
                 }
                 // The page count before adding is captured so that OnPagesLoaded reports the index
                 // of the first new page.
@@ -623,7 +623,7 @@ namespace C1.Win.FlexReport
                 foreach (var column in layoutState.ColumnSets)
                 {
                     C1Page page = new C1Page(InternalDocument);
-                    page.Owner = (IC1PageOwner)this;
+                    page.Owner = this;
                     page.PageIndex = activeState.Pages.Count;
                     page.X = column.ColumnIndex;
                     page.Y = layoutState.PageIndex;
@@ -883,9 +883,9 @@ namespace C1.Win.FlexReport
             int gi = groups.Count - 1;
             for (; gi >= 0 && groups[gi].FooterSection.PrintAtPageBottom; gi--)
             {
-                IGroupContext currentFreable = groups[gi];
-                Section objSection = currentFreable.FooterSection;
-                DataScope scopeBackup = dataScopeManager.SetDataScope(currentFreable.DataScope2);
+                IGroupContext currentFreeable = groups[gi];
+                Section objSection = currentFreeable.FooterSection;
+                DataScope scopeBackup = dataScopeManager.SetDataScope(currentFreeable.FooterDataScope);
                 if (behaviorOptions.FireOnFormatForEachInstanceOfRepeatedGroupSection)
                 {
                     objSection.CalcSize(false, true);
@@ -908,7 +908,7 @@ namespace C1.Win.FlexReport
             {
                 IGroupContext currentFreeable = groups[gj];
                 Section section = currentFreeable.FooterSection;
-                DataScope scopeBackup = dataScopeManager.SetDataScope(currentFreeable.DataScope2);
+                DataScope scopeBackup = dataScopeManager.SetDataScope(currentFreeable.FooterDataScope);
                 if (behaviorOptions.FireOnFormatForEachInstanceOfRepeatedGroupSection)
                 {
                     section.CalcSize(false, true);

@@ -315,8 +315,8 @@ namespace C1.Win.FlexReport
             section.AreaFragment.ChildFragments.Add(item.FragmentDefaultMode);
             item.VerticalSplit = SplitHorzBehavior;
             item.HorizontalSplit = SplitVertBehavior;
-            item.SetVerticalLines2(Align, ActualAutoWidth, WritingMode);
-            item.SetVerticalLines1(Align, ActualAutoHeight, WritingMode);
+            item.SetOwnHorizontalLines(Align, ActualAutoWidth, WritingMode);
+            item.SetOwnVerticalLines(Align, ActualAutoHeight, WritingMode);
             renderValue.SetValue(fieldValue, displayText, Format);
             UpdateTextStyle(item, fieldValue, true, isCheckBox);
             return item;
@@ -606,8 +606,8 @@ namespace C1.Win.FlexReport
             IC1TextMeasurementContext context = ParentReport.TextMeasurement;
             C1TextLayout layout = context.TextLayout;
             layout.Clear();
-            layout.MaxWidth = width.HasValue ? (double?)C1TextMeasurementContextExt.ToPixelsX(context, width.Value, UnitTypeEnum.Twip) : null;
-            layout.MaxHeight = height.HasValue ? (double?)C1TextMeasurementContextExt.ToPixelsY(context, height.Value, UnitTypeEnum.Twip) : null;
+            layout.MaxWidth = width.HasValue ? C1TextMeasurementContextExt.ToPixelsX(context, width.Value, UnitTypeEnum.Twip) : null;
+            layout.MaxHeight = height.HasValue ? C1TextMeasurementContextExt.ToPixelsY(context, height.Value, UnitTypeEnum.Twip) : null;
             layout.GdiCompatible = false;
             layout.WordWrap = WordWrap;
             layout.RightToLeft = ActualRightToLeft;
@@ -815,7 +815,7 @@ namespace C1.Win.FlexReport
                 }
                 else
                 {
-                    ParentReport.ScopeStack.Evaluate(info.Expression, (object)text, out value);
+                    ParentReport.ScopeStack.Evaluate(info.Expression, text, out value);
                     // Expressions that depend on second-pass identifiers are kept, so
                     // CreateRenderObject can register a deferred update once those identifiers are
                     // known.
@@ -1092,7 +1092,7 @@ namespace C1.Win.FlexReport
             }
         }
 
-        [DefaultValue((string)null)]
+        [DefaultValue(null)]
         [C1Category("Data")]
         [C1Description("Field.Text", "Specifies the field's text.")]
         public string Text
@@ -1116,7 +1116,7 @@ namespace C1.Win.FlexReport
             }
         }
 
-        [DefaultValue((string)null)]
+        [DefaultValue(null)]
         [C1Category("Special")]
         [C1Description("SubreportField.Subreport", "Specifies another BraneLia object to be rendered within this field.")]
         public BraneLia Subreport
@@ -1365,7 +1365,7 @@ namespace C1.Win.FlexReport
             }
         }
 
-        [DefaultValue((string)null)]
+        [DefaultValue(null)]
         [C1Category("Appearance")]
         [C1Description("Field.Format", "Specifies a string used to format the field value.")]
         public string Format
@@ -1451,7 +1451,7 @@ namespace C1.Win.FlexReport
             }
         }
 
-        [DefaultValue((string)null)]
+        [DefaultValue(null)]
         [C1Category("Image")]
         [C1Description("Field.Picture", "The static or databound picture to display in the field.")]
         public object Picture
@@ -1632,7 +1632,7 @@ namespace C1.Win.FlexReport
         {
             AreaContainer container = subreportContainer;
             AreaBody body = container.Body;
-            body.Children2.Add(a);
+            body.ChildItems.Add(a);
             a.Parent = body;
             container.Metrics.ProcessControlList(a);
             // A child is placed at the current body height with zero width, so items never

@@ -94,8 +94,8 @@ namespace C1.Win.FlexReport
             section.AreaFragment.ChildFragments.Add(fragment);
             item.VerticalSplit = SplitHorzBehavior;
             item.HorizontalSplit = SplitVertBehavior;
-            item.SetVerticalLines2(Align, false, WritingMode);
-            item.SetVerticalLines1(Align, false, WritingMode);
+            item.SetOwnHorizontalLines(Align, false, WritingMode);
+            item.SetOwnVerticalLines(Align, false, WritingMode);
             foreach (ParagraphItem pi in content)
                 paragraph.Content.Add(pi.CreateLinkedRenderObject(fragment));
             ApplyParagraphStyle(paragraph);
@@ -143,8 +143,8 @@ namespace C1.Win.FlexReport
             c1.IC1TextMeasurementContext tmc = ParentReport.TextMeasurement;
             c1.C1TextLayout layout = tmc.TextLayout;
             layout.Clear();
-            layout.MaxWidth = layoutW.HasValue ? (double?)tmc.ToPixelsX(layoutW.Value, UnitTypeEnum.Document) : null;
-            layout.MaxHeight = layoutH.HasValue ? (double?)tmc.ToPixelsY(layoutH.Value, UnitTypeEnum.Document) : null;
+            layout.MaxWidth = layoutW.HasValue ? tmc.ToPixelsX(layoutW.Value, UnitTypeEnum.Document) : null;
+            layout.MaxHeight = layoutH.HasValue ? tmc.ToPixelsY(layoutH.Value, UnitTypeEnum.Document) : null;
             layout.WordWrap = WordWrap;
             layout.RightToLeft = ActualRightToLeft;
             layout.LineSpacing = LineSpacing / 100d;

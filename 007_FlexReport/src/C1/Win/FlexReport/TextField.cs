@@ -247,7 +247,7 @@ namespace C1.Win.FlexReport
 				styleHelper.FontBytes = this.Font.FontData?.Data;
 				styleHelper.FontValue = this.Font.Font;
 
-				// SB#0036812. Check whether the font can be selected
+				// Check whether the font can be selected
 				try
 				{
 					string fontName = styleHelper.FontValue.Name;
@@ -289,8 +289,8 @@ namespace C1.Win.FlexReport
 			newContext.VerticalSplit = this.SplitHorzBehavior;
 			newContext.HorizontalSplit = this.SplitVertBehavior;
 
-			newContext.SetVerticalLines2( Align, false, WritingMode);
-			newContext.SetVerticalLines1( Align, false, WritingMode);
+			newContext.SetOwnHorizontalLines( Align, false, WritingMode);
+			newContext.SetOwnVerticalLines( Align, false, WritingMode);
 
 			string formattedText;
 			object currentValue;
@@ -355,8 +355,8 @@ namespace C1.Win.FlexReport
 			textLayout.Clear();
 			// A null limit leaves that side unconstrained. Limits are converted from document
 			// units to pixels, and results are converted back.
-			textLayout.MaxWidth = layoutW.HasValue ? (double?)tmc.ToPixelsX(layoutW.Value, UnitTypeEnum.Document) : null;
-			textLayout.MaxHeight = layoutH.HasValue ? (double?)tmc.ToPixelsY(layoutH.Value, UnitTypeEnum.Document) : null;
+			textLayout.MaxWidth = layoutW.HasValue ? tmc.ToPixelsX(layoutW.Value, UnitTypeEnum.Document) : null;
+			textLayout.MaxHeight = layoutH.HasValue ? tmc.ToPixelsY(layoutH.Value, UnitTypeEnum.Document) : null;
 			textLayout.GdiCompatible = false;
 			textLayout.WordWrap = this.WordWrap;
 			textLayout.RightToLeft = this.ActualRightToLeft;

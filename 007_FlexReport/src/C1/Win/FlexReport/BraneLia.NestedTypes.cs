@@ -154,7 +154,7 @@ namespace C1.Win.FlexReport
 				{
 					if (rep.reportInfo.ShouldSerialize())
 					{
-						w.WriteObject("ReportInfo", (IC1Serializable)rep.reportInfo, false, false);
+						w.WriteObject("ReportInfo", rep.reportInfo, false, false);
 					}
 				}
 
@@ -164,7 +164,7 @@ namespace C1.Win.FlexReport
 				{
 					if (rep.behaviorOptions.ShouldSerialize())
 					{
-						w.WriteObject("BehaviorOptions", (IC1Serializable)rep.behaviorOptions, false, false);
+						w.WriteObject("BehaviorOptions", rep.behaviorOptions, false, false);
 					}
 				}
 
@@ -173,7 +173,7 @@ namespace C1.Win.FlexReport
 				/// Layout is always written, unlike the other nested objects, so every saved report
 				/// carries a Layout entry.
 				/// </summary>
-				internal void WriteLayout(C1WriterBase w, T rep) { w.WriteObject("Layout", (IC1Serializable)rep.layout, false, false); }
+				internal void WriteLayout(C1WriterBase w, T rep) { w.WriteObject("Layout", rep.layout, false, false); }
 				internal void ReadLayout(C1ReaderBase r, T rep) { r.ReadObject(rep.layout, null); }
 				/// <summary>
 				/// Font is never written, yet ReadFont still accepts a Font entry so input that
@@ -242,7 +242,7 @@ namespace C1.Win.FlexReport
 					{
 						// Fields are written with explicit type-name encoding modes, because each
 						// item can be a different FieldBase subtype.
-						w.WriteCollection("Fields", rep.fields, false, (C1TypeNameEncodingMode)0, false, (C1TypeNameEncodingMode)2, true);
+						w.WriteCollection("Fields", rep.fields, false, C1TypeNameEncodingMode.None, false, C1TypeNameEncodingMode.Full, true);
 					}
 				}
 
@@ -258,7 +258,7 @@ namespace C1.Win.FlexReport
 				{
 					if (rep.primaryWatermark.ShouldSerialize())
 					{
-						w.WriteObject("Watermark", (IC1Serializable)rep.primaryWatermark, false, false);
+						w.WriteObject("Watermark", rep.primaryWatermark, false, false);
 					}
 				}
 
@@ -268,7 +268,7 @@ namespace C1.Win.FlexReport
 				{
 					if (rep.overlayValue.ShouldSerialize())
 					{
-						w.WriteObject("Overlay", (IC1Serializable)rep.overlayValue, false, false);
+						w.WriteObject("Overlay", rep.overlayValue, false, false);
 					}
 				}
 
@@ -383,7 +383,7 @@ namespace C1.Win.FlexReport
 		private class ColumnState
 		{
 			public int Level;
-			public LayoutItemList<SectionBand> Sections2;
+			public LayoutItemList<SectionBand> Sections;
 			public ColumnCarrier Top;
 			public DataHandler Handler;
 			public readonly List<ForcePageEntry> Entries = new List<ForcePageEntry>();
@@ -445,7 +445,7 @@ namespace C1.Win.FlexReport
 				public int Bookmark;
 				public DocumentContext Options;
 				public int Stamp;
-				public List<Tuple<FieldBase, object>> Fields2;
+				public List<Tuple<FieldBase, object>> FieldValues;
 
 				/// <summary>
 				/// Snapshots the data scope, bookmark, document context and scope depth at the
@@ -459,7 +459,7 @@ namespace C1.Win.FlexReport
 					this.Bookmark = this.Handler.GetBookmark();
 					this.Options = report.documentContext;
 					this.Stamp = report.scopeCollection.Depth;
-					this.Fields2 = fields;
+					this.FieldValues = fields;
 					this.Section = section;
 					this.IsVisible = this.Section.Visible;
 					// A hidden section gets height 0 and no print-at-bottom flags.
@@ -515,15 +515,15 @@ namespace C1.Win.FlexReport
 
 		private class PageBuffer
 		{
-			public C1Document Document2;
+			public C1Document Document;
 			public List<C1Page> Pages;
 			public bool IsFresh;
 
 			public PageBuffer()
 			{
-				Document2 = new C1Document();
-				Document2.MeasurementUnits = (UnitTypeEnum)5;
-				Document2.CompatibilityOptions.BordersMode = (BordersModeEnum)1;
+				Document = new C1Document();
+				Document.MeasurementUnits = MeasurementUnits;
+				Document.CompatibilityOptions.BordersMode = BordersModeEnum.Outside;
 				Pages = new List<C1Page>();
 				IsFresh = true;
 			}
@@ -534,9 +534,9 @@ namespace C1.Win.FlexReport
 			/// </summary>
 			public void Reset()
 			{
-				Document2.Clear();
-				Document2.MeasurementUnits = (UnitTypeEnum)5;
-				Document2.CompatibilityOptions.BordersMode = (BordersModeEnum)1;
+				Document.Clear();
+				Document.MeasurementUnits = MeasurementUnits;
+				Document.CompatibilityOptions.BordersMode = BordersModeEnum.Outside;
 				Pages.Clear();
 				IsFresh = true;
 			}
@@ -610,10 +610,10 @@ namespace C1.Win.FlexReport
 				CursorY = BodyBottom = PageHeight - MarginBottom;
 			}
 
-			public List<ColumnState2> ColumnSets = new List<ColumnState2>();
+			public List<ColumnLayoutState> ColumnSets = new List<ColumnLayoutState>();
 		}
 
-		internal class ColumnState2
+		internal class ColumnLayoutState
 		{
 			public int ColumnIndex;
 			public int ColumnCount;
@@ -650,7 +650,7 @@ namespace C1.Win.FlexReport
 			public bool IsHidden;
 
 			Section IGroupContext.FooterSection { get { return Group.SectionFooter; } }
-			DataScope IGroupContext.DataScope2 { get { return Scope; } }
+			DataScope IGroupContext.FooterDataScope { get { return Scope; } }
 		}
 
 		private class GroupList : List<GroupEntry>
@@ -706,7 +706,7 @@ namespace C1.Win.FlexReport
 			/// Compares component by component, most significant first. Neither argument may be
 			/// null.
 			/// </summary>
-			public static int Compare2(ReportVersion a, ReportVersion b)
+			public static int Compare(ReportVersion a, ReportVersion b)
 			{
 				int cmp = a.major - b.major;
 				if (cmp != 0)

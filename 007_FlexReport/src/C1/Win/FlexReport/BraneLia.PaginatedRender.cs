@@ -243,12 +243,12 @@ namespace C1.Win.FlexReport
 					this.reportPhase = DrawMode.None;
 				}
 				this.isPreparing = false;
-				bool flag2 = true;
+				bool headerFits = true;
 				// If the page header does not fit above the cursor on the first column set,
 				// nothing is placed and the body is not shifted down.
 				if (!flag || this.layout.PageHeader == HdrFtrEnum.AllPages || this.layout.PageHeader == HdrFtrEnum.NotWithReportFtr)
 				{
-					double num = 0d;
+					double headerHeight = 0d;
 					for (int i = 0; i < this.pageLayout.ColumnSets.Count; i++)
 					{
 						this.currentPage = this.pageLayout.ColumnSets[i];
@@ -260,7 +260,7 @@ namespace C1.Win.FlexReport
 							// the height already accepted.
 							if (i == 0 && DoubleExtensions.IsLess(this.pageLayout.CursorY - this.currentY, renderHeight))
 							{
-								flag2 = false;
+								headerFits = false;
 								break;
 							}
 							// With horizontal splitting the header spans the full page width less
@@ -273,22 +273,22 @@ namespace C1.Win.FlexReport
 							{
 								this.RenderSectionAt(this.sectionCollection.PageHeader, this.currentPage.MarginLeft, this.currentY, this.currentPage.MarginLeft + this.pageLayout.Width * this.pageLayout.Columns, this.currentY + renderHeight);
 							}
-							num = Math.Max(num, renderHeight);
+							headerHeight = Math.Max(headerHeight, renderHeight);
 						}
 					}
-					if (flag2)
+					if (headerFits)
 					{
 						// Body space starts below the tallest header placed across all column
 						// sets.
-						this.currentY += num;
+						this.currentY += headerHeight;
 						this.bottomSpaceLeft = this.currentY;
 						this.maxY = this.currentY;
-						this.pageLayout.BodyTop += num;
+						this.pageLayout.BodyTop += headerHeight;
 					}
 				}
 				context.LongOperationThrowIfCancelled(0.1);
 				this.currentPage = this.pageLayout.ColumnSets[0];
-				this.isRendering = flag2;
+				this.isRendering = headerFits;
 				// With no data the detail section is laid out once on its own, with no record
 				// loop.
 				if (this.currentData == EmptyDataHandler.Instance)
@@ -387,23 +387,23 @@ namespace C1.Win.FlexReport
 				// ones.
 				if (this.Layout.Columns > 1 && rendered.Style == ColumnLayoutMode.Across)
 				{
-					state.Sections2.Add(rendered);
-					if (state.Sections2.Count >= this.Layout.Columns)
+					state.Sections.Add(rendered);
+					if (state.Sections.Count >= this.Layout.Columns)
 					{
-						this.renderState.AddChildFragment(SectionLayoutItem.CreateFromRows(state.Sections2, this.Layout.Width));
+						this.renderState.AddChildFragment(SectionLayoutItem.CreateFromRows(state.Sections, this.Layout.Width));
 						state.Level++;
-						state.Sections2 = new LayoutItemList<SectionBand>();
+						state.Sections = new LayoutItemList<SectionBand>();
 					}
 				}
 				else
 				{
 					// A non-column section first flushes any partial row, so column output is
 					// never reordered after it.
-					if (state.Sections2.Count > 0)
+					if (state.Sections.Count > 0)
 					{
-						this.renderState.AddChildFragment(SectionLayoutItem.CreateFromRows(state.Sections2, this.Layout.Width));
+						this.renderState.AddChildFragment(SectionLayoutItem.CreateFromRows(state.Sections, this.Layout.Width));
 						state.Level++;
-						state.Sections2 = new LayoutItemList<SectionBand>();
+						state.Sections = new LayoutItemList<SectionBand>();
 					}
 					this.renderState.AddChildFragment(rendered);
 					state.Level++;
@@ -668,7 +668,7 @@ namespace C1.Win.FlexReport
 				ColumnState state = new ColumnState
 				{
 					Handler = this.currentData,
-					Sections2 = new LayoutItemList<SectionBand>()
+					Sections = new LayoutItemList<SectionBand>()
 				};
 				this.CollectSection(this.sectionCollection.PageHeader, state);
 				this.CollectSection(this.sectionCollection.Header, state);
@@ -691,9 +691,9 @@ namespace C1.Win.FlexReport
 				this.CollectSection(this.sectionCollection.PageFooter, state);
 				this.CollectSection(this.sectionCollection.Footer, state);
 				// Flushes a final partial row of column sections.
-				if (state.Sections2.Count > 0)
+				if (state.Sections.Count > 0)
 				{
-					this.renderState.AddChildFragment(SectionLayoutItem.CreateFromRows(state.Sections2, this.Layout.Width));
+					this.renderState.AddChildFragment(SectionLayoutItem.CreateFromRows(state.Sections, this.Layout.Width));
 				}
 			}
 			finally
@@ -829,7 +829,7 @@ namespace C1.Win.FlexReport
 		{
 			get
 			{
-				return this.RootReport.activeState.Document2;
+				return this.RootReport.activeState.Document;
 			}
 		}
 
@@ -1175,8 +1175,8 @@ namespace C1.Win.FlexReport
 			this.overlayValue = new Watermark(this);
 			this.reportInfo = new ReportInfo();
 			this.reportInfo.PropertyChanged += new PropertyChangedEventHandler(this.OnOwnerPropertyChanged);
-			this.headerPageInfo = new PageBuffer();
-			this.footerPageInfo = new PageBuffer();
+			this.paginatedBuffer = new PageBuffer();
+			this.continuousBuffer = new PageBuffer();
 			this.doEvents = true;
 			this.exposeScriptObjects = false;
 			this.allowEvents = true;

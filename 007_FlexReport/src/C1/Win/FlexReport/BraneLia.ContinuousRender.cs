@@ -84,7 +84,7 @@ namespace C1.Win.FlexReport
 			pageLayout.PageIndex = gPageIndex;
 			pageLayout.InitializeFromLayout(layout);
 
-			currentPage = new ColumnState2();
+			currentPage = new ColumnLayoutState();
 			currentPage.ColumnIndex = 0;
 			currentPage.ColumnCount = gPageNumber;
 			currentPage.Number = pageEndIndex;
@@ -218,7 +218,7 @@ namespace C1.Win.FlexReport
 			++pageEndIndex;
 
 			int gColumnIndex = currentPage.ColumnIndex + 1;
-			currentPage = new ColumnState2();
+			currentPage = new ColumnLayoutState();
 			currentPage.InitializeFromLayout(layout);
 			currentPage.ColumnIndex = gColumnIndex;
 
@@ -280,7 +280,7 @@ namespace C1.Win.FlexReport
 
 		private void ArrangeRows(SectionBand s, int beginIndex, int endIndex, ref double curYPos)
 		{
-			double gWidth = ((LayoutItem)s).ContentWidth;
+			double gWidth = s.ContentWidth;
 
 			for(int i = beginIndex; i < endIndex; ++i)
 			{
@@ -290,7 +290,7 @@ namespace C1.Win.FlexReport
 			}
 		}
 
-		private void PlaceSection(SectionBand s, ColumnState2 column, double x1, double y0, double x2, double defaultY1)
+		private void PlaceSection(SectionBand s, ColumnLayoutState column, double x1, double y0, double x2, double defaultY1)
 		{
 			if(s.PrintAtPageBottom)
 			{
@@ -874,13 +874,13 @@ namespace C1.Win.FlexReport
 				return;
 
 			if(documentContext.FirstFragment == null)
-				documentContext.FirstFragment = ((ContainerItem)macroSection).AreaFragment;
+				documentContext.FirstFragment = macroSection.AreaFragment;
 
-			documentContext.LastFragment = ((ContainerItem)macroSection).AreaFragment;
+			documentContext.LastFragment = macroSection.AreaFragment;
 			// Every enclosing group context is extended to this fragment, so outer group ranges
 			// cover nested content.
 			for(DocumentContext g = documentContext.Next; g != null; g = g.Next)
-				g.LastFragment = ((ContainerItem)macroSection).AreaFragment;
+				g.LastFragment = macroSection.AreaFragment;
 		}
 
 		private void PlaceSectionInLayout(SectionBand report, double x1, double y1, double xSize)
@@ -912,7 +912,7 @@ namespace C1.Win.FlexReport
 
 			if(columnLayoutMode == ColumnLayoutMode.None)
 				PlaceSectionInLayout(report, columnLeft, currentY,
-					Math.Max(pageLayout.Width * pageLayout.Columns, ((LayoutItem)report).Width));
+					Math.Max(pageLayout.Width * pageLayout.Columns, report.Width));
 			else
 				PlaceSectionInLayout(report, columnLeft, currentY, pageLayout.Width);
 
@@ -1017,12 +1017,12 @@ namespace C1.Win.FlexReport
 				PrintRecords(context, s.DataHandler, layoutingContext);
 			}
 
-			// Fields in this group's level or deeper, plus section 0, reset their running sums
+			// Fields in this group's level or deeper, plus the detail section, reset their running sums
 			// after the group, e.g. index 1 gives sections 8 and up.
 			int gIndex = index * 2 + 6;
 			foreach(FieldBase field in fields)
 			{
-				if((int)field.Section >= gIndex || (int)field.Section == 0)
+				if((int)field.Section >= gIndex || field.Section == SectionTypeEnum.Detail)
 					field.ResetRunningSum();
 			}
 
@@ -1062,7 +1062,7 @@ namespace C1.Win.FlexReport
 		{
 			lock(lockObject)
 			{
-				ColumnState2 gPageLayout = pageLayout.ColumnSets[0];
+				ColumnLayoutState gPageLayout = pageLayout.ColumnSets[0];
 				C1Page gCurPage;
 				RenderSection section;
 				RenderSectionFragment fragment;
@@ -1080,7 +1080,7 @@ namespace C1.Win.FlexReport
 					gCurPage.Margins = new Thickness(0, 0, 0, 0);
 
 					section = new RenderSection();
-					activeState.Document2.Body.Sections.Add(section);
+					activeState.Document.Body.Sections.Add(section);
 
 					fragment = new RenderSectionFragment(section);
 					gCurPage.Fragments.Add(fragment);
@@ -1088,7 +1088,7 @@ namespace C1.Win.FlexReport
 				else
 				{
 					gCurPage = activeState.Pages[0];
-					section = activeState.Document2.Body.Sections[0];
+					section = activeState.Document.Body.Sections[0];
 					fragment = (RenderSectionFragment) gCurPage.Fragments[0];
 				}
 				gCurPage.FullWidth = Math.Max(paperSize.Width, currentPage.Width);
@@ -1097,7 +1097,7 @@ namespace C1.Win.FlexReport
 
 				foreach(SectionBand report in gPageLayout.Elements)
 				{
-					RenderObject gArea = (RenderObject) ((ContainerItem)report).Area;
+					RenderObject gArea = report.Area;
 					// Areas that already have an owner were attached by an earlier commit, so they
 					// are not added a second time.
 					if(gArea.Owner == null)
@@ -1109,7 +1109,7 @@ namespace C1.Win.FlexReport
 						else
 							section.ChildObjects.Add(gArea);
 					}
-					fragment.ChildFragments.Add((RenderFragment) ((ContainerItem)report).AreaFragment);
+					fragment.ChildFragments.Add(report.AreaFragment);
 				}
 
 				RenderFragment bgFragment = primaryWatermark.GetRenderFragment(gCurPage, "Watermark");
@@ -1137,7 +1137,7 @@ namespace C1.Win.FlexReport
 				pageLayout = new PageLayoutState();
 				pageLayout.PageIndex = 0;
 				pageLayout.InitializeEmpty(layout);
-				currentPage = new ColumnState2();
+				currentPage = new ColumnLayoutState();
 				currentPage.ColumnIndex = 0;
 				currentPage.ColumnCount = 1;
 				currentPage.Number = pageEndIndex;
@@ -1286,8 +1286,8 @@ namespace C1.Win.FlexReport
 				// Entries recorded before more scope levels were open can carry a stamp above the
 				// current scope count, so the depth is capped at the collection size.
 				scopeCollection.Depth = Math.Min(item.Stamp, scopeCollection.Count);
-				if(item.Fields2 != null)
-					foreach(Tuple<FieldBase, object> fs in item.Fields2)
+				if(item.FieldValues != null)
+					foreach(Tuple<FieldBase, object> fs in item.FieldValues)
 						fs.Item1.SetRenderValue(fs.Item2);
 
 				ProcessSectionLayout(item.Section);
