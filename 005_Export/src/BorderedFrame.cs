@@ -151,14 +151,14 @@ abstract class BorderedFrame: RtfShading
             }
             if (width > 0)
             {
-                writer.f(keyword);
+                writer.WriteControlWord(keyword);
                 this.WriteBorder(writer, width, color, style);
             }
             else
             {
                 if (keyword.StartsWith("ts"))
                 {
-                    writer.f(keyword);
+                    writer.WriteControlWord(keyword);
                 }
             }
         }

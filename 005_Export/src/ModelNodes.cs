@@ -64,10 +64,10 @@ internal abstract class BookmarkMarker : RtfNode, ILayoutable, IRtfWritable
 
 	internal override void WriteRtf(RtfWriter writer)
 	{
-		writer.b();
-		writer.f(Keyword);
-		writer.m(Name, true, false);
-		writer.c();
+		writer.WriteIgnorableGroupStart();
+		writer.WriteControlWord(Keyword);
+		writer.WriteText(Name, true, false);
+		writer.WriteGroupEnd();
 	}
 
 	internal override void ReadXml(XmlReader reader)

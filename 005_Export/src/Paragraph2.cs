@@ -672,25 +672,25 @@ class Paragraph2: RtfShading, C1.C1Word.Objects.IRtfContent, System.Collections.
     }
     internal override void WriteRtf(RtfWriter writer)
     {
-        writer.f("pard");
+        writer.WriteControlWord("pard");
         RtfCell cell = this.ContainingCell;
         if (cell != null)
         {
-            writer.f("intbl");
+            writer.WriteControlWord("intbl");
             int nesting = this.CountAncestors(typeof(RtfCell));
             if (nesting > 1)
             {
-                writer.i("itap", nesting);
+                writer.WriteControlWord("itap", nesting);
             }
         }
         else
         {
-            writer.f("plain");
+            writer.WriteControlWord("plain");
         }
 
         if (string.IsNullOrEmpty(this.Style?.Name))
         {
-            writer.f("");
+            writer.WriteControlWord("");
             if (this.FindListPosition(out int listId, out int level))
             {
                 ListTable lists = this.Document.Content.ContainingCell;
@@ -706,7 +706,7 @@ class Paragraph2: RtfShading, C1.C1Word.Objects.IRtfContent, System.Collections.
             }
             if (this.pageBreakBefore)
             {
-                writer.f("pagebb");
+                writer.WriteControlWord("pagebb");
             }
             base.WriteRtf(writer);
         }
@@ -726,26 +726,26 @@ class Paragraph2: RtfShading, C1.C1Word.Objects.IRtfContent, System.Collections.
         {
             if (this.Style == null || !color.Equals(this.Style?.ChildStyles.ForeColor))
             {
-                writer.i("cf", 1 + this.Document.AddColor(color));
+                writer.WriteControlWord("cf", 1 + this.Document.AddColor(color));
             }
         }
 
         switch (this.Alignment)
         {
             case Alignment.Center2:
-                writer.f("qc");
+                writer.WriteControlWord("qc");
                 break;
             case Alignment.Justified:
-                writer.f("qj");
+                writer.WriteControlWord("qj");
                 break;
             case Alignment.None2:
-                writer.f("ql");
+                writer.WriteControlWord("ql");
                 break;
             case Alignment.Right2:
-                writer.f("qr");
+                writer.WriteControlWord("qr");
                 break;
         }
-        writer.l();
+        writer.WriteSeparator();
         this.content.WriteRtf(writer);
         if (!(this is ListItem))
         {
@@ -754,12 +754,12 @@ class Paragraph2: RtfShading, C1.C1Word.Objects.IRtfContent, System.Collections.
                 int count = cell.Paragraphs.Count;
                 if ((count <= 0 || cell.Paragraphs[count - 1] != this) && !(this.content.Current is TextRun && ((TextRun)this.content.Current).Parent == ""))
                 {
-                    writer.f("par");
+                    writer.WriteControlWord("par");
                 }
             }
             else if (!(this.content.Current is TextRun && ((TextRun)this.content.Current).Parent == ""))
             {
-                writer.f("par");
+                writer.WriteControlWord("par");
             }
         }
     }
@@ -770,68 +770,68 @@ class Paragraph2: RtfShading, C1.C1Word.Objects.IRtfContent, System.Collections.
         {
             case Alignment.None2:
             default:
-                writer.f("ql");
+                writer.WriteControlWord("ql");
                 break;
             case Alignment.Right2:
-                writer.f("qr");
+                writer.WriteControlWord("qr");
                 break;
             case Alignment.Center2:
-                writer.f("qc");
+                writer.WriteControlWord("qc");
                 break;
             case Alignment.Justified:
-                writer.f("qj");
+                writer.WriteControlWord("qj");
                 break;
         }
-        writer.l();
+        writer.WriteSeparator();
         if (this.firstLineIndent != this.leftIndent)
         {
-            writer.j("fi", this.firstLineIndent);
+            writer.WriteTwips("fi", this.firstLineIndent);
         }
-        writer.j("li", this.leftIndent);
-        writer.j("ri", this.rightIndent);
+        writer.WriteTwips("li", this.leftIndent);
+        writer.WriteTwips("ri", this.rightIndent);
         if (this.spaceBefore > 0)
         {
-            writer.j("sb", this.spaceBefore);
+            writer.WriteTwips("sb", this.spaceBefore);
         }
         if (this.spaceAfter > 0)
         {
-            writer.j("sa", this.spaceAfter);
+            writer.WriteTwips("sa", this.spaceAfter);
         }
         if (this.lineSpacing != Paragraph2.DefaultFontSize)
         {
-            writer.j("sl", this.lineSpacing);
+            writer.WriteTwips("sl", this.lineSpacing);
         }
         if (this.tabStops != null && this.tabStops.Count > 0)
         {
-            writer.i("slmult", 1);
+            writer.WriteControlWord("slmult", 1);
             foreach (float tabStop in this.tabStops)
             {
-                writer.j("tx", tabStop);
+                writer.WriteTwips("tx", tabStop);
             }
         }
 
-        writer.f("aspalpha");
-        writer.f("faauto");
-        writer.l();
+        writer.WriteControlWord("aspalpha");
+        writer.WriteControlWord("faauto");
+        writer.WriteSeparator();
         if (this.font != null)
         {
-            writer.i("fs", (int)(this.font.Size * 2));
+            writer.WriteControlWord("fs", (int)(this.font.Size * 2));
         }
         System.Drawing.Color color = this.ForeColor;
         if (!ThemeColor.IsBlack(color))
         {
-            writer.i("cf", 1 + this.Document.AddColor(color));
+            writer.WriteControlWord("cf", 1 + this.Document.AddColor(color));
         }
         System.Globalization.CultureInfo culture = Language;
-        writer.i("lang", culture.TextInfo.LCID);
-        writer.i("langfe", culture.TextInfo.LCID);
+        writer.WriteControlWord("lang", culture.TextInfo.LCID);
+        writer.WriteControlWord("langfe", culture.TextInfo.LCID);
         if (this.font != null)
         {
             int fontIndex = this.Document.Content.ContainingParagraph.GetFontIndex(this.font);
-            writer.f("loch");
-            writer.i("af", fontIndex);
-            writer.f("hich");
-            writer.i("af", fontIndex);
+            writer.WriteControlWord("loch");
+            writer.WriteControlWord("af", fontIndex);
+            writer.WriteControlWord("hich");
+            writer.WriteControlWord("af", fontIndex);
         }
     }
     internal override void ReadXml(System.Xml.XmlReader reader)

@@ -178,28 +178,28 @@ class PropertyBag: RtfNode, System.Collections.IEnumerable
             object value = this[name];
             if (!string.IsNullOrEmpty(name) && value != null)
             {
-                writer.a();
-                writer.f("sp");
-                writer.a();
-                writer.f("sn");
-                writer.m(name, true, false);
-                writer.c();
-                writer.a();
-                writer.f("sv");
+                writer.WriteGroupStart();
+                writer.WriteControlWord("sp");
+                writer.WriteGroupStart();
+                writer.WriteControlWord("sn");
+                writer.WriteText(name, true, false);
+                writer.WriteGroupEnd();
+                writer.WriteGroupStart();
+                writer.WriteControlWord("sv");
                 if (value is RtfNode)
                 {
                     ((RtfNode)value).WriteRtf(writer);
                 }
                 else if (value is byte[])
                 {
-                    writer.n((byte[])value);
+                    writer.WriteHex((byte[])value);
                 }
                 else
                 {
-                    writer.m(PropertyBag.ValueToString(value), true, false);
+                    writer.WriteText(PropertyBag.ValueToString(value), true, false);
                 }
-                writer.c();
-                writer.c();
+                writer.WriteGroupEnd();
+                writer.WriteGroupEnd();
             }
         }
     }

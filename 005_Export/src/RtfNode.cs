@@ -501,9 +501,9 @@ internal abstract class RtfBorders : RtfNode
 	internal void WriteBorder(RtfWriter writer, float width, System.Drawing.Color color, BorderStyle style)
 	{
 		if (style == BorderStyle.aa) return;
-		writer.f(DocumentContext.FormatBorderStyle(style));
-		writer.j("", width);
-		if (!ThemeColor.IsBlack(color)) writer.i("brdrcf", 1 + this.Document.AddColor(color));
+		writer.WriteControlWord(DocumentContext.FormatBorderStyle(style));
+		writer.WriteTwips("", width);
+		if (!ThemeColor.IsBlack(color)) writer.WriteControlWord("brdrcf", 1 + this.Document.AddColor(color));
 	}
 
 	internal virtual void WriteBorderSide(RtfWriter writer, string keyword)
@@ -521,9 +521,9 @@ internal abstract class RtfBorders : RtfNode
 			case "rv": vc = this.verticalColor; f = this.verticalWidth; style = this.verticalStyle; break;
 		}
 		if (f > 0)
-		{ writer.f(keyword); this.WriteBorder(writer, f, vc, style); }
+		{ writer.WriteControlWord(keyword); this.WriteBorder(writer, f, vc, style); }
 		else if (keyword.StartsWith("ts"))
-			writer.f(keyword);
+			writer.WriteControlWord(keyword);
 	}
 
 	internal virtual void WriteBorders(RtfWriter writer)
@@ -632,10 +632,10 @@ internal abstract class RtfShading : RtfBorders
 		{
 			string s = (prefix != null && prefix.Length > 0) ? "" : "raw";
 			if (this.foregroundColor.A > 0) { foreColor = this.foregroundColor; s = ""; }
-			if (foreColor.A > 0) writer.i(prefix + "cfpat" + s, 1 + this.Document.AddColor(foreColor));
+			if (foreColor.A > 0) writer.WriteControlWord(prefix + "cfpat" + s, 1 + this.Document.AddColor(foreColor));
 			s = (prefix != null && prefix.Length > 0) ? "" : "raw";
 			if (this.backgroundColor.A > 0) { backColor = this.backgroundColor; s = ""; }
-			if (backColor.A > 0) writer.i(prefix + "cbpat" + s, 1 + this.Document.AddColor(backColor));
+			if (backColor.A > 0) writer.WriteControlWord(prefix + "cbpat" + s, 1 + this.Document.AddColor(backColor));
 		}
 	}
 
@@ -751,7 +751,7 @@ internal abstract class RtfShading : RtfBorders
 			switch (pattern)
 			{
 				case RtfPatternType.Automatic:	break;
-				case RtfPatternType.Solid: writer.i(s, 10000); break;
+				case RtfPatternType.Solid: writer.WriteControlWord(s, 10000); break;
 				case RtfPatternType.Percent2_5:
 				case RtfPatternType.Percent5:
 				case RtfPatternType.Percent7_5:
@@ -792,19 +792,19 @@ internal abstract class RtfShading : RtfBorders
 				case RtfPatternType.Percent95:
 				case RtfPatternType.Percent97_5:
 					float f = Convert.ToSingle(pattern.ToString().Substring(7).Replace('_', '.'), System.Globalization.CultureInfo.InvariantCulture);
-					writer.i(s, (int)Math.Round(f * 100)); break;
-				case RtfPatternType.DarkHorizontal: writer.f(prefix + "bgdkhoriz" + r); break;
-				case RtfPatternType.DarkVertical: writer.f(prefix + "bgdkvert" + r); break;
-				case RtfPatternType.DarkForwardDiagonal: writer.f(prefix + "bgdkfdiag" + r); break;
-				case RtfPatternType.DarkBackwardDiagonal: writer.f(prefix + "bgdkbdiag" + r); break;
-				case RtfPatternType.DarkCross: writer.f(prefix + "bgdkcross" + r); break;
-				case RtfPatternType.DarkDiagonalCross: writer.f(prefix + "bgdkdcross" + r); break;
-				case RtfPatternType.Horizontal: writer.f(prefix + "bghoriz" + r); break;
-				case RtfPatternType.Vertical: writer.f(prefix + "bgvert" + r); break;
-				case RtfPatternType.ForwardDiagonal: writer.f(prefix + "bgfdiag" + r); break;
-				case RtfPatternType.BackwardDiagonal: writer.f(prefix + "bgbdiag" + r); break;
-				case RtfPatternType.Cross: writer.f(prefix + "bgcross" + r); break;
-				case RtfPatternType.DiagonalCross: writer.f(prefix + "bgdcross" + r); break;
+					writer.WriteControlWord(s, (int)Math.Round(f * 100)); break;
+				case RtfPatternType.DarkHorizontal: writer.WriteControlWord(prefix + "bgdkhoriz" + r); break;
+				case RtfPatternType.DarkVertical: writer.WriteControlWord(prefix + "bgdkvert" + r); break;
+				case RtfPatternType.DarkForwardDiagonal: writer.WriteControlWord(prefix + "bgdkfdiag" + r); break;
+				case RtfPatternType.DarkBackwardDiagonal: writer.WriteControlWord(prefix + "bgdkbdiag" + r); break;
+				case RtfPatternType.DarkCross: writer.WriteControlWord(prefix + "bgdkcross" + r); break;
+				case RtfPatternType.DarkDiagonalCross: writer.WriteControlWord(prefix + "bgdkdcross" + r); break;
+				case RtfPatternType.Horizontal: writer.WriteControlWord(prefix + "bghoriz" + r); break;
+				case RtfPatternType.Vertical: writer.WriteControlWord(prefix + "bgvert" + r); break;
+				case RtfPatternType.ForwardDiagonal: writer.WriteControlWord(prefix + "bgfdiag" + r); break;
+				case RtfPatternType.BackwardDiagonal: writer.WriteControlWord(prefix + "bgbdiag" + r); break;
+				case RtfPatternType.Cross: writer.WriteControlWord(prefix + "bgcross" + r); break;
+				case RtfPatternType.DiagonalCross: writer.WriteControlWord(prefix + "bgdcross" + r); break;
 			}
 		}
 	}

@@ -46,69 +46,63 @@ internal class RtfWriter : RtfReaderBase
 	}
 
 	#region groups
-	public void a() { Put("{", false); }
-	public void Begin() { a(); }
-	public void BeginGroup() { a(); }
-	public void OpenGroup() { a(); }
-	public void WriteGroupStart() { a(); }
-	public void WriteStartF() { a(); }
-	public void StartScope() { a(); }
+	public void WriteGroupStart() { Put("{", false); }
+	public void Begin() { WriteGroupStart(); }
+	public void BeginGroup() { WriteGroupStart(); }
+	public void OpenGroup() { WriteGroupStart(); }
+	public void WriteStartF() { WriteGroupStart(); }
+	public void StartScope() { WriteGroupStart(); }
 
-	public void b() { Put("{\\*", false); }
-	public void BeginIgnorable() { b(); }
-	public void BeginIgnorableGroup() { b(); }
-	public void OpenIgnorableGroup() { b(); }
-	public void WriteIgnorableGroupStart() { b(); }
-	public void OpenDestination() { b(); }
+	public void WriteIgnorableGroupStart() { Put("{\\*", false); }
+	public void BeginIgnorable() { WriteIgnorableGroupStart(); }
+	public void BeginIgnorableGroup() { WriteIgnorableGroupStart(); }
+	public void OpenIgnorableGroup() { WriteIgnorableGroupStart(); }
+	public void OpenDestination() { WriteIgnorableGroupStart(); }
 
-	public void c() { Put("}", false); }
-	public void End() { c(); }
-	public void EndGroup() { c(); }
-	public void CloseGroup() { c(); }
-	public void WriteGroupEnd() { c(); }
-	public void WriteEndF() { c(); }
-	public void EndScope() { c(); }
+	public void WriteGroupEnd() { Put("}", false); }
+	public void End() { WriteGroupEnd(); }
+	public void EndGroup() { WriteGroupEnd(); }
+	public void CloseGroup() { WriteGroupEnd(); }
+	public void WriteEndF() { WriteGroupEnd(); }
+	public void EndScope() { WriteGroupEnd(); }
 	#endregion
 
 	#region control words
-	public void f(string word)
+	public void WriteControlWord(string word)
 	{
 		if (!string.IsNullOrEmpty(word))
 			Put("\\" + word, true);
 	}
-	public void WriteKeyword(string word) { f(word); }
-	public void WriteControl(string word) { f(word); }
-	public void WriteControlWord(string word) { f(word); }
+	public void WriteKeyword(string word) { WriteControlWord(word); }
+	public void WriteControl(string word) { WriteControlWord(word); }
 
-	public void i(string word, int value)
+	public void WriteControlWord(string word, int value)
 	{
 		if (!string.IsNullOrEmpty(word))
 			Put("\\" + word + value.ToString(CultureInfo.InvariantCulture), true);
 	}
-	public void WriteControl(string word, int value) { i(word, value); }
-	public void WriteControlWord(string word, int value) { i(word, value); }
-	public void WriteProperty(string word, int value) { i(word, value); }
-	public void WriteKeywordI(string word, int value) { i(word, value); }
-	public void WriteIntParameter(string word, int value) { i(word, value); }
-	public void WriteNumberedControlWord(string word, int value) { i(word, value); }
-	public void WriteParameter(string word, int value) { i(word, value); }
-	public void WriteByteParameter(string word, byte value) { i(word, value); }
-	public void WriteValue(string word, int value) { i(word, value); }
+	public void WriteControl(string word, int value) { WriteControlWord(word, value); }
+	public void WriteProperty(string word, int value) { WriteControlWord(word, value); }
+	public void WriteKeywordI(string word, int value) { WriteControlWord(word, value); }
+	public void WriteIntParameter(string word, int value) { WriteControlWord(word, value); }
+	public void WriteNumberedControlWord(string word, int value) { WriteControlWord(word, value); }
+	public void WriteParameter(string word, int value) { WriteControlWord(word, value); }
+	public void WriteByteParameter(string word, byte value) { WriteControlWord(word, value); }
+	public void WriteValue(string word, int value) { WriteControlWord(word, value); }
 
 	/// <summary>A value in points, written in twips (twentieths of a point).</summary>
-	public void j(string word, float points)
+	public void WriteTwips(string word, float points)
 	{
-		i(word, (int)Math.Round(points * 20f));
+		WriteControlWord(word, (int)Math.Round(points * 20f));
 	}
-	public void WriteControl(string word, float points) { j(word, points); }
-	public void WriteProperty(string word, float points) { j(word, points); }
-	public void WriteKeywordT(string word, float points) { j(word, points); }
-	public void WriteTwips(string word, float points) { j(word, points); }
-	public void WriteFloatParameter(string word, float points) { j(word, points); }
+	public void WriteControl(string word, float points) { WriteTwips(word, points); }
+	public void WriteProperty(string word, float points) { WriteTwips(word, points); }
+	public void WriteKeywordT(string word, float points) { WriteTwips(word, points); }
+	public void WriteFloatParameter(string word, float points) { WriteTwips(word, points); }
 	#endregion
 
 	#region text
-	public void m(string text, bool escape, bool symbolFont)
+	public void WriteText(string text, bool escape, bool symbolFont)
 	{
 		if (string.IsNullOrEmpty(text))
 			return;
@@ -132,15 +126,14 @@ internal class RtfWriter : RtfReaderBase
 		afterWord = false;
 		afterText = true;
 	}
-	public void WriteText(string text, bool escape, bool symbolFont) { m(text, escape, symbolFont); }
 
 	/// <summary>Binary data, written as hex digits.</summary>
-	public void n(byte[] data)
+	public void WriteHex(byte[] data)
 	{
 		StringBuilder sb = new StringBuilder(data.Length * 2);
 		foreach (byte value in data)
 			sb.Append(value.ToString("x2"));
-		m(sb.ToString(), false, false);
+		WriteText(sb.ToString(), false, false);
 	}
 	#endregion
 
@@ -167,10 +160,9 @@ internal class RtfWriter : RtfReaderBase
 	public void WriteLine() { Put(";\r\n", false); }
 
 	/// <summary>A line break between parts of the RTF; readers skip it.</summary>
-	public void l() { Put("\r\n", false); }
-	public void WriteSeparator() { l(); }
-	public void EndParagraph() { l(); }
-	public void BeginContent() { l(); }
-	public void WriteProperty() { l(); }
+	public void WriteSeparator() { Put("\r\n", false); }
+	public void EndParagraph() { WriteSeparator(); }
+	public void BeginContent() { WriteSeparator(); }
+	public void WriteProperty() { WriteSeparator(); }
 	#endregion
 }

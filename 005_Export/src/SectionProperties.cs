@@ -501,38 +501,38 @@ internal class SectionProperties : RtfBorders, IFieldHost, IRtfContent, IEnumera
 		bool flag = this is WordDocument;
 		if (flag)
 		{
-			writer.i("fet", 0);
+			writer.WriteControlWord("fet", 0);
 		}
 		else
 		{
-			writer.f("sect");
-			writer.l();
+			writer.WriteControlWord("sect");
+			writer.WriteSeparator();
 		}
-		writer.f("sectd");
-		writer.l();
+		writer.WriteControlWord("sectd");
+		writer.WriteSeparator();
 		if (this.breakType != RtfBorderSide.Page)
 		{
 			switch (this.breakType)
 			{
 			case RtfBorderSide.OddPage:
-				writer.f("sbkodd");
+				writer.WriteControlWord("sbkodd");
 				break;
 			case RtfBorderSide.EvenPage:
-				writer.f("sbkeven");
+				writer.WriteControlWord("sbkeven");
 				break;
 			case RtfBorderSide.Continuous:
-				writer.f("sbknone");
+				writer.WriteControlWord("sbknone");
 				break;
 			}
 		}
 		if (!flag)
 		{
-			writer.j("pgwsxn", this.IsBlockContainer.Width);
-			writer.j("pghsxn", this.IsBlockContainer.Height);
-			writer.j("marglsxn", this.ContainingCell);
-			writer.j("margrsxn", this.ContainingParagraph);
-			writer.j("margtsxn", this.ContainingRow);
-			writer.j("margbsxn", this.ContainingSection);
+			writer.WriteTwips("pgwsxn", this.IsBlockContainer.Width);
+			writer.WriteTwips("pghsxn", this.IsBlockContainer.Height);
+			writer.WriteTwips("marglsxn", this.ContainingCell);
+			writer.WriteTwips("margrsxn", this.ContainingParagraph);
+			writer.WriteTwips("margtsxn", this.ContainingRow);
+			writer.WriteTwips("margbsxn", this.ContainingSection);
 		}
 		this.WriteBorderSide(writer, "pgbrdrt");
 		this.WriteBorderSide(writer, "pgbrdrl");
@@ -544,9 +544,9 @@ internal class SectionProperties : RtfBorders, IFieldHost, IRtfContent, IEnumera
 		{
 			if (flag2)
 			{
-				writer.f("");
+				writer.WriteControlWord("");
 			}
-			writer.i("linex", 0);
+			writer.WriteControlWord("linex", 0);
 			if (this.columns.Count > 0)
 			{
 				this.columns.WriteRtf(writer);
@@ -555,16 +555,16 @@ internal class SectionProperties : RtfBorders, IFieldHost, IRtfContent, IEnumera
 			{
 				if (flag3)
 				{
-					writer.j("headery", this.headerDistance);
-					writer.j("footery", this.footerDistance);
-					writer.j("colsx", this.columnSpacing);
+					writer.WriteTwips("headery", this.headerDistance);
+					writer.WriteTwips("footery", this.footerDistance);
+					writer.WriteTwips("colsx", this.columnSpacing);
 				}
-				writer.f("endnhere");
-				writer.i("sectlinegrid", 360);
+				writer.WriteControlWord("endnhere");
+				writer.WriteControlWord("sectlinegrid", 360);
 			}
-			writer.f("sectdefaultcl");
-			writer.i("sectrsid", this.sectionRsid);
-			writer.f("");
+			writer.WriteControlWord("sectdefaultcl");
+			writer.WriteControlWord("sectrsid", this.sectionRsid);
+			writer.WriteControlWord("");
 		}
 		if (flag && flag3)
 		{

@@ -693,7 +693,7 @@ internal class TextRun : RtfNode, ILayoutable, IRtfWritable
 
 	internal override void WriteRtf(RtfWriter dsw)
 	{
-		dsw.a();
+		dsw.WriteGroupStart();
 		string text = this.text != null ? this.text : string.Empty;
 		Paragraph2 oOwner = base.ContainingRow;
 		ListItem oListItem = oOwner as ListItem;
@@ -707,7 +707,7 @@ internal class TextRun : RtfNode, ILayoutable, IRtfWritable
 			this.WriteCharFormat(dsw);
 			if (this.outline)
 			{
-				dsw.f("outl");
+				dsw.WriteControlWord("outl");
 			}
 			this.WriteExtraFormat(dsw, false);
 			this.WriteLanguage(dsw);
@@ -748,25 +748,25 @@ internal class TextRun : RtfNode, ILayoutable, IRtfWritable
 		}
 		if (this.borderWidth > 0f && this.borderStyle != BorderStyle.aa)
 		{
-			dsw.f("");
-			dsw.f(DocumentContext.FormatBorderStyle(this.borderStyle));
-			dsw.j("brdrw", this.borderWidth);
+			dsw.WriteControlWord("");
+			dsw.WriteControlWord(DocumentContext.FormatBorderStyle(this.borderStyle));
+			dsw.WriteTwips("brdrw", this.borderWidth);
 			if (!ThemeColor.IsBlack(this.borderColor))
 			{
-				dsw.i("brdrcf", 1 + this.Document.AddColor(this.borderColor));
+				dsw.WriteControlWord("brdrcf", 1 + this.Document.AddColor(this.borderColor));
 			}
 		}
 		if (text.Length > 0)
 		{
 			bool symbolFont = this.Font.Name.StartsWith("Symbol") || this.Font.Name.Equals("Wingdings") || this.Font.Name.Equals("Trebuchet MS");
 			((RtfReaderBase)dsw).Level = this.Font.GdiCharSet;
-			dsw.m(text, true, symbolFont);
+			dsw.WriteText(text, true, symbolFont);
 		}
 		else
 		{
-			dsw.f("par");
+			dsw.WriteControlWord("par");
 		}
-		dsw.c();
+		dsw.WriteGroupEnd();
 	}
 	internal void WriteCharFormat(RtfWriter dsw)
 	{
@@ -776,121 +776,121 @@ internal class TextRun : RtfNode, ILayoutable, IRtfWritable
 	{
 		if (font.Bold)
 		{
-			sw.f("b");
+			sw.WriteControlWord("b");
 		}
 		if (font.Italic)
 		{
-			sw.f("i");
+			sw.WriteControlWord("i");
 		}
 		if (font.Strikeout)
 		{
-			sw.f("strike");
+			sw.WriteControlWord("strike");
 		}
 		switch (underlineType)
 		{
 			case UnderlineStyle.b:
-				sw.f("ul");
+				sw.WriteControlWord("ul");
 				break;
 			case UnderlineStyle.c:
-				sw.f("ulw");
+				sw.WriteControlWord("ulw");
 				break;
 			case UnderlineStyle.g:
-				sw.f("v");
+				sw.WriteControlWord("v");
 				break;
 			case UnderlineStyle.h:
-				sw.f("ulth");
+				sw.WriteControlWord("ulth");
 				break;
 			case UnderlineStyle.e:
-				sw.f("uld");
+				sw.WriteControlWord("uld");
 				break;
 			case UnderlineStyle.f:
-				sw.f("ulthd");
+				sw.WriteControlWord("ulthd");
 				break;
 			case UnderlineStyle.d:
-				sw.f("uldb");
+				sw.WriteControlWord("uldb");
 				break;
 			case UnderlineStyle.i:
-				sw.f("uldash");
+				sw.WriteControlWord("uldash");
 				break;
 			case UnderlineStyle.j:
-				sw.f("ulthdash");
+				sw.WriteControlWord("ulthdash");
 				break;
 			case UnderlineStyle.s:
-				sw.f("ulldash");
+				sw.WriteControlWord("ulldash");
 				break;
 			case UnderlineStyle.t:
-				sw.f("");
+				sw.WriteControlWord("");
 				break;
 			case UnderlineStyle.l:
-				sw.f("uldashd");
+				sw.WriteControlWord("uldashd");
 				break;
 			case UnderlineStyle.m:
-				sw.f("ulthdashd");
+				sw.WriteControlWord("ulthdashd");
 				break;
 			case UnderlineStyle.n:
-				sw.f("uldashdd");
+				sw.WriteControlWord("uldashdd");
 				break;
 			case UnderlineStyle.o:
-				sw.f("ulthdashdd");
+				sw.WriteControlWord("ulthdashdd");
 				break;
 			case UnderlineStyle.p:
-				sw.f("ulwave");
+				sw.WriteControlWord("ulwave");
 				break;
 			case UnderlineStyle.q:
-				sw.f("ulhwave");
+				sw.WriteControlWord("ulhwave");
 				break;
 			case UnderlineStyle.r:
-				sw.f("ululdbwave");
+				sw.WriteControlWord("ululdbwave");
 				break;
 		}
-		sw.i("f", doc.Content.ContainingParagraph.GetFontIndex(font));
-		sw.i("fs", (int)(font.Size * 2f));
+		sw.WriteControlWord("f", doc.Content.ContainingParagraph.GetFontIndex(font));
+		sw.WriteControlWord("fs", (int)(font.Size * 2f));
 	}
 	internal void WriteExtraFormat(RtfWriter sw, bool omitBlack = false)
 	{
 		Paragraph2 oOwner = base.ContainingRow;
 		if (TextRun.HasRightToLeftChars(this.text))
 		{
-			sw.f("");
+			sw.WriteControlWord("");
 		}
 		if (this.superscript)
 		{
-			sw.f("super");
+			sw.WriteControlWord("super");
 		}
 		if (this.subscript)
 		{
-			sw.f("sub");
+			sw.WriteControlWord("sub");
 		}
 		Color color = this.ForeColor;
 		if ((!omitBlack || !ThemeColor.IsBlack(color)) && !ThemeColor.IsTransparent(color))
 		{
-			sw.i("cf", 1 + this.Document.AddColor(color));
+			sw.WriteControlWord("cf", 1 + this.Document.AddColor(color));
 		}
 		else
 		{
 			if (!ThemeColor.IsZero(color) && ThemeColor.IsTransparent(color))
 			{
-				sw.f("v");
+				sw.WriteControlWord("v");
 			}
 		}
 		if (oOwner == null || !ThemeColor.IsSameAs(oOwner.ak, this.highlightColor))
 		{
 			if (!ThemeColor.IsTransparent(this.highlightColor))
 			{
-				sw.i("highlight", 1 + this.Document.AddColor(this.highlightColor));
+				sw.WriteControlWord("highlight", 1 + this.Document.AddColor(this.highlightColor));
 			}
 		}
 		if (this.characterSpacing != 0f && !TextRun.HasEastAsianChars(this.text))
 		{
-			sw.i("expnd", Math.Max(Math.Min((int)(4f * this.characterSpacing), 56), -7));
-			sw.j("expndtw", this.characterSpacing);
+			sw.WriteControlWord("expnd", Math.Max(Math.Min((int)(4f * this.characterSpacing), 56), -7));
+			sw.WriteTwips("expndtw", this.characterSpacing);
 		}
 	}
 	internal void WriteLanguage(RtfWriter sw)
 	{
 		int lcid = this.IsBlockContainer.TextInfo.LCID;
-		sw.i("lang", lcid);
-		sw.i("langfe", lcid);
+		sw.WriteControlWord("lang", lcid);
+		sw.WriteControlWord("langfe", lcid);
 	}
 	internal override void ReadXml(XmlReader xdr)
 	{

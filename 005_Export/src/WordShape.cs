@@ -1439,27 +1439,27 @@ internal class WordShape : RtfNode, Canvas2{
 
     internal override void WriteRtf(RtfWriter writer)
     {
-        writer.a();
-        writer.f("shp");
-        writer.b();
-        writer.f("shpinst");
-        writer.i("shplid", this.shapeId);
+        writer.WriteGroupStart();
+        writer.WriteControlWord("shp");
+        writer.WriteIgnorableGroupStart();
+        writer.WriteControlWord("shpinst");
+        writer.WriteControlWord("shplid", this.shapeId);
         this.Properties.WriteRtf(writer);
         if (this.element is RtfShape)
         {
             ParagraphCollection paragraphs = this.ContainingParagraph as ParagraphCollection;
             if (paragraphs != null && paragraphs.Count > 0)
             {
-                writer.a();
-                writer.f("");
-                writer.l();
+                writer.WriteGroupStart();
+                writer.WriteControlWord("");
+                writer.WriteSeparator();
                 paragraphs.WriteRtf(writer);
-                writer.c();
+                writer.WriteGroupEnd();
             }
         }
 
-        writer.c();
-        writer.c();
+        writer.WriteGroupEnd();
+        writer.WriteGroupEnd();
     }
 
     internal override void ReadXml(XmlReader reader)
@@ -1729,17 +1729,17 @@ internal class WordShape : RtfNode, Canvas2{
                             link += "/";
                         }
 
-                        writer.b();
-                        writer.f("hl");
-                        writer.a();
-                        writer.f("hlfr");
-                        writer.m(link, true, false);
-                        writer.c();
-                        writer.a();
-                        writer.f(isFile ? "hlsrc" : "hlloc");
-                        writer.m(link, true, false);
-                        writer.c();
-                        writer.c();
+                        writer.WriteIgnorableGroupStart();
+                        writer.WriteControlWord("hl");
+                        writer.WriteGroupStart();
+                        writer.WriteControlWord("hlfr");
+                        writer.WriteText(link, true, false);
+                        writer.WriteGroupEnd();
+                        writer.WriteGroupStart();
+                        writer.WriteControlWord(isFile ? "hlsrc" : "hlloc");
+                        writer.WriteText(link, true, false);
+                        writer.WriteGroupEnd();
+                        writer.WriteGroupEnd();
                         properties["pihlShape"] = stream.ToArray();
                         properties["fIsButton"] = 1;
                     }
