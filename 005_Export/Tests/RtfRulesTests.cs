@@ -55,7 +55,7 @@ public class RtfRulesTests
 	{
 		var r = Reader(@"\b x");
 		Assert.True(r.Read(false, false));
-		r.i();
+		r.PushBack();
 		Assert.True(r.Read(false, false));
 		Assert.Equal("b", r.CurrentText);
 	}

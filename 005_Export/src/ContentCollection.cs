@@ -26,8 +26,8 @@ class ContentCollection: ParagraphCollection
         if (run == null)
         {
             run = new TextRun(this);
-            run.IsBlockContainer = reader.f(depth);
-            run.Font = reader.u_;
+            run.IsBlockContainer = reader.CultureAt(depth);
+            run.Font = reader.Font;
         }
         run.ReadRtf(reader);
         if ((run.Parent).Length > 0)

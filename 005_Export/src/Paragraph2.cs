@@ -586,9 +586,9 @@ class Paragraph2: RtfShading, C1.C1Word.Objects.IRtfContent, System.Collections.
         this.listLevel = this.listId = -1;
         try
         {
-            while (reader.j(false, false))
+            while (reader.Read(false, false))
             {
-                if (reader.a)
+                if (reader.IsRunStart)
                 {
                     run = this.content.ReadText(reader, run);
                 }
@@ -607,13 +607,13 @@ class Paragraph2: RtfShading, C1.C1Word.Objects.IRtfContent, System.Collections.
                                     continue;
                                 case "plain":
                                     this.Initialize();
-                                    reader.u_ = this.Document.DefaultFont;
-                                    reader.t_ = this.Document.ShapeLineColor;
+                                    reader.Font = this.Document.DefaultFont;
+                                    reader.TextColor = this.Document.ShapeLineColor;
                                     continue;
                                 case "pard":
                                     if (this.content.Count > 0)
                                     {
-                                        reader.i();
+                                        reader.PushBack();
                                         return;
                                     }
                                     continue;
@@ -626,7 +626,7 @@ class Paragraph2: RtfShading, C1.C1Word.Objects.IRtfContent, System.Collections.
                                 case "nestcell":
                                 case "nesttableprops":
                                 case "column":
-                                    reader.i();
+                                    reader.PushBack();
                                     return;
                                 case "par":
                                     Add(run != null ? run : new TextRun(this.content));
@@ -667,7 +667,7 @@ class Paragraph2: RtfShading, C1.C1Word.Objects.IRtfContent, System.Collections.
         }
         finally
         {
-            this.font = reader.g(depth);
+            this.font = reader.FontAt(depth);
         }
     }
     internal override void WriteRtf(RtfWriter writer)

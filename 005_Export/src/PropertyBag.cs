@@ -107,7 +107,7 @@ class PropertyBag: RtfNode, System.Collections.IEnumerable
         int depth = reader.Depth;
         bool readingName = false;
         bool readingValue = false;
-        while (reader.j(false, false))
+        while (reader.Read(false, false))
         {
             switch (reader.CurrentKind)
             {

@@ -449,7 +449,7 @@ internal abstract class RtfBorders : RtfNode
 		width = 0;
 		color = System.Drawing.Color.FromArgb(255, 0, 0, 0);
 		style = BorderStyle.b;
-		while (reader.j(false, false))
+		while (reader.Read(false, false))
 		{
 			if (reader.CurrentText == "brdrnone")
 			{
@@ -475,12 +475,12 @@ internal abstract class RtfBorders : RtfNode
 				{
 					style = bz; continue;
 				}
-				reader.i();
+				reader.PushBack();
 				break;
 			}
 			else
 			{
-				reader.i();
+				reader.PushBack();
 				break;
 			}
 		}

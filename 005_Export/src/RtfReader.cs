@@ -86,7 +86,6 @@ internal class RtfReader : RtfReaderBase
 	public bool Read() { return Read(false, false); }
 	public bool ReadToken(bool skipLineBreaks, bool keepDelimiter) { return Read(skipLineBreaks, keepDelimiter); }
 	public bool ReadRtfToken(bool skipLineBreaks, bool keepDelimiter) { return Read(skipLineBreaks, keepDelimiter); }
-	public bool j(bool skipLineBreaks, bool keepDelimiter) { return Read(skipLineBreaks, keepDelimiter); }
 
 	/// <summary>The next read gives the current token again.</summary>
 	public void PushBack()
@@ -96,7 +95,6 @@ internal class RtfReader : RtfReaderBase
 	}
 	public void Unread() { PushBack(); }
 	public void ReadToken() { PushBack(); }
-	public void i() { PushBack(); }
 
 	/// <summary>Index of the current token; Seek goes back to it.</summary>
 	public int Position
@@ -151,7 +149,7 @@ internal class RtfReader : RtfReaderBase
 	}
 
 	/// <summary>True on text and on a character formatting word: where a text run starts.</summary>
-	public bool a
+	public bool IsRunStart
 	{
 		get
 		{
@@ -192,28 +190,23 @@ internal class RtfReader : RtfReaderBase
 	public Font Font
 	{
 		get { return font; }
-	}
-
-	public Font u_
-	{
-		get { return font; }
 		set { font = value; }
 	}
 
-	public Color t_
+	public Color TextColor
 	{
 		get { return color; }
 		set { color = value; }
 	}
 
 	/// <summary>The font in force at the given group depth.</summary>
-	public Font g(int level)
+	public Font FontAt(int level)
 	{
 		return level >= 0 && level < Depth && level < groupFonts.Count ? groupFonts[level] : font;
 	}
 
 	/// <summary>The language in force at the given group depth.</summary>
-	public CultureInfo f(int level)
+	public CultureInfo CultureAt(int level)
 	{
 		return level >= 0 && level < Depth && level < groupCultures.Count ? groupCultures[level] : context.Culture;
 	}
@@ -243,7 +236,6 @@ internal class RtfReader : RtfReaderBase
 	{
 		encoding = GetCodePage(context.Culture.TextInfo.ANSICodePage);
 	}
-	public void b() { UpdateEncoding(); }
 
 	private void Keep(int level)
 	{

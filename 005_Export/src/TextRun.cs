@@ -366,9 +366,9 @@ internal class TextRun : RtfNode, ILayoutable, IRtfWritable
 		if (f0 != ((RtfReaderBase)ctxt).Context.CurrentFontValue)
 		{
 			((RtfReaderBase)ctxt).Context.SetFont(f0, false);
-			ctxt.u_ = this.RunFont = f0;
+			ctxt.Font = this.RunFont = f0;
 		}
-		ctxt.t_ = this.ForeColor;
+		ctxt.TextColor = this.ForeColor;
 	}
 	internal bool TryApplyProperty(RtfReader dsc)
 	{
@@ -423,7 +423,7 @@ internal class TextRun : RtfNode, ILayoutable, IRtfWritable
 				case "lang":
 					c = DocumentContext.GetCultureByLcid(numbered.Value);
 					((RtfReaderBase)dsc).Context.Culture = this.culture = c;
-					dsc.b();
+					dsc.UpdateEncoding();
 					return true;
 				case "langfe":
 				case "langnp":
@@ -568,7 +568,7 @@ internal class TextRun : RtfNode, ILayoutable, IRtfWritable
 		this.fontStyle = this.RunFont.Style;
 		this.fontSize = this.RunFont.Size;
 		this.fontIndex = -1;
-		this.foreColor = dsc.t_;
+		this.foreColor = dsc.TextColor;
 		int textLength = base.Parent is ContentCollection ? ((ContentCollection)base.Parent).TotalTextLength : 0;
 		bool startLoop = true;
 		while (startLoop)
@@ -586,7 +586,7 @@ internal class TextRun : RtfNode, ILayoutable, IRtfWritable
 								this.text += chunk[i].ToString();
 							}
 						}
-						if (dsc.j(false, false))
+						if (dsc.Read(false, false))
 						{
 							if (((RtfReaderBase)dsc).CurrentKind == TokenKind.Text2)
 							{
@@ -599,7 +599,7 @@ internal class TextRun : RtfNode, ILayoutable, IRtfWritable
 							}
 							else
 							{
-								dsc.i();
+								dsc.PushBack();
 							}
 						}
 						return;
@@ -610,7 +610,7 @@ internal class TextRun : RtfNode, ILayoutable, IRtfWritable
 					switch (word)
 					{
 						case "chbrdr":
-							DocumentContext.ThrowIfNotRtf(dsc.j(false, false));
+							DocumentContext.ThrowIfNotRtf(dsc.Read(false, false));
 							this.borderStyle = DocumentContext.ParseBorderStyle(((RtfReaderBase)dsc).CurrentText);
 							break;
 						case "par":
@@ -625,20 +625,20 @@ internal class TextRun : RtfNode, ILayoutable, IRtfWritable
 						case "bkmkstart":
 						case "shppict":
 						case "listtext":
-							dsc.i();
+							dsc.PushBack();
 							return;
 						case "ql":
 						case "qc":
 						case "qr":
 						case "qj":
-							dsc.i();
+							dsc.PushBack();
 							if (base.Parent is ContentCollection)
 							{
 								if (!((ContentCollection)base.Parent).ContainingRow.ReadProperty(dsc))
 								{
 									break;
 								}
-								dsc.j(false, false);
+								dsc.Read(false, false);
 							}
 							else
 								return;
@@ -687,7 +687,7 @@ internal class TextRun : RtfNode, ILayoutable, IRtfWritable
 					WordDocument.SkipUnknown(dsc);
 					break;
 			}
-			startLoop = dsc.j(false, (textLength > 0));
+			startLoop = dsc.Read(false, (textLength > 0));
 		}
 	}
 

@@ -1349,7 +1349,7 @@ internal class WordShape : RtfNode, Canvas2{
         int depth = reader.Depth;
         ParagraphCollection paragraphs;
         PropertyBag properties = new PropertyBag(this);
-        while (reader.j(false, false))
+        while (reader.Read(false, false))
         {
             switch (reader.CurrentKind)
             {
@@ -1367,7 +1367,7 @@ internal class WordShape : RtfNode, Canvas2{
                             continue;
 
                         case "shptxt":
-                            DocumentContext.ThrowIfNotRtf(reader.j(false, false));
+                            DocumentContext.ThrowIfNotRtf(reader.Read(false, false));
                             paragraphs = this.ContainingParagraph as ParagraphCollection;
                             if (paragraphs == null)
                             {
@@ -1991,7 +1991,7 @@ internal class WordShape : RtfNode, Canvas2{
                 {
                     using (RtfReader reader = new RtfReader(((RtfNode)this).Document, stream))
                     {
-                        while (reader.j(false, false))
+                        while (reader.Read(false, false))
                         {
                             switch (reader.CurrentKind)
                             {
