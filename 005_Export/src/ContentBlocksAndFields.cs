@@ -925,7 +925,7 @@ internal class DateValue : RtfNode
     {
     }
 
-    public DateTime Parent
+    public DateTime Value
     {
         get
         {
@@ -972,7 +972,7 @@ internal class DateValue : RtfNode
 
     internal override void WriteRtf(RtfWriter w)
     {
-        DateTime value = this.Parent;
+        DateTime value = this.Value;
         w.WriteIntParameter("yr", value.Year);
         w.WriteIntParameter("mo", value.Month);
         w.WriteIntParameter("dy", value.Day);
@@ -990,7 +990,7 @@ internal class DateValue : RtfNode
 
     internal override void WriteXml(XmlWriter writer)
     {
-        DateTime d = this.Parent.ToUniversalTime();
+        DateTime d = this.Value.ToUniversalTime();
         writer.WriteString(d.ToString("u").Replace(' ', 'T'));
     }
 
@@ -1004,7 +1004,7 @@ internal class DateValue : RtfNode
 
     public static implicit operator DateTime(DateValue dt)
     {
-        return dt.Parent;
+        return dt.Value;
     }
 }
 

@@ -195,7 +195,7 @@ internal class DocumentProperties2 : RtfNode, DocumentProperties
 	/// Rtf version number
 	/// </summary>
 	[DefaultValue(0)]
-	public new int Parent
+	public int Version
 	{
 		get
 		{
@@ -231,12 +231,12 @@ internal class DocumentProperties2 : RtfNode, DocumentProperties
 						case "creatim":
 							DateValue dt = new DateValue();
 							dt.ReadRtf(reader);
-							_createTime = dt.Parent;
+							_createTime = dt.Value;
 							break;
 						case "revtim":
 							DateValue dt2 = new DateValue();
 							dt2.ReadRtf(reader);
-							_revisionTime = dt2.Parent;
+							_revisionTime = dt2.Value;
 							break;
 						default:
 							name = dest.Value;
@@ -438,12 +438,12 @@ internal class DocumentProperties2 : RtfNode, DocumentProperties
 					case "Created":
 						DateValue dt = new DateValue();
 						dt.ReadXml(reader);
-						_createTime = dt.Parent;
+						_createTime = dt.Value;
 						break;
 					case "LastSaved":
 						DateValue dt2 = new DateValue();
 						dt2.ReadXml(reader);
-						_revisionTime = dt2.Parent;
+						_revisionTime = dt2.Value;
 						break;
 					case "Company":
 						_company = reader.ReadContentAsString();
