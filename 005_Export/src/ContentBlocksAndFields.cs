@@ -317,7 +317,7 @@ internal abstract class RtfContentBlock : RtfObjectCollection, C1.C1Word.Objects
         while (reader.Read(false, false))
         {
             // A paragraph whose \par was read (its last run is the empty one) takes nothing more: what follows starts the next one.
-            if ((indicator?.Current as TextRun)?.Parent == "")
+            if ((indicator?.Current as TextRun)?.Text == "")
             {
                 indicator = null;
             }

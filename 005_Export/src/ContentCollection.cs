@@ -14,7 +14,7 @@ class ContentCollection: ParagraphCollection
                 RtfNode node = this[index];
                 if (node is TextRun)
                 {
-                    length += (((TextRun)node).Parent).Length;
+                    length += (((TextRun)node).Text).Length;
                 }
             }
             return length;
@@ -26,11 +26,11 @@ class ContentCollection: ParagraphCollection
         if (run == null)
         {
             run = new TextRun(this);
-            run.IsBlockContainer = reader.CultureAt(depth);
+            run.Culture = reader.CultureAt(depth);
             run.Font = reader.Font;
         }
         run.ReadRtf(reader);
-        if ((run.Parent).Length > 0)
+        if ((run.Text).Length > 0)
         {
             this.Add(run);
             return null;
@@ -48,12 +48,12 @@ class ContentCollection: ParagraphCollection
                 TextRun run = node as TextRun;
                 if (run != null)
                 {
-                    if (!lastHadText && (run.Parent).Length == 0)
+                    if (!lastHadText && (run.Text).Length == 0)
                     {
                         lastHadText = true;
                         continue;
                     }
-                    lastHadText = (run.Parent).Length > 0;
+                    lastHadText = (run.Text).Length > 0;
                 }
                 node.WriteRtf(writer);
             }

@@ -2336,7 +2336,7 @@ internal partial class DocumentContext : C1.C1Word.Objects.IRtfContent, IEnumera
 			run = new TextRun(txt, this.font);
 			run.ForeColor = color;
 			run.HighlightColor = shapeFillColor;
-			run.ContainingBlock = rightIndent;
+			run.CharacterSpacing = rightIndent;
 
 			result.Add(run);
 		}
@@ -2696,7 +2696,7 @@ internal partial class DocumentContext : C1.C1Word.Objects.IRtfContent, IEnumera
 			else if (node is TextRun)
 			{
 				bool newWord = true;
-				string text = ((TextRun)node).Parent;
+				string text = ((TextRun)node).Text;
 				for (int i = 0; i < text.Length; i++)
 				{
 					// A word starts at each non-whitespace character that follows whitespace or

@@ -1538,7 +1538,7 @@ internal class DocxLoader
                     {
                         if (item is TextRun)
                         {
-                            ((TextRun)item).IsBlockContainer = culture;
+                            ((TextRun)item).Culture = culture;
                         }
                     }
                 }
@@ -1588,7 +1588,7 @@ internal class DocxLoader
                         }
                         else if (attribute == "hint")
                         {
-                            run.ContainingParagraph = reader.Value.Equals("eastAsia");
+                            run.EastAsianHint = reader.Value.Equals("eastAsia");
                         }
                     }
                 }
@@ -1634,7 +1634,7 @@ internal class DocxLoader
                     {
                         if (DocxLoader.GetLocalName(reader) == "val")
                         {
-                            run.ContainingCell = DocxLoader.ParseUnderline(reader.Value);
+                            run.Underline = DocxLoader.ParseUnderline(reader.Value);
                         }
                     }
                 }
@@ -1649,11 +1649,11 @@ internal class DocxLoader
                         string position = reader.Value.Trim().ToLower();
                         if (position == "subscript")
                         {
-                            run.IsInline = true;
+                            run.Subscript = true;
                         }
                         else if (position == "superscript")
                         {
-                            run.ContainingSpan = true;
+                            run.Superscript = true;
                         }
                     }
                 }
@@ -1695,7 +1695,7 @@ internal class DocxLoader
                         }
                         try
                         {
-                            run.IsBlockContainer = CultureInfo.GetCultureInfo(reader.Value);
+                            run.Culture = CultureInfo.GetCultureInfo(reader.Value);
                         }
                         catch
                         {
@@ -1983,7 +1983,7 @@ internal class DocxLoader
                                 // ahead of the field, and a fresh run takes its place.
                                 if (text.Length > 0)
                                 {
-                                    run.Parent = text.ToString();
+                                    run.Text = text.ToString();
                                     text.Remove(0, text.Length);
                                     fieldContent.Add(run);
                                 }
@@ -2023,7 +2023,7 @@ internal class DocxLoader
                             // symbol font when one was given.
                             text.Append((char)symbolChar);
                         }
-                        run.Parent = text.ToString();
+                        run.Text = text.ToString();
                         if (hasBreak)
                         {
                             // A break with no text becomes a standalone wrap break. With text, the
@@ -2042,7 +2042,7 @@ internal class DocxLoader
                         // content rather than returned.
                         if (fieldBegun | inFieldCode)
                         {
-                            if (fieldContent != null & fieldBegun && run.Parent.Length > 0)
+                            if (fieldContent != null & fieldBegun && run.Text.Length > 0)
                             {
                                 fieldContent.Add(run);
                             }

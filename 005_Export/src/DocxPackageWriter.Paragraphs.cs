@@ -372,9 +372,9 @@ internal partial class DocxPackageWriter {
         {
             new TextRun((RtfNode)paragraph) { Font = colorFormatter.DefaultFont };
             TextRun run = new TextRun((RtfNode)paragraph);
-            run.Parent = paragraph.Text;
+            run.Text = paragraph.Text;
             run.Font = paragraph.GetFont();
-            run.IsBlockContainer = paragraph.Language;
+            run.Culture = paragraph.Language;
             run.ForeColor = paragraph.GetShading();
             run.HighlightColor = paragraph.GetHighlight();
             this.WriteRunProperties(writer, run, null, false, false, false);
@@ -423,7 +423,7 @@ internal partial class DocxPackageWriter {
                 // In a paragraph with several children, an empty-text run acts as a split point.
                 // Later children go into a clone that is written after this w:p closes. For
                 // example [A, "", B] gives w:p(A) followed by w:p(B).
-                if (((count > 1) && ((child is TextRun) && ((TextRun)child).Parent.Equals(string.Empty))))
+                if (((count > 1) && ((child is TextRun) && ((TextRun)child).Text.Equals(string.Empty))))
                 {
                     target = null;
                     continue;
@@ -562,7 +562,7 @@ internal partial class DocxPackageWriter {
         // A run counts as East Asian when its flag is set or its text contains East Asian
         // characters. This decides the eastAsia font attributes and the lang exception further
         // down.
-        bool eastAsian = run.ContainingParagraph || TextRun.HasEastAsianChars(run.Parent);
+        bool eastAsian = run.EastAsianHint || TextRun.HasEastAsianChars(run.Text);
         writer.WriteStartElement("rPr", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
         if (((runStyleName != null) && (runStyleName.Length > 0)))
         {
@@ -577,35 +577,35 @@ internal partial class DocxPackageWriter {
             Font baseFont = ((baseRun != null) ? (baseRun.Font) : (colorFormatter.DefaultFont));
             this.WriteFontProperties(writer, font, baseFont, eastAsian, omitDefaults, defaultHint);
         }
-        if (((run.ContainingCell != UnderlineStyle.None) && ((baseRun == null) || (baseRun.ContainingCell != run.ContainingCell))))
+        if (((run.Underline != UnderlineStyle.None) && ((baseRun == null) || (baseRun.Underline != run.Underline))))
         {
             writer.WriteStartElement("u", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
-            writer.WriteAttributeString("w", "val", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", UnderlineToXml(run.ContainingCell));
+            writer.WriteAttributeString("w", "val", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", UnderlineToXml(run.Underline));
             writer.WriteEndElement();
         }
-        if (run.IsInline && ((baseRun == null) || (baseRun.IsInline != run.IsInline)))
+        if (run.Subscript && ((baseRun == null) || (baseRun.Subscript != run.Subscript)))
         {
             writer.WriteStartElement("vertAlign", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
             writer.WriteAttributeString("w", "val", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", "subscript");
             writer.WriteEndElement();
         }
-        else if (run.ContainingSpan)
+        else if (run.Superscript)
         {
-            if (((baseRun == null) || (baseRun.ContainingSpan != run.ContainingSpan)))
+            if (((baseRun == null) || (baseRun.Superscript != run.Superscript)))
             {
                 writer.WriteStartElement("vertAlign", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
                 writer.WriteAttributeString("w", "val", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", "superscript");
                 writer.WriteEndElement();
             }
         }
-        if (run.ContainingBlock != 0f)
+        if (run.CharacterSpacing != 0f)
         {
-            if (((baseRun == null) || (baseRun.ContainingBlock != run.ContainingBlock)))
+            if (((baseRun == null) || (baseRun.CharacterSpacing != run.CharacterSpacing)))
             {
                 writer.WriteStartElement("spacing", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
                 // Character spacing is in twentieths of a point, rounded. For example 1.5 becomes
                 // 30.
-                writer.WriteAttributeString("w", "val", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ((int)System.Math.Round((double)(run.ContainingBlock * 20f))).ToString());
+                writer.WriteAttributeString("w", "val", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ((int)System.Math.Round((double)(run.CharacterSpacing * 20f))).ToString());
                 writer.WriteEndElement();
             }
         }
@@ -653,9 +653,9 @@ internal partial class DocxPackageWriter {
                 }
             }
         }
-        if ((((run.IsBlockContainer != colorFormatter.Culture)) && ((baseRun == null) || !(baseRun.IsBlockContainer == run.IsBlockContainer))))
+        if ((((run.Culture != colorFormatter.Culture)) && ((baseRun == null) || !(baseRun.Culture == run.Culture))))
         {
-            string language = run.IsBlockContainer.Name;
+            string language = run.Culture.Name;
             // lang is omitted for "en-" cultures unless the run is East Asian. It is also omitted
             // when the run's culture equals the formatter's culture.
             if (((!string.IsNullOrEmpty(language)) && (!language.StartsWith("en-") | eastAsian)))
@@ -675,11 +675,11 @@ internal partial class DocxPackageWriter {
         this.WriteRunProperties(writer, run, style != null ? ((style).Formatting) : (null), false, false, false);
         // Text made only of NUL characters is treated as empty, so the run is written with
         // properties and no text.
-        if ((run.Parent.Trim(new char[] { (char)0 }).Length > 0))
+        if ((run.Text.Trim(new char[] { (char)0 }).Length > 0))
         {
             // Tabs become w:tab elements between text pieces. For example "a\tb" gives t(a), tab,
             // t(b), and "\t" alone gives just one tab.
-            string[] parts = run.Parent.Split('\t');
+            string[] parts = run.Text.Split('\t');
             for (int i = 0; i < parts.Length; i++)
             {
                 if ((i > 0))

@@ -972,7 +972,7 @@ internal class ListItem : Paragraph2, ILayoutable, IRtfWritable
 						for (int i = 0; i < starts.Count; ++i)
 							target[i] = starts[i];
 						TextRun run = new TextRun(this);
-						run.Parent = FormatText(lv, target);
+						run.Text = FormatText(lv, target);
 						Contents.Add(run);
 						switch (lv.ContainingBlock)
 						{
@@ -1007,7 +1007,7 @@ internal class ListItem : Paragraph2, ILayoutable, IRtfWritable
 		{
 			st.WriteRtf(writer);
 			// force a tab, regardless of the follow character of the level
-			st.Parent = "\t";
+			st.Text = "\t";
 			st.WriteRtf(writer);
 		}
 		else
@@ -1043,7 +1043,7 @@ internal class ListItem : Paragraph2, ILayoutable, IRtfWritable
 		{
 			st.WriteText(w);
 			// force a tab, regardless of the follow character of the level
-			st.Parent = "\t";
+			st.Text = "\t";
 			st.WriteText(w);
 		}
 		else
@@ -1069,7 +1069,7 @@ internal class ListItem : Paragraph2, ILayoutable, IRtfWritable
 				if (ThemeColor.IsBlack(iT.ForeColor))
 					iT.ForeColor = ContainingRow.ForeColor;
 			}
-			iT.Parent = FormatText(l, ComputeCounters(table, l));
+			iT.Text = FormatText(l, ComputeCounters(table, l));
 			return iT;
 		}
 		return null;

@@ -324,7 +324,7 @@ class Paragraph2: RtfShading, C1.C1Word.Objects.IRtfContent, System.Collections.
             {
                 if (item is TextRun)
                 {
-                    text.Append(((TextRun)item).Parent);
+                    text.Append(((TextRun)item).Text);
                 }
                 else
                 {
@@ -377,7 +377,7 @@ class Paragraph2: RtfShading, C1.C1Word.Objects.IRtfContent, System.Collections.
             foreach (var item in this.content)
             {
                 TextRun run = ((RtfNode)(object)item) as TextRun;
-                if (run == null || run.Parent != "")
+                if (run == null || run.Text != "")
                 {
                     return false;
                 }
@@ -396,11 +396,11 @@ class Paragraph2: RtfShading, C1.C1Word.Objects.IRtfContent, System.Collections.
                 TextRun run = ((RtfNode)(object)item) as TextRun;
                 if (run != null)
                 {
-                    if (culture != documentCulture && culture != run.IsBlockContainer)
+                    if (culture != documentCulture && culture != run.Culture)
                     {
                         return documentCulture;
                     }
-                    culture = run.IsBlockContainer;
+                    culture = run.Culture;
                 }
             }
             return culture;
@@ -752,12 +752,12 @@ class Paragraph2: RtfShading, C1.C1Word.Objects.IRtfContent, System.Collections.
             if (cell != null)
             {
                 int count = cell.Paragraphs.Count;
-                if ((count <= 0 || cell.Paragraphs[count - 1] != this) && !(this.content.Current is TextRun && ((TextRun)this.content.Current).Parent == ""))
+                if ((count <= 0 || cell.Paragraphs[count - 1] != this) && !(this.content.Current is TextRun && ((TextRun)this.content.Current).Text == ""))
                 {
                     writer.WriteControlWord("par");
                 }
             }
-            else if (!(this.content.Current is TextRun && ((TextRun)this.content.Current).Parent == ""))
+            else if (!(this.content.Current is TextRun && ((TextRun)this.content.Current).Text == ""))
             {
                 writer.WriteControlWord("par");
             }

@@ -856,7 +856,7 @@ internal class HyperlinkField : FieldBase, IFieldHost, IRtfContent, IEnumerable,
     {
       TextRun run = (TextRun)node;
       if(_underline != UnderlineStyle.None)
-        run.ContainingCell = _underline;
+        run.Underline = _underline;
       if(!ThemeColor.IsTransparent(_foreColor))
         run.ForeColor = _foreColor;
       if(!ThemeColor.IsTransparent(_backColor))

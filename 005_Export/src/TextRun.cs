@@ -79,7 +79,7 @@ internal class TextRun : RtfNode, ILayoutable, IRtfWritable
 	#endregion
 
 	#region public methods
-	public string Parent
+	public string Text
 	{
 		get
 		{
@@ -114,7 +114,7 @@ internal class TextRun : RtfNode, ILayoutable, IRtfWritable
 			this.RunFont = value;
 		}
 	}
-	public CultureInfo IsBlockContainer
+	public CultureInfo Culture
 	{
 		get
 		{
@@ -130,7 +130,7 @@ internal class TextRun : RtfNode, ILayoutable, IRtfWritable
 		}
 	}
 
-	public UnderlineStyle ContainingCell
+	public UnderlineStyle Underline
 	{
 		get
 		{
@@ -142,9 +142,9 @@ internal class TextRun : RtfNode, ILayoutable, IRtfWritable
 		}
 	}
 
-	public bool ContainingParagraph { get; set; }
+	public bool EastAsianHint { get; set; }
 
-	public bool ContainingRow
+	public bool Outline
 	{
 		get
 		{
@@ -173,7 +173,7 @@ internal class TextRun : RtfNode, ILayoutable, IRtfWritable
 		}
 	}
 
-	public float ContainingBlock
+	public float CharacterSpacing
 	{
 		get
 		{
@@ -184,7 +184,7 @@ internal class TextRun : RtfNode, ILayoutable, IRtfWritable
 			this.characterSpacing = value;
 		}
 	}
-	public bool ContainingSpan
+	public bool Superscript
 	{
 		get
 		{
@@ -196,7 +196,7 @@ internal class TextRun : RtfNode, ILayoutable, IRtfWritable
 		}
 	}
 
-	public bool IsInline
+	public bool Subscript
 	{
 		get
 		{
@@ -770,7 +770,7 @@ internal class TextRun : RtfNode, ILayoutable, IRtfWritable
 	}
 	internal void WriteCharFormat(RtfWriter dsw)
 	{
-		WriteFontFormat(dsw, this.Document, this.Font, this.ContainingCell);
+		WriteFontFormat(dsw, this.Document, this.Font, this.Underline);
 	}
 	internal static void WriteFontFormat(RtfWriter sw, DocumentContext doc, Font font, UnderlineStyle underlineType = UnderlineStyle.a)
 	{
@@ -888,7 +888,7 @@ internal class TextRun : RtfNode, ILayoutable, IRtfWritable
 	}
 	internal void WriteLanguage(RtfWriter sw)
 	{
-		int lcid = this.IsBlockContainer.TextInfo.LCID;
+		int lcid = this.Culture.TextInfo.LCID;
 		sw.WriteControlWord("lang", lcid);
 		sw.WriteControlWord("langfe", lcid);
 	}
@@ -901,7 +901,7 @@ internal class TextRun : RtfNode, ILayoutable, IRtfWritable
 		xdw.WriteStartElement("w", "r", xmlns);
 		TextRun.WriteRunProperties(xdw, this.Document, new TextRun[] { this });
 		xdw.WriteStartElement("w", "t", xmlns);
-		xdw.WriteString(this.Parent);
+		xdw.WriteString(this.Text);
 		xdw.WriteEndElement();
 		xdw.WriteEndElement();
 	}
@@ -971,10 +971,10 @@ internal class TextRun : RtfNode, ILayoutable, IRtfWritable
 			xdw.WriteStartElement("w", "strike", xmlns);
 			xdw.WriteEndElement();
 		}
-		UnderlineStyle underlineType = prs[0].ContainingCell;
+		UnderlineStyle underlineType = prs[0].Underline;
 		foreach (var pr in prs)
 		{
-			if (!pr.Font.Underline || pr.ContainingCell != underlineType)
+			if (!pr.Font.Underline || pr.Underline != underlineType)
 			{
 				underlineType = UnderlineStyle.a;
 				break;
@@ -1057,10 +1057,10 @@ internal class TextRun : RtfNode, ILayoutable, IRtfWritable
 			xdw.WriteAttributeString("w", "val", xmlns, sSize);
 			xdw.WriteEndElement();
 		}
-		CultureInfo culture = prs[0].IsBlockContainer;
+		CultureInfo culture = prs[0].Culture;
 		foreach (var pr in prs)
 		{
-			if (culture != pr.IsBlockContainer)
+			if (culture != pr.Culture)
 			{
 				culture = null;
 				break;
@@ -1079,7 +1079,7 @@ internal class TextRun : RtfNode, ILayoutable, IRtfWritable
 	}
 	internal override void WriteText(TextWriter dtw)
 	{
-		dtw.Write(this.Parent);
+		dtw.Write(this.Text);
 	}
 	internal override void Reset()
 	{

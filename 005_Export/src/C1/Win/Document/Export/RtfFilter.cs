@@ -445,11 +445,11 @@ namespace C1.Win.Document.Export
                 switch (style.TextPosition)
                 {
                     case TextPositionEnum.Subscript:
-                        rtfText.IsInline = true;
+                        rtfText.Subscript = true;
                         break;
 
                     case TextPositionEnum.Superscript:
-                        rtfText.ContainingSpan = true;
+                        rtfText.Superscript = true;
                         break;
                 }
 
@@ -459,7 +459,7 @@ namespace C1.Win.Document.Export
                         rtfText.Font = DocumentContext.FitTextCharHeight(text, cdg, docScale);
                         break;
                     case TextFitMode.AutoCharSpacing:
-                        rtfText.ContainingBlock = DocumentContext.FitTextCharSpacing(text, cdg, docScale);
+                        rtfText.CharacterSpacing = DocumentContext.FitTextCharSpacing(text, cdg, docScale);
                         break;
                 }
             }
@@ -564,7 +564,7 @@ namespace C1.Win.Document.Export
                         {
                             for (int i = s; i < result.Contents.Count; i++)
                             {
-                                if ((result.Contents[i] is TextRun) && (((TextRun)result.Contents[i]).Parent.Equals("\t")))
+                                if ((result.Contents[i] is TextRun) && (((TextRun)result.Contents[i]).Text.Equals("\t")))
                                 {
                                     index = i;
                                     break;
