@@ -109,18 +109,18 @@ internal partial class DocumentContext : C1.C1Word.Objects.IRtfContent, IEnumera
 	[C1.C1Word.C1Description("C1WordDocument.PageSize", "Specifies default page size for the document.")]
 	public SizeF PageSize
 	{
-		get { return section.IsBlockContainer; }
+		get { return section.PageSize; }
 		set
 		{
-			SizeF old = section.IsBlockContainer;
+			SizeF old = section.PageSize;
 			if (old != value)
 			{
 				// A change of less than half a point, or a section with no content yet, updates
 				// the page in place. Otherwise a new section is started so earlier content keeps
 				// its size.
-				if (section.IsInline.Count == 0 || (Math.Abs(old.Width - value.Width) < 0.5f && Math.Abs(old.Height - value.Height) < 0.5f))
+				if (section.Paragraphs.Count == 0 || (Math.Abs(old.Width - value.Width) < 0.5f && Math.Abs(old.Height - value.Height) < 0.5f))
 				{
-					section.IsBlockContainer = value;    // update default page
+					section.PageSize = value;    // update default page
 				}
 				else
 				{
@@ -128,11 +128,11 @@ internal partial class DocumentContext : C1.C1Word.Objects.IRtfContent, IEnumera
 					// committed or added below.
 					SectionProperties r = content.Count > 0 ? new SectionProperties((RtfNode)content) : content;
 
-					r.IsBlockContainer = value;
-					r.ContainingCell = section.ContainingCell;
-					r.ContainingRow = section.ContainingRow;
-					r.ContainingParagraph = section.ContainingParagraph;
-					r.ContainingSection = section.ContainingSection;
+					r.PageSize = value;
+					r.LeftMargin = section.LeftMargin;
+					r.TopMargin = section.TopMargin;
+					r.RightMargin = section.RightMargin;
+					r.BottomMargin = section.BottomMargin;
 
 					// The pending frame is committed before the new section is added, so drawn
 					// shapes stay on the old page size.
@@ -158,9 +158,9 @@ internal partial class DocumentContext : C1.C1Word.Objects.IRtfContent, IEnumera
 			// The width and height are swapped only when the current shape disagrees with the
 			// requested orientation. Setting the same value twice is therefore a no-op on the
 			// size.
-			if (value && section.IsBlockContainer.Width < section.IsBlockContainer.Height || !value && section.IsBlockContainer.Width > section.IsBlockContainer.Height)
+			if (value && section.PageSize.Width < section.PageSize.Height || !value && section.PageSize.Width > section.PageSize.Height)
 			{
-				PageSize = new SizeF(section.IsBlockContainer.Height, section.IsBlockContainer.Width);
+				PageSize = new SizeF(section.PageSize.Height, section.PageSize.Width);
 			}
 			landscape = value;
 		}
@@ -247,36 +247,36 @@ internal partial class DocumentContext : C1.C1Word.Objects.IRtfContent, IEnumera
 	[DefaultValue(85.05f)]
 	public float SectionLeft
 	{
-		get { return section.ContainingCell; }
-		set { section.ContainingCell = value; }
+		get { return section.LeftMargin; }
+		set { section.LeftMargin = value; }
 	}
 
 	[DefaultValue(42.55f)]
 	public float SectionTop
 	{
-		get { return section.ContainingParagraph; }
-		set { section.ContainingParagraph = value; }
+		get { return section.RightMargin; }
+		set { section.RightMargin = value; }
 	}
 
 	[DefaultValue(56.7f)]
 	public float SectionRight
 	{
-		get { return section.ContainingRow; }
-		set { section.ContainingRow = value; }
+		get { return section.TopMargin; }
+		set { section.TopMargin = value; }
 	}
 
 	[DefaultValue(56.7f)]
 	public float SectionBottom
 	{
-		get { return section.ContainingSection; }
-		set { section.ContainingSection = value; }
+		get { return section.BottomMargin; }
+		set { section.BottomMargin = value; }
 	}
 
 	[Browsable(false)]
 	[DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)]
 	public RectangleF PrintableArea
 	{
-		get { return section.LeftWidth; }
+		get { return section.TextArea; }
 	}
 
 	[Browsable(false)]
@@ -930,7 +930,7 @@ internal partial class DocumentContext : C1.C1Word.Objects.IRtfContent, IEnumera
 		}
 
 		// 5) add content
-		foreach (RtfNode node in ((SectionProperties)r.Content).IsInline)
+		foreach (RtfNode node in ((SectionProperties)r.Content).Paragraphs)
 		{
 			if (i != null)
 			{
@@ -951,7 +951,7 @@ internal partial class DocumentContext : C1.C1Word.Objects.IRtfContent, IEnumera
 			contentChanged = false;
 			firstPage = false;
 			newSectionPending = false;
-			OnPageAdded(new ChangeTracker(section.IsInline));				// call event
+			OnPageAdded(new ChangeTracker(section.Paragraphs));				// call event
 		}
 		else
 		{
@@ -972,7 +972,7 @@ internal partial class DocumentContext : C1.C1Word.Objects.IRtfContent, IEnumera
 					section.Add(new Paragraph2());
 				}
 			}
-			OnPageAdded(new ChangeTracker(section.IsInline));				// call event
+			OnPageAdded(new ChangeTracker(section.Paragraphs));				// call event
 			contentChanged = false;
 		}
 		// The page counter advances on every new page, including the first.
@@ -987,10 +987,10 @@ internal partial class DocumentContext : C1.C1Word.Objects.IRtfContent, IEnumera
 			section = r;
 			content.Add(section);
 			// Only sections of a non-default kind count as a new page and raise the event.
-			if (section.ContainingSpan != RtfBorderSide.Default)
+			if (section.BreakType != RtfBorderSide.Default)
 			{
 				content.PageIndex++;
-				OnPageAdded(new ChangeTracker(section.IsInline));
+				OnPageAdded(new ChangeTracker(section.Paragraphs));
 			}
 			contentChanged = false;
 			newSectionPending = false;
@@ -2639,20 +2639,20 @@ internal partial class DocumentContext : C1.C1Word.Objects.IRtfContent, IEnumera
 		float pb = m.Bottom * pointsToTweips;
 
 		// A new section is created only when any scaled value differs from the current section.
-		if (u != section.IsBlockContainer
-			|| pl != section.ContainingCell
-			|| pt != section.ContainingRow
-			|| pr != section.ContainingParagraph
-			|| pb != section.ContainingSection
+		if (u != section.PageSize
+			|| pl != section.LeftMargin
+			|| pt != section.TopMargin
+			|| pr != section.RightMargin
+			|| pb != section.BottomMargin
 			)
 		{
 			section = new SectionProperties((RtfNode)content)
 			{
-				IsBlockContainer = u,
-				ContainingCell = pl,
-				ContainingRow = pt,
-				ContainingParagraph = pr,
-				ContainingSection = pb
+				PageSize = u,
+				LeftMargin = pl,
+				TopMargin = pt,
+				RightMargin = pr,
+				BottomMargin = pb
 			};
 			contentChanged = true;
 		}

@@ -1115,11 +1115,11 @@ internal class DocxLoader
             string name = DocxLoader.GetLocalName(reader);
             if (name == "hdr")
             {
-                block = section.TopColor;
+                block = section.Header;
             }
             else if (name == "ftr")
             {
-                block = section.LeftColor;
+                block = section.Footer;
             }
             else if (name == "sdt")
             {
@@ -2655,7 +2655,7 @@ internal class DocxLoader
             }
             if (matchingStart == null && parent is SectionProperties)
             {
-                matchingStart = this.FindBookmarkStart(((SectionProperties)parent).IsInline, bookmarkEnd.Id);
+                matchingStart = this.FindBookmarkStart(((SectionProperties)parent).Paragraphs, bookmarkEnd.Id);
             }
             // Every end pops one name, whether or not a start was found. The name is used only
             // when no start matched.
@@ -2733,7 +2733,7 @@ internal class DocxLoader
                             height = DocxLoader.ParseLength(reader.Value);
                         }
                     }
-                    section.IsBlockContainer = new SizeF((float)width, (float)height);
+                    section.PageSize = new SizeF((float)width, (float)height);
                 }
                 else if (name == "pgMar")
                 {
@@ -2742,27 +2742,27 @@ internal class DocxLoader
                         string attribute = DocxLoader.GetLocalName(reader);
                         if (attribute == "top")
                         {
-                            section.ContainingRow = DocxLoader.ParseLength(reader.Value);
+                            section.TopMargin = DocxLoader.ParseLength(reader.Value);
                         }
                         else if (attribute == "right")
                         {
-                            section.ContainingParagraph = DocxLoader.ParseLength(reader.Value);
+                            section.RightMargin = DocxLoader.ParseLength(reader.Value);
                         }
                         else if (attribute == "bottom")
                         {
-                            section.ContainingSection = DocxLoader.ParseLength(reader.Value);
+                            section.BottomMargin = DocxLoader.ParseLength(reader.Value);
                         }
                         else if (attribute == "left")
                         {
-                            section.ContainingCell = DocxLoader.ParseLength(reader.Value);
+                            section.LeftMargin = DocxLoader.ParseLength(reader.Value);
                         }
                         else if (attribute == "header")
                         {
-                            section.RightColor = DocxLoader.ParseLength(reader.Value);
+                            section.HeaderDistance = DocxLoader.ParseLength(reader.Value);
                         }
                         else if (attribute == "footer")
                         {
-                            section.BottomColor = DocxLoader.ParseLength(reader.Value);
+                            section.FooterDistance = DocxLoader.ParseLength(reader.Value);
                         }
                     }
                 }
@@ -2781,15 +2781,15 @@ internal class DocxLoader
                         string sectionType = reader.Value;
                         if (sectionType == "evenPage")
                         {
-                            section.ContainingSpan = RtfBorderSide.c;
+                            section.BreakType = RtfBorderSide.c;
                         }
                         else if (sectionType == "continuous")
                         {
-                            section.ContainingSpan = RtfBorderSide.d;
+                            section.BreakType = RtfBorderSide.d;
                         }
                         else if (sectionType == "oddPage")
                         {
-                            section.ContainingSpan = RtfBorderSide.b;
+                            section.BreakType = RtfBorderSide.b;
                         }
                     }
                 }
@@ -2804,7 +2804,7 @@ internal class DocxLoader
                         }
                         else if (attribute == "space")
                         {
-                            section.HorizontalColor = DocxLoader.ParseLength(reader.Value);
+                            section.ColumnSpacing = DocxLoader.ParseLength(reader.Value);
                         }
                     }
                 }
@@ -2825,8 +2825,8 @@ internal class DocxLoader
                     }
                     // More col elements than the cols count fails the format check, so cols must
                     // come before col.
-                    DocxLoader.Check(section.Parent.Count < columnCount);
-                    section.Parent.Add(column);
+                    DocxLoader.Check(section.Columns.Count < columnCount);
+                    section.Columns.Add(column);
                 }
                 else if (name == "headerReference" || name == "footerReference")
                 {
@@ -2844,9 +2844,9 @@ internal class DocxLoader
             else if (nodeType == XmlNodeType.EndElement && reader.Depth <= depth)
             {
                 // Missing col elements are padded with default columns up to the declared count.
-                while (section.Parent.Count < columnCount)
+                while (section.Columns.Count < columnCount)
                 {
-                    section.Parent.Add(new RtfColumn());
+                    section.Columns.Add(new RtfColumn());
                 }
                 return;
             }
@@ -3048,12 +3048,12 @@ internal class DocxLoader
                     // into that one, and it is also listed in the section body.
                     if (node is SectionProperties)
                     {
-                        this.doc.CurrentSectionBody.IsInline.Add(node);
+                        this.doc.CurrentSectionBody.Paragraphs.Add(node);
                         section = (SectionProperties)node;
                     }
                     else if (node is GroupNode)
                     {
-                        section.IsInline.Add(node);
+                        section.Paragraphs.Add(node);
                     }
                 }
             }

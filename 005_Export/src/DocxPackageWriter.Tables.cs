@@ -429,10 +429,10 @@ internal partial class DocxPackageWriter
         writer.WriteStartElement("sectPr", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
         // Only the final section gets the distinct revision id.
         writer.WriteAttributeString("w", "rsidR", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", isLast ? "003E491C" : "00000000");
-        if (section.ContainingSpan != 0)
+        if (section.BreakType != 0)
         {
             writer.WriteStartElement("type", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
-            switch (section.ContainingSpan)
+            switch (section.BreakType)
             {
                 case RtfBorderSide.EvenPage:
                     writer.WriteAttributeString("w", "val", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", "evenPage");
@@ -446,9 +446,9 @@ internal partial class DocxPackageWriter
             }
             writer.WriteEndElement();
         }
-        if (section.TopColor.Paragraphs.Count > 0)
+        if (section.Header.Paragraphs.Count > 0)
         {
-            string headerPart = this.AddStoryPart(section.TopColor);
+            string headerPart = this.AddStoryPart(section.Header);
             // The relationship id is the 1-based position of the story part in the current part's
             // target list. This depends on AddStoryPart having registered the part there first.
             int headerId = 1 + hyperlinkTargets[currentPartName].IndexOf(headerPart);
@@ -457,16 +457,16 @@ internal partial class DocxPackageWriter
             writer.WriteAttributeString("r", "id", "http://schemas.openxmlformats.org/officeDocument/2006/relationships", string.Format("rId{0}", headerId));
             writer.WriteEndElement();
         }
-        if (section.LeftColor.Paragraphs.Count > 0)
+        if (section.Footer.Paragraphs.Count > 0)
         {
-            string footerPart = this.AddStoryPart(section.LeftColor);
+            string footerPart = this.AddStoryPart(section.Footer);
             int footerId = 1 + hyperlinkTargets[currentPartName].IndexOf(footerPart);
             writer.WriteStartElement("footerReference", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
             writer.WriteAttributeString("w", "type", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", "default");
             writer.WriteAttributeString("r", "id", "http://schemas.openxmlformats.org/officeDocument/2006/relationships", string.Format("rId{0}", footerId));
             writer.WriteEndElement();
         }
-        var pageSize = section.IsBlockContainer;
+        var pageSize = section.PageSize;
         // Points are converted to twips (times 20) and capped at 32767. Example: a 612-point width
         // becomes 12240.
         int pageWidth = Math.Min((int)Math.Round((double)(pageSize.Width * 20f)), 32767);
@@ -482,12 +482,12 @@ internal partial class DocxPackageWriter
         }
         writer.WriteEndElement();
         writer.WriteStartElement("pgMar", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
-        writer.WriteAttributeString("w", "top", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ToTwips(section.ContainingRow));
-        writer.WriteAttributeString("w", "right", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ToTwips(section.ContainingParagraph));
-        writer.WriteAttributeString("w", "bottom", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ToTwips(section.ContainingSection));
-        writer.WriteAttributeString("w", "left", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ToTwips(section.ContainingCell));
-        writer.WriteAttributeString("w", "header", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ToTwips(section.RightColor));
-        writer.WriteAttributeString("w", "footer", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ToTwips(section.BottomColor));
+        writer.WriteAttributeString("w", "top", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ToTwips(section.TopMargin));
+        writer.WriteAttributeString("w", "right", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ToTwips(section.RightMargin));
+        writer.WriteAttributeString("w", "bottom", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ToTwips(section.BottomMargin));
+        writer.WriteAttributeString("w", "left", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ToTwips(section.LeftMargin));
+        writer.WriteAttributeString("w", "header", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ToTwips(section.HeaderDistance));
+        writer.WriteAttributeString("w", "footer", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ToTwips(section.FooterDistance));
         writer.WriteAttributeString("w", "gutter", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", "0");
         writer.WriteEndElement();
         if (((RtfBorders)section).TopWidth > 0f || ((RtfBorders)section).BottomWidth > 0f || ((RtfBorders)section).LeftWidth > 0f || ((RtfBorders)section).RightWidth > 0f)
@@ -495,18 +495,18 @@ internal partial class DocxPackageWriter
             this.WriteBorders(writer, "pgBorders", section);
         }
         writer.WriteStartElement("cols", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
-        int columnCount = section.Parent.Count;
+        int columnCount = section.Columns.Count;
         bool hasWidths = false;
         if (columnCount > 0)
         {
-            writer.WriteAttributeString("w", "num", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", section.Parent.Count.ToString());
+            writer.WriteAttributeString("w", "num", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", section.Columns.Count.ToString());
         }
-        writer.WriteAttributeString("w", "space", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ToTwips(section.HorizontalColor));
+        writer.WriteAttributeString("w", "space", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ToTwips(section.ColumnSpacing));
         // Per-column col elements are written only when at least one width differs from -1.
         // Otherwise Word spaces the columns evenly.
         for (int i = 0; i < columnCount; i++)
         {
-            if (section.Parent[i].Width != -1f)
+            if (section.Columns[i].Width != -1f)
             {
                 hasWidths = true;
                 break;
@@ -516,7 +516,7 @@ internal partial class DocxPackageWriter
         {
             for (int i = 0; i < columnCount; i++)
             {
-                RtfColumn column = section.Parent[i];
+                RtfColumn column = section.Columns[i];
                 writer.WriteStartElement("col", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
                 if (column.Width != -1f)
                 {
@@ -541,10 +541,10 @@ internal partial class DocxPackageWriter
     {
         Paragraph2 paragraph = null;
         List<SectionProperties> subSections = new List<SectionProperties>();
-        TocField tocField = section.LeftStyle;
+        TocField tocField = section.Toc;
         // Inline items are gathered into one paragraph until a block item arrives. That block item
         // then flushes the pending paragraph and is written on its own.
-        foreach (RtfNode item in section.IsInline)
+        foreach (RtfNode item in section.Paragraphs)
         {
             if (!(item is ContentBlock))
             {

@@ -150,7 +150,7 @@ class RtfColumns : RtfObjectCollection
         {
             throw new FormatException("The owner is RTF section only.");
         }
-        RtfColumns cloneobj = ((SectionProperties)parent).Parent;
+        RtfColumns cloneobj = ((SectionProperties)parent).Columns;
         cloneobj.Clear();
         for (int m = 0; m < Count; m++)
         {

@@ -85,7 +85,7 @@ internal class SectionProperties : RtfBorders, IFieldHost, IRtfContent, IEnumera
 		}
 	}
 
-	public RtfColumns Parent
+	public RtfColumns Columns
 	{
 		get
 		{
@@ -93,7 +93,7 @@ internal class SectionProperties : RtfBorders, IFieldHost, IRtfContent, IEnumera
 		}
 	}
 
-	public RectangleF LeftWidth
+	public RectangleF TextArea
 	{
 		get
 		{
@@ -103,7 +103,7 @@ internal class SectionProperties : RtfBorders, IFieldHost, IRtfContent, IEnumera
 		}
 	}
 
-	public SizeF IsBlockContainer
+	public SizeF PageSize
 	{
 		get
 		{
@@ -119,7 +119,7 @@ internal class SectionProperties : RtfBorders, IFieldHost, IRtfContent, IEnumera
 		}
 	}
 
-	public float ContainingCell
+	public float LeftMargin
 	{
 		get
 		{
@@ -131,7 +131,7 @@ internal class SectionProperties : RtfBorders, IFieldHost, IRtfContent, IEnumera
 		}
 	}
 
-	public float ContainingParagraph
+	public float RightMargin
 	{
 		get
 		{
@@ -143,7 +143,7 @@ internal class SectionProperties : RtfBorders, IFieldHost, IRtfContent, IEnumera
 		}
 	}
 
-	public float ContainingRow
+	public float TopMargin
 	{
 		get
 		{
@@ -155,7 +155,7 @@ internal class SectionProperties : RtfBorders, IFieldHost, IRtfContent, IEnumera
 		}
 	}
 
-	public float ContainingSection
+	public float BottomMargin
 	{
 		get
 		{
@@ -179,7 +179,7 @@ internal class SectionProperties : RtfBorders, IFieldHost, IRtfContent, IEnumera
 		}
 	}
 
-	public RtfBorderSide ContainingSpan
+	public RtfBorderSide BreakType
 	{
 		get
 		{
@@ -191,7 +191,7 @@ internal class SectionProperties : RtfBorders, IFieldHost, IRtfContent, IEnumera
 		}
 	}
 
-	public ParagraphCollection IsInline
+	public ParagraphCollection Paragraphs
 	{
 		get
 		{
@@ -199,7 +199,7 @@ internal class SectionProperties : RtfBorders, IFieldHost, IRtfContent, IEnumera
 		}
 	}
 
-	public TocField LeftStyle
+	public TocField Toc
 	{
 		get
 		{
@@ -213,11 +213,11 @@ internal class SectionProperties : RtfBorders, IFieldHost, IRtfContent, IEnumera
 
 	TocField FieldHost.Toc
 	{
-		get { return this.LeftStyle; }
-		set { this.LeftStyle = value; }
+		get { return this.Toc; }
+		set { this.Toc = value; }
 	}
 
-	public HeaderSection TopColor
+	public HeaderSection Header
 	{
 		get
 		{
@@ -225,7 +225,7 @@ internal class SectionProperties : RtfBorders, IFieldHost, IRtfContent, IEnumera
 		}
 	}
 
-	public FooterSection LeftColor
+	public FooterSection Footer
 	{
 		get
 		{
@@ -233,7 +233,7 @@ internal class SectionProperties : RtfBorders, IFieldHost, IRtfContent, IEnumera
 		}
 	}
 
-	public float RightColor
+	public float HeaderDistance
 	{
 		get
 		{
@@ -245,7 +245,7 @@ internal class SectionProperties : RtfBorders, IFieldHost, IRtfContent, IEnumera
 		}
 	}
 
-	public float BottomColor
+	public float FooterDistance
 	{
 		get
 		{
@@ -257,7 +257,7 @@ internal class SectionProperties : RtfBorders, IFieldHost, IRtfContent, IEnumera
 		}
 	}
 
-	internal float HorizontalColor
+	internal float ColumnSpacing
 	{
 		get
 		{
@@ -269,7 +269,7 @@ internal class SectionProperties : RtfBorders, IFieldHost, IRtfContent, IEnumera
 		}
 	}
 
-	internal WordDocument VerticalColor
+	internal WordDocument RootDocument
 	{
 		get
 		{
@@ -327,7 +327,7 @@ internal class SectionProperties : RtfBorders, IFieldHost, IRtfContent, IEnumera
 	internal List<ListItem> FindFieldCharacters(int value)
 	{
 		List<ListItem> list = new List<ListItem>();
-		foreach (RtfNode current in this.IsInline)
+		foreach (RtfNode current in this.Paragraphs)
 		{
 			Paragraph2 paragraph = current as Paragraph2;
 			if (paragraph != null)
@@ -527,18 +527,18 @@ internal class SectionProperties : RtfBorders, IFieldHost, IRtfContent, IEnumera
 		}
 		if (!flag)
 		{
-			writer.WriteTwips("pgwsxn", this.IsBlockContainer.Width);
-			writer.WriteTwips("pghsxn", this.IsBlockContainer.Height);
-			writer.WriteTwips("marglsxn", this.ContainingCell);
-			writer.WriteTwips("margrsxn", this.ContainingParagraph);
-			writer.WriteTwips("margtsxn", this.ContainingRow);
-			writer.WriteTwips("margbsxn", this.ContainingSection);
+			writer.WriteTwips("pgwsxn", this.PageSize.Width);
+			writer.WriteTwips("pghsxn", this.PageSize.Height);
+			writer.WriteTwips("marglsxn", this.LeftMargin);
+			writer.WriteTwips("margrsxn", this.RightMargin);
+			writer.WriteTwips("margtsxn", this.TopMargin);
+			writer.WriteTwips("margbsxn", this.BottomMargin);
 		}
 		this.WriteBorderSide(writer, "pgbrdrt");
 		this.WriteBorderSide(writer, "pgbrdrl");
 		this.WriteBorderSide(writer, "pgbrdrb");
 		this.WriteBorderSide(writer, "pgbrdrr");
-		bool flag2 = this.IsBlockContainer.Width > this.IsBlockContainer.Height;
+		bool flag2 = this.PageSize.Width > this.PageSize.Height;
 		bool flag3 = this.header.Paragraphs.Count > 0 || this.footer.Paragraphs.Count > 0;
 		if ((!flag || this.columns.Count > 0) || flag2 || flag3)
 		{

@@ -472,12 +472,12 @@ internal class WordDocument : SectionProperties
 
 		_info.WriteRtf(writer);
 		// Paper width and height are capped at 1580 before they are written.
-		writer.WriteControl("paperw", Math.Min(base.IsBlockContainer.Width, 1580f));
-		writer.WriteControl("paperh", Math.Min(base.IsBlockContainer.Height, 1580f));
-		writer.WriteControl("margl", base.ContainingCell);
-		writer.WriteControl("margr", base.ContainingParagraph);
-		writer.WriteControl("margt", base.ContainingRow);
-		writer.WriteControl("margb", base.ContainingSection);
+		writer.WriteControl("paperw", Math.Min(base.PageSize.Width, 1580f));
+		writer.WriteControl("paperh", Math.Min(base.PageSize.Height, 1580f));
+		writer.WriteControl("margl", base.LeftMargin);
+		writer.WriteControl("margr", base.RightMargin);
+		writer.WriteControl("margt", base.TopMargin);
+		writer.WriteControl("margb", base.BottomMargin);
 
 		// Ends the document-level property run before the body content is written.
 		writer.WriteProperty();

@@ -499,12 +499,12 @@ namespace C1.Win.Document.Export
             var pageWidth = Offset2Point(p.Width, 0d);
             var pageHeight = Offset2Point(p.Height, 0d);
             var docSize = new SizeF(pageWidth, pageHeight);
-            mb.IsBlockContainer = docSize;
+            mb.PageSize = docSize;
 
-            mb.ContainingCell = Offset2Point(p.LeftMargin, 0d);
-            mb.ContainingRow = Offset2Point(p.TopMargin, 0d);
-            mb.ContainingParagraph = Offset2Point(p.RightMargin, 0d);
-            mb.ContainingSection = Offset2Point(p.BottomMargin, 0d);
+            mb.LeftMargin = Offset2Point(p.LeftMargin, 0d);
+            mb.TopMargin = Offset2Point(p.TopMargin, 0d);
+            mb.RightMargin = Offset2Point(p.RightMargin, 0d);
+            mb.BottomMargin = Offset2Point(p.BottomMargin, 0d);
         }
 
         /// <summary>
@@ -1422,14 +1422,14 @@ namespace C1.Win.Document.Export
                 if (GetLinksCount(curDocument.Section) > 0)
                 {
                     section = new SectionProperties();
-                    section.ContainingSpan = RtfBorderSide.All;
-                    curDocument.Section.Parent.Clone(section);
+                    section.BreakType = RtfBorderSide.All;
+                    curDocument.Section.Columns.Clone(section);
                     this.CurrentContainer.Add(section);
                 }
                 if (section == null)
                     section = curDocument.Section;
                 this.ApplyBorders(section, item.Style);
-                this.CurrentContainer = section.IsInline;
+                this.CurrentContainer = section.Paragraphs;
             }
 
             try
@@ -2491,13 +2491,13 @@ namespace C1.Win.Document.Export
             var savedContent = this.headerFooterContent;
             if (node.Kind == RtfNodeKind.Header)
             {
-                _RtfDocument.CurrentSectionBody.RightColor = _RtfDocument.CurrentSectionBody.ContainingRow + this.ToInch(node.Bounds.Height, 0d);
-                this.headerFooterContent = _RtfDocument.CurrentSectionBody.TopColor;
+                _RtfDocument.CurrentSectionBody.HeaderDistance = _RtfDocument.CurrentSectionBody.TopMargin + this.ToInch(node.Bounds.Height, 0d);
+                this.headerFooterContent = _RtfDocument.CurrentSectionBody.Header;
             }
             else if (node.Kind == RtfNodeKind.Footer)
             {
-                _RtfDocument.CurrentSectionBody.BottomColor = _RtfDocument.CurrentSectionBody.ContainingSection + this.ToInch(node.Bounds.Height, 0d);
-                this.headerFooterContent = _RtfDocument.CurrentSectionBody.LeftColor;
+                _RtfDocument.CurrentSectionBody.FooterDistance = _RtfDocument.CurrentSectionBody.BottomMargin + this.ToInch(node.Bounds.Height, 0d);
+                this.headerFooterContent = _RtfDocument.CurrentSectionBody.Footer;
             }
             try
             {
@@ -2634,7 +2634,7 @@ namespace C1.Win.Document.Export
             var frame = new DrawingNode(container.Current);
             frame.ContainingRow = 0f;
             if (node.Kind == RtfNodeKind.Header)
-                frame.ContainingSection = -(_RtfDocument.CurrentSectionBody.RightColor - _RtfDocument.CurrentSectionBody.ContainingRow);
+                frame.ContainingSection = -(_RtfDocument.CurrentSectionBody.HeaderDistance - _RtfDocument.CurrentSectionBody.TopMargin);
             else if (node.Kind == RtfNodeKind.Footer)
                 frame.ContainingSection = 0f;
             frame.ContainingBlock = this.ToInch(node.Bounds.Width, 0d);
