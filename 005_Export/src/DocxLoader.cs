@@ -2173,11 +2173,11 @@ internal class DocxLoader
                         string attribute = DocxLoader.GetLocalName(reader);
                         if (attribute == "w")
                         {
-                            table.IsInline = DocxLoader.ParseLength(reader.Value);
+                            table.PreferredWidth = DocxLoader.ParseLength(reader.Value);
                         }
                         else if (attribute == "type" && reader.Value.Equals("auto"))
                         {
-                            table.IsInline = 0f;
+                            table.PreferredWidth = 0f;
                         }
                     }
                 }
@@ -2190,11 +2190,11 @@ internal class DocxLoader
                         {
                             // tblInd is taken as a raw number here, without the twip conversion
                             // used for the table width.
-                            table.RightColor = (float)DocxLoader.ParseDouble(reader.Value);
+                            table.Indent = (float)DocxLoader.ParseDouble(reader.Value);
                         }
                         else if (attribute == "type" && reader.Value.Equals("auto"))
                         {
-                            table.RightColor = 0f;
+                            table.Indent = 0f;
                         }
                     }
                 }
@@ -2230,7 +2230,7 @@ internal class DocxLoader
                         }
                         // Table justification also updates the document's current alignment.
                         this.doc.Alignment = DocxLoader.ParseAlignment(reader.Value);
-                        table.ContainingSpan = DocxLoader.ApplyHorizontalAlignment(table.ContainingSpan, this.doc.Alignment);
+                        table.Alignment = DocxLoader.ApplyHorizontalAlignment(table.Alignment, this.doc.Alignment);
                     }
                 }
                 else if (name == "tblStyle")
@@ -2239,7 +2239,7 @@ internal class DocxLoader
                     {
                         if (DocxLoader.GetLocalName(reader) == "val")
                         {
-                            table.ContainingBlock = this.doc.Content.ContainingSection[reader.Value] as TableStyle;
+                            table.Style = this.doc.Content.ContainingSection[reader.Value] as TableStyle;
                         }
                     }
                 }
@@ -2249,7 +2249,7 @@ internal class DocxLoader
                     {
                         if (DocxLoader.GetLocalName(reader) == "w")
                         {
-                            table.LeftColor.Add(DocxLoader.ParseLength(reader.Value));
+                            table.ColumnValues.Add(DocxLoader.ParseLength(reader.Value));
                         }
                     }
                 }
@@ -2258,7 +2258,7 @@ internal class DocxLoader
                     RtfRow row = this.ReadTableRow(reader, table, alignment);
                     if (row != null)
                     {
-                        table.ContainingRow.Add(row);
+                        table.Rows.Add(row);
                     }
                 }
             }
@@ -2286,19 +2286,19 @@ internal class DocxLoader
                 }
                 // Grid column widths fill in cells that set no width of their own. The scan stops
                 // after the first row that received any width.
-                if (table.LeftColor.Count > 0)
+                if (table.ColumnValues.Count > 0)
                 {
                     int assigned = 0;
-                    for (int i = 0; i < table.ContainingRow.Count; i++)
+                    for (int i = 0; i < table.Rows.Count; i++)
                     {
-                        for (int j = 0; j < table.LeftColor.Count; j++)
+                        for (int j = 0; j < table.ColumnValues.Count; j++)
                         {
                             RtfCell cell = table[i, j];
                             // Only cells with no width of their own are filled. A cell that
                             // already has a width keeps it.
                             if (cell != null && cell.IsMainMerged && cell.MergeType == default && cell.Width == 0f)
                             {
-                                cell.Width = table.LeftColor[j];
+                                cell.Width = table.ColumnValues[j];
                                 assigned++;
                             }
                         }
@@ -2323,7 +2323,7 @@ internal class DocxLoader
             return null;
         }
 
-        RtfRow row = new RtfRow(table.ContainingRow);
+        RtfRow row = new RtfRow(table.Rows);
         bool inExceptions = false;
         bool inCellMargins = false;
         while (reader.Read())
@@ -2513,7 +2513,7 @@ internal class DocxLoader
                             // Example: a merge starting at row 2 that spans 2 rows covers rows 2
                             // and 3. It matches only when the table holds 4 rows, so the row being
                             // read is row 4.
-                            if (rowIndex + rowSpan != cell.Table.ContainingRow.Count)
+                            if (rowIndex + rowSpan != cell.Table.Rows.Count)
                             {
                                 continue;
                             }

@@ -13,26 +13,26 @@ internal partial class DocxPackageWriter
     {
         writer.WriteStartElement("tbl", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
         writer.WriteStartElement("tblPr", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
-        if (table.ContainingBlock != null && colorFormatter.Content.ContainingSection.Contains(table.ContainingBlock))
+        if (table.Style != null && colorFormatter.Content.ContainingSection.Contains(table.Style))
         {
             writer.WriteStartElement("tblStyle", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
-            writer.WriteAttributeString("w", "val", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ((Style2)table.ContainingBlock).Name);
+            writer.WriteAttributeString("w", "val", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ((Style2)table.Style).Name);
             writer.WriteEndElement();
         }
         // A negative value omits tblW. Zero is written as auto width, and a positive value as a
         // fixed width.
-        if (table.IsInline >= 0f)
+        if (table.PreferredWidth >= 0f)
         {
             writer.WriteStartElement("tblW", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
-            writer.WriteAttributeString("w", "w", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ToTwips(table.IsInline));
-            if (table.IsInline == 0f)
+            writer.WriteAttributeString("w", "w", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ToTwips(table.PreferredWidth));
+            if (table.PreferredWidth == 0f)
             {
                 writer.WriteAttributeString("w", "type", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", "auto");
             }
             writer.WriteEndElement();
         }
         string alignment = string.Empty;
-        switch (table.ContainingSpan)
+        switch (table.Alignment)
         {
             case ContentAlignment.TopCenter:
             case ContentAlignment.MiddleCenter:
@@ -70,12 +70,12 @@ internal partial class DocxPackageWriter
         // code read the last element and the loop below take differences.
         List<float> gridLines = new List<float>();
         gridLines.Add(0f);
-        if (table.LeftColor.Count > 0)
+        if (table.ColumnValues.Count > 0)
         {
             float position = 0f;
-            for (int columnIndex = 0; columnIndex < table.LeftColor.Count; columnIndex++)
+            for (int columnIndex = 0; columnIndex < table.ColumnValues.Count; columnIndex++)
             {
-                position += table.LeftColor[columnIndex];
+                position += table.ColumnValues[columnIndex];
                 gridLines.Add(position);
             }
         }
@@ -84,10 +84,10 @@ internal partial class DocxPackageWriter
             // With no explicit column widths, grid lines are collected from the cumulative right
             // edges of every cell in every row. Edges within 2 points of an existing line are
             // merged, so rounding noise does not add slivers of columns.
-            for (int rowIndex = 0; rowIndex < table.ContainingRow.Count; rowIndex++)
+            for (int rowIndex = 0; rowIndex < table.Rows.Count; rowIndex++)
             {
                 float position = 0f;
-                for (int columnIndex = 0; columnIndex < table.ContainingParagraph; columnIndex++)
+                for (int columnIndex = 0; columnIndex < table.ColumnCount; columnIndex++)
                 {
                     RtfCell cell = table[rowIndex, columnIndex];
                     if (cell != null && cell.IsMainMerged)
@@ -130,9 +130,9 @@ internal partial class DocxPackageWriter
             previous = gridLines[index];
         }
         writer.WriteEndElement();
-        for (int rowIndex = 0; rowIndex < table.ContainingRow.Count; rowIndex++)
+        for (int rowIndex = 0; rowIndex < table.Rows.Count; rowIndex++)
         {
-            this.WriteTableRow(writer, table.ContainingRow[rowIndex], gridLines);
+            this.WriteTableRow(writer, table.Rows[rowIndex], gridLines);
         }
         writer.WriteEndElement();
     }
@@ -144,10 +144,10 @@ internal partial class DocxPackageWriter
         writer.WriteAttributeString("w", "rsidR", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", "00000000");
         writer.WriteAttributeString("w", "rsidRPr", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", "00C871B3");
         writer.WriteStartElement("tblPrEx", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
-        if (row.HorizontalColor.ContainingBlock != null && colorFormatter.Content.ContainingSection.Contains(row.HorizontalColor.ContainingBlock))
+        if (row.HorizontalColor.Style != null && colorFormatter.Content.ContainingSection.Contains(row.HorizontalColor.Style))
         {
             writer.WriteStartElement("tblStyle", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
-            writer.WriteAttributeString("w", "val", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ((Style2)row.HorizontalColor.ContainingBlock).Name);
+            writer.WriteAttributeString("w", "val", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ((Style2)row.HorizontalColor.Style).Name);
             writer.WriteEndElement();
         }
         writer.WriteStartElement("tblCellMar", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
@@ -282,7 +282,7 @@ internal partial class DocxPackageWriter
             }
             writer.WriteEndElement();
         }
-        if (cell.Table.ContainingBlock == null || !((RtfBorders)cell).HasNoBorders)
+        if (cell.Table.Style == null || !((RtfBorders)cell).HasNoBorders)
         {
             this.WriteBorders(writer, "tcBorders", cell, true);
             this.WriteCellMargins(writer, "tcMar", cell);

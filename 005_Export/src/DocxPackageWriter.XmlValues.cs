@@ -105,7 +105,7 @@ internal partial class DocxPackageWriter
 			else
 			{
 				// The table's bottom border only falls through to cells in the last row.
-				borderInstance = (cell.Row.Parent == cell.Table.ContainingRow.Count - 1) ? cell.Table : borderInstance;
+				borderInstance = (cell.Row.Parent == cell.Table.Rows.Count - 1) ? cell.Table : borderInstance;
 			}
 		}
 

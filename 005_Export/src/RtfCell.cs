@@ -85,7 +85,7 @@ internal class RtfCell : AlignedItem
 			Table2 table = this.Table;
 			for (int iRow = 1; iRow < this.RowSpan; ++iRow)
 			{
-				RtfRow nextRow = table.ContainingRow[nRowIndex + iRow];
+				RtfRow nextRow = table.Rows[nRowIndex + iRow];
 				nHeight += nextRow.VerticalSpacing;
 				nHeight += nextRow.LeftWidth;
 				nHeight += nextRow.VerticalPadding;
@@ -389,7 +389,7 @@ internal class RtfCell : AlignedItem
 					continue;
 				}
 				RtfCell fake = Table[rowIndex + nRow, colIndex + nCol];
-				RtfRow row = Table.ContainingRow[rowIndex + nRow];
+				RtfRow row = Table.Rows[rowIndex + nRow];
 				if (bCreateCells)
 				{
 					if (null == fake || fake.IsMainMerged)
@@ -564,7 +564,7 @@ internal class RtfCell : AlignedItem
 
 				tmp.ReadRtf(r);
 
-				int nestingLevel = this.Table.BottomColor;
+				int nestingLevel = this.Table.NestingLevel;
 
 				if (tmp.NestingLevel > nestingLevel)
 				{
@@ -818,7 +818,7 @@ internal class RtfCell : AlignedItem
 	{
 		int iRow = Row.Parent;
 		int iCol = Index;
-		int iRowMax = Table.ContainingRow.Count - 1;
+		int iRowMax = Table.Rows.Count - 1;
 		int iColMax = Row.ContainingSection.Count - 1;
 
 		switch (MergeType)
@@ -866,9 +866,9 @@ internal class RtfCell : AlignedItem
 		BorderedFrame borders;
 
 		Table2 table = this.Table;
-		BorderedFrame tableBorder = table.ContainingBlock != null ? table.ContainingBlock.Cell : null;
+		BorderedFrame tableBorder = table.Style != null ? table.Style.Cell : null;
 		if (tableBorder != null && !tableBorder.HasAnyBorder)
-			tableBorder = table.ContainingBlock.Grid;
+			tableBorder = table.Style.Grid;
 
 		if (TopWidth < 0)
 		{

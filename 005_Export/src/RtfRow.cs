@@ -65,7 +65,7 @@ class RtfRow : AlignedItem
     {
         get
         {
-            return HorizontalColor.ContainingRow.IndexOf(this);
+            return HorizontalColor.Rows.IndexOf(this);
         }
     }
 
@@ -266,7 +266,7 @@ class RtfRow : AlignedItem
                 case "ts":
                     Style2 prop = reader.Context.Content.ContainingSection.FindStyle("ts", num.Value);
                     DocumentContext.ThrowIfNotRtf(prop != null && prop is TableStyle);
-                    HorizontalColor.ContainingBlock = (TableStyle)prop;
+                    HorizontalColor.Style = (TableStyle)prop;
                     return true;
                 case "trpaddfl":
                 case "trpaddfr":
@@ -313,7 +313,7 @@ class RtfRow : AlignedItem
             switch (reader.CurrentText)
             {
                 case "trkeep":
-                    HorizontalColor.Parent = true;
+                    HorizontalColor.IsHeaderRepeated = true;
                     return true;
                 case "lastrow":
                     _lastRow = true;
@@ -426,8 +426,8 @@ class RtfRow : AlignedItem
                     switch (reader.CurrentText)
                     {
                         case "irow":
-                            if (HorizontalColor != null && HorizontalColor.ContainingRow.Count > num.Value)
-                                cell = HorizontalColor.ContainingRow[num.Value];
+                            if (HorizontalColor != null && HorizontalColor.Rows.Count > num.Value)
+                                cell = HorizontalColor.Rows[num.Value];
                             _itbl = num.Value;
                             break;
                         case "irowband":
@@ -468,9 +468,9 @@ class RtfRow : AlignedItem
 
         writer.WriteKeyword(@"trowd");
 
-        if (HorizontalColor.ContainingBlock != null)
+        if (HorizontalColor.Style != null)
         {
-            writer.WriteProperty(@"ts", HorizontalColor.ContainingBlock.ContainingRow);
+            writer.WriteProperty(@"ts", HorizontalColor.Style.ContainingRow);
         }
         if (this._height != 0)
         {
@@ -480,11 +480,11 @@ class RtfRow : AlignedItem
         {
             writer.WriteProperty(@"trwWidth", this._width);
         }
-        if (HorizontalColor.Parent)
+        if (HorizontalColor.IsHeaderRepeated)
         {
             writer.WriteKeyword(@"trkeep");
         }
-        if (Parent <= HorizontalColor.IsBlockContainer)
+        if (Parent <= HorizontalColor.HeaderIndex)
         {
             writer.WriteKeyword(@"trhdr");
         }
@@ -512,11 +512,11 @@ class RtfRow : AlignedItem
         }
 
         int lastRowIndex = -1;
-        BorderedFrame styleBorders = HorizontalColor.ContainingBlock != null ? HorizontalColor.ContainingBlock.Cell : null;
+        BorderedFrame styleBorders = HorizontalColor.Style != null ? HorizontalColor.Style.Cell : null;
         if (styleBorders != null && !styleBorders.HasAnyBorder)
         {
-            styleBorders = HorizontalColor.ContainingBlock.Grid;
-            lastRowIndex = HorizontalColor.ContainingRow.Count - 1;
+            styleBorders = HorizontalColor.Style.Grid;
+            lastRowIndex = HorizontalColor.Rows.Count - 1;
         }
 
         BorderedFrame border = HasTopBorder || HorizontalColor.HasTopBorder ? BorderSource(HasTopBorder) : cellIndex == 0 ? styleBorders : null;
@@ -608,7 +608,7 @@ class RtfRow : AlignedItem
     /// </summary>
     internal void WriteSpacing(RtfWriter writer)
     {
-        RtfRow styleRow = HorizontalColor.ContainingBlock != null ? HorizontalColor.ContainingBlock.Row : null;
+        RtfRow styleRow = HorizontalColor.Style != null ? HorizontalColor.Style.Row : null;
         RtfRow tmp = _spacingLeft > 0 || _spacingTop > 0 || _spacingBottom > 0 || _spacingRight > 0 ? this : styleRow;
         if (tmp != null && tmp._spacingLeft > 0)
         {

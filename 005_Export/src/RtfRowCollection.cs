@@ -47,7 +47,7 @@ internal class RtfRowCollection : RtfObjectCollection
 	{
 		int n = 0;
 
-		if (Table.BottomColor < 2)
+		if (Table.NestingLevel < 2)
 			this.Clear();
 
 		while (r.CurrentText.Length > 2 && r.CurrentText.StartsWith("cl", StringComparison.Ordinal))
@@ -73,7 +73,7 @@ internal class RtfRowCollection : RtfObjectCollection
 			} while (r.IsIgnorable);
 		}
 
-		if (Table.BottomColor <= 1)
+		if (Table.NestingLevel <= 1)
 			ReadCells(r);
 	}
 
@@ -145,6 +145,6 @@ internal class RtfRowCollection : RtfObjectCollection
 	{
 		Table2 table = this.Table;
 		if (table != null)
-			table.ContainingParagraph = Math.Max(Count, table.ContainingParagraph);
+			table.ColumnCount = Math.Max(Count, table.ColumnCount);
 	}
 }

@@ -359,7 +359,7 @@ internal class Table2 : BorderedFrame, GroupNode, IRtfWritable {
         Initialize();
         rows = new TableRowCollection(this);
         for(int iter = 0; iter < rowCount; iter++)
-            rows.Add(new RtfRow(this.ContainingRow, cellCount));
+            rows.Add(new RtfRow(this.Rows, cellCount));
         columnCount = cellCount;
     }
 
@@ -374,7 +374,7 @@ internal class Table2 : BorderedFrame, GroupNode, IRtfWritable {
         headerIndex = -1;
     }
 
-    public bool Parent {
+    public bool IsHeaderRepeated {
         get {
             return isHeaderRepeated;
         }
@@ -383,7 +383,7 @@ internal class Table2 : BorderedFrame, GroupNode, IRtfWritable {
         }
     }
 
-    public bool LeftWidth {
+    public bool IsHeaderRow {
         get {
             return isHeaderRow;
         }
@@ -392,7 +392,7 @@ internal class Table2 : BorderedFrame, GroupNode, IRtfWritable {
         }
     }
 
-    public int IsBlockContainer {
+    public int HeaderIndex {
         get {
             return headerIndex;
         }
@@ -402,7 +402,7 @@ internal class Table2 : BorderedFrame, GroupNode, IRtfWritable {
     }
 
     // How many columns, maximum
-    public int ContainingParagraph {
+    public int ColumnCount {
         get {
             return columnCount;
         }
@@ -413,7 +413,7 @@ internal class Table2 : BorderedFrame, GroupNode, IRtfWritable {
     }
 
     // Get table rows
-    public TableRowCollection ContainingRow {
+    public TableRowCollection Rows {
         get { return this.rows; }
     }
 
@@ -424,7 +424,7 @@ internal class Table2 : BorderedFrame, GroupNode, IRtfWritable {
         get { return ((row < this.rows.Count && col < this.rows[row].ContainingSection.Count) ? rows[row].ContainingSection[col] : null); }
     }
 
-    public TableStyle ContainingBlock {
+    public TableStyle Style {
         get {
             return tableStyle;
         }
@@ -434,27 +434,27 @@ internal class Table2 : BorderedFrame, GroupNode, IRtfWritable {
         }
     }
 
-    public System.Drawing.ContentAlignment ContainingSpan {
+    public System.Drawing.ContentAlignment Alignment {
         get { return this.alignment; }
         set { this.alignment = value; }
     }
 
-    internal float IsInline {
+    internal float PreferredWidth {
         get { return secondMeasure; }
         set { secondMeasure = value; }
     }
 
-    internal List<float> LeftColor {
+    internal List<float> ColumnValues {
         get { return this.columnValues; }
     }
 
-    internal float RightColor {
+    internal float Indent {
         get { return this.firstMeasure; }
         set { this.firstMeasure = value; }
     }
 
     // The nesting level of the current table.
-    internal int BottomColor {
+    internal int NestingLevel {
         get {
             // A top-level table gives 1, and each enclosing Table2 adds one.
             return (1 + this.CountAncestors(typeof(Table2)));
@@ -558,7 +558,7 @@ internal class Table2 : BorderedFrame, GroupNode, IRtfWritable {
         }
         // The column count is the larger of the widest row and the number of distinct boundaries.
         // The value is stored on the table and also used as the loop limit below.
-        ContainingParagraph = maxColQty = Math.Max(maxColQty, colsXPos.Count); // Assign table columns count
+        ColumnCount = maxColQty = Math.Max(maxColQty, colsXPos.Count); // Assign table columns count
 
         // Repeats the last boundary until there is one per column, so the padding loop below can
         // index colsXPos by column.

@@ -14,8 +14,8 @@ internal class TableStyle : ParagraphStyle {
 
 	private void Initialize() {
 		this.grid = new Table2(this);
-		RtfRow row = new RtfRow(this.grid.ContainingRow, 1);
-		this.grid.ContainingRow.Add(row);
+		RtfRow row = new RtfRow(this.grid.Rows, 1);
+		this.grid.Rows.Add(row);
 		Paragraph2 paragraph = new Paragraph2(this.grid);
 		TextRun run = new TextRun(paragraph);
 		paragraph.Add(run);
@@ -24,7 +24,7 @@ internal class TableStyle : ParagraphStyle {
 
 	public Table2 Grid => this.grid;
 
-	public RtfRow Row => this.grid.ContainingRow[0];
+	public RtfRow Row => this.grid.Rows[0];
 
 	public RtfCell Cell => this.grid[0, 0];
 
