@@ -1041,7 +1041,7 @@ internal partial class DocumentContext : C1.C1Word.Objects.IRtfContent, IEnumera
 
 	private static string GetDefaultNumberFormat(ListLevel lf)
 	{
-		switch (lf.ContainingSection)
+		switch (lf.NumberFormat)
 		{
 			case NumberFormat2.DiamondBullet:
 			case NumberFormat2.Bullet:
@@ -1052,18 +1052,18 @@ internal partial class DocumentContext : C1.C1Word.Objects.IRtfContent, IEnumera
 			case NumberFormat2.None:
 				return string.Empty;
 			default:
-				int[] u = lf.ContainingRow;
+				int[] u = lf.LevelNumbers;
 				// Placeholders are %n level references. For example, level 3 with three level
 				// numbers gives "%1.%2.%3.", and level 1 gives "%1.".
-				if (u.Length == 3 && lf.Parent >= 3)
+				if (u.Length == 3 && lf.Level >= 3)
 				{
-					return string.Format("%{0}.%{1}.%{2}.", lf.Parent - 2, lf.Parent - 1, lf.Parent);
+					return string.Format("%{0}.%{1}.%{2}.", lf.Level - 2, lf.Level - 1, lf.Level);
 				}
-				else if (u.Length == 2 && lf.Parent >= 2)
+				else if (u.Length == 2 && lf.Level >= 2)
 				{
-					return string.Format("%{0}.%{1}.", lf.Parent - 1, lf.Parent);
+					return string.Format("%{0}.%{1}.", lf.Level - 1, lf.Level);
 				}
-				return string.Format("%{0}.", lf.Parent);
+				return string.Format("%{0}.", lf.Level);
 		}
 	}
 
@@ -1153,19 +1153,19 @@ internal partial class DocumentContext : C1.C1Word.Objects.IRtfContent, IEnumera
 						iLevels.Add(1 + r);
 				}
 				lf.StartAt = 1;
-				lf.ContainingSection = type;
-				lf.Parent = n1;
-				lf.ContainingRow = iLevels.ToArray();
-				lf.ContainingParagraph = GetDefaultNumberFormat(lf);
+				lf.NumberFormat = type;
+				lf.Level = n1;
+				lf.LevelNumbers = iLevels.ToArray();
+				lf.LevelText = GetDefaultNumberFormat(lf);
 				// Indent and the single tab stop grow with the level. For example, level 3 with
 				// the default 36-point spacing gives 108.
 				float r1 = n1 * LineSpacing;
 				var i1 = new List<float>();
 				i1.Add(r1);
-				lf.IsInline.TabStops = i1.ToArray();
-				lf.IsInline.LeftIndent = r1;
-				lf.IsInline.Spacing = LineSpacing;
-				lf.IsInline.Font = CurrentFontValue;
+				lf.ParagraphProperties.TabStops = i1.ToArray();
+				lf.ParagraphProperties.LeftIndent = r1;
+				lf.ParagraphProperties.Spacing = LineSpacing;
+				lf.ParagraphProperties.Font = CurrentFontValue;
 
 				Font f = DefaultFont;
 				switch (type)

@@ -927,7 +927,7 @@ internal class DocxLoader
                     {
                         if (DocxLoader.GetLocalName(reader) == "val" && level != null)
                         {
-                            level.ContainingSection = DocxLoader.ParseNumberFormat(reader.Value);
+                            level.NumberFormat = DocxLoader.ParseNumberFormat(reader.Value);
                         }
                     }
                 }
@@ -938,7 +938,7 @@ internal class DocxLoader
                     {
                         if (DocxLoader.GetLocalName(reader) == "val" && level != null)
                         {
-                            level.ContainingParagraph = reader.Value;
+                            level.LevelText = reader.Value;
                         }
                     }
                 }
@@ -949,19 +949,19 @@ internal class DocxLoader
                     {
                         if (DocxLoader.GetLocalName(reader) == "val" && level != null)
                         {
-                            level.ContainingSpan = DocxLoader.ParseAlignment(reader.Value);
+                            level.Alignment = DocxLoader.ParseAlignment(reader.Value);
                         }
                     }
                 }
                 else if (name == "pPr")
                 {
                     DocxLoader.Check(level != null);
-                    this.ReadParagraphProperties(reader, level.IsInline, false);
-                    if (level.IsInline.Spacing > 0f)
+                    this.ReadParagraphProperties(reader, level.ParagraphProperties, false);
+                    if (level.ParagraphProperties.Spacing > 0f)
                     {
                         // A positive hanging indent on a list level becomes the document line
                         // spacing value. The last such level wins.
-                        this.doc.LineSpacing = level.IsInline.Spacing;
+                        this.doc.LineSpacing = level.ParagraphProperties.Spacing;
                     }
                 }
                 else if (name == "rPr")

@@ -507,15 +507,15 @@ internal partial class DocxPackageWriter
 					writer.WriteEndElement();
 				}
 				writer.WriteStartElement("numFmt", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
-				writer.WriteAttributeString("w", "val", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", NumberFormatToXml(level.ContainingSection));
+				writer.WriteAttributeString("w", "val", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", NumberFormatToXml(level.NumberFormat));
 				writer.WriteEndElement();
 				writer.WriteStartElement("lvlText", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
-				writer.WriteAttributeString("w", "val", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", level.ContainingParagraph);
+				writer.WriteAttributeString("w", "val", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", level.LevelText);
 				writer.WriteEndElement();
 				writer.WriteStartElement("lvlJc", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
-				writer.WriteAttributeString("w", "val", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", AlignmentToXml(level.ContainingSpan));
+				writer.WriteAttributeString("w", "val", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", AlignmentToXml(level.Alignment));
 				writer.WriteEndElement();
-				WriteParagraphProperties(writer, level.IsInline, null, false, true);
+				WriteParagraphProperties(writer, level.ParagraphProperties, null, false, true);
 				WriteRunProperties(writer, level.RunProperties, null, false, false, true);
 				writer.WriteEndElement();
 				levelIndex++;

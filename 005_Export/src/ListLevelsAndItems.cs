@@ -30,7 +30,7 @@ internal class ListLevel : RtfNode
 	}
 	#endregion Internal Methods
 	#region Public Properties
-	public int Parent
+	public int Level
 	{
 		get
 		{
@@ -58,7 +58,7 @@ internal class ListLevel : RtfNode
 	// <summary>
 	// Gets or sets number of points that the text is indented from the indentation set for this list level in the list data.
 	// </summary>
-	public float IsBlockContainer
+	public float Indent
 	{
 		get
 		{
@@ -72,7 +72,7 @@ internal class ListLevel : RtfNode
 	// <summary>
 	// Gets or sets space in points between the number and the text when this list level is applied to a paragraph.
 	// </summary>
-	public float ContainingCell
+	public float Space
 	{
 		get
 		{
@@ -86,7 +86,7 @@ internal class ListLevel : RtfNode
 	// <summary>
 	// Gets or sets string containing a series of Unicode text characters that represent the formatting of the level.
 	// </summary>
-	public string ContainingParagraph
+	public string LevelText
 	{
 		get
 		{
@@ -102,7 +102,7 @@ internal class ListLevel : RtfNode
 	// <summary>
 	// Gets or sets values for a series of single byte characters that specify where the list level numbers are to be inserted into the level text string.
 	// </summary>
-	public int[] ContainingRow
+	public int[] LevelNumbers
 	{
 		get
 		{
@@ -128,7 +128,7 @@ internal class ListLevel : RtfNode
 	// <summary>
 	// Get sor set a value that specifies the type of number to be used in an automatic list.
 	// </summary>
-	public NumberFormat2 ContainingSection
+	public NumberFormat2 NumberFormat
 	{
 		get
 		{
@@ -142,7 +142,7 @@ internal class ListLevel : RtfNode
 	// <summary>
 	// Gets or sets the type of character that is used to separate a list item's number from the item's text.
 	// </summary>
-	public FollowCharacter ContainingBlock
+	public FollowCharacter Follow
 	{
 		get
 		{
@@ -156,7 +156,7 @@ internal class ListLevel : RtfNode
 	// <summary>
 	// Gets or sets a value that specifies the justification of the list level.
 	// </summary>
-	public Alignment ContainingSpan
+	public Alignment Alignment
 	{
 		get
 		{
@@ -169,7 +169,7 @@ internal class ListLevel : RtfNode
 	}
 	#endregion Public Properties
 	#region Internal Properties
-	internal Paragraph2 IsInline
+	internal Paragraph2 ParagraphProperties
 	{
 		get
 		{
@@ -367,7 +367,7 @@ internal class ListLevel : RtfNode
 						case "fi":
 						case "li":
 						case "lin":
-							this.IsInline.ReadProperty(reader);
+							this.ParagraphProperties.ReadProperty(reader);
 							break;
 
 						default:
@@ -449,9 +449,9 @@ internal class ListLevel : RtfNode
 
 		writer.EndParagraph();
 
-		float p = this.IsInline.LeftIndent;
+		float p = this.ParagraphProperties.LeftIndent;
 
-		writer.WriteProperty("fi", this.IsInline.FirstLineIndent);
+		writer.WriteProperty("fi", this.ParagraphProperties.FirstLineIndent);
 		// li and lin both take the paragraph's block indent, so left indent and leading indent are
 		// always written equal.
 		writer.WriteProperty("li", p);
@@ -790,7 +790,7 @@ internal class ListItem : Paragraph2, ILayoutable, IRtfWritable
 			{
 				ListLevel l = definition[this.LeftWidth];
 				this.text = FormatText(l, this.ComputeCounters(table, l));
-				list_Format = l.ContainingSection;
+				list_Format = l.NumberFormat;
 			}
 		}
 	}
@@ -835,7 +835,7 @@ internal class ListItem : Paragraph2, ILayoutable, IRtfWritable
 			if (definition != null && startat < definition.Count && listLevel == null)
 				listLevel = definition[startat];
 			if (listLevel != null)
-				format = listLevel.ContainingSection;
+				format = listLevel.NumberFormat;
 		}
 		// Holds one counter per level from 0 up to this item's level. Only the item's own level
 		// starts at 1; the levels above start at 0 and are lifted to 1 at the end if nothing set
@@ -881,13 +881,13 @@ internal class ListItem : Paragraph2, ILayoutable, IRtfWritable
 									// item's level, or when its level shares this item's number
 									// format.
 									if (tag.LeftWidth <= startat ||
-										lvl.ContainingSection == format)
+										lvl.NumberFormat == format)
 									{
 										int fs = tag.LeftWidth;
 										// Same list, same format and a level within range: that
 										// level's counter is bumped, and every deeper level is
 										// reset so that only the item's own level restarts at 1.
-										if (tag.Parent == this.Parent && lvl.ContainingSection == format && fs < target.Count)
+										if (tag.Parent == this.Parent && lvl.NumberFormat == format && fs < target.Count)
 										{
 											// we are restarting in this gap.
 											target[fs]++;
@@ -895,7 +895,7 @@ internal class ListItem : Paragraph2, ILayoutable, IRtfWritable
 											for (int jl = fs + 1; jl < target.Count; ++jl)
 												target[jl] = (jl >= startat) ? 1 : 0;
 										}
-										else if (lvl.ContainingSection < format)
+										else if (lvl.NumberFormat < format)
 										{
 											// we have restarted from a level above
 											// restart the numbering on our side.
@@ -974,7 +974,7 @@ internal class ListItem : Paragraph2, ILayoutable, IRtfWritable
 						TextRun run = new TextRun(this);
 						run.Text = FormatText(lv, target);
 						Contents.Add(run);
-						switch (lv.ContainingBlock)
+						switch (lv.Follow)
 						{
 							case FollowCharacter.Space:
 								Contents.Add(new TextRun(" "));
@@ -1114,7 +1114,7 @@ internal class ListItem : Paragraph2, ILayoutable, IRtfWritable
 	internal static string FormatText(ListLevel l, int[] replacements)
 	{
 		System.Text.StringBuilder sb = new System.Text.StringBuilder();
-		string s = l.ContainingParagraph;
+		string s = l.LevelText;
 		// Counts every '%' in the text, including ones not followed by digits, so a literal '%'
 		// shifts which placeholder counts as the last one.
 		int stops = s.Split('%').Length - 1;
@@ -1144,7 +1144,7 @@ internal class ListItem : Paragraph2, ILayoutable, IRtfWritable
 					// so %2 with StartAt 5 and counter 1 gives 5, while %1 keeps its counter. A
 					// StartAt of 0 or less is treated as 1.
 					ser = Math.Max(1, (stops == lv) ? l.StartAt : 1) + ser - 1;
-					switch (l.ContainingSection)
+					switch (l.NumberFormat)
 					{
 						#region switch Format
 						case NumberFormat2.Decimal:

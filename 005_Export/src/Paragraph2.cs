@@ -697,7 +697,7 @@ class Paragraph2: RtfShading, C1.C1Word.Objects.IRtfContent, System.Collections.
                 ListDefinition definition = lists != null && lists.Count > 0 ? lists[0] as ListDefinition : null;
                 if (level >= 0 && level < definition.Count)
                 {
-                    definition[level].IsInline.WriteFormatting(writer);
+                    definition[level].ParagraphProperties.WriteFormatting(writer);
                 }
             }
             else
