@@ -394,8 +394,8 @@ internal abstract class RtfContentBlock : RtfObjectCollection, C1.C1Word.Objects
             // The label takes the list and level that its paragraph names before or after it (\ls, \ilvl).
             if (row.ListId != -1 || listId != -1)
             {
-                ((ListItem)c).Parent = row.ListId != -1 ? row.ListId : listId;
-                ((ListItem)c).LeftWidth = Math.Max(0, row.ListId != -1 ? row.ListLevel : level);
+                ((ListItem)c).ListDefinitionId = row.ListId != -1 ? row.ListId : listId;
+                ((ListItem)c).Level = Math.Max(0, row.ListId != -1 ? row.ListLevel : level);
             }
         }
         else if (customIndicator != null && c is ILayoutable)
@@ -497,26 +497,26 @@ internal abstract class RtfContentBlock : RtfObjectCollection, C1.C1Word.Objects
                         {
                             if (p0.ListId != -1)
                             {
-                                listItem.Parent = p0.ListId;
+                                listItem.ListDefinitionId = p0.ListId;
                                 if (p0.ListLevel != -1)
                                 {
-                                    listItem.LeftWidth = p0.ListLevel;
+                                    listItem.Level = p0.ListLevel;
                                 }
                                 else
                                 {
-                                    listItem.LeftWidth = 0;
+                                    listItem.Level = 0;
                                 }
                             }
                             else if (y1 != -1)
                             {
-                                listItem.Parent = y1;
+                                listItem.ListDefinitionId = y1;
                                 if (p0.ListLevel != -1)
                                 {
-                                    listItem.LeftWidth = p0.ListLevel;
+                                    listItem.Level = p0.ListLevel;
                                 }
                                 else if (x1 != -1)
                                 {
-                                    listItem.LeftWidth = x1;
+                                    listItem.Level = x1;
                                 }
                             }
                         }

@@ -1205,8 +1205,8 @@ internal partial class DocumentContext : C1.C1Word.Objects.IRtfContent, IEnumera
 			if (item.Key > 0)
 			{
 				ListItem li = new ListItem(paragraph.Contents);
-				li.LeftWidth = item.Key - 1;
-				li.Parent = ListIdValue;
+				li.Level = item.Key - 1;
+				li.ListDefinitionId = ListIdValue;
 				paragraph.Add(li);
 				result.Add(li);
 			}

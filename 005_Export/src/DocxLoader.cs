@@ -1231,7 +1231,7 @@ internal class DocxLoader
                     {
                         if (DocxLoader.GetLocalName(reader) == "val" && listItem != null)
                         {
-                            listItem.LeftWidth = DocxLoader.ParseInt(reader.Value);
+                            listItem.Level = DocxLoader.ParseInt(reader.Value);
                         }
                     }
                 }
@@ -1241,7 +1241,7 @@ internal class DocxLoader
                     {
                         if (DocxLoader.GetLocalName(reader) == "val" && listItem != null)
                         {
-                            listItem.Parent = DocxLoader.ParseInt(reader.Value);
+                            listItem.ListDefinitionId = DocxLoader.ParseInt(reader.Value);
                         }
                     }
                 }
@@ -1462,7 +1462,7 @@ internal class DocxLoader
                         {
                             // The list level is stored one-based here, so ilvl 0 gives 1. The pPr
                             // path stores it unchanged.
-                            listItem.LeftWidth = DocxLoader.ParseInt(reader.Value) + 1;
+                            listItem.Level = DocxLoader.ParseInt(reader.Value) + 1;
                         }
                     }
                 }
@@ -1472,7 +1472,7 @@ internal class DocxLoader
                     {
                         if (DocxLoader.GetLocalName(reader) == "val")
                         {
-                            listItem.Parent = DocxLoader.ParseInt(reader.Value);
+                            listItem.ListDefinitionId = DocxLoader.ParseInt(reader.Value);
                         }
                     }
                 }

@@ -562,7 +562,7 @@ internal class ListOverride : RtfNode
 	// <summary>
 	// Gets or sets integer that is the ID of the list definition whose level settings are being overridden.
 	// </summary>
-	public int Parent
+	public int ListId
 	{
 		get
 		{
@@ -587,7 +587,7 @@ internal class ListOverride : RtfNode
 		}
 	}
 
-	public int IsBlockContainer
+	public int Start
 	{
 		get
 		{
@@ -602,7 +602,7 @@ internal class ListOverride : RtfNode
 	// <summary>
 	// Gets or sets an integer value indicating an index into an internal table of list override format structures.
 	// </summary>
-	public int ContainingCell
+	public int OverrideIndex
 	{
 		get
 		{
@@ -617,7 +617,7 @@ internal class ListOverride : RtfNode
 	// <summary>
 	// Gets a value indicating whether level-numbering restarts at the starting number for this list override format.
 	// </summary>
-	public bool ContainingParagraph
+	public bool HasStart
 	{
 		get
 		{
@@ -750,7 +750,7 @@ internal class ListItem : Paragraph2, ILayoutable, IRtfWritable
 	}
 	#endregion
 	#region Public Properties
-	public int Parent
+	public int ListDefinitionId
 	{
 		get
 		{
@@ -766,7 +766,7 @@ internal class ListItem : Paragraph2, ILayoutable, IRtfWritable
 		}
 	}
 
-	public int LeftWidth
+	public int Level
 	{
 		get
 		{
@@ -785,10 +785,10 @@ internal class ListItem : Paragraph2, ILayoutable, IRtfWritable
 		ListTable table = Document.Content.ContainingCell;
 		if (table != null && table.Count > 0)
 		{
-			ListDefinition definition = table.FindById(this.Parent);
-			if (definition != null && this.LeftWidth >= 0 && this.LeftWidth < definition.Count)
+			ListDefinition definition = table.FindById(this.ListDefinitionId);
+			if (definition != null && this.Level >= 0 && this.Level < definition.Count)
 			{
-				ListLevel l = definition[this.LeftWidth];
+				ListLevel l = definition[this.Level];
 				this.text = FormatText(l, this.ComputeCounters(table, l));
 				list_Format = l.NumberFormat;
 			}
@@ -799,7 +799,7 @@ internal class ListItem : Paragraph2, ILayoutable, IRtfWritable
 	// <summary>
 	// Gets the number that was created to label the item.
 	// </summary>
-	public string IsBlockContainer
+	public string Label
 	{
 		get
 		{
@@ -812,7 +812,7 @@ internal class ListItem : Paragraph2, ILayoutable, IRtfWritable
 	// <summary>
 	// Gets a value designating the number format for the list. (Read-only.)
 	// </summary>
-	public NumberFormat2 ContainingCell
+	public NumberFormat2 NumberFormat
 	{
 		get
 		{
@@ -828,10 +828,10 @@ internal class ListItem : Paragraph2, ILayoutable, IRtfWritable
 	internal int[] ComputeCounters(ListTable table, ListLevel listLevel = null)
 	{
 		NumberFormat2 format = NumberFormat2.None;
-		int startat = Math.Max(0, this.LeftWidth);
+		int startat = Math.Max(0, this.Level);
 		if (table != null && table.Count > 0)
 		{
-			ListDefinition definition = table.FindById(this.Parent);
+			ListDefinition definition = table.FindById(this.ListDefinitionId);
 			if (definition != null && startat < definition.Count && listLevel == null)
 				listLevel = definition[startat];
 			if (listLevel != null)
@@ -871,23 +871,23 @@ internal class ListItem : Paragraph2, ILayoutable, IRtfWritable
 									first = false;
 									break;
 								}
-								ListDefinition lv = table.FindById(tag.Parent);
+								ListDefinition lv = table.FindById(tag.ListDefinitionId);
 								if (lv != null)
 								{
 									// tag.LeftWidth is clamped below at 0 but not checked against
 									// lv's level count.
-									ListLevel lvl = lv[Math.Max(0, tag.LeftWidth)];
+									ListLevel lvl = lv[Math.Max(0, tag.Level)];
 									// An earlier item is considered when it sits at or above this
 									// item's level, or when its level shares this item's number
 									// format.
-									if (tag.LeftWidth <= startat ||
+									if (tag.Level <= startat ||
 										lvl.NumberFormat == format)
 									{
-										int fs = tag.LeftWidth;
+										int fs = tag.Level;
 										// Same list, same format and a level within range: that
 										// level's counter is bumped, and every deeper level is
 										// reset so that only the item's own level restarts at 1.
-										if (tag.Parent == this.Parent && lvl.NumberFormat == format && fs < target.Count)
+										if (tag.ListDefinitionId == this.ListDefinitionId && lvl.NumberFormat == format && fs < target.Count)
 										{
 											// we are restarting in this gap.
 											target[fs]++;
@@ -928,12 +928,12 @@ internal class ListItem : Paragraph2, ILayoutable, IRtfWritable
 		{
 			foreach (ListDefinition definition in table)
 			{
-				if (this.Parent == definition.ContainingCell)
+				if (this.ListDefinitionId == definition.ContainingCell)
 				{
 					int index = 0;
 					foreach (ListLevel lv in definition)
 					{
-						if (this.LeftWidth == index)
+						if (this.Level == index)
 							return lv;
 						index++;
 					}
@@ -952,7 +952,7 @@ internal class ListItem : Paragraph2, ILayoutable, IRtfWritable
 		{
 			foreach (ListDefinition definition in table)
 			{
-				if (this.Parent != definition.ContainingCell)
+				if (this.ListDefinitionId != definition.ContainingCell)
 					continue;
 
 				int index = 0;
@@ -964,7 +964,7 @@ internal class ListItem : Paragraph2, ILayoutable, IRtfWritable
 
 				foreach (ListLevel lv in definition)
 				{
-					if (this.LeftWidth == index)
+					if (this.Level == index)
 					{
 						// Replaces any existing label runs with the newly formatted label and its
 						// follow character.
@@ -1016,7 +1016,7 @@ internal class ListItem : Paragraph2, ILayoutable, IRtfWritable
 		}
 		writer.EndScope();
 		// The ls and ilvl keywords are written only for a positive list id.
-		if (this.Parent > 0)
+		if (this.ListDefinitionId > 0)
 		{
 			if (_list >= 0)
 				writer.WriteProperty("ls", _list);
@@ -1053,11 +1053,11 @@ internal class ListItem : Paragraph2, ILayoutable, IRtfWritable
 	{
 		ListTable table = Document.Content.ContainingCell;
 		// FindById is called on table without a null check.
-		ListDefinition definition = table.FindById(this.Parent);
-		if (definition != null && this.LeftWidth >= 0 && this.LeftWidth < definition.Count)
+		ListDefinition definition = table.FindById(this.ListDefinitionId);
+		if (definition != null && this.Level >= 0 && this.Level < definition.Count)
 		{
 			System.Drawing.Font refFnt = Document.DefaultFont;
-			ListLevel l = definition[this.LeftWidth];
+			ListLevel l = definition[this.Level];
 			TextRun iT = l.RunProperties.Clone() as TextRun;
 
 			// Run settings left at the default font or black take the containing paragraph's font

@@ -65,11 +65,11 @@ internal class ListTable: RtfObjectCollection
 							// values.
 							foreach(ListDefinition rl in this)
 							{
-								if(rl.ListId == lo.Parent)
+								if(rl.ListId == lo.ListId)
 								{
-									rl.ContainingSection = lo.ContainingParagraph;
-									rl.ContainingParagraph = lo.IsBlockContainer;
-									rl.ContainingCell = lo.ContainingCell;
+									rl.ContainingSection = lo.HasStart;
+									rl.ContainingParagraph = lo.Start;
+									rl.ContainingCell = lo.OverrideIndex;
 									break;
 								}
 							}

@@ -440,8 +440,8 @@ class Paragraph2: RtfShading, C1.C1Word.Objects.IRtfContent, System.Collections.
             System.Collections.Generic.List<ListItem> items = this.ContainingRow.Contents.GetParagraphsUntil(this, true);
             if (items.Count == 1)
             {
-                level = items[0].LeftWidth;
-                listId = items[0].Parent;
+                level = items[0].Level;
+                listId = items[0].ListDefinitionId;
                 return true;
             }
         }
@@ -453,23 +453,23 @@ class Paragraph2: RtfShading, C1.C1Word.Objects.IRtfContent, System.Collections.
             {
                 if (listId < 0 && level < 0)
                 {
-                    listId = item.Parent;
-                    format = item.ContainingCell;
-                    level = item.LeftWidth;
+                    listId = item.ListDefinitionId;
+                    format = item.NumberFormat;
+                    level = item.Level;
                     found = true;
                 }
-                else if (listId > 0 && item.Parent <= 0 && item.LeftWidth <= 0)
+                else if (listId > 0 && item.ListDefinitionId <= 0 && item.Level <= 0)
                 {
-                    item.Parent = listId;
-                    item.LeftWidth = level;
+                    item.ListDefinitionId = listId;
+                    item.Level = level;
                 }
                 else
                 {
-                    if (format < item.ContainingCell && level == item.LeftWidth)
+                    if (format < item.NumberFormat && level == item.Level)
                     {
-                        item.LeftWidth = level + 1;
+                        item.Level = level + 1;
                     }
-                    if (listId != item.Parent || level != item.LeftWidth)
+                    if (listId != item.ListDefinitionId || level != item.Level)
                     {
                         found = false;
                     }

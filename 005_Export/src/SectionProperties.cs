@@ -335,7 +335,7 @@ internal class SectionProperties : RtfBorders, IFieldHost, IRtfContent, IEnumera
 				foreach (RtfNode current2 in paragraph.Contents)
 				{
 					ListItem item = current2 as ListItem;
-					if (item != null && item.LeftWidth == value)
+					if (item != null && item.Level == value)
 					{
 						list.Add(item);
 					}
