@@ -25,7 +25,7 @@ internal class ThemeColor : RtfNode
     {
     }
 
-    public Color Parent
+    public Color Color
     {
         get
         {
@@ -186,7 +186,7 @@ internal class ThemeColor : RtfNode
 
     public static implicit operator Color(ThemeColor color)
     {
-        return color.Parent;
+        return color.Color;
     }
 }
 
@@ -530,7 +530,7 @@ internal abstract class RtfContentBlock : RtfObjectCollection, C1.C1Word.Objects
                     if (((RtfReaderBase)r).CurrentText == "tqr")
                     {
                         SectionBreak section = new SectionBreak(owner);
-                        ((SectionBreak)section).ContainingSection = p1.Alignment;
+                        ((SectionBreak)section).Alignment = p1.Alignment;
                         section.ReadRtf(r);
                         return section;
                     }
@@ -597,7 +597,7 @@ internal class ParagraphCollection : RtfContentBlock
     {
     }
 
-    public bool Parent
+    public bool HasOnlyLayoutContent
     {
         get
         {
@@ -742,7 +742,7 @@ internal class SectionBreak : ParagraphCollection, GroupNode, IRtfWritable, Fiel
         _headerParagraph.Add(new TextRun(owner));
     }
 
-    public int Parent
+    public int Id
     {
         get
         {
@@ -763,7 +763,7 @@ internal class SectionBreak : ParagraphCollection, GroupNode, IRtfWritable, Fiel
         }
     }
 
-    public TextRun IsBlockContainer
+    public TextRun RunProperties
     {
         get
         {
@@ -771,7 +771,7 @@ internal class SectionBreak : ParagraphCollection, GroupNode, IRtfWritable, Fiel
         }
     }
 
-    public TextRun ContainingCell
+    public TextRun EndRunProperties
     {
         get
         {
@@ -795,7 +795,7 @@ internal class SectionBreak : ParagraphCollection, GroupNode, IRtfWritable, Fiel
         }
     }
 
-    public string ContainingParagraph
+    public string DocPartGallery
     {
         get
         {
@@ -808,7 +808,7 @@ internal class SectionBreak : ParagraphCollection, GroupNode, IRtfWritable, Fiel
         }
     }
 
-    public string ContainingRow
+    public string DocPartUnique
     {
         get
         {
@@ -821,7 +821,7 @@ internal class SectionBreak : ParagraphCollection, GroupNode, IRtfWritable, Fiel
         }
     }
 
-    public Alignment ContainingSection
+    public Alignment Alignment
     {
         get
         {
@@ -846,7 +846,7 @@ internal class SectionBreak : ParagraphCollection, GroupNode, IRtfWritable, Fiel
     {
         w.WriteControlWord("pard");
         w.WriteControlWord("plain");
-        switch (this.ContainingSection)
+        switch (this.Alignment)
         {
             case Alignment.Center2:
                 w.WriteControlWord("qc");
@@ -1342,7 +1342,7 @@ internal abstract class FieldWithCode : FieldBase, GroupNode, IRtfWritable, ILay
         get { return this._proofEnabled; }
     }
 
-    internal Int32 IsBlockContainer
+    internal Int32 ResultRevisionId
     {
         get
         {
@@ -1461,7 +1461,7 @@ internal abstract class FieldWithCode : FieldBase, GroupNode, IRtfWritable, ILay
             array.WriteControlWord("noproof");
         }
 
-        array.WriteIntParameter("insrsid", this.IsBlockContainer);
+        array.WriteIntParameter("insrsid", this.ResultRevisionId);
 
         array.WriteText(this.Argument, true, false);
         array.EndGroup();
@@ -1527,7 +1527,7 @@ internal abstract class ParagraphFieldBase : FieldWithCode
     {
     }
 
-    public SectionBreak Parent
+    public SectionBreak ContainingSectionBreak
     {
         get
         {
@@ -1651,7 +1651,7 @@ internal class PageField : AutoNumberField
         this.Number = 1;
     }
 
-    internal Int32 Parent
+    internal Int32 PageNumber
     {
         get
         {
@@ -1718,7 +1718,7 @@ internal class NumPagesField : FieldWithCode
         pageCount = 1;
     }
 
-    internal Int32 Parent
+    internal Int32 PageCount
     {
         get
         {
@@ -1778,7 +1778,7 @@ internal class NumPagesField : FieldWithCode
     {
         get
         {
-            return this.Parent.ToString();
+            return this.PageCount.ToString();
         }
         set
         {
@@ -1790,7 +1790,7 @@ internal class NumPagesField : FieldWithCode
     {
         get
         {
-            return this.Parent;
+            return this.PageCount;
         }
     }
 }
@@ -1811,7 +1811,7 @@ internal class NumWordsField : FieldWithCode
         wordCount = 1;
     }
 
-    internal Int32 Parent
+    internal Int32 WordCount
     {
         get
         {
@@ -1871,7 +1871,7 @@ internal class NumWordsField : FieldWithCode
     {
         get
         {
-            return this.Parent.ToString();
+            return this.WordCount.ToString();
         }
         set
         {
@@ -1883,7 +1883,7 @@ internal class NumWordsField : FieldWithCode
     {
         get
         {
-            return this.Parent;
+            return this.WordCount;
         }
     }
 

@@ -914,7 +914,7 @@ internal partial class DocumentContext : C1.C1Word.Objects.IRtfContent, IEnumera
 		// 2) copy colors
 		foreach (ThemeColor rc in r.Content.ContainingRow)
 		{
-			AddColor(rc.Parent);
+			AddColor(rc.Color);
 		}
 
 		// 3) copy styles
@@ -3224,7 +3224,7 @@ internal partial class DocumentContext : C1.C1Word.Objects.IRtfContent, IEnumera
 			ThemeColor rc = content.ContainingRow[i];
 			// Lookup compares all four ARGB channels, so the same RGB with a different alpha gets
 			// its own entry.
-			if ((rc.Parent.A == colorValue.A) && (rc.Parent.R == colorValue.R) && (rc.Parent.G == colorValue.G) && (rc.Parent.B == colorValue.B))
+			if ((rc.Color.A == colorValue.A) && (rc.Color.R == colorValue.R) && (rc.Color.G == colorValue.G) && (rc.Color.B == colorValue.B))
 			{
 				return i;
 			}
@@ -3239,7 +3239,7 @@ internal partial class DocumentContext : C1.C1Word.Objects.IRtfContent, IEnumera
 		// An index beyond the table yields opaque black instead of throwing.
 		if (nIndex < col.Count)
 		{
-			return content.ContainingRow[nIndex].Parent;
+			return content.ContainingRow[nIndex].Color;
 		}
 		return Color.FromArgb(255, 0, 0, 0);
 	}

@@ -2892,11 +2892,11 @@ internal class DocxLoader
                 {
                     if (inProperties)
                     {
-                        this.ReadRunProperties(reader, tag.IsBlockContainer);
+                        this.ReadRunProperties(reader, tag.RunProperties);
                     }
                     else if (inEndProperties)
                     {
-                        this.ReadRunProperties(reader, tag.ContainingCell);
+                        this.ReadRunProperties(reader, tag.EndRunProperties);
                     }
                 }
                 else if (name == "id")
@@ -2910,7 +2910,7 @@ internal class DocxLoader
                         int id;
                         if (inProperties && int.TryParse(reader.Value, out id))
                         {
-                            tag.Parent = id;
+                            tag.Id = id;
                         }
                     }
                 }
@@ -2920,7 +2920,7 @@ internal class DocxLoader
                     {
                         if (DocxLoader.GetLocalName(reader) == "val" && inProperties & inPartObject)
                         {
-                            tag.ContainingParagraph = reader.Value;
+                            tag.DocPartGallery = reader.Value;
                         }
                     }
                 }
@@ -2930,7 +2930,7 @@ internal class DocxLoader
                     {
                         if (DocxLoader.GetLocalName(reader) == "val" && inProperties & inPartObject)
                         {
-                            tag.ContainingRow = reader.Value;
+                            tag.DocPartUnique = reader.Value;
                         }
                     }
                 }

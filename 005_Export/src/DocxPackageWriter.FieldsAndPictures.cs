@@ -11,29 +11,29 @@ internal partial class DocxPackageWriter
   {
     writer.WriteStartElement("sdt", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
     writer.WriteStartElement("sdtPr", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
-    this.WriteRunProperties(writer, block.IsBlockContainer, null, false, false, true);
+    this.WriteRunProperties(writer, block.RunProperties, null, false, false, true);
     writer.WriteEndElement();
     // An id of zero means none is assigned, and no id element is written.
-    if (block.Parent != 0)
+    if (block.Id != 0)
     {
       writer.WriteStartElement("id", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
-      writer.WriteAttributeString("w", "val", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", block.Parent.ToString());
+      writer.WriteAttributeString("w", "val", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", block.Id.ToString());
       writer.WriteEndElement();
     }
     writer.WriteStartElement("docPartObj", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
     writer.WriteStartElement("docPartGallery", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
     // An empty gallery or unique value writes the element without a val attribute rather than
     // omitting it.
-    if (!string.IsNullOrEmpty(block.ContainingParagraph))
-      writer.WriteAttributeString("w", "val", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", block.ContainingParagraph);
+    if (!string.IsNullOrEmpty(block.DocPartGallery))
+      writer.WriteAttributeString("w", "val", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", block.DocPartGallery);
     writer.WriteEndElement();
     writer.WriteStartElement("docPartUnique", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
-    if (!string.IsNullOrEmpty(block.ContainingRow))
-      writer.WriteAttributeString("w", "val", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", block.ContainingRow);
+    if (!string.IsNullOrEmpty(block.DocPartUnique))
+      writer.WriteAttributeString("w", "val", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", block.DocPartUnique);
     writer.WriteEndElement();
     writer.WriteEndElement();
     writer.WriteStartElement("sdtEndPr", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
-    this.WriteRunProperties(writer, block.ContainingCell, null, false, false, false);
+    this.WriteRunProperties(writer, block.EndRunProperties, null, false, false, false);
     writer.WriteEndElement();
     TocField toc = block.Toc;
     writer.WriteStartElement("sdtContent", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
