@@ -34,8 +34,8 @@ internal class CharacterStyle : Style2 {
 				break;
 			case TokenKind.Integer:
 				RtfNumberedControlWord word = (RtfNumberedControlWord)reader.Current;
-				if (this.ContainingRow == -1 && ((RtfControlWord)word).Value == this.StyleKind) {
-					this.ContainingRow = word.Value;
+				if (this.Id == -1 && ((RtfControlWord)word).Value == this.StyleKind) {
+					this.Id = word.Value;
 				}
 				break;
 			case TokenKind.GroupOpen:
@@ -65,7 +65,7 @@ internal class CharacterStyle : Style2 {
 
 	internal override void WriteRtf(RtfWriter writer) {
 		writer.OpenIgnorableGroup();
-		writer.WriteControlWord(this.StyleKind, this.ContainingRow);
+		writer.WriteControlWord(this.StyleKind, this.Id);
 		writer.WriteSeparator();
 		writer.WriteControlWord("additive");
 		writer.WriteControlWord("ssemihidden");

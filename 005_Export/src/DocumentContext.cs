@@ -864,22 +864,22 @@ internal partial class DocumentContext : C1.C1Word.Objects.IRtfContent, IEnumera
 
 		var nb = new CharacterStyle((RtfNode)Content.ContainingSection);
 		nb.Name = "DefaultParagraphFont";
-		nb.IsBlockContainer = "Default Paragraph Font";
-		nb.ContainingSection = 1;
+		nb.DisplayName = "Default Paragraph Font";
+		nb.UiPriority = 1;
 		Content.ContainingSection.Add(nb);
 
 		var mr = new TableStyle((RtfNode)Content.ContainingSection);
 		mr.Name = "TableNormal";
-		mr.IsBlockContainer = "Normal Table";
-		mr.ContainingSection = 99;
+		mr.DisplayName = "Normal Table";
+		mr.UiPriority = 99;
 		mr.Row.RightColor = 5.4f;
 		mr.Row.BottomColor = 5.4f;
 		Content.ContainingSection.Add(mr);
 
 		var no = new ListStyle((RtfNode)Content.ContainingSection);
 		no.Name = "NoList";
-		no.IsBlockContainer = "No List";
-		no.ContainingSection = 99;
+		no.DisplayName = "No List";
+		no.UiPriority = 99;
 		Content.ContainingSection.Add(no);
 	}
 

@@ -644,7 +644,7 @@ internal class DocxLoader
                     {
                         if (DocxLoader.GetLocalName(reader) == "val" && style != null)
                         {
-                            style.IsBlockContainer = reader.Value;
+                            style.DisplayName = reader.Value;
                         }
                     }
                 }
@@ -654,7 +654,7 @@ internal class DocxLoader
                     {
                         if (DocxLoader.GetLocalName(reader) == "val" && style != null)
                         {
-                            style.ContainingSection = DocxLoader.ParseInt(reader.Value);
+                            style.UiPriority = DocxLoader.ParseInt(reader.Value);
                         }
                     }
                 }
@@ -667,7 +667,7 @@ internal class DocxLoader
                             // basedOn only finds styles defined earlier in the file. A base
                             // declared later resolves through the collection lookup as it stands.
                             Style2 baseStyle = this.doc.Content.ContainingSection[reader.Value];
-                            style.ContainingSpan = baseStyle;
+                            style.ParentStyle = baseStyle;
                         }
                     }
                 }
@@ -1527,7 +1527,7 @@ internal class DocxLoader
                     RtfCell cell = ((RtfNode)paragraph).Parent as RtfCell;
                     if (cell != null)
                     {
-                        ((AlignedItem)cell).Parent = DocxLoader.ApplyHorizontalAlignment(((AlignedItem)cell).Parent, alignment);
+                        ((AlignedItem)cell).Alignment = DocxLoader.ApplyHorizontalAlignment(((AlignedItem)cell).Alignment, alignment);
                     }
                 }
                 // A paragraph-level language different from the document's is pushed down to every
@@ -2384,7 +2384,7 @@ internal class DocxLoader
                             continue;
                         }
                         this.doc.Alignment = DocxLoader.ParseAlignment(reader.Value);
-                        ((AlignedItem)row).Parent = DocxLoader.ApplyHorizontalAlignment(((AlignedItem)row).Parent, this.doc.Alignment);
+                        ((AlignedItem)row).Alignment = DocxLoader.ApplyHorizontalAlignment(((AlignedItem)row).Alignment, this.doc.Alignment);
                     }
                 }
                 else if (name == "tc")
@@ -2537,18 +2537,18 @@ internal class DocxLoader
                             continue;
                         }
                         string verticalAlignment = reader.Value.Trim().ToLower();
-                        ContentAlignment current = ((AlignedItem)cell).Parent;
+                        ContentAlignment current = ((AlignedItem)cell).Alignment;
                         // Vertical alignment keeps the cell's current horizontal position.
                         // "center" on a top-right cell gives middle-right.
                         bool isCenter = current == ContentAlignment.TopCenter || current == ContentAlignment.MiddleCenter || current == ContentAlignment.BottomCenter;
                         bool isRight = current == ContentAlignment.TopRight || current == ContentAlignment.MiddleRight || current == ContentAlignment.BottomRight;
                         if (verticalAlignment == "center")
                         {
-                            ((AlignedItem)cell).Parent = (isCenter ? ContentAlignment.MiddleCenter : (isRight ? ContentAlignment.MiddleRight : ContentAlignment.MiddleLeft));
+                            ((AlignedItem)cell).Alignment = (isCenter ? ContentAlignment.MiddleCenter : (isRight ? ContentAlignment.MiddleRight : ContentAlignment.MiddleLeft));
                         }
                         else if (verticalAlignment == "bottom")
                         {
-                            ((AlignedItem)cell).Parent = (isCenter ? ContentAlignment.BottomCenter : (isRight ? ContentAlignment.BottomRight : ContentAlignment.BottomLeft));
+                            ((AlignedItem)cell).Alignment = (isCenter ? ContentAlignment.BottomCenter : (isRight ? ContentAlignment.BottomRight : ContentAlignment.BottomLeft));
                         }
                     }
                 }

@@ -1069,33 +1069,33 @@ internal partial class DocxPackageWriter
                 text = "numbering";
                 // IsBlockContainer is what gets written as the display name in w:name. An empty
                 // value gets the usual name for that style type.
-                if (string.IsNullOrEmpty(style.IsBlockContainer))
+                if (string.IsNullOrEmpty(style.DisplayName))
                 {
-                    style.IsBlockContainer = "No List";
+                    style.DisplayName = "No List";
                 }
             }
             else if (style is TableStyle)
             {
                 text = "table";
-                if (string.IsNullOrEmpty(style.IsBlockContainer))
+                if (string.IsNullOrEmpty(style.DisplayName))
                 {
-                    style.IsBlockContainer = "Normal Table";
+                    style.DisplayName = "Normal Table";
                 }
             }
             else if (style is ParagraphStyle)
             {
                 text = "paragraph";
-                if (string.IsNullOrEmpty(style.IsBlockContainer))
+                if (string.IsNullOrEmpty(style.DisplayName))
                 {
-                    style.IsBlockContainer = "Normal";
+                    style.DisplayName = "Normal";
                 }
             }
             else if (style is CharacterStyle)
             {
                 text = "character";
-                if (string.IsNullOrEmpty(style.IsBlockContainer))
+                if (string.IsNullOrEmpty(style.DisplayName))
                 {
-                    style.IsBlockContainer = "Default Paragraph Font";
+                    style.DisplayName = "Default Paragraph Font";
                 }
             }
             // Both null and empty names get a generated id.
@@ -1107,28 +1107,28 @@ internal partial class DocxPackageWriter
             a.WriteStartElement("style", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
             a.WriteAttributeString("w", "type", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", text);
             // Any style without a parent is flagged as a default style, and it gets no basedOn.
-            if (style.ContainingSpan == null)
+            if (style.ParentStyle == null)
             {
                 a.WriteAttributeString("w", "default", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", "1");
             }
             a.WriteAttributeString("w", "styleId", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", style.Name);
             a.WriteStartElement("name", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
-            a.WriteAttributeString("w", "val", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", style.IsBlockContainer);
+            a.WriteAttributeString("w", "val", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", style.DisplayName);
             a.WriteEndElement();
-            if (style.ContainingSpan != null)
+            if (style.ParentStyle != null)
             {
                 a.WriteStartElement("basedOn", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
                 // This reads the parent's Name as it is right now. An unnamed parent only gets its
                 // generated id when its own turn comes in this loop, so a parent must come before
                 // its children for basedOn to carry that id.
-                a.WriteAttributeString("w", "val", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", style.ContainingSpan.Name);
+                a.WriteAttributeString("w", "val", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", style.ParentStyle.Name);
                 a.WriteEndElement();
             }
             // Zero and negative values write no uiPriority element.
-            if (style.ContainingSection > 0)
+            if (style.UiPriority > 0)
             {
                 a.WriteStartElement("uiPriority", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
-                a.WriteAttributeString("w", "val", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", style.ContainingSection.ToString());
+                a.WriteAttributeString("w", "val", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", style.UiPriority.ToString());
                 a.WriteEndElement();
             }
             switch (text)
@@ -1137,7 +1137,7 @@ internal partial class DocxPackageWriter
                 {
                     // The cast gives null when there is no parent or the parent is not a paragraph
                     // style, and then null is passed as the parent formatting below.
-                    ParagraphStyle parentStyle = style.ContainingSpan as ParagraphStyle;
+                    ParagraphStyle parentStyle = style.ParentStyle as ParagraphStyle;
                     // Every paragraph style is written with qFormat, whatever its own settings
                     // are.
                     a.WriteStartElement("qFormat", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");

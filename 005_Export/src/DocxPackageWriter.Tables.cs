@@ -192,7 +192,7 @@ internal partial class DocxPackageWriter
             writer.WriteEndElement();
         }
         string alignment = string.Empty;
-        switch (((AlignedItem)row).Parent)
+        switch (((AlignedItem)row).Alignment)
         {
             case ContentAlignment.TopCenter:
             case ContentAlignment.MiddleCenter:
@@ -312,7 +312,7 @@ internal partial class DocxPackageWriter
             writer.WriteEndElement();
         }
         string verticalAlignment = string.Empty;
-        switch (((AlignedItem)cell).Parent)
+        switch (((AlignedItem)cell).Alignment)
         {
             case ContentAlignment.MiddleLeft:
             case ContentAlignment.MiddleCenter:
@@ -365,7 +365,7 @@ internal partial class DocxPackageWriter
                     writer.WriteAttributeString("w", "after", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", "0");
                     writer.WriteEndElement();
                     string alignment = string.Empty;
-                    switch (((AlignedItem)cell).Parent)
+                    switch (((AlignedItem)cell).Alignment)
                     {
                         case ContentAlignment.TopCenter:
                         case ContentAlignment.MiddleCenter:

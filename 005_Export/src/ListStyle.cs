@@ -27,18 +27,18 @@ internal class ListStyle : Style2 {
 				case "langfenp":
 					break;
 				case "ls":
-					if (this.ContainingRow == -1) {
-						this.ContainingRow = word.Value;
+					if (this.Id == -1) {
+						this.Id = word.Value;
 					}
 					break;
 				case "langnp":
 					var culture = DocumentContext.GetCultureByLcid(word.Value);
 					if (culture != this.Document.Culture) {
-						this.ContainingParagraph = culture;
+						this.Culture = culture;
 					}
 					break;
 				case "snext":
-					this.ContainingBlock = word.Value;
+					this.NextStyleId = word.Value;
 					break;
 				default:
 					WordDocument.SkipUnknown(reader);
@@ -75,7 +75,7 @@ internal class ListStyle : Style2 {
 
 	internal override void WriteRtf(RtfWriter writer) {
 		writer.OpenIgnorableGroup();
-		writer.WriteControlWord(this.StyleKind, this.ContainingRow);
+		writer.WriteControlWord(this.StyleKind, this.Id);
 		writer.WriteSeparator();
 		writer.WriteText(this.Name, true, false);
 		writer.WriteDelimiter();

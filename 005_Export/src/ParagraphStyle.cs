@@ -45,18 +45,18 @@ internal class ParagraphStyle : Style2 {
 				case "langfenp":
 					break;
 				case "s":
-					if (this.ContainingRow == -1) {
-						this.ContainingRow = word.Value;
+					if (this.Id == -1) {
+						this.Id = word.Value;
 					}
 					break;
 				case "langnp":
 					var culture = DocumentContext.GetCultureByLcid(word.Value);
 					if (culture != this.Document.Culture) {
-						this.ContainingParagraph = culture;
+						this.Culture = culture;
 					}
 					break;
 				case "snext":
-					this.ContainingBlock = word.Value;
+					this.NextStyleId = word.Value;
 					break;
 				default:
 					if (!this.ChildStyles.ReadProperty(reader) && !this.Formatting.TryApplyProperty(reader)) {
@@ -92,13 +92,13 @@ internal class ParagraphStyle : Style2 {
 
 	internal override void WriteRtf(RtfWriter writer) {
 		writer.OpenGroup();
-		if (this.ContainingRow > 0) {
-			writer.WriteControlWord(this.StyleKind, this.ContainingRow);
+		if (this.Id > 0) {
+			writer.WriteControlWord(this.StyleKind, this.Id);
 		}
 
 		this.WriteBody(writer);
 		writer.WriteSeparator();
-		writer.WriteControlWord("snext", this.ContainingBlock);
+		writer.WriteControlWord("snext", this.NextStyleId);
 		writer.WriteText(base.Name, true, false);
 		writer.WriteDelimiter();
 		writer.CloseGroup();
@@ -113,8 +113,8 @@ internal class ParagraphStyle : Style2 {
 	}
 
 	internal void WriteCommon(RtfWriter writer) {
-		if (this.ContainingRow > 0) {
-			writer.WriteControlWord(this.StyleKind, this.ContainingRow);
+		if (this.Id > 0) {
+			writer.WriteControlWord(this.StyleKind, this.Id);
 		}
 
 		this.WriteBody(writer);

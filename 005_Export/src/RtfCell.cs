@@ -602,7 +602,7 @@ internal class RtfCell : AlignedItem
 				w.WriteKeyword("pard");
 				w.WriteKeyword("intbl");
 				w.WriteKeyword("");
-				switch (Parent)
+				switch (Alignment)
 				{
 					case ContentAlignment.TopLeft:
 					case ContentAlignment.MiddleLeft:
@@ -687,53 +687,53 @@ internal class RtfCell : AlignedItem
 					m_mergeKind = CellMergeType.VerticalMerged;
 					return true;
 				case "clvertalt":
-					switch (Parent)
+					switch (Alignment)
 					{
 						case ContentAlignment.MiddleLeft:
 						case ContentAlignment.BottomLeft:
-							Parent = ContentAlignment.TopLeft;
+							Alignment = ContentAlignment.TopLeft;
 							break;
 						case ContentAlignment.MiddleCenter:
 						case ContentAlignment.BottomCenter:
-							Parent = ContentAlignment.TopCenter;
+							Alignment = ContentAlignment.TopCenter;
 							break;
 						case ContentAlignment.MiddleRight:
 						case ContentAlignment.BottomRight:
-							Parent = ContentAlignment.TopRight;
+							Alignment = ContentAlignment.TopRight;
 							break;
 					}
 					return true;
 				case "clvertalc":
-					switch (Parent)
+					switch (Alignment)
 					{
 						case ContentAlignment.TopLeft:
 						case ContentAlignment.BottomLeft:
-							Parent = ContentAlignment.MiddleLeft;
+							Alignment = ContentAlignment.MiddleLeft;
 							break;
 						case ContentAlignment.TopCenter:
 						case ContentAlignment.BottomCenter:
-							Parent = ContentAlignment.MiddleCenter;
+							Alignment = ContentAlignment.MiddleCenter;
 							break;
 						case ContentAlignment.TopRight:
 						case ContentAlignment.BottomRight:
-							Parent = ContentAlignment.MiddleRight;
+							Alignment = ContentAlignment.MiddleRight;
 							break;
 					}
 					return true;
 				case "clvertalb":
-					switch (Parent)
+					switch (Alignment)
 					{
 						case ContentAlignment.TopLeft:
 						case ContentAlignment.MiddleLeft:
-							Parent = ContentAlignment.BottomLeft;
+							Alignment = ContentAlignment.BottomLeft;
 							break;
 						case ContentAlignment.TopCenter:
 						case ContentAlignment.MiddleCenter:
-							Parent = ContentAlignment.BottomCenter;
+							Alignment = ContentAlignment.BottomCenter;
 							break;
 						case ContentAlignment.TopRight:
 						case ContentAlignment.MiddleRight:
-							Parent = ContentAlignment.BottomRight;
+							Alignment = ContentAlignment.BottomRight;
 							break;
 					}
 					return true;
@@ -839,7 +839,7 @@ internal class RtfCell : AlignedItem
 				break;
 		}
 
-		switch (Parent)
+		switch (Alignment)
 		{
 			case ContentAlignment.TopLeft:
 			case ContentAlignment.TopCenter:

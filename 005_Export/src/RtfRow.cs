@@ -319,36 +319,36 @@ class RtfRow : AlignedItem
                     _lastRow = true;
                     return true;
                 case "trql":
-                    switch (base.Parent)
+                    switch (base.Alignment)
                     {
-                        case ContentAlignment.TopRight: base.Parent = ContentAlignment.TopLeft; break;
-                        case ContentAlignment.MiddleRight: base.Parent = ContentAlignment.MiddleLeft; break;
-                        case ContentAlignment.BottomRight: base.Parent = ContentAlignment.BottomLeft; break;
-                        case ContentAlignment.TopCenter: base.Parent = ContentAlignment.TopLeft; break;
-                        case ContentAlignment.MiddleCenter: base.Parent = ContentAlignment.MiddleLeft; break;
-                        case ContentAlignment.BottomCenter: base.Parent = ContentAlignment.BottomLeft; break;
+                        case ContentAlignment.TopRight: base.Alignment = ContentAlignment.TopLeft; break;
+                        case ContentAlignment.MiddleRight: base.Alignment = ContentAlignment.MiddleLeft; break;
+                        case ContentAlignment.BottomRight: base.Alignment = ContentAlignment.BottomLeft; break;
+                        case ContentAlignment.TopCenter: base.Alignment = ContentAlignment.TopLeft; break;
+                        case ContentAlignment.MiddleCenter: base.Alignment = ContentAlignment.MiddleLeft; break;
+                        case ContentAlignment.BottomCenter: base.Alignment = ContentAlignment.BottomLeft; break;
                     }
                     return true;
                 case "trqc":
-                    switch (base.Parent)
+                    switch (base.Alignment)
                     {
-                        case ContentAlignment.TopLeft: base.Parent = ContentAlignment.TopCenter; break;
-                        case ContentAlignment.MiddleLeft: base.Parent = ContentAlignment.MiddleCenter; break;
-                        case ContentAlignment.BottomLeft: base.Parent = ContentAlignment.BottomCenter; break;
-                        case ContentAlignment.TopRight: base.Parent = ContentAlignment.TopCenter; break;
-                        case ContentAlignment.MiddleRight: base.Parent = ContentAlignment.MiddleCenter; break;
-                        case ContentAlignment.BottomRight: base.Parent = ContentAlignment.BottomCenter; break;
+                        case ContentAlignment.TopLeft: base.Alignment = ContentAlignment.TopCenter; break;
+                        case ContentAlignment.MiddleLeft: base.Alignment = ContentAlignment.MiddleCenter; break;
+                        case ContentAlignment.BottomLeft: base.Alignment = ContentAlignment.BottomCenter; break;
+                        case ContentAlignment.TopRight: base.Alignment = ContentAlignment.TopCenter; break;
+                        case ContentAlignment.MiddleRight: base.Alignment = ContentAlignment.MiddleCenter; break;
+                        case ContentAlignment.BottomRight: base.Alignment = ContentAlignment.BottomCenter; break;
                     }
                     return true;
                 case "trqr":
-                    switch (base.Parent)
+                    switch (base.Alignment)
                     {
-                        case ContentAlignment.TopLeft: base.Parent = ContentAlignment.TopRight; break;
-                        case ContentAlignment.TopCenter: base.Parent = ContentAlignment.TopRight; break;
-                        case ContentAlignment.MiddleLeft: base.Parent = ContentAlignment.MiddleRight; break;
-                        case ContentAlignment.MiddleCenter: base.Parent = ContentAlignment.MiddleRight; break;
-                        case ContentAlignment.BottomLeft: base.Parent = ContentAlignment.BottomRight; break;
-                        case ContentAlignment.BottomCenter: base.Parent = ContentAlignment.BottomRight; break;
+                        case ContentAlignment.TopLeft: base.Alignment = ContentAlignment.TopRight; break;
+                        case ContentAlignment.TopCenter: base.Alignment = ContentAlignment.TopRight; break;
+                        case ContentAlignment.MiddleLeft: base.Alignment = ContentAlignment.MiddleRight; break;
+                        case ContentAlignment.MiddleCenter: base.Alignment = ContentAlignment.MiddleRight; break;
+                        case ContentAlignment.BottomLeft: base.Alignment = ContentAlignment.BottomRight; break;
+                        case ContentAlignment.BottomCenter: base.Alignment = ContentAlignment.BottomRight; break;
                     }
                     return true;
                 default: break;
@@ -470,7 +470,7 @@ class RtfRow : AlignedItem
 
         if (HorizontalColor.Style != null)
         {
-            writer.WriteProperty(@"ts", HorizontalColor.Style.ContainingRow);
+            writer.WriteProperty(@"ts", HorizontalColor.Style.Id);
         }
         if (this._height != 0)
         {
@@ -489,7 +489,7 @@ class RtfRow : AlignedItem
             writer.WriteKeyword(@"trhdr");
         }
 
-        switch (base.Parent)
+        switch (base.Alignment)
         {
             case ContentAlignment.TopLeft:
             case ContentAlignment.MiddleLeft:

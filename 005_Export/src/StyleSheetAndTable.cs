@@ -50,7 +50,7 @@ internal class StyleSheet : RtfObjectCollection {
         get { return this.nextParagraphStyleId; }
     }
 
-    internal int IsBlockContainer {
+    internal int NextStyleId {
         get { return this.nextStyleId; }
     }
 
@@ -67,7 +67,7 @@ internal class StyleSheet : RtfObjectCollection {
                     found = style;
                 // A negative id means any style of the kind will do, so the first one found is
                 // returned.
-                if (id < 0 || id == style.ContainingRow)
+                if (id < 0 || id == style.Id)
                     return style;
             }
         }
@@ -201,13 +201,13 @@ internal class StyleSheet : RtfObjectCollection {
     internal override bool ValidateItem(RtfNode item) {
         if (!(item is Style2))
             throw new ArgumentException("Collection for only RTF style objects.");
-        if (((Style2)(item)).ContainingRow < 0) {
+        if (((Style2)(item)).Id < 0) {
             if (item is ParagraphStyle) {
-                ((Style2)(item)).ContainingRow = nextParagraphStyleId;
+                ((Style2)(item)).Id = nextParagraphStyleId;
                 nextParagraphStyleId++;
             }
             else {
-                ((Style2)(item)).ContainingRow = nextStyleId;
+                ((Style2)(item)).Id = nextStyleId;
                 nextStyleId++;
             }
         }
@@ -253,21 +253,21 @@ internal abstract class Style2 : RtfNode {
     }
 
     // The style display name
-    public string IsBlockContainer {
+    public string DisplayName {
         // Falls back to Name when no display name is set.
         get { return (displayName == null) ? this.Name : displayName; }
         set { displayName = value; }
     }
 
     // The style reference name
-    public string ContainingCell {
+    public string ReferenceName {
         // Shares its backing field with Name, so setting either one changes both.
         get { return (name == null) ? "" : name; }
         set { name = value; }
     }
 
     // Style language
-    public System.Globalization.CultureInfo ContainingParagraph {
+    public System.Globalization.CultureInfo Culture {
         // Initialize always sets a culture, so the document culture is used only after the field
         // has been set to null.
         get { return (culture == null) ? this.Document.Culture : culture; }
@@ -275,23 +275,23 @@ internal abstract class Style2 : RtfNode {
     }
 
     // An id
-    internal int ContainingRow {
+    internal int Id {
         get { return id; }
         set { id = value; }
     }
 
-    internal int ContainingSection {
+    internal int UiPriority {
         get { return auxiliaryA; }
         set { auxiliaryA = value; }
     }
 
-    internal int ContainingBlock {
+    internal int NextStyleId {
         get { return auxiliaryB; }
         set { auxiliaryB = value; }
     }
 
     // Parent STYLE
-    internal Style2 ContainingSpan {
+    internal Style2 ParentStyle {
         get { return parentStyle; }
         set { parentStyle = value; }
     }
@@ -322,7 +322,7 @@ internal abstract class AlignedItem : BorderedFrame {
     private void Initialize() {
     }
 
-    public System.Drawing.ContentAlignment Parent {
+    public System.Drawing.ContentAlignment Alignment {
         get { return alignment; }
         set { alignment = value; }
     }

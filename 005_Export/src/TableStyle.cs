@@ -75,18 +75,18 @@ internal class TableStyle : ParagraphStyle {
 				case "langfenp":
 					break;
 				case "ts":
-					if (this.ContainingRow == -1) {
-						this.ContainingRow = word.Value;
+					if (this.Id == -1) {
+						this.Id = word.Value;
 					}
 					break;
 				case "langnp":
 					var culture = DocumentContext.GetCultureByLcid(word.Value);
 					if (culture != this.Document.Culture) {
-						this.ContainingParagraph = culture;
+						this.Culture = culture;
 					}
 					break;
 				case "snext":
-					this.ContainingBlock = word.Value;
+					this.NextStyleId = word.Value;
 					break;
 				default:
 					if ((!inRow || !this.Row.ApplyControlWord(reader)) && !this.ChildStyles.ReadProperty(reader) && !this.Formatting.TryApplyProperty(reader)) {
@@ -123,7 +123,7 @@ internal class TableStyle : ParagraphStyle {
 
 	internal override void WriteRtf(RtfWriter writer) {
 		writer.OpenIgnorableGroup();
-		writer.WriteControlWord(this.StyleKind, this.ContainingRow);
+		writer.WriteControlWord(this.StyleKind, this.Id);
 		writer.WriteSeparator();
 		writer.WriteControlWord("tsrowd");
 		writer.WriteControlWord("", 3);
@@ -143,7 +143,7 @@ internal class TableStyle : ParagraphStyle {
 		writer.WriteSeparator();
 		this.WriteBody(writer);
 		writer.WriteSeparator();
-		writer.WriteControlWord("snext", this.ContainingBlock);
+		writer.WriteControlWord("snext", this.NextStyleId);
 		writer.WriteSeparator();
 		writer.WriteControlWord("ssemihidden");
 		writer.WriteText(this.Name, true, false);

@@ -711,13 +711,13 @@ namespace C1.Win.Document.Export
                         switch (result.Alignment)
                         {
                             case Alignment.Right2:
-                                ((AlignedItem)cell).Parent = ContentAlignment.MiddleRight;
+                                ((AlignedItem)cell).Alignment = ContentAlignment.MiddleRight;
                                 break;
                             case Alignment.Center2:
-                                ((AlignedItem)cell).Parent = ContentAlignment.MiddleCenter;
+                                ((AlignedItem)cell).Alignment = ContentAlignment.MiddleCenter;
                                 break;
                             default:
-                                ((AlignedItem)cell).Parent = ContentAlignment.MiddleLeft;
+                                ((AlignedItem)cell).Alignment = ContentAlignment.MiddleLeft;
                                 break;
                         }
                         break;
@@ -725,13 +725,13 @@ namespace C1.Win.Document.Export
                         switch (result.Alignment)
                         {
                             case Alignment.Right2:
-                                ((AlignedItem)cell).Parent = ContentAlignment.BottomRight;
+                                ((AlignedItem)cell).Alignment = ContentAlignment.BottomRight;
                                 break;
                             case Alignment.Center2:
-                                ((AlignedItem)cell).Parent = ContentAlignment.BottomCenter;
+                                ((AlignedItem)cell).Alignment = ContentAlignment.BottomCenter;
                                 break;
                             default:
-                                ((AlignedItem)cell).Parent = ContentAlignment.BottomLeft;
+                                ((AlignedItem)cell).Alignment = ContentAlignment.BottomLeft;
                                 break;
                         }
                         break;
@@ -739,13 +739,13 @@ namespace C1.Win.Document.Export
                         switch (result.Alignment)
                         {
                             case Alignment.Right2:
-                                ((AlignedItem)cell).Parent = ContentAlignment.TopRight;
+                                ((AlignedItem)cell).Alignment = ContentAlignment.TopRight;
                                 break;
                             case Alignment.Center2:
-                                ((AlignedItem)cell).Parent = ContentAlignment.TopCenter;
+                                ((AlignedItem)cell).Alignment = ContentAlignment.TopCenter;
                                 break;
                             default:
-                                ((AlignedItem)cell).Parent = ContentAlignment.TopLeft;
+                                ((AlignedItem)cell).Alignment = ContentAlignment.TopLeft;
                                 break;
                         }
                         break;
@@ -792,25 +792,25 @@ namespace C1.Win.Document.Export
                     case ImageAlignVertEnum.Center:
                         switch (result.LeftWidth)
                         {
-                            case Alignment.Center2: ((AlignedItem)cc).Parent = ContentAlignment.MiddleCenter; break;
-                            case Alignment.Right2: ((AlignedItem)cc).Parent = ContentAlignment.MiddleRight; break;
-                            default: ((AlignedItem)cc).Parent = ContentAlignment.MiddleLeft; break;
+                            case Alignment.Center2: ((AlignedItem)cc).Alignment = ContentAlignment.MiddleCenter; break;
+                            case Alignment.Right2: ((AlignedItem)cc).Alignment = ContentAlignment.MiddleRight; break;
+                            default: ((AlignedItem)cc).Alignment = ContentAlignment.MiddleLeft; break;
                         }
                         break;
                     case ImageAlignVertEnum.Bottom:
                         switch (result.LeftWidth)
                         {
-                            case Alignment.Center2: ((AlignedItem)cc).Parent = ContentAlignment.BottomCenter; break;
-                            case Alignment.Right2: ((AlignedItem)cc).Parent = ContentAlignment.BottomRight; break;
-                            default: ((AlignedItem)cc).Parent = ContentAlignment.BottomLeft; break;
+                            case Alignment.Center2: ((AlignedItem)cc).Alignment = ContentAlignment.BottomCenter; break;
+                            case Alignment.Right2: ((AlignedItem)cc).Alignment = ContentAlignment.BottomRight; break;
+                            default: ((AlignedItem)cc).Alignment = ContentAlignment.BottomLeft; break;
                         }
                         break;
                     default:
                         switch (result.LeftWidth)
                         {
-                            case Alignment.Center2: ((AlignedItem)cc).Parent = ContentAlignment.TopCenter; break;
-                            case Alignment.Right2: ((AlignedItem)cc).Parent = ContentAlignment.TopRight; break;
-                            default: ((AlignedItem)cc).Parent = ContentAlignment.TopLeft; break;
+                            case Alignment.Center2: ((AlignedItem)cc).Alignment = ContentAlignment.TopCenter; break;
+                            case Alignment.Right2: ((AlignedItem)cc).Alignment = ContentAlignment.TopRight; break;
+                            default: ((AlignedItem)cc).Alignment = ContentAlignment.TopLeft; break;
                         }
                         break;
                 }
@@ -882,25 +882,25 @@ namespace C1.Win.Document.Export
                 case ImageAlignVertEnum.Top:
                     switch (iAlign.AlignHorz)
                     {
-                        case ImageAlignHorzEnum.Center: ((AlignedItem)cell).Parent = ContentAlignment.TopCenter; break;
-                        case ImageAlignHorzEnum.Right: ((AlignedItem)cell).Parent = ContentAlignment.TopRight; break;
-                        case ImageAlignHorzEnum.Left: ((AlignedItem)cell).Parent = ContentAlignment.TopLeft; break;
+                        case ImageAlignHorzEnum.Center: ((AlignedItem)cell).Alignment = ContentAlignment.TopCenter; break;
+                        case ImageAlignHorzEnum.Right: ((AlignedItem)cell).Alignment = ContentAlignment.TopRight; break;
+                        case ImageAlignHorzEnum.Left: ((AlignedItem)cell).Alignment = ContentAlignment.TopLeft; break;
                     }
                     break;
                 case ImageAlignVertEnum.Center:
                     switch (iAlign.AlignHorz)
                     {
-                        case ImageAlignHorzEnum.Center: ((AlignedItem)cell).Parent = ContentAlignment.MiddleCenter; break;
-                        case ImageAlignHorzEnum.Right: ((AlignedItem)cell).Parent = ContentAlignment.MiddleRight; break;
-                        case ImageAlignHorzEnum.Left: ((AlignedItem)cell).Parent = ContentAlignment.MiddleLeft; break;
+                        case ImageAlignHorzEnum.Center: ((AlignedItem)cell).Alignment = ContentAlignment.MiddleCenter; break;
+                        case ImageAlignHorzEnum.Right: ((AlignedItem)cell).Alignment = ContentAlignment.MiddleRight; break;
+                        case ImageAlignHorzEnum.Left: ((AlignedItem)cell).Alignment = ContentAlignment.MiddleLeft; break;
                     }
                     break;
                 case ImageAlignVertEnum.Bottom:
                     switch (iAlign.AlignHorz)
                     {
-                        case ImageAlignHorzEnum.Center: ((AlignedItem)cell).Parent = ContentAlignment.BottomCenter; break;
-                        case ImageAlignHorzEnum.Right: ((AlignedItem)cell).Parent = ContentAlignment.BottomRight; break;
-                        case ImageAlignHorzEnum.Left: ((AlignedItem)cell).Parent = ContentAlignment.BottomLeft; break;
+                        case ImageAlignHorzEnum.Center: ((AlignedItem)cell).Alignment = ContentAlignment.BottomCenter; break;
+                        case ImageAlignHorzEnum.Right: ((AlignedItem)cell).Alignment = ContentAlignment.BottomRight; break;
+                        case ImageAlignHorzEnum.Left: ((AlignedItem)cell).Alignment = ContentAlignment.BottomLeft; break;
                     }
                     break;
             }
@@ -2420,7 +2420,7 @@ namespace C1.Win.Document.Export
             if (style != null)
             {
                 if (cell != null)
-                    ((AlignedItem)cell).Parent = ToContentAlignment(style.ImageAlign);
+                    ((AlignedItem)cell).Alignment = ToContentAlignment(style.ImageAlign);
                 picture.LeftWidth = ToImageAlignment(style.ImageAlign);
                 this.ApplyStyleBackgroundColor(picture, style, false);
             }
