@@ -1254,7 +1254,7 @@ internal partial class DocumentContext : C1.C1Word.Objects.IRtfContent, IEnumera
 	public Picture2 AddImageWithAlignment(Image image, Alignment align)
 	{
 		var pic = new Picture2((RtfNode)section, image);
-		pic.LeftWidth = align;
+		pic.Alignment = align;
 		Add(pic);
 		return pic;
 	}
@@ -2432,7 +2432,7 @@ internal partial class DocumentContext : C1.C1Word.Objects.IRtfContent, IEnumera
 			// The tolerance is 1 plus the line width converted back by 9525. For example,
 			// LineWidth 19050 gives 3, and a shape with curves multiplies it by 7 to give 21.
 			float indent = 1f + selectedShape.Document / 9525f;
-			if (selectedShape is ShapeOutline && ((ShapeOutline)selectedShape).Parent) indent *= 7f;
+			if (selectedShape is ShapeOutline && ((ShapeOutline)selectedShape).HasCurvePoints) indent *= 7f;
 			// The test rectangle is first grown so that a frame drawn just outside the image
 			// because of its stroke still counts as enclosing it. It is then shrunk back before
 			// the reverse check.
@@ -2456,8 +2456,8 @@ internal partial class DocumentContext : C1.C1Word.Objects.IRtfContent, IEnumera
 		selectedShape = currentFrame.GetOrAddPicture(destRect);
 		selectedShape.Picture = new Picture2((RtfNode)section, image)
 		{
-			ContainingRow = (float)destRect.Height,
-			ContainingParagraph = (float)destRect.Width,
+			Height = (float)destRect.Height,
+			Width = (float)destRect.Width,
 		};
 		selectedShape.Description = DocumentText;
 		// Cropping applies only when a source rectangle is given, differs from the destination and
@@ -2469,11 +2469,11 @@ internal partial class DocumentContext : C1.C1Word.Objects.IRtfContent, IEnumera
 			if (intersect.Left > destRect.Left)
 				selectedShape.Picture.CropLeft = (float)(intersect.Left - destRect.Left);
 			if (intersect.Right < destRect.Right)
-				selectedShape.Picture.LeftColor = (float)(destRect.Right - intersect.Right);
+				selectedShape.Picture.CropRight = (float)(destRect.Right - intersect.Right);
 			if (intersect.Top > destRect.Top)
 				selectedShape.Picture.CropTop = (float)(intersect.Top - destRect.Top);
 			if (intersect.Bottom < destRect.Bottom)
-				selectedShape.Picture.RightColor = (float)(destRect.Bottom - intersect.Bottom);
+				selectedShape.Picture.CropBottom = (float)(destRect.Bottom - intersect.Bottom);
 		}
 	}
 

@@ -3132,8 +3132,8 @@ internal class DocxLoader
                 if (drawing.ContainingCell.Count == 1 && drawing.ContainingCell[0].Picture != null)
                 {
                     Picture2 picture = drawing.ContainingCell[0].Picture;
-                    picture.ContainingParagraph = drawing.ContainingCell[0].IsInline;
-                    picture.ContainingRow = drawing.ContainingCell[0].Height;
+                    picture.Width = drawing.ContainingCell[0].IsInline;
+                    picture.Height = drawing.ContainingCell[0].Height;
                     return picture;
                 }
                 return drawing;
@@ -3597,7 +3597,7 @@ internal class DocxLoader
                     continue;
                 }
                 Picture2 picture = new Picture2(parent, image);
-                picture.IsBlockContainer = title;
+                picture.Description = title;
                 shape.Picture = picture;
             }
             else if (name == "wrap")
@@ -4555,9 +4555,9 @@ internal class DocxLoader
                 }
                 Image image = this.LoadImage(embedId);
                 Picture2 picture = new Picture2((RtfNode)shape, image);
-                picture.ContainingParagraph = (float)width;
-                picture.ContainingRow = (float)height;
-                picture.IsBlockContainer = pictureName;
+                picture.Width = (float)width;
+                picture.Height = (float)height;
+                picture.Description = pictureName;
                 // A shape that received a picture takes the picture kind.
                 shape.ShapeType = ShapeKind.bx;
                 return picture;

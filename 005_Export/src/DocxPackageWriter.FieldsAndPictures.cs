@@ -135,10 +135,10 @@ internal partial class DocxPackageWriter
     Paragraph2 paragraph = ((RtfNode) picture).ContainingRow;
     // A picture outside any paragraph that has an alignment gets its own paragraph carrying that
     // alignment. The flag tracks that this method must close it.
-    if (paragraph == null && picture.LeftWidth != Alignment.Default2)
+    if (paragraph == null && picture.Alignment != Alignment.Default2)
     {
       paragraph = new Paragraph2();
-      paragraph.Alignment = picture.LeftWidth;
+      paragraph.Alignment = picture.Alignment;
       writer.WriteStartElement("p", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
       this.WriteParagraphProperties(writer, paragraph, null, true, false);
       paragraphOpened = true;
@@ -146,7 +146,7 @@ internal partial class DocxPackageWriter
     // w:pict is run content, so the picture goes in a run of its own.
     writer.WriteStartElement("r", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
     writer.WriteStartElement("pict", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
-    Image image = picture.Parent;
+    Image image = picture.Image;
     ImageFormat rawFormat = image.RawFormat;
     string imageKey = this.RegisterImage(image, rawFormat);
     ShapeKind shapeKind = ShapeKind.PictureFrame;
@@ -155,7 +155,7 @@ internal partial class DocxPackageWriter
     // A shapetype definition is written only for floating pictures, pictures with an element, or
     // scaled pictures. In the other cases the shape refers to the type id without defining it
     // here.
-    if (paragraph == null && cell == null || element != null || picture.BottomColor != 100 || picture.HorizontalColor != 100)
+    if (paragraph == null && cell == null || element != null || picture.ScaleX != 100 || picture.ScaleY != 100)
     {
       writer.WriteStartElement("shapetype", "urn:schemas-microsoft-com:vml");
       writer.WriteAttributeString("id", "_x0000_t" + ((int) shapeKind).ToString());
@@ -221,8 +221,8 @@ internal partial class DocxPackageWriter
     }
     // The size is scaled by a percentage. A base of 200 at 50 gives 100pt, and the result is
     // rounded to whole points.
-    int width = (int) Math.Round((double) (picture.ContainingParagraph * picture.BottomColor / 100f));
-    int height = (int) Math.Round((double) (picture.ContainingRow * picture.HorizontalColor / 100f));
+    int width = (int) Math.Round((double) (picture.Width * picture.ScaleX / 100f));
+    int height = (int) Math.Round((double) (picture.Height * picture.ScaleY / 100f));
     writer.WriteStartElement("shape", "urn:schemas-microsoft-com:vml");
     writer.WriteAttributeString("id", string.Format("_x0000_s{0}", (object) this.nextId));
     writer.WriteAttributeString("type", "#_x0000_t" + ((int) shapeKind).ToString());
@@ -266,7 +266,7 @@ internal partial class DocxPackageWriter
     int relationshipIndex = 1 + this.hyperlinkTargets[this.currentPartName].IndexOf(imageKey);
     writer.WriteStartElement("imagedata", "urn:schemas-microsoft-com:vml");
     writer.WriteAttributeString("r", "id", "http://schemas.openxmlformats.org/officeDocument/2006/relationships", string.Format("rId{0}", (object) relationshipIndex));
-    writer.WriteAttributeString("o", "title", "urn:schemas-microsoft-com:office:office", picture.IsBlockContainer);
+    writer.WriteAttributeString("o", "title", "urn:schemas-microsoft-com:office:office", picture.Description);
     writer.WriteEndElement();
     if (element != null)
     {

@@ -386,7 +386,7 @@ internal partial class DocxPackageWriter {
             RtfNode onlyChild = paragraph.Contents[0];
             if (onlyChild is Picture2)
             {
-                alignment = ((Picture2)onlyChild).LeftWidth;
+                alignment = ((Picture2)onlyChild).Alignment;
             }
         }
         if (alignment != Alignment.Default2)

@@ -612,7 +612,7 @@ internal partial class DocxPackageWriter
 					{
 						// A picture's LeftWidth is copied onto the paragraph being built. When
 						// several pictures share a paragraph, the last one wins.
-						paragraph.Alignment = ((Picture2)item).LeftWidth;
+						paragraph.Alignment = ((Picture2)item).Alignment;
 					}
 					paragraph.Add(item);
 					continue;

@@ -305,7 +305,7 @@ internal partial class DocxPackageWriter
 			#region pic
 			if (shape.Picture != null)
 			{
-				string link = this.RegisterImage(shape.Picture.Parent, shape.Picture.VerticalColor);
+				string link = this.RegisterImage(shape.Picture.Image, shape.Picture.ImageFormat);
 				// The relationship id is the image link's position in the current part's target
 				// list plus one. The link must already be registered there, or IndexOf returns -1
 				// and the id becomes rId0.
@@ -342,20 +342,20 @@ internal partial class DocxPackageWriter
 					writer.WriteAttributeString("l", ToTwips(cropScaleX * shape.Picture.CropLeft));
 					pictureWidth -= shape.Picture.CropLeft;
 				}
-				if (shape.Picture.LeftColor != 0f)
+				if (shape.Picture.CropRight != 0f)
 				{
-					writer.WriteAttributeString("r", ToTwips(cropScaleX * shape.Picture.LeftColor));
-					pictureWidth -= shape.Picture.LeftColor;
+					writer.WriteAttributeString("r", ToTwips(cropScaleX * shape.Picture.CropRight));
+					pictureWidth -= shape.Picture.CropRight;
 				}
 				if (shape.Picture.CropTop != 0f)
 				{
 					writer.WriteAttributeString("t", ToTwips(cropScaleY * shape.Picture.CropTop));
 					pictureHeight -= shape.Picture.CropTop;
 				}
-				if (shape.Picture.RightColor != 0f)
+				if (shape.Picture.CropBottom != 0f)
 				{
-					writer.WriteAttributeString("b", ToTwips(cropScaleY * shape.Picture.RightColor));
-					pictureHeight -= shape.Picture.RightColor;
+					writer.WriteAttributeString("b", ToTwips(cropScaleY * shape.Picture.CropBottom));
+					pictureHeight -= shape.Picture.CropBottom;
 				}
 				writer.WriteEndElement(); // srcRect
 				writer.WriteStartElement("stretch", "http://schemas.openxmlformats.org/drawingml/2006/main");
@@ -648,16 +648,16 @@ internal partial class DocxPackageWriter
 					// Clearing the name makes the picture frame's id the generated "_x0000_s" form
 					// below.
 					shapeName = string.Empty;
-					if (shape.Picture != null && shape.Picture.Parent != null)
+					if (shape.Picture != null && shape.Picture.Image != null)
 					{
-						string link = this.RegisterImage(shape.Picture.Parent, shape.Picture.VerticalColor);
+						string link = this.RegisterImage(shape.Picture.Image, shape.Picture.ImageFormat);
 						// Backslashes are normalised before the lookup, so the registered link
 						// must already use forward slashes to be found.
 						link = link.Replace('\\', '/');
 						int relationshipId = 1 + this.hyperlinkTargets[this.currentPartName].IndexOf(link);
 						attributeParts = new List<string[]>();
 						attributeParts.Add(new string[] { "r", "id", string.Format("rId{0}", relationshipId) });
-						attributeParts.Add(new string[] { "o", "title", shape.Picture.IsBlockContainer });
+						attributeParts.Add(new string[] { "o", "title", shape.Picture.Description });
 						elements.Add("imagedata", attributeParts);
 					}
 					else

@@ -562,7 +562,7 @@ internal partial class DocxPackageWriter
                         }
                         if (item is Picture2)
                         {
-                            paragraph.Alignment = ((Picture2)item).LeftWidth;
+                            paragraph.Alignment = ((Picture2)item).Alignment;
                         }
                         paragraph.Add(item);
                     }

@@ -18,7 +18,7 @@ internal class ShapeOutline : WordShape
 	#endregion
 
 	#region public methods
-	public bool Parent => this.hasCurvePoints;
+	public bool HasCurvePoints => this.hasCurvePoints;
 
 	public void AddPoint(double x, double y)
 	{

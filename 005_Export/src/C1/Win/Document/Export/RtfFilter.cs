@@ -779,9 +779,9 @@ namespace C1.Win.Document.Export
             var iAlign = style.ImageAlign;
             switch (iAlign.AlignHorz)
             {
-                case ImageAlignHorzEnum.Center: result.LeftWidth = Alignment.Center2; break;
-                case ImageAlignHorzEnum.Right: result.LeftWidth = Alignment.Right2; break;
-                default: result.LeftWidth = Alignment.None2; break;
+                case ImageAlignHorzEnum.Center: result.Alignment = Alignment.Center2; break;
+                case ImageAlignHorzEnum.Right: result.Alignment = Alignment.Right2; break;
+                default: result.Alignment = Alignment.None2; break;
             }
 
             var cc = this.CurrentContainer.Current.ContainingCell;
@@ -790,7 +790,7 @@ namespace C1.Win.Document.Export
                 switch (iAlign.AlignVert)
                 {
                     case ImageAlignVertEnum.Center:
-                        switch (result.LeftWidth)
+                        switch (result.Alignment)
                         {
                             case Alignment.Center2: ((AlignedItem)cc).Alignment = ContentAlignment.MiddleCenter; break;
                             case Alignment.Right2: ((AlignedItem)cc).Alignment = ContentAlignment.MiddleRight; break;
@@ -798,7 +798,7 @@ namespace C1.Win.Document.Export
                         }
                         break;
                     case ImageAlignVertEnum.Bottom:
-                        switch (result.LeftWidth)
+                        switch (result.Alignment)
                         {
                             case Alignment.Center2: ((AlignedItem)cc).Alignment = ContentAlignment.BottomCenter; break;
                             case Alignment.Right2: ((AlignedItem)cc).Alignment = ContentAlignment.BottomRight; break;
@@ -806,7 +806,7 @@ namespace C1.Win.Document.Export
                         }
                         break;
                     default:
-                        switch (result.LeftWidth)
+                        switch (result.Alignment)
                         {
                             case Alignment.Center2: ((AlignedItem)cc).Alignment = ContentAlignment.TopCenter; break;
                             case Alignment.Right2: ((AlignedItem)cc).Alignment = ContentAlignment.TopRight; break;
@@ -821,26 +821,26 @@ namespace C1.Win.Document.Export
             // in a 600-wide area gives 600x300. Without it, the picture is stretched to fill the
             // whole area.
             RectangleF docSize = _RtfDocument.PrintableArea;
-            if (result.ContainingParagraph > docSize.Width || result.ContainingRow > docSize.Height)
+            if (result.Width > docSize.Width || result.Height > docSize.Height)
             {
                 if (iAlign.KeepAspectRatio)
                 {
-                    float korr = result.ContainingParagraph / result.ContainingRow;
-                    if (result.ContainingParagraph > docSize.Width)
+                    float korr = result.Width / result.Height;
+                    if (result.Width > docSize.Width)
                     {
-                        result.ContainingParagraph = (float)docSize.Width;
-                        result.ContainingRow = result.ContainingParagraph / korr;
+                        result.Width = (float)docSize.Width;
+                        result.Height = result.Width / korr;
                     }
-                    if (result.ContainingRow > docSize.Height)
+                    if (result.Height > docSize.Height)
                     {
-                        result.ContainingRow = (float)docSize.Height;
-                        result.ContainingParagraph = result.ContainingRow / korr;
+                        result.Height = (float)docSize.Height;
+                        result.Width = result.Height / korr;
                     }
                 }
                 else
                 {
-                    result.ContainingRow = (float)docSize.Height;
-                    result.ContainingParagraph = (float)docSize.Width;
+                    result.Height = (float)docSize.Height;
+                    result.Width = (float)docSize.Width;
                 }
             }
 
@@ -855,25 +855,25 @@ namespace C1.Win.Document.Export
             // is used.
             if (!pictRect.IsEmpty)
             {
-                result.ContainingParagraph = (float)pictRect.Width;
-                result.ContainingRow = (float)pictRect.Height;
+                result.Width = (float)pictRect.Width;
+                result.Height = (float)pictRect.Height;
             }
 
             if (iAlign == null) return result;
 
             switch (iAlign.AlignHorz)
             {
-                case ImageAlignHorzEnum.Center: result.LeftWidth = Alignment.Center2; break;
-                case ImageAlignHorzEnum.Right: result.LeftWidth = Alignment.Right2; break;
+                case ImageAlignHorzEnum.Center: result.Alignment = Alignment.Center2; break;
+                case ImageAlignHorzEnum.Right: result.Alignment = Alignment.Right2; break;
             }
 
             // An oversized picture is flagged and fitted to the printable area. The flag is read
             // later as the stretch marker.
-            if (result.ContainingParagraph > _RtfDocument.PrintableArea.Width || result.ContainingRow > _RtfDocument.PrintableArea.Height)
+            if (result.Width > _RtfDocument.PrintableArea.Width || result.Height > _RtfDocument.PrintableArea.Height)
             {
-                result.ContainingSection = true;
-                result.ContainingRow = (float)_RtfDocument.PrintableArea.Height;
-                result.ContainingParagraph = (float)_RtfDocument.PrintableArea.Width;
+                result.LockAspectRatio = true;
+                result.Height = (float)_RtfDocument.PrintableArea.Height;
+                result.Width = (float)_RtfDocument.PrintableArea.Width;
             }
             if (cell == null) return result;
 
@@ -912,18 +912,18 @@ namespace C1.Win.Document.Export
             {
                 if (iAlign.KeepAspectRatio)
                 {
-                    result.ContainingRow = cell.Width / result.ContainingParagraph * result.ContainingRow;
+                    result.Height = cell.Width / result.Width * result.Height;
                 }
-                result.ContainingParagraph = cell.Width;
+                result.Width = cell.Width;
             }
 
             if (pictRect.IsEmpty && iAlign.StretchVert)
             {
                 if (iAlign.KeepAspectRatio)
                 {
-                    result.ContainingParagraph = cell.Row.LeftWidth / result.ContainingRow * result.ContainingParagraph;
+                    result.Width = cell.Row.LeftWidth / result.Height * result.Width;
                 }
-                result.ContainingRow = cell.Row.LeftWidth;
+                result.Height = cell.Row.LeftWidth;
             }
 
             return result;
@@ -1588,11 +1588,11 @@ namespace C1.Win.Document.Export
 
             var curParagraph = this.CurrentPara(rd, false);
             var pict = this.RtfPicture(image, rd.Style);
-            var bmp = pict.Parent;
+            var bmp = pict.Image;
             // The stretch flag from RtfPicture is saved, cleared during sizing and restored
             // afterwards.
-            bool stretch = pict.ContainingSection;
-            pict.ContainingSection = false;
+            bool stretch = pict.LockAspectRatio;
+            pict.LockAspectRatio = false;
             var box = this.FragmentRect(renderFragment);
 
             double br;
@@ -1606,13 +1606,13 @@ namespace C1.Win.Document.Export
                     br = Offset2Point(rdPos.Height, 1d);
                     // The object's box is fitted to the picture's aspect ratio by shrinking the
                     // tighter dimension, which gives letterbox sizing.
-                    if ((pict.ContainingParagraph / swh) > (pict.ContainingRow / br))
+                    if ((pict.Width / swh) > (pict.Height / br))
                     {
-                        br = pict.ContainingRow * swh / pict.ContainingParagraph;
+                        br = pict.Height * swh / pict.Width;
                     }
                     else
                     {
-                        swh = pict.ContainingParagraph * br / pict.ContainingRow;
+                        swh = pict.Width * br / pict.Height;
                     }
                 }
                 else
@@ -1628,13 +1628,13 @@ namespace C1.Win.Document.Export
             }
             // The computed box is applied only when its ratio is within 0.1 of the picture's
             // ratio, so a distorted fit keeps the picture's own size.
-            if (Math.Abs((pict.ContainingParagraph / swh) - (pict.ContainingRow / br)) < 0.1)
+            if (Math.Abs((pict.Width / swh) - (pict.Height / br)) < 0.1)
             {
-                pict.ContainingParagraph = (float)swh;
-                pict.ContainingRow = (float)br;
+                pict.Width = (float)swh;
+                pict.Height = (float)br;
             }
 
-            pict.ContainingSection = stretch;
+            pict.LockAspectRatio = stretch;
             this.ApplyBorders(pict, rd.Style);
 
             curParagraph.Add(pict);
@@ -2394,16 +2394,16 @@ namespace C1.Win.Document.Export
                     return;
                 }
                 var pict = this.RtfPicture(renderImage.Image, node.RenderObject.Style);
-                var pictureShape = new PictureShape(pict.Parent, -1f, -1f);
+                var pictureShape = new PictureShape(pict.Image, -1f, -1f);
                 pictureShape.Element.Fill = WrapType2.Behind;
                 pictureShape.Element.DashStyle = DashStyle3.Fixed;
-                if (pict.LeftWidth == Alignment.Center2)
+                if (pict.Alignment == Alignment.Center2)
                 {
                     pictureShape.Element.Bounds = new Rectangle(
-                        (int)(_RtfDocument.PageSize.Width - pict.ContainingParagraph) / 2,
-                        (int)(_RtfDocument.PageSize.Height - pict.ContainingRow) / 2,
-                        (int)pict.ContainingParagraph,
-                        (int)pict.ContainingRow);
+                        (int)(_RtfDocument.PageSize.Width - pict.Width) / 2,
+                        (int)(_RtfDocument.PageSize.Height - pict.Height) / 2,
+                        (int)pict.Width,
+                        (int)pict.Height);
                 }
                 this.headerFooterContent.Add(pictureShape);
                 return;
@@ -2421,14 +2421,14 @@ namespace C1.Win.Document.Export
             {
                 if (cell != null)
                     ((AlignedItem)cell).Alignment = ToContentAlignment(style.ImageAlign);
-                picture.LeftWidth = ToImageAlignment(style.ImageAlign);
+                picture.Alignment = ToImageAlignment(style.ImageAlign);
                 this.ApplyStyleBackgroundColor(picture, style, false);
             }
             // The picture is scaled to the node width and keeps its ratio. For example, a 200x100
             // image in a 3-wide node becomes 3x1.5.
-            float ratio = picture.ContainingParagraph / picture.ContainingRow;
-            picture.ContainingParagraph = this.ToInch(node.Bounds.Width, 0d);
-            picture.ContainingRow = picture.ContainingParagraph / ratio;
+            float ratio = picture.Width / picture.Height;
+            picture.Width = this.ToInch(node.Bounds.Width, 0d);
+            picture.Height = picture.Width / ratio;
             this.ApplyBorders(picture, node.RenderObject.Style);
             container.Add(picture);
         }
