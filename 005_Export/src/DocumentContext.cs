@@ -2406,7 +2406,7 @@ internal partial class DocumentContext : C1.C1Word.Objects.IRtfContent, IEnumera
 		}
 
 		selectedShape = currentFrame.GetOrAddTextBox(rectangle, anchorWrapRegion);
-		selectedShape.ContainingParagraph.Add(rc);
+		selectedShape.TextContent.Add(rc);
 		selectedShape.IsStrokeOnly = false;
 		selectedShape.TextLeft = 0;
 		selectedShape.TextTop = 0;

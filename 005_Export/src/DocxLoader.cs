@@ -3132,7 +3132,7 @@ internal class DocxLoader
                 if (drawing.ContainingCell.Count == 1 && drawing.ContainingCell[0].Picture != null)
                 {
                     Picture2 picture = drawing.ContainingCell[0].Picture;
-                    picture.Width = drawing.ContainingCell[0].IsInline;
+                    picture.Width = drawing.ContainingCell[0].Width;
                     picture.Height = drawing.ContainingCell[0].Height;
                     return picture;
                 }
@@ -3317,11 +3317,11 @@ internal class DocxLoader
                         }
                         if (reader.Value.Length == 12)
                         {
-                            shape.ContainingCell = DocxLoader.ParseIntBase(reader.Value.Substring(8), 16);
+                            shape.Index = DocxLoader.ParseIntBase(reader.Value.Substring(8), 16);
                         }
                         else
                         {
-                            shape.ContainingCell = DocxLoader.ParseInt(reader.Value.Substring(8));
+                            shape.Index = DocxLoader.ParseInt(reader.Value.Substring(8));
                         }
                     }
                     else if (attribute == "spid")
@@ -3358,11 +3358,11 @@ internal class DocxLoader
                             string property = pair[0].Trim().ToLower();
                             if (property == "left" || property == "margin-left")
                             {
-                                shape.ContainingRow = DocxLoader.ParseLength(pair[1]);
+                                shape.Left = DocxLoader.ParseLength(pair[1]);
                             }
                             else if (property == "top" || property == "margin-top")
                             {
-                                shape.ContainingSection = DocxLoader.ParseLength(pair[1]);
+                                shape.Top = DocxLoader.ParseLength(pair[1]);
                             }
                             else if (property == "rotation")
                             {
@@ -3370,7 +3370,7 @@ internal class DocxLoader
                             }
                             else if (property == "width")
                             {
-                                shape.IsInline = DocxLoader.ParseLength(pair[1]);
+                                shape.Width = DocxLoader.ParseLength(pair[1]);
                             }
                             else if (property == "height")
                             {
@@ -3417,8 +3417,8 @@ internal class DocxLoader
                         string[] coordinates = reader.Value.Split(',');
                         if (coordinates.Length == 2)
                         {
-                            shape.ContainingRow = DocxLoader.ParseLength(coordinates[0]);
-                            shape.ContainingSection = DocxLoader.ParseLength(coordinates[1]);
+                            shape.Left = DocxLoader.ParseLength(coordinates[0]);
+                            shape.Top = DocxLoader.ParseLength(coordinates[1]);
                         }
                     }
                     else if (attribute == "to")
@@ -3426,8 +3426,8 @@ internal class DocxLoader
                         string[] coordinates = reader.Value.Split(',');
                         if (coordinates.Length == 2)
                         {
-                            shape.ContainingBlock = DocxLoader.ParseLength(coordinates[0]);
-                            shape.ContainingSpan = DocxLoader.ParseLength(coordinates[1]);
+                            shape.Right = DocxLoader.ParseLength(coordinates[0]);
+                            shape.Bottom = DocxLoader.ParseLength(coordinates[1]);
                         }
                     }
                     else if (attribute == "path")
@@ -4114,7 +4114,7 @@ internal class DocxLoader
                         string attribute = reader.Name;
                         if (attribute == "id")
                         {
-                            shape.ContainingCell = DocxLoader.ParseInt(reader.Value);
+                            shape.Index = DocxLoader.ParseInt(reader.Value);
                         }
                         else if (attribute == "name")
                         {
@@ -4141,11 +4141,11 @@ internal class DocxLoader
                         {
                             // Offsets and extents are in EMU, at 12700 per point, so x 635000
                             // gives 50 pt.
-                            shape.ContainingRow = DocxLoader.ParseInt(reader.Value) / 12700f;
+                            shape.Left = DocxLoader.ParseInt(reader.Value) / 12700f;
                         }
                         else if (attribute == "y")
                         {
-                            shape.ContainingSection = DocxLoader.ParseInt(reader.Value) / 12700f;
+                            shape.Top = DocxLoader.ParseInt(reader.Value) / 12700f;
                         }
                     }
                 }
@@ -4158,11 +4158,11 @@ internal class DocxLoader
                         {
                             // The right and bottom edges are stored as the offset plus the extent,
                             // so the off element must be read before ext.
-                            shape.ContainingBlock = shape.ContainingRow + DocxLoader.ParseInt(reader.Value) / 12700f;
+                            shape.Right = shape.Left + DocxLoader.ParseInt(reader.Value) / 12700f;
                         }
                         else if (attribute == "cy")
                         {
-                            shape.ContainingSpan = shape.ContainingSection + DocxLoader.ParseInt(reader.Value) / 12700f;
+                            shape.Bottom = shape.Top + DocxLoader.ParseInt(reader.Value) / 12700f;
                         }
                     }
                 }
@@ -4489,9 +4489,9 @@ internal class DocxLoader
                             width = DocxLoader.ParseDouble(reader.Value) / 12600d;
                             // The picture extent sets the shape size only when no size was set
                             // earlier.
-                            if (shape.IsInline <= 0f)
+                            if (shape.Width <= 0f)
                             {
-                                shape.IsInline = (float)width;
+                                shape.Width = (float)width;
                             }
                         }
                         else if (attribute == "cy")
@@ -4521,11 +4521,11 @@ internal class DocxLoader
                         string attribute = reader.Name;
                         if (attribute == "x")
                         {
-                            shape.ContainingRow = DocxLoader.ParseInt(reader.Value) / 12700f;
+                            shape.Left = DocxLoader.ParseInt(reader.Value) / 12700f;
                         }
                         else if (attribute == "y")
                         {
-                            shape.ContainingSection = DocxLoader.ParseInt(reader.Value) / 12700f;
+                            shape.Top = DocxLoader.ParseInt(reader.Value) / 12700f;
                         }
                     }
                 }

@@ -138,7 +138,7 @@ internal partial class DocxPackageWriter {
             int shapeId = drawing.Parent;
             List<ShapeKind> writtenKinds = new List<ShapeKind>();
             foreach (WordShape shape in drawing.ContainingCell) {
-                shape.ContainingCell = shapeId = shapeId + 1;
+                shape.Index = shapeId = shapeId + 1;
                 // WriteShape is told whether this is the first shape of its kind in the drawing.
                 // Kinds are tracked per call, so each drawing starts with an empty list.
                 bool firstOfKind = !writtenKinds.Contains(shape.ShapeType);
@@ -319,7 +319,7 @@ internal partial class DocxPackageWriter {
             int shapeId = drawing.Parent;
             List<ShapeKind> writtenKinds = new List<ShapeKind>();
             foreach (WordShape shape in drawing.ContainingCell) {
-                shape.ContainingCell = shapeId = shapeId + 1;
+                shape.Index = shapeId = shapeId + 1;
                 bool firstOfKind = !writtenKinds.Contains(shape.ShapeType);
                 this.WriteShape(writer, shape, firstOfKind);
                 if (firstOfKind) {

@@ -334,7 +334,7 @@ internal partial class DocxPackageWriter
   {
     int[,] points = shape.Vertices;
     int[] segments = shape.SegmentInfo;
-    int width = 20 * (int) Math.Round((double) shape.IsInline);
+    int width = 20 * (int) Math.Round((double) shape.Width);
     int height = 20 * (int) Math.Round((double) shape.Height);
     // When the shape carries neither points nor segments, its own size is used to build a closed
     // rectangle. It starts at the origin and repeats the first corner as a fifth point. If only

@@ -91,7 +91,7 @@ internal partial class DocxPackageWriter
 				// not written at all.
 				if (textContent == null || textContent.Count == 0)
 				{
-					textContent = shape.ContainingParagraph;
+					textContent = shape.TextContent;
 					if (textContent == null)
 					{
 						return;
@@ -162,9 +162,9 @@ internal partial class DocxPackageWriter
 			if (element is PointPairShape12) // hack to support flip
 			{
 				SD.Point start = ((PointPairShape12)element).StartPoint;
-				if (start.X > shape.ContainingRow)
+				if (start.X > shape.Left)
 					flipH = true;
-				if (start.Y > shape.ContainingSection)
+				if (start.Y > shape.Top)
 					flipV = true;
 			}
 			if (flipH)
@@ -178,11 +178,11 @@ internal partial class DocxPackageWriter
 			writer.WriteStartElement("off", "http://schemas.openxmlformats.org/drawingml/2006/main");
 			// Offsets are relative to the enclosing drawing's group origin. The drawing ancestor
 			// must exist here, because it is dereferenced without a null check.
-			writer.WriteAttributeString("x", ToTwips(635f * (shape.ContainingRow - drawing.GroupLeft)));
-			writer.WriteAttributeString("y", ToTwips(635f * (shape.ContainingSection - drawing.GroupTop)));
+			writer.WriteAttributeString("x", ToTwips(635f * (shape.Left - drawing.GroupLeft)));
+			writer.WriteAttributeString("y", ToTwips(635f * (shape.Top - drawing.GroupTop)));
 			writer.WriteEndElement();
 			writer.WriteStartElement("ext", "http://schemas.openxmlformats.org/drawingml/2006/main");
-			writer.WriteAttributeString("cx", ToTwips(635f * shape.IsInline));
+			writer.WriteAttributeString("cx", ToTwips(635f * shape.Width));
 			writer.WriteAttributeString("cy", ToTwips(635f * shape.Height));
 			writer.WriteEndElement();
 			writer.WriteEndElement();
@@ -310,7 +310,7 @@ internal partial class DocxPackageWriter
 				// list plus one. The link must already be registered there, or IndexOf returns -1
 				// and the id becomes rId0.
 				int relationshipId = 1 + this.hyperlinkTargets[this.currentPartName].IndexOf(link);
-				float pictureWidth = shape.IsInline;
+				float pictureWidth = shape.Width;
 				float pictureHeight = shape.Height;
 				writer.WriteStartElement("pic", "pic", "http://schemas.openxmlformats.org/drawingml/2006/picture");
 				writer.WriteAttributeString("xmlns", "pic", null, "http://schemas.openxmlformats.org/drawingml/2006/picture");
@@ -374,8 +374,8 @@ internal partial class DocxPackageWriter
 				writer.WriteStartElement("off", "http://schemas.openxmlformats.org/drawingml/2006/main");
 				// Unlike the shape above, picture offsets are not made relative to the group
 				// origin.
-				writer.WriteAttributeString("x", ToTwips(635f * shape.ContainingRow));
-				writer.WriteAttributeString("y", ToTwips(635f * shape.ContainingSection));
+				writer.WriteAttributeString("x", ToTwips(635f * shape.Left));
+				writer.WriteAttributeString("y", ToTwips(635f * shape.Top));
 				writer.WriteEndElement();
 				writer.WriteStartElement("ext", "http://schemas.openxmlformats.org/drawingml/2006/main");
 				writer.WriteAttributeString("cx", ToTwips(635f * pictureWidth));
@@ -471,11 +471,11 @@ internal partial class DocxPackageWriter
 			}
 			// Legacy coordinates are written as the float value times 20, rounded, so 12.3 becomes
 			// 246.
-			int left = (int)System.Math.Round((double)shape.ContainingRow * 20);
-			int top = (int)System.Math.Round((double)shape.ContainingSection * 20);
+			int left = (int)System.Math.Round((double)shape.Left * 20);
+			int top = (int)System.Math.Round((double)shape.Top * 20);
 			// Width alone is padded by 5 units. The freeform coordsize below subtracts 1 from this
 			// padded width.
-			int shapeWidth = 5 + (int)System.Math.Round((double)shape.IsInline * 20);
+			int shapeWidth = 5 + (int)System.Math.Round((double)shape.Width * 20);
 			int shapeHeight = (int)System.Math.Round((double)shape.Height * 20);
 
 			List<string[]> attributeParts;
@@ -691,7 +691,7 @@ internal partial class DocxPackageWriter
 					textContent = ((RtfShape)element).Content;
 					if (textContent == null || textContent.Count == 0)
 					{
-						textContent = shape.ContainingParagraph;
+						textContent = shape.TextContent;
 					}
 					#endregion
 					break;

@@ -312,7 +312,7 @@ internal class DrawingNode : FieldBase, GroupNode, IRtfWritable
 					{
 						case ShapeKind.Kind12:
 							using (Pen p = new Pen(d.LineColor, (float)d.Document))
-								g.DrawLine(p, d.ContainingRow, d.ContainingSection, d.ContainingBlock, d.ContainingSpan);
+								g.DrawLine(p, d.Left, d.Top, d.Right, d.Bottom);
 							break;
 
 						case ShapeKind.Rectangle:
@@ -322,12 +322,12 @@ internal class DrawingNode : FieldBase, GroupNode, IRtfWritable
 								byte alpha = (byte)(d.FillOpacity / 256);
 								c = Color.FromArgb(alpha, c.R, c.G, c.B);
 								using (Brush b = new SolidBrush(c))
-									g.FillRectangle(b, d.ContainingRow, d.ContainingSection, d.ContainingBlock - d.ContainingRow, d.ContainingSpan - d.ContainingSection);
+									g.FillRectangle(b, d.Left, d.Top, d.Right - d.Left, d.Bottom - d.Top);
 							}
 							if (d.HasLine)
 							{
 								using (Pen p = new Pen(d.LineColor, (float)d.Document))
-									g.DrawRectangle(p, d.ContainingRow, d.ContainingSection, d.ContainingBlock - d.ContainingRow, d.ContainingSpan - d.ContainingSection);
+									g.DrawRectangle(p, d.Left, d.Top, d.Right - d.Left, d.Bottom - d.Top);
 							}
 							break;
 						case ShapeKind.Ellipse:
@@ -337,12 +337,12 @@ internal class DrawingNode : FieldBase, GroupNode, IRtfWritable
 								byte alpha = (byte)(d.FillOpacity / 256);
 								c = Color.FromArgb(alpha, c.R, c.G, c.B);
 								using (Brush b = new SolidBrush(c))
-									g.FillEllipse(b, d.ContainingRow, d.ContainingSection, d.ContainingBlock - d.ContainingRow, d.ContainingSpan - d.ContainingSection);
+									g.FillEllipse(b, d.Left, d.Top, d.Right - d.Left, d.Bottom - d.Top);
 							}
 							if (d.HasLine)
 							{
 								using (Pen p = new Pen(d.LineColor, (float)d.Document))
-									g.DrawEllipse(p, d.ContainingRow, d.ContainingSection, d.ContainingBlock - d.ContainingRow, d.ContainingSpan - d.ContainingSection);
+									g.DrawEllipse(p, d.Left, d.Top, d.Right - d.Left, d.Bottom - d.Top);
 							}
 							break;
 
@@ -352,14 +352,14 @@ internal class DrawingNode : FieldBase, GroupNode, IRtfWritable
 								float round = d.AdjustValue;
 								PointF[] pts = new PointF[]
 						{
-							new PointF(d.ContainingRow + round, d.ContainingSection),
-							new PointF(d.ContainingBlock - round, d.ContainingSection),
-							new PointF(d.ContainingBlock, d.ContainingSection + round),
-							new PointF(d.ContainingBlock, d.ContainingSpan - round),
-							new PointF(d.ContainingBlock - round, d.ContainingSpan),
-							new PointF(d.ContainingRow + round, d.ContainingSpan),
-							new PointF(d.ContainingRow, d.ContainingSpan - round),
-							new PointF(d.ContainingRow, d.ContainingSection + round),
+							new PointF(d.Left + round, d.Top),
+							new PointF(d.Right - round, d.Top),
+							new PointF(d.Right, d.Top + round),
+							new PointF(d.Right, d.Bottom - round),
+							new PointF(d.Right - round, d.Bottom),
+							new PointF(d.Left + round, d.Bottom),
+							new PointF(d.Left, d.Bottom - round),
+							new PointF(d.Left, d.Top + round),
 						};
 								GraphicsPath p = new GraphicsPath();
 								p.AddClosedCurve(pts);
@@ -405,10 +405,10 @@ internal class DrawingNode : FieldBase, GroupNode, IRtfWritable
 		{
 			WordShape root = new WordShape((RtfNode)this, ShapeKind.PictureFrame)
 			{
-				ContainingRow = GroupLeft,
-				ContainingSection = GroupTop,
-				ContainingBlock = GroupRight,
-				ContainingSpan = Result,
+				Left = GroupLeft,
+				Top = GroupTop,
+				Right = GroupRight,
+				Bottom = Result,
 				isGroup = true,
 				hasAnchor = true,
 				hasShapeType = true,
@@ -501,10 +501,10 @@ internal class DrawingNode : FieldBase, GroupNode, IRtfWritable
 		{
 			if (!s.Bounds.IsEmpty)
 			{
-				left = s.ContainingRow;
-				top = s.ContainingSection;
-				right = s.ContainingBlock;
-				bottom = s.ContainingSpan;
+				left = s.Left;
+				top = s.Top;
+				right = s.Right;
+				bottom = s.Bottom;
 			}
 		}
 		for (int i = 0; i < pts.Length; i++)
@@ -544,10 +544,10 @@ internal class DrawingNode : FieldBase, GroupNode, IRtfWritable
 			s = CreateElement(ShapeKind.NotPrimitive);
 		else
 			AddElement(s);
-		s.ContainingRow = left;
-		s.ContainingSection = top;
-		s.ContainingBlock = right;
-		s.ContainingSpan = bottom;
+		s.Left = left;
+		s.Top = top;
+		s.Right = right;
+		s.Bottom = bottom;
 		s.GeoBottom = bottom - top;
 		s.GeoRight = right - left;
 		s.ShapePath = (short)4;
@@ -599,8 +599,8 @@ internal class DrawingNode : FieldBase, GroupNode, IRtfWritable
 		int[,] vertices = new int[pts.Length, 2];
 		for (int i = 0; i < pts.Length; i++)
 		{
-			vertices[i, 0] = (int)Math.Round((pts[i].X - s.ContainingRow) * 20f);
-			vertices[i, 1] = (int)Math.Round((pts[i].Y - s.ContainingSection) * 20f);
+			vertices[i, 0] = (int)Math.Round((pts[i].X - s.Left) * 20f);
+			vertices[i, 1] = (int)Math.Round((pts[i].Y - s.Top) * 20f);
 		}
 		s.Vertices = vertices;
 		s.SegmentInfo = info;
@@ -1001,13 +1001,13 @@ internal class DrawingNode : FieldBase, GroupNode, IRtfWritable
 		ShapeProperties.WriteRtf(w);
 
 		// update root shape bounds from group bounds
-		txbxContainer[0].ContainingRow = GroupLeft;
-		txbxContainer[0].ContainingSection = GroupTop;
-		txbxContainer[0].ContainingBlock = GroupRight;
-		txbxContainer[0].ContainingSpan = Result;
+		txbxContainer[0].Left = GroupLeft;
+		txbxContainer[0].Top = GroupTop;
+		txbxContainer[0].Right = GroupRight;
+		txbxContainer[0].Bottom = Result;
 		int group = lid;
 		for (int i = 0; i < txbxContainer.Count; i++)
-			txbxContainer[i].ContainingCell = ++group;
+			txbxContainer[i].Index = ++group;
 		txbxContainer.WriteRtf(w);
 
 		w.CloseGroup();

@@ -77,9 +77,9 @@ internal abstract class Element2
     }
     set
     {
-      if ((object) this.owner is WordShape && ((WordShape) (object) this.owner).IsBlockContainer != null)
+      if ((object) this.owner is WordShape && ((WordShape) (object) this.owner).OwnerDrawing != null)
       {
-        DrawingNode drawing = ((WordShape) (object) this.owner).IsBlockContainer;
+        DrawingNode drawing = ((WordShape) (object) this.owner).OwnerDrawing;
         drawing.ContainingRow = Math.Min(drawing.ContainingRow, value.X / 20f);
         drawing.ContainingSection = Math.Min(drawing.ContainingSection, value.Y / 20f);
       }
@@ -99,9 +99,9 @@ internal abstract class Element2
     }
     set
     {
-      if ((object) this.owner is WordShape && ((WordShape) (object) this.owner).IsBlockContainer != null)
+      if ((object) this.owner is WordShape && ((WordShape) (object) this.owner).OwnerDrawing != null)
       {
-        DrawingNode drawing = ((WordShape) (object) this.owner).IsBlockContainer;
+        DrawingNode drawing = ((WordShape) (object) this.owner).OwnerDrawing;
         drawing.ContainingSpan = Math.Max(drawing.ContainingSpan, value.Y / 20f);
         drawing.ContainingBlock = Math.Max(drawing.ContainingBlock, value.X / 20f);
       }

@@ -65,7 +65,7 @@ internal class ShapeOutline : WordShape
 		}
 		float tolerance = this.Document / 9525f;
 		tolerance = Math.Max(tolerance, 1f) * (this.hasCurvePoints ? 10 : 1);
-		if (minX - tolerance <= this.ContainingRow && minY - tolerance <= this.ContainingSection && maxX + tolerance >= this.ContainingBlock && maxY + tolerance >= this.ContainingSpan)
+		if (minX - tolerance <= this.Left && minY - tolerance <= this.Top && maxX + tolerance >= this.Right && maxY + tolerance >= this.Bottom)
 		{
 			return true;
 		}

@@ -746,7 +746,7 @@ internal class WordShape : RtfNode, Canvas2{
         get { return this.element; }
     }
 
-    public DrawingNode IsBlockContainer
+    public DrawingNode OwnerDrawing
     {
         get
         {
@@ -759,7 +759,7 @@ internal class WordShape : RtfNode, Canvas2{
         }
     }
 
-    internal int ContainingCell
+    internal int Index
     {
         get
         {
@@ -771,7 +771,7 @@ internal class WordShape : RtfNode, Canvas2{
         }
     }
 
-    internal C1.C1Word.Objects.IRtfContent ContainingParagraph
+    internal C1.C1Word.Objects.IRtfContent TextContent
     {
         get
         {
@@ -786,31 +786,31 @@ internal class WordShape : RtfNode, Canvas2{
         }
     }
 
-    internal float ContainingRow
+    internal float Left
     {
         get { return this.element.Left / 20f; }
         set { this.element.Bounds = new Rectangle((int)Math.Round(value * 20f), this.element.Top, this.element.Width, this.element.Height); }
     }
 
-    internal float ContainingSection
+    internal float Top
     {
         get { return this.element.Top / 20f; }
         set { this.element.Bounds = new Rectangle(this.element.Left, (int)Math.Round(value * 20f), this.element.Width, this.element.Height); }
     }
 
-    internal float ContainingBlock
+    internal float Right
     {
         get => this.element.Right / 20f;
         set => this.element.Bounds = new Rectangle(this.element.Left, this.element.Top, (int)Math.Round(value * 20f) - this.element.Left, this.element.Height);
     }
 
-    internal float ContainingSpan
+    internal float Bottom
     {
         get { return this.element.Bottom / 20f; }
         set { this.element.Bounds = new Rectangle(this.element.Left, this.element.Top, this.element.Width, (int)Math.Round(value * 20f) - this.element.Top); }
     }
 
-    internal float IsInline
+    internal float Width
     {
         get { return this.element.Width / 20f; }
         set { this.element.Bounds = new Rectangle(this.element.Left, this.element.Top, (int)Math.Round(value * 20f), this.element.Height); }
@@ -1368,7 +1368,7 @@ internal class WordShape : RtfNode, Canvas2{
 
                         case "shptxt":
                             DocumentContext.ThrowIfNotRtf(reader.Read(false, false));
-                            paragraphs = this.ContainingParagraph as ParagraphCollection;
+                            paragraphs = this.TextContent as ParagraphCollection;
                             if (paragraphs == null)
                             {
                                 continue;
@@ -1382,7 +1382,7 @@ internal class WordShape : RtfNode, Canvas2{
                             continue;
 
                         case "pard":
-                            paragraphs = this.ContainingParagraph as ParagraphCollection;
+                            paragraphs = this.TextContent as ParagraphCollection;
                             if (paragraphs == null)
                             {
                                 continue;
@@ -1447,7 +1447,7 @@ internal class WordShape : RtfNode, Canvas2{
         this.Properties.WriteRtf(writer);
         if (this.element is RtfShape)
         {
-            ParagraphCollection paragraphs = this.ContainingParagraph as ParagraphCollection;
+            ParagraphCollection paragraphs = this.TextContent as ParagraphCollection;
             if (paragraphs != null && paragraphs.Count > 0)
             {
                 writer.WriteGroupStart();
@@ -1518,10 +1518,10 @@ internal class WordShape : RtfNode, Canvas2{
                 }
                 else
                 {
-                    properties["relLeft"] = offsetX + this.ContainingRow;
-                    properties["relTop"] = offsetY + this.ContainingSection;
-                    properties["relRight"] = offsetX + this.ContainingBlock;
-                    properties["relBottom"] = offsetY + this.ContainingSpan;
+                    properties["relLeft"] = offsetX + this.Left;
+                    properties["relTop"] = offsetY + this.Top;
+                    properties["relRight"] = offsetX + this.Right;
+                    properties["relBottom"] = offsetY + this.Bottom;
                 }
             }
             properties["fRelFlipH"] = this.FlipH;
@@ -1771,10 +1771,10 @@ internal class WordShape : RtfNode, Canvas2{
             {
                 float offsetX = drawing.ContainingRow;
                 float offsetY = drawing.ContainingSection;
-                float left = this.ContainingRow;
-                float top = this.ContainingSection;
-                float right = this.ContainingBlock;
-                float bottom = this.ContainingSpan;
+                float left = this.Left;
+                float top = this.Top;
+                float right = this.Right;
+                float bottom = this.Bottom;
                 if (value.Contains2("relLeft"))
                 {
                     left = Convert.ToInt32(value["relLeft"]) / 20f - offsetX;
