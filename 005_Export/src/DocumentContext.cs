@@ -184,7 +184,7 @@ internal partial class DocumentContext : C1.C1Word.Objects.IRtfContent, IEnumera
 
 	public DocumentProperties ColorPalette
 	{
-		get { return content.ContainingSpan; }
+		get { return content.Info; }
 	}
 
 	[Browsable(false)]
@@ -205,8 +205,8 @@ internal partial class DocumentContext : C1.C1Word.Objects.IRtfContent, IEnumera
 	[DefaultValue("C1.Word")]
 	public string Creator
 	{
-		get { return content.IsInline; }
-		set { content.IsInline = value; }
+		get { return content.Generator; }
+		set { content.Generator = value; }
 	}
 
 	[DefaultValue(true)]
@@ -338,7 +338,7 @@ internal partial class DocumentContext : C1.C1Word.Objects.IRtfContent, IEnumera
 
 	public CultureInfo Culture
 	{
-		get { return content.TopColor; }
+		get { return content.Culture; }
 		set
 		{
 			// The cached culture is replaced only while it is still the invariant culture. The
@@ -347,7 +347,7 @@ internal partial class DocumentContext : C1.C1Word.Objects.IRtfContent, IEnumera
 			{
 				culture = value;
 			}
-			content.TopColor = value;
+			content.Culture = value;
 		}
 	}
 
@@ -858,29 +858,29 @@ internal partial class DocumentContext : C1.C1Word.Objects.IRtfContent, IEnumera
 		Font f = new Font("Times New Roman", 12f, FontStyle.Regular);
 		SetFont(f, false);
 
-		var normal = new ParagraphStyle((RtfNode)Content.ContainingSection);
+		var normal = new ParagraphStyle((RtfNode)Content.Styles);
 		normal.Name = "Normal";
-		Content.ContainingSection.Add(normal);
+		Content.Styles.Add(normal);
 
-		var nb = new CharacterStyle((RtfNode)Content.ContainingSection);
+		var nb = new CharacterStyle((RtfNode)Content.Styles);
 		nb.Name = "DefaultParagraphFont";
 		nb.DisplayName = "Default Paragraph Font";
 		nb.UiPriority = 1;
-		Content.ContainingSection.Add(nb);
+		Content.Styles.Add(nb);
 
-		var mr = new TableStyle((RtfNode)Content.ContainingSection);
+		var mr = new TableStyle((RtfNode)Content.Styles);
 		mr.Name = "TableNormal";
 		mr.DisplayName = "Normal Table";
 		mr.UiPriority = 99;
 		mr.Row.RightColor = 5.4f;
 		mr.Row.BottomColor = 5.4f;
-		Content.ContainingSection.Add(mr);
+		Content.Styles.Add(mr);
 
-		var no = new ListStyle((RtfNode)Content.ContainingSection);
+		var no = new ListStyle((RtfNode)Content.Styles);
 		no.Name = "NoList";
 		no.DisplayName = "No List";
 		no.UiPriority = 99;
-		Content.ContainingSection.Add(no);
+		Content.Styles.Add(no);
 	}
 
 	public void FinishPage()
@@ -906,27 +906,27 @@ internal partial class DocumentContext : C1.C1Word.Objects.IRtfContent, IEnumera
 	public void AppendContent(DocumentContext r, C1.C1Word.Objects.IRtfContent i)
 	{
 		// 1) copy fonts
-		foreach (RtfFont rf in r.Content.ContainingParagraph)
+		foreach (RtfFont rf in r.Content.Fonts)
 		{
 			SetFont(rf.SourceFont, false);
 		}
 
 		// 2) copy colors
-		foreach (ThemeColor rc in r.Content.ContainingRow)
+		foreach (ThemeColor rc in r.Content.Colors)
 		{
 			AddColor(rc.Color);
 		}
 
 		// 3) copy styles
-		foreach (Style2 rl in r.Content.ContainingSection)
+		foreach (Style2 rl in r.Content.Styles)
 		{
-			content.ContainingSection.Add(rl);
+			content.Styles.Add(rl);
 		}
 
 		// 4) copy lists
-		if (r.Content.ContainingCell != null)
+		if (r.Content.Lists != null)
 		{
-			content.ContainingCell = r.Content.ContainingCell;
+			content.Lists = r.Content.Lists;
 		}
 
 		// 5) add content
@@ -1099,13 +1099,13 @@ internal partial class DocumentContext : C1.C1Word.Objects.IRtfContent, IEnumera
 	internal ListDefinition GetOrCreateList(NumberFormat2 type)
 	{
 		ListDefinition n = null;
-		ListTable t = content.ContainingCell;
+		ListTable t = content.Lists;
 
 		if (t == null)
 		{
 			t = new ListTable(content);
 			t.Parent = false;
-			content.ContainingCell = t;
+			content.Lists = t;
 		}
 		else
 		{
@@ -3218,10 +3218,10 @@ internal partial class DocumentContext : C1.C1Word.Objects.IRtfContent, IEnumera
 			return -1;
 		}
 
-		int c = content.ContainingRow.Count;
+		int c = content.Colors.Count;
 		for (int i = 0; i < c; i++)
 		{
-			ThemeColor rc = content.ContainingRow[i];
+			ThemeColor rc = content.Colors[i];
 			// Lookup compares all four ARGB channels, so the same RGB with a different alpha gets
 			// its own entry.
 			if ((rc.Color.A == colorValue.A) && (rc.Color.R == colorValue.R) && (rc.Color.G == colorValue.G) && (rc.Color.B == colorValue.B))
@@ -3229,17 +3229,17 @@ internal partial class DocumentContext : C1.C1Word.Objects.IRtfContent, IEnumera
 				return i;
 			}
 		}
-		content.ContainingRow.Add(new ThemeColor(colorValue));
+		content.Colors.Add(new ThemeColor(colorValue));
 		return c;
 	}
 
 	internal Color GetColor(int nIndex)
 	{
-		RtfColorTable col = content.ContainingRow;
+		RtfColorTable col = content.Colors;
 		// An index beyond the table yields opaque black instead of throwing.
 		if (nIndex < col.Count)
 		{
-			return content.ContainingRow[nIndex].Color;
+			return content.Colors[nIndex].Color;
 		}
 		return Color.FromArgb(255, 0, 0, 0);
 	}
@@ -3526,12 +3526,12 @@ internal partial class DocumentContext : C1.C1Word.Objects.IRtfContent, IEnumera
 		int fontIndex = -1;
 		// An existing table entry that matches is updated from the new font. Otherwise the font is
 		// appended and its table position becomes its entry number.
-		foreach (RtfFont rf in content.ContainingParagraph)
+		foreach (RtfFont rf in content.Fonts)
 		{
 			if (rf.Matches(font))
 			{
 				rtfFont = rf;
-				fontIndex = content.ContainingParagraph.GetOrAddFont((Font)rf);
+				fontIndex = content.Fonts.GetOrAddFont((Font)rf);
 				break;
 			}
 		}
@@ -3539,8 +3539,8 @@ internal partial class DocumentContext : C1.C1Word.Objects.IRtfContent, IEnumera
 		if (rtfFont == null)
 		{
 			rtfFont = new RtfFont(font);
-			fontIndex = content.ContainingParagraph.Count;
-			content.ContainingParagraph.Add(rtfFont);
+			fontIndex = content.Fonts.Count;
+			content.Fonts.Add(rtfFont);
 			rtfFont.Index = fontIndex;
 		}
 		else

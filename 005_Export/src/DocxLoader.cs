@@ -541,8 +541,8 @@ internal class DocxLoader
         string styleId = string.Empty;
         // Both collections are reset so reloading into the same document does not duplicate
         // styles.
-        this.doc.Content.ContainingParagraph.Clear();
-        this.doc.Content.ContainingSection.Clear();
+        this.doc.Content.Fonts.Clear();
+        this.doc.Content.Styles.Clear();
         while (reader.Read())
         {
             XmlNodeType nodeType = reader.NodeType;
@@ -617,23 +617,23 @@ internal class DocxLoader
                     style = null;
                     if (styleType == "paragraph")
                     {
-                        style = new ParagraphStyle((RtfNode)this.doc.Content.ContainingSection);
+                        style = new ParagraphStyle((RtfNode)this.doc.Content.Styles);
                     }
                     else if (styleType == "character")
                     {
-                        style = new CharacterStyle((RtfNode)this.doc.Content.ContainingSection);
+                        style = new CharacterStyle((RtfNode)this.doc.Content.Styles);
                     }
                     else if (styleType == "table")
                     {
-                        style = new TableStyle((RtfNode)this.doc.Content.ContainingSection);
+                        style = new TableStyle((RtfNode)this.doc.Content.Styles);
                     }
                     else if (styleType == "numbering")
                     {
-                        style = new ListStyle((RtfNode)this.doc.Content.ContainingSection);
+                        style = new ListStyle((RtfNode)this.doc.Content.Styles);
                     }
                     if (style != null)
                     {
-                        this.doc.Content.ContainingSection.Add(style);
+                        this.doc.Content.Styles.Add(style);
                         style.Name = styleId;
                     }
                     styleType = string.Empty;
@@ -666,7 +666,7 @@ internal class DocxLoader
                         {
                             // basedOn only finds styles defined earlier in the file. A base
                             // declared later resolves through the collection lookup as it stands.
-                            Style2 baseStyle = this.doc.Content.ContainingSection[reader.Value];
+                            Style2 baseStyle = this.doc.Content.Styles[reader.Value];
                             style.ParentStyle = baseStyle;
                         }
                     }
@@ -749,7 +749,7 @@ internal class DocxLoader
     private void ReadFontTable(XmlReader reader)
     {
         RtfFont rtfFont = null;
-        this.doc.Content.ContainingParagraph.Clear();
+        this.doc.Content.Fonts.Clear();
         while (reader.Read())
         {
             XmlNodeType nodeType = reader.NodeType;
@@ -838,7 +838,7 @@ internal class DocxLoader
         Dictionary<int, ListDefinition> definitions = new Dictionary<int, ListDefinition>();
         // Numbering is cleared first, so a document without a numbering part, or a reload, carries
         // no stale lists.
-        this.doc.Content.ContainingCell = null;
+        this.doc.Content.Lists = null;
         while (reader.Read())
         {
             XmlNodeType nodeType = reader.NodeType;
@@ -848,7 +848,7 @@ internal class DocxLoader
                 if (name == "numbering")
                 {
                     listTable = new ListTable(this.doc.Content);
-                    this.doc.Content.ContainingCell = listTable;
+                    this.doc.Content.Lists = listTable;
                 }
                 else if (name == "abstractNum")
                 {
@@ -1268,7 +1268,7 @@ internal class DocxLoader
                         {
                             continue;
                         }
-                        Style2 style = this.doc.Content.ContainingSection[reader.Value];
+                        Style2 style = this.doc.Content.Styles[reader.Value];
                         if (!(style is ParagraphStyle))
                         {
                             continue;
@@ -2239,7 +2239,7 @@ internal class DocxLoader
                     {
                         if (DocxLoader.GetLocalName(reader) == "val")
                         {
-                            table.Style = this.doc.Content.ContainingSection[reader.Value] as TableStyle;
+                            table.Style = this.doc.Content.Styles[reader.Value] as TableStyle;
                         }
                     }
                 }

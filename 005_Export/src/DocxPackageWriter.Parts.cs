@@ -182,7 +182,7 @@ internal partial class DocxPackageWriter
 		WriteNamespaceDeclarations(writer, BorderFlags.Option14);
 		// One font element is written per entry in the content's font list. Duplicates in that
 		// list are written again as they are.
-		foreach (RtfFont item in colorFormatter.Content.ContainingParagraph)
+		foreach (RtfFont item in colorFormatter.Content.Fonts)
 		{
 			Font font = item.SourceFont;
 			string name = item.StoredName;

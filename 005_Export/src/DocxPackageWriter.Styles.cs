@@ -1058,7 +1058,7 @@ internal partial class DocxPackageWriter
         // Counter for generated style ids. Starting at -1 gives the first unnamed style "a", and
         // later ones "a0", "a1", and so on. For example, three unnamed styles get "a", "a0", "a1".
         int num = -1;
-        foreach (Style2 style in this.colorFormatter.Content.ContainingSection)
+        foreach (Style2 style in this.colorFormatter.Content.Styles)
         {
             string text = string.Empty;
             // The type string chosen here also selects the formatting block in the switch below. A

@@ -197,7 +197,7 @@ internal partial class DocxPackageWriter
 
 			// The numbering part and its relationship exist only when the content has a list
 			// table.
-			var listTable = colorFormatter.Content.ContainingCell;
+			var listTable = colorFormatter.Content.Lists;
 			if (listTable != null)
 			{
 				using (MemoryStream stream = new MemoryStream())

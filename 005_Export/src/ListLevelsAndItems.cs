@@ -782,7 +782,7 @@ internal class ListItem : Paragraph2, ILayoutable, IRtfWritable
 	#region Private Methods
 	private void InitLabel()
 	{
-		ListTable table = Document.Content.ContainingCell;
+		ListTable table = Document.Content.Lists;
 		if (table != null && table.Count > 0)
 		{
 			ListDefinition definition = table.FindById(this.ListDefinitionId);
@@ -923,7 +923,7 @@ internal class ListItem : Paragraph2, ILayoutable, IRtfWritable
 	{
 		if (context == null)
 			context = Document;
-		ListTable table = context.Content.ContainingCell;
+		ListTable table = context.Content.Lists;
 		if (table != null)
 		{
 			foreach (ListDefinition definition in table)
@@ -946,7 +946,7 @@ internal class ListItem : Paragraph2, ILayoutable, IRtfWritable
 	{
 		if (context == null)
 			context = Document;
-		ListTable table = context.Content.ContainingCell;
+		ListTable table = context.Content.Lists;
 		int[] target = ComputeCounters(table, null);
 		if (table != null)
 		{
@@ -1051,7 +1051,7 @@ internal class ListItem : Paragraph2, ILayoutable, IRtfWritable
 	}
 	public TextRun BuildLabel()
 	{
-		ListTable table = Document.Content.ContainingCell;
+		ListTable table = Document.Content.Lists;
 		// FindById is called on table without a null check.
 		ListDefinition definition = table.FindById(this.ListDefinitionId);
 		if (definition != null && this.Level >= 0 && this.Level < definition.Count)

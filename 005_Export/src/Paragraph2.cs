@@ -693,7 +693,7 @@ class Paragraph2: RtfShading, C1.C1Word.Objects.IRtfContent, System.Collections.
             writer.WriteControlWord("");
             if (this.FindListPosition(out int listId, out int level))
             {
-                ListTable lists = this.Document.Content.ContainingCell;
+                ListTable lists = this.Document.Content.Lists;
                 ListDefinition definition = lists != null && lists.Count > 0 ? lists[0] as ListDefinition : null;
                 if (level >= 0 && level < definition.Count)
                 {
@@ -827,7 +827,7 @@ class Paragraph2: RtfShading, C1.C1Word.Objects.IRtfContent, System.Collections.
         writer.WriteControlWord("langfe", culture.TextInfo.LCID);
         if (this.font != null)
         {
-            int fontIndex = this.Document.Content.ContainingParagraph.GetFontIndex(this.font);
+            int fontIndex = this.Document.Content.Fonts.GetFontIndex(this.font);
             writer.WriteControlWord("loch");
             writer.WriteControlWord("af", fontIndex);
             writer.WriteControlWord("hich");
@@ -882,10 +882,10 @@ class Paragraph2: RtfShading, C1.C1Word.Objects.IRtfContent, System.Collections.
     {
         this.content.RegisterColors(context);
         base.RegisterColors(context);
-        if (this.du != null && !string.IsNullOrEmpty(this.du.Name) && !context.Content.ContainingSection.Contains(this.du))
+        if (this.du != null && !string.IsNullOrEmpty(this.du.Name) && !context.Content.Styles.Contains(this.du))
         {
             this.du.RegisterColors(context);
-            context.Content.ContainingSection.Add(this.du);
+            context.Content.Styles.Add(this.du);
         }
         if (this.font != null)
         {

@@ -98,7 +98,7 @@ internal class RtfColorTable : RtfObjectCollection
 		if (c == null)
 			throw new System.FormatException("The owner is RTF document main section only.");
 
-		RtfColorTable colors = c.ContainingRow;
+		RtfColorTable colors = c.Colors;
 		colors.Clear();
 		for (int nC = 0; nC < this.Count; ++nC)
 		{

@@ -134,7 +134,7 @@ internal class FontTable : RtfObjectCollection
     {
       throw new FormatException("The owner is RTF document main section only.");
     }
-    FontTable result = ((WordDocument)owner).ContainingParagraph;
+    FontTable result = ((WordDocument)owner).Fonts;
     result.Clear();
     for(int i = 0; i < Count; i++)
     {

@@ -264,7 +264,7 @@ class RtfRow : AlignedItem
                 case "trftsWidthB":
                     return true;
                 case "ts":
-                    Style2 prop = reader.Context.Content.ContainingSection.FindStyle("ts", num.Value);
+                    Style2 prop = reader.Context.Content.Styles.FindStyle("ts", num.Value);
                     DocumentContext.ThrowIfNotRtf(prop != null && prop is TableStyle);
                     HorizontalColor.Style = (TableStyle)prop;
                     return true;

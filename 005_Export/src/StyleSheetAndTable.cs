@@ -184,7 +184,7 @@ internal class StyleSheet : RtfObjectCollection {
     public override RtfObjectCollection Clone(RtfNode owner) {
         if (!(owner is WordDocument))
             throw new FormatException("The owner is RTF document main section only.");
-        var styles = ((WordDocument)(owner)).ContainingSection;
+        var styles = ((WordDocument)(owner)).Styles;
         styles.Clear();
         for(int index = 0; index < Count; index++) {
             var style = ((Style2)(this[index].Clone()));
@@ -508,9 +508,9 @@ internal class Table2 : BorderedFrame, GroupNode, IRtfWritable {
     internal override void RegisterColors(DocumentContext context) {
         // A named table style is registered in the document's style collection only once, even
         // when several tables share it.
-        if(this.tableStyle != null && !string.IsNullOrEmpty(this.tableStyle.Name) && !context.Content.ContainingSection.Contains(this.tableStyle)) {
+        if(this.tableStyle != null && !string.IsNullOrEmpty(this.tableStyle.Name) && !context.Content.Styles.Contains(this.tableStyle)) {
             this.tableStyle.RegisterColors(context);
-            context.Content.ContainingSection.Add(this.tableStyle);
+            context.Content.Styles.Add(this.tableStyle);
         }
         rows.RegisterColors(context);
         base.RegisterColors(context);

@@ -352,7 +352,7 @@ internal class TextRun : RtfNode, ILayoutable, IRtfWritable
 
 		if (this.fontIndex != -1)
 		{
-			RtfFont style = ((RtfReaderBase)ctxt).Context.Content.ContainingParagraph.FindByIndex(this.fontIndex);
+			RtfFont style = ((RtfReaderBase)ctxt).Context.Content.Fonts.FindByIndex(this.fontIndex);
 			familyName = style.StoredName;
 			f0 = style.SourceFont;
 		}
@@ -843,7 +843,7 @@ internal class TextRun : RtfNode, ILayoutable, IRtfWritable
 				sw.WriteControlWord("ululdbwave");
 				break;
 		}
-		sw.WriteControlWord("f", doc.Content.ContainingParagraph.GetFontIndex(font));
+		sw.WriteControlWord("f", doc.Content.Fonts.GetFontIndex(font));
 		sw.WriteControlWord("fs", (int)(font.Size * 2f));
 	}
 	internal void WriteExtraFormat(RtfWriter sw, bool omitBlack = false)

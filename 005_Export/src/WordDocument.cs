@@ -53,7 +53,7 @@ internal class WordDocument : SectionProperties
 		_produce = DefaultProduction;
 	}
 
-	public new int Parent
+	public int Version
 	{
 		get
 		{
@@ -67,7 +67,7 @@ internal class WordDocument : SectionProperties
 		}
 	}
 
-	public new int LeftWidth
+	public int RtfVersion
 	{
 		get
 		{
@@ -82,7 +82,7 @@ internal class WordDocument : SectionProperties
 		}
 	}
 
-	public new int IsBlockContainer
+	public int AnsiCodePage
 	{
 		get
 		{
@@ -94,7 +94,7 @@ internal class WordDocument : SectionProperties
 		}
 	}
 
-	internal new ListTable ContainingCell
+	internal ListTable Lists
 	{
 		get
 		{
@@ -106,7 +106,7 @@ internal class WordDocument : SectionProperties
 		}
 	}
 	
-	internal new FontTable ContainingParagraph
+	internal FontTable Fonts
 	{
 		get
 		{
@@ -114,7 +114,7 @@ internal class WordDocument : SectionProperties
 		}
 	}
 
-	internal new RtfColorTable ContainingRow
+	internal RtfColorTable Colors
 	{
 		get
 		{
@@ -122,7 +122,7 @@ internal class WordDocument : SectionProperties
 		}
 	}
 
-	internal new StyleSheet ContainingSection
+	internal StyleSheet Styles
 	{
 		get
 		{
@@ -130,7 +130,7 @@ internal class WordDocument : SectionProperties
 		}
 	}
 
-	internal new RtfDocumentVariableTable ContainingBlock
+	internal RtfDocumentVariableTable Variables
 	{
 		get
 		{
@@ -138,7 +138,7 @@ internal class WordDocument : SectionProperties
 		}
 	}
 
-	internal new DocumentProperties2 ContainingSpan
+	internal DocumentProperties2 Info
 	{
 		get
 		{
@@ -146,7 +146,7 @@ internal class WordDocument : SectionProperties
 		}
 	}
 
-	internal new string IsInline
+	internal string Generator
 	{
 		get
 		{
@@ -158,7 +158,7 @@ internal class WordDocument : SectionProperties
 		}
 	}
 
-	internal new CultureInfo TopColor
+	internal CultureInfo Culture
 	{
 		get
 		{
@@ -174,7 +174,7 @@ internal class WordDocument : SectionProperties
 		}
 	}
 
-	internal new int[] LeftColor
+	internal int[] Revisions
 	{
 		get
 		{
@@ -207,7 +207,7 @@ internal class WordDocument : SectionProperties
 		}
 	}
 
-	internal new bool BottomColor
+	internal bool LockedDefault
 	{
 		get
 		{
