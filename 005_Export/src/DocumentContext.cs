@@ -872,8 +872,8 @@ internal partial class DocumentContext : C1.C1Word.Objects.IRtfContent, IEnumera
 		mr.Name = "TableNormal";
 		mr.DisplayName = "Normal Table";
 		mr.UiPriority = 99;
-		mr.Row.RightColor = 5.4f;
-		mr.Row.BottomColor = 5.4f;
+		mr.Row.PaddingLeft = 5.4f;
+		mr.Row.PaddingRight = 5.4f;
 		Content.Styles.Add(mr);
 
 		var no = new ListStyle((RtfNode)Content.Styles);

@@ -705,7 +705,7 @@ internal class DocxLoader
                     }
                     if (style is TableStyle && indent > 0f)
                     {
-                        ((TableStyle)style).Row.IsBlockContainer = indent;
+                        ((TableStyle)style).Row.Left = indent;
                     }
                 }
                 else if (name == "tblCellMar")
@@ -2351,7 +2351,7 @@ internal class DocxLoader
                     {
                         if (DocxLoader.GetLocalName(reader) == "w" && inCellMargins)
                         {
-                            row.IsInline = (float)DocxLoader.ParseDouble(reader.Value);
+                            row.SpacingTop = (float)DocxLoader.ParseDouble(reader.Value);
                         }
                     }
                 }
@@ -2361,7 +2361,7 @@ internal class DocxLoader
                     {
                         if (DocxLoader.GetLocalName(reader) == "w" && inCellMargins)
                         {
-                            row.LeftColor = (float)DocxLoader.ParseDouble(reader.Value);
+                            row.SpacingBottom = (float)DocxLoader.ParseDouble(reader.Value);
                         }
                     }
                 }
@@ -2371,7 +2371,7 @@ internal class DocxLoader
                     {
                         if (DocxLoader.GetLocalName(reader) == "val")
                         {
-                            row.LeftWidth = DocxLoader.ParseLength(reader.Value);
+                            row.Height = DocxLoader.ParseLength(reader.Value);
                         }
                     }
                 }
@@ -2392,7 +2392,7 @@ internal class DocxLoader
                     RtfCell cell = this.ReadTableCell(reader, row);
                     if (cell != null)
                     {
-                        row.ContainingSection.Add(cell);
+                        row.Cells.Add(cell);
                     }
                 }
             }
@@ -2413,7 +2413,7 @@ internal class DocxLoader
             return null;
         }
 
-        RtfCell cell = new RtfCell(row.ContainingSection);
+        RtfCell cell = new RtfCell(row.Cells);
         bool inCellProperties = false;
         while (reader.Read())
         {
@@ -2507,7 +2507,7 @@ internal class DocxLoader
                         // current row is not yet in the table's row list.
                         foreach (KeyValuePair<RtfCell, long> mergeEntry in this.verticalMergeState)
                         {
-                            int rowIndex = mergeEntry.Key.Row.Parent;
+                            int rowIndex = mergeEntry.Key.Row.Index;
                             long span = mergeEntry.Value;
                             int rowSpan = (int)(span >> 32);
                             // Example: a merge starting at row 2 that spans 2 rows covers rows 2

@@ -1169,7 +1169,7 @@ internal partial class DocxPackageWriter
                     a.WriteStartElement("tblInd", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
                     // With type "dxa" the width is in twentieths of a point, so ToTwips must
                     // return that unit.
-                    a.WriteAttributeString("w", "w", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ToTwips(tableStyle.Row.IsBlockContainer));
+                    a.WriteAttributeString("w", "w", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ToTwips(tableStyle.Row.Left));
                     a.WriteAttributeString("w", "type", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", "dxa");
                     a.WriteEndElement();
                     // The border block is written only when the style's table has a border.

@@ -144,42 +144,42 @@ internal partial class DocxPackageWriter
         writer.WriteAttributeString("w", "rsidR", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", "00000000");
         writer.WriteAttributeString("w", "rsidRPr", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", "00C871B3");
         writer.WriteStartElement("tblPrEx", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
-        if (row.HorizontalColor.Style != null && colorFormatter.Content.Styles.Contains(row.HorizontalColor.Style))
+        if (row.Table.Style != null && colorFormatter.Content.Styles.Contains(row.Table.Style))
         {
             writer.WriteStartElement("tblStyle", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
-            writer.WriteAttributeString("w", "val", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ((Style2)row.HorizontalColor.Style).Name);
+            writer.WriteAttributeString("w", "val", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ((Style2)row.Table.Style).Name);
             writer.WriteEndElement();
         }
         writer.WriteStartElement("tblCellMar", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
         writer.WriteStartElement("top", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
-        writer.WriteAttributeString("w", "w", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", row.IsInline.ToString(CultureInfo.InvariantCulture));
+        writer.WriteAttributeString("w", "w", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", row.SpacingTop.ToString(CultureInfo.InvariantCulture));
         writer.WriteAttributeString("w", "type", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", "dxa");
         writer.WriteEndElement();
         writer.WriteStartElement("bottom", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
-        writer.WriteAttributeString("w", "w", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", row.LeftColor.ToString(CultureInfo.InvariantCulture));
+        writer.WriteAttributeString("w", "w", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", row.SpacingBottom.ToString(CultureInfo.InvariantCulture));
         writer.WriteAttributeString("w", "type", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", "dxa");
         writer.WriteEndElement();
         writer.WriteEndElement();
         writer.WriteEndElement();
         // The last grid line is the full table width, because the grid always starts at 0.
         float rowWidth = gridLines[gridLines.Count - 1];
-        if (row.LeftWidth != 0f || row.ContainingCell != 100)
+        if (row.Height != 0f || row.WidthPercent != 100)
         {
             writer.WriteStartElement("trPr", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
-            if (row.LeftWidth != 0f)
+            if (row.Height != 0f)
             {
                 writer.WriteStartElement("trHeight", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
                 // Clamps the height to at least 1 point, so a negative or tiny nonzero height
                 // still writes a positive trHeight.
-                writer.WriteAttributeString("w", "val", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ToTwips(Math.Max(1f, row.LeftWidth)));
+                writer.WriteAttributeString("w", "val", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ToTwips(Math.Max(1f, row.Height)));
                 writer.WriteEndElement();
             }
-            if (row.ContainingCell != 100)
+            if (row.WidthPercent != 100)
             {
                 // Shrinks the row to the given percentage and reports the cut part as trailing
                 // grid space. Example: a 400-point row at 75 percent leaves 100 points in wAfter,
                 // and 300 points are used for the cells.
-                float remaining = rowWidth * (1f - (float)row.ContainingCell / 100f);
+                float remaining = rowWidth * (1f - (float)row.WidthPercent / 100f);
                 rowWidth -= remaining;
                 writer.WriteStartElement("gridAfter", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
                 writer.WriteAttributeString("w", "val", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", "1");
@@ -213,9 +213,9 @@ internal partial class DocxPackageWriter
         }
         float position = 0f;
         // Writes at most 63 cells per row. Any cells beyond that are dropped from the output.
-        for (int cellIndex = 0; cellIndex < Math.Min(63, row.ContainingSection.Count); )
+        for (int cellIndex = 0; cellIndex < Math.Min(63, row.Cells.Count); )
         {
-            RtfCell cell = row.ContainingSection[cellIndex];
+            RtfCell cell = row.Cells[cellIndex];
             position = this.WriteTableCell(writer, cell, position, rowWidth, gridLines);
             // For a cell that fails this check, the merge count is read from its linked cell
             // rather than from the cell itself.

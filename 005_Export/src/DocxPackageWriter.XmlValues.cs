@@ -65,7 +65,7 @@ internal partial class DocxPackageWriter
 			}
 			else
 			{
-				borderInstance = (cell.Row.Parent == 0) ? cell.Table : borderInstance;
+				borderInstance = (cell.Row.Index == 0) ? cell.Table : borderInstance;
 			}
 		}
 
@@ -105,7 +105,7 @@ internal partial class DocxPackageWriter
 			else
 			{
 				// The table's bottom border only falls through to cells in the last row.
-				borderInstance = (cell.Row.Parent == cell.Table.Rows.Count - 1) ? cell.Table : borderInstance;
+				borderInstance = (cell.Row.Index == cell.Table.Rows.Count - 1) ? cell.Table : borderInstance;
 			}
 		}
 
@@ -164,7 +164,7 @@ internal partial class DocxPackageWriter
 		// right 
 		borderInstance = item;
 		// Only the last cell of a row inherits a right border from the row or table.
-		if (borderInstance.RightWidth == 0 && cell != null && cell.Index == cell.Row.ContainingSection.Count - 1)
+		if (borderInstance.RightWidth == 0 && cell != null && cell.Index == cell.Row.Cells.Count - 1)
 		{
 			if (cell.Row.RightWidth > 0)
 			{

@@ -45,7 +45,7 @@ internal class RtfCell : AlignedItem
 	{
 		get
 		{
-			return Row.ContainingSection.IndexOf(this);
+			return Row.Cells.IndexOf(this);
 		}
 	}
 
@@ -77,17 +77,17 @@ internal class RtfCell : AlignedItem
 			if (this.m_merged != null)
 				return 0;
 
-			float nHeight = this.Row.LeftWidth;
+			float nHeight = this.Row.Height;
 			if (this.RowSpan <= 1)
 				return nHeight;
 
-			int nRowIndex = this.Row.Parent;
+			int nRowIndex = this.Row.Index;
 			Table2 table = this.Table;
 			for (int iRow = 1; iRow < this.RowSpan; ++iRow)
 			{
 				RtfRow nextRow = table.Rows[nRowIndex + iRow];
 				nHeight += nextRow.VerticalSpacing;
-				nHeight += nextRow.LeftWidth;
+				nHeight += nextRow.Height;
 				nHeight += nextRow.VerticalPadding;
 			}
 			return nHeight;
@@ -111,7 +111,7 @@ internal class RtfCell : AlignedItem
 			float nWidth = this.m_nWidth;
 			for (int iCol = 1; iCol < this.ColSpan; ++iCol)
 			{
-				RtfCell nextCell = row.ContainingSection[nColIndex + iCol];
+				RtfCell nextCell = row.Cells[nColIndex + iCol];
 				nWidth += row.HorizontalSpacing;
 				nWidth += nextCell.m_nWidth;
 				nWidth += row.HorizontalPadding;
@@ -360,7 +360,7 @@ internal class RtfCell : AlignedItem
 		down = Math.Max(1, down);
 		across = Math.Max(1, across);
 
-		int rowIndex = Row.Parent;
+		int rowIndex = Row.Index;
 		int colIndex = Index;
 
 		if (IsMerged)
@@ -394,9 +394,9 @@ internal class RtfCell : AlignedItem
 				{
 					if (null == fake || fake.IsMainMerged)
 					{
-						fake = new RtfCell(row.ContainingSection);
+						fake = new RtfCell(row.Cells);
 						fake.StoredWidth = 0;
-						row.ContainingSection.InsertItem(colIndex + nCol, fake);
+						row.Cells.InsertItem(colIndex + nCol, fake);
 					}
 				}
 				MergeCell(fake, 0 != nCol, 0 != nRow);
@@ -458,7 +458,7 @@ internal class RtfCell : AlignedItem
 	{
 		int nColIndex = Index;
 		RtfRow row = Row;
-		float left = nColIndex == 0 ? row.IsBlockContainer : row.ContainingSection[nColIndex - 1].m_nRight;
+		float left = nColIndex == 0 ? row.Left : row.Cells[nColIndex - 1].m_nRight;
 		return m_nRight - left - row.HorizontalSpacing - LeftWidth - RightWidth - row.HorizontalPadding;
 	}
 
@@ -498,7 +498,7 @@ internal class RtfCell : AlignedItem
 								{
 									if (Row != null)
 									{
-										++Row.TopStyle;
+										++Row.CellsRead;
 									}
 									return;
 								}
@@ -816,10 +816,10 @@ internal class RtfCell : AlignedItem
 
 	internal override void WriteRtf(RtfWriter w)
 	{
-		int iRow = Row.Parent;
+		int iRow = Row.Index;
 		int iCol = Index;
 		int iRowMax = Table.Rows.Count - 1;
-		int iColMax = Row.ContainingSection.Count - 1;
+		int iColMax = Row.Cells.Count - 1;
 
 		switch (MergeType)
 		{
@@ -1183,7 +1183,7 @@ internal class RtfCell : AlignedItem
 	{
 		if (this.IsMerged)
 		{
-			int rowIndex = Row.Parent;
+			int rowIndex = Row.Index;
 			int colIndex = Index;
 			for (int nRow = 0; nRow < RowSpan; ++nRow)
 			{

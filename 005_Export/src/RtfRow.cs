@@ -61,11 +61,11 @@ class RtfRow : AlignedItem
 
     #region ** properties
 
-    public new int Parent
+    public int Index
     {
         get
         {
-            return HorizontalColor.Rows.IndexOf(this);
+            return Table.Rows.IndexOf(this);
         }
     }
 
@@ -74,7 +74,7 @@ class RtfRow : AlignedItem
     /// If value is zero, RTF object assumes row's height is 
     /// size enough to fit content (auto-height).
     /// </summary>
-    public new float LeftWidth
+    public float Height
     {
         get
         { 
@@ -90,7 +90,7 @@ class RtfRow : AlignedItem
     /// Gets or sets the left position, in points, of the row 
     /// from the left edge of the column.
     /// </summary>
-    public new float IsBlockContainer
+    public float Left
     {
         get
         { 
@@ -102,7 +102,7 @@ class RtfRow : AlignedItem
         }
     }
 
-     public new float IsInline
+     public float SpacingTop
     {
         get
         { 
@@ -113,7 +113,7 @@ class RtfRow : AlignedItem
             _spacingTop = value; 
         }
     }
-    public new float ContainingSpan
+    public float SpacingLeft
     {
         get
         { 
@@ -124,7 +124,7 @@ class RtfRow : AlignedItem
             _spacingLeft = value; 
         }
     }
-    public new float TopColor
+    public float SpacingRight
     {
         get
         { 
@@ -135,7 +135,7 @@ class RtfRow : AlignedItem
             _spacingRight = value; 
         }
     }
-    public new float LeftColor
+    public float SpacingBottom
     {
         get
         { 
@@ -147,13 +147,13 @@ class RtfRow : AlignedItem
         }
     }
 
-    public new float RightColor
+    public float PaddingLeft
     {
         get { return _paddingLeft; }
         set { _paddingLeft = value; }
     }
 
-    public new float BottomColor
+    public float PaddingRight
     {
         get { return _paddingRight; }
         set { _paddingRight = value; }
@@ -162,7 +162,7 @@ class RtfRow : AlignedItem
     /// <summary>
     /// Gets or sets the width of row as percentage to document's width.
     /// </summary>
-    public new int ContainingCell
+    public int WidthPercent
     {
         get { return _width; }
         set { _width = value; }
@@ -171,7 +171,7 @@ class RtfRow : AlignedItem
     /// <summary>
     /// Gets the cells of the row.
     /// </summary>
-    public new RtfRowCollection ContainingSection
+    public RtfRowCollection Cells
     {
         get { return _cellCollection; }
     }
@@ -179,7 +179,7 @@ class RtfRow : AlignedItem
     /// <summary>
     /// Internal use only.
     /// </summary>
-    internal new Table2 HorizontalColor
+    internal Table2 Table
     {
         get { return (Table2)((RtfNode)this).Parent.Parent; }
     }
@@ -187,7 +187,7 @@ class RtfRow : AlignedItem
     /// <summary>
     /// Indicates row's index in current parent
     /// </summary>
-    internal new int VerticalColor
+    internal int IndexInParent
     {
         get { return _itbl; }
     }
@@ -195,7 +195,7 @@ class RtfRow : AlignedItem
     /// <summary>
     /// Internal use only.
     /// </summary>
-    internal new int TopStyle
+    internal int CellsRead
     {
         get { return _ttp; }
         set { _ttp = value; }
@@ -204,7 +204,7 @@ class RtfRow : AlignedItem
     /// <summary>
     /// Indicates if current row is the last row of table.
     /// </summary>
-    internal new bool LeftStyle
+    internal bool IsLastRow
     {
         get { return _itbl == -1 || _lastRow; }
     }
@@ -212,7 +212,7 @@ class RtfRow : AlignedItem
     /// <summary>
     /// Internal use only.
     /// </summary>
-    internal new float RightStyle
+    internal float MaxWidth
     {
         get { return _maxWidth; }
         set { _maxWidth = Math.Max(_maxWidth, value); }
@@ -266,7 +266,7 @@ class RtfRow : AlignedItem
                 case "ts":
                     Style2 prop = reader.Context.Content.Styles.FindStyle("ts", num.Value);
                     DocumentContext.ThrowIfNotRtf(prop != null && prop is TableStyle);
-                    HorizontalColor.Style = (TableStyle)prop;
+                    Table.Style = (TableStyle)prop;
                     return true;
                 case "trpaddfl":
                 case "trpaddfr":
@@ -313,7 +313,7 @@ class RtfRow : AlignedItem
             switch (reader.CurrentText)
             {
                 case "trkeep":
-                    HorizontalColor.IsHeaderRepeated = true;
+                    Table.IsHeaderRepeated = true;
                     return true;
                 case "lastrow":
                     _lastRow = true;
@@ -393,7 +393,7 @@ class RtfRow : AlignedItem
                         case "trowd":
                         case "nestrow":
                         case "row":
-                            if (!(cell != this && cell.LeftStyle) && _ttp == 0)
+                            if (!(cell != this && cell.IsLastRow) && _ttp == 0)
                             {
                                 cell = this;
                                 continue;
@@ -426,8 +426,8 @@ class RtfRow : AlignedItem
                     switch (reader.CurrentText)
                     {
                         case "irow":
-                            if (HorizontalColor != null && HorizontalColor.Rows.Count > num.Value)
-                                cell = HorizontalColor.Rows[num.Value];
+                            if (Table != null && Table.Rows.Count > num.Value)
+                                cell = Table.Rows[num.Value];
                             _itbl = num.Value;
                             break;
                         case "irowband":
@@ -464,13 +464,13 @@ class RtfRow : AlignedItem
     /// <param name="writer"></param>
     internal override void WriteRtf(RtfWriter writer)
     {
-        int cellIndex = Parent;
+        int cellIndex = Index;
 
         writer.WriteKeyword(@"trowd");
 
-        if (HorizontalColor.Style != null)
+        if (Table.Style != null)
         {
-            writer.WriteProperty(@"ts", HorizontalColor.Style.Id);
+            writer.WriteProperty(@"ts", Table.Style.Id);
         }
         if (this._height != 0)
         {
@@ -480,11 +480,11 @@ class RtfRow : AlignedItem
         {
             writer.WriteProperty(@"trwWidth", this._width);
         }
-        if (HorizontalColor.IsHeaderRepeated)
+        if (Table.IsHeaderRepeated)
         {
             writer.WriteKeyword(@"trkeep");
         }
-        if (Parent <= HorizontalColor.HeaderIndex)
+        if (Index <= Table.HeaderIndex)
         {
             writer.WriteKeyword(@"trhdr");
         }
@@ -512,56 +512,56 @@ class RtfRow : AlignedItem
         }
 
         int lastRowIndex = -1;
-        BorderedFrame styleBorders = HorizontalColor.Style != null ? HorizontalColor.Style.Cell : null;
+        BorderedFrame styleBorders = Table.Style != null ? Table.Style.Cell : null;
         if (styleBorders != null && !styleBorders.HasAnyBorder)
         {
-            styleBorders = HorizontalColor.Style.Grid;
-            lastRowIndex = HorizontalColor.Rows.Count - 1;
+            styleBorders = Table.Style.Grid;
+            lastRowIndex = Table.Rows.Count - 1;
         }
 
-        BorderedFrame border = HasTopBorder || HorizontalColor.HasTopBorder ? BorderSource(HasTopBorder) : cellIndex == 0 ? styleBorders : null;
+        BorderedFrame border = HasTopBorder || Table.HasTopBorder ? BorderSource(HasTopBorder) : cellIndex == 0 ? styleBorders : null;
         if (border != null && ((RtfBorders)border).TopWidth > 0 && border.TopStyle != BorderStyle.None)
         {
             writer.WriteKeyword(@"");
             WriteBorder(writer, ((RtfBorders)border).TopWidth, border.TopColor, border.TopStyle);
         }
-        border = HasLeftBorder || HorizontalColor.HasLeftBorder ? BorderSource(HasLeftBorder) : styleBorders;
+        border = HasLeftBorder || Table.HasLeftBorder ? BorderSource(HasLeftBorder) : styleBorders;
         if (border != null && ((RtfBorders)border).LeftWidth > 0 && ((RtfBorders)border).LeftStyle != BorderStyle.None)
         {
             writer.WriteKeyword(@"");
             WriteBorder(writer, ((RtfBorders)border).LeftWidth, border.LeftColor, ((RtfBorders)border).LeftStyle);
         }
-        border = HasRightBorder || HorizontalColor.HasRightBorder ? BorderSource(HasRightBorder) : styleBorders;
+        border = HasRightBorder || Table.HasRightBorder ? BorderSource(HasRightBorder) : styleBorders;
         if (border != null && ((RtfBorders)border).RightWidth > 0 && ((RtfBorders)border).RightStyle != BorderStyle.None)
         {
             writer.WriteKeyword(@"");
             WriteBorder(writer, ((RtfBorders)border).RightWidth, border.RightColor, ((RtfBorders)border).RightStyle);
         }
-        border = HasBottomBorder || HorizontalColor.HasBottomBorder ? BorderSource(HasBottomBorder) : cellIndex == lastRowIndex ? styleBorders : null;
+        border = HasBottomBorder || Table.HasBottomBorder ? BorderSource(HasBottomBorder) : cellIndex == lastRowIndex ? styleBorders : null;
         if (border != null && ((RtfBorders)border).BottomWidth > 0 && ((RtfBorders)border).BottomStyle != BorderStyle.None)
         {
             writer.WriteKeyword(@"");
             WriteBorder(writer, ((RtfBorders)border).BottomWidth, border.BottomColor, ((RtfBorders)border).BottomStyle);
         }
-        border = HasHorizontalBorder || HorizontalColor.HasHorizontalBorder ? BorderSource(HasHorizontalBorder) : styleBorders;
+        border = HasHorizontalBorder || Table.HasHorizontalBorder ? BorderSource(HasHorizontalBorder) : styleBorders;
         if (border != null && ((RtfBorders)border).HorizontalWidth > 0 && border.HorizontalStyle != BorderStyle.None)
         {
             writer.WriteKeyword(@"");
             WriteBorder(writer, ((RtfBorders)border).HorizontalWidth, border.HorizontalColor, border.HorizontalStyle);
         }
-        border = HasVerticalBorder || HorizontalColor.HasVerticalBorder ? BorderSource(HasVerticalBorder) : styleBorders;
+        border = HasVerticalBorder || Table.HasVerticalBorder ? BorderSource(HasVerticalBorder) : styleBorders;
         if (border != null && ((RtfBorders)border).VerticalWidth > 0 && border.VerticalStyle != BorderStyle.None)
         {
             writer.WriteKeyword(@"");
             WriteBorder(writer, ((RtfBorders)border).VerticalWidth, border.VerticalColor, border.VerticalStyle);
         }
-        border = HasGrBorder || HorizontalColor.HasGrBorder ? BorderSource(HasGrBorder) : styleBorders;
+        border = HasGrBorder || Table.HasGrBorder ? BorderSource(HasGrBorder) : styleBorders;
         if (border != null && border.GrBorderWidth > 0 && border.GrBorderStyle != BorderStyle.None)
         {
             writer.WriteKeyword(@"");
             WriteBorder(writer, border.GrBorderWidth, border.GrBorderColor, border.GrBorderStyle);
         }
-        border = HasGlBorder || HorizontalColor.HasGlBorder ? BorderSource(HasGlBorder) : styleBorders;
+        border = HasGlBorder || Table.HasGlBorder ? BorderSource(HasGlBorder) : styleBorders;
         if (border != null && border.GlBorderWidth > 0 && border.GlBorderStyle != BorderStyle.None)
         {
             writer.WriteKeyword(@"");
@@ -608,7 +608,7 @@ class RtfRow : AlignedItem
     /// </summary>
     internal void WriteSpacing(RtfWriter writer)
     {
-        RtfRow styleRow = HorizontalColor.Style != null ? HorizontalColor.Style.Row : null;
+        RtfRow styleRow = Table.Style != null ? Table.Style.Row : null;
         RtfRow tmp = _spacingLeft > 0 || _spacingTop > 0 || _spacingBottom > 0 || _spacingRight > 0 ? this : styleRow;
         if (tmp != null && tmp._spacingLeft > 0)
         {
@@ -641,7 +641,7 @@ class RtfRow : AlignedItem
     // Returns the object whose border is written: the row itself or its table.
     private BorderedFrame BorderSource(bool own)
     {
-        Table2 table = HorizontalColor;
+        Table2 table = Table;
         if (!own && table != null)
         {
             return table;

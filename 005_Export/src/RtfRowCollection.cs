@@ -122,7 +122,7 @@ internal class RtfRowCollection : RtfObjectCollection
 		if (!(owner is RtfRow))
 			throw new FormatException("The owner is RTF row only.");
 
-		RtfRowCollection cells = ((RtfRow)owner).ContainingSection;
+		RtfRowCollection cells = ((RtfRow)owner).Cells;
 		cells.Clear();
 		for (int nC = 0; nC < this.Count; ++nC)
 		{

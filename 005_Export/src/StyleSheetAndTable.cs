@@ -421,7 +421,7 @@ internal class Table2 : BorderedFrame, GroupNode, IRtfWritable {
     public RtfCell this[int row, int col] {
         // Returns null rather than throwing when the row or column is past the end. Negative
         // indexes are not checked here.
-        get { return ((row < this.rows.Count && col < this.rows[row].ContainingSection.Count) ? rows[row].ContainingSection[col] : null); }
+        get { return ((row < this.rows.Count && col < this.rows[row].Cells.Count) ? rows[row].Cells[col] : null); }
     }
 
     public TableStyle Style {
@@ -537,10 +537,10 @@ internal class Table2 : BorderedFrame, GroupNode, IRtfWritable {
 
         // Collect the columns positions. These are our columns boudaries.
         for(int rowIndx = 0; rowIndx < rowQty; rowIndx++) {
-            int cellQty = this.rows[rowIndx].ContainingSection.Count;
+            int cellQty = this.rows[rowIndx].Cells.Count;
             maxColQty = Math.Max(maxColQty, cellQty);
             for(int cellIndx = 0; cellIndx < cellQty; cellIndx++) {
-                RtfCell m = this.rows[rowIndx].ContainingSection[cellIndx];
+                RtfCell m = this.rows[rowIndx].Cells[cellIndx];
                 // Horizontally merged cells add no boundary of their own, because they continue
                 // the cell to their left.
                 if(m.RawMergeKind == CellMergeType.HorizontallyMerged)
@@ -570,16 +570,16 @@ internal class Table2 : BorderedFrame, GroupNode, IRtfWritable {
             var r = rows[rowIndx];
             // Pads short rows. Each new cell ends at the next boundary, and its width is the gap
             // from the previous boundary.
-            for(int colIndx = rows[rowIndx].ContainingSection.Count; colIndx < maxColQty; colIndx++) {
-                var c = new RtfCell(r.ContainingSection);
+            for(int colIndx = rows[rowIndx].Cells.Count; colIndx < maxColQty; colIndx++) {
+                var c = new RtfCell(r.Cells);
                 c.CellX = colsXPos[colIndx];
                 c.StoredWidth = c.CellX - colsXPos[colIndx - 1];
-                r.ContainingSection.Add(c);
+                r.Cells.Add(c);
             }
 
             //<  recognize contructed columns from verticaly merged cells >//
             for(int colIndx = 0; colIndx < maxColQty; colIndx++) {
-                var c = r.ContainingSection[colIndx];
+                var c = r.Cells[colIndx];
                 CellMergeType mergeKind = c.RawMergeKind;
                 if(c.IsMainMerged) {
                     int j2 = colIndx;
@@ -591,7 +591,7 @@ internal class Table2 : BorderedFrame, GroupNode, IRtfWritable {
                     }
                     // Create the new cells which construct the width of the current collomn.
                     for(int j3 = colIndx; j3 < j2; j3++)
-                        r.ContainingSection.InsertItem((colIndx + 1), new RtfCell(r.ContainingSection));
+                        r.Cells.InsertItem((colIndx + 1), new RtfCell(r.Cells));
                     // Span width counts the cell itself plus every boundary it covers. For
                     // example, j2 = colIndx + 2 gives w = 3.
                     int w = (j2 - colIndx + 1); // Constructed collumns
@@ -599,13 +599,13 @@ internal class Table2 : BorderedFrame, GroupNode, IRtfWritable {
 
                     // Reculculate constructed collumns width
                     if(w > 1) {
-                        float cellSpace = r.ContainingSpan + r.TopColor;
+                        float cellSpace = r.SpacingLeft + r.SpacingRight;
                         // The cell's width, less the spacing between the constructed cells, is
                         // shared equally. For example, width 3.0, spacing 0.1 and w = 3 give (3.0
                         // - 0.2) / 3 ≈ 0.933 each.
                         float width = (c.StoredWidth - (cellSpace * (w - 1))) / w;
                         for(int j = 0; j < w; j++)
-                            r.ContainingSection[colIndx + j].StoredWidth = width;
+                            r.Cells[colIndx + j].StoredWidth = width;
                     }
                 }
                 // A vertically merged cell searches upward for the nearest cell in the same column
@@ -613,11 +613,11 @@ internal class Table2 : BorderedFrame, GroupNode, IRtfWritable {
                 // found.
                 if(mergeKind == CellMergeType.VerticallyMerged) {
                     int k2 = 1;
-                    while(!this.rows[(rowIndx - k2)].ContainingSection[colIndx].IsMainMerged) {
+                    while(!this.rows[(rowIndx - k2)].Cells[colIndx].IsMainMerged) {
                         DocumentContext.ThrowIfNotRtf(k2 < rowIndx);
                         k2++;
                     }
-                    RtfCell u = this.rows[(rowIndx - k2)].ContainingSection[colIndx];
+                    RtfCell u = this.rows[(rowIndx - k2)].Cells[colIndx];
                     DocumentContext.ThrowIfNotRtf(c.ColSpan == u.ColSpan);
                     u.SpanCells((k2 + 1), u.ColSpan);
                 }
@@ -628,10 +628,10 @@ internal class Table2 : BorderedFrame, GroupNode, IRtfWritable {
             for(int colIndx = 0; colIndx < maxColQty; colIndx++) {
                 // Recognize the leftmost cell in the row
                 // The leftmost cell width should be different of other cells width
-                float w = r.ContainingSection[colIndx].StoredWidth;
+                float w = r.Cells[colIndx].StoredWidth;
                 int k2 = 0;
                 for(int cellIndx = 0; cellIndx < maxColQty; cellIndx++) {
-                    if(cellIndx != colIndx && Math.Abs(w - r.ContainingSection[cellIndx].StoredWidth) < minDistBWCols)
+                    if(cellIndx != colIndx && Math.Abs(w - r.Cells[cellIndx].StoredWidth) < minDistBWCols)
                         k2++;
                 }
                 num3 = Math.Max(k2, num3);
@@ -639,16 +639,16 @@ internal class Table2 : BorderedFrame, GroupNode, IRtfWritable {
             for(int colIndx = 0; colIndx < maxColQty; colIndx++) {
                 // Recognize the leftmost cell in the row
                 // The leftmost cell width should be different of other cells width
-                var c = r.ContainingSection[colIndx];
+                var c = r.Cells[colIndx];
                 float w = c.StoredWidth;
                 int k2 = 0;
                 int l2 = 0;
                 for(int cellIndx = 0; cellIndx < maxColQty; cellIndx++) {
                     if(cellIndx == colIndx)
                         continue;
-                    if(r.ContainingSection[cellIndx].IsWidthSet)
+                    if(r.Cells[cellIndx].IsWidthSet)
                         l2++;
-                    else if(Math.Abs(w - r.ContainingSection[cellIndx].StoredWidth) < minDistBWCols)
+                    else if(Math.Abs(w - r.Cells[cellIndx].StoredWidth) < minDistBWCols)
                         k2++;
                 }
                 // Keeps a cell's own width only when at most half the other cells share it, and
@@ -690,7 +690,7 @@ internal class Table2 : BorderedFrame, GroupNode, IRtfWritable {
                 // reader.
                 int position = reader.Position;
                 skipDepth = int.MaxValue;
-                RtfCell cell = new RtfCell(row.ContainingSection);
+                RtfCell cell = new RtfCell(row.Cells);
                 cell.ReadCellContent(reader);
                 if(((RtfReaderBase)(reader)).CurrentKind == TokenKind.ControlWord) {
                     string word;
@@ -709,7 +709,7 @@ internal class Table2 : BorderedFrame, GroupNode, IRtfWritable {
                             flag = false;
                             break;
                         case "nestcell":
-                            row.ContainingSection.Add(cell);
+                            row.Cells.Add(cell);
                             reader.Read();
                             continue;
                         case "cell":
@@ -724,7 +724,7 @@ internal class Table2 : BorderedFrame, GroupNode, IRtfWritable {
                     }
                 }
             }
-            int count = row.TopStyle;
+            int count = row.CellsRead;
             row.ReadRtf(reader);
             // Rows with no cells are not added to the table.
             if(count > 0)
@@ -743,8 +743,8 @@ internal class Table2 : BorderedFrame, GroupNode, IRtfWritable {
         for(int rowIndx = 0; rowIndx < this.rows.Count; rowIndx++) {
             RtfRow row = rows[rowIndx];
             int cellIndx = 0;
-            while(cellIndx < row.ContainingSection.Count) {
-                RtfCell cell = row.ContainingSection[cellIndx];
+            while(cellIndx < row.Cells.Count) {
+                RtfCell cell = row.Cells[cellIndx];
                 cell.WriteCellEnd(writer);
                 if(!cell.IsMainMerged)
                     cell = cell.Merged;

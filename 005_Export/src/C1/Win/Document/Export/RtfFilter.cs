@@ -921,9 +921,9 @@ namespace C1.Win.Document.Export
             {
                 if (iAlign.KeepAspectRatio)
                 {
-                    result.Width = cell.Row.LeftWidth / result.Height * result.Width;
+                    result.Width = cell.Row.Height / result.Height * result.Width;
                 }
-                result.Height = cell.Row.LeftWidth;
+                result.Height = cell.Row.Height;
             }
 
             return result;
@@ -2532,7 +2532,7 @@ namespace C1.Win.Document.Export
             {
                 for (int c = 0; c < node.ColumnCount; c++)
                 {
-                    table.Rows[r].ContainingSection[c].Width = this.ToInch(node.ColumnWidths[c], 0d);
+                    table.Rows[r].Cells[c].Width = this.ToInch(node.ColumnWidths[c], 0d);
                 }
             }
             for (int i = 0; i < node.Children.Count; i++)
@@ -2545,7 +2545,7 @@ namespace C1.Win.Document.Export
             }
             if (top > 0d)
             {
-                table.Rows[0].ContainingSection[0].TopPadding = this.ToInch(top, 0d);
+                table.Rows[0].Cells[0].TopPadding = this.ToInch(top, 0d);
                 for (int i = 0; i < node.Children.Count; i++)
                 {
                     for (int j = 0; j < node.Children[i].Children.Count; j++)
@@ -2557,7 +2557,7 @@ namespace C1.Win.Document.Export
             }
             for (int r = 0; r < node.RowCount; r++)
             {
-                table.Rows[r].LeftWidth = this.ToInch(node.RowHeights[r], 0d);
+                table.Rows[r].Height = this.ToInch(node.RowHeights[r], 0d);
                 if (node.RowStyles[r] != null)
                 {
                     this.ApplyStyleMarginBorderColor(table.Rows[r], node.RowStyles[r]);
@@ -2580,7 +2580,7 @@ namespace C1.Win.Document.Export
         private void RenderTableCells(RtfTableNode node, Table2 table, int row = -1, int column = -1)
         {
             bool nested = row != -1 && column != -1;
-            float height = nested ? table.Rows[row].LeftWidth / 4f : 0f;
+            float height = nested ? table.Rows[row].Height / 4f : 0f;
             for (int r = 0; r < node.RowCount; r++)
             {
                 if (nested)
@@ -2593,9 +2593,9 @@ namespace C1.Win.Document.Export
                     if (!nested)
                     {
                         if (cellNode.RowSpan > 1 || cellNode.ColumnSpan > 1)
-                            table.Rows[r].ContainingSection[c].SpanCells(cellNode.RowSpan, cellNode.ColumnSpan);
+                            table.Rows[r].Cells[c].SpanCells(cellNode.RowSpan, cellNode.ColumnSpan);
                     }
-                    this.CurrentContainer = nested ? table.Rows[row].ContainingSection[column].Paragraphs : table.Rows[r].ContainingSection[c].Paragraphs;
+                    this.CurrentContainer = nested ? table.Rows[row].Cells[column].Paragraphs : table.Rows[r].Cells[c].Paragraphs;
                     for (int i = 0; i < cellNode.Children.Count; i++)
                     {
                         var child = cellNode.Children[i];
@@ -2616,7 +2616,7 @@ namespace C1.Win.Document.Export
                 }
             }
             if (nested)
-                table.Rows[row].LeftWidth = Math.Max(height, table.Rows[row].LeftWidth);
+                table.Rows[row].Height = Math.Max(height, table.Rows[row].Height);
         }
 
         /// <summary>
@@ -2695,9 +2695,9 @@ namespace C1.Win.Document.Export
                 {
                     var table = new Table2(1, 1);
                     this.CurrentContainer.Add(table);
-                    table.Rows[0].LeftWidth = this.ToInch(node.Bounds.Height, 0d);
-                    table.Rows[0].ContainingSection[0].Width = this.ToInch(node.Bounds.Width, 0d);
-                    container = table.Rows[0].ContainingSection[0].Paragraphs;
+                    table.Rows[0].Height = this.ToInch(node.Bounds.Height, 0d);
+                    table.Rows[0].Cells[0].Width = this.ToInch(node.Bounds.Width, 0d);
+                    container = table.Rows[0].Cells[0].Paragraphs;
                 }
                 container.Add(frame);
                 isNew = true;
