@@ -887,7 +887,7 @@ internal partial class DocumentContext : C1.C1Word.Objects.IRtfContent, IEnumera
 	{
 		// A new page is requested only when the section or the current frame has content, so
 		// repeated calls do not add blank pages.
-		if (section.Count > 0 || currentFrame != null && currentFrame.ContainingCell.Count > 0)
+		if (section.Count > 0 || currentFrame != null && currentFrame.Shapes.Count > 0)
 		{
 			StartNewSection(false);
 		}
@@ -2568,14 +2568,14 @@ internal partial class DocumentContext : C1.C1Word.Objects.IRtfContent, IEnumera
 	{
 		return new DrawingNode(owner)
 		{
-			ContainingRow = 0f,
-			ContainingSection = 0f,
-			ContainingBlock = (float)destRect.Width,
-			ContainingSpan = (float)destRect.Height,
+			Left = 0f,
+			Top = 0f,
+			Right = (float)destRect.Width,
+			Bottom = (float)destRect.Height,
 			GroupLeft = (float)destRect.Left,
 			GroupTop = (float)destRect.Top,
 			GroupRight = (float)destRect.Right,
-			Result = (float)destRect.Bottom
+			GroupBottom = (float)destRect.Bottom
 		};
 	}
 
@@ -2587,7 +2587,7 @@ internal partial class DocumentContext : C1.C1Word.Objects.IRtfContent, IEnumera
 	{
 		// A frame is added only once, and only if it holds shapes, so repeated commits do not
 		// duplicate it.
-		if (currentFrame != null && currentFrame.ContainingCell.Count > 0 && !section.Contains(currentFrame))
+		if (currentFrame != null && currentFrame.Shapes.Count > 0 && !section.Contains(currentFrame))
 		{
 			// The pending page is opened first, so the frame is placed on the new page and not the
 			// previous one.

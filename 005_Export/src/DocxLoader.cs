@@ -3129,11 +3129,11 @@ internal class DocxLoader
                 }
                 // A drawing with one shape that holds a picture is returned as that picture,
                 // carrying the shape's width and height.
-                if (drawing.ContainingCell.Count == 1 && drawing.ContainingCell[0].Picture != null)
+                if (drawing.Shapes.Count == 1 && drawing.Shapes[0].Picture != null)
                 {
-                    Picture2 picture = drawing.ContainingCell[0].Picture;
-                    picture.Width = drawing.ContainingCell[0].Width;
-                    picture.Height = drawing.ContainingCell[0].Height;
+                    Picture2 picture = drawing.Shapes[0].Picture;
+                    picture.Width = drawing.Shapes[0].Width;
+                    picture.Height = drawing.Shapes[0].Height;
                     return picture;
                 }
                 return drawing;
@@ -3155,15 +3155,15 @@ internal class DocxLoader
                         // 12 characters.
                         if (!reader.Value.ToLower().StartsWith("_x") || reader.Value.Length <= 8)
                         {
-                            drawing.Owner = reader.Value;
+                            drawing.Name = reader.Value;
                         }
                         else if (reader.Value.Length == 12)
                         {
-                            drawing.Parent = DocxLoader.ParseIntBase(reader.Value.Substring(8), 16);
+                            drawing.Id = DocxLoader.ParseIntBase(reader.Value.Substring(8), 16);
                         }
                         else
                         {
-                            drawing.Parent = DocxLoader.ParseInt(reader.Value.Substring(8));
+                            drawing.Id = DocxLoader.ParseInt(reader.Value.Substring(8));
                         }
                     }
                     else if (attribute == "spid")
@@ -3174,11 +3174,11 @@ internal class DocxLoader
                         }
                         if (reader.Value.Length == 12)
                         {
-                            drawing.Parent = DocxLoader.ParseIntBase(reader.Value.Substring(8), 16);
+                            drawing.Id = DocxLoader.ParseIntBase(reader.Value.Substring(8), 16);
                         }
                         else
                         {
-                            drawing.Parent = DocxLoader.ParseInt(reader.Value.Substring(8));
+                            drawing.Id = DocxLoader.ParseInt(reader.Value.Substring(8));
                         }
                     }
                     else if (attribute == "style")
@@ -3194,21 +3194,21 @@ internal class DocxLoader
                             string property = pair[0].Trim().ToLower();
                             if (property == "margin-left")
                             {
-                                drawing.ContainingRow = DocxLoader.ParseLength(pair[1]);
+                                drawing.Left = DocxLoader.ParseLength(pair[1]);
                             }
                             else if (property == "margin-top")
                             {
-                                drawing.ContainingSection = DocxLoader.ParseLength(pair[1]);
+                                drawing.Top = DocxLoader.ParseLength(pair[1]);
                             }
                             else if (property == "width")
                             {
                                 // Width and height are stored as right and bottom edges, so
                                 // margins must come first in the style text.
-                                drawing.ContainingBlock = drawing.ContainingRow + DocxLoader.ParseLength(pair[1]);
+                                drawing.Right = drawing.Left + DocxLoader.ParseLength(pair[1]);
                             }
                             else if (property == "height")
                             {
-                                drawing.ContainingSpan = drawing.ContainingSection + DocxLoader.ParseLength(pair[1]);
+                                drawing.Bottom = drawing.Top + DocxLoader.ParseLength(pair[1]);
                             }
                             else if (property == "mso-position-horizontal-relative")
                             {
@@ -3305,7 +3305,7 @@ internal class DocxLoader
                 {
                     shape.LineColor = Color.FromArgb(0, 255, 255, 255);
                 }
-                drawing.ContainingCell.Add(shape);
+                drawing.Shapes.Add(shape);
                 while (reader.MoveToNextAttribute())
                 {
                     string attribute = reader.Name;
@@ -3332,11 +3332,11 @@ internal class DocxLoader
                         }
                         if (reader.Value.Length == 12)
                         {
-                            drawing.Parent = DocxLoader.ParseIntBase(reader.Value.Substring(8), 16);
+                            drawing.Id = DocxLoader.ParseIntBase(reader.Value.Substring(8), 16);
                         }
                         else
                         {
-                            drawing.Parent = DocxLoader.ParseInt(reader.Value.Substring(8));
+                            drawing.Id = DocxLoader.ParseInt(reader.Value.Substring(8));
                         }
                     }
                     else if (attribute == "type")
@@ -3780,11 +3780,11 @@ internal class DocxLoader
                         {
                             // Drawing coordinates are divided by 12600, while shape offsets use
                             // 12700. 1260000 here gives 100.
-                            drawing.ContainingRow = DocxLoader.ParseInt(reader.Value) / 12600f;
+                            drawing.Left = DocxLoader.ParseInt(reader.Value) / 12600f;
                         }
                         else if (attribute == "y")
                         {
-                            drawing.ContainingSection = DocxLoader.ParseInt(reader.Value) / 12600f;
+                            drawing.Top = DocxLoader.ParseInt(reader.Value) / 12600f;
                         }
                     }
                 }
@@ -3847,7 +3847,7 @@ internal class DocxLoader
                         // The offset value is the text node that follows, so the reader is moved
                         // onto it.
                         reader.Read();
-                        drawing.IsLocked = DocxLoader.ParseInt(reader.Value) / 12600f;
+                        drawing.PositionH = DocxLoader.ParseInt(reader.Value) / 12600f;
                     }
                     else if (inPositionV)
                     {
@@ -3865,12 +3865,12 @@ internal class DocxLoader
                             width = DocxLoader.ParseInt(reader.Value) / 12600f;
                             // The extent is added to the current position, so simplePos must come
                             // before extent to shift the box.
-                            drawing.ContainingBlock = drawing.ContainingRow + width;
+                            drawing.Right = drawing.Left + width;
                         }
                         else if (attribute == "cy")
                         {
                             height = DocxLoader.ParseInt(reader.Value) / 12600f;
-                            drawing.ContainingSpan = drawing.ContainingSection + height;
+                            drawing.Bottom = drawing.Top + height;
                         }
                     }
                 }
@@ -3881,11 +3881,11 @@ internal class DocxLoader
                         string attribute = reader.Name;
                         if (attribute == "id")
                         {
-                            drawing.Parent = DocxLoader.ParseInt(reader.Value);
+                            drawing.Id = DocxLoader.ParseInt(reader.Value);
                         }
                         else if (attribute == "name")
                         {
-                            drawing.Owner = reader.Value;
+                            drawing.Name = reader.Value;
                         }
                     }
                 }
@@ -3896,7 +3896,7 @@ internal class DocxLoader
                     {
                         continue;
                     }
-                    drawing.ContainingCell.Add(shape);
+                    drawing.Shapes.Add(shape);
                     currentShape = shape;
                 }
                 else if (name == "inline")
@@ -3925,7 +3925,7 @@ internal class DocxLoader
                             currentShape.TextRight = DocxLoader.ParseInt(reader.Value);
                         }
                     }
-                    drawing.ContainingCell.Add(currentShape);
+                    drawing.Shapes.Add(currentShape);
                 }
                 else if (name == "cNvPr")
                 {
@@ -3978,7 +3978,7 @@ internal class DocxLoader
                 else if (name == "wrapTight")
                 {
                     currentShape = new WordShape((RtfNode)drawing);
-                    drawing.ContainingCell.Add(currentShape);
+                    drawing.Shapes.Add(currentShape);
                     this.SkipElement(reader);
                 }
             }

@@ -7,7 +7,7 @@ internal partial class DocxPackageWriter {
     private void WriteDrawing(XmlWriter writer, DrawingNode drawing) {
         // The width and height are scaled by 20 and rounded to whole numbers for the group's
         // coordsize on line 208. For example, a width of 72.4 gives 1448.
-        int coordWidth = (int)Math.Round((double)(drawing.IsInline * 20f));
+        int coordWidth = (int)Math.Round((double)(drawing.Width * 20f));
         int coordHeight = (int)Math.Round((double)(drawing.Height * 20f));
         // A drawing inside a row is written without its own paragraph, so the p start here and its
         // end on line 154 must stay under the same condition.
@@ -36,7 +36,7 @@ internal partial class DocxPackageWriter {
             writer.WriteAttributeString("relativeHeight", "251660288");
             // behindDoc, locked, layoutInCell and allowOverlap are each written as "1" or "0" from
             // the drawing's flags.
-            writer.WriteAttributeString("behindDoc", drawing.Document ? "1" : "0");
+            writer.WriteAttributeString("behindDoc", drawing.DocumentBackground ? "1" : "0");
             writer.WriteAttributeString("locked", ((FieldBase)drawing).IsLocked ? "1" : "0");
             writer.WriteAttributeString("layoutInCell", drawing.LayoutInCell ? "1" : "0");
             writer.WriteAttributeString("allowOverlap", drawing.AllowOverlap ? "1" : "0");
@@ -44,14 +44,14 @@ internal partial class DocxPackageWriter {
             writer.WriteAttributeString("x", "0");
             writer.WriteAttributeString("y", "0");
             writer.WriteEndElement();
-            float offsetX = drawing.IsLocked;
+            float offsetX = drawing.PositionH;
             writer.WriteStartElement("positionH", "http://schemas.openxmlformats.org/drawingml/2006/wordprocessingDrawing");
             switch (drawing.PositionRelH) {
             case RelativePosition.Margin:
                 writer.WriteAttributeString("relativeFrom", "margin");
                 // With margin-relative positioning, drawing.ContainingRow is added to the
                 // horizontal offset. Page and character positions use the offset alone.
-                offsetX += drawing.ContainingRow;
+                offsetX += drawing.Left;
                 break;
             case RelativePosition.Page:
                 writer.WriteAttributeString("relativeFrom", "page");
@@ -73,7 +73,7 @@ internal partial class DocxPackageWriter {
                 writer.WriteAttributeString("relativeFrom", "margin");
                 // With margin-relative positioning, drawing.ContainingSection is added to the
                 // vertical offset. Page and line positions use the offset alone.
-                offsetY += drawing.ContainingSection;
+                offsetY += drawing.Top;
                 break;
             case RelativePosition.Page:
                 writer.WriteAttributeString("relativeFrom", "page");
@@ -87,7 +87,7 @@ internal partial class DocxPackageWriter {
             writer.WriteEndElement();
             writer.WriteEndElement();
             writer.WriteStartElement("extent", "http://schemas.openxmlformats.org/drawingml/2006/wordprocessingDrawing");
-            writer.WriteAttributeString("cx", ToTwips(630f * drawing.IsInline));
+            writer.WriteAttributeString("cx", ToTwips(630f * drawing.Width));
             writer.WriteAttributeString("cy", ToTwips(630f * drawing.Height));
             writer.WriteEndElement();
             writer.WriteStartElement("effectExtent", "http://schemas.openxmlformats.org/drawingml/2006/wordprocessingDrawing");
@@ -99,7 +99,7 @@ internal partial class DocxPackageWriter {
             writer.WriteStartElement("wrapNone", "http://schemas.openxmlformats.org/drawingml/2006/wordprocessingDrawing");
             writer.WriteEndElement();
             writer.WriteStartElement("docPr", "http://schemas.openxmlformats.org/drawingml/2006/wordprocessingDrawing");
-            writer.WriteAttributeString("id", drawing.Parent.ToString());
+            writer.WriteAttributeString("id", drawing.Id.ToString());
             writer.WriteAttributeString("name", "Canvas 2");
             writer.WriteEndElement();
             writer.WriteStartElement("cNvGraphicFramePr", "http://schemas.openxmlformats.org/drawingml/2006/wordprocessingDrawing");
@@ -135,9 +135,9 @@ internal partial class DocxPackageWriter {
             }
             // Shapes are numbered consecutively after drawing.Parent, which is also used as the
             // docPr id and the VML group id. With Parent = 10, three shapes get 11, 12 and 13.
-            int shapeId = drawing.Parent;
+            int shapeId = drawing.Id;
             List<ShapeKind> writtenKinds = new List<ShapeKind>();
-            foreach (WordShape shape in drawing.ContainingCell) {
+            foreach (WordShape shape in drawing.Shapes) {
                 shape.Index = shapeId = shapeId + 1;
                 // WriteShape is told whether this is the first shape of its kind in the drawing.
                 // Kinds are tracked per call, so each drawing starts with an empty list.
@@ -208,15 +208,15 @@ internal partial class DocxPackageWriter {
                 relativeV = string.Empty;
                 break;
             }
-            float offsetX = drawing.IsLocked;
+            float offsetX = drawing.PositionH;
             float offsetY = drawing.PositionV;
             StringBuilder style = new StringBuilder();
             style.AppendFormat("position:{0};", "absolute");
             // The VML margin-left and margin-top always add ContainingRow and ContainingSection,
             // regardless of the relative setting. The anchor branch adds them only for Margin.
-            style.AppendFormat("margin-left:{0};", FormatPoints(drawing.ContainingRow + offsetX));
-            style.AppendFormat("margin-top:{0};", FormatPoints(drawing.ContainingSection + offsetY));
-            style.AppendFormat("width:{0};", FormatPoints(drawing.IsInline));
+            style.AppendFormat("margin-left:{0};", FormatPoints(drawing.Left + offsetX));
+            style.AppendFormat("margin-top:{0};", FormatPoints(drawing.Top + offsetY));
+            style.AppendFormat("width:{0};", FormatPoints(drawing.Width));
             style.AppendFormat("height:{0};", FormatPoints(drawing.Height));
             // z-index is the last property without a trailing semicolon, so the optional
             // properties that follow each start with one.
@@ -230,7 +230,7 @@ internal partial class DocxPackageWriter {
             writer.WriteStartElement("group", "urn:schemas-microsoft-com:vml");
             // The group id is drawing.Parent in hexadecimal padded to four digits. For example,
             // Parent = 26 gives _x0000_s001A.
-            writer.WriteAttributeString("id", "_x0000_s" + drawing.Parent.ToString("X4"));
+            writer.WriteAttributeString("id", "_x0000_s" + drawing.Id.ToString("X4"));
             writer.WriteAttributeString("editas", "canvas");
             writer.WriteAttributeString("style", style.ToString());
             writer.WriteAttributeString("coordsize", string.Format("{0},{1}", coordWidth, coordHeight));
@@ -316,9 +316,9 @@ internal partial class DocxPackageWriter {
             writer.WriteEndElement();
             // This loop numbers and writes shapes the same way as the canvas branch, so each
             // shape's id follows drawing.Parent in both output forms.
-            int shapeId = drawing.Parent;
+            int shapeId = drawing.Id;
             List<ShapeKind> writtenKinds = new List<ShapeKind>();
-            foreach (WordShape shape in drawing.ContainingCell) {
+            foreach (WordShape shape in drawing.Shapes) {
                 shape.Index = shapeId = shapeId + 1;
                 bool firstOfKind = !writtenKinds.Contains(shape.ShapeType);
                 this.WriteShape(writer, shape, firstOfKind);

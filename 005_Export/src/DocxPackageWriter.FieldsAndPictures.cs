@@ -291,9 +291,9 @@ internal partial class DocxPackageWriter
   {
     // Model values are rounded and multiplied by 20. For example, 10.4 becomes 10 and then 200.
     // Left and top are clamped at zero so the box never starts at a negative coordinate.
-    int left = 20 * (int) Math.Max(0.0, Math.Round((double) drawing.ContainingRow));
-    int top = 20 * (int) Math.Max(0.0, Math.Round((double) drawing.ContainingSection));
-    int width = 20 * (int) Math.Round((double) drawing.IsInline);
+    int left = 20 * (int) Math.Max(0.0, Math.Round((double) drawing.Left));
+    int top = 20 * (int) Math.Max(0.0, Math.Round((double) drawing.Top));
+    int width = 20 * (int) Math.Round((double) drawing.Width);
     int height = 20 * (int) Math.Round((double) drawing.Height);
     int[,] points = new int[4, 2]
     {

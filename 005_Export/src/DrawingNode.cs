@@ -66,7 +66,7 @@ internal class DrawingNode : FieldBase, GroupNode, IRtfWritable
 
 	#region Public properties
 
-	public new int Parent
+	public int Id
 	{
 		get { return lid; }
 		internal set { lid = value; }
@@ -75,7 +75,7 @@ internal class DrawingNode : FieldBase, GroupNode, IRtfWritable
 	/// <summary>
 	/// Name of the shape.
 	/// </summary>
-	public new string Owner
+	public string Name
 	{
 		get { return name; }
 		internal set { name = value; }
@@ -84,14 +84,14 @@ internal class DrawingNode : FieldBase, GroupNode, IRtfWritable
 	/// <summary>
 	/// Bounds of the shape.
 	/// </summary>
-	public new RectangleF IsBlockContainer
+	public RectangleF Bounds
 	{
 		get
 		{
-			float left = ContainingRow;
-			float top = ContainingSection;
-			float right = ContainingBlock;
-			float bottom = ContainingSpan;
+			float left = Left;
+			float top = Top;
+			float right = Right;
+			float bottom = Bottom;
 			float w = right - left;
 			float h = bottom - top;
 			return new RectangleF(left, top, w, h);
@@ -113,7 +113,7 @@ internal class DrawingNode : FieldBase, GroupNode, IRtfWritable
 	/// <summary>
 	/// Gets the child shapes.
 	/// </summary>
-	public new ShapeCollection ContainingCell
+	public ShapeCollection Shapes
 	{
 		get { return txbxContainer; }
 	}
@@ -127,31 +127,31 @@ internal class DrawingNode : FieldBase, GroupNode, IRtfWritable
 		return AddElement(sr);
 	}
 
-	public new float ContainingRow
+	public float Left
 	{
 		get { return left; }
 		set { left = value; }
 	}
 
-	public new float ContainingSection
+	public float Top
 	{
 		get { return top; }
 		set { top = value; }
 	}
 
-	public new float ContainingBlock
+	public float Right
 	{
 		get { return right; }
 		set { right = value; }
 	}
 
-	public new float ContainingSpan
+	public float Bottom
 	{
 		get { return bottom; }
 		set { bottom = value; }
 	}
 
-	public new float IsInline
+	public float Width
 	{
 		get { return right - left; }
 	}
@@ -179,7 +179,7 @@ internal class DrawingNode : FieldBase, GroupNode, IRtfWritable
 		set { text_right = value; }
 	}
 
-	public new float Result
+	public float GroupBottom
 	{
 		get { return Math.Max(text_bottom, bottom); }
 		set { text_bottom = value; }
@@ -188,7 +188,7 @@ internal class DrawingNode : FieldBase, GroupNode, IRtfWritable
 	/// <summary>
 	/// Horizontal flip.
 	/// </summary>
-	public new bool HasMergeFormat
+	public bool FlipHorizontal
 	{
 		get { return flipH; }
 		set { flipH = value; }
@@ -197,7 +197,7 @@ internal class DrawingNode : FieldBase, GroupNode, IRtfWritable
 	/// <summary>
 	/// Vertical flip.
 	/// </summary>
-	public new bool IsEditable
+	public bool FlipVertical
 	{
 		get { return flipV; }
 		set { flipV = value; }
@@ -209,7 +209,7 @@ internal class DrawingNode : FieldBase, GroupNode, IRtfWritable
 		set { fAspectLock = value; }
 	}
 
-	public new float IsLocked
+	public float PositionH
 	{
 		get { return relativeHorizontalPosition; }
 		set { relativeHorizontalPosition = value; }
@@ -245,7 +245,7 @@ internal class DrawingNode : FieldBase, GroupNode, IRtfWritable
 		set { allowOverlap = value; }
 	}
 
-	public new bool Document
+	public bool DocumentBackground
 	{
 		get { return docbackground; }
 		set { docbackground = value; }
@@ -293,7 +293,7 @@ internal class DrawingNode : FieldBase, GroupNode, IRtfWritable
 	public Metafile RenderToMetafile()
 	{
 		Metafile res = null;
-		Rectangle r = new Rectangle(0, 0, (int)IsInline, (int)Height);
+		Rectangle r = new Rectangle(0, 0, (int)Width, (int)Height);
 		// 1x1 dummy bitmap to obtain Graphics and DC
 		using (Bitmap bmp = new Bitmap(1, 1))
 		using (Graphics temp = Graphics.FromImage(bmp))
@@ -408,7 +408,7 @@ internal class DrawingNode : FieldBase, GroupNode, IRtfWritable
 				Left = GroupLeft,
 				Top = GroupTop,
 				Right = GroupRight,
-				Bottom = Result,
+				Bottom = GroupBottom,
 				isGroup = true,
 				hasAnchor = true,
 				hasShapeType = true,
@@ -1004,7 +1004,7 @@ internal class DrawingNode : FieldBase, GroupNode, IRtfWritable
 		txbxContainer[0].Left = GroupLeft;
 		txbxContainer[0].Top = GroupTop;
 		txbxContainer[0].Right = GroupRight;
-		txbxContainer[0].Bottom = Result;
+		txbxContainer[0].Bottom = GroupBottom;
 		int group = lid;
 		for (int i = 0; i < txbxContainer.Count; i++)
 			txbxContainer[i].Index = ++group;
@@ -1072,7 +1072,7 @@ internal class DrawingNode : FieldBase, GroupNode, IRtfWritable
 			tmp["groupLeft"] = GroupLeft;
 			tmp["groupTop"] = GroupTop;
 			tmp["groupRight"] = GroupRight;
-			tmp["groupBottom"] = Result;
+			tmp["groupBottom"] = GroupBottom;
 			tmp["fFlipH"] = flipH;
 			tmp["fFlipV"] = flipV;
 			tmp["fLockRotation"] = fLockRotation;

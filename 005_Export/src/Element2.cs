@@ -80,8 +80,8 @@ internal abstract class Element2
       if ((object) this.owner is WordShape && ((WordShape) (object) this.owner).OwnerDrawing != null)
       {
         DrawingNode drawing = ((WordShape) (object) this.owner).OwnerDrawing;
-        drawing.ContainingRow = Math.Min(drawing.ContainingRow, value.X / 20f);
-        drawing.ContainingSection = Math.Min(drawing.ContainingSection, value.Y / 20f);
+        drawing.Left = Math.Min(drawing.Left, value.X / 20f);
+        drawing.Top = Math.Min(drawing.Top, value.Y / 20f);
       }
       this.startPoint = value;
     }
@@ -102,8 +102,8 @@ internal abstract class Element2
       if ((object) this.owner is WordShape && ((WordShape) (object) this.owner).OwnerDrawing != null)
       {
         DrawingNode drawing = ((WordShape) (object) this.owner).OwnerDrawing;
-        drawing.ContainingSpan = Math.Max(drawing.ContainingSpan, value.Y / 20f);
-        drawing.ContainingBlock = Math.Max(drawing.ContainingBlock, value.X / 20f);
+        drawing.Bottom = Math.Max(drawing.Bottom, value.Y / 20f);
+        drawing.Right = Math.Max(drawing.Right, value.X / 20f);
       }
       this.endPoint = value;
     }

@@ -19,7 +19,7 @@ internal class EmfRenderer
 	{
 		DrawingNode frame = context.CurrentFrame;
 		SizeF size = metafile.PhysicalDimension;
-		RectangleF bounds = new RectangleF(frame.GroupLeft, frame.GroupTop, frame.GroupRight - frame.GroupLeft, frame.Result - frame.GroupTop);
+		RectangleF bounds = new RectangleF(frame.GroupLeft, frame.GroupTop, frame.GroupRight - frame.GroupLeft, frame.GroupBottom - frame.GroupTop);
 		if (bounds.Width <= 0f || bounds.Height <= 0f)
 			bounds.Size = new SizeF(size.Width * context.ShapeScaleX, size.Height * context.ShapeScaleY);
 		context.DrawImage(metafile, bounds);

@@ -1505,8 +1505,8 @@ internal class WordShape : RtfNode, Canvas2{
             DrawingNode drawing = this.FindAncestor(typeof(DrawingNode)) as DrawingNode;
             if (drawing != null)
             {
-                float offsetX = drawing.ContainingRow;
-                float offsetY = drawing.ContainingSection;
+                float offsetX = drawing.Left;
+                float offsetY = drawing.Top;
                 if (this.ShapeType == ShapeKind.Kind12)
                 {
                     Point start = this.Element.StartPoint;
@@ -1769,8 +1769,8 @@ internal class WordShape : RtfNode, Canvas2{
             DrawingNode drawing = this.FindAncestor(typeof(DrawingNode)) as DrawingNode;
             if (drawing != null)
             {
-                float offsetX = drawing.ContainingRow;
-                float offsetY = drawing.ContainingSection;
+                float offsetX = drawing.Left;
+                float offsetY = drawing.Top;
                 float left = this.Left;
                 float top = this.Top;
                 float right = this.Right;

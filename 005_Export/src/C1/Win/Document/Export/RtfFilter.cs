@@ -1962,7 +1962,7 @@ namespace C1.Win.Document.Export
                 this.ShapeBackColor(style, rect);
                 this.SetDrawingMetrics(rtfObject, renderObject, rect);
                 var rtfObject2 = this._RtfDocument.CurrentFrame.CreateFromSource(rtfObject);
-                this._RtfDocument.CurrentFrame.ContainingCell.Add(rtfObject2);
+                this._RtfDocument.CurrentFrame.Shapes.Add(rtfObject2);
                 if (!StructureFilter.IsEmptyColor(style.ShapeFillColor))
                 {
                     var rsObj = rtfObject2.Element as RtfShape;
@@ -2632,13 +2632,13 @@ namespace C1.Win.Document.Export
             this.CurrentContainer = container;
             this.Paged = true;
             var frame = new DrawingNode(container.Current);
-            frame.ContainingRow = 0f;
+            frame.Left = 0f;
             if (node.Kind == RtfNodeKind.Header)
-                frame.ContainingSection = -(_RtfDocument.CurrentSectionBody.HeaderDistance - _RtfDocument.CurrentSectionBody.TopMargin);
+                frame.Top = -(_RtfDocument.CurrentSectionBody.HeaderDistance - _RtfDocument.CurrentSectionBody.TopMargin);
             else if (node.Kind == RtfNodeKind.Footer)
-                frame.ContainingSection = 0f;
-            frame.ContainingBlock = this.ToInch(node.Bounds.Width, 0d);
-            frame.ContainingSpan = frame.ContainingSection + this.ToInch(node.Bounds.Height, 0d);
+                frame.Top = 0f;
+            frame.Right = this.ToInch(node.Bounds.Width, 0d);
+            frame.Bottom = frame.Top + this.ToInch(node.Bounds.Height, 0d);
             container.Add(frame);
             _RtfDocument.CurrentFrame = frame;
             if (node.Fragment != null)
@@ -2679,17 +2679,17 @@ namespace C1.Win.Document.Export
             if (fragment != null && fragment.ParentFragment != null && renderFragmentRanges.TryGetValue(fragment.ParentFragment, out frame))
             {
                 int margin = 5;
-                frame.ContainingBlock = Math.Max(frame.ContainingBlock, margin + this.ToInch(fragment.Bounds.Right, 0d));
-                frame.ContainingSpan = Math.Max(frame.ContainingSpan, margin + this.ToInch(fragment.Bounds.Bottom, 0d));
+                frame.Right = Math.Max(frame.Right, margin + this.ToInch(fragment.Bounds.Right, 0d));
+                frame.Bottom = Math.Max(frame.Bottom, margin + this.ToInch(fragment.Bounds.Bottom, 0d));
             }
             else
             {
                 frame = new DrawingNode(container.Current)
                 {
-                    ContainingRow = 0f,
-                    ContainingSection = 0f,
-                    ContainingBlock = this.ToInch(node.Bounds.Width, 0d),
-                    ContainingSpan = this.ToInch(node.Bounds.Height, 0d)
+                    Left = 0f,
+                    Top = 0f,
+                    Right = this.ToInch(node.Bounds.Width, 0d),
+                    Bottom = this.ToInch(node.Bounds.Height, 0d)
                 };
                 if (this.CurrentContainer.Current.ContainingCell == null)
                 {
