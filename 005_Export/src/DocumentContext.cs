@@ -1070,11 +1070,11 @@ internal partial class DocumentContext : C1.C1Word.Objects.IRtfContent, IEnumera
 	internal int GetListId(ListDefinition rlist)
 	{
 		// A list that already has a positive index keeps it.
-		int index = rlist.ContainingRow;
+		int index = rlist.OverrideId;
 		if (index > 0)
 			return index;
 
-		NumberFormat2 type = rlist.ContainingBlock;
+		NumberFormat2 type = rlist.LastAccessedLevel;
 		index = 0;
 
 		ListTable parent = ((RtfNode)rlist).Parent as ListTable;
@@ -1085,10 +1085,10 @@ internal partial class DocumentContext : C1.C1Word.Objects.IRtfContent, IEnumera
 				ListDefinition r = parent[i] as ListDefinition;
 				// The first list in the same table with the same type supplies the index. It is
 				// written back to both lists so later calls return immediately.
-				if (r != null && r.ContainingBlock == type)
+				if (r != null && r.LastAccessedLevel == type)
 				{
-					index = r.ContainingRow > 0 ? r.ContainingRow : r.ListId;
-					rlist.ContainingRow = r.ContainingRow = index;
+					index = r.OverrideId > 0 ? r.OverrideId : r.ListId;
+					rlist.OverrideId = r.OverrideId = index;
 					return index;
 				}
 			}
@@ -1104,7 +1104,7 @@ internal partial class DocumentContext : C1.C1Word.Objects.IRtfContent, IEnumera
 		if (t == null)
 		{
 			t = new ListTable(content);
-			t.Parent = false;
+			t.IsNested = false;
 			content.Lists = t;
 		}
 		else
@@ -1114,7 +1114,7 @@ internal partial class DocumentContext : C1.C1Word.Objects.IRtfContent, IEnumera
 			for (int i = 0; i < t.Count; i++)
 			{
 				ListDefinition r = t[i] as ListDefinition;
-				if (r != null && r.ContainingBlock == type)
+				if (r != null && r.LastAccessedLevel == type)
 				{
 					n = r;		// the list with the same type is found
 					break;
@@ -1125,12 +1125,12 @@ internal partial class DocumentContext : C1.C1Word.Objects.IRtfContent, IEnumera
 		if (n == null)
 		{
 			n = new ListDefinition(t);
-			n.Parent = t.GetHashCode();
+			n.TemplateId = t.GetHashCode();
 			n.Style = 9;
-			n.ContainingBlock = type;
+			n.LastAccessedLevel = type;
 			t.Add(n);
 			// The index is assigned after Add, so it is one-based: the first list gets 1.
-			n.ContainingRow = t.Count;
+			n.OverrideId = t.Count;
 
 			var iLevels = new List<int>();
 			for (int i = 0; i < n.Style; i++)

@@ -864,10 +864,10 @@ internal class DocxLoader
                         }
                         // Ids are parsed as hex as soon as any character is not a decimal digit or
                         // a leading minus: "10" gives 10, "1A" gives 26.
-                        definition.IsBlockContainer = DocxLoader.ParseNumber(reader.Value, true);
-                        if (!definitions.ContainsKey(definition.IsBlockContainer))
+                        definition.AbstractNumId = DocxLoader.ParseNumber(reader.Value, true);
+                        if (!definitions.ContainsKey(definition.AbstractNumId))
                         {
-                            definitions.Add(definition.IsBlockContainer, definition);
+                            definitions.Add(definition.AbstractNumId, definition);
                         }
                         listTable.Add(definition);
                     }
@@ -879,7 +879,7 @@ internal class DocxLoader
                     {
                         if (DocxLoader.GetLocalName(reader) == "val" && listTable != null)
                         {
-                            listTable.Parent = reader.Value.Equals("hybridMultilevel");
+                            listTable.IsNested = reader.Value.Equals("hybridMultilevel");
                         }
                     }
                 }
@@ -890,7 +890,7 @@ internal class DocxLoader
                     {
                         if (DocxLoader.GetLocalName(reader) == "val" && definition != null)
                         {
-                            definition.Parent = DocxLoader.ParseNumber(reader.Value, true);
+                            definition.TemplateId = DocxLoader.ParseNumber(reader.Value, true);
                         }
                     }
                 }
@@ -1001,7 +1001,7 @@ internal class DocxLoader
                         // refer to a definition read earlier in the file.
                         if (numberingId > 0 && definitions.ContainsKey(abstractId))
                         {
-                            definitions[abstractId].ContainingCell = numberingId;
+                            definitions[abstractId].ListIdValue = numberingId;
                         }
                     }
                 }

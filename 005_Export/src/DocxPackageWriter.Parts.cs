@@ -461,7 +461,7 @@ internal partial class DocxPackageWriter
 		{
 			templateIndex++;
 			writer.WriteStartElement("abstractNum", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
-			writer.WriteAttributeString("w", "abstractNumId", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", definition.IsBlockContainer.ToString());
+			writer.WriteAttributeString("w", "abstractNumId", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", definition.AbstractNumId.ToString());
 			writer.WriteStartElement("multiLevelType", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
 			if (definition.Style > 0 && definition.Style < 9)
 			{
@@ -469,7 +469,7 @@ internal partial class DocxPackageWriter
 			}
 			else
 			{
-				writer.WriteAttributeString("w", "val", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", listTable.Parent ? "hybridMultilevel" : "multilevel");
+				writer.WriteAttributeString("w", "val", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", listTable.IsNested ? "hybridMultilevel" : "multilevel");
 			}
 			writer.WriteEndElement();
 			writer.WriteStartElement("tmpl", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
@@ -528,9 +528,9 @@ internal partial class DocxPackageWriter
 		foreach (KeyValuePair<int, ListDefinition> entry in entries)
 		{
 			writer.WriteStartElement("num", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
-			writer.WriteAttributeString("w", "numId", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", entry.Value.ContainingCell.ToString());
+			writer.WriteAttributeString("w", "numId", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", entry.Value.ListIdValue.ToString());
 			writer.WriteStartElement("abstractNumId", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
-			writer.WriteAttributeString("w", "val", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", entry.Value.IsBlockContainer.ToString());
+			writer.WriteAttributeString("w", "val", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", entry.Value.AbstractNumId.ToString());
 			writer.WriteEndElement();
 			writer.WriteEndElement();
 		}

@@ -25,19 +25,19 @@ internal class ListDefinition: RtfObjectCollection, IRtfListItem
 	{
 		// -1 marks both the map id and the list id as unset. ListTable.ResolveEntries replaces
 		// these values later.
-		this.IsBlockContainer = -1;
-		this.ContainingCell = -1;
+		this.AbstractNumId = -1;
+		this.ListIdValue = -1;
 	}
 
 	public int ListId
 	{
 		get
 		{
-			return ContainingCell;
+			return ListIdValue;
 		}
 	}
 
-	public new int Parent
+	public int TemplateId
 	{
 		get
 		{
@@ -62,7 +62,7 @@ internal class ListDefinition: RtfObjectCollection, IRtfListItem
 		}
 	}
 
-	internal new int IsBlockContainer
+	internal int AbstractNumId
 	{
 		get
 		{
@@ -74,7 +74,7 @@ internal class ListDefinition: RtfObjectCollection, IRtfListItem
 		}
 	}
 
-	internal new int ContainingCell
+	internal int ListIdValue
 	{
 		get
 		{
@@ -86,7 +86,7 @@ internal class ListDefinition: RtfObjectCollection, IRtfListItem
 		}
 	}
 
-	internal new int ContainingParagraph
+	internal int OverrideFormatId
 	{
 		get
 		{
@@ -99,7 +99,7 @@ internal class ListDefinition: RtfObjectCollection, IRtfListItem
 		}
 	}
 
-	public new int ContainingRow
+	public int OverrideId
 	{
 		get
 		{
@@ -107,8 +107,8 @@ internal class ListDefinition: RtfObjectCollection, IRtfListItem
 			// negative.
 			if(_overrideID <= 0)
 			{
-				if(ContainingCell >= 0)
-					return ContainingCell;
+				if(ListIdValue >= 0)
+					return ListIdValue;
 				return 0;
 			}
 			return _overrideID;
@@ -119,7 +119,7 @@ internal class ListDefinition: RtfObjectCollection, IRtfListItem
 		}
 	}
 
-	internal new bool ContainingSection
+	internal bool OverwriteLevels
 	{
 		get
 		{
@@ -131,7 +131,7 @@ internal class ListDefinition: RtfObjectCollection, IRtfListItem
 		}
 	}
 
-	internal new NumberFormat2 ContainingBlock
+	internal NumberFormat2 LastAccessedLevel
 	{
 		get
 		{
@@ -182,10 +182,10 @@ internal class ListDefinition: RtfObjectCollection, IRtfListItem
 					switch(reader.CurrentText)
 					{
 						case "listid":
-							this.ContainingCell = integer.Value;
+							this.ListIdValue = integer.Value;
 							continue;
 						case "listtemplateid":
-							this.Parent = integer.Value;
+							this.TemplateId = integer.Value;
 							continue;
 						case "listsimple":
 							this.Style = integer.Value;
@@ -229,7 +229,7 @@ internal class ListDefinition: RtfObjectCollection, IRtfListItem
 	{
 		writer.Begin();
 		writer.WriteControl("list");
-		writer.WriteControl("listtemplateid", Parent);
+		writer.WriteControl("listtemplateid", TemplateId);
 		// Only values 1 to 8 are written as listsimple. 0 and 9 are written as listhybrid.
 		if(this.Style > 0 && Style < 9)
 		{

@@ -416,7 +416,7 @@ internal class ListLevel : RtfNode
 		writer.WriteKeyword("leveltext");
 
 		if (targetLS != null)
-			writer.WriteProperty("leveltemplateid", targetLS.Parent);
+			writer.WriteProperty("leveltemplateid", targetLS.TemplateId);
 
 		if (!string.IsNullOrEmpty(ltext))
 		{
@@ -928,7 +928,7 @@ internal class ListItem : Paragraph2, ILayoutable, IRtfWritable
 		{
 			foreach (ListDefinition definition in table)
 			{
-				if (this.ListDefinitionId == definition.ContainingCell)
+				if (this.ListDefinitionId == definition.ListIdValue)
 				{
 					int index = 0;
 					foreach (ListLevel lv in definition)
@@ -952,7 +952,7 @@ internal class ListItem : Paragraph2, ILayoutable, IRtfWritable
 		{
 			foreach (ListDefinition definition in table)
 			{
-				if (this.ListDefinitionId != definition.ContainingCell)
+				if (this.ListDefinitionId != definition.ListIdValue)
 					continue;
 
 				int index = 0;

@@ -14,7 +14,7 @@ internal class ListTable: RtfObjectCollection
 	internal ListTable(WordDocument owner):base(owner)
 	{
 		// The nested flag is set to true when the table is created.
-		this.Parent = true;
+		this.IsNested = true;
 	}
 
 	#endregion
@@ -23,7 +23,7 @@ internal class ListTable: RtfObjectCollection
 
 	private bool _nested;
 
-	public new bool Parent
+	public bool IsNested
 	{
 		get { return _nested; }
 		set { _nested = value; }
@@ -54,8 +54,8 @@ internal class ListTable: RtfObjectCollection
 							list.ReadRtf(reader);
 							// A definition read without a map id takes its level count as the map
 							// id.
-							if(list.IsBlockContainer < 0)
-								list.IsBlockContainer = list.Count;
+							if(list.AbstractNumId < 0)
+								list.AbstractNumId = list.Count;
 							Add(list);
 							continue;
 						case "listoverride":
@@ -67,9 +67,9 @@ internal class ListTable: RtfObjectCollection
 							{
 								if(rl.ListId == lo.ListId)
 								{
-									rl.ContainingSection = lo.HasStart;
-									rl.ContainingParagraph = lo.Start;
-									rl.ContainingCell = lo.OverrideIndex;
+									rl.OverwriteLevels = lo.HasStart;
+									rl.OverrideFormatId = lo.Start;
+									rl.ListIdValue = lo.OverrideIndex;
 									break;
 								}
 							}
@@ -120,7 +120,7 @@ internal class ListTable: RtfObjectCollection
 	{
 		foreach(ListDefinition style in this)
 		{
-			if(style.ContainingCell == id)
+			if(style.ListIdValue == id)
 			{
 				return style;
 			}
@@ -156,21 +156,21 @@ internal class ListTable: RtfObjectCollection
 				buffer.Add(tostr, mapping.Count);
 				// The sort key is the definition's ContainingRow. If that key is taken, the next
 				// free integer is used.
-				int order = rl.ContainingRow;
+				int order = rl.OverrideId;
 				while(mapping.ContainsKey(order))
 					order ++;
 				mapping.Add(order, rl);
-				if(rl.IsBlockContainer >= 0)
+				if(rl.AbstractNumId >= 0)
 				{
-					while(reverseList.ContainsKey(rl.IsBlockContainer))
-						rl.IsBlockContainer ++;
-					reverseList.Add(rl.IsBlockContainer, order);
+					while(reverseList.ContainsKey(rl.AbstractNumId))
+						rl.AbstractNumId ++;
+					reverseList.Add(rl.AbstractNumId, order);
 				}
 				// Positive list ids are recorded first. When two definitions have the same id,
 				// both keep it, because only the first is recorded in reverseOverrideList.
-				if(rl.ContainingCell > 0 && !reverseOverrideList.ContainsKey(rl.ContainingCell))
+				if(rl.ListIdValue > 0 && !reverseOverrideList.ContainsKey(rl.ListIdValue))
 				{
-					reverseOverrideList.Add(rl.ContainingCell, order);
+					reverseOverrideList.Add(rl.ListIdValue, order);
 				}
 				keepList.Add(rl);
 			}
@@ -180,23 +180,23 @@ internal class ListTable: RtfObjectCollection
 		// value at or above 0, and list ids from the lowest free value at or above 1.
 		foreach(KeyValuePair<int, ListDefinition> ele in mapping)
 		{
-			int key = ele.Value.IsBlockContainer;
+			int key = ele.Value.AbstractNumId;
 			if(key < 0)
 			{
 				key = 0;
 				while(reverseList.ContainsKey(key))
 					key ++;
 				reverseList.Add(key, ele.Key);
-				ele.Value.IsBlockContainer = key;
+				ele.Value.AbstractNumId = key;
 			}
-			int override_key = ele.Value.ContainingCell;
+			int override_key = ele.Value.ListIdValue;
 			if(override_key <= 0)
 			{
 				override_key = 1;
 				while(reverseOverrideList.ContainsKey(override_key))
 					override_key ++;
 				reverseOverrideList.Add(override_key, ele.Key);
-				ele.Value.ContainingCell = override_key;
+				ele.Value.ListIdValue = override_key;
 			}
 		}
 
@@ -230,8 +230,8 @@ internal class ListTable: RtfObjectCollection
 			writer.WriteControl("listoverride");
 			writer.WriteControl("listid", rl.ListId);
 			writer.WriteControl("listoverridecount", rl.Style);
-			if(rl.ContainingParagraph > 0)
-				writer.WriteControl("listoverrideformat", rl.ContainingParagraph);
+			if(rl.OverrideFormatId > 0)
+				writer.WriteControl("listoverrideformat", rl.OverrideFormatId);
 			n++;
 			writer.WriteControl("ls", n);
 			writer.End();
