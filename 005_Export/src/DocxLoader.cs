@@ -2816,11 +2816,11 @@ internal class DocxLoader
                         string attribute = DocxLoader.GetLocalName(reader);
                         if (attribute == "w")
                         {
-                            column.ContainingParagraph = DocxLoader.ParseLength(reader.Value);
+                            column.StoredWidth = DocxLoader.ParseLength(reader.Value);
                         }
                         else if (attribute == "space")
                         {
-                            column.IsBlockContainer = DocxLoader.ParseLength(reader.Value);
+                            column.Space = DocxLoader.ParseLength(reader.Value);
                         }
                     }
                     // More col elements than the cols count fails the format check, so cols must

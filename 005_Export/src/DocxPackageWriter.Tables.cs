@@ -525,7 +525,7 @@ internal partial class DocxPackageWriter
                 // The last column gets no trailing space, because nothing follows it.
                 if (i < columnCount - 1)
                 {
-                    writer.WriteAttributeString("w", "space", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ToTwips(column.IsBlockContainer));
+                    writer.WriteAttributeString("w", "space", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ToTwips(column.Space));
                 }
                 writer.WriteEndElement();
             }

@@ -62,7 +62,7 @@ class RtfColumns : RtfObjectCollection
                             float colsr = num.Value / 20.0f;
                             if (col < 1 || col > Count)
                                 break;
-                            this[col - 1].IsBlockContainer = colsr;
+                            this[col - 1].Space = colsr;
                             x += colsr;
                             break;
                         case "colsx":
@@ -98,7 +98,7 @@ class RtfColumns : RtfObjectCollection
         writer.WriteProperty(@"", this.Count);
         writer.WriteProperty(@"colsx", this._columnSpace);
         writer.WriteKeyword(@"endnhere");
-        if (!IsBlockContainer)
+        if (!AllAutoWidth)
         {
             for (int i = 0; i < Count; i++)
             {
@@ -107,7 +107,7 @@ class RtfColumns : RtfObjectCollection
                 col.WriteRtf(writer);
                 if (i < Count - 1)
                 {
-                    writer.WriteProperty(@"colsr", col.IsBlockContainer);
+                    writer.WriteProperty(@"colsr", col.Space);
                 }
             }
         }
@@ -174,13 +174,13 @@ class RtfColumns : RtfObjectCollection
         }
     }
 
-    internal new bool IsBlockContainer
+    internal bool AllAutoWidth
     {
         get
         {
             foreach (object elem in this)
             {
-                if (!((RtfColumn)elem).Parent)
+                if (!((RtfColumn)elem).AutoWidth)
                     return false;
             }
             return true;
@@ -216,7 +216,7 @@ class RtfColumns : RtfObjectCollection
         for (int i = 0; i < Count; i++)
         {
             RtfColumn col = this[i];
-            if (col.Parent)
+            if (col.AutoWidth)
                 notAutoCnt++;
             else
             {
@@ -224,9 +224,9 @@ class RtfColumns : RtfObjectCollection
             }
             if (i < Count - 1)
             {
-                width += col.IsBlockContainer;
-                if (minSpace > col.IsBlockContainer)
-                    minSpace = col.IsBlockContainer;
+                width += col.Space;
+                if (minSpace > col.Space)
+                    minSpace = col.Space;
 
             }
         }
@@ -234,8 +234,8 @@ class RtfColumns : RtfObjectCollection
         for (int i = 0; i < Count; i++)
         {
             RtfColumn col = this[i];
-            if (col.Parent)
-                col.ContainingParagraph = width;
+            if (col.AutoWidth)
+                col.StoredWidth = width;
         }
         if (minSpace < float.MaxValue)
             _columnSpace = minSpace;
@@ -285,7 +285,7 @@ class RtfColumn : RtfNode
     /// <summary>
     /// Gets or sets if column width can be setted automaticly.
     /// </summary>
-    public new bool Parent
+    public bool AutoWidth
     {
         get { return _auto; }
         set { _auto = value; }
@@ -311,7 +311,7 @@ class RtfColumn : RtfNode
     /// <summary>
     /// Gets or sets the space between two columns.
     /// </summary>
-    public new float IsBlockContainer
+    public float Space
     {
         get { return _space; }
         set { _space = Math.Max(value, 0); }
@@ -320,7 +320,7 @@ class RtfColumn : RtfNode
     /// <summary>
     /// Internal use only.
     /// </summary>
-    internal new float ContainingParagraph
+    internal float StoredWidth
     {
         get { return _width; }
         set { _width = Math.Max(value, 0); }
