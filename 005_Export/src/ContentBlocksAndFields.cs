@@ -40,15 +40,15 @@ internal class ThemeColor : RtfNode
         byte green = 0;
         byte blue = 0;
         int tint = 0;
-        int depth = ((RtfReaderBase)r).Depth;
+        int depth = r.Depth;
         RtfNumberedControlWord token = null;
 
         while (r.Read(false, false))
         {
-            switch (((RtfReaderBase)r).CurrentKind)
+            switch (r.CurrentKind)
             {
                 case TokenKind.ControlWord:
-                    switch (((RtfReaderBase)r).CurrentText)
+                    switch (r.CurrentText)
                     {
                         case "ctextone": continue;
                         case "caccenttwo": continue;
@@ -57,8 +57,8 @@ internal class ThemeColor : RtfNode
                     }
                     break;
                 case TokenKind.Integer:
-                    token = (RtfNumberedControlWord)((RtfReaderBase)r).Current;
-                    switch (((RtfReaderBase)r).CurrentText)
+                    token = (RtfNumberedControlWord)r.Current;
+                    switch (r.CurrentText)
                     {
                         case "red": red = (byte)token.Value; break;
                         case "green": green = (byte)token.Value; break;
@@ -75,8 +75,8 @@ internal class ThemeColor : RtfNode
                     }
                     return;
                 case TokenKind.GroupOpen:
-                    RtfGroup group = (RtfGroup)((RtfReaderBase)r).Current;
-                    if ((depth == ((RtfReaderBase)r).Depth) && group.IsClosing == true)
+                    RtfGroup group = (RtfGroup)r.Current;
+                    if ((depth == r.Depth) && group.IsClosing == true)
                     {
                         this._color = System.Drawing.Color.FromArgb(alpha, red, green, blue);
                         return;
@@ -309,7 +309,7 @@ internal abstract class RtfContentBlock : RtfObjectCollection, C1.C1Word.Objects
 
     internal static bool ReadContent(RtfReader reader, C1.C1Word.Objects.IRtfContent content)
     {
-        int depth = ((RtfReaderBase)reader).Depth;
+        int depth = reader.Depth;
         int count = content.Count;
         ContentCollection indicator = null;
         IFieldHost host = content as IFieldHost;
@@ -323,14 +323,14 @@ internal abstract class RtfContentBlock : RtfObjectCollection, C1.C1Word.Objects
             }
             if (ReadElement(reader, content, ref indicator))
             {
-                if (depth > ((RtfReaderBase)reader).Depth)
+                if (depth > reader.Depth)
                 {
                     return true;
                 }
                 continue;
             }
 
-            switch (((RtfReaderBase)reader).CurrentKind)
+            switch (reader.CurrentKind)
             {
                 case TokenKind.ControlWord:
                 case TokenKind.Integer:
@@ -343,13 +343,13 @@ internal abstract class RtfContentBlock : RtfObjectCollection, C1.C1Word.Objects
 
                 case TokenKind.GroupOpen:
                 case TokenKind.GroupClose:
-                    RtfGroup group = (RtfGroup)((RtfReaderBase)reader).Current;
+                    RtfGroup group = (RtfGroup)reader.Current;
 
-                    if (depth > ((RtfReaderBase)reader).Depth && group.IsClosing == true)
+                    if (depth > reader.Depth && group.IsClosing == true)
                     {
                         return content.Count > count;
                     }
-                    DocumentContext.ThrowIfNotRtf(depth <= ((RtfReaderBase)reader).Depth);
+                    DocumentContext.ThrowIfNotRtf(depth <= reader.Depth);
                     break;
 
                 case TokenKind.GroupStart:
@@ -463,9 +463,9 @@ internal abstract class RtfContentBlock : RtfObjectCollection, C1.C1Word.Objects
             r.EnterGroup();
         }
 
-        if (((RtfReaderBase)r).CurrentKind == TokenKind.ControlWord)
+        if (r.CurrentKind == TokenKind.ControlWord)
         {
-            switch (((RtfReaderBase)r).CurrentText)
+            switch (r.CurrentText)
             {
                 case "line":
                     return new TextWrapBreak(owner);
@@ -523,11 +523,11 @@ internal abstract class RtfContentBlock : RtfObjectCollection, C1.C1Word.Objects
                         return null;
                     }
                     Paragraph2 p1 = new Paragraph2(owner);
-                    p1.Alignment = ((RtfReaderBase)r).Context.Alignment;
-                    ((RtfReaderBase)r).Context.ResetFonts();
+                    p1.Alignment = r.Context.Alignment;
+                    r.Context.ResetFonts();
                     p1.ReadRtf(r);
 
-                    if (((RtfReaderBase)r).CurrentText == "tqr")
+                    if (r.CurrentText == "tqr")
                     {
                         SectionBreak section = new SectionBreak(owner);
                         ((SectionBreak)section).Alignment = p1.Alignment;
@@ -574,14 +574,14 @@ internal abstract class RtfContentBlock : RtfObjectCollection, C1.C1Word.Objects
 
     internal static void SkipGroup(RtfReader r)
     {
-        int depth = ((RtfReaderBase)r).Depth;
+        int depth = r.Depth;
         while (r.Read(false, false))
         {
-            if (((RtfReaderBase)r).CurrentKind == TokenKind.GroupOpen || ((RtfReaderBase)r).CurrentKind == TokenKind.GroupClose)
+            if (r.CurrentKind == TokenKind.GroupOpen || r.CurrentKind == TokenKind.GroupClose)
             {
-                RtfGroup group = (RtfGroup)((RtfReaderBase)r).Current;
+                RtfGroup group = (RtfGroup)r.Current;
 
-                if (depth > ((RtfReaderBase)r).Depth && group.IsClosing == true)
+                if (depth > r.Depth && group.IsClosing == true)
                 {
                     return;
                 }
@@ -945,11 +945,11 @@ internal class DateValue : RtfNode
         {
             RtfNumberedControlWord token = null;
 
-            switch (((RtfReaderBase)r).CurrentKind)
+            switch (r.CurrentKind)
             {
                 case TokenKind.Integer:
-                    token = (RtfNumberedControlWord)((RtfReaderBase)r).Current;
-                    switch (((RtfReaderBase)r).CurrentText)
+                    token = (RtfNumberedControlWord)r.Current;
+                    switch (r.CurrentText)
                     {
                         case "yr": year = token.Value; break;
                         case "mo": month = token.Value; break;
@@ -960,7 +960,7 @@ internal class DateValue : RtfNode
                     }
                     break;
                 case TokenKind.GroupOpen:
-                    DocumentContext.ThrowIfNotRtf(((RtfGroup)((RtfReaderBase)r).Current).IsClosing && year > 0 && month > 0 && day > 0);
+                    DocumentContext.ThrowIfNotRtf(((RtfGroup)r.Current).IsClosing && year > 0 && month > 0 && day > 0);
                     v = new DateTime(year, month, day, hour, minute, second);
                     return;
                 default:
@@ -1097,14 +1097,14 @@ internal abstract class FieldBase : RtfNode
         Boolean isEditable = false;
         Boolean isLocked = false;
         FieldBase field = null;
-        Int32 depth = ((RtfReaderBase)r).Depth;
+        Int32 depth = r.Depth;
 
         while (r.Read(false, false))
         {
-            switch (((RtfReaderBase)r).CurrentKind)
+            switch (r.CurrentKind)
             {
                 case TokenKind.ControlWord:
-                    switch (((RtfReaderBase)r).CurrentText)
+                    switch (r.CurrentText)
                     {
                         case "fldinst":
                         case "hich":
@@ -1140,8 +1140,8 @@ internal abstract class FieldBase : RtfNode
 
                 case TokenKind.Integer:
                     {
-                        RtfNumberedControlWord token = (RtfNumberedControlWord)((RtfReaderBase)r).Current;
-                        String value = ((RtfReaderBase)r).CurrentText;
+                        RtfNumberedControlWord token = (RtfNumberedControlWord)r.Current;
+                        String value = r.CurrentText;
 
                         switch (value)
                         {
@@ -1165,7 +1165,7 @@ internal abstract class FieldBase : RtfNode
 
                 case TokenKind.GroupOpen:
                 case TokenKind.GroupClose:
-                    if (depth > ((RtfReaderBase)r).Depth && ((RtfGroup)((RtfReaderBase)r).Current).IsClosing == true)
+                    if (depth > r.Depth && ((RtfGroup)r.Current).IsClosing == true)
                     {
                         return field;
                     }
@@ -1173,7 +1173,7 @@ internal abstract class FieldBase : RtfNode
 
                 case TokenKind.Text2:
                     {
-                        String text = ((RtfReaderBase)r).CurrentValue.Trim();
+                        String text = r.CurrentValue.Trim();
                         if (text.Length > 0)
                         {
                             Boolean hasMergeFormat = false;
@@ -1352,19 +1352,19 @@ internal abstract class FieldWithCode : FieldBase, GroupNode, IRtfWritable, ILay
 
     internal override void ReadRtf(RtfReader r)
     {
-        Int32 depth = ((RtfReaderBase)r).Depth;
+        Int32 depth = r.Depth;
         while (r.Read(false, false))
         {
-            switch (((RtfReaderBase)r).CurrentKind)
+            switch (r.CurrentKind)
             {
                 case TokenKind.Text2:
-                    if (((RtfReaderBase)r).CurrentValue != "")
+                    if (r.CurrentValue != "")
                     {
-                        this.Argument = ((RtfReaderBase)r).CurrentValue.Trim();
+                        this.Argument = r.CurrentValue.Trim();
                     }
                     break;
                 case TokenKind.ControlWord:
-                    if (((RtfReaderBase)r).CurrentText == "noproof")
+                    if (r.CurrentText == "noproof")
                     {
                         _proofEnabled = false;
                     }
@@ -1374,12 +1374,12 @@ internal abstract class FieldWithCode : FieldBase, GroupNode, IRtfWritable, ILay
                     }
                     break;
                 case TokenKind.Integer:
-                    RtfNumberedControlWord token = (RtfNumberedControlWord)((RtfReaderBase)r).Current;
-                    switch (((RtfReaderBase)r).CurrentText)
+                    RtfNumberedControlWord token = (RtfNumberedControlWord)r.Current;
+                    switch (r.CurrentText)
                     {
                         case "lang":
                             CultureInfo culture = DocumentContext.GetCultureByLcid(token.Value);
-                            ((RtfReaderBase)r).Context.Culture = _culture = culture;
+                            r.Context.Culture = _culture = culture;
                             r.UpdateEncoding();
                             break;
                         case "langfe":
@@ -1395,9 +1395,9 @@ internal abstract class FieldWithCode : FieldBase, GroupNode, IRtfWritable, ILay
                     }
                     break;
                 case TokenKind.GroupOpen:
-                    RtfGroup group = (RtfGroup)((RtfReaderBase)r).Current;
+                    RtfGroup group = (RtfGroup)r.Current;
 
-                    if (depth > ((RtfReaderBase)r).Depth && group.IsClosing == true)
+                    if (depth > r.Depth && group.IsClosing == true)
                     {
                         return;
                     }

@@ -459,17 +459,17 @@ internal abstract class RtfBorders : RtfNode
 			}
 			else if (reader.CurrentText == "brdrw")
 			{
-				DocumentContext.ThrowIfNotRtf(((RtfReaderBase)reader).CurrentKind == TokenKind.Integer);
-				width = ((RtfNumberedControlWord)((RtfReaderBase)reader).Current).Value / 20f;
+				DocumentContext.ThrowIfNotRtf(reader.CurrentKind == TokenKind.Integer);
+				width = ((RtfNumberedControlWord)reader.Current).Value / 20f;
 			}
 			else if (reader.CurrentText == "brdrcf")
 			{
-				DocumentContext.ThrowIfNotRtf(((RtfReaderBase)reader).CurrentKind == TokenKind.Integer);
-				color = this.Document.GetColor(((RtfNumberedControlWord)((RtfReaderBase)reader).Current).Value - 1);
+				DocumentContext.ThrowIfNotRtf(reader.CurrentKind == TokenKind.Integer);
+				color = this.Document.GetColor(((RtfNumberedControlWord)reader.Current).Value - 1);
 			}
-			else if (((RtfReaderBase)reader).CurrentKind == TokenKind.ControlWord)
+			else if (reader.CurrentKind == TokenKind.ControlWord)
 			{
-				DocumentContext.ThrowIfNotRtf(((RtfReaderBase)reader).CurrentKind == TokenKind.ControlWord);
+				DocumentContext.ThrowIfNotRtf(reader.CurrentKind == TokenKind.ControlWord);
 				BorderStyle bz = DocumentContext.ParseBorderStyle(reader.CurrentText);
 				if (bz != BorderStyle.a)
 				{
@@ -608,14 +608,14 @@ internal abstract class RtfShading : RtfBorders
 
 	internal bool ReadPatternColors(RtfReader reader, string prefix)
 	{
-		RtfNumberedControlWord word = ((RtfReaderBase)reader).Current as RtfNumberedControlWord;
+		RtfNumberedControlWord word = reader.Current as RtfNumberedControlWord;
 		if (word != null)
 		{
-			if (((RtfReaderBase)reader).CurrentText == prefix + "cfpat" ||
-				((RtfReaderBase)reader).CurrentText == prefix + "cfpatraw")
+			if (reader.CurrentText == prefix + "cfpat" ||
+				reader.CurrentText == prefix + "cfpatraw")
 			{ this.foregroundColor = this.Document.GetColor(word.Value - 1); return true; }
-			else if (((RtfReaderBase)reader).CurrentText == prefix + "cbpat" ||
-					 ((RtfReaderBase)reader).CurrentText == prefix + "cbpatraw")
+			else if (reader.CurrentText == prefix + "cbpat" ||
+					 reader.CurrentText == prefix + "cbpatraw")
 			{ this.backgroundColor = this.Document.GetColor(word.Value - 1); return true; }
 		}
 		return false;
@@ -641,12 +641,12 @@ internal abstract class RtfShading : RtfBorders
 
 	internal bool ReadPatternType(RtfReader reader, string prefix)
 	{
-		RtfNumberedControlWord word = ((RtfReaderBase)reader).Current as RtfNumberedControlWord;
+		RtfNumberedControlWord word = reader.Current as RtfNumberedControlWord;
 		if (word != null)
 		{
-			if (((RtfReaderBase)reader).CurrentText == "shading" ||
-				((RtfReaderBase)reader).CurrentText == prefix + "shdng" ||
-				((RtfReaderBase)reader).CurrentText == prefix + "shdngraw")
+			if (reader.CurrentText == "shading" ||
+				reader.CurrentText == prefix + "shdng" ||
+				reader.CurrentText == prefix + "shdngraw")
 			{
 				switch ((int)Math.Round(word.Value / 250.0) * 250)
 				{
@@ -694,43 +694,43 @@ internal abstract class RtfShading : RtfBorders
 				return true;
 			}
 		}
-		else if (((RtfReaderBase)reader).Current is RtfControlWord)
+		else if (reader.Current is RtfControlWord)
 		{
-			if (((RtfReaderBase)reader).CurrentText == prefix + "bgdkhoriz" ||
-				((RtfReaderBase)reader).CurrentText == prefix + "bgdkhorizraw")
+			if (reader.CurrentText == prefix + "bgdkhoriz" ||
+				reader.CurrentText == prefix + "bgdkhorizraw")
 			{ this.patternType = RtfPatternType.DarkHorizontal; return true; }
-			else if (((RtfReaderBase)reader).CurrentText == prefix + "bgdkvert" ||
-				((RtfReaderBase)reader).CurrentText == prefix + "bgdkvertraw")
+			else if (reader.CurrentText == prefix + "bgdkvert" ||
+				reader.CurrentText == prefix + "bgdkvertraw")
 			{ this.patternType = RtfPatternType.DarkVertical; return true; }
-			else if (((RtfReaderBase)reader).CurrentText == prefix + "bgdkfdiag" ||
-					 ((RtfReaderBase)reader).CurrentText == prefix + "bgdkfdiagraw")
+			else if (reader.CurrentText == prefix + "bgdkfdiag" ||
+					 reader.CurrentText == prefix + "bgdkfdiagraw")
 			{ this.patternType = RtfPatternType.DarkForwardDiagonal; return true; }
-			else if (((RtfReaderBase)reader).CurrentText == prefix + "bgdkbdiag" ||
-					 ((RtfReaderBase)reader).CurrentText == prefix + "bgdkbdiagraw")
+			else if (reader.CurrentText == prefix + "bgdkbdiag" ||
+					 reader.CurrentText == prefix + "bgdkbdiagraw")
 			{ this.patternType = RtfPatternType.DarkBackwardDiagonal; return true; }
-			else if (((RtfReaderBase)reader).CurrentText == prefix + "bgdkcross" ||
-					 ((RtfReaderBase)reader).CurrentText == prefix + "bgdkcrossraw")
+			else if (reader.CurrentText == prefix + "bgdkcross" ||
+					 reader.CurrentText == prefix + "bgdkcrossraw")
 			{ this.patternType = RtfPatternType.DarkCross; return true; }
-			else if (((RtfReaderBase)reader).CurrentText == prefix + "bgdkdcross" ||
-					 ((RtfReaderBase)reader).CurrentText == prefix + "bgdkdcrossraw")
+			else if (reader.CurrentText == prefix + "bgdkdcross" ||
+					 reader.CurrentText == prefix + "bgdkdcrossraw")
 			{ this.patternType = RtfPatternType.DarkDiagonalCross; return true; }
-			else if (((RtfReaderBase)reader).CurrentText == prefix + "bghoriz" ||
-					 ((RtfReaderBase)reader).CurrentText == prefix + "bghorizraw")
+			else if (reader.CurrentText == prefix + "bghoriz" ||
+					 reader.CurrentText == prefix + "bghorizraw")
 			{ this.patternType = RtfPatternType.Horizontal; return true; }
-			else if (((RtfReaderBase)reader).CurrentText == prefix + "bgvert" ||
-					 ((RtfReaderBase)reader).CurrentText == prefix + "bgvertraw")
+			else if (reader.CurrentText == prefix + "bgvert" ||
+					 reader.CurrentText == prefix + "bgvertraw")
 			{ this.patternType = RtfPatternType.Vertical; return true; }
-			else if (((RtfReaderBase)reader).CurrentText == prefix + "bgfdiag" ||
-					 ((RtfReaderBase)reader).CurrentText == prefix + "bgfdiagraw")
+			else if (reader.CurrentText == prefix + "bgfdiag" ||
+					 reader.CurrentText == prefix + "bgfdiagraw")
 			{ this.patternType = RtfPatternType.ForwardDiagonal; return true; }
-			else if (((RtfReaderBase)reader).CurrentText == prefix + "bgbdiag" ||
-					 ((RtfReaderBase)reader).CurrentText == prefix + "bgbdiagraw")
+			else if (reader.CurrentText == prefix + "bgbdiag" ||
+					 reader.CurrentText == prefix + "bgbdiagraw")
 			{ this.patternType = RtfPatternType.BackwardDiagonal; return true; }
-			else if (((RtfReaderBase)reader).CurrentText == prefix + "bgcross" ||
-					 ((RtfReaderBase)reader).CurrentText == prefix + "bgcrossraw")
+			else if (reader.CurrentText == prefix + "bgcross" ||
+					 reader.CurrentText == prefix + "bgcrossraw")
 			{ this.patternType = RtfPatternType.Cross; return true; }
-			else if (((RtfReaderBase)reader).CurrentText == prefix + "bgdcross" ||
-					 ((RtfReaderBase)reader).CurrentText == prefix + "bgdcrossraw")
+			else if (reader.CurrentText == prefix + "bgdcross" ||
+					 reader.CurrentText == prefix + "bgdcrossraw")
 			{ this.patternType = RtfPatternType.DiagonalCross; return true; }
 		}
 		return false;

@@ -80,24 +80,24 @@ internal class StyleSheet : RtfObjectCollection {
     /// skipped as unknown.
     /// </summary>
     internal override void ReadRtf(RtfReader reader) {
-        int startDepth = ((RtfReaderBase)(reader)).Depth;
+        int startDepth = reader.Depth;
         // The control word "\s" is carrying style number (IS) value.
         // The control word "\cs" is carrying character style number (ISCS) value.
         while (reader.Read(true, false)) {
-            switch (((RtfReaderBase)(reader)).CurrentKind) {
+            switch (reader.CurrentKind) {
                 case (TokenKind.GroupOpen):
                 case (TokenKind.GroupClose): {
-                        RtfGroup group = (RtfGroup)(((RtfReaderBase)(reader)).Current);
+                        RtfGroup group = (RtfGroup)(reader.Current);
                         // Depth falling below the starting depth on a closing group means the
                         // style sheet group itself has ended.
-                        if (startDepth > ((RtfReaderBase)(reader)).Depth && group.IsClosing)
+                        if (startDepth > reader.Depth && group.IsClosing)
                             return;
                         // Peeks one token ahead and then steps back, so the style reader starts at
                         // the group's first control word.
                         if (!reader.Read())
                             continue;
                         reader.Unread();
-                        switch (((RtfReaderBase)(reader)).CurrentText) {
+                        switch (reader.CurrentText) {
                             case "s":
                                 var paragraphStyle = new ParagraphStyle((RtfNode)(this));
                                 paragraphStyle.ReadRtf(reader);
@@ -664,7 +664,7 @@ internal class Table2 : BorderedFrame, GroupNode, IRtfWritable {
 
     // Recursive creation of tables, read block inside table row settings
     internal void ReadRow(RtfReader reader) {
-        int startDepth = ((RtfReaderBase)(reader)).Depth;
+        int startDepth = reader.Depth;
         do {
             RtfRow row = new RtfRow(this.rows);
             bool flag = true;
@@ -672,16 +672,16 @@ internal class Table2 : BorderedFrame, GroupNode, IRtfWritable {
             while(flag) {
                 // Skips "nestrow" words, ignorable destinations and anything inside a
                 // "nonesttables" group. Running out of input ends the read.
-                if(((RtfReaderBase)(reader)).CurrentText == "nestrow" || ((RtfReaderBase)(reader)).Depth >= skipDepth || reader.IsIgnorable) {
+                if(reader.CurrentText == "nestrow" || reader.Depth >= skipDepth || reader.IsIgnorable) {
                     if(reader.Read())
                         continue;
                     return;
                 }
-                if(((RtfReaderBase)(reader)).CurrentText == "nonesttables") {
+                if(reader.CurrentText == "nonesttables") {
                     // Remembers the depth of the "nonesttables" group so that everything inside it
                     // is skipped, because that group holds the fallback text for readers without
                     // nested-table support.
-                    skipDepth = ((RtfReaderBase)(reader)).Depth;
+                    skipDepth = reader.Depth;
                     if(reader.Read())
                         continue;
                     return;
@@ -692,9 +692,9 @@ internal class Table2 : BorderedFrame, GroupNode, IRtfWritable {
                 skipDepth = int.MaxValue;
                 RtfCell cell = new RtfCell(row.Cells);
                 cell.ReadCellContent(reader);
-                if(((RtfReaderBase)(reader)).CurrentKind == TokenKind.ControlWord) {
+                if(reader.CurrentKind == TokenKind.ControlWord) {
                     string word;
-                    switch (word = ((RtfReaderBase)(reader)).CurrentText) {
+                    switch (word = reader.CurrentText) {
                         case "row":
                         case "trowd":
                             flag = false;
@@ -702,7 +702,7 @@ internal class Table2 : BorderedFrame, GroupNode, IRtfWritable {
                         case "nesttableprops":
                             // Consumes the run of property words, then steps back one token so
                             // that row.ReadRtf starts at the row definition.
-                            while (((((RtfReaderBase)(reader)).CurrentText == "nesttableprops") || (((RtfReaderBase)(reader)).CurrentText == "trowd"))) {
+                            while (((reader.CurrentText == "nesttableprops") || (reader.CurrentText == "trowd"))) {
                                 reader.Read();
                             }
                             reader.Unread();
@@ -718,7 +718,7 @@ internal class Table2 : BorderedFrame, GroupNode, IRtfWritable {
                             reader.Seek(position);
                             return;
                         default:
-                            if(((RtfReaderBase)(reader)).Depth >= startDepth)
+                            if(reader.Depth >= startDepth)
                                 continue;
                             return;
                     }
@@ -732,9 +732,9 @@ internal class Table2 : BorderedFrame, GroupNode, IRtfWritable {
 
             // Stops when the reader is still inside a deeper group than the one the read started
             // at.
-            if(startDepth < ((RtfReaderBase)(reader)).Depth) return;
+            if(startDepth < reader.Depth) return;
             if(!reader.Read()) return;
-        } while(reader.IsGroupStart || reader.IsGroupOpen || ((RtfReaderBase)(reader)).CurrentText == "trowd" || (((RtfReaderBase)(reader)).CurrentText == "nestrow"));
+        } while(reader.IsGroupStart || reader.IsGroupOpen || reader.CurrentText == "trowd" || (reader.CurrentText == "nestrow"));
         reader.Unread();
     }
 

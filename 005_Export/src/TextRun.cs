@@ -352,7 +352,7 @@ internal class TextRun : RtfNode, ILayoutable, IRtfWritable
 
 		if (this.fontIndex != -1)
 		{
-			RtfFont style = ((RtfReaderBase)ctxt).Context.Content.Fonts.FindByIndex(this.fontIndex);
+			RtfFont style = ctxt.Context.Content.Fonts.FindByIndex(this.fontIndex);
 			familyName = style.StoredName;
 			f0 = style.SourceFont;
 		}
@@ -363,20 +363,20 @@ internal class TextRun : RtfNode, ILayoutable, IRtfWritable
 				f0 = new Font(familyName, this.fontSize, this.fontStyle, f0.Unit, f0.GdiCharSet, f0.GdiVerticalFont);
 			}
 		}
-		if (f0 != ((RtfReaderBase)ctxt).Context.CurrentFontValue)
+		if (f0 != ctxt.Context.CurrentFontValue)
 		{
-			((RtfReaderBase)ctxt).Context.SetFont(f0, false);
+			ctxt.Context.SetFont(f0, false);
 			ctxt.Font = this.RunFont = f0;
 		}
 		ctxt.TextColor = this.ForeColor;
 	}
 	internal bool TryApplyProperty(RtfReader dsc)
 	{
-		RtfNumberedControlWord numbered = ((RtfReaderBase)dsc).Current as RtfNumberedControlWord;
+		RtfNumberedControlWord numbered = dsc.Current as RtfNumberedControlWord;
 		CultureInfo c;
 		if (numbered != null)
 		{
-			switch (((RtfReaderBase)dsc).CurrentText)
+			switch (dsc.CurrentText)
 			{
 				case "f":
 					this.fontIndex = numbered.Value;
@@ -422,7 +422,7 @@ internal class TextRun : RtfNode, ILayoutable, IRtfWritable
 					return true;
 				case "lang":
 					c = DocumentContext.GetCultureByLcid(numbered.Value);
-					((RtfReaderBase)dsc).Context.Culture = this.culture = c;
+					dsc.Context.Culture = this.culture = c;
 					dsc.UpdateEncoding();
 					return true;
 				case "langfe":
@@ -450,9 +450,9 @@ internal class TextRun : RtfNode, ILayoutable, IRtfWritable
 					return true;
 			}
 		}
-		else if (((RtfReaderBase)dsc).Current is RtfControlWord)
+		else if (dsc.Current is RtfControlWord)
 		{
-			switch (((RtfReaderBase)dsc).CurrentText)
+			switch (dsc.CurrentText)
 			{
 				case "b":
 					this.fontStyle |= FontStyle.Bold;
@@ -558,7 +558,7 @@ internal class TextRun : RtfNode, ILayoutable, IRtfWritable
 
 	internal override void ReadRtf(RtfReader dsc)
 	{
-		int ownerGroupStartPos = ((RtfReaderBase)dsc).Depth;
+		int ownerGroupStartPos = dsc.Depth;
 		this.Reset();
 		this.culture = this.Document.Culture;
 		if (this.RunFont == null)
@@ -573,10 +573,10 @@ internal class TextRun : RtfNode, ILayoutable, IRtfWritable
 		bool startLoop = true;
 		while (startLoop)
 		{
-			switch (((RtfReaderBase)dsc).CurrentKind)
+			switch (dsc.CurrentKind)
 			{
 				case TokenKind.Text2:
-					string chunk = ((RtfReaderBase)dsc).CurrentValue;
+					string chunk = dsc.CurrentValue;
 					if (chunk.Length > 0)
 					{
 						for (int i = 0; i < chunk.Length; i++)
@@ -588,11 +588,11 @@ internal class TextRun : RtfNode, ILayoutable, IRtfWritable
 						}
 						if (dsc.Read(false, false))
 						{
-							if (((RtfReaderBase)dsc).CurrentKind == TokenKind.Text2)
+							if (dsc.CurrentKind == TokenKind.Text2)
 							{
 								continue;
 							}
-							if (((RtfReaderBase)dsc).CurrentKind == TokenKind.End)
+							if (dsc.CurrentKind == TokenKind.End)
 							{
 								this.text += ";";
 								return;
@@ -606,12 +606,12 @@ internal class TextRun : RtfNode, ILayoutable, IRtfWritable
 					}
 					break;
 				case TokenKind.ControlWord:
-					string word = ((RtfReaderBase)dsc).CurrentText;
+					string word = dsc.CurrentText;
 					switch (word)
 					{
 						case "chbrdr":
 							DocumentContext.ThrowIfNotRtf(dsc.Read(false, false));
-							this.borderStyle = DocumentContext.ParseBorderStyle(((RtfReaderBase)dsc).CurrentText);
+							this.borderStyle = DocumentContext.ParseBorderStyle(dsc.CurrentText);
 							break;
 						case "par":
 						case "shpgrp":
@@ -653,16 +653,16 @@ internal class TextRun : RtfNode, ILayoutable, IRtfWritable
 					break;
 				case TokenKind.GroupOpen:
 				case TokenKind.GroupClose:
-					RtfGroup group = (RtfGroup)((RtfReaderBase)dsc).Current;
-					if (ownerGroupStartPos > ((RtfReaderBase)dsc).Depth && group.IsClosing)
+					RtfGroup group = (RtfGroup)dsc.Current;
+					if (ownerGroupStartPos > dsc.Depth && group.IsClosing)
 					{
 						return;
 					}
-					DocumentContext.ThrowIfNotRtf(ownerGroupStartPos <= ((RtfReaderBase)dsc).Depth);
+					DocumentContext.ThrowIfNotRtf(ownerGroupStartPos <= dsc.Depth);
 					break;
 				case TokenKind.Integer:
-					RtfNumberedControlWord numbered = (RtfNumberedControlWord)((RtfReaderBase)dsc).Current;
-					word = ((RtfReaderBase)dsc).CurrentText;
+					RtfNumberedControlWord numbered = (RtfNumberedControlWord)dsc.Current;
+					word = dsc.CurrentText;
 					switch (word)
 					{
 						case "brdrw":
@@ -759,7 +759,7 @@ internal class TextRun : RtfNode, ILayoutable, IRtfWritable
 		if (text.Length > 0)
 		{
 			bool symbolFont = this.Font.Name.StartsWith("Symbol") || this.Font.Name.Equals("Wingdings") || this.Font.Name.Equals("Trebuchet MS");
-			((RtfReaderBase)dsw).Level = this.Font.GdiCharSet;
+			dsw.Level = this.Font.GdiCharSet;
 			dsw.WriteText(text, true, symbolFont);
 		}
 		else
