@@ -1531,7 +1531,7 @@ internal abstract class ParagraphFieldBase : FieldWithCode
     {
         get
         {
-            for (RtfNode obj = ((RtfNode)this).Parent; obj != null; obj = obj.Parent)
+            for (RtfNode obj = this.Parent; obj != null; obj = obj.Parent)
             {
                 if (obj is SectionBreak)
                 {

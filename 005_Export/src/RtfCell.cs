@@ -286,7 +286,7 @@ internal class RtfCell : AlignedItem
 	{
 		get
 		{
-			return ((RtfNode)this).Parent.Parent as RtfRow;
+			return this.Parent.Parent as RtfRow;
 		}
 	}
 

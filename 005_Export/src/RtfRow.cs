@@ -181,7 +181,7 @@ class RtfRow : AlignedItem
     /// </summary>
     internal Table2 Table
     {
-        get { return (Table2)((RtfNode)this).Parent.Parent; }
+        get { return (Table2)this.Parent.Parent; }
     }
 
     /// <summary>
@@ -581,7 +581,7 @@ class RtfRow : AlignedItem
             }
             i += Math.Max(cell.ColSpan, 1);
         }
-        if (((RtfNode)this).ContainingCell != null)
+        if (this.ContainingCell != null)
         {
             writer.WriteKeyword(@"nestrow");
             return;

@@ -273,7 +273,7 @@ internal class SectionProperties : RtfBorders, IFieldHost, IRtfContent, IEnumera
 	{
 		get
 		{
-			return (this as WordDocument) ?? (((RtfNode)this).Parent as WordDocument);
+			return (this as WordDocument) ?? (this.Parent as WordDocument);
 		}
 	}
 
@@ -285,7 +285,7 @@ internal class SectionProperties : RtfBorders, IFieldHost, IRtfContent, IEnumera
 	public virtual void Add(RtfNode node)
 	{
 		DocumentContext context = base.Document;
-		if (((RtfNode)this).Parent != null && context.NewSectionPending)
+		if (this.Parent != null && context.NewSectionPending)
 		{
 			this.paragraphs.Add(new PageBreak());
 			context.OnPageAdded(new ChangeTracker(this.paragraphs));

@@ -41,7 +41,7 @@ internal class ShapeOutline : WordShape
 
 	internal void Flush(bool ellipse)
 	{
-		DrawingNode drawing = ((RtfNode)this).Parent as DrawingNode;
+		DrawingNode drawing = this.Parent as DrawingNode;
 		CurvePoint[] curvePoints = this.points.ToArray();
 		drawing.AddCurvePoints(this, curvePoints, ellipse);
 	}
