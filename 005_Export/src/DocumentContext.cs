@@ -1434,7 +1434,7 @@ internal partial class DocumentContext : C1.C1Word.Objects.IRtfContent, IEnumera
 
 		// Pen width is multiplied by 9525 and rounded to a whole number. For example, a 2-unit pen
 		// gives 19050 and a 0.5-unit pen gives 4763.
-		sh.Document = (int)Math.Round((double)(9525f * p.Width));
+		sh.LineWidth = (int)Math.Round((double)(9525f * p.Width));
 		sh.Description = DocumentText;
 		sh.LineColor = p.Color;
 		sh.ZOrder = DashStyle3.Solid;
@@ -1468,7 +1468,7 @@ internal partial class DocumentContext : C1.C1Word.Objects.IRtfContent, IEnumera
 			sh = selectedShape = currentFrame.AddPolyline(rgp);
 		}
 
-		sh.Document = (int)Math.Round((double)(9525f * p.Width));
+		sh.LineWidth = (int)Math.Round((double)(9525f * p.Width));
 		sh.Description = DocumentText;
 		sh.LineColor = p.Color;
 		sh.ZOrder = DashStyle3.Solid;
@@ -1504,7 +1504,7 @@ internal partial class DocumentContext : C1.C1Word.Objects.IRtfContent, IEnumera
 			sh.IsStrokeOnly = true;
 		}
 
-		sh.Document = (int)Math.Round((double)(9525f * p.Width));
+		sh.LineWidth = (int)Math.Round((double)(9525f * p.Width));
 		sh.Description = DocumentText;
 		sh.LineColor = p.Color;
 		sh.ZOrder = DashStyle3.Solid;
@@ -1576,7 +1576,7 @@ internal partial class DocumentContext : C1.C1Word.Objects.IRtfContent, IEnumera
 			sh = selectedShape = currentFrame.AddSmoothCurve(rgp);
 		}
 
-		sh.Document = (int)Math.Round((double)(9525f * p.Width));
+		sh.LineWidth = (int)Math.Round((double)(9525f * p.Width));
 		sh.Description = DocumentText;
 		sh.LineColor = p.Color;
 		sh.IsStrokeOnly = true;
@@ -1637,7 +1637,7 @@ internal partial class DocumentContext : C1.C1Word.Objects.IRtfContent, IEnumera
 
 		WordShape shp;
 		selectedShape = shp = currentFrame.AddPathWithTypes(rgp, types, pixelOffsetModeHalf);
-		shp.Document = (int)Math.Round((double)(9525f * p.Width));
+		shp.LineWidth = (int)Math.Round((double)(9525f * p.Width));
 		shp.Description = DocumentText;
 		shp.LineColor = p.Color;
 		shp.ZOrder = DashStyle3.Solid;
@@ -1678,7 +1678,7 @@ internal partial class DocumentContext : C1.C1Word.Objects.IRtfContent, IEnumera
 		SetPen(p);
 
 		selectedShape = currentFrame.GetOrAddRectangle(r);
-		selectedShape.Document = (int)Math.Round((double)(9525f * p.Width));
+		selectedShape.LineWidth = (int)Math.Round((double)(9525f * p.Width));
 		selectedShape.Description = DocumentText;
 		selectedShape.LineColor = p.Color;
 		selectedShape.IsStrokeOnly = true;
@@ -1732,7 +1732,7 @@ internal partial class DocumentContext : C1.C1Word.Objects.IRtfContent, IEnumera
 		// zero sum still takes the rounded-rectangle path here, unlike FillRoundedRectangle.
 		float radius = 10f * (rds.Width + rds.Height);
 		selectedShape = currentFrame.GetOrAddRoundedRectangle(r, radius);
-		selectedShape.Document = (int)Math.Round((double)(9525f * p.Width));
+		selectedShape.LineWidth = (int)Math.Round((double)(9525f * p.Width));
 		selectedShape.Description = DocumentText;
 		selectedShape.LineColor = p.Color;
 		selectedShape.IsStrokeOnly = true;
@@ -1783,7 +1783,7 @@ internal partial class DocumentContext : C1.C1Word.Objects.IRtfContent, IEnumera
 
 		SetPen(p);
 		selectedShape = currentFrame.GetOrAddEllipse(r);
-		selectedShape.Document = (int)Math.Round((double)(9525f * p.Width));
+		selectedShape.LineWidth = (int)Math.Round((double)(9525f * p.Width));
 		selectedShape.Description = DocumentText;
 		selectedShape.LineColor = p.Color;
 		selectedShape.IsStrokeOnly = true;
@@ -1823,7 +1823,7 @@ internal partial class DocumentContext : C1.C1Word.Objects.IRtfContent, IEnumera
 
 		SetPen(p);
 		selectedShape = currentFrame.AddArc(r, stAngle, swAngle, true);
-		selectedShape.Document = (int)Math.Round((double)(9525f * p.Width));
+		selectedShape.LineWidth = (int)Math.Round((double)(9525f * p.Width));
 		selectedShape.Description = DocumentText;
 		selectedShape.LineColor = p.Color;
 		selectedShape.IsStrokeOnly = true;
@@ -1868,7 +1868,7 @@ internal partial class DocumentContext : C1.C1Word.Objects.IRtfContent, IEnumera
 		}
 
 		selectedShape = currentFrame.AddArcSegment(r, stAngle, swAngle, true);
-		selectedShape.Document = (int)Math.Round((double)(9525f * p.Width));
+		selectedShape.LineWidth = (int)Math.Round((double)(9525f * p.Width));
 		selectedShape.Description = DocumentText;
 		selectedShape.LineColor = p.Color;
 		selectedShape.IsStrokeOnly = true;
@@ -2431,7 +2431,7 @@ internal partial class DocumentContext : C1.C1Word.Objects.IRtfContent, IEnumera
 			RectangleF test = destRect;
 			// The tolerance is 1 plus the line width converted back by 9525. For example,
 			// LineWidth 19050 gives 3, and a shape with curves multiplies it by 7 to give 21.
-			float indent = 1f + selectedShape.Document / 9525f;
+			float indent = 1f + selectedShape.LineWidth / 9525f;
 			if (selectedShape is ShapeOutline && ((ShapeOutline)selectedShape).HasCurvePoints) indent *= 7f;
 			// The test rectangle is first grown so that a frame drawn just outside the image
 			// because of its stroke still counts as enclosing it. It is then shrunk back before

@@ -3565,7 +3565,7 @@ internal class DocxLoader
                     {
                         // The stroke weight is converted to EMU at 12700 per point, so 1pt gives
                         // 12700.
-                        shape.Document = (int)Math.Round((double)(DocxLoader.ParseLength(reader.Value) * 12700f));
+                        shape.LineWidth = (int)Math.Round((double)(DocxLoader.ParseLength(reader.Value) * 12700f));
                     }
                 }
             }
@@ -4094,7 +4094,7 @@ internal class DocxLoader
                         // A line width makes the outline visible and black. A later srgbClr or
                         // schemeClr inside ln overrides the colour.
                         shape.LineColor = Color.FromArgb(255, 0, 0, 0);
-                        shape.Document = DocxLoader.ParseInt(reader.Value);
+                        shape.LineWidth = DocxLoader.ParseInt(reader.Value);
                     }
                     else if (attribute == "cmpd")
                     {

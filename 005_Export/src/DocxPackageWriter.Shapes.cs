@@ -230,7 +230,7 @@ internal partial class DocxPackageWriter
 				writer.WriteStartElement("ln", "http://schemas.openxmlformats.org/drawingml/2006/main");
 				// LineWeight is written unscaled, so it must already be in EMU; the legacy branch
 				// treats the same value as EMU too (9525 = 0.75pt).
-				writer.WriteAttributeString("w", shape.Document.ToString()); // EMU
+				writer.WriteAttributeString("w", shape.LineWidth.ToString()); // EMU
 				if (element.Pattern != CompoundBorderType.Single)
 				{
 					writer.WriteAttributeString("cmpd", CompoundTypeToXml(element.Pattern));
@@ -727,7 +727,7 @@ internal partial class DocxPackageWriter
 				}
 				// Stroke attributes are written for a visible line colour when the line is stroked
 				// with weight 0 or has any positive weight.
-				if (!ThemeColor.IsTransparent(shape.LineColor) && ((shape.HasLine && shape.Document == 0) || shape.Document > 0))
+				if (!ThemeColor.IsTransparent(shape.LineColor) && ((shape.HasLine && shape.LineWidth == 0) || shape.LineWidth > 0))
 				{
 					if (!shape.HasLine && !ThemeColor.IsBlack(shape.LineColor) && !attributes.ContainsKey("stroked"))
 					{
@@ -739,13 +739,13 @@ internal partial class DocxPackageWriter
 					}
 					// Weight 9525 EMU (0.75pt) is omitted as the default. Other weights become
 					// points at 12700 EMU per point, so 25400 gives 2pt.
-					if (shape.Document == 0)
+					if (shape.LineWidth == 0)
 					{
 						attributes.Add("strokeweight", "0");
 					}
-					else if (shape.Document != 9525)
+					else if (shape.LineWidth != 9525)
 					{
-						attributes.Add("strokeweight", string.Format("{0}pt", FormatFloatNoLeadingZero(shape.Document / 12700f)));
+						attributes.Add("strokeweight", string.Format("{0}pt", FormatFloatNoLeadingZero(shape.LineWidth / 12700f)));
 					}
 					string dashStyle = DashStyleToPattern((DashStyle2)shape.LineDashing);
 					if (!string.IsNullOrEmpty(dashStyle))

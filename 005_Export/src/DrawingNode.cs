@@ -311,7 +311,7 @@ internal class DrawingNode : FieldBase, GroupNode, IRtfWritable
 					switch (d.ShapeType)
 					{
 						case ShapeKind.Kind12:
-							using (Pen p = new Pen(d.LineColor, (float)d.Document))
+							using (Pen p = new Pen(d.LineColor, (float)d.LineWidth))
 								g.DrawLine(p, d.Left, d.Top, d.Right, d.Bottom);
 							break;
 
@@ -326,7 +326,7 @@ internal class DrawingNode : FieldBase, GroupNode, IRtfWritable
 							}
 							if (d.HasLine)
 							{
-								using (Pen p = new Pen(d.LineColor, (float)d.Document))
+								using (Pen p = new Pen(d.LineColor, (float)d.LineWidth))
 									g.DrawRectangle(p, d.Left, d.Top, d.Right - d.Left, d.Bottom - d.Top);
 							}
 							break;
@@ -341,7 +341,7 @@ internal class DrawingNode : FieldBase, GroupNode, IRtfWritable
 							}
 							if (d.HasLine)
 							{
-								using (Pen p = new Pen(d.LineColor, (float)d.Document))
+								using (Pen p = new Pen(d.LineColor, (float)d.LineWidth))
 									g.DrawEllipse(p, d.Left, d.Top, d.Right - d.Left, d.Bottom - d.Top);
 							}
 							break;
@@ -373,7 +373,7 @@ internal class DrawingNode : FieldBase, GroupNode, IRtfWritable
 								}
 								if (d.HasLine)
 								{
-									using (Pen pn = new Pen(d.LineColor, (float)d.Document))
+									using (Pen pn = new Pen(d.LineColor, (float)d.LineWidth))
 										g.DrawPath(pn, p);
 								}
 								#endregion
@@ -527,7 +527,7 @@ internal class DrawingNode : FieldBase, GroupNode, IRtfWritable
 				if (s != null)
 				{
 					WordShape found = txbxContainer[j];
-					found.Document = Math.Max(found.Document, s.Document);
+					found.LineWidth = Math.Max(found.LineWidth, s.LineWidth);
 					if (s.LineColor.A > 0)
 						found.LineColor = s.LineColor;
 					if (s.FillColor.A > 0)

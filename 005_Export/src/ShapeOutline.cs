@@ -63,7 +63,7 @@ internal class ShapeOutline : WordShape
 			minY = Math.Min((double)pts[i].Y, minY);
 			maxY = Math.Max((double)pts[i].Y, maxY);
 		}
-		float tolerance = this.Document / 9525f;
+		float tolerance = this.LineWidth / 9525f;
 		tolerance = Math.Max(tolerance, 1f) * (this.hasCurvePoints ? 10 : 1);
 		if (minX - tolerance <= this.Left && minY - tolerance <= this.Top && maxX + tolerance >= this.Right && maxY + tolerance >= this.Bottom)
 		{

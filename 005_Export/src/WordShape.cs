@@ -902,7 +902,7 @@ internal class WordShape : RtfNode, Canvas2{
         set { this.element.LineColor = value; }
     }
 
-    internal int Document
+    internal int LineWidth
     {
         get
         {
@@ -1694,9 +1694,9 @@ internal class WordShape : RtfNode, Canvas2{
                     properties["fArrowheadsOK"] = this.ArrowheadsOk;
                 }
 
-                if (this.Document != 9525)
+                if (this.LineWidth != 9525)
                 {
-                    properties["lineWidth"] = this.Document;
+                    properties["lineWidth"] = this.LineWidth;
                 }
 
                 if (this.LineDashing != 0)
@@ -1967,7 +1967,7 @@ internal class WordShape : RtfNode, Canvas2{
 
             if (value.Contains2("lineWidth"))
             {
-                this.Document = (int)value["lineWidth"];
+                this.LineWidth = (int)value["lineWidth"];
             }
 
             if (value.Contains2("fNoFillHitTest"))
