@@ -1607,7 +1607,7 @@ internal class WordShape : RtfNode, Canvas2{
 
             if (this.Picture != null)
             {
-                this.Picture.RegisterColors(((RtfNode)this).Document);
+                this.Picture.RegisterColors(this.Document);
                 properties["pib"] = this.Picture;
                 properties["pibFlags"] = 2;
             }
@@ -1615,7 +1615,7 @@ internal class WordShape : RtfNode, Canvas2{
             if (this.FillImage != null)
             {
                 Picture2 fillBlip = new Picture2(this.FillImage);
-                fillBlip.RegisterColors(((RtfNode)this).Document);
+                fillBlip.RegisterColors(this.Document);
                 properties["fillBlip"] = fillBlip;
             }
 
@@ -1720,7 +1720,7 @@ internal class WordShape : RtfNode, Canvas2{
             {
                 using (MemoryStream stream = new MemoryStream())
                 {
-                    using (RtfWriter writer = new RtfWriter(((RtfNode)this).Document, stream))
+                    using (RtfWriter writer = new RtfWriter(this.Document, stream))
                     {
                         string link = this.Hyperlink;
                         bool isFile = HyperlinkField.IsFilePath(link);
@@ -1989,7 +1989,7 @@ internal class WordShape : RtfNode, Canvas2{
             {
                 using (MemoryStream stream = new MemoryStream(Encoding.UTF8.GetBytes((string)value["pihlShape"])))
                 {
-                    using (RtfReader reader = new RtfReader(((RtfNode)this).Document, stream))
+                    using (RtfReader reader = new RtfReader(this.Document, stream))
                     {
                         while (reader.Read(false, false))
                         {
