@@ -541,8 +541,8 @@ internal class DocxLoader
         string styleId = string.Empty;
         // Both collections are reset so reloading into the same document does not duplicate
         // styles.
-        this.doc.Content.ContainingParagraph.Clear();
-        this.doc.Content.ContainingSection.Clear();
+        this.doc.Content.Fonts.Clear();
+        this.doc.Content.Styles.Clear();
         while (reader.Read())
         {
             XmlNodeType nodeType = reader.NodeType;
@@ -617,23 +617,23 @@ internal class DocxLoader
                     style = null;
                     if (styleType == "paragraph")
                     {
-                        style = new ParagraphStyle((RtfNode)this.doc.Content.ContainingSection);
+                        style = new ParagraphStyle((RtfNode)this.doc.Content.Styles);
                     }
                     else if (styleType == "character")
                     {
-                        style = new CharacterStyle((RtfNode)this.doc.Content.ContainingSection);
+                        style = new CharacterStyle((RtfNode)this.doc.Content.Styles);
                     }
                     else if (styleType == "table")
                     {
-                        style = new TableStyle((RtfNode)this.doc.Content.ContainingSection);
+                        style = new TableStyle((RtfNode)this.doc.Content.Styles);
                     }
                     else if (styleType == "numbering")
                     {
-                        style = new ListStyle((RtfNode)this.doc.Content.ContainingSection);
+                        style = new ListStyle((RtfNode)this.doc.Content.Styles);
                     }
                     if (style != null)
                     {
-                        this.doc.Content.ContainingSection.Add(style);
+                        this.doc.Content.Styles.Add(style);
                         style.Name = styleId;
                     }
                     styleType = string.Empty;
@@ -644,7 +644,7 @@ internal class DocxLoader
                     {
                         if (DocxLoader.GetLocalName(reader) == "val" && style != null)
                         {
-                            style.IsBlockContainer = reader.Value;
+                            style.DisplayName = reader.Value;
                         }
                     }
                 }
@@ -654,7 +654,7 @@ internal class DocxLoader
                     {
                         if (DocxLoader.GetLocalName(reader) == "val" && style != null)
                         {
-                            style.ContainingSection = DocxLoader.ParseInt(reader.Value);
+                            style.UiPriority = DocxLoader.ParseInt(reader.Value);
                         }
                     }
                 }
@@ -666,8 +666,8 @@ internal class DocxLoader
                         {
                             // basedOn only finds styles defined earlier in the file. A base
                             // declared later resolves through the collection lookup as it stands.
-                            Style2 baseStyle = this.doc.Content.ContainingSection[reader.Value];
-                            style.ContainingSpan = baseStyle;
+                            Style2 baseStyle = this.doc.Content.Styles[reader.Value];
+                            style.ParentStyle = baseStyle;
                         }
                     }
                 }
@@ -705,7 +705,7 @@ internal class DocxLoader
                     }
                     if (style is TableStyle && indent > 0f)
                     {
-                        ((TableStyle)style).Row.IsBlockContainer = indent;
+                        ((TableStyle)style).Row.Left = indent;
                     }
                 }
                 else if (name == "tblCellMar")
@@ -749,7 +749,7 @@ internal class DocxLoader
     private void ReadFontTable(XmlReader reader)
     {
         RtfFont rtfFont = null;
-        this.doc.Content.ContainingParagraph.Clear();
+        this.doc.Content.Fonts.Clear();
         while (reader.Read())
         {
             XmlNodeType nodeType = reader.NodeType;
@@ -838,7 +838,7 @@ internal class DocxLoader
         Dictionary<int, ListDefinition> definitions = new Dictionary<int, ListDefinition>();
         // Numbering is cleared first, so a document without a numbering part, or a reload, carries
         // no stale lists.
-        this.doc.Content.ContainingCell = null;
+        this.doc.Content.Lists = null;
         while (reader.Read())
         {
             XmlNodeType nodeType = reader.NodeType;
@@ -848,7 +848,7 @@ internal class DocxLoader
                 if (name == "numbering")
                 {
                     listTable = new ListTable(this.doc.Content);
-                    this.doc.Content.ContainingCell = listTable;
+                    this.doc.Content.Lists = listTable;
                 }
                 else if (name == "abstractNum")
                 {
@@ -864,10 +864,10 @@ internal class DocxLoader
                         }
                         // Ids are parsed as hex as soon as any character is not a decimal digit or
                         // a leading minus: "10" gives 10, "1A" gives 26.
-                        definition.IsBlockContainer = DocxLoader.ParseNumber(reader.Value, true);
-                        if (!definitions.ContainsKey(definition.IsBlockContainer))
+                        definition.AbstractNumId = DocxLoader.ParseNumber(reader.Value, true);
+                        if (!definitions.ContainsKey(definition.AbstractNumId))
                         {
-                            definitions.Add(definition.IsBlockContainer, definition);
+                            definitions.Add(definition.AbstractNumId, definition);
                         }
                         listTable.Add(definition);
                     }
@@ -879,7 +879,7 @@ internal class DocxLoader
                     {
                         if (DocxLoader.GetLocalName(reader) == "val" && listTable != null)
                         {
-                            listTable.Parent = reader.Value.Equals("hybridMultilevel");
+                            listTable.IsNested = reader.Value.Equals("hybridMultilevel");
                         }
                     }
                 }
@@ -890,7 +890,7 @@ internal class DocxLoader
                     {
                         if (DocxLoader.GetLocalName(reader) == "val" && definition != null)
                         {
-                            definition.Parent = DocxLoader.ParseNumber(reader.Value, true);
+                            definition.TemplateId = DocxLoader.ParseNumber(reader.Value, true);
                         }
                     }
                 }
@@ -927,7 +927,7 @@ internal class DocxLoader
                     {
                         if (DocxLoader.GetLocalName(reader) == "val" && level != null)
                         {
-                            level.ContainingSection = DocxLoader.ParseNumberFormat(reader.Value);
+                            level.NumberFormat = DocxLoader.ParseNumberFormat(reader.Value);
                         }
                     }
                 }
@@ -938,7 +938,7 @@ internal class DocxLoader
                     {
                         if (DocxLoader.GetLocalName(reader) == "val" && level != null)
                         {
-                            level.ContainingParagraph = reader.Value;
+                            level.LevelText = reader.Value;
                         }
                     }
                 }
@@ -949,19 +949,19 @@ internal class DocxLoader
                     {
                         if (DocxLoader.GetLocalName(reader) == "val" && level != null)
                         {
-                            level.ContainingSpan = DocxLoader.ParseAlignment(reader.Value);
+                            level.Alignment = DocxLoader.ParseAlignment(reader.Value);
                         }
                     }
                 }
                 else if (name == "pPr")
                 {
                     DocxLoader.Check(level != null);
-                    this.ReadParagraphProperties(reader, level.IsInline, false);
-                    if (level.IsInline.Spacing > 0f)
+                    this.ReadParagraphProperties(reader, level.ParagraphProperties, false);
+                    if (level.ParagraphProperties.Spacing > 0f)
                     {
                         // A positive hanging indent on a list level becomes the document line
                         // spacing value. The last such level wins.
-                        this.doc.LineSpacing = level.IsInline.Spacing;
+                        this.doc.LineSpacing = level.ParagraphProperties.Spacing;
                     }
                 }
                 else if (name == "rPr")
@@ -1001,7 +1001,7 @@ internal class DocxLoader
                         // refer to a definition read earlier in the file.
                         if (numberingId > 0 && definitions.ContainsKey(abstractId))
                         {
-                            definitions[abstractId].ContainingCell = numberingId;
+                            definitions[abstractId].ListIdValue = numberingId;
                         }
                     }
                 }
@@ -1115,11 +1115,11 @@ internal class DocxLoader
             string name = DocxLoader.GetLocalName(reader);
             if (name == "hdr")
             {
-                block = section.TopColor;
+                block = section.Header;
             }
             else if (name == "ftr")
             {
-                block = section.LeftColor;
+                block = section.Footer;
             }
             else if (name == "sdt")
             {
@@ -1231,7 +1231,7 @@ internal class DocxLoader
                     {
                         if (DocxLoader.GetLocalName(reader) == "val" && listItem != null)
                         {
-                            listItem.LeftWidth = DocxLoader.ParseInt(reader.Value);
+                            listItem.Level = DocxLoader.ParseInt(reader.Value);
                         }
                     }
                 }
@@ -1241,7 +1241,7 @@ internal class DocxLoader
                     {
                         if (DocxLoader.GetLocalName(reader) == "val" && listItem != null)
                         {
-                            listItem.Parent = DocxLoader.ParseInt(reader.Value);
+                            listItem.ListDefinitionId = DocxLoader.ParseInt(reader.Value);
                         }
                     }
                 }
@@ -1268,7 +1268,7 @@ internal class DocxLoader
                         {
                             continue;
                         }
-                        Style2 style = this.doc.Content.ContainingSection[reader.Value];
+                        Style2 style = this.doc.Content.Styles[reader.Value];
                         if (!(style is ParagraphStyle))
                         {
                             continue;
@@ -1462,7 +1462,7 @@ internal class DocxLoader
                         {
                             // The list level is stored one-based here, so ilvl 0 gives 1. The pPr
                             // path stores it unchanged.
-                            listItem.LeftWidth = DocxLoader.ParseInt(reader.Value) + 1;
+                            listItem.Level = DocxLoader.ParseInt(reader.Value) + 1;
                         }
                     }
                 }
@@ -1472,7 +1472,7 @@ internal class DocxLoader
                     {
                         if (DocxLoader.GetLocalName(reader) == "val")
                         {
-                            listItem.Parent = DocxLoader.ParseInt(reader.Value);
+                            listItem.ListDefinitionId = DocxLoader.ParseInt(reader.Value);
                         }
                     }
                 }
@@ -1527,7 +1527,7 @@ internal class DocxLoader
                     RtfCell cell = ((RtfNode)paragraph).Parent as RtfCell;
                     if (cell != null)
                     {
-                        ((AlignedItem)cell).Parent = DocxLoader.ApplyHorizontalAlignment(((AlignedItem)cell).Parent, alignment);
+                        ((AlignedItem)cell).Alignment = DocxLoader.ApplyHorizontalAlignment(((AlignedItem)cell).Alignment, alignment);
                     }
                 }
                 // A paragraph-level language different from the document's is pushed down to every
@@ -1538,7 +1538,7 @@ internal class DocxLoader
                     {
                         if (item is TextRun)
                         {
-                            ((TextRun)item).IsBlockContainer = culture;
+                            ((TextRun)item).Culture = culture;
                         }
                     }
                 }
@@ -1588,7 +1588,7 @@ internal class DocxLoader
                         }
                         else if (attribute == "hint")
                         {
-                            run.ContainingParagraph = reader.Value.Equals("eastAsia");
+                            run.EastAsianHint = reader.Value.Equals("eastAsia");
                         }
                     }
                 }
@@ -1634,7 +1634,7 @@ internal class DocxLoader
                     {
                         if (DocxLoader.GetLocalName(reader) == "val")
                         {
-                            run.ContainingCell = DocxLoader.ParseUnderline(reader.Value);
+                            run.Underline = DocxLoader.ParseUnderline(reader.Value);
                         }
                     }
                 }
@@ -1649,11 +1649,11 @@ internal class DocxLoader
                         string position = reader.Value.Trim().ToLower();
                         if (position == "subscript")
                         {
-                            run.IsInline = true;
+                            run.Subscript = true;
                         }
                         else if (position == "superscript")
                         {
-                            run.ContainingSpan = true;
+                            run.Superscript = true;
                         }
                     }
                 }
@@ -1695,7 +1695,7 @@ internal class DocxLoader
                         }
                         try
                         {
-                            run.IsBlockContainer = CultureInfo.GetCultureInfo(reader.Value);
+                            run.Culture = CultureInfo.GetCultureInfo(reader.Value);
                         }
                         catch
                         {
@@ -1983,7 +1983,7 @@ internal class DocxLoader
                                 // ahead of the field, and a fresh run takes its place.
                                 if (text.Length > 0)
                                 {
-                                    run.Parent = text.ToString();
+                                    run.Text = text.ToString();
                                     text.Remove(0, text.Length);
                                     fieldContent.Add(run);
                                 }
@@ -2023,7 +2023,7 @@ internal class DocxLoader
                             // symbol font when one was given.
                             text.Append((char)symbolChar);
                         }
-                        run.Parent = text.ToString();
+                        run.Text = text.ToString();
                         if (hasBreak)
                         {
                             // A break with no text becomes a standalone wrap break. With text, the
@@ -2042,7 +2042,7 @@ internal class DocxLoader
                         // content rather than returned.
                         if (fieldBegun | inFieldCode)
                         {
-                            if (fieldContent != null & fieldBegun && run.Parent.Length > 0)
+                            if (fieldContent != null & fieldBegun && run.Text.Length > 0)
                             {
                                 fieldContent.Add(run);
                             }
@@ -2173,11 +2173,11 @@ internal class DocxLoader
                         string attribute = DocxLoader.GetLocalName(reader);
                         if (attribute == "w")
                         {
-                            table.IsInline = DocxLoader.ParseLength(reader.Value);
+                            table.PreferredWidth = DocxLoader.ParseLength(reader.Value);
                         }
                         else if (attribute == "type" && reader.Value.Equals("auto"))
                         {
-                            table.IsInline = 0f;
+                            table.PreferredWidth = 0f;
                         }
                     }
                 }
@@ -2190,11 +2190,11 @@ internal class DocxLoader
                         {
                             // tblInd is taken as a raw number here, without the twip conversion
                             // used for the table width.
-                            table.RightColor = (float)DocxLoader.ParseDouble(reader.Value);
+                            table.Indent = (float)DocxLoader.ParseDouble(reader.Value);
                         }
                         else if (attribute == "type" && reader.Value.Equals("auto"))
                         {
-                            table.RightColor = 0f;
+                            table.Indent = 0f;
                         }
                     }
                 }
@@ -2230,7 +2230,7 @@ internal class DocxLoader
                         }
                         // Table justification also updates the document's current alignment.
                         this.doc.Alignment = DocxLoader.ParseAlignment(reader.Value);
-                        table.ContainingSpan = DocxLoader.ApplyHorizontalAlignment(table.ContainingSpan, this.doc.Alignment);
+                        table.Alignment = DocxLoader.ApplyHorizontalAlignment(table.Alignment, this.doc.Alignment);
                     }
                 }
                 else if (name == "tblStyle")
@@ -2239,7 +2239,7 @@ internal class DocxLoader
                     {
                         if (DocxLoader.GetLocalName(reader) == "val")
                         {
-                            table.ContainingBlock = this.doc.Content.ContainingSection[reader.Value] as TableStyle;
+                            table.Style = this.doc.Content.Styles[reader.Value] as TableStyle;
                         }
                     }
                 }
@@ -2249,7 +2249,7 @@ internal class DocxLoader
                     {
                         if (DocxLoader.GetLocalName(reader) == "w")
                         {
-                            table.LeftColor.Add(DocxLoader.ParseLength(reader.Value));
+                            table.ColumnValues.Add(DocxLoader.ParseLength(reader.Value));
                         }
                     }
                 }
@@ -2258,7 +2258,7 @@ internal class DocxLoader
                     RtfRow row = this.ReadTableRow(reader, table, alignment);
                     if (row != null)
                     {
-                        table.ContainingRow.Add(row);
+                        table.Rows.Add(row);
                     }
                 }
             }
@@ -2286,19 +2286,19 @@ internal class DocxLoader
                 }
                 // Grid column widths fill in cells that set no width of their own. The scan stops
                 // after the first row that received any width.
-                if (table.LeftColor.Count > 0)
+                if (table.ColumnValues.Count > 0)
                 {
                     int assigned = 0;
-                    for (int i = 0; i < table.ContainingRow.Count; i++)
+                    for (int i = 0; i < table.Rows.Count; i++)
                     {
-                        for (int j = 0; j < table.LeftColor.Count; j++)
+                        for (int j = 0; j < table.ColumnValues.Count; j++)
                         {
                             RtfCell cell = table[i, j];
                             // Only cells with no width of their own are filled. A cell that
                             // already has a width keeps it.
                             if (cell != null && cell.IsMainMerged && cell.MergeType == default && cell.Width == 0f)
                             {
-                                cell.Width = table.LeftColor[j];
+                                cell.Width = table.ColumnValues[j];
                                 assigned++;
                             }
                         }
@@ -2323,7 +2323,7 @@ internal class DocxLoader
             return null;
         }
 
-        RtfRow row = new RtfRow(table.ContainingRow);
+        RtfRow row = new RtfRow(table.Rows);
         bool inExceptions = false;
         bool inCellMargins = false;
         while (reader.Read())
@@ -2351,7 +2351,7 @@ internal class DocxLoader
                     {
                         if (DocxLoader.GetLocalName(reader) == "w" && inCellMargins)
                         {
-                            row.IsInline = (float)DocxLoader.ParseDouble(reader.Value);
+                            row.SpacingTop = (float)DocxLoader.ParseDouble(reader.Value);
                         }
                     }
                 }
@@ -2361,7 +2361,7 @@ internal class DocxLoader
                     {
                         if (DocxLoader.GetLocalName(reader) == "w" && inCellMargins)
                         {
-                            row.LeftColor = (float)DocxLoader.ParseDouble(reader.Value);
+                            row.SpacingBottom = (float)DocxLoader.ParseDouble(reader.Value);
                         }
                     }
                 }
@@ -2371,7 +2371,7 @@ internal class DocxLoader
                     {
                         if (DocxLoader.GetLocalName(reader) == "val")
                         {
-                            row.LeftWidth = DocxLoader.ParseLength(reader.Value);
+                            row.Height = DocxLoader.ParseLength(reader.Value);
                         }
                     }
                 }
@@ -2384,7 +2384,7 @@ internal class DocxLoader
                             continue;
                         }
                         this.doc.Alignment = DocxLoader.ParseAlignment(reader.Value);
-                        ((AlignedItem)row).Parent = DocxLoader.ApplyHorizontalAlignment(((AlignedItem)row).Parent, this.doc.Alignment);
+                        ((AlignedItem)row).Alignment = DocxLoader.ApplyHorizontalAlignment(((AlignedItem)row).Alignment, this.doc.Alignment);
                     }
                 }
                 else if (name == "tc")
@@ -2392,7 +2392,7 @@ internal class DocxLoader
                     RtfCell cell = this.ReadTableCell(reader, row);
                     if (cell != null)
                     {
-                        row.ContainingSection.Add(cell);
+                        row.Cells.Add(cell);
                     }
                 }
             }
@@ -2413,7 +2413,7 @@ internal class DocxLoader
             return null;
         }
 
-        RtfCell cell = new RtfCell(row.ContainingSection);
+        RtfCell cell = new RtfCell(row.Cells);
         bool inCellProperties = false;
         while (reader.Read())
         {
@@ -2507,13 +2507,13 @@ internal class DocxLoader
                         // current row is not yet in the table's row list.
                         foreach (KeyValuePair<RtfCell, long> mergeEntry in this.verticalMergeState)
                         {
-                            int rowIndex = mergeEntry.Key.Row.Parent;
+                            int rowIndex = mergeEntry.Key.Row.Index;
                             long span = mergeEntry.Value;
                             int rowSpan = (int)(span >> 32);
                             // Example: a merge starting at row 2 that spans 2 rows covers rows 2
                             // and 3. It matches only when the table holds 4 rows, so the row being
                             // read is row 4.
-                            if (rowIndex + rowSpan != cell.Table.ContainingRow.Count)
+                            if (rowIndex + rowSpan != cell.Table.Rows.Count)
                             {
                                 continue;
                             }
@@ -2537,18 +2537,18 @@ internal class DocxLoader
                             continue;
                         }
                         string verticalAlignment = reader.Value.Trim().ToLower();
-                        ContentAlignment current = ((AlignedItem)cell).Parent;
+                        ContentAlignment current = ((AlignedItem)cell).Alignment;
                         // Vertical alignment keeps the cell's current horizontal position.
                         // "center" on a top-right cell gives middle-right.
                         bool isCenter = current == ContentAlignment.TopCenter || current == ContentAlignment.MiddleCenter || current == ContentAlignment.BottomCenter;
                         bool isRight = current == ContentAlignment.TopRight || current == ContentAlignment.MiddleRight || current == ContentAlignment.BottomRight;
                         if (verticalAlignment == "center")
                         {
-                            ((AlignedItem)cell).Parent = (isCenter ? ContentAlignment.MiddleCenter : (isRight ? ContentAlignment.MiddleRight : ContentAlignment.MiddleLeft));
+                            ((AlignedItem)cell).Alignment = (isCenter ? ContentAlignment.MiddleCenter : (isRight ? ContentAlignment.MiddleRight : ContentAlignment.MiddleLeft));
                         }
                         else if (verticalAlignment == "bottom")
                         {
-                            ((AlignedItem)cell).Parent = (isCenter ? ContentAlignment.BottomCenter : (isRight ? ContentAlignment.BottomRight : ContentAlignment.BottomLeft));
+                            ((AlignedItem)cell).Alignment = (isCenter ? ContentAlignment.BottomCenter : (isRight ? ContentAlignment.BottomRight : ContentAlignment.BottomLeft));
                         }
                     }
                 }
@@ -2655,7 +2655,7 @@ internal class DocxLoader
             }
             if (matchingStart == null && parent is SectionProperties)
             {
-                matchingStart = this.FindBookmarkStart(((SectionProperties)parent).IsInline, bookmarkEnd.Id);
+                matchingStart = this.FindBookmarkStart(((SectionProperties)parent).Paragraphs, bookmarkEnd.Id);
             }
             // Every end pops one name, whether or not a start was found. The name is used only
             // when no start matched.
@@ -2733,7 +2733,7 @@ internal class DocxLoader
                             height = DocxLoader.ParseLength(reader.Value);
                         }
                     }
-                    section.IsBlockContainer = new SizeF((float)width, (float)height);
+                    section.PageSize = new SizeF((float)width, (float)height);
                 }
                 else if (name == "pgMar")
                 {
@@ -2742,27 +2742,27 @@ internal class DocxLoader
                         string attribute = DocxLoader.GetLocalName(reader);
                         if (attribute == "top")
                         {
-                            section.ContainingRow = DocxLoader.ParseLength(reader.Value);
+                            section.TopMargin = DocxLoader.ParseLength(reader.Value);
                         }
                         else if (attribute == "right")
                         {
-                            section.ContainingParagraph = DocxLoader.ParseLength(reader.Value);
+                            section.RightMargin = DocxLoader.ParseLength(reader.Value);
                         }
                         else if (attribute == "bottom")
                         {
-                            section.ContainingSection = DocxLoader.ParseLength(reader.Value);
+                            section.BottomMargin = DocxLoader.ParseLength(reader.Value);
                         }
                         else if (attribute == "left")
                         {
-                            section.ContainingCell = DocxLoader.ParseLength(reader.Value);
+                            section.LeftMargin = DocxLoader.ParseLength(reader.Value);
                         }
                         else if (attribute == "header")
                         {
-                            section.RightColor = DocxLoader.ParseLength(reader.Value);
+                            section.HeaderDistance = DocxLoader.ParseLength(reader.Value);
                         }
                         else if (attribute == "footer")
                         {
-                            section.BottomColor = DocxLoader.ParseLength(reader.Value);
+                            section.FooterDistance = DocxLoader.ParseLength(reader.Value);
                         }
                     }
                 }
@@ -2781,15 +2781,15 @@ internal class DocxLoader
                         string sectionType = reader.Value;
                         if (sectionType == "evenPage")
                         {
-                            section.ContainingSpan = RtfBorderSide.c;
+                            section.BreakType = RtfBorderSide.c;
                         }
                         else if (sectionType == "continuous")
                         {
-                            section.ContainingSpan = RtfBorderSide.d;
+                            section.BreakType = RtfBorderSide.d;
                         }
                         else if (sectionType == "oddPage")
                         {
-                            section.ContainingSpan = RtfBorderSide.b;
+                            section.BreakType = RtfBorderSide.b;
                         }
                     }
                 }
@@ -2804,7 +2804,7 @@ internal class DocxLoader
                         }
                         else if (attribute == "space")
                         {
-                            section.HorizontalColor = DocxLoader.ParseLength(reader.Value);
+                            section.ColumnSpacing = DocxLoader.ParseLength(reader.Value);
                         }
                     }
                 }
@@ -2816,17 +2816,17 @@ internal class DocxLoader
                         string attribute = DocxLoader.GetLocalName(reader);
                         if (attribute == "w")
                         {
-                            column.ContainingParagraph = DocxLoader.ParseLength(reader.Value);
+                            column.StoredWidth = DocxLoader.ParseLength(reader.Value);
                         }
                         else if (attribute == "space")
                         {
-                            column.IsBlockContainer = DocxLoader.ParseLength(reader.Value);
+                            column.Space = DocxLoader.ParseLength(reader.Value);
                         }
                     }
                     // More col elements than the cols count fails the format check, so cols must
                     // come before col.
-                    DocxLoader.Check(section.Parent.Count < columnCount);
-                    section.Parent.Add(column);
+                    DocxLoader.Check(section.Columns.Count < columnCount);
+                    section.Columns.Add(column);
                 }
                 else if (name == "headerReference" || name == "footerReference")
                 {
@@ -2844,9 +2844,9 @@ internal class DocxLoader
             else if (nodeType == XmlNodeType.EndElement && reader.Depth <= depth)
             {
                 // Missing col elements are padded with default columns up to the declared count.
-                while (section.Parent.Count < columnCount)
+                while (section.Columns.Count < columnCount)
                 {
-                    section.Parent.Add(new RtfColumn());
+                    section.Columns.Add(new RtfColumn());
                 }
                 return;
             }
@@ -2892,11 +2892,11 @@ internal class DocxLoader
                 {
                     if (inProperties)
                     {
-                        this.ReadRunProperties(reader, tag.IsBlockContainer);
+                        this.ReadRunProperties(reader, tag.RunProperties);
                     }
                     else if (inEndProperties)
                     {
-                        this.ReadRunProperties(reader, tag.ContainingCell);
+                        this.ReadRunProperties(reader, tag.EndRunProperties);
                     }
                 }
                 else if (name == "id")
@@ -2910,7 +2910,7 @@ internal class DocxLoader
                         int id;
                         if (inProperties && int.TryParse(reader.Value, out id))
                         {
-                            tag.Parent = id;
+                            tag.Id = id;
                         }
                     }
                 }
@@ -2920,7 +2920,7 @@ internal class DocxLoader
                     {
                         if (DocxLoader.GetLocalName(reader) == "val" && inProperties & inPartObject)
                         {
-                            tag.ContainingParagraph = reader.Value;
+                            tag.DocPartGallery = reader.Value;
                         }
                     }
                 }
@@ -2930,7 +2930,7 @@ internal class DocxLoader
                     {
                         if (DocxLoader.GetLocalName(reader) == "val" && inProperties & inPartObject)
                         {
-                            tag.ContainingRow = reader.Value;
+                            tag.DocPartUnique = reader.Value;
                         }
                     }
                 }
@@ -3048,12 +3048,12 @@ internal class DocxLoader
                     // into that one, and it is also listed in the section body.
                     if (node is SectionProperties)
                     {
-                        this.doc.CurrentSectionBody.IsInline.Add(node);
+                        this.doc.CurrentSectionBody.Paragraphs.Add(node);
                         section = (SectionProperties)node;
                     }
                     else if (node is GroupNode)
                     {
-                        section.IsInline.Add(node);
+                        section.Paragraphs.Add(node);
                     }
                 }
             }
@@ -3129,11 +3129,11 @@ internal class DocxLoader
                 }
                 // A drawing with one shape that holds a picture is returned as that picture,
                 // carrying the shape's width and height.
-                if (drawing.ContainingCell.Count == 1 && drawing.ContainingCell[0].Picture != null)
+                if (drawing.Shapes.Count == 1 && drawing.Shapes[0].Picture != null)
                 {
-                    Picture2 picture = drawing.ContainingCell[0].Picture;
-                    picture.ContainingParagraph = drawing.ContainingCell[0].IsInline;
-                    picture.ContainingRow = drawing.ContainingCell[0].Height;
+                    Picture2 picture = drawing.Shapes[0].Picture;
+                    picture.Width = drawing.Shapes[0].Width;
+                    picture.Height = drawing.Shapes[0].Height;
                     return picture;
                 }
                 return drawing;
@@ -3155,15 +3155,15 @@ internal class DocxLoader
                         // 12 characters.
                         if (!reader.Value.ToLower().StartsWith("_x") || reader.Value.Length <= 8)
                         {
-                            drawing.Owner = reader.Value;
+                            drawing.Name = reader.Value;
                         }
                         else if (reader.Value.Length == 12)
                         {
-                            drawing.Parent = DocxLoader.ParseIntBase(reader.Value.Substring(8), 16);
+                            drawing.Id = DocxLoader.ParseIntBase(reader.Value.Substring(8), 16);
                         }
                         else
                         {
-                            drawing.Parent = DocxLoader.ParseInt(reader.Value.Substring(8));
+                            drawing.Id = DocxLoader.ParseInt(reader.Value.Substring(8));
                         }
                     }
                     else if (attribute == "spid")
@@ -3174,11 +3174,11 @@ internal class DocxLoader
                         }
                         if (reader.Value.Length == 12)
                         {
-                            drawing.Parent = DocxLoader.ParseIntBase(reader.Value.Substring(8), 16);
+                            drawing.Id = DocxLoader.ParseIntBase(reader.Value.Substring(8), 16);
                         }
                         else
                         {
-                            drawing.Parent = DocxLoader.ParseInt(reader.Value.Substring(8));
+                            drawing.Id = DocxLoader.ParseInt(reader.Value.Substring(8));
                         }
                     }
                     else if (attribute == "style")
@@ -3194,21 +3194,21 @@ internal class DocxLoader
                             string property = pair[0].Trim().ToLower();
                             if (property == "margin-left")
                             {
-                                drawing.ContainingRow = DocxLoader.ParseLength(pair[1]);
+                                drawing.Left = DocxLoader.ParseLength(pair[1]);
                             }
                             else if (property == "margin-top")
                             {
-                                drawing.ContainingSection = DocxLoader.ParseLength(pair[1]);
+                                drawing.Top = DocxLoader.ParseLength(pair[1]);
                             }
                             else if (property == "width")
                             {
                                 // Width and height are stored as right and bottom edges, so
                                 // margins must come first in the style text.
-                                drawing.ContainingBlock = drawing.ContainingRow + DocxLoader.ParseLength(pair[1]);
+                                drawing.Right = drawing.Left + DocxLoader.ParseLength(pair[1]);
                             }
                             else if (property == "height")
                             {
-                                drawing.ContainingSpan = drawing.ContainingSection + DocxLoader.ParseLength(pair[1]);
+                                drawing.Bottom = drawing.Top + DocxLoader.ParseLength(pair[1]);
                             }
                             else if (property == "mso-position-horizontal-relative")
                             {
@@ -3305,7 +3305,7 @@ internal class DocxLoader
                 {
                     shape.LineColor = Color.FromArgb(0, 255, 255, 255);
                 }
-                drawing.ContainingCell.Add(shape);
+                drawing.Shapes.Add(shape);
                 while (reader.MoveToNextAttribute())
                 {
                     string attribute = reader.Name;
@@ -3317,11 +3317,11 @@ internal class DocxLoader
                         }
                         if (reader.Value.Length == 12)
                         {
-                            shape.ContainingCell = DocxLoader.ParseIntBase(reader.Value.Substring(8), 16);
+                            shape.Index = DocxLoader.ParseIntBase(reader.Value.Substring(8), 16);
                         }
                         else
                         {
-                            shape.ContainingCell = DocxLoader.ParseInt(reader.Value.Substring(8));
+                            shape.Index = DocxLoader.ParseInt(reader.Value.Substring(8));
                         }
                     }
                     else if (attribute == "spid")
@@ -3332,11 +3332,11 @@ internal class DocxLoader
                         }
                         if (reader.Value.Length == 12)
                         {
-                            drawing.Parent = DocxLoader.ParseIntBase(reader.Value.Substring(8), 16);
+                            drawing.Id = DocxLoader.ParseIntBase(reader.Value.Substring(8), 16);
                         }
                         else
                         {
-                            drawing.Parent = DocxLoader.ParseInt(reader.Value.Substring(8));
+                            drawing.Id = DocxLoader.ParseInt(reader.Value.Substring(8));
                         }
                     }
                     else if (attribute == "type")
@@ -3358,11 +3358,11 @@ internal class DocxLoader
                             string property = pair[0].Trim().ToLower();
                             if (property == "left" || property == "margin-left")
                             {
-                                shape.ContainingRow = DocxLoader.ParseLength(pair[1]);
+                                shape.Left = DocxLoader.ParseLength(pair[1]);
                             }
                             else if (property == "top" || property == "margin-top")
                             {
-                                shape.ContainingSection = DocxLoader.ParseLength(pair[1]);
+                                shape.Top = DocxLoader.ParseLength(pair[1]);
                             }
                             else if (property == "rotation")
                             {
@@ -3370,7 +3370,7 @@ internal class DocxLoader
                             }
                             else if (property == "width")
                             {
-                                shape.IsInline = DocxLoader.ParseLength(pair[1]);
+                                shape.Width = DocxLoader.ParseLength(pair[1]);
                             }
                             else if (property == "height")
                             {
@@ -3417,8 +3417,8 @@ internal class DocxLoader
                         string[] coordinates = reader.Value.Split(',');
                         if (coordinates.Length == 2)
                         {
-                            shape.ContainingRow = DocxLoader.ParseLength(coordinates[0]);
-                            shape.ContainingSection = DocxLoader.ParseLength(coordinates[1]);
+                            shape.Left = DocxLoader.ParseLength(coordinates[0]);
+                            shape.Top = DocxLoader.ParseLength(coordinates[1]);
                         }
                     }
                     else if (attribute == "to")
@@ -3426,8 +3426,8 @@ internal class DocxLoader
                         string[] coordinates = reader.Value.Split(',');
                         if (coordinates.Length == 2)
                         {
-                            shape.ContainingBlock = DocxLoader.ParseLength(coordinates[0]);
-                            shape.ContainingSpan = DocxLoader.ParseLength(coordinates[1]);
+                            shape.Right = DocxLoader.ParseLength(coordinates[0]);
+                            shape.Bottom = DocxLoader.ParseLength(coordinates[1]);
                         }
                     }
                     else if (attribute == "path")
@@ -3565,7 +3565,7 @@ internal class DocxLoader
                     {
                         // The stroke weight is converted to EMU at 12700 per point, so 1pt gives
                         // 12700.
-                        shape.Document = (int)Math.Round((double)(DocxLoader.ParseLength(reader.Value) * 12700f));
+                        shape.LineWidth = (int)Math.Round((double)(DocxLoader.ParseLength(reader.Value) * 12700f));
                     }
                 }
             }
@@ -3597,7 +3597,7 @@ internal class DocxLoader
                     continue;
                 }
                 Picture2 picture = new Picture2(parent, image);
-                picture.IsBlockContainer = title;
+                picture.Description = title;
                 shape.Picture = picture;
             }
             else if (name == "wrap")
@@ -3780,11 +3780,11 @@ internal class DocxLoader
                         {
                             // Drawing coordinates are divided by 12600, while shape offsets use
                             // 12700. 1260000 here gives 100.
-                            drawing.ContainingRow = DocxLoader.ParseInt(reader.Value) / 12600f;
+                            drawing.Left = DocxLoader.ParseInt(reader.Value) / 12600f;
                         }
                         else if (attribute == "y")
                         {
-                            drawing.ContainingSection = DocxLoader.ParseInt(reader.Value) / 12600f;
+                            drawing.Top = DocxLoader.ParseInt(reader.Value) / 12600f;
                         }
                     }
                 }
@@ -3847,7 +3847,7 @@ internal class DocxLoader
                         // The offset value is the text node that follows, so the reader is moved
                         // onto it.
                         reader.Read();
-                        drawing.IsLocked = DocxLoader.ParseInt(reader.Value) / 12600f;
+                        drawing.PositionH = DocxLoader.ParseInt(reader.Value) / 12600f;
                     }
                     else if (inPositionV)
                     {
@@ -3865,12 +3865,12 @@ internal class DocxLoader
                             width = DocxLoader.ParseInt(reader.Value) / 12600f;
                             // The extent is added to the current position, so simplePos must come
                             // before extent to shift the box.
-                            drawing.ContainingBlock = drawing.ContainingRow + width;
+                            drawing.Right = drawing.Left + width;
                         }
                         else if (attribute == "cy")
                         {
                             height = DocxLoader.ParseInt(reader.Value) / 12600f;
-                            drawing.ContainingSpan = drawing.ContainingSection + height;
+                            drawing.Bottom = drawing.Top + height;
                         }
                     }
                 }
@@ -3881,11 +3881,11 @@ internal class DocxLoader
                         string attribute = reader.Name;
                         if (attribute == "id")
                         {
-                            drawing.Parent = DocxLoader.ParseInt(reader.Value);
+                            drawing.Id = DocxLoader.ParseInt(reader.Value);
                         }
                         else if (attribute == "name")
                         {
-                            drawing.Owner = reader.Value;
+                            drawing.Name = reader.Value;
                         }
                     }
                 }
@@ -3896,7 +3896,7 @@ internal class DocxLoader
                     {
                         continue;
                     }
-                    drawing.ContainingCell.Add(shape);
+                    drawing.Shapes.Add(shape);
                     currentShape = shape;
                 }
                 else if (name == "inline")
@@ -3925,7 +3925,7 @@ internal class DocxLoader
                             currentShape.TextRight = DocxLoader.ParseInt(reader.Value);
                         }
                     }
-                    drawing.ContainingCell.Add(currentShape);
+                    drawing.Shapes.Add(currentShape);
                 }
                 else if (name == "cNvPr")
                 {
@@ -3978,7 +3978,7 @@ internal class DocxLoader
                 else if (name == "wrapTight")
                 {
                     currentShape = new WordShape((RtfNode)drawing);
-                    drawing.ContainingCell.Add(currentShape);
+                    drawing.Shapes.Add(currentShape);
                     this.SkipElement(reader);
                 }
             }
@@ -4094,7 +4094,7 @@ internal class DocxLoader
                         // A line width makes the outline visible and black. A later srgbClr or
                         // schemeClr inside ln overrides the colour.
                         shape.LineColor = Color.FromArgb(255, 0, 0, 0);
-                        shape.Document = DocxLoader.ParseInt(reader.Value);
+                        shape.LineWidth = DocxLoader.ParseInt(reader.Value);
                     }
                     else if (attribute == "cmpd")
                     {
@@ -4114,7 +4114,7 @@ internal class DocxLoader
                         string attribute = reader.Name;
                         if (attribute == "id")
                         {
-                            shape.ContainingCell = DocxLoader.ParseInt(reader.Value);
+                            shape.Index = DocxLoader.ParseInt(reader.Value);
                         }
                         else if (attribute == "name")
                         {
@@ -4141,11 +4141,11 @@ internal class DocxLoader
                         {
                             // Offsets and extents are in EMU, at 12700 per point, so x 635000
                             // gives 50 pt.
-                            shape.ContainingRow = DocxLoader.ParseInt(reader.Value) / 12700f;
+                            shape.Left = DocxLoader.ParseInt(reader.Value) / 12700f;
                         }
                         else if (attribute == "y")
                         {
-                            shape.ContainingSection = DocxLoader.ParseInt(reader.Value) / 12700f;
+                            shape.Top = DocxLoader.ParseInt(reader.Value) / 12700f;
                         }
                     }
                 }
@@ -4158,11 +4158,11 @@ internal class DocxLoader
                         {
                             // The right and bottom edges are stored as the offset plus the extent,
                             // so the off element must be read before ext.
-                            shape.ContainingBlock = shape.ContainingRow + DocxLoader.ParseInt(reader.Value) / 12700f;
+                            shape.Right = shape.Left + DocxLoader.ParseInt(reader.Value) / 12700f;
                         }
                         else if (attribute == "cy")
                         {
-                            shape.ContainingSpan = shape.ContainingSection + DocxLoader.ParseInt(reader.Value) / 12700f;
+                            shape.Bottom = shape.Top + DocxLoader.ParseInt(reader.Value) / 12700f;
                         }
                     }
                 }
@@ -4489,9 +4489,9 @@ internal class DocxLoader
                             width = DocxLoader.ParseDouble(reader.Value) / 12600d;
                             // The picture extent sets the shape size only when no size was set
                             // earlier.
-                            if (shape.IsInline <= 0f)
+                            if (shape.Width <= 0f)
                             {
-                                shape.IsInline = (float)width;
+                                shape.Width = (float)width;
                             }
                         }
                         else if (attribute == "cy")
@@ -4521,11 +4521,11 @@ internal class DocxLoader
                         string attribute = reader.Name;
                         if (attribute == "x")
                         {
-                            shape.ContainingRow = DocxLoader.ParseInt(reader.Value) / 12700f;
+                            shape.Left = DocxLoader.ParseInt(reader.Value) / 12700f;
                         }
                         else if (attribute == "y")
                         {
-                            shape.ContainingSection = DocxLoader.ParseInt(reader.Value) / 12700f;
+                            shape.Top = DocxLoader.ParseInt(reader.Value) / 12700f;
                         }
                     }
                 }
@@ -4555,9 +4555,9 @@ internal class DocxLoader
                 }
                 Image image = this.LoadImage(embedId);
                 Picture2 picture = new Picture2((RtfNode)shape, image);
-                picture.ContainingParagraph = (float)width;
-                picture.ContainingRow = (float)height;
-                picture.IsBlockContainer = pictureName;
+                picture.Width = (float)width;
+                picture.Height = (float)height;
+                picture.Description = pictureName;
                 // A shape that received a picture takes the picture kind.
                 shape.ShapeType = ShapeKind.bx;
                 return picture;

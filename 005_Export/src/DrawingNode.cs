@@ -66,7 +66,7 @@ internal class DrawingNode : FieldBase, GroupNode, IRtfWritable
 
 	#region Public properties
 
-	public new int Parent
+	public int Id
 	{
 		get { return lid; }
 		internal set { lid = value; }
@@ -75,7 +75,7 @@ internal class DrawingNode : FieldBase, GroupNode, IRtfWritable
 	/// <summary>
 	/// Name of the shape.
 	/// </summary>
-	public new string Owner
+	public string Name
 	{
 		get { return name; }
 		internal set { name = value; }
@@ -84,14 +84,14 @@ internal class DrawingNode : FieldBase, GroupNode, IRtfWritable
 	/// <summary>
 	/// Bounds of the shape.
 	/// </summary>
-	public new RectangleF IsBlockContainer
+	public RectangleF Bounds
 	{
 		get
 		{
-			float left = ContainingRow;
-			float top = ContainingSection;
-			float right = ContainingBlock;
-			float bottom = ContainingSpan;
+			float left = Left;
+			float top = Top;
+			float right = Right;
+			float bottom = Bottom;
 			float w = right - left;
 			float h = bottom - top;
 			return new RectangleF(left, top, w, h);
@@ -113,7 +113,7 @@ internal class DrawingNode : FieldBase, GroupNode, IRtfWritable
 	/// <summary>
 	/// Gets the child shapes.
 	/// </summary>
-	public new ShapeCollection ContainingCell
+	public ShapeCollection Shapes
 	{
 		get { return txbxContainer; }
 	}
@@ -127,31 +127,31 @@ internal class DrawingNode : FieldBase, GroupNode, IRtfWritable
 		return AddElement(sr);
 	}
 
-	public new float ContainingRow
+	public float Left
 	{
 		get { return left; }
 		set { left = value; }
 	}
 
-	public new float ContainingSection
+	public float Top
 	{
 		get { return top; }
 		set { top = value; }
 	}
 
-	public new float ContainingBlock
+	public float Right
 	{
 		get { return right; }
 		set { right = value; }
 	}
 
-	public new float ContainingSpan
+	public float Bottom
 	{
 		get { return bottom; }
 		set { bottom = value; }
 	}
 
-	public new float IsInline
+	public float Width
 	{
 		get { return right - left; }
 	}
@@ -179,7 +179,7 @@ internal class DrawingNode : FieldBase, GroupNode, IRtfWritable
 		set { text_right = value; }
 	}
 
-	public new float Result
+	public float GroupBottom
 	{
 		get { return Math.Max(text_bottom, bottom); }
 		set { text_bottom = value; }
@@ -188,7 +188,7 @@ internal class DrawingNode : FieldBase, GroupNode, IRtfWritable
 	/// <summary>
 	/// Horizontal flip.
 	/// </summary>
-	public new bool HasMergeFormat
+	public bool FlipHorizontal
 	{
 		get { return flipH; }
 		set { flipH = value; }
@@ -197,7 +197,7 @@ internal class DrawingNode : FieldBase, GroupNode, IRtfWritable
 	/// <summary>
 	/// Vertical flip.
 	/// </summary>
-	public new bool IsEditable
+	public bool FlipVertical
 	{
 		get { return flipV; }
 		set { flipV = value; }
@@ -209,7 +209,7 @@ internal class DrawingNode : FieldBase, GroupNode, IRtfWritable
 		set { fAspectLock = value; }
 	}
 
-	public new float IsLocked
+	public float PositionH
 	{
 		get { return relativeHorizontalPosition; }
 		set { relativeHorizontalPosition = value; }
@@ -245,7 +245,7 @@ internal class DrawingNode : FieldBase, GroupNode, IRtfWritable
 		set { allowOverlap = value; }
 	}
 
-	public new bool Document
+	public bool DocumentBackground
 	{
 		get { return docbackground; }
 		set { docbackground = value; }
@@ -293,7 +293,7 @@ internal class DrawingNode : FieldBase, GroupNode, IRtfWritable
 	public Metafile RenderToMetafile()
 	{
 		Metafile res = null;
-		Rectangle r = new Rectangle(0, 0, (int)IsInline, (int)Height);
+		Rectangle r = new Rectangle(0, 0, (int)Width, (int)Height);
 		// 1x1 dummy bitmap to obtain Graphics and DC
 		using (Bitmap bmp = new Bitmap(1, 1))
 		using (Graphics temp = Graphics.FromImage(bmp))
@@ -311,8 +311,8 @@ internal class DrawingNode : FieldBase, GroupNode, IRtfWritable
 					switch (d.ShapeType)
 					{
 						case ShapeKind.Kind12:
-							using (Pen p = new Pen(d.LineColor, (float)d.Document))
-								g.DrawLine(p, d.ContainingRow, d.ContainingSection, d.ContainingBlock, d.ContainingSpan);
+							using (Pen p = new Pen(d.LineColor, (float)d.LineWidth))
+								g.DrawLine(p, d.Left, d.Top, d.Right, d.Bottom);
 							break;
 
 						case ShapeKind.Rectangle:
@@ -322,12 +322,12 @@ internal class DrawingNode : FieldBase, GroupNode, IRtfWritable
 								byte alpha = (byte)(d.FillOpacity / 256);
 								c = Color.FromArgb(alpha, c.R, c.G, c.B);
 								using (Brush b = new SolidBrush(c))
-									g.FillRectangle(b, d.ContainingRow, d.ContainingSection, d.ContainingBlock - d.ContainingRow, d.ContainingSpan - d.ContainingSection);
+									g.FillRectangle(b, d.Left, d.Top, d.Right - d.Left, d.Bottom - d.Top);
 							}
 							if (d.HasLine)
 							{
-								using (Pen p = new Pen(d.LineColor, (float)d.Document))
-									g.DrawRectangle(p, d.ContainingRow, d.ContainingSection, d.ContainingBlock - d.ContainingRow, d.ContainingSpan - d.ContainingSection);
+								using (Pen p = new Pen(d.LineColor, (float)d.LineWidth))
+									g.DrawRectangle(p, d.Left, d.Top, d.Right - d.Left, d.Bottom - d.Top);
 							}
 							break;
 						case ShapeKind.Ellipse:
@@ -337,12 +337,12 @@ internal class DrawingNode : FieldBase, GroupNode, IRtfWritable
 								byte alpha = (byte)(d.FillOpacity / 256);
 								c = Color.FromArgb(alpha, c.R, c.G, c.B);
 								using (Brush b = new SolidBrush(c))
-									g.FillEllipse(b, d.ContainingRow, d.ContainingSection, d.ContainingBlock - d.ContainingRow, d.ContainingSpan - d.ContainingSection);
+									g.FillEllipse(b, d.Left, d.Top, d.Right - d.Left, d.Bottom - d.Top);
 							}
 							if (d.HasLine)
 							{
-								using (Pen p = new Pen(d.LineColor, (float)d.Document))
-									g.DrawEllipse(p, d.ContainingRow, d.ContainingSection, d.ContainingBlock - d.ContainingRow, d.ContainingSpan - d.ContainingSection);
+								using (Pen p = new Pen(d.LineColor, (float)d.LineWidth))
+									g.DrawEllipse(p, d.Left, d.Top, d.Right - d.Left, d.Bottom - d.Top);
 							}
 							break;
 
@@ -352,14 +352,14 @@ internal class DrawingNode : FieldBase, GroupNode, IRtfWritable
 								float round = d.AdjustValue;
 								PointF[] pts = new PointF[]
 						{
-							new PointF(d.ContainingRow + round, d.ContainingSection),
-							new PointF(d.ContainingBlock - round, d.ContainingSection),
-							new PointF(d.ContainingBlock, d.ContainingSection + round),
-							new PointF(d.ContainingBlock, d.ContainingSpan - round),
-							new PointF(d.ContainingBlock - round, d.ContainingSpan),
-							new PointF(d.ContainingRow + round, d.ContainingSpan),
-							new PointF(d.ContainingRow, d.ContainingSpan - round),
-							new PointF(d.ContainingRow, d.ContainingSection + round),
+							new PointF(d.Left + round, d.Top),
+							new PointF(d.Right - round, d.Top),
+							new PointF(d.Right, d.Top + round),
+							new PointF(d.Right, d.Bottom - round),
+							new PointF(d.Right - round, d.Bottom),
+							new PointF(d.Left + round, d.Bottom),
+							new PointF(d.Left, d.Bottom - round),
+							new PointF(d.Left, d.Top + round),
 						};
 								GraphicsPath p = new GraphicsPath();
 								p.AddClosedCurve(pts);
@@ -373,7 +373,7 @@ internal class DrawingNode : FieldBase, GroupNode, IRtfWritable
 								}
 								if (d.HasLine)
 								{
-									using (Pen pn = new Pen(d.LineColor, (float)d.Document))
+									using (Pen pn = new Pen(d.LineColor, (float)d.LineWidth))
 										g.DrawPath(pn, p);
 								}
 								#endregion
@@ -405,10 +405,10 @@ internal class DrawingNode : FieldBase, GroupNode, IRtfWritable
 		{
 			WordShape root = new WordShape((RtfNode)this, ShapeKind.PictureFrame)
 			{
-				ContainingRow = GroupLeft,
-				ContainingSection = GroupTop,
-				ContainingBlock = GroupRight,
-				ContainingSpan = Result,
+				Left = GroupLeft,
+				Top = GroupTop,
+				Right = GroupRight,
+				Bottom = GroupBottom,
 				isGroup = true,
 				hasAnchor = true,
 				hasShapeType = true,
@@ -501,10 +501,10 @@ internal class DrawingNode : FieldBase, GroupNode, IRtfWritable
 		{
 			if (!s.Bounds.IsEmpty)
 			{
-				left = s.ContainingRow;
-				top = s.ContainingSection;
-				right = s.ContainingBlock;
-				bottom = s.ContainingSpan;
+				left = s.Left;
+				top = s.Top;
+				right = s.Right;
+				bottom = s.Bottom;
 			}
 		}
 		for (int i = 0; i < pts.Length; i++)
@@ -527,7 +527,7 @@ internal class DrawingNode : FieldBase, GroupNode, IRtfWritable
 				if (s != null)
 				{
 					WordShape found = txbxContainer[j];
-					found.Document = Math.Max(found.Document, s.Document);
+					found.LineWidth = Math.Max(found.LineWidth, s.LineWidth);
 					if (s.LineColor.A > 0)
 						found.LineColor = s.LineColor;
 					if (s.FillColor.A > 0)
@@ -544,10 +544,10 @@ internal class DrawingNode : FieldBase, GroupNode, IRtfWritable
 			s = CreateElement(ShapeKind.NotPrimitive);
 		else
 			AddElement(s);
-		s.ContainingRow = left;
-		s.ContainingSection = top;
-		s.ContainingBlock = right;
-		s.ContainingSpan = bottom;
+		s.Left = left;
+		s.Top = top;
+		s.Right = right;
+		s.Bottom = bottom;
 		s.GeoBottom = bottom - top;
 		s.GeoRight = right - left;
 		s.ShapePath = (short)4;
@@ -599,8 +599,8 @@ internal class DrawingNode : FieldBase, GroupNode, IRtfWritable
 		int[,] vertices = new int[pts.Length, 2];
 		for (int i = 0; i < pts.Length; i++)
 		{
-			vertices[i, 0] = (int)Math.Round((pts[i].X - s.ContainingRow) * 20f);
-			vertices[i, 1] = (int)Math.Round((pts[i].Y - s.ContainingSection) * 20f);
+			vertices[i, 0] = (int)Math.Round((pts[i].X - s.Left) * 20f);
+			vertices[i, 1] = (int)Math.Round((pts[i].Y - s.Top) * 20f);
 		}
 		s.Vertices = vertices;
 		s.SegmentInfo = info;
@@ -1001,13 +1001,13 @@ internal class DrawingNode : FieldBase, GroupNode, IRtfWritable
 		ShapeProperties.WriteRtf(w);
 
 		// update root shape bounds from group bounds
-		txbxContainer[0].ContainingRow = GroupLeft;
-		txbxContainer[0].ContainingSection = GroupTop;
-		txbxContainer[0].ContainingBlock = GroupRight;
-		txbxContainer[0].ContainingSpan = Result;
+		txbxContainer[0].Left = GroupLeft;
+		txbxContainer[0].Top = GroupTop;
+		txbxContainer[0].Right = GroupRight;
+		txbxContainer[0].Bottom = GroupBottom;
 		int group = lid;
 		for (int i = 0; i < txbxContainer.Count; i++)
-			txbxContainer[i].ContainingCell = ++group;
+			txbxContainer[i].Index = ++group;
 		txbxContainer.WriteRtf(w);
 
 		w.CloseGroup();
@@ -1072,7 +1072,7 @@ internal class DrawingNode : FieldBase, GroupNode, IRtfWritable
 			tmp["groupLeft"] = GroupLeft;
 			tmp["groupTop"] = GroupTop;
 			tmp["groupRight"] = GroupRight;
-			tmp["groupBottom"] = Result;
+			tmp["groupBottom"] = GroupBottom;
 			tmp["fFlipH"] = flipH;
 			tmp["fFlipV"] = flipV;
 			tmp["fLockRotation"] = fLockRotation;

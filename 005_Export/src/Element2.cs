@@ -77,11 +77,11 @@ internal abstract class Element2
     }
     set
     {
-      if ((object) this.owner is WordShape && ((WordShape) (object) this.owner).IsBlockContainer != null)
+      if ((object) this.owner is WordShape && ((WordShape) (object) this.owner).OwnerDrawing != null)
       {
-        DrawingNode drawing = ((WordShape) (object) this.owner).IsBlockContainer;
-        drawing.ContainingRow = Math.Min(drawing.ContainingRow, value.X / 20f);
-        drawing.ContainingSection = Math.Min(drawing.ContainingSection, value.Y / 20f);
+        DrawingNode drawing = ((WordShape) (object) this.owner).OwnerDrawing;
+        drawing.Left = Math.Min(drawing.Left, value.X / 20f);
+        drawing.Top = Math.Min(drawing.Top, value.Y / 20f);
       }
       this.startPoint = value;
     }
@@ -99,11 +99,11 @@ internal abstract class Element2
     }
     set
     {
-      if ((object) this.owner is WordShape && ((WordShape) (object) this.owner).IsBlockContainer != null)
+      if ((object) this.owner is WordShape && ((WordShape) (object) this.owner).OwnerDrawing != null)
       {
-        DrawingNode drawing = ((WordShape) (object) this.owner).IsBlockContainer;
-        drawing.ContainingSpan = Math.Max(drawing.ContainingSpan, value.Y / 20f);
-        drawing.ContainingBlock = Math.Max(drawing.ContainingBlock, value.X / 20f);
+        DrawingNode drawing = ((WordShape) (object) this.owner).OwnerDrawing;
+        drawing.Bottom = Math.Max(drawing.Bottom, value.Y / 20f);
+        drawing.Right = Math.Max(drawing.Right, value.X / 20f);
       }
       this.endPoint = value;
     }

@@ -324,7 +324,7 @@ class Paragraph2: RtfShading, C1.C1Word.Objects.IRtfContent, System.Collections.
             {
                 if (item is TextRun)
                 {
-                    text.Append(((TextRun)item).Parent);
+                    text.Append(((TextRun)item).Text);
                 }
                 else
                 {
@@ -377,7 +377,7 @@ class Paragraph2: RtfShading, C1.C1Word.Objects.IRtfContent, System.Collections.
             foreach (var item in this.content)
             {
                 TextRun run = ((RtfNode)(object)item) as TextRun;
-                if (run == null || run.Parent != "")
+                if (run == null || run.Text != "")
                 {
                     return false;
                 }
@@ -396,11 +396,11 @@ class Paragraph2: RtfShading, C1.C1Word.Objects.IRtfContent, System.Collections.
                 TextRun run = ((RtfNode)(object)item) as TextRun;
                 if (run != null)
                 {
-                    if (culture != documentCulture && culture != run.IsBlockContainer)
+                    if (culture != documentCulture && culture != run.Culture)
                     {
                         return documentCulture;
                     }
-                    culture = run.IsBlockContainer;
+                    culture = run.Culture;
                 }
             }
             return culture;
@@ -440,8 +440,8 @@ class Paragraph2: RtfShading, C1.C1Word.Objects.IRtfContent, System.Collections.
             System.Collections.Generic.List<ListItem> items = this.ContainingRow.Contents.GetParagraphsUntil(this, true);
             if (items.Count == 1)
             {
-                level = items[0].LeftWidth;
-                listId = items[0].Parent;
+                level = items[0].Level;
+                listId = items[0].ListDefinitionId;
                 return true;
             }
         }
@@ -453,23 +453,23 @@ class Paragraph2: RtfShading, C1.C1Word.Objects.IRtfContent, System.Collections.
             {
                 if (listId < 0 && level < 0)
                 {
-                    listId = item.Parent;
-                    format = item.ContainingCell;
-                    level = item.LeftWidth;
+                    listId = item.ListDefinitionId;
+                    format = item.NumberFormat;
+                    level = item.Level;
                     found = true;
                 }
-                else if (listId > 0 && item.Parent <= 0 && item.LeftWidth <= 0)
+                else if (listId > 0 && item.ListDefinitionId <= 0 && item.Level <= 0)
                 {
-                    item.Parent = listId;
-                    item.LeftWidth = level;
+                    item.ListDefinitionId = listId;
+                    item.Level = level;
                 }
                 else
                 {
-                    if (format < item.ContainingCell && level == item.LeftWidth)
+                    if (format < item.NumberFormat && level == item.Level)
                     {
-                        item.LeftWidth = level + 1;
+                        item.Level = level + 1;
                     }
-                    if (listId != item.Parent || level != item.LeftWidth)
+                    if (listId != item.ListDefinitionId || level != item.Level)
                     {
                         found = false;
                     }
@@ -586,9 +586,9 @@ class Paragraph2: RtfShading, C1.C1Word.Objects.IRtfContent, System.Collections.
         this.listLevel = this.listId = -1;
         try
         {
-            while (reader.j(false, false))
+            while (reader.Read(false, false))
             {
-                if (reader.a)
+                if (reader.IsRunStart)
                 {
                     run = this.content.ReadText(reader, run);
                 }
@@ -607,13 +607,13 @@ class Paragraph2: RtfShading, C1.C1Word.Objects.IRtfContent, System.Collections.
                                     continue;
                                 case "plain":
                                     this.Initialize();
-                                    reader.u_ = this.Document.DefaultFont;
-                                    reader.t_ = this.Document.ShapeLineColor;
+                                    reader.Font = this.Document.DefaultFont;
+                                    reader.TextColor = this.Document.ShapeLineColor;
                                     continue;
                                 case "pard":
                                     if (this.content.Count > 0)
                                     {
-                                        reader.i();
+                                        reader.PushBack();
                                         return;
                                     }
                                     continue;
@@ -626,7 +626,7 @@ class Paragraph2: RtfShading, C1.C1Word.Objects.IRtfContent, System.Collections.
                                 case "nestcell":
                                 case "nesttableprops":
                                 case "column":
-                                    reader.i();
+                                    reader.PushBack();
                                     return;
                                 case "par":
                                     Add(run != null ? run : new TextRun(this.content));
@@ -667,37 +667,37 @@ class Paragraph2: RtfShading, C1.C1Word.Objects.IRtfContent, System.Collections.
         }
         finally
         {
-            this.font = reader.g(depth);
+            this.font = reader.FontAt(depth);
         }
     }
     internal override void WriteRtf(RtfWriter writer)
     {
-        writer.f("pard");
+        writer.WriteControlWord("pard");
         RtfCell cell = this.ContainingCell;
         if (cell != null)
         {
-            writer.f("intbl");
+            writer.WriteControlWord("intbl");
             int nesting = this.CountAncestors(typeof(RtfCell));
             if (nesting > 1)
             {
-                writer.i("itap", nesting);
+                writer.WriteControlWord("itap", nesting);
             }
         }
         else
         {
-            writer.f("plain");
+            writer.WriteControlWord("plain");
         }
 
         if (string.IsNullOrEmpty(this.Style?.Name))
         {
-            writer.f("");
+            writer.WriteControlWord("");
             if (this.FindListPosition(out int listId, out int level))
             {
-                ListTable lists = this.Document.Content.ContainingCell;
+                ListTable lists = this.Document.Content.Lists;
                 ListDefinition definition = lists != null && lists.Count > 0 ? lists[0] as ListDefinition : null;
                 if (level >= 0 && level < definition.Count)
                 {
-                    definition[level].IsInline.WriteFormatting(writer);
+                    definition[level].ParagraphProperties.WriteFormatting(writer);
                 }
             }
             else
@@ -706,7 +706,7 @@ class Paragraph2: RtfShading, C1.C1Word.Objects.IRtfContent, System.Collections.
             }
             if (this.pageBreakBefore)
             {
-                writer.f("pagebb");
+                writer.WriteControlWord("pagebb");
             }
             base.WriteRtf(writer);
         }
@@ -726,40 +726,40 @@ class Paragraph2: RtfShading, C1.C1Word.Objects.IRtfContent, System.Collections.
         {
             if (this.Style == null || !color.Equals(this.Style?.ChildStyles.ForeColor))
             {
-                writer.i("cf", 1 + this.Document.AddColor(color));
+                writer.WriteControlWord("cf", 1 + this.Document.AddColor(color));
             }
         }
 
         switch (this.Alignment)
         {
             case Alignment.Center2:
-                writer.f("qc");
+                writer.WriteControlWord("qc");
                 break;
             case Alignment.Justified:
-                writer.f("qj");
+                writer.WriteControlWord("qj");
                 break;
             case Alignment.None2:
-                writer.f("ql");
+                writer.WriteControlWord("ql");
                 break;
             case Alignment.Right2:
-                writer.f("qr");
+                writer.WriteControlWord("qr");
                 break;
         }
-        writer.l();
+        writer.WriteSeparator();
         this.content.WriteRtf(writer);
         if (!(this is ListItem))
         {
             if (cell != null)
             {
                 int count = cell.Paragraphs.Count;
-                if ((count <= 0 || cell.Paragraphs[count - 1] != this) && !(this.content.Current is TextRun && ((TextRun)this.content.Current).Parent == ""))
+                if ((count <= 0 || cell.Paragraphs[count - 1] != this) && !(this.content.Current is TextRun && ((TextRun)this.content.Current).Text == ""))
                 {
-                    writer.f("par");
+                    writer.WriteControlWord("par");
                 }
             }
-            else if (!(this.content.Current is TextRun && ((TextRun)this.content.Current).Parent == ""))
+            else if (!(this.content.Current is TextRun && ((TextRun)this.content.Current).Text == ""))
             {
-                writer.f("par");
+                writer.WriteControlWord("par");
             }
         }
     }
@@ -770,68 +770,68 @@ class Paragraph2: RtfShading, C1.C1Word.Objects.IRtfContent, System.Collections.
         {
             case Alignment.None2:
             default:
-                writer.f("ql");
+                writer.WriteControlWord("ql");
                 break;
             case Alignment.Right2:
-                writer.f("qr");
+                writer.WriteControlWord("qr");
                 break;
             case Alignment.Center2:
-                writer.f("qc");
+                writer.WriteControlWord("qc");
                 break;
             case Alignment.Justified:
-                writer.f("qj");
+                writer.WriteControlWord("qj");
                 break;
         }
-        writer.l();
+        writer.WriteSeparator();
         if (this.firstLineIndent != this.leftIndent)
         {
-            writer.j("fi", this.firstLineIndent);
+            writer.WriteTwips("fi", this.firstLineIndent);
         }
-        writer.j("li", this.leftIndent);
-        writer.j("ri", this.rightIndent);
+        writer.WriteTwips("li", this.leftIndent);
+        writer.WriteTwips("ri", this.rightIndent);
         if (this.spaceBefore > 0)
         {
-            writer.j("sb", this.spaceBefore);
+            writer.WriteTwips("sb", this.spaceBefore);
         }
         if (this.spaceAfter > 0)
         {
-            writer.j("sa", this.spaceAfter);
+            writer.WriteTwips("sa", this.spaceAfter);
         }
         if (this.lineSpacing != Paragraph2.DefaultFontSize)
         {
-            writer.j("sl", this.lineSpacing);
+            writer.WriteTwips("sl", this.lineSpacing);
         }
         if (this.tabStops != null && this.tabStops.Count > 0)
         {
-            writer.i("slmult", 1);
+            writer.WriteControlWord("slmult", 1);
             foreach (float tabStop in this.tabStops)
             {
-                writer.j("tx", tabStop);
+                writer.WriteTwips("tx", tabStop);
             }
         }
 
-        writer.f("aspalpha");
-        writer.f("faauto");
-        writer.l();
+        writer.WriteControlWord("aspalpha");
+        writer.WriteControlWord("faauto");
+        writer.WriteSeparator();
         if (this.font != null)
         {
-            writer.i("fs", (int)(this.font.Size * 2));
+            writer.WriteControlWord("fs", (int)(this.font.Size * 2));
         }
         System.Drawing.Color color = this.ForeColor;
         if (!ThemeColor.IsBlack(color))
         {
-            writer.i("cf", 1 + this.Document.AddColor(color));
+            writer.WriteControlWord("cf", 1 + this.Document.AddColor(color));
         }
         System.Globalization.CultureInfo culture = Language;
-        writer.i("lang", culture.TextInfo.LCID);
-        writer.i("langfe", culture.TextInfo.LCID);
+        writer.WriteControlWord("lang", culture.TextInfo.LCID);
+        writer.WriteControlWord("langfe", culture.TextInfo.LCID);
         if (this.font != null)
         {
-            int fontIndex = this.Document.Content.ContainingParagraph.GetFontIndex(this.font);
-            writer.f("loch");
-            writer.i("af", fontIndex);
-            writer.f("hich");
-            writer.i("af", fontIndex);
+            int fontIndex = this.Document.Content.Fonts.GetFontIndex(this.font);
+            writer.WriteControlWord("loch");
+            writer.WriteControlWord("af", fontIndex);
+            writer.WriteControlWord("hich");
+            writer.WriteControlWord("af", fontIndex);
         }
     }
     internal override void ReadXml(System.Xml.XmlReader reader)
@@ -882,10 +882,10 @@ class Paragraph2: RtfShading, C1.C1Word.Objects.IRtfContent, System.Collections.
     {
         this.content.RegisterColors(context);
         base.RegisterColors(context);
-        if (this.du != null && !string.IsNullOrEmpty(this.du.Name) && !context.Content.ContainingSection.Contains(this.du))
+        if (this.du != null && !string.IsNullOrEmpty(this.du.Name) && !context.Content.Styles.Contains(this.du))
         {
             this.du.RegisterColors(context);
-            context.Content.ContainingSection.Add(this.du);
+            context.Content.Styles.Add(this.du);
         }
         if (this.font != null)
         {

@@ -45,7 +45,7 @@ internal class RtfCell : AlignedItem
 	{
 		get
 		{
-			return Row.ContainingSection.IndexOf(this);
+			return Row.Cells.IndexOf(this);
 		}
 	}
 
@@ -77,17 +77,17 @@ internal class RtfCell : AlignedItem
 			if (this.m_merged != null)
 				return 0;
 
-			float nHeight = this.Row.LeftWidth;
+			float nHeight = this.Row.Height;
 			if (this.RowSpan <= 1)
 				return nHeight;
 
-			int nRowIndex = this.Row.Parent;
+			int nRowIndex = this.Row.Index;
 			Table2 table = this.Table;
 			for (int iRow = 1; iRow < this.RowSpan; ++iRow)
 			{
-				RtfRow nextRow = table.ContainingRow[nRowIndex + iRow];
+				RtfRow nextRow = table.Rows[nRowIndex + iRow];
 				nHeight += nextRow.VerticalSpacing;
-				nHeight += nextRow.LeftWidth;
+				nHeight += nextRow.Height;
 				nHeight += nextRow.VerticalPadding;
 			}
 			return nHeight;
@@ -111,7 +111,7 @@ internal class RtfCell : AlignedItem
 			float nWidth = this.m_nWidth;
 			for (int iCol = 1; iCol < this.ColSpan; ++iCol)
 			{
-				RtfCell nextCell = row.ContainingSection[nColIndex + iCol];
+				RtfCell nextCell = row.Cells[nColIndex + iCol];
 				nWidth += row.HorizontalSpacing;
 				nWidth += nextCell.m_nWidth;
 				nWidth += row.HorizontalPadding;
@@ -286,7 +286,7 @@ internal class RtfCell : AlignedItem
 	{
 		get
 		{
-			return ((RtfNode)this).Parent.Parent as RtfRow;
+			return this.Parent.Parent as RtfRow;
 		}
 	}
 
@@ -360,7 +360,7 @@ internal class RtfCell : AlignedItem
 		down = Math.Max(1, down);
 		across = Math.Max(1, across);
 
-		int rowIndex = Row.Parent;
+		int rowIndex = Row.Index;
 		int colIndex = Index;
 
 		if (IsMerged)
@@ -389,14 +389,14 @@ internal class RtfCell : AlignedItem
 					continue;
 				}
 				RtfCell fake = Table[rowIndex + nRow, colIndex + nCol];
-				RtfRow row = Table.ContainingRow[rowIndex + nRow];
+				RtfRow row = Table.Rows[rowIndex + nRow];
 				if (bCreateCells)
 				{
 					if (null == fake || fake.IsMainMerged)
 					{
-						fake = new RtfCell(row.ContainingSection);
+						fake = new RtfCell(row.Cells);
 						fake.StoredWidth = 0;
-						row.ContainingSection.InsertItem(colIndex + nCol, fake);
+						row.Cells.InsertItem(colIndex + nCol, fake);
 					}
 				}
 				MergeCell(fake, 0 != nCol, 0 != nRow);
@@ -458,7 +458,7 @@ internal class RtfCell : AlignedItem
 	{
 		int nColIndex = Index;
 		RtfRow row = Row;
-		float left = nColIndex == 0 ? row.IsBlockContainer : row.ContainingSection[nColIndex - 1].m_nRight;
+		float left = nColIndex == 0 ? row.Left : row.Cells[nColIndex - 1].m_nRight;
 		return m_nRight - left - row.HorizontalSpacing - LeftWidth - RightWidth - row.HorizontalPadding;
 	}
 
@@ -498,7 +498,7 @@ internal class RtfCell : AlignedItem
 								{
 									if (Row != null)
 									{
-										++Row.TopStyle;
+										++Row.CellsRead;
 									}
 									return;
 								}
@@ -564,7 +564,7 @@ internal class RtfCell : AlignedItem
 
 				tmp.ReadRtf(r);
 
-				int nestingLevel = this.Table.BottomColor;
+				int nestingLevel = this.Table.NestingLevel;
 
 				if (tmp.NestingLevel > nestingLevel)
 				{
@@ -602,7 +602,7 @@ internal class RtfCell : AlignedItem
 				w.WriteKeyword("pard");
 				w.WriteKeyword("intbl");
 				w.WriteKeyword("");
-				switch (Parent)
+				switch (Alignment)
 				{
 					case ContentAlignment.TopLeft:
 					case ContentAlignment.MiddleLeft:
@@ -687,53 +687,53 @@ internal class RtfCell : AlignedItem
 					m_mergeKind = CellMergeType.VerticalMerged;
 					return true;
 				case "clvertalt":
-					switch (Parent)
+					switch (Alignment)
 					{
 						case ContentAlignment.MiddleLeft:
 						case ContentAlignment.BottomLeft:
-							Parent = ContentAlignment.TopLeft;
+							Alignment = ContentAlignment.TopLeft;
 							break;
 						case ContentAlignment.MiddleCenter:
 						case ContentAlignment.BottomCenter:
-							Parent = ContentAlignment.TopCenter;
+							Alignment = ContentAlignment.TopCenter;
 							break;
 						case ContentAlignment.MiddleRight:
 						case ContentAlignment.BottomRight:
-							Parent = ContentAlignment.TopRight;
+							Alignment = ContentAlignment.TopRight;
 							break;
 					}
 					return true;
 				case "clvertalc":
-					switch (Parent)
+					switch (Alignment)
 					{
 						case ContentAlignment.TopLeft:
 						case ContentAlignment.BottomLeft:
-							Parent = ContentAlignment.MiddleLeft;
+							Alignment = ContentAlignment.MiddleLeft;
 							break;
 						case ContentAlignment.TopCenter:
 						case ContentAlignment.BottomCenter:
-							Parent = ContentAlignment.MiddleCenter;
+							Alignment = ContentAlignment.MiddleCenter;
 							break;
 						case ContentAlignment.TopRight:
 						case ContentAlignment.BottomRight:
-							Parent = ContentAlignment.MiddleRight;
+							Alignment = ContentAlignment.MiddleRight;
 							break;
 					}
 					return true;
 				case "clvertalb":
-					switch (Parent)
+					switch (Alignment)
 					{
 						case ContentAlignment.TopLeft:
 						case ContentAlignment.MiddleLeft:
-							Parent = ContentAlignment.BottomLeft;
+							Alignment = ContentAlignment.BottomLeft;
 							break;
 						case ContentAlignment.TopCenter:
 						case ContentAlignment.MiddleCenter:
-							Parent = ContentAlignment.BottomCenter;
+							Alignment = ContentAlignment.BottomCenter;
 							break;
 						case ContentAlignment.TopRight:
 						case ContentAlignment.MiddleRight:
-							Parent = ContentAlignment.BottomRight;
+							Alignment = ContentAlignment.BottomRight;
 							break;
 					}
 					return true;
@@ -816,10 +816,10 @@ internal class RtfCell : AlignedItem
 
 	internal override void WriteRtf(RtfWriter w)
 	{
-		int iRow = Row.Parent;
+		int iRow = Row.Index;
 		int iCol = Index;
-		int iRowMax = Table.ContainingRow.Count - 1;
-		int iColMax = Row.ContainingSection.Count - 1;
+		int iRowMax = Table.Rows.Count - 1;
+		int iColMax = Row.Cells.Count - 1;
 
 		switch (MergeType)
 		{
@@ -839,7 +839,7 @@ internal class RtfCell : AlignedItem
 				break;
 		}
 
-		switch (Parent)
+		switch (Alignment)
 		{
 			case ContentAlignment.TopLeft:
 			case ContentAlignment.TopCenter:
@@ -866,9 +866,9 @@ internal class RtfCell : AlignedItem
 		BorderedFrame borders;
 
 		Table2 table = this.Table;
-		BorderedFrame tableBorder = table.ContainingBlock != null ? table.ContainingBlock.Cell : null;
+		BorderedFrame tableBorder = table.Style != null ? table.Style.Cell : null;
 		if (tableBorder != null && !tableBorder.HasAnyBorder)
-			tableBorder = table.ContainingBlock.Grid;
+			tableBorder = table.Style.Grid;
 
 		if (TopWidth < 0)
 		{
@@ -1183,7 +1183,7 @@ internal class RtfCell : AlignedItem
 	{
 		if (this.IsMerged)
 		{
-			int rowIndex = Row.Parent;
+			int rowIndex = Row.Index;
 			int colIndex = Index;
 			for (int nRow = 0; nRow < RowSpan; ++nRow)
 			{

@@ -18,7 +18,7 @@ internal class ShapeOutline : WordShape
 	#endregion
 
 	#region public methods
-	public bool Parent => this.hasCurvePoints;
+	public bool HasCurvePoints => this.hasCurvePoints;
 
 	public void AddPoint(double x, double y)
 	{
@@ -41,7 +41,7 @@ internal class ShapeOutline : WordShape
 
 	internal void Flush(bool ellipse)
 	{
-		DrawingNode drawing = ((RtfNode)this).Parent as DrawingNode;
+		DrawingNode drawing = this.Parent as DrawingNode;
 		CurvePoint[] curvePoints = this.points.ToArray();
 		drawing.AddCurvePoints(this, curvePoints, ellipse);
 	}
@@ -63,9 +63,9 @@ internal class ShapeOutline : WordShape
 			minY = Math.Min((double)pts[i].Y, minY);
 			maxY = Math.Max((double)pts[i].Y, maxY);
 		}
-		float tolerance = this.Document / 9525f;
+		float tolerance = this.LineWidth / 9525f;
 		tolerance = Math.Max(tolerance, 1f) * (this.hasCurvePoints ? 10 : 1);
-		if (minX - tolerance <= this.ContainingRow && minY - tolerance <= this.ContainingSection && maxX + tolerance >= this.ContainingBlock && maxY + tolerance >= this.ContainingSpan)
+		if (minX - tolerance <= this.Left && minY - tolerance <= this.Top && maxX + tolerance >= this.Right && maxY + tolerance >= this.Bottom)
 		{
 			return true;
 		}

@@ -14,8 +14,8 @@ internal class TableStyle : ParagraphStyle {
 
 	private void Initialize() {
 		this.grid = new Table2(this);
-		RtfRow row = new RtfRow(this.grid.ContainingRow, 1);
-		this.grid.ContainingRow.Add(row);
+		RtfRow row = new RtfRow(this.grid.Rows, 1);
+		this.grid.Rows.Add(row);
 		Paragraph2 paragraph = new Paragraph2(this.grid);
 		TextRun run = new TextRun(paragraph);
 		paragraph.Add(run);
@@ -24,7 +24,7 @@ internal class TableStyle : ParagraphStyle {
 
 	public Table2 Grid => this.grid;
 
-	public RtfRow Row => this.grid.ContainingRow[0];
+	public RtfRow Row => this.grid.Rows[0];
 
 	public RtfCell Cell => this.grid[0, 0];
 
@@ -75,18 +75,18 @@ internal class TableStyle : ParagraphStyle {
 				case "langfenp":
 					break;
 				case "ts":
-					if (this.ContainingRow == -1) {
-						this.ContainingRow = word.Value;
+					if (this.Id == -1) {
+						this.Id = word.Value;
 					}
 					break;
 				case "langnp":
 					var culture = DocumentContext.GetCultureByLcid(word.Value);
 					if (culture != this.Document.Culture) {
-						this.ContainingParagraph = culture;
+						this.Culture = culture;
 					}
 					break;
 				case "snext":
-					this.ContainingBlock = word.Value;
+					this.NextStyleId = word.Value;
 					break;
 				default:
 					if ((!inRow || !this.Row.ApplyControlWord(reader)) && !this.ChildStyles.ReadProperty(reader) && !this.Formatting.TryApplyProperty(reader)) {
@@ -123,7 +123,7 @@ internal class TableStyle : ParagraphStyle {
 
 	internal override void WriteRtf(RtfWriter writer) {
 		writer.OpenIgnorableGroup();
-		writer.WriteControlWord(this.StyleKind, this.ContainingRow);
+		writer.WriteControlWord(this.StyleKind, this.Id);
 		writer.WriteSeparator();
 		writer.WriteControlWord("tsrowd");
 		writer.WriteControlWord("", 3);
@@ -143,7 +143,7 @@ internal class TableStyle : ParagraphStyle {
 		writer.WriteSeparator();
 		this.WriteBody(writer);
 		writer.WriteSeparator();
-		writer.WriteControlWord("snext", this.ContainingBlock);
+		writer.WriteControlWord("snext", this.NextStyleId);
 		writer.WriteSeparator();
 		writer.WriteControlWord("ssemihidden");
 		writer.WriteText(this.Name, true, false);

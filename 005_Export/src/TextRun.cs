@@ -79,7 +79,7 @@ internal class TextRun : RtfNode, ILayoutable, IRtfWritable
 	#endregion
 
 	#region public methods
-	public string Parent
+	public string Text
 	{
 		get
 		{
@@ -114,7 +114,7 @@ internal class TextRun : RtfNode, ILayoutable, IRtfWritable
 			this.RunFont = value;
 		}
 	}
-	public CultureInfo IsBlockContainer
+	public CultureInfo Culture
 	{
 		get
 		{
@@ -130,7 +130,7 @@ internal class TextRun : RtfNode, ILayoutable, IRtfWritable
 		}
 	}
 
-	public UnderlineStyle ContainingCell
+	public UnderlineStyle Underline
 	{
 		get
 		{
@@ -142,9 +142,9 @@ internal class TextRun : RtfNode, ILayoutable, IRtfWritable
 		}
 	}
 
-	public bool ContainingParagraph { get; set; }
+	public bool EastAsianHint { get; set; }
 
-	public bool ContainingRow
+	public bool Outline
 	{
 		get
 		{
@@ -173,7 +173,7 @@ internal class TextRun : RtfNode, ILayoutable, IRtfWritable
 		}
 	}
 
-	public float ContainingBlock
+	public float CharacterSpacing
 	{
 		get
 		{
@@ -184,7 +184,7 @@ internal class TextRun : RtfNode, ILayoutable, IRtfWritable
 			this.characterSpacing = value;
 		}
 	}
-	public bool ContainingSpan
+	public bool Superscript
 	{
 		get
 		{
@@ -196,7 +196,7 @@ internal class TextRun : RtfNode, ILayoutable, IRtfWritable
 		}
 	}
 
-	public bool IsInline
+	public bool Subscript
 	{
 		get
 		{
@@ -352,7 +352,7 @@ internal class TextRun : RtfNode, ILayoutable, IRtfWritable
 
 		if (this.fontIndex != -1)
 		{
-			RtfFont style = ((RtfReaderBase)ctxt).Context.Content.ContainingParagraph.FindByIndex(this.fontIndex);
+			RtfFont style = ctxt.Context.Content.Fonts.FindByIndex(this.fontIndex);
 			familyName = style.StoredName;
 			f0 = style.SourceFont;
 		}
@@ -363,20 +363,20 @@ internal class TextRun : RtfNode, ILayoutable, IRtfWritable
 				f0 = new Font(familyName, this.fontSize, this.fontStyle, f0.Unit, f0.GdiCharSet, f0.GdiVerticalFont);
 			}
 		}
-		if (f0 != ((RtfReaderBase)ctxt).Context.CurrentFontValue)
+		if (f0 != ctxt.Context.CurrentFontValue)
 		{
-			((RtfReaderBase)ctxt).Context.SetFont(f0, false);
-			ctxt.u_ = this.RunFont = f0;
+			ctxt.Context.SetFont(f0, false);
+			ctxt.Font = this.RunFont = f0;
 		}
-		ctxt.t_ = this.ForeColor;
+		ctxt.TextColor = this.ForeColor;
 	}
 	internal bool TryApplyProperty(RtfReader dsc)
 	{
-		RtfNumberedControlWord numbered = ((RtfReaderBase)dsc).Current as RtfNumberedControlWord;
+		RtfNumberedControlWord numbered = dsc.Current as RtfNumberedControlWord;
 		CultureInfo c;
 		if (numbered != null)
 		{
-			switch (((RtfReaderBase)dsc).CurrentText)
+			switch (dsc.CurrentText)
 			{
 				case "f":
 					this.fontIndex = numbered.Value;
@@ -422,8 +422,8 @@ internal class TextRun : RtfNode, ILayoutable, IRtfWritable
 					return true;
 				case "lang":
 					c = DocumentContext.GetCultureByLcid(numbered.Value);
-					((RtfReaderBase)dsc).Context.Culture = this.culture = c;
-					dsc.b();
+					dsc.Context.Culture = this.culture = c;
+					dsc.UpdateEncoding();
 					return true;
 				case "langfe":
 				case "langnp":
@@ -450,9 +450,9 @@ internal class TextRun : RtfNode, ILayoutable, IRtfWritable
 					return true;
 			}
 		}
-		else if (((RtfReaderBase)dsc).Current is RtfControlWord)
+		else if (dsc.Current is RtfControlWord)
 		{
-			switch (((RtfReaderBase)dsc).CurrentText)
+			switch (dsc.CurrentText)
 			{
 				case "b":
 					this.fontStyle |= FontStyle.Bold;
@@ -558,7 +558,7 @@ internal class TextRun : RtfNode, ILayoutable, IRtfWritable
 
 	internal override void ReadRtf(RtfReader dsc)
 	{
-		int ownerGroupStartPos = ((RtfReaderBase)dsc).Depth;
+		int ownerGroupStartPos = dsc.Depth;
 		this.Reset();
 		this.culture = this.Document.Culture;
 		if (this.RunFont == null)
@@ -568,15 +568,15 @@ internal class TextRun : RtfNode, ILayoutable, IRtfWritable
 		this.fontStyle = this.RunFont.Style;
 		this.fontSize = this.RunFont.Size;
 		this.fontIndex = -1;
-		this.foreColor = dsc.t_;
+		this.foreColor = dsc.TextColor;
 		int textLength = base.Parent is ContentCollection ? ((ContentCollection)base.Parent).TotalTextLength : 0;
 		bool startLoop = true;
 		while (startLoop)
 		{
-			switch (((RtfReaderBase)dsc).CurrentKind)
+			switch (dsc.CurrentKind)
 			{
 				case TokenKind.Text2:
-					string chunk = ((RtfReaderBase)dsc).CurrentValue;
+					string chunk = dsc.CurrentValue;
 					if (chunk.Length > 0)
 					{
 						for (int i = 0; i < chunk.Length; i++)
@@ -586,32 +586,32 @@ internal class TextRun : RtfNode, ILayoutable, IRtfWritable
 								this.text += chunk[i].ToString();
 							}
 						}
-						if (dsc.j(false, false))
+						if (dsc.Read(false, false))
 						{
-							if (((RtfReaderBase)dsc).CurrentKind == TokenKind.Text2)
+							if (dsc.CurrentKind == TokenKind.Text2)
 							{
 								continue;
 							}
-							if (((RtfReaderBase)dsc).CurrentKind == TokenKind.End)
+							if (dsc.CurrentKind == TokenKind.End)
 							{
 								this.text += ";";
 								return;
 							}
 							else
 							{
-								dsc.i();
+								dsc.PushBack();
 							}
 						}
 						return;
 					}
 					break;
 				case TokenKind.ControlWord:
-					string word = ((RtfReaderBase)dsc).CurrentText;
+					string word = dsc.CurrentText;
 					switch (word)
 					{
 						case "chbrdr":
-							DocumentContext.ThrowIfNotRtf(dsc.j(false, false));
-							this.borderStyle = DocumentContext.ParseBorderStyle(((RtfReaderBase)dsc).CurrentText);
+							DocumentContext.ThrowIfNotRtf(dsc.Read(false, false));
+							this.borderStyle = DocumentContext.ParseBorderStyle(dsc.CurrentText);
 							break;
 						case "par":
 						case "shpgrp":
@@ -625,20 +625,20 @@ internal class TextRun : RtfNode, ILayoutable, IRtfWritable
 						case "bkmkstart":
 						case "shppict":
 						case "listtext":
-							dsc.i();
+							dsc.PushBack();
 							return;
 						case "ql":
 						case "qc":
 						case "qr":
 						case "qj":
-							dsc.i();
+							dsc.PushBack();
 							if (base.Parent is ContentCollection)
 							{
 								if (!((ContentCollection)base.Parent).ContainingRow.ReadProperty(dsc))
 								{
 									break;
 								}
-								dsc.j(false, false);
+								dsc.Read(false, false);
 							}
 							else
 								return;
@@ -653,16 +653,16 @@ internal class TextRun : RtfNode, ILayoutable, IRtfWritable
 					break;
 				case TokenKind.GroupOpen:
 				case TokenKind.GroupClose:
-					RtfGroup group = (RtfGroup)((RtfReaderBase)dsc).Current;
-					if (ownerGroupStartPos > ((RtfReaderBase)dsc).Depth && group.IsClosing)
+					RtfGroup group = (RtfGroup)dsc.Current;
+					if (ownerGroupStartPos > dsc.Depth && group.IsClosing)
 					{
 						return;
 					}
-					DocumentContext.ThrowIfNotRtf(ownerGroupStartPos <= ((RtfReaderBase)dsc).Depth);
+					DocumentContext.ThrowIfNotRtf(ownerGroupStartPos <= dsc.Depth);
 					break;
 				case TokenKind.Integer:
-					RtfNumberedControlWord numbered = (RtfNumberedControlWord)((RtfReaderBase)dsc).Current;
-					word = ((RtfReaderBase)dsc).CurrentText;
+					RtfNumberedControlWord numbered = (RtfNumberedControlWord)dsc.Current;
+					word = dsc.CurrentText;
 					switch (word)
 					{
 						case "brdrw":
@@ -687,13 +687,13 @@ internal class TextRun : RtfNode, ILayoutable, IRtfWritable
 					WordDocument.SkipUnknown(dsc);
 					break;
 			}
-			startLoop = dsc.j(false, (textLength > 0));
+			startLoop = dsc.Read(false, (textLength > 0));
 		}
 	}
 
 	internal override void WriteRtf(RtfWriter dsw)
 	{
-		dsw.a();
+		dsw.WriteGroupStart();
 		string text = this.text != null ? this.text : string.Empty;
 		Paragraph2 oOwner = base.ContainingRow;
 		ListItem oListItem = oOwner as ListItem;
@@ -707,7 +707,7 @@ internal class TextRun : RtfNode, ILayoutable, IRtfWritable
 			this.WriteCharFormat(dsw);
 			if (this.outline)
 			{
-				dsw.f("outl");
+				dsw.WriteControlWord("outl");
 			}
 			this.WriteExtraFormat(dsw, false);
 			this.WriteLanguage(dsw);
@@ -748,149 +748,149 @@ internal class TextRun : RtfNode, ILayoutable, IRtfWritable
 		}
 		if (this.borderWidth > 0f && this.borderStyle != BorderStyle.aa)
 		{
-			dsw.f("");
-			dsw.f(DocumentContext.FormatBorderStyle(this.borderStyle));
-			dsw.j("brdrw", this.borderWidth);
+			dsw.WriteControlWord("");
+			dsw.WriteControlWord(DocumentContext.FormatBorderStyle(this.borderStyle));
+			dsw.WriteTwips("brdrw", this.borderWidth);
 			if (!ThemeColor.IsBlack(this.borderColor))
 			{
-				dsw.i("brdrcf", 1 + this.Document.AddColor(this.borderColor));
+				dsw.WriteControlWord("brdrcf", 1 + this.Document.AddColor(this.borderColor));
 			}
 		}
 		if (text.Length > 0)
 		{
 			bool symbolFont = this.Font.Name.StartsWith("Symbol") || this.Font.Name.Equals("Wingdings") || this.Font.Name.Equals("Trebuchet MS");
-			((RtfReaderBase)dsw).Level = this.Font.GdiCharSet;
-			dsw.m(text, true, symbolFont);
+			dsw.Level = this.Font.GdiCharSet;
+			dsw.WriteText(text, true, symbolFont);
 		}
 		else
 		{
-			dsw.f("par");
+			dsw.WriteControlWord("par");
 		}
-		dsw.c();
+		dsw.WriteGroupEnd();
 	}
 	internal void WriteCharFormat(RtfWriter dsw)
 	{
-		WriteFontFormat(dsw, this.Document, this.Font, this.ContainingCell);
+		WriteFontFormat(dsw, this.Document, this.Font, this.Underline);
 	}
 	internal static void WriteFontFormat(RtfWriter sw, DocumentContext doc, Font font, UnderlineStyle underlineType = UnderlineStyle.a)
 	{
 		if (font.Bold)
 		{
-			sw.f("b");
+			sw.WriteControlWord("b");
 		}
 		if (font.Italic)
 		{
-			sw.f("i");
+			sw.WriteControlWord("i");
 		}
 		if (font.Strikeout)
 		{
-			sw.f("strike");
+			sw.WriteControlWord("strike");
 		}
 		switch (underlineType)
 		{
 			case UnderlineStyle.b:
-				sw.f("ul");
+				sw.WriteControlWord("ul");
 				break;
 			case UnderlineStyle.c:
-				sw.f("ulw");
+				sw.WriteControlWord("ulw");
 				break;
 			case UnderlineStyle.g:
-				sw.f("v");
+				sw.WriteControlWord("v");
 				break;
 			case UnderlineStyle.h:
-				sw.f("ulth");
+				sw.WriteControlWord("ulth");
 				break;
 			case UnderlineStyle.e:
-				sw.f("uld");
+				sw.WriteControlWord("uld");
 				break;
 			case UnderlineStyle.f:
-				sw.f("ulthd");
+				sw.WriteControlWord("ulthd");
 				break;
 			case UnderlineStyle.d:
-				sw.f("uldb");
+				sw.WriteControlWord("uldb");
 				break;
 			case UnderlineStyle.i:
-				sw.f("uldash");
+				sw.WriteControlWord("uldash");
 				break;
 			case UnderlineStyle.j:
-				sw.f("ulthdash");
+				sw.WriteControlWord("ulthdash");
 				break;
 			case UnderlineStyle.s:
-				sw.f("ulldash");
+				sw.WriteControlWord("ulldash");
 				break;
 			case UnderlineStyle.t:
-				sw.f("");
+				sw.WriteControlWord("");
 				break;
 			case UnderlineStyle.l:
-				sw.f("uldashd");
+				sw.WriteControlWord("uldashd");
 				break;
 			case UnderlineStyle.m:
-				sw.f("ulthdashd");
+				sw.WriteControlWord("ulthdashd");
 				break;
 			case UnderlineStyle.n:
-				sw.f("uldashdd");
+				sw.WriteControlWord("uldashdd");
 				break;
 			case UnderlineStyle.o:
-				sw.f("ulthdashdd");
+				sw.WriteControlWord("ulthdashdd");
 				break;
 			case UnderlineStyle.p:
-				sw.f("ulwave");
+				sw.WriteControlWord("ulwave");
 				break;
 			case UnderlineStyle.q:
-				sw.f("ulhwave");
+				sw.WriteControlWord("ulhwave");
 				break;
 			case UnderlineStyle.r:
-				sw.f("ululdbwave");
+				sw.WriteControlWord("ululdbwave");
 				break;
 		}
-		sw.i("f", doc.Content.ContainingParagraph.GetFontIndex(font));
-		sw.i("fs", (int)(font.Size * 2f));
+		sw.WriteControlWord("f", doc.Content.Fonts.GetFontIndex(font));
+		sw.WriteControlWord("fs", (int)(font.Size * 2f));
 	}
 	internal void WriteExtraFormat(RtfWriter sw, bool omitBlack = false)
 	{
 		Paragraph2 oOwner = base.ContainingRow;
 		if (TextRun.HasRightToLeftChars(this.text))
 		{
-			sw.f("");
+			sw.WriteControlWord("");
 		}
 		if (this.superscript)
 		{
-			sw.f("super");
+			sw.WriteControlWord("super");
 		}
 		if (this.subscript)
 		{
-			sw.f("sub");
+			sw.WriteControlWord("sub");
 		}
 		Color color = this.ForeColor;
 		if ((!omitBlack || !ThemeColor.IsBlack(color)) && !ThemeColor.IsTransparent(color))
 		{
-			sw.i("cf", 1 + this.Document.AddColor(color));
+			sw.WriteControlWord("cf", 1 + this.Document.AddColor(color));
 		}
 		else
 		{
 			if (!ThemeColor.IsZero(color) && ThemeColor.IsTransparent(color))
 			{
-				sw.f("v");
+				sw.WriteControlWord("v");
 			}
 		}
 		if (oOwner == null || !ThemeColor.IsSameAs(oOwner.ak, this.highlightColor))
 		{
 			if (!ThemeColor.IsTransparent(this.highlightColor))
 			{
-				sw.i("highlight", 1 + this.Document.AddColor(this.highlightColor));
+				sw.WriteControlWord("highlight", 1 + this.Document.AddColor(this.highlightColor));
 			}
 		}
 		if (this.characterSpacing != 0f && !TextRun.HasEastAsianChars(this.text))
 		{
-			sw.i("expnd", Math.Max(Math.Min((int)(4f * this.characterSpacing), 56), -7));
-			sw.j("expndtw", this.characterSpacing);
+			sw.WriteControlWord("expnd", Math.Max(Math.Min((int)(4f * this.characterSpacing), 56), -7));
+			sw.WriteTwips("expndtw", this.characterSpacing);
 		}
 	}
 	internal void WriteLanguage(RtfWriter sw)
 	{
-		int lcid = this.IsBlockContainer.TextInfo.LCID;
-		sw.i("lang", lcid);
-		sw.i("langfe", lcid);
+		int lcid = this.Culture.TextInfo.LCID;
+		sw.WriteControlWord("lang", lcid);
+		sw.WriteControlWord("langfe", lcid);
 	}
 	internal override void ReadXml(XmlReader xdr)
 	{
@@ -901,7 +901,7 @@ internal class TextRun : RtfNode, ILayoutable, IRtfWritable
 		xdw.WriteStartElement("w", "r", xmlns);
 		TextRun.WriteRunProperties(xdw, this.Document, new TextRun[] { this });
 		xdw.WriteStartElement("w", "t", xmlns);
-		xdw.WriteString(this.Parent);
+		xdw.WriteString(this.Text);
 		xdw.WriteEndElement();
 		xdw.WriteEndElement();
 	}
@@ -971,10 +971,10 @@ internal class TextRun : RtfNode, ILayoutable, IRtfWritable
 			xdw.WriteStartElement("w", "strike", xmlns);
 			xdw.WriteEndElement();
 		}
-		UnderlineStyle underlineType = prs[0].ContainingCell;
+		UnderlineStyle underlineType = prs[0].Underline;
 		foreach (var pr in prs)
 		{
-			if (!pr.Font.Underline || pr.ContainingCell != underlineType)
+			if (!pr.Font.Underline || pr.Underline != underlineType)
 			{
 				underlineType = UnderlineStyle.a;
 				break;
@@ -1057,10 +1057,10 @@ internal class TextRun : RtfNode, ILayoutable, IRtfWritable
 			xdw.WriteAttributeString("w", "val", xmlns, sSize);
 			xdw.WriteEndElement();
 		}
-		CultureInfo culture = prs[0].IsBlockContainer;
+		CultureInfo culture = prs[0].Culture;
 		foreach (var pr in prs)
 		{
-			if (culture != pr.IsBlockContainer)
+			if (culture != pr.Culture)
 			{
 				culture = null;
 				break;
@@ -1079,7 +1079,7 @@ internal class TextRun : RtfNode, ILayoutable, IRtfWritable
 	}
 	internal override void WriteText(TextWriter dtw)
 	{
-		dtw.Write(this.Parent);
+		dtw.Write(this.Text);
 	}
 	internal override void Reset()
 	{

@@ -746,7 +746,7 @@ internal class WordShape : RtfNode, Canvas2{
         get { return this.element; }
     }
 
-    public DrawingNode IsBlockContainer
+    public DrawingNode OwnerDrawing
     {
         get
         {
@@ -759,7 +759,7 @@ internal class WordShape : RtfNode, Canvas2{
         }
     }
 
-    internal int ContainingCell
+    internal int Index
     {
         get
         {
@@ -771,7 +771,7 @@ internal class WordShape : RtfNode, Canvas2{
         }
     }
 
-    internal C1.C1Word.Objects.IRtfContent ContainingParagraph
+    internal C1.C1Word.Objects.IRtfContent TextContent
     {
         get
         {
@@ -786,31 +786,31 @@ internal class WordShape : RtfNode, Canvas2{
         }
     }
 
-    internal float ContainingRow
+    internal float Left
     {
         get { return this.element.Left / 20f; }
         set { this.element.Bounds = new Rectangle((int)Math.Round(value * 20f), this.element.Top, this.element.Width, this.element.Height); }
     }
 
-    internal float ContainingSection
+    internal float Top
     {
         get { return this.element.Top / 20f; }
         set { this.element.Bounds = new Rectangle(this.element.Left, (int)Math.Round(value * 20f), this.element.Width, this.element.Height); }
     }
 
-    internal float ContainingBlock
+    internal float Right
     {
         get => this.element.Right / 20f;
         set => this.element.Bounds = new Rectangle(this.element.Left, this.element.Top, (int)Math.Round(value * 20f) - this.element.Left, this.element.Height);
     }
 
-    internal float ContainingSpan
+    internal float Bottom
     {
         get { return this.element.Bottom / 20f; }
         set { this.element.Bounds = new Rectangle(this.element.Left, this.element.Top, this.element.Width, (int)Math.Round(value * 20f) - this.element.Top); }
     }
 
-    internal float IsInline
+    internal float Width
     {
         get { return this.element.Width / 20f; }
         set { this.element.Bounds = new Rectangle(this.element.Left, this.element.Top, (int)Math.Round(value * 20f), this.element.Height); }
@@ -902,7 +902,7 @@ internal class WordShape : RtfNode, Canvas2{
         set { this.element.LineColor = value; }
     }
 
-    internal int Document
+    internal int LineWidth
     {
         get
         {
@@ -1349,7 +1349,7 @@ internal class WordShape : RtfNode, Canvas2{
         int depth = reader.Depth;
         ParagraphCollection paragraphs;
         PropertyBag properties = new PropertyBag(this);
-        while (reader.j(false, false))
+        while (reader.Read(false, false))
         {
             switch (reader.CurrentKind)
             {
@@ -1367,8 +1367,8 @@ internal class WordShape : RtfNode, Canvas2{
                             continue;
 
                         case "shptxt":
-                            DocumentContext.ThrowIfNotRtf(reader.j(false, false));
-                            paragraphs = this.ContainingParagraph as ParagraphCollection;
+                            DocumentContext.ThrowIfNotRtf(reader.Read(false, false));
+                            paragraphs = this.TextContent as ParagraphCollection;
                             if (paragraphs == null)
                             {
                                 continue;
@@ -1382,7 +1382,7 @@ internal class WordShape : RtfNode, Canvas2{
                             continue;
 
                         case "pard":
-                            paragraphs = this.ContainingParagraph as ParagraphCollection;
+                            paragraphs = this.TextContent as ParagraphCollection;
                             if (paragraphs == null)
                             {
                                 continue;
@@ -1439,27 +1439,27 @@ internal class WordShape : RtfNode, Canvas2{
 
     internal override void WriteRtf(RtfWriter writer)
     {
-        writer.a();
-        writer.f("shp");
-        writer.b();
-        writer.f("shpinst");
-        writer.i("shplid", this.shapeId);
+        writer.WriteGroupStart();
+        writer.WriteControlWord("shp");
+        writer.WriteIgnorableGroupStart();
+        writer.WriteControlWord("shpinst");
+        writer.WriteControlWord("shplid", this.shapeId);
         this.Properties.WriteRtf(writer);
         if (this.element is RtfShape)
         {
-            ParagraphCollection paragraphs = this.ContainingParagraph as ParagraphCollection;
+            ParagraphCollection paragraphs = this.TextContent as ParagraphCollection;
             if (paragraphs != null && paragraphs.Count > 0)
             {
-                writer.a();
-                writer.f("");
-                writer.l();
+                writer.WriteGroupStart();
+                writer.WriteControlWord("");
+                writer.WriteSeparator();
                 paragraphs.WriteRtf(writer);
-                writer.c();
+                writer.WriteGroupEnd();
             }
         }
 
-        writer.c();
-        writer.c();
+        writer.WriteGroupEnd();
+        writer.WriteGroupEnd();
     }
 
     internal override void ReadXml(XmlReader reader)
@@ -1505,8 +1505,8 @@ internal class WordShape : RtfNode, Canvas2{
             DrawingNode drawing = this.FindAncestor(typeof(DrawingNode)) as DrawingNode;
             if (drawing != null)
             {
-                float offsetX = drawing.ContainingRow;
-                float offsetY = drawing.ContainingSection;
+                float offsetX = drawing.Left;
+                float offsetY = drawing.Top;
                 if (this.ShapeType == ShapeKind.Kind12)
                 {
                     Point start = this.Element.StartPoint;
@@ -1518,10 +1518,10 @@ internal class WordShape : RtfNode, Canvas2{
                 }
                 else
                 {
-                    properties["relLeft"] = offsetX + this.ContainingRow;
-                    properties["relTop"] = offsetY + this.ContainingSection;
-                    properties["relRight"] = offsetX + this.ContainingBlock;
-                    properties["relBottom"] = offsetY + this.ContainingSpan;
+                    properties["relLeft"] = offsetX + this.Left;
+                    properties["relTop"] = offsetY + this.Top;
+                    properties["relRight"] = offsetX + this.Right;
+                    properties["relBottom"] = offsetY + this.Bottom;
                 }
             }
             properties["fRelFlipH"] = this.FlipH;
@@ -1607,7 +1607,7 @@ internal class WordShape : RtfNode, Canvas2{
 
             if (this.Picture != null)
             {
-                this.Picture.RegisterColors(((RtfNode)this).Document);
+                this.Picture.RegisterColors(this.Document);
                 properties["pib"] = this.Picture;
                 properties["pibFlags"] = 2;
             }
@@ -1615,7 +1615,7 @@ internal class WordShape : RtfNode, Canvas2{
             if (this.FillImage != null)
             {
                 Picture2 fillBlip = new Picture2(this.FillImage);
-                fillBlip.RegisterColors(((RtfNode)this).Document);
+                fillBlip.RegisterColors(this.Document);
                 properties["fillBlip"] = fillBlip;
             }
 
@@ -1694,9 +1694,9 @@ internal class WordShape : RtfNode, Canvas2{
                     properties["fArrowheadsOK"] = this.ArrowheadsOk;
                 }
 
-                if (this.Document != 9525)
+                if (this.LineWidth != 9525)
                 {
-                    properties["lineWidth"] = this.Document;
+                    properties["lineWidth"] = this.LineWidth;
                 }
 
                 if (this.LineDashing != 0)
@@ -1720,7 +1720,7 @@ internal class WordShape : RtfNode, Canvas2{
             {
                 using (MemoryStream stream = new MemoryStream())
                 {
-                    using (RtfWriter writer = new RtfWriter(((RtfNode)this).Document, stream))
+                    using (RtfWriter writer = new RtfWriter(this.Document, stream))
                     {
                         string link = this.Hyperlink;
                         bool isFile = HyperlinkField.IsFilePath(link);
@@ -1729,17 +1729,17 @@ internal class WordShape : RtfNode, Canvas2{
                             link += "/";
                         }
 
-                        writer.b();
-                        writer.f("hl");
-                        writer.a();
-                        writer.f("hlfr");
-                        writer.m(link, true, false);
-                        writer.c();
-                        writer.a();
-                        writer.f(isFile ? "hlsrc" : "hlloc");
-                        writer.m(link, true, false);
-                        writer.c();
-                        writer.c();
+                        writer.WriteIgnorableGroupStart();
+                        writer.WriteControlWord("hl");
+                        writer.WriteGroupStart();
+                        writer.WriteControlWord("hlfr");
+                        writer.WriteText(link, true, false);
+                        writer.WriteGroupEnd();
+                        writer.WriteGroupStart();
+                        writer.WriteControlWord(isFile ? "hlsrc" : "hlloc");
+                        writer.WriteText(link, true, false);
+                        writer.WriteGroupEnd();
+                        writer.WriteGroupEnd();
                         properties["pihlShape"] = stream.ToArray();
                         properties["fIsButton"] = 1;
                     }
@@ -1769,12 +1769,12 @@ internal class WordShape : RtfNode, Canvas2{
             DrawingNode drawing = this.FindAncestor(typeof(DrawingNode)) as DrawingNode;
             if (drawing != null)
             {
-                float offsetX = drawing.ContainingRow;
-                float offsetY = drawing.ContainingSection;
-                float left = this.ContainingRow;
-                float top = this.ContainingSection;
-                float right = this.ContainingBlock;
-                float bottom = this.ContainingSpan;
+                float offsetX = drawing.Left;
+                float offsetY = drawing.Top;
+                float left = this.Left;
+                float top = this.Top;
+                float right = this.Right;
+                float bottom = this.Bottom;
                 if (value.Contains2("relLeft"))
                 {
                     left = Convert.ToInt32(value["relLeft"]) / 20f - offsetX;
@@ -1967,7 +1967,7 @@ internal class WordShape : RtfNode, Canvas2{
 
             if (value.Contains2("lineWidth"))
             {
-                this.Document = (int)value["lineWidth"];
+                this.LineWidth = (int)value["lineWidth"];
             }
 
             if (value.Contains2("fNoFillHitTest"))
@@ -1989,9 +1989,9 @@ internal class WordShape : RtfNode, Canvas2{
             {
                 using (MemoryStream stream = new MemoryStream(Encoding.UTF8.GetBytes((string)value["pihlShape"])))
                 {
-                    using (RtfReader reader = new RtfReader(((RtfNode)this).Document, stream))
+                    using (RtfReader reader = new RtfReader(this.Document, stream))
                     {
-                        while (reader.j(false, false))
+                        while (reader.Read(false, false))
                         {
                             switch (reader.CurrentKind)
                             {

@@ -445,11 +445,11 @@ namespace C1.Win.Document.Export
                 switch (style.TextPosition)
                 {
                     case TextPositionEnum.Subscript:
-                        rtfText.IsInline = true;
+                        rtfText.Subscript = true;
                         break;
 
                     case TextPositionEnum.Superscript:
-                        rtfText.ContainingSpan = true;
+                        rtfText.Superscript = true;
                         break;
                 }
 
@@ -459,7 +459,7 @@ namespace C1.Win.Document.Export
                         rtfText.Font = DocumentContext.FitTextCharHeight(text, cdg, docScale);
                         break;
                     case TextFitMode.AutoCharSpacing:
-                        rtfText.ContainingBlock = DocumentContext.FitTextCharSpacing(text, cdg, docScale);
+                        rtfText.CharacterSpacing = DocumentContext.FitTextCharSpacing(text, cdg, docScale);
                         break;
                 }
             }
@@ -499,12 +499,12 @@ namespace C1.Win.Document.Export
             var pageWidth = Offset2Point(p.Width, 0d);
             var pageHeight = Offset2Point(p.Height, 0d);
             var docSize = new SizeF(pageWidth, pageHeight);
-            mb.IsBlockContainer = docSize;
+            mb.PageSize = docSize;
 
-            mb.ContainingCell = Offset2Point(p.LeftMargin, 0d);
-            mb.ContainingRow = Offset2Point(p.TopMargin, 0d);
-            mb.ContainingParagraph = Offset2Point(p.RightMargin, 0d);
-            mb.ContainingSection = Offset2Point(p.BottomMargin, 0d);
+            mb.LeftMargin = Offset2Point(p.LeftMargin, 0d);
+            mb.TopMargin = Offset2Point(p.TopMargin, 0d);
+            mb.RightMargin = Offset2Point(p.RightMargin, 0d);
+            mb.BottomMargin = Offset2Point(p.BottomMargin, 0d);
         }
 
         /// <summary>
@@ -564,7 +564,7 @@ namespace C1.Win.Document.Export
                         {
                             for (int i = s; i < result.Contents.Count; i++)
                             {
-                                if ((result.Contents[i] is TextRun) && (((TextRun)result.Contents[i]).Parent.Equals("\t")))
+                                if ((result.Contents[i] is TextRun) && (((TextRun)result.Contents[i]).Text.Equals("\t")))
                                 {
                                     index = i;
                                     break;
@@ -711,13 +711,13 @@ namespace C1.Win.Document.Export
                         switch (result.Alignment)
                         {
                             case Alignment.Right2:
-                                ((AlignedItem)cell).Parent = ContentAlignment.MiddleRight;
+                                ((AlignedItem)cell).Alignment = ContentAlignment.MiddleRight;
                                 break;
                             case Alignment.Center2:
-                                ((AlignedItem)cell).Parent = ContentAlignment.MiddleCenter;
+                                ((AlignedItem)cell).Alignment = ContentAlignment.MiddleCenter;
                                 break;
                             default:
-                                ((AlignedItem)cell).Parent = ContentAlignment.MiddleLeft;
+                                ((AlignedItem)cell).Alignment = ContentAlignment.MiddleLeft;
                                 break;
                         }
                         break;
@@ -725,13 +725,13 @@ namespace C1.Win.Document.Export
                         switch (result.Alignment)
                         {
                             case Alignment.Right2:
-                                ((AlignedItem)cell).Parent = ContentAlignment.BottomRight;
+                                ((AlignedItem)cell).Alignment = ContentAlignment.BottomRight;
                                 break;
                             case Alignment.Center2:
-                                ((AlignedItem)cell).Parent = ContentAlignment.BottomCenter;
+                                ((AlignedItem)cell).Alignment = ContentAlignment.BottomCenter;
                                 break;
                             default:
-                                ((AlignedItem)cell).Parent = ContentAlignment.BottomLeft;
+                                ((AlignedItem)cell).Alignment = ContentAlignment.BottomLeft;
                                 break;
                         }
                         break;
@@ -739,13 +739,13 @@ namespace C1.Win.Document.Export
                         switch (result.Alignment)
                         {
                             case Alignment.Right2:
-                                ((AlignedItem)cell).Parent = ContentAlignment.TopRight;
+                                ((AlignedItem)cell).Alignment = ContentAlignment.TopRight;
                                 break;
                             case Alignment.Center2:
-                                ((AlignedItem)cell).Parent = ContentAlignment.TopCenter;
+                                ((AlignedItem)cell).Alignment = ContentAlignment.TopCenter;
                                 break;
                             default:
-                                ((AlignedItem)cell).Parent = ContentAlignment.TopLeft;
+                                ((AlignedItem)cell).Alignment = ContentAlignment.TopLeft;
                                 break;
                         }
                         break;
@@ -779,9 +779,9 @@ namespace C1.Win.Document.Export
             var iAlign = style.ImageAlign;
             switch (iAlign.AlignHorz)
             {
-                case ImageAlignHorzEnum.Center: result.LeftWidth = Alignment.Center2; break;
-                case ImageAlignHorzEnum.Right: result.LeftWidth = Alignment.Right2; break;
-                default: result.LeftWidth = Alignment.None2; break;
+                case ImageAlignHorzEnum.Center: result.Alignment = Alignment.Center2; break;
+                case ImageAlignHorzEnum.Right: result.Alignment = Alignment.Right2; break;
+                default: result.Alignment = Alignment.None2; break;
             }
 
             var cc = this.CurrentContainer.Current.ContainingCell;
@@ -790,27 +790,27 @@ namespace C1.Win.Document.Export
                 switch (iAlign.AlignVert)
                 {
                     case ImageAlignVertEnum.Center:
-                        switch (result.LeftWidth)
+                        switch (result.Alignment)
                         {
-                            case Alignment.Center2: ((AlignedItem)cc).Parent = ContentAlignment.MiddleCenter; break;
-                            case Alignment.Right2: ((AlignedItem)cc).Parent = ContentAlignment.MiddleRight; break;
-                            default: ((AlignedItem)cc).Parent = ContentAlignment.MiddleLeft; break;
+                            case Alignment.Center2: ((AlignedItem)cc).Alignment = ContentAlignment.MiddleCenter; break;
+                            case Alignment.Right2: ((AlignedItem)cc).Alignment = ContentAlignment.MiddleRight; break;
+                            default: ((AlignedItem)cc).Alignment = ContentAlignment.MiddleLeft; break;
                         }
                         break;
                     case ImageAlignVertEnum.Bottom:
-                        switch (result.LeftWidth)
+                        switch (result.Alignment)
                         {
-                            case Alignment.Center2: ((AlignedItem)cc).Parent = ContentAlignment.BottomCenter; break;
-                            case Alignment.Right2: ((AlignedItem)cc).Parent = ContentAlignment.BottomRight; break;
-                            default: ((AlignedItem)cc).Parent = ContentAlignment.BottomLeft; break;
+                            case Alignment.Center2: ((AlignedItem)cc).Alignment = ContentAlignment.BottomCenter; break;
+                            case Alignment.Right2: ((AlignedItem)cc).Alignment = ContentAlignment.BottomRight; break;
+                            default: ((AlignedItem)cc).Alignment = ContentAlignment.BottomLeft; break;
                         }
                         break;
                     default:
-                        switch (result.LeftWidth)
+                        switch (result.Alignment)
                         {
-                            case Alignment.Center2: ((AlignedItem)cc).Parent = ContentAlignment.TopCenter; break;
-                            case Alignment.Right2: ((AlignedItem)cc).Parent = ContentAlignment.TopRight; break;
-                            default: ((AlignedItem)cc).Parent = ContentAlignment.TopLeft; break;
+                            case Alignment.Center2: ((AlignedItem)cc).Alignment = ContentAlignment.TopCenter; break;
+                            case Alignment.Right2: ((AlignedItem)cc).Alignment = ContentAlignment.TopRight; break;
+                            default: ((AlignedItem)cc).Alignment = ContentAlignment.TopLeft; break;
                         }
                         break;
                 }
@@ -821,26 +821,26 @@ namespace C1.Win.Document.Export
             // in a 600-wide area gives 600x300. Without it, the picture is stretched to fill the
             // whole area.
             RectangleF docSize = _RtfDocument.PrintableArea;
-            if (result.ContainingParagraph > docSize.Width || result.ContainingRow > docSize.Height)
+            if (result.Width > docSize.Width || result.Height > docSize.Height)
             {
                 if (iAlign.KeepAspectRatio)
                 {
-                    float korr = result.ContainingParagraph / result.ContainingRow;
-                    if (result.ContainingParagraph > docSize.Width)
+                    float korr = result.Width / result.Height;
+                    if (result.Width > docSize.Width)
                     {
-                        result.ContainingParagraph = (float)docSize.Width;
-                        result.ContainingRow = result.ContainingParagraph / korr;
+                        result.Width = (float)docSize.Width;
+                        result.Height = result.Width / korr;
                     }
-                    if (result.ContainingRow > docSize.Height)
+                    if (result.Height > docSize.Height)
                     {
-                        result.ContainingRow = (float)docSize.Height;
-                        result.ContainingParagraph = result.ContainingRow / korr;
+                        result.Height = (float)docSize.Height;
+                        result.Width = result.Height / korr;
                     }
                 }
                 else
                 {
-                    result.ContainingRow = (float)docSize.Height;
-                    result.ContainingParagraph = (float)docSize.Width;
+                    result.Height = (float)docSize.Height;
+                    result.Width = (float)docSize.Width;
                 }
             }
 
@@ -855,25 +855,25 @@ namespace C1.Win.Document.Export
             // is used.
             if (!pictRect.IsEmpty)
             {
-                result.ContainingParagraph = (float)pictRect.Width;
-                result.ContainingRow = (float)pictRect.Height;
+                result.Width = (float)pictRect.Width;
+                result.Height = (float)pictRect.Height;
             }
 
             if (iAlign == null) return result;
 
             switch (iAlign.AlignHorz)
             {
-                case ImageAlignHorzEnum.Center: result.LeftWidth = Alignment.Center2; break;
-                case ImageAlignHorzEnum.Right: result.LeftWidth = Alignment.Right2; break;
+                case ImageAlignHorzEnum.Center: result.Alignment = Alignment.Center2; break;
+                case ImageAlignHorzEnum.Right: result.Alignment = Alignment.Right2; break;
             }
 
             // An oversized picture is flagged and fitted to the printable area. The flag is read
             // later as the stretch marker.
-            if (result.ContainingParagraph > _RtfDocument.PrintableArea.Width || result.ContainingRow > _RtfDocument.PrintableArea.Height)
+            if (result.Width > _RtfDocument.PrintableArea.Width || result.Height > _RtfDocument.PrintableArea.Height)
             {
-                result.ContainingSection = true;
-                result.ContainingRow = (float)_RtfDocument.PrintableArea.Height;
-                result.ContainingParagraph = (float)_RtfDocument.PrintableArea.Width;
+                result.LockAspectRatio = true;
+                result.Height = (float)_RtfDocument.PrintableArea.Height;
+                result.Width = (float)_RtfDocument.PrintableArea.Width;
             }
             if (cell == null) return result;
 
@@ -882,25 +882,25 @@ namespace C1.Win.Document.Export
                 case ImageAlignVertEnum.Top:
                     switch (iAlign.AlignHorz)
                     {
-                        case ImageAlignHorzEnum.Center: ((AlignedItem)cell).Parent = ContentAlignment.TopCenter; break;
-                        case ImageAlignHorzEnum.Right: ((AlignedItem)cell).Parent = ContentAlignment.TopRight; break;
-                        case ImageAlignHorzEnum.Left: ((AlignedItem)cell).Parent = ContentAlignment.TopLeft; break;
+                        case ImageAlignHorzEnum.Center: ((AlignedItem)cell).Alignment = ContentAlignment.TopCenter; break;
+                        case ImageAlignHorzEnum.Right: ((AlignedItem)cell).Alignment = ContentAlignment.TopRight; break;
+                        case ImageAlignHorzEnum.Left: ((AlignedItem)cell).Alignment = ContentAlignment.TopLeft; break;
                     }
                     break;
                 case ImageAlignVertEnum.Center:
                     switch (iAlign.AlignHorz)
                     {
-                        case ImageAlignHorzEnum.Center: ((AlignedItem)cell).Parent = ContentAlignment.MiddleCenter; break;
-                        case ImageAlignHorzEnum.Right: ((AlignedItem)cell).Parent = ContentAlignment.MiddleRight; break;
-                        case ImageAlignHorzEnum.Left: ((AlignedItem)cell).Parent = ContentAlignment.MiddleLeft; break;
+                        case ImageAlignHorzEnum.Center: ((AlignedItem)cell).Alignment = ContentAlignment.MiddleCenter; break;
+                        case ImageAlignHorzEnum.Right: ((AlignedItem)cell).Alignment = ContentAlignment.MiddleRight; break;
+                        case ImageAlignHorzEnum.Left: ((AlignedItem)cell).Alignment = ContentAlignment.MiddleLeft; break;
                     }
                     break;
                 case ImageAlignVertEnum.Bottom:
                     switch (iAlign.AlignHorz)
                     {
-                        case ImageAlignHorzEnum.Center: ((AlignedItem)cell).Parent = ContentAlignment.BottomCenter; break;
-                        case ImageAlignHorzEnum.Right: ((AlignedItem)cell).Parent = ContentAlignment.BottomRight; break;
-                        case ImageAlignHorzEnum.Left: ((AlignedItem)cell).Parent = ContentAlignment.BottomLeft; break;
+                        case ImageAlignHorzEnum.Center: ((AlignedItem)cell).Alignment = ContentAlignment.BottomCenter; break;
+                        case ImageAlignHorzEnum.Right: ((AlignedItem)cell).Alignment = ContentAlignment.BottomRight; break;
+                        case ImageAlignHorzEnum.Left: ((AlignedItem)cell).Alignment = ContentAlignment.BottomLeft; break;
                     }
                     break;
             }
@@ -912,18 +912,18 @@ namespace C1.Win.Document.Export
             {
                 if (iAlign.KeepAspectRatio)
                 {
-                    result.ContainingRow = cell.Width / result.ContainingParagraph * result.ContainingRow;
+                    result.Height = cell.Width / result.Width * result.Height;
                 }
-                result.ContainingParagraph = cell.Width;
+                result.Width = cell.Width;
             }
 
             if (pictRect.IsEmpty && iAlign.StretchVert)
             {
                 if (iAlign.KeepAspectRatio)
                 {
-                    result.ContainingParagraph = cell.Row.LeftWidth / result.ContainingRow * result.ContainingParagraph;
+                    result.Width = cell.Row.Height / result.Height * result.Width;
                 }
-                result.ContainingRow = cell.Row.LeftWidth;
+                result.Height = cell.Row.Height;
             }
 
             return result;
@@ -1422,14 +1422,14 @@ namespace C1.Win.Document.Export
                 if (GetLinksCount(curDocument.Section) > 0)
                 {
                     section = new SectionProperties();
-                    section.ContainingSpan = RtfBorderSide.All;
-                    curDocument.Section.Parent.Clone(section);
+                    section.BreakType = RtfBorderSide.All;
+                    curDocument.Section.Columns.Clone(section);
                     this.CurrentContainer.Add(section);
                 }
                 if (section == null)
                     section = curDocument.Section;
                 this.ApplyBorders(section, item.Style);
-                this.CurrentContainer = section.IsInline;
+                this.CurrentContainer = section.Paragraphs;
             }
 
             try
@@ -1588,11 +1588,11 @@ namespace C1.Win.Document.Export
 
             var curParagraph = this.CurrentPara(rd, false);
             var pict = this.RtfPicture(image, rd.Style);
-            var bmp = pict.Parent;
+            var bmp = pict.Image;
             // The stretch flag from RtfPicture is saved, cleared during sizing and restored
             // afterwards.
-            bool stretch = pict.ContainingSection;
-            pict.ContainingSection = false;
+            bool stretch = pict.LockAspectRatio;
+            pict.LockAspectRatio = false;
             var box = this.FragmentRect(renderFragment);
 
             double br;
@@ -1606,13 +1606,13 @@ namespace C1.Win.Document.Export
                     br = Offset2Point(rdPos.Height, 1d);
                     // The object's box is fitted to the picture's aspect ratio by shrinking the
                     // tighter dimension, which gives letterbox sizing.
-                    if ((pict.ContainingParagraph / swh) > (pict.ContainingRow / br))
+                    if ((pict.Width / swh) > (pict.Height / br))
                     {
-                        br = pict.ContainingRow * swh / pict.ContainingParagraph;
+                        br = pict.Height * swh / pict.Width;
                     }
                     else
                     {
-                        swh = pict.ContainingParagraph * br / pict.ContainingRow;
+                        swh = pict.Width * br / pict.Height;
                     }
                 }
                 else
@@ -1628,13 +1628,13 @@ namespace C1.Win.Document.Export
             }
             // The computed box is applied only when its ratio is within 0.1 of the picture's
             // ratio, so a distorted fit keeps the picture's own size.
-            if (Math.Abs((pict.ContainingParagraph / swh) - (pict.ContainingRow / br)) < 0.1)
+            if (Math.Abs((pict.Width / swh) - (pict.Height / br)) < 0.1)
             {
-                pict.ContainingParagraph = (float)swh;
-                pict.ContainingRow = (float)br;
+                pict.Width = (float)swh;
+                pict.Height = (float)br;
             }
 
-            pict.ContainingSection = stretch;
+            pict.LockAspectRatio = stretch;
             this.ApplyBorders(pict, rd.Style);
 
             curParagraph.Add(pict);
@@ -1962,7 +1962,7 @@ namespace C1.Win.Document.Export
                 this.ShapeBackColor(style, rect);
                 this.SetDrawingMetrics(rtfObject, renderObject, rect);
                 var rtfObject2 = this._RtfDocument.CurrentFrame.CreateFromSource(rtfObject);
-                this._RtfDocument.CurrentFrame.ContainingCell.Add(rtfObject2);
+                this._RtfDocument.CurrentFrame.Shapes.Add(rtfObject2);
                 if (!StructureFilter.IsEmptyColor(style.ShapeFillColor))
                 {
                     var rsObj = rtfObject2.Element as RtfShape;
@@ -2394,16 +2394,16 @@ namespace C1.Win.Document.Export
                     return;
                 }
                 var pict = this.RtfPicture(renderImage.Image, node.RenderObject.Style);
-                var pictureShape = new PictureShape(pict.Parent, -1f, -1f);
+                var pictureShape = new PictureShape(pict.Image, -1f, -1f);
                 pictureShape.Element.Fill = WrapType2.Behind;
                 pictureShape.Element.DashStyle = DashStyle3.Fixed;
-                if (pict.LeftWidth == Alignment.Center2)
+                if (pict.Alignment == Alignment.Center2)
                 {
                     pictureShape.Element.Bounds = new Rectangle(
-                        (int)(_RtfDocument.PageSize.Width - pict.ContainingParagraph) / 2,
-                        (int)(_RtfDocument.PageSize.Height - pict.ContainingRow) / 2,
-                        (int)pict.ContainingParagraph,
-                        (int)pict.ContainingRow);
+                        (int)(_RtfDocument.PageSize.Width - pict.Width) / 2,
+                        (int)(_RtfDocument.PageSize.Height - pict.Height) / 2,
+                        (int)pict.Width,
+                        (int)pict.Height);
                 }
                 this.headerFooterContent.Add(pictureShape);
                 return;
@@ -2420,15 +2420,15 @@ namespace C1.Win.Document.Export
             if (style != null)
             {
                 if (cell != null)
-                    ((AlignedItem)cell).Parent = ToContentAlignment(style.ImageAlign);
-                picture.LeftWidth = ToImageAlignment(style.ImageAlign);
+                    ((AlignedItem)cell).Alignment = ToContentAlignment(style.ImageAlign);
+                picture.Alignment = ToImageAlignment(style.ImageAlign);
                 this.ApplyStyleBackgroundColor(picture, style, false);
             }
             // The picture is scaled to the node width and keeps its ratio. For example, a 200x100
             // image in a 3-wide node becomes 3x1.5.
-            float ratio = picture.ContainingParagraph / picture.ContainingRow;
-            picture.ContainingParagraph = this.ToInch(node.Bounds.Width, 0d);
-            picture.ContainingRow = picture.ContainingParagraph / ratio;
+            float ratio = picture.Width / picture.Height;
+            picture.Width = this.ToInch(node.Bounds.Width, 0d);
+            picture.Height = picture.Width / ratio;
             this.ApplyBorders(picture, node.RenderObject.Style);
             container.Add(picture);
         }
@@ -2491,13 +2491,13 @@ namespace C1.Win.Document.Export
             var savedContent = this.headerFooterContent;
             if (node.Kind == RtfNodeKind.Header)
             {
-                _RtfDocument.CurrentSectionBody.RightColor = _RtfDocument.CurrentSectionBody.ContainingRow + this.ToInch(node.Bounds.Height, 0d);
-                this.headerFooterContent = _RtfDocument.CurrentSectionBody.TopColor;
+                _RtfDocument.CurrentSectionBody.HeaderDistance = _RtfDocument.CurrentSectionBody.TopMargin + this.ToInch(node.Bounds.Height, 0d);
+                this.headerFooterContent = _RtfDocument.CurrentSectionBody.Header;
             }
             else if (node.Kind == RtfNodeKind.Footer)
             {
-                _RtfDocument.CurrentSectionBody.BottomColor = _RtfDocument.CurrentSectionBody.ContainingSection + this.ToInch(node.Bounds.Height, 0d);
-                this.headerFooterContent = _RtfDocument.CurrentSectionBody.LeftColor;
+                _RtfDocument.CurrentSectionBody.FooterDistance = _RtfDocument.CurrentSectionBody.BottomMargin + this.ToInch(node.Bounds.Height, 0d);
+                this.headerFooterContent = _RtfDocument.CurrentSectionBody.Footer;
             }
             try
             {
@@ -2532,7 +2532,7 @@ namespace C1.Win.Document.Export
             {
                 for (int c = 0; c < node.ColumnCount; c++)
                 {
-                    table.ContainingRow[r].ContainingSection[c].Width = this.ToInch(node.ColumnWidths[c], 0d);
+                    table.Rows[r].Cells[c].Width = this.ToInch(node.ColumnWidths[c], 0d);
                 }
             }
             for (int i = 0; i < node.Children.Count; i++)
@@ -2545,7 +2545,7 @@ namespace C1.Win.Document.Export
             }
             if (top > 0d)
             {
-                table.ContainingRow[0].ContainingSection[0].TopPadding = this.ToInch(top, 0d);
+                table.Rows[0].Cells[0].TopPadding = this.ToInch(top, 0d);
                 for (int i = 0; i < node.Children.Count; i++)
                 {
                     for (int j = 0; j < node.Children[i].Children.Count; j++)
@@ -2557,11 +2557,11 @@ namespace C1.Win.Document.Export
             }
             for (int r = 0; r < node.RowCount; r++)
             {
-                table.ContainingRow[r].LeftWidth = this.ToInch(node.RowHeights[r], 0d);
+                table.Rows[r].Height = this.ToInch(node.RowHeights[r], 0d);
                 if (node.RowStyles[r] != null)
                 {
-                    this.ApplyStyleMarginBorderColor(table.ContainingRow[r], node.RowStyles[r]);
-                    this.ApplyBorders(table.ContainingRow[r], node.RowStyles[r]);
+                    this.ApplyStyleMarginBorderColor(table.Rows[r], node.RowStyles[r]);
+                    this.ApplyBorders(table.Rows[r], node.RowStyles[r]);
                 }
             }
             if (node.Style != null)
@@ -2580,7 +2580,7 @@ namespace C1.Win.Document.Export
         private void RenderTableCells(RtfTableNode node, Table2 table, int row = -1, int column = -1)
         {
             bool nested = row != -1 && column != -1;
-            float height = nested ? table.ContainingRow[row].LeftWidth / 4f : 0f;
+            float height = nested ? table.Rows[row].Height / 4f : 0f;
             for (int r = 0; r < node.RowCount; r++)
             {
                 if (nested)
@@ -2593,9 +2593,9 @@ namespace C1.Win.Document.Export
                     if (!nested)
                     {
                         if (cellNode.RowSpan > 1 || cellNode.ColumnSpan > 1)
-                            table.ContainingRow[r].ContainingSection[c].SpanCells(cellNode.RowSpan, cellNode.ColumnSpan);
+                            table.Rows[r].Cells[c].SpanCells(cellNode.RowSpan, cellNode.ColumnSpan);
                     }
-                    this.CurrentContainer = nested ? table.ContainingRow[row].ContainingSection[column].Paragraphs : table.ContainingRow[r].ContainingSection[c].Paragraphs;
+                    this.CurrentContainer = nested ? table.Rows[row].Cells[column].Paragraphs : table.Rows[r].Cells[c].Paragraphs;
                     for (int i = 0; i < cellNode.Children.Count; i++)
                     {
                         var child = cellNode.Children[i];
@@ -2616,7 +2616,7 @@ namespace C1.Win.Document.Export
                 }
             }
             if (nested)
-                table.ContainingRow[row].LeftWidth = Math.Max(height, table.ContainingRow[row].LeftWidth);
+                table.Rows[row].Height = Math.Max(height, table.Rows[row].Height);
         }
 
         /// <summary>
@@ -2632,13 +2632,13 @@ namespace C1.Win.Document.Export
             this.CurrentContainer = container;
             this.Paged = true;
             var frame = new DrawingNode(container.Current);
-            frame.ContainingRow = 0f;
+            frame.Left = 0f;
             if (node.Kind == RtfNodeKind.Header)
-                frame.ContainingSection = -(_RtfDocument.CurrentSectionBody.RightColor - _RtfDocument.CurrentSectionBody.ContainingRow);
+                frame.Top = -(_RtfDocument.CurrentSectionBody.HeaderDistance - _RtfDocument.CurrentSectionBody.TopMargin);
             else if (node.Kind == RtfNodeKind.Footer)
-                frame.ContainingSection = 0f;
-            frame.ContainingBlock = this.ToInch(node.Bounds.Width, 0d);
-            frame.ContainingSpan = frame.ContainingSection + this.ToInch(node.Bounds.Height, 0d);
+                frame.Top = 0f;
+            frame.Right = this.ToInch(node.Bounds.Width, 0d);
+            frame.Bottom = frame.Top + this.ToInch(node.Bounds.Height, 0d);
             container.Add(frame);
             _RtfDocument.CurrentFrame = frame;
             if (node.Fragment != null)
@@ -2679,25 +2679,25 @@ namespace C1.Win.Document.Export
             if (fragment != null && fragment.ParentFragment != null && renderFragmentRanges.TryGetValue(fragment.ParentFragment, out frame))
             {
                 int margin = 5;
-                frame.ContainingBlock = Math.Max(frame.ContainingBlock, margin + this.ToInch(fragment.Bounds.Right, 0d));
-                frame.ContainingSpan = Math.Max(frame.ContainingSpan, margin + this.ToInch(fragment.Bounds.Bottom, 0d));
+                frame.Right = Math.Max(frame.Right, margin + this.ToInch(fragment.Bounds.Right, 0d));
+                frame.Bottom = Math.Max(frame.Bottom, margin + this.ToInch(fragment.Bounds.Bottom, 0d));
             }
             else
             {
                 frame = new DrawingNode(container.Current)
                 {
-                    ContainingRow = 0f,
-                    ContainingSection = 0f,
-                    ContainingBlock = this.ToInch(node.Bounds.Width, 0d),
-                    ContainingSpan = this.ToInch(node.Bounds.Height, 0d)
+                    Left = 0f,
+                    Top = 0f,
+                    Right = this.ToInch(node.Bounds.Width, 0d),
+                    Bottom = this.ToInch(node.Bounds.Height, 0d)
                 };
                 if (this.CurrentContainer.Current.ContainingCell == null)
                 {
                     var table = new Table2(1, 1);
                     this.CurrentContainer.Add(table);
-                    table.ContainingRow[0].LeftWidth = this.ToInch(node.Bounds.Height, 0d);
-                    table.ContainingRow[0].ContainingSection[0].Width = this.ToInch(node.Bounds.Width, 0d);
-                    container = table.ContainingRow[0].ContainingSection[0].Paragraphs;
+                    table.Rows[0].Height = this.ToInch(node.Bounds.Height, 0d);
+                    table.Rows[0].Cells[0].Width = this.ToInch(node.Bounds.Width, 0d);
+                    container = table.Rows[0].Cells[0].Paragraphs;
                 }
                 container.Add(frame);
                 isNew = true;

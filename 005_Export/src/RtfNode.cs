@@ -449,7 +449,7 @@ internal abstract class RtfBorders : RtfNode
 		width = 0;
 		color = System.Drawing.Color.FromArgb(255, 0, 0, 0);
 		style = BorderStyle.b;
-		while (reader.j(false, false))
+		while (reader.Read(false, false))
 		{
 			if (reader.CurrentText == "brdrnone")
 			{
@@ -459,28 +459,28 @@ internal abstract class RtfBorders : RtfNode
 			}
 			else if (reader.CurrentText == "brdrw")
 			{
-				DocumentContext.ThrowIfNotRtf(((RtfReaderBase)reader).CurrentKind == TokenKind.Integer);
-				width = ((RtfNumberedControlWord)((RtfReaderBase)reader).Current).Value / 20f;
+				DocumentContext.ThrowIfNotRtf(reader.CurrentKind == TokenKind.Integer);
+				width = ((RtfNumberedControlWord)reader.Current).Value / 20f;
 			}
 			else if (reader.CurrentText == "brdrcf")
 			{
-				DocumentContext.ThrowIfNotRtf(((RtfReaderBase)reader).CurrentKind == TokenKind.Integer);
-				color = this.Document.GetColor(((RtfNumberedControlWord)((RtfReaderBase)reader).Current).Value - 1);
+				DocumentContext.ThrowIfNotRtf(reader.CurrentKind == TokenKind.Integer);
+				color = this.Document.GetColor(((RtfNumberedControlWord)reader.Current).Value - 1);
 			}
-			else if (((RtfReaderBase)reader).CurrentKind == TokenKind.ControlWord)
+			else if (reader.CurrentKind == TokenKind.ControlWord)
 			{
-				DocumentContext.ThrowIfNotRtf(((RtfReaderBase)reader).CurrentKind == TokenKind.ControlWord);
+				DocumentContext.ThrowIfNotRtf(reader.CurrentKind == TokenKind.ControlWord);
 				BorderStyle bz = DocumentContext.ParseBorderStyle(reader.CurrentText);
 				if (bz != BorderStyle.a)
 				{
 					style = bz; continue;
 				}
-				reader.i();
+				reader.PushBack();
 				break;
 			}
 			else
 			{
-				reader.i();
+				reader.PushBack();
 				break;
 			}
 		}
@@ -501,9 +501,9 @@ internal abstract class RtfBorders : RtfNode
 	internal void WriteBorder(RtfWriter writer, float width, System.Drawing.Color color, BorderStyle style)
 	{
 		if (style == BorderStyle.aa) return;
-		writer.f(DocumentContext.FormatBorderStyle(style));
-		writer.j("", width);
-		if (!ThemeColor.IsBlack(color)) writer.i("brdrcf", 1 + this.Document.AddColor(color));
+		writer.WriteControlWord(DocumentContext.FormatBorderStyle(style));
+		writer.WriteTwips("", width);
+		if (!ThemeColor.IsBlack(color)) writer.WriteControlWord("brdrcf", 1 + this.Document.AddColor(color));
 	}
 
 	internal virtual void WriteBorderSide(RtfWriter writer, string keyword)
@@ -521,9 +521,9 @@ internal abstract class RtfBorders : RtfNode
 			case "rv": vc = this.verticalColor; f = this.verticalWidth; style = this.verticalStyle; break;
 		}
 		if (f > 0)
-		{ writer.f(keyword); this.WriteBorder(writer, f, vc, style); }
+		{ writer.WriteControlWord(keyword); this.WriteBorder(writer, f, vc, style); }
 		else if (keyword.StartsWith("ts"))
-			writer.f(keyword);
+			writer.WriteControlWord(keyword);
 	}
 
 	internal virtual void WriteBorders(RtfWriter writer)
@@ -608,14 +608,14 @@ internal abstract class RtfShading : RtfBorders
 
 	internal bool ReadPatternColors(RtfReader reader, string prefix)
 	{
-		RtfNumberedControlWord word = ((RtfReaderBase)reader).Current as RtfNumberedControlWord;
+		RtfNumberedControlWord word = reader.Current as RtfNumberedControlWord;
 		if (word != null)
 		{
-			if (((RtfReaderBase)reader).CurrentText == prefix + "cfpat" ||
-				((RtfReaderBase)reader).CurrentText == prefix + "cfpatraw")
+			if (reader.CurrentText == prefix + "cfpat" ||
+				reader.CurrentText == prefix + "cfpatraw")
 			{ this.foregroundColor = this.Document.GetColor(word.Value - 1); return true; }
-			else if (((RtfReaderBase)reader).CurrentText == prefix + "cbpat" ||
-					 ((RtfReaderBase)reader).CurrentText == prefix + "cbpatraw")
+			else if (reader.CurrentText == prefix + "cbpat" ||
+					 reader.CurrentText == prefix + "cbpatraw")
 			{ this.backgroundColor = this.Document.GetColor(word.Value - 1); return true; }
 		}
 		return false;
@@ -632,21 +632,21 @@ internal abstract class RtfShading : RtfBorders
 		{
 			string s = (prefix != null && prefix.Length > 0) ? "" : "raw";
 			if (this.foregroundColor.A > 0) { foreColor = this.foregroundColor; s = ""; }
-			if (foreColor.A > 0) writer.i(prefix + "cfpat" + s, 1 + this.Document.AddColor(foreColor));
+			if (foreColor.A > 0) writer.WriteControlWord(prefix + "cfpat" + s, 1 + this.Document.AddColor(foreColor));
 			s = (prefix != null && prefix.Length > 0) ? "" : "raw";
 			if (this.backgroundColor.A > 0) { backColor = this.backgroundColor; s = ""; }
-			if (backColor.A > 0) writer.i(prefix + "cbpat" + s, 1 + this.Document.AddColor(backColor));
+			if (backColor.A > 0) writer.WriteControlWord(prefix + "cbpat" + s, 1 + this.Document.AddColor(backColor));
 		}
 	}
 
 	internal bool ReadPatternType(RtfReader reader, string prefix)
 	{
-		RtfNumberedControlWord word = ((RtfReaderBase)reader).Current as RtfNumberedControlWord;
+		RtfNumberedControlWord word = reader.Current as RtfNumberedControlWord;
 		if (word != null)
 		{
-			if (((RtfReaderBase)reader).CurrentText == "shading" ||
-				((RtfReaderBase)reader).CurrentText == prefix + "shdng" ||
-				((RtfReaderBase)reader).CurrentText == prefix + "shdngraw")
+			if (reader.CurrentText == "shading" ||
+				reader.CurrentText == prefix + "shdng" ||
+				reader.CurrentText == prefix + "shdngraw")
 			{
 				switch ((int)Math.Round(word.Value / 250.0) * 250)
 				{
@@ -694,43 +694,43 @@ internal abstract class RtfShading : RtfBorders
 				return true;
 			}
 		}
-		else if (((RtfReaderBase)reader).Current is RtfControlWord)
+		else if (reader.Current is RtfControlWord)
 		{
-			if (((RtfReaderBase)reader).CurrentText == prefix + "bgdkhoriz" ||
-				((RtfReaderBase)reader).CurrentText == prefix + "bgdkhorizraw")
+			if (reader.CurrentText == prefix + "bgdkhoriz" ||
+				reader.CurrentText == prefix + "bgdkhorizraw")
 			{ this.patternType = RtfPatternType.DarkHorizontal; return true; }
-			else if (((RtfReaderBase)reader).CurrentText == prefix + "bgdkvert" ||
-				((RtfReaderBase)reader).CurrentText == prefix + "bgdkvertraw")
+			else if (reader.CurrentText == prefix + "bgdkvert" ||
+				reader.CurrentText == prefix + "bgdkvertraw")
 			{ this.patternType = RtfPatternType.DarkVertical; return true; }
-			else if (((RtfReaderBase)reader).CurrentText == prefix + "bgdkfdiag" ||
-					 ((RtfReaderBase)reader).CurrentText == prefix + "bgdkfdiagraw")
+			else if (reader.CurrentText == prefix + "bgdkfdiag" ||
+					 reader.CurrentText == prefix + "bgdkfdiagraw")
 			{ this.patternType = RtfPatternType.DarkForwardDiagonal; return true; }
-			else if (((RtfReaderBase)reader).CurrentText == prefix + "bgdkbdiag" ||
-					 ((RtfReaderBase)reader).CurrentText == prefix + "bgdkbdiagraw")
+			else if (reader.CurrentText == prefix + "bgdkbdiag" ||
+					 reader.CurrentText == prefix + "bgdkbdiagraw")
 			{ this.patternType = RtfPatternType.DarkBackwardDiagonal; return true; }
-			else if (((RtfReaderBase)reader).CurrentText == prefix + "bgdkcross" ||
-					 ((RtfReaderBase)reader).CurrentText == prefix + "bgdkcrossraw")
+			else if (reader.CurrentText == prefix + "bgdkcross" ||
+					 reader.CurrentText == prefix + "bgdkcrossraw")
 			{ this.patternType = RtfPatternType.DarkCross; return true; }
-			else if (((RtfReaderBase)reader).CurrentText == prefix + "bgdkdcross" ||
-					 ((RtfReaderBase)reader).CurrentText == prefix + "bgdkdcrossraw")
+			else if (reader.CurrentText == prefix + "bgdkdcross" ||
+					 reader.CurrentText == prefix + "bgdkdcrossraw")
 			{ this.patternType = RtfPatternType.DarkDiagonalCross; return true; }
-			else if (((RtfReaderBase)reader).CurrentText == prefix + "bghoriz" ||
-					 ((RtfReaderBase)reader).CurrentText == prefix + "bghorizraw")
+			else if (reader.CurrentText == prefix + "bghoriz" ||
+					 reader.CurrentText == prefix + "bghorizraw")
 			{ this.patternType = RtfPatternType.Horizontal; return true; }
-			else if (((RtfReaderBase)reader).CurrentText == prefix + "bgvert" ||
-					 ((RtfReaderBase)reader).CurrentText == prefix + "bgvertraw")
+			else if (reader.CurrentText == prefix + "bgvert" ||
+					 reader.CurrentText == prefix + "bgvertraw")
 			{ this.patternType = RtfPatternType.Vertical; return true; }
-			else if (((RtfReaderBase)reader).CurrentText == prefix + "bgfdiag" ||
-					 ((RtfReaderBase)reader).CurrentText == prefix + "bgfdiagraw")
+			else if (reader.CurrentText == prefix + "bgfdiag" ||
+					 reader.CurrentText == prefix + "bgfdiagraw")
 			{ this.patternType = RtfPatternType.ForwardDiagonal; return true; }
-			else if (((RtfReaderBase)reader).CurrentText == prefix + "bgbdiag" ||
-					 ((RtfReaderBase)reader).CurrentText == prefix + "bgbdiagraw")
+			else if (reader.CurrentText == prefix + "bgbdiag" ||
+					 reader.CurrentText == prefix + "bgbdiagraw")
 			{ this.patternType = RtfPatternType.BackwardDiagonal; return true; }
-			else if (((RtfReaderBase)reader).CurrentText == prefix + "bgcross" ||
-					 ((RtfReaderBase)reader).CurrentText == prefix + "bgcrossraw")
+			else if (reader.CurrentText == prefix + "bgcross" ||
+					 reader.CurrentText == prefix + "bgcrossraw")
 			{ this.patternType = RtfPatternType.Cross; return true; }
-			else if (((RtfReaderBase)reader).CurrentText == prefix + "bgdcross" ||
-					 ((RtfReaderBase)reader).CurrentText == prefix + "bgdcrossraw")
+			else if (reader.CurrentText == prefix + "bgdcross" ||
+					 reader.CurrentText == prefix + "bgdcrossraw")
 			{ this.patternType = RtfPatternType.DiagonalCross; return true; }
 		}
 		return false;
@@ -751,7 +751,7 @@ internal abstract class RtfShading : RtfBorders
 			switch (pattern)
 			{
 				case RtfPatternType.Automatic:	break;
-				case RtfPatternType.Solid: writer.i(s, 10000); break;
+				case RtfPatternType.Solid: writer.WriteControlWord(s, 10000); break;
 				case RtfPatternType.Percent2_5:
 				case RtfPatternType.Percent5:
 				case RtfPatternType.Percent7_5:
@@ -792,19 +792,19 @@ internal abstract class RtfShading : RtfBorders
 				case RtfPatternType.Percent95:
 				case RtfPatternType.Percent97_5:
 					float f = Convert.ToSingle(pattern.ToString().Substring(7).Replace('_', '.'), System.Globalization.CultureInfo.InvariantCulture);
-					writer.i(s, (int)Math.Round(f * 100)); break;
-				case RtfPatternType.DarkHorizontal: writer.f(prefix + "bgdkhoriz" + r); break;
-				case RtfPatternType.DarkVertical: writer.f(prefix + "bgdkvert" + r); break;
-				case RtfPatternType.DarkForwardDiagonal: writer.f(prefix + "bgdkfdiag" + r); break;
-				case RtfPatternType.DarkBackwardDiagonal: writer.f(prefix + "bgdkbdiag" + r); break;
-				case RtfPatternType.DarkCross: writer.f(prefix + "bgdkcross" + r); break;
-				case RtfPatternType.DarkDiagonalCross: writer.f(prefix + "bgdkdcross" + r); break;
-				case RtfPatternType.Horizontal: writer.f(prefix + "bghoriz" + r); break;
-				case RtfPatternType.Vertical: writer.f(prefix + "bgvert" + r); break;
-				case RtfPatternType.ForwardDiagonal: writer.f(prefix + "bgfdiag" + r); break;
-				case RtfPatternType.BackwardDiagonal: writer.f(prefix + "bgbdiag" + r); break;
-				case RtfPatternType.Cross: writer.f(prefix + "bgcross" + r); break;
-				case RtfPatternType.DiagonalCross: writer.f(prefix + "bgdcross" + r); break;
+					writer.WriteControlWord(s, (int)Math.Round(f * 100)); break;
+				case RtfPatternType.DarkHorizontal: writer.WriteControlWord(prefix + "bgdkhoriz" + r); break;
+				case RtfPatternType.DarkVertical: writer.WriteControlWord(prefix + "bgdkvert" + r); break;
+				case RtfPatternType.DarkForwardDiagonal: writer.WriteControlWord(prefix + "bgdkfdiag" + r); break;
+				case RtfPatternType.DarkBackwardDiagonal: writer.WriteControlWord(prefix + "bgdkbdiag" + r); break;
+				case RtfPatternType.DarkCross: writer.WriteControlWord(prefix + "bgdkcross" + r); break;
+				case RtfPatternType.DarkDiagonalCross: writer.WriteControlWord(prefix + "bgdkdcross" + r); break;
+				case RtfPatternType.Horizontal: writer.WriteControlWord(prefix + "bghoriz" + r); break;
+				case RtfPatternType.Vertical: writer.WriteControlWord(prefix + "bgvert" + r); break;
+				case RtfPatternType.ForwardDiagonal: writer.WriteControlWord(prefix + "bgfdiag" + r); break;
+				case RtfPatternType.BackwardDiagonal: writer.WriteControlWord(prefix + "bgbdiag" + r); break;
+				case RtfPatternType.Cross: writer.WriteControlWord(prefix + "bgcross" + r); break;
+				case RtfPatternType.DiagonalCross: writer.WriteControlWord(prefix + "bgdcross" + r); break;
 			}
 		}
 	}

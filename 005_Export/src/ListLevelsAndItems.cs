@@ -30,7 +30,7 @@ internal class ListLevel : RtfNode
 	}
 	#endregion Internal Methods
 	#region Public Properties
-	public int Parent
+	public int Level
 	{
 		get
 		{
@@ -58,7 +58,7 @@ internal class ListLevel : RtfNode
 	// <summary>
 	// Gets or sets number of points that the text is indented from the indentation set for this list level in the list data.
 	// </summary>
-	public float IsBlockContainer
+	public float Indent
 	{
 		get
 		{
@@ -72,7 +72,7 @@ internal class ListLevel : RtfNode
 	// <summary>
 	// Gets or sets space in points between the number and the text when this list level is applied to a paragraph.
 	// </summary>
-	public float ContainingCell
+	public float Space
 	{
 		get
 		{
@@ -86,7 +86,7 @@ internal class ListLevel : RtfNode
 	// <summary>
 	// Gets or sets string containing a series of Unicode text characters that represent the formatting of the level.
 	// </summary>
-	public string ContainingParagraph
+	public string LevelText
 	{
 		get
 		{
@@ -102,7 +102,7 @@ internal class ListLevel : RtfNode
 	// <summary>
 	// Gets or sets values for a series of single byte characters that specify where the list level numbers are to be inserted into the level text string.
 	// </summary>
-	public int[] ContainingRow
+	public int[] LevelNumbers
 	{
 		get
 		{
@@ -128,7 +128,7 @@ internal class ListLevel : RtfNode
 	// <summary>
 	// Get sor set a value that specifies the type of number to be used in an automatic list.
 	// </summary>
-	public NumberFormat2 ContainingSection
+	public NumberFormat2 NumberFormat
 	{
 		get
 		{
@@ -142,7 +142,7 @@ internal class ListLevel : RtfNode
 	// <summary>
 	// Gets or sets the type of character that is used to separate a list item's number from the item's text.
 	// </summary>
-	public FollowCharacter ContainingBlock
+	public FollowCharacter Follow
 	{
 		get
 		{
@@ -156,7 +156,7 @@ internal class ListLevel : RtfNode
 	// <summary>
 	// Gets or sets a value that specifies the justification of the list level.
 	// </summary>
-	public Alignment ContainingSpan
+	public Alignment Alignment
 	{
 		get
 		{
@@ -169,7 +169,7 @@ internal class ListLevel : RtfNode
 	}
 	#endregion Public Properties
 	#region Internal Properties
-	internal Paragraph2 IsInline
+	internal Paragraph2 ParagraphProperties
 	{
 		get
 		{
@@ -367,7 +367,7 @@ internal class ListLevel : RtfNode
 						case "fi":
 						case "li":
 						case "lin":
-							this.IsInline.ReadProperty(reader);
+							this.ParagraphProperties.ReadProperty(reader);
 							break;
 
 						default:
@@ -416,7 +416,7 @@ internal class ListLevel : RtfNode
 		writer.WriteKeyword("leveltext");
 
 		if (targetLS != null)
-			writer.WriteProperty("leveltemplateid", targetLS.Parent);
+			writer.WriteProperty("leveltemplateid", targetLS.TemplateId);
 
 		if (!string.IsNullOrEmpty(ltext))
 		{
@@ -449,9 +449,9 @@ internal class ListLevel : RtfNode
 
 		writer.EndParagraph();
 
-		float p = this.IsInline.LeftIndent;
+		float p = this.ParagraphProperties.LeftIndent;
 
-		writer.WriteProperty("fi", this.IsInline.FirstLineIndent);
+		writer.WriteProperty("fi", this.ParagraphProperties.FirstLineIndent);
 		// li and lin both take the paragraph's block indent, so left indent and leading indent are
 		// always written equal.
 		writer.WriteProperty("li", p);
@@ -562,7 +562,7 @@ internal class ListOverride : RtfNode
 	// <summary>
 	// Gets or sets integer that is the ID of the list definition whose level settings are being overridden.
 	// </summary>
-	public int Parent
+	public int ListId
 	{
 		get
 		{
@@ -587,7 +587,7 @@ internal class ListOverride : RtfNode
 		}
 	}
 
-	public int IsBlockContainer
+	public int Start
 	{
 		get
 		{
@@ -602,7 +602,7 @@ internal class ListOverride : RtfNode
 	// <summary>
 	// Gets or sets an integer value indicating an index into an internal table of list override format structures.
 	// </summary>
-	public int ContainingCell
+	public int OverrideIndex
 	{
 		get
 		{
@@ -617,7 +617,7 @@ internal class ListOverride : RtfNode
 	// <summary>
 	// Gets a value indicating whether level-numbering restarts at the starting number for this list override format.
 	// </summary>
-	public bool ContainingParagraph
+	public bool HasStart
 	{
 		get
 		{
@@ -750,7 +750,7 @@ internal class ListItem : Paragraph2, ILayoutable, IRtfWritable
 	}
 	#endregion
 	#region Public Properties
-	public int Parent
+	public int ListDefinitionId
 	{
 		get
 		{
@@ -766,7 +766,7 @@ internal class ListItem : Paragraph2, ILayoutable, IRtfWritable
 		}
 	}
 
-	public int LeftWidth
+	public int Level
 	{
 		get
 		{
@@ -782,15 +782,15 @@ internal class ListItem : Paragraph2, ILayoutable, IRtfWritable
 	#region Private Methods
 	private void InitLabel()
 	{
-		ListTable table = Document.Content.ContainingCell;
+		ListTable table = Document.Content.Lists;
 		if (table != null && table.Count > 0)
 		{
-			ListDefinition definition = table.FindById(this.Parent);
-			if (definition != null && this.LeftWidth >= 0 && this.LeftWidth < definition.Count)
+			ListDefinition definition = table.FindById(this.ListDefinitionId);
+			if (definition != null && this.Level >= 0 && this.Level < definition.Count)
 			{
-				ListLevel l = definition[this.LeftWidth];
+				ListLevel l = definition[this.Level];
 				this.text = FormatText(l, this.ComputeCounters(table, l));
-				list_Format = l.ContainingSection;
+				list_Format = l.NumberFormat;
 			}
 		}
 	}
@@ -799,7 +799,7 @@ internal class ListItem : Paragraph2, ILayoutable, IRtfWritable
 	// <summary>
 	// Gets the number that was created to label the item.
 	// </summary>
-	public string IsBlockContainer
+	public string Label
 	{
 		get
 		{
@@ -812,7 +812,7 @@ internal class ListItem : Paragraph2, ILayoutable, IRtfWritable
 	// <summary>
 	// Gets a value designating the number format for the list. (Read-only.)
 	// </summary>
-	public NumberFormat2 ContainingCell
+	public NumberFormat2 NumberFormat
 	{
 		get
 		{
@@ -828,14 +828,14 @@ internal class ListItem : Paragraph2, ILayoutable, IRtfWritable
 	internal int[] ComputeCounters(ListTable table, ListLevel listLevel = null)
 	{
 		NumberFormat2 format = NumberFormat2.None;
-		int startat = Math.Max(0, this.LeftWidth);
+		int startat = Math.Max(0, this.Level);
 		if (table != null && table.Count > 0)
 		{
-			ListDefinition definition = table.FindById(this.Parent);
+			ListDefinition definition = table.FindById(this.ListDefinitionId);
 			if (definition != null && startat < definition.Count && listLevel == null)
 				listLevel = definition[startat];
 			if (listLevel != null)
-				format = listLevel.ContainingSection;
+				format = listLevel.NumberFormat;
 		}
 		// Holds one counter per level from 0 up to this item's level. Only the item's own level
 		// starts at 1; the levels above start at 0 and are lifted to 1 at the end if nothing set
@@ -871,23 +871,23 @@ internal class ListItem : Paragraph2, ILayoutable, IRtfWritable
 									first = false;
 									break;
 								}
-								ListDefinition lv = table.FindById(tag.Parent);
+								ListDefinition lv = table.FindById(tag.ListDefinitionId);
 								if (lv != null)
 								{
 									// tag.LeftWidth is clamped below at 0 but not checked against
 									// lv's level count.
-									ListLevel lvl = lv[Math.Max(0, tag.LeftWidth)];
+									ListLevel lvl = lv[Math.Max(0, tag.Level)];
 									// An earlier item is considered when it sits at or above this
 									// item's level, or when its level shares this item's number
 									// format.
-									if (tag.LeftWidth <= startat ||
-										lvl.ContainingSection == format)
+									if (tag.Level <= startat ||
+										lvl.NumberFormat == format)
 									{
-										int fs = tag.LeftWidth;
+										int fs = tag.Level;
 										// Same list, same format and a level within range: that
 										// level's counter is bumped, and every deeper level is
 										// reset so that only the item's own level restarts at 1.
-										if (tag.Parent == this.Parent && lvl.ContainingSection == format && fs < target.Count)
+										if (tag.ListDefinitionId == this.ListDefinitionId && lvl.NumberFormat == format && fs < target.Count)
 										{
 											// we are restarting in this gap.
 											target[fs]++;
@@ -895,7 +895,7 @@ internal class ListItem : Paragraph2, ILayoutable, IRtfWritable
 											for (int jl = fs + 1; jl < target.Count; ++jl)
 												target[jl] = (jl >= startat) ? 1 : 0;
 										}
-										else if (lvl.ContainingSection < format)
+										else if (lvl.NumberFormat < format)
 										{
 											// we have restarted from a level above
 											// restart the numbering on our side.
@@ -923,17 +923,17 @@ internal class ListItem : Paragraph2, ILayoutable, IRtfWritable
 	{
 		if (context == null)
 			context = Document;
-		ListTable table = context.Content.ContainingCell;
+		ListTable table = context.Content.Lists;
 		if (table != null)
 		{
 			foreach (ListDefinition definition in table)
 			{
-				if (this.Parent == definition.ContainingCell)
+				if (this.ListDefinitionId == definition.ListIdValue)
 				{
 					int index = 0;
 					foreach (ListLevel lv in definition)
 					{
-						if (this.LeftWidth == index)
+						if (this.Level == index)
 							return lv;
 						index++;
 					}
@@ -946,13 +946,13 @@ internal class ListItem : Paragraph2, ILayoutable, IRtfWritable
 	{
 		if (context == null)
 			context = Document;
-		ListTable table = context.Content.ContainingCell;
+		ListTable table = context.Content.Lists;
 		int[] target = ComputeCounters(table, null);
 		if (table != null)
 		{
 			foreach (ListDefinition definition in table)
 			{
-				if (this.Parent != definition.ContainingCell)
+				if (this.ListDefinitionId != definition.ListIdValue)
 					continue;
 
 				int index = 0;
@@ -964,7 +964,7 @@ internal class ListItem : Paragraph2, ILayoutable, IRtfWritable
 
 				foreach (ListLevel lv in definition)
 				{
-					if (this.LeftWidth == index)
+					if (this.Level == index)
 					{
 						// Replaces any existing label runs with the newly formatted label and its
 						// follow character.
@@ -972,9 +972,9 @@ internal class ListItem : Paragraph2, ILayoutable, IRtfWritable
 						for (int i = 0; i < starts.Count; ++i)
 							target[i] = starts[i];
 						TextRun run = new TextRun(this);
-						run.Parent = FormatText(lv, target);
+						run.Text = FormatText(lv, target);
 						Contents.Add(run);
-						switch (lv.ContainingBlock)
+						switch (lv.Follow)
 						{
 							case FollowCharacter.Space:
 								Contents.Add(new TextRun(" "));
@@ -1007,7 +1007,7 @@ internal class ListItem : Paragraph2, ILayoutable, IRtfWritable
 		{
 			st.WriteRtf(writer);
 			// force a tab, regardless of the follow character of the level
-			st.Parent = "\t";
+			st.Text = "\t";
 			st.WriteRtf(writer);
 		}
 		else
@@ -1016,7 +1016,7 @@ internal class ListItem : Paragraph2, ILayoutable, IRtfWritable
 		}
 		writer.EndScope();
 		// The ls and ilvl keywords are written only for a positive list id.
-		if (this.Parent > 0)
+		if (this.ListDefinitionId > 0)
 		{
 			if (_list >= 0)
 				writer.WriteProperty("ls", _list);
@@ -1043,7 +1043,7 @@ internal class ListItem : Paragraph2, ILayoutable, IRtfWritable
 		{
 			st.WriteText(w);
 			// force a tab, regardless of the follow character of the level
-			st.Parent = "\t";
+			st.Text = "\t";
 			st.WriteText(w);
 		}
 		else
@@ -1051,13 +1051,13 @@ internal class ListItem : Paragraph2, ILayoutable, IRtfWritable
 	}
 	public TextRun BuildLabel()
 	{
-		ListTable table = Document.Content.ContainingCell;
+		ListTable table = Document.Content.Lists;
 		// FindById is called on table without a null check.
-		ListDefinition definition = table.FindById(this.Parent);
-		if (definition != null && this.LeftWidth >= 0 && this.LeftWidth < definition.Count)
+		ListDefinition definition = table.FindById(this.ListDefinitionId);
+		if (definition != null && this.Level >= 0 && this.Level < definition.Count)
 		{
 			System.Drawing.Font refFnt = Document.DefaultFont;
-			ListLevel l = definition[this.LeftWidth];
+			ListLevel l = definition[this.Level];
 			TextRun iT = l.RunProperties.Clone() as TextRun;
 
 			// Run settings left at the default font or black take the containing paragraph's font
@@ -1069,7 +1069,7 @@ internal class ListItem : Paragraph2, ILayoutable, IRtfWritable
 				if (ThemeColor.IsBlack(iT.ForeColor))
 					iT.ForeColor = ContainingRow.ForeColor;
 			}
-			iT.Parent = FormatText(l, ComputeCounters(table, l));
+			iT.Text = FormatText(l, ComputeCounters(table, l));
 			return iT;
 		}
 		return null;
@@ -1114,7 +1114,7 @@ internal class ListItem : Paragraph2, ILayoutable, IRtfWritable
 	internal static string FormatText(ListLevel l, int[] replacements)
 	{
 		System.Text.StringBuilder sb = new System.Text.StringBuilder();
-		string s = l.ContainingParagraph;
+		string s = l.LevelText;
 		// Counts every '%' in the text, including ones not followed by digits, so a literal '%'
 		// shifts which placeholder counts as the last one.
 		int stops = s.Split('%').Length - 1;
@@ -1144,7 +1144,7 @@ internal class ListItem : Paragraph2, ILayoutable, IRtfWritable
 					// so %2 with StartAt 5 and counter 1 gives 5, while %1 keeps its counter. A
 					// StartAt of 0 or less is treated as 1.
 					ser = Math.Max(1, (stops == lv) ? l.StartAt : 1) + ser - 1;
-					switch (l.ContainingSection)
+					switch (l.NumberFormat)
 					{
 						#region switch Format
 						case NumberFormat2.Decimal:

@@ -25,7 +25,7 @@ internal class ThemeColor : RtfNode
     {
     }
 
-    public Color Parent
+    public Color Color
     {
         get
         {
@@ -40,15 +40,15 @@ internal class ThemeColor : RtfNode
         byte green = 0;
         byte blue = 0;
         int tint = 0;
-        int depth = ((RtfReaderBase)r).Depth;
+        int depth = r.Depth;
         RtfNumberedControlWord token = null;
 
         while (r.Read(false, false))
         {
-            switch (((RtfReaderBase)r).CurrentKind)
+            switch (r.CurrentKind)
             {
                 case TokenKind.ControlWord:
-                    switch (((RtfReaderBase)r).CurrentText)
+                    switch (r.CurrentText)
                     {
                         case "ctextone": continue;
                         case "caccenttwo": continue;
@@ -57,8 +57,8 @@ internal class ThemeColor : RtfNode
                     }
                     break;
                 case TokenKind.Integer:
-                    token = (RtfNumberedControlWord)((RtfReaderBase)r).Current;
-                    switch (((RtfReaderBase)r).CurrentText)
+                    token = (RtfNumberedControlWord)r.Current;
+                    switch (r.CurrentText)
                     {
                         case "red": red = (byte)token.Value; break;
                         case "green": green = (byte)token.Value; break;
@@ -75,8 +75,8 @@ internal class ThemeColor : RtfNode
                     }
                     return;
                 case TokenKind.GroupOpen:
-                    RtfGroup group = (RtfGroup)((RtfReaderBase)r).Current;
-                    if ((depth == ((RtfReaderBase)r).Depth) && group.IsClosing == true)
+                    RtfGroup group = (RtfGroup)r.Current;
+                    if ((depth == r.Depth) && group.IsClosing == true)
                     {
                         this._color = System.Drawing.Color.FromArgb(alpha, red, green, blue);
                         return;
@@ -186,7 +186,7 @@ internal class ThemeColor : RtfNode
 
     public static implicit operator Color(ThemeColor color)
     {
-        return color.Parent;
+        return color.Color;
     }
 }
 
@@ -309,7 +309,7 @@ internal abstract class RtfContentBlock : RtfObjectCollection, C1.C1Word.Objects
 
     internal static bool ReadContent(RtfReader reader, C1.C1Word.Objects.IRtfContent content)
     {
-        int depth = ((RtfReaderBase)reader).Depth;
+        int depth = reader.Depth;
         int count = content.Count;
         ContentCollection indicator = null;
         IFieldHost host = content as IFieldHost;
@@ -317,20 +317,20 @@ internal abstract class RtfContentBlock : RtfObjectCollection, C1.C1Word.Objects
         while (reader.Read(false, false))
         {
             // A paragraph whose \par was read (its last run is the empty one) takes nothing more: what follows starts the next one.
-            if ((indicator?.Current as TextRun)?.Parent == "")
+            if ((indicator?.Current as TextRun)?.Text == "")
             {
                 indicator = null;
             }
             if (ReadElement(reader, content, ref indicator))
             {
-                if (depth > ((RtfReaderBase)reader).Depth)
+                if (depth > reader.Depth)
                 {
                     return true;
                 }
                 continue;
             }
 
-            switch (((RtfReaderBase)reader).CurrentKind)
+            switch (reader.CurrentKind)
             {
                 case TokenKind.ControlWord:
                 case TokenKind.Integer:
@@ -343,13 +343,13 @@ internal abstract class RtfContentBlock : RtfObjectCollection, C1.C1Word.Objects
 
                 case TokenKind.GroupOpen:
                 case TokenKind.GroupClose:
-                    RtfGroup group = (RtfGroup)((RtfReaderBase)reader).Current;
+                    RtfGroup group = (RtfGroup)reader.Current;
 
-                    if (depth > ((RtfReaderBase)reader).Depth && group.IsClosing == true)
+                    if (depth > reader.Depth && group.IsClosing == true)
                     {
                         return content.Count > count;
                     }
-                    DocumentContext.ThrowIfNotRtf(depth <= ((RtfReaderBase)reader).Depth);
+                    DocumentContext.ThrowIfNotRtf(depth <= reader.Depth);
                     break;
 
                 case TokenKind.GroupStart:
@@ -394,8 +394,8 @@ internal abstract class RtfContentBlock : RtfObjectCollection, C1.C1Word.Objects
             // The label takes the list and level that its paragraph names before or after it (\ls, \ilvl).
             if (row.ListId != -1 || listId != -1)
             {
-                ((ListItem)c).Parent = row.ListId != -1 ? row.ListId : listId;
-                ((ListItem)c).LeftWidth = Math.Max(0, row.ListId != -1 ? row.ListLevel : level);
+                ((ListItem)c).ListDefinitionId = row.ListId != -1 ? row.ListId : listId;
+                ((ListItem)c).Level = Math.Max(0, row.ListId != -1 ? row.ListLevel : level);
             }
         }
         else if (customIndicator != null && c is ILayoutable)
@@ -463,9 +463,9 @@ internal abstract class RtfContentBlock : RtfObjectCollection, C1.C1Word.Objects
             r.EnterGroup();
         }
 
-        if (((RtfReaderBase)r).CurrentKind == TokenKind.ControlWord)
+        if (r.CurrentKind == TokenKind.ControlWord)
         {
-            switch (((RtfReaderBase)r).CurrentText)
+            switch (r.CurrentText)
             {
                 case "line":
                     return new TextWrapBreak(owner);
@@ -497,40 +497,40 @@ internal abstract class RtfContentBlock : RtfObjectCollection, C1.C1Word.Objects
                         {
                             if (p0.ListId != -1)
                             {
-                                listItem.Parent = p0.ListId;
+                                listItem.ListDefinitionId = p0.ListId;
                                 if (p0.ListLevel != -1)
                                 {
-                                    listItem.LeftWidth = p0.ListLevel;
+                                    listItem.Level = p0.ListLevel;
                                 }
                                 else
                                 {
-                                    listItem.LeftWidth = 0;
+                                    listItem.Level = 0;
                                 }
                             }
                             else if (y1 != -1)
                             {
-                                listItem.Parent = y1;
+                                listItem.ListDefinitionId = y1;
                                 if (p0.ListLevel != -1)
                                 {
-                                    listItem.LeftWidth = p0.ListLevel;
+                                    listItem.Level = p0.ListLevel;
                                 }
                                 else if (x1 != -1)
                                 {
-                                    listItem.LeftWidth = x1;
+                                    listItem.Level = x1;
                                 }
                             }
                         }
                         return null;
                     }
                     Paragraph2 p1 = new Paragraph2(owner);
-                    p1.Alignment = ((RtfReaderBase)r).Context.Alignment;
-                    ((RtfReaderBase)r).Context.ResetFonts();
+                    p1.Alignment = r.Context.Alignment;
+                    r.Context.ResetFonts();
                     p1.ReadRtf(r);
 
-                    if (((RtfReaderBase)r).CurrentText == "tqr")
+                    if (r.CurrentText == "tqr")
                     {
                         SectionBreak section = new SectionBreak(owner);
-                        ((SectionBreak)section).ContainingSection = p1.Alignment;
+                        ((SectionBreak)section).Alignment = p1.Alignment;
                         section.ReadRtf(r);
                         return section;
                     }
@@ -574,14 +574,14 @@ internal abstract class RtfContentBlock : RtfObjectCollection, C1.C1Word.Objects
 
     internal static void SkipGroup(RtfReader r)
     {
-        int depth = ((RtfReaderBase)r).Depth;
+        int depth = r.Depth;
         while (r.Read(false, false))
         {
-            if (((RtfReaderBase)r).CurrentKind == TokenKind.GroupOpen || ((RtfReaderBase)r).CurrentKind == TokenKind.GroupClose)
+            if (r.CurrentKind == TokenKind.GroupOpen || r.CurrentKind == TokenKind.GroupClose)
             {
-                RtfGroup group = (RtfGroup)((RtfReaderBase)r).Current;
+                RtfGroup group = (RtfGroup)r.Current;
 
-                if (depth > ((RtfReaderBase)r).Depth && group.IsClosing == true)
+                if (depth > r.Depth && group.IsClosing == true)
                 {
                     return;
                 }
@@ -597,7 +597,7 @@ internal class ParagraphCollection : RtfContentBlock
     {
     }
 
-    public bool Parent
+    public bool HasOnlyLayoutContent
     {
         get
         {
@@ -742,7 +742,7 @@ internal class SectionBreak : ParagraphCollection, GroupNode, IRtfWritable, Fiel
         _headerParagraph.Add(new TextRun(owner));
     }
 
-    public int Parent
+    public int Id
     {
         get
         {
@@ -763,7 +763,7 @@ internal class SectionBreak : ParagraphCollection, GroupNode, IRtfWritable, Fiel
         }
     }
 
-    public TextRun IsBlockContainer
+    public TextRun RunProperties
     {
         get
         {
@@ -771,7 +771,7 @@ internal class SectionBreak : ParagraphCollection, GroupNode, IRtfWritable, Fiel
         }
     }
 
-    public TextRun ContainingCell
+    public TextRun EndRunProperties
     {
         get
         {
@@ -795,7 +795,7 @@ internal class SectionBreak : ParagraphCollection, GroupNode, IRtfWritable, Fiel
         }
     }
 
-    public string ContainingParagraph
+    public string DocPartGallery
     {
         get
         {
@@ -808,7 +808,7 @@ internal class SectionBreak : ParagraphCollection, GroupNode, IRtfWritable, Fiel
         }
     }
 
-    public string ContainingRow
+    public string DocPartUnique
     {
         get
         {
@@ -821,7 +821,7 @@ internal class SectionBreak : ParagraphCollection, GroupNode, IRtfWritable, Fiel
         }
     }
 
-    public Alignment ContainingSection
+    public Alignment Alignment
     {
         get
         {
@@ -846,7 +846,7 @@ internal class SectionBreak : ParagraphCollection, GroupNode, IRtfWritable, Fiel
     {
         w.WriteControlWord("pard");
         w.WriteControlWord("plain");
-        switch (this.ContainingSection)
+        switch (this.Alignment)
         {
             case Alignment.Center2:
                 w.WriteControlWord("qc");
@@ -925,7 +925,7 @@ internal class DateValue : RtfNode
     {
     }
 
-    public DateTime Parent
+    public DateTime Value
     {
         get
         {
@@ -945,11 +945,11 @@ internal class DateValue : RtfNode
         {
             RtfNumberedControlWord token = null;
 
-            switch (((RtfReaderBase)r).CurrentKind)
+            switch (r.CurrentKind)
             {
                 case TokenKind.Integer:
-                    token = (RtfNumberedControlWord)((RtfReaderBase)r).Current;
-                    switch (((RtfReaderBase)r).CurrentText)
+                    token = (RtfNumberedControlWord)r.Current;
+                    switch (r.CurrentText)
                     {
                         case "yr": year = token.Value; break;
                         case "mo": month = token.Value; break;
@@ -960,7 +960,7 @@ internal class DateValue : RtfNode
                     }
                     break;
                 case TokenKind.GroupOpen:
-                    DocumentContext.ThrowIfNotRtf(((RtfGroup)((RtfReaderBase)r).Current).IsClosing && year > 0 && month > 0 && day > 0);
+                    DocumentContext.ThrowIfNotRtf(((RtfGroup)r.Current).IsClosing && year > 0 && month > 0 && day > 0);
                     v = new DateTime(year, month, day, hour, minute, second);
                     return;
                 default:
@@ -972,7 +972,7 @@ internal class DateValue : RtfNode
 
     internal override void WriteRtf(RtfWriter w)
     {
-        DateTime value = this.Parent;
+        DateTime value = this.Value;
         w.WriteIntParameter("yr", value.Year);
         w.WriteIntParameter("mo", value.Month);
         w.WriteIntParameter("dy", value.Day);
@@ -990,7 +990,7 @@ internal class DateValue : RtfNode
 
     internal override void WriteXml(XmlWriter writer)
     {
-        DateTime d = this.Parent.ToUniversalTime();
+        DateTime d = this.Value.ToUniversalTime();
         writer.WriteString(d.ToString("u").Replace(' ', 'T'));
     }
 
@@ -1004,7 +1004,7 @@ internal class DateValue : RtfNode
 
     public static implicit operator DateTime(DateValue dt)
     {
-        return dt.Parent;
+        return dt.Value;
     }
 }
 
@@ -1097,14 +1097,14 @@ internal abstract class FieldBase : RtfNode
         Boolean isEditable = false;
         Boolean isLocked = false;
         FieldBase field = null;
-        Int32 depth = ((RtfReaderBase)r).Depth;
+        Int32 depth = r.Depth;
 
         while (r.Read(false, false))
         {
-            switch (((RtfReaderBase)r).CurrentKind)
+            switch (r.CurrentKind)
             {
                 case TokenKind.ControlWord:
-                    switch (((RtfReaderBase)r).CurrentText)
+                    switch (r.CurrentText)
                     {
                         case "fldinst":
                         case "hich":
@@ -1140,8 +1140,8 @@ internal abstract class FieldBase : RtfNode
 
                 case TokenKind.Integer:
                     {
-                        RtfNumberedControlWord token = (RtfNumberedControlWord)((RtfReaderBase)r).Current;
-                        String value = ((RtfReaderBase)r).CurrentText;
+                        RtfNumberedControlWord token = (RtfNumberedControlWord)r.Current;
+                        String value = r.CurrentText;
 
                         switch (value)
                         {
@@ -1165,7 +1165,7 @@ internal abstract class FieldBase : RtfNode
 
                 case TokenKind.GroupOpen:
                 case TokenKind.GroupClose:
-                    if (depth > ((RtfReaderBase)r).Depth && ((RtfGroup)((RtfReaderBase)r).Current).IsClosing == true)
+                    if (depth > r.Depth && ((RtfGroup)r.Current).IsClosing == true)
                     {
                         return field;
                     }
@@ -1173,7 +1173,7 @@ internal abstract class FieldBase : RtfNode
 
                 case TokenKind.Text2:
                     {
-                        String text = ((RtfReaderBase)r).CurrentValue.Trim();
+                        String text = r.CurrentValue.Trim();
                         if (text.Length > 0)
                         {
                             Boolean hasMergeFormat = false;
@@ -1342,7 +1342,7 @@ internal abstract class FieldWithCode : FieldBase, GroupNode, IRtfWritable, ILay
         get { return this._proofEnabled; }
     }
 
-    internal Int32 IsBlockContainer
+    internal Int32 ResultRevisionId
     {
         get
         {
@@ -1352,19 +1352,19 @@ internal abstract class FieldWithCode : FieldBase, GroupNode, IRtfWritable, ILay
 
     internal override void ReadRtf(RtfReader r)
     {
-        Int32 depth = ((RtfReaderBase)r).Depth;
+        Int32 depth = r.Depth;
         while (r.Read(false, false))
         {
-            switch (((RtfReaderBase)r).CurrentKind)
+            switch (r.CurrentKind)
             {
                 case TokenKind.Text2:
-                    if (((RtfReaderBase)r).CurrentValue != "")
+                    if (r.CurrentValue != "")
                     {
-                        this.Argument = ((RtfReaderBase)r).CurrentValue.Trim();
+                        this.Argument = r.CurrentValue.Trim();
                     }
                     break;
                 case TokenKind.ControlWord:
-                    if (((RtfReaderBase)r).CurrentText == "noproof")
+                    if (r.CurrentText == "noproof")
                     {
                         _proofEnabled = false;
                     }
@@ -1374,12 +1374,12 @@ internal abstract class FieldWithCode : FieldBase, GroupNode, IRtfWritable, ILay
                     }
                     break;
                 case TokenKind.Integer:
-                    RtfNumberedControlWord token = (RtfNumberedControlWord)((RtfReaderBase)r).Current;
-                    switch (((RtfReaderBase)r).CurrentText)
+                    RtfNumberedControlWord token = (RtfNumberedControlWord)r.Current;
+                    switch (r.CurrentText)
                     {
                         case "lang":
                             CultureInfo culture = DocumentContext.GetCultureByLcid(token.Value);
-                            ((RtfReaderBase)r).Context.Culture = _culture = culture;
+                            r.Context.Culture = _culture = culture;
                             r.UpdateEncoding();
                             break;
                         case "langfe":
@@ -1395,9 +1395,9 @@ internal abstract class FieldWithCode : FieldBase, GroupNode, IRtfWritable, ILay
                     }
                     break;
                 case TokenKind.GroupOpen:
-                    RtfGroup group = (RtfGroup)((RtfReaderBase)r).Current;
+                    RtfGroup group = (RtfGroup)r.Current;
 
-                    if (depth > ((RtfReaderBase)r).Depth && group.IsClosing == true)
+                    if (depth > r.Depth && group.IsClosing == true)
                     {
                         return;
                     }
@@ -1461,7 +1461,7 @@ internal abstract class FieldWithCode : FieldBase, GroupNode, IRtfWritable, ILay
             array.WriteControlWord("noproof");
         }
 
-        array.WriteIntParameter("insrsid", this.IsBlockContainer);
+        array.WriteIntParameter("insrsid", this.ResultRevisionId);
 
         array.WriteText(this.Argument, true, false);
         array.EndGroup();
@@ -1527,11 +1527,11 @@ internal abstract class ParagraphFieldBase : FieldWithCode
     {
     }
 
-    public SectionBreak Parent
+    public SectionBreak ContainingSectionBreak
     {
         get
         {
-            for (RtfNode obj = ((RtfNode)this).Parent; obj != null; obj = obj.Parent)
+            for (RtfNode obj = this.Parent; obj != null; obj = obj.Parent)
             {
                 if (obj is SectionBreak)
                 {
@@ -1651,7 +1651,7 @@ internal class PageField : AutoNumberField
         this.Number = 1;
     }
 
-    internal Int32 Parent
+    internal Int32 PageNumber
     {
         get
         {
@@ -1718,7 +1718,7 @@ internal class NumPagesField : FieldWithCode
         pageCount = 1;
     }
 
-    internal Int32 Parent
+    internal Int32 PageCount
     {
         get
         {
@@ -1778,7 +1778,7 @@ internal class NumPagesField : FieldWithCode
     {
         get
         {
-            return this.Parent.ToString();
+            return this.PageCount.ToString();
         }
         set
         {
@@ -1790,7 +1790,7 @@ internal class NumPagesField : FieldWithCode
     {
         get
         {
-            return this.Parent;
+            return this.PageCount;
         }
     }
 }
@@ -1811,7 +1811,7 @@ internal class NumWordsField : FieldWithCode
         wordCount = 1;
     }
 
-    internal Int32 Parent
+    internal Int32 WordCount
     {
         get
         {
@@ -1871,7 +1871,7 @@ internal class NumWordsField : FieldWithCode
     {
         get
         {
-            return this.Parent.ToString();
+            return this.WordCount.ToString();
         }
         set
         {
@@ -1883,7 +1883,7 @@ internal class NumWordsField : FieldWithCode
     {
         get
         {
-            return this.Parent;
+            return this.WordCount;
         }
     }
 

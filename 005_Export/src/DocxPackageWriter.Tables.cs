@@ -13,26 +13,26 @@ internal partial class DocxPackageWriter
     {
         writer.WriteStartElement("tbl", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
         writer.WriteStartElement("tblPr", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
-        if (table.ContainingBlock != null && colorFormatter.Content.ContainingSection.Contains(table.ContainingBlock))
+        if (table.Style != null && colorFormatter.Content.Styles.Contains(table.Style))
         {
             writer.WriteStartElement("tblStyle", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
-            writer.WriteAttributeString("w", "val", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ((Style2)table.ContainingBlock).Name);
+            writer.WriteAttributeString("w", "val", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ((Style2)table.Style).Name);
             writer.WriteEndElement();
         }
         // A negative value omits tblW. Zero is written as auto width, and a positive value as a
         // fixed width.
-        if (table.IsInline >= 0f)
+        if (table.PreferredWidth >= 0f)
         {
             writer.WriteStartElement("tblW", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
-            writer.WriteAttributeString("w", "w", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ToTwips(table.IsInline));
-            if (table.IsInline == 0f)
+            writer.WriteAttributeString("w", "w", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ToTwips(table.PreferredWidth));
+            if (table.PreferredWidth == 0f)
             {
                 writer.WriteAttributeString("w", "type", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", "auto");
             }
             writer.WriteEndElement();
         }
         string alignment = string.Empty;
-        switch (table.ContainingSpan)
+        switch (table.Alignment)
         {
             case ContentAlignment.TopCenter:
             case ContentAlignment.MiddleCenter:
@@ -70,12 +70,12 @@ internal partial class DocxPackageWriter
         // code read the last element and the loop below take differences.
         List<float> gridLines = new List<float>();
         gridLines.Add(0f);
-        if (table.LeftColor.Count > 0)
+        if (table.ColumnValues.Count > 0)
         {
             float position = 0f;
-            for (int columnIndex = 0; columnIndex < table.LeftColor.Count; columnIndex++)
+            for (int columnIndex = 0; columnIndex < table.ColumnValues.Count; columnIndex++)
             {
-                position += table.LeftColor[columnIndex];
+                position += table.ColumnValues[columnIndex];
                 gridLines.Add(position);
             }
         }
@@ -84,10 +84,10 @@ internal partial class DocxPackageWriter
             // With no explicit column widths, grid lines are collected from the cumulative right
             // edges of every cell in every row. Edges within 2 points of an existing line are
             // merged, so rounding noise does not add slivers of columns.
-            for (int rowIndex = 0; rowIndex < table.ContainingRow.Count; rowIndex++)
+            for (int rowIndex = 0; rowIndex < table.Rows.Count; rowIndex++)
             {
                 float position = 0f;
-                for (int columnIndex = 0; columnIndex < table.ContainingParagraph; columnIndex++)
+                for (int columnIndex = 0; columnIndex < table.ColumnCount; columnIndex++)
                 {
                     RtfCell cell = table[rowIndex, columnIndex];
                     if (cell != null && cell.IsMainMerged)
@@ -130,9 +130,9 @@ internal partial class DocxPackageWriter
             previous = gridLines[index];
         }
         writer.WriteEndElement();
-        for (int rowIndex = 0; rowIndex < table.ContainingRow.Count; rowIndex++)
+        for (int rowIndex = 0; rowIndex < table.Rows.Count; rowIndex++)
         {
-            this.WriteTableRow(writer, table.ContainingRow[rowIndex], gridLines);
+            this.WriteTableRow(writer, table.Rows[rowIndex], gridLines);
         }
         writer.WriteEndElement();
     }
@@ -144,42 +144,42 @@ internal partial class DocxPackageWriter
         writer.WriteAttributeString("w", "rsidR", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", "00000000");
         writer.WriteAttributeString("w", "rsidRPr", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", "00C871B3");
         writer.WriteStartElement("tblPrEx", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
-        if (row.HorizontalColor.ContainingBlock != null && colorFormatter.Content.ContainingSection.Contains(row.HorizontalColor.ContainingBlock))
+        if (row.Table.Style != null && colorFormatter.Content.Styles.Contains(row.Table.Style))
         {
             writer.WriteStartElement("tblStyle", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
-            writer.WriteAttributeString("w", "val", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ((Style2)row.HorizontalColor.ContainingBlock).Name);
+            writer.WriteAttributeString("w", "val", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ((Style2)row.Table.Style).Name);
             writer.WriteEndElement();
         }
         writer.WriteStartElement("tblCellMar", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
         writer.WriteStartElement("top", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
-        writer.WriteAttributeString("w", "w", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", row.IsInline.ToString(CultureInfo.InvariantCulture));
+        writer.WriteAttributeString("w", "w", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", row.SpacingTop.ToString(CultureInfo.InvariantCulture));
         writer.WriteAttributeString("w", "type", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", "dxa");
         writer.WriteEndElement();
         writer.WriteStartElement("bottom", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
-        writer.WriteAttributeString("w", "w", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", row.LeftColor.ToString(CultureInfo.InvariantCulture));
+        writer.WriteAttributeString("w", "w", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", row.SpacingBottom.ToString(CultureInfo.InvariantCulture));
         writer.WriteAttributeString("w", "type", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", "dxa");
         writer.WriteEndElement();
         writer.WriteEndElement();
         writer.WriteEndElement();
         // The last grid line is the full table width, because the grid always starts at 0.
         float rowWidth = gridLines[gridLines.Count - 1];
-        if (row.LeftWidth != 0f || row.ContainingCell != 100)
+        if (row.Height != 0f || row.WidthPercent != 100)
         {
             writer.WriteStartElement("trPr", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
-            if (row.LeftWidth != 0f)
+            if (row.Height != 0f)
             {
                 writer.WriteStartElement("trHeight", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
                 // Clamps the height to at least 1 point, so a negative or tiny nonzero height
                 // still writes a positive trHeight.
-                writer.WriteAttributeString("w", "val", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ToTwips(Math.Max(1f, row.LeftWidth)));
+                writer.WriteAttributeString("w", "val", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ToTwips(Math.Max(1f, row.Height)));
                 writer.WriteEndElement();
             }
-            if (row.ContainingCell != 100)
+            if (row.WidthPercent != 100)
             {
                 // Shrinks the row to the given percentage and reports the cut part as trailing
                 // grid space. Example: a 400-point row at 75 percent leaves 100 points in wAfter,
                 // and 300 points are used for the cells.
-                float remaining = rowWidth * (1f - (float)row.ContainingCell / 100f);
+                float remaining = rowWidth * (1f - (float)row.WidthPercent / 100f);
                 rowWidth -= remaining;
                 writer.WriteStartElement("gridAfter", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
                 writer.WriteAttributeString("w", "val", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", "1");
@@ -192,7 +192,7 @@ internal partial class DocxPackageWriter
             writer.WriteEndElement();
         }
         string alignment = string.Empty;
-        switch (((AlignedItem)row).Parent)
+        switch (((AlignedItem)row).Alignment)
         {
             case ContentAlignment.TopCenter:
             case ContentAlignment.MiddleCenter:
@@ -213,9 +213,9 @@ internal partial class DocxPackageWriter
         }
         float position = 0f;
         // Writes at most 63 cells per row. Any cells beyond that are dropped from the output.
-        for (int cellIndex = 0; cellIndex < Math.Min(63, row.ContainingSection.Count); )
+        for (int cellIndex = 0; cellIndex < Math.Min(63, row.Cells.Count); )
         {
-            RtfCell cell = row.ContainingSection[cellIndex];
+            RtfCell cell = row.Cells[cellIndex];
             position = this.WriteTableCell(writer, cell, position, rowWidth, gridLines);
             // For a cell that fails this check, the merge count is read from its linked cell
             // rather than from the cell itself.
@@ -282,7 +282,7 @@ internal partial class DocxPackageWriter
             }
             writer.WriteEndElement();
         }
-        if (cell.Table.ContainingBlock == null || !((RtfBorders)cell).HasNoBorders)
+        if (cell.Table.Style == null || !((RtfBorders)cell).HasNoBorders)
         {
             this.WriteBorders(writer, "tcBorders", cell, true);
             this.WriteCellMargins(writer, "tcMar", cell);
@@ -312,7 +312,7 @@ internal partial class DocxPackageWriter
             writer.WriteEndElement();
         }
         string verticalAlignment = string.Empty;
-        switch (((AlignedItem)cell).Parent)
+        switch (((AlignedItem)cell).Alignment)
         {
             case ContentAlignment.MiddleLeft:
             case ContentAlignment.MiddleCenter:
@@ -365,7 +365,7 @@ internal partial class DocxPackageWriter
                     writer.WriteAttributeString("w", "after", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", "0");
                     writer.WriteEndElement();
                     string alignment = string.Empty;
-                    switch (((AlignedItem)cell).Parent)
+                    switch (((AlignedItem)cell).Alignment)
                     {
                         case ContentAlignment.TopCenter:
                         case ContentAlignment.MiddleCenter:
@@ -429,10 +429,10 @@ internal partial class DocxPackageWriter
         writer.WriteStartElement("sectPr", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
         // Only the final section gets the distinct revision id.
         writer.WriteAttributeString("w", "rsidR", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", isLast ? "003E491C" : "00000000");
-        if (section.ContainingSpan != 0)
+        if (section.BreakType != 0)
         {
             writer.WriteStartElement("type", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
-            switch (section.ContainingSpan)
+            switch (section.BreakType)
             {
                 case RtfBorderSide.EvenPage:
                     writer.WriteAttributeString("w", "val", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", "evenPage");
@@ -446,9 +446,9 @@ internal partial class DocxPackageWriter
             }
             writer.WriteEndElement();
         }
-        if (section.TopColor.Paragraphs.Count > 0)
+        if (section.Header.Paragraphs.Count > 0)
         {
-            string headerPart = this.AddStoryPart(section.TopColor);
+            string headerPart = this.AddStoryPart(section.Header);
             // The relationship id is the 1-based position of the story part in the current part's
             // target list. This depends on AddStoryPart having registered the part there first.
             int headerId = 1 + hyperlinkTargets[currentPartName].IndexOf(headerPart);
@@ -457,16 +457,16 @@ internal partial class DocxPackageWriter
             writer.WriteAttributeString("r", "id", "http://schemas.openxmlformats.org/officeDocument/2006/relationships", string.Format("rId{0}", headerId));
             writer.WriteEndElement();
         }
-        if (section.LeftColor.Paragraphs.Count > 0)
+        if (section.Footer.Paragraphs.Count > 0)
         {
-            string footerPart = this.AddStoryPart(section.LeftColor);
+            string footerPart = this.AddStoryPart(section.Footer);
             int footerId = 1 + hyperlinkTargets[currentPartName].IndexOf(footerPart);
             writer.WriteStartElement("footerReference", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
             writer.WriteAttributeString("w", "type", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", "default");
             writer.WriteAttributeString("r", "id", "http://schemas.openxmlformats.org/officeDocument/2006/relationships", string.Format("rId{0}", footerId));
             writer.WriteEndElement();
         }
-        var pageSize = section.IsBlockContainer;
+        var pageSize = section.PageSize;
         // Points are converted to twips (times 20) and capped at 32767. Example: a 612-point width
         // becomes 12240.
         int pageWidth = Math.Min((int)Math.Round((double)(pageSize.Width * 20f)), 32767);
@@ -482,12 +482,12 @@ internal partial class DocxPackageWriter
         }
         writer.WriteEndElement();
         writer.WriteStartElement("pgMar", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
-        writer.WriteAttributeString("w", "top", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ToTwips(section.ContainingRow));
-        writer.WriteAttributeString("w", "right", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ToTwips(section.ContainingParagraph));
-        writer.WriteAttributeString("w", "bottom", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ToTwips(section.ContainingSection));
-        writer.WriteAttributeString("w", "left", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ToTwips(section.ContainingCell));
-        writer.WriteAttributeString("w", "header", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ToTwips(section.RightColor));
-        writer.WriteAttributeString("w", "footer", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ToTwips(section.BottomColor));
+        writer.WriteAttributeString("w", "top", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ToTwips(section.TopMargin));
+        writer.WriteAttributeString("w", "right", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ToTwips(section.RightMargin));
+        writer.WriteAttributeString("w", "bottom", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ToTwips(section.BottomMargin));
+        writer.WriteAttributeString("w", "left", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ToTwips(section.LeftMargin));
+        writer.WriteAttributeString("w", "header", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ToTwips(section.HeaderDistance));
+        writer.WriteAttributeString("w", "footer", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ToTwips(section.FooterDistance));
         writer.WriteAttributeString("w", "gutter", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", "0");
         writer.WriteEndElement();
         if (((RtfBorders)section).TopWidth > 0f || ((RtfBorders)section).BottomWidth > 0f || ((RtfBorders)section).LeftWidth > 0f || ((RtfBorders)section).RightWidth > 0f)
@@ -495,18 +495,18 @@ internal partial class DocxPackageWriter
             this.WriteBorders(writer, "pgBorders", section);
         }
         writer.WriteStartElement("cols", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
-        int columnCount = section.Parent.Count;
+        int columnCount = section.Columns.Count;
         bool hasWidths = false;
         if (columnCount > 0)
         {
-            writer.WriteAttributeString("w", "num", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", section.Parent.Count.ToString());
+            writer.WriteAttributeString("w", "num", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", section.Columns.Count.ToString());
         }
-        writer.WriteAttributeString("w", "space", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ToTwips(section.HorizontalColor));
+        writer.WriteAttributeString("w", "space", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ToTwips(section.ColumnSpacing));
         // Per-column col elements are written only when at least one width differs from -1.
         // Otherwise Word spaces the columns evenly.
         for (int i = 0; i < columnCount; i++)
         {
-            if (section.Parent[i].Width != -1f)
+            if (section.Columns[i].Width != -1f)
             {
                 hasWidths = true;
                 break;
@@ -516,7 +516,7 @@ internal partial class DocxPackageWriter
         {
             for (int i = 0; i < columnCount; i++)
             {
-                RtfColumn column = section.Parent[i];
+                RtfColumn column = section.Columns[i];
                 writer.WriteStartElement("col", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
                 if (column.Width != -1f)
                 {
@@ -525,7 +525,7 @@ internal partial class DocxPackageWriter
                 // The last column gets no trailing space, because nothing follows it.
                 if (i < columnCount - 1)
                 {
-                    writer.WriteAttributeString("w", "space", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ToTwips(column.IsBlockContainer));
+                    writer.WriteAttributeString("w", "space", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ToTwips(column.Space));
                 }
                 writer.WriteEndElement();
             }
@@ -541,10 +541,10 @@ internal partial class DocxPackageWriter
     {
         Paragraph2 paragraph = null;
         List<SectionProperties> subSections = new List<SectionProperties>();
-        TocField tocField = section.LeftStyle;
+        TocField tocField = section.Toc;
         // Inline items are gathered into one paragraph until a block item arrives. That block item
         // then flushes the pending paragraph and is written on its own.
-        foreach (RtfNode item in section.IsInline)
+        foreach (RtfNode item in section.Paragraphs)
         {
             if (!(item is ContentBlock))
             {
@@ -562,7 +562,7 @@ internal partial class DocxPackageWriter
                         }
                         if (item is Picture2)
                         {
-                            paragraph.Alignment = ((Picture2)item).LeftWidth;
+                            paragraph.Alignment = ((Picture2)item).Alignment;
                         }
                         paragraph.Add(item);
                     }

@@ -182,7 +182,7 @@ internal partial class DocxPackageWriter
 		WriteNamespaceDeclarations(writer, BorderFlags.Option14);
 		// One font element is written per entry in the content's font list. Duplicates in that
 		// list are written again as they are.
-		foreach (RtfFont item in colorFormatter.Content.ContainingParagraph)
+		foreach (RtfFont item in colorFormatter.Content.Fonts)
 		{
 			Font font = item.SourceFont;
 			string name = item.StoredName;
@@ -461,7 +461,7 @@ internal partial class DocxPackageWriter
 		{
 			templateIndex++;
 			writer.WriteStartElement("abstractNum", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
-			writer.WriteAttributeString("w", "abstractNumId", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", definition.IsBlockContainer.ToString());
+			writer.WriteAttributeString("w", "abstractNumId", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", definition.AbstractNumId.ToString());
 			writer.WriteStartElement("multiLevelType", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
 			if (definition.Style > 0 && definition.Style < 9)
 			{
@@ -469,7 +469,7 @@ internal partial class DocxPackageWriter
 			}
 			else
 			{
-				writer.WriteAttributeString("w", "val", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", listTable.Parent ? "hybridMultilevel" : "multilevel");
+				writer.WriteAttributeString("w", "val", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", listTable.IsNested ? "hybridMultilevel" : "multilevel");
 			}
 			writer.WriteEndElement();
 			writer.WriteStartElement("tmpl", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
@@ -507,15 +507,15 @@ internal partial class DocxPackageWriter
 					writer.WriteEndElement();
 				}
 				writer.WriteStartElement("numFmt", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
-				writer.WriteAttributeString("w", "val", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", NumberFormatToXml(level.ContainingSection));
+				writer.WriteAttributeString("w", "val", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", NumberFormatToXml(level.NumberFormat));
 				writer.WriteEndElement();
 				writer.WriteStartElement("lvlText", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
-				writer.WriteAttributeString("w", "val", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", level.ContainingParagraph);
+				writer.WriteAttributeString("w", "val", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", level.LevelText);
 				writer.WriteEndElement();
 				writer.WriteStartElement("lvlJc", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
-				writer.WriteAttributeString("w", "val", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", AlignmentToXml(level.ContainingSpan));
+				writer.WriteAttributeString("w", "val", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", AlignmentToXml(level.Alignment));
 				writer.WriteEndElement();
-				WriteParagraphProperties(writer, level.IsInline, null, false, true);
+				WriteParagraphProperties(writer, level.ParagraphProperties, null, false, true);
 				WriteRunProperties(writer, level.RunProperties, null, false, false, true);
 				writer.WriteEndElement();
 				levelIndex++;
@@ -528,9 +528,9 @@ internal partial class DocxPackageWriter
 		foreach (KeyValuePair<int, ListDefinition> entry in entries)
 		{
 			writer.WriteStartElement("num", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
-			writer.WriteAttributeString("w", "numId", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", entry.Value.ContainingCell.ToString());
+			writer.WriteAttributeString("w", "numId", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", entry.Value.ListIdValue.ToString());
 			writer.WriteStartElement("abstractNumId", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
-			writer.WriteAttributeString("w", "val", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", entry.Value.IsBlockContainer.ToString());
+			writer.WriteAttributeString("w", "val", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", entry.Value.AbstractNumId.ToString());
 			writer.WriteEndElement();
 			writer.WriteEndElement();
 		}
@@ -612,7 +612,7 @@ internal partial class DocxPackageWriter
 					{
 						// A picture's LeftWidth is copied onto the paragraph being built. When
 						// several pictures share a paragraph, the last one wins.
-						paragraph.Alignment = ((Picture2)item).LeftWidth;
+						paragraph.Alignment = ((Picture2)item).Alignment;
 					}
 					paragraph.Add(item);
 					continue;

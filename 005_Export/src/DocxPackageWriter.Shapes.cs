@@ -91,7 +91,7 @@ internal partial class DocxPackageWriter
 				// not written at all.
 				if (textContent == null || textContent.Count == 0)
 				{
-					textContent = shape.ContainingParagraph;
+					textContent = shape.TextContent;
 					if (textContent == null)
 					{
 						return;
@@ -162,9 +162,9 @@ internal partial class DocxPackageWriter
 			if (element is PointPairShape12) // hack to support flip
 			{
 				SD.Point start = ((PointPairShape12)element).StartPoint;
-				if (start.X > shape.ContainingRow)
+				if (start.X > shape.Left)
 					flipH = true;
-				if (start.Y > shape.ContainingSection)
+				if (start.Y > shape.Top)
 					flipV = true;
 			}
 			if (flipH)
@@ -178,11 +178,11 @@ internal partial class DocxPackageWriter
 			writer.WriteStartElement("off", "http://schemas.openxmlformats.org/drawingml/2006/main");
 			// Offsets are relative to the enclosing drawing's group origin. The drawing ancestor
 			// must exist here, because it is dereferenced without a null check.
-			writer.WriteAttributeString("x", ToTwips(635f * (shape.ContainingRow - drawing.GroupLeft)));
-			writer.WriteAttributeString("y", ToTwips(635f * (shape.ContainingSection - drawing.GroupTop)));
+			writer.WriteAttributeString("x", ToTwips(635f * (shape.Left - drawing.GroupLeft)));
+			writer.WriteAttributeString("y", ToTwips(635f * (shape.Top - drawing.GroupTop)));
 			writer.WriteEndElement();
 			writer.WriteStartElement("ext", "http://schemas.openxmlformats.org/drawingml/2006/main");
-			writer.WriteAttributeString("cx", ToTwips(635f * shape.IsInline));
+			writer.WriteAttributeString("cx", ToTwips(635f * shape.Width));
 			writer.WriteAttributeString("cy", ToTwips(635f * shape.Height));
 			writer.WriteEndElement();
 			writer.WriteEndElement();
@@ -230,7 +230,7 @@ internal partial class DocxPackageWriter
 				writer.WriteStartElement("ln", "http://schemas.openxmlformats.org/drawingml/2006/main");
 				// LineWeight is written unscaled, so it must already be in EMU; the legacy branch
 				// treats the same value as EMU too (9525 = 0.75pt).
-				writer.WriteAttributeString("w", shape.Document.ToString()); // EMU
+				writer.WriteAttributeString("w", shape.LineWidth.ToString()); // EMU
 				if (element.Pattern != CompoundBorderType.Single)
 				{
 					writer.WriteAttributeString("cmpd", CompoundTypeToXml(element.Pattern));
@@ -305,12 +305,12 @@ internal partial class DocxPackageWriter
 			#region pic
 			if (shape.Picture != null)
 			{
-				string link = this.RegisterImage(shape.Picture.Parent, shape.Picture.VerticalColor);
+				string link = this.RegisterImage(shape.Picture.Image, shape.Picture.ImageFormat);
 				// The relationship id is the image link's position in the current part's target
 				// list plus one. The link must already be registered there, or IndexOf returns -1
 				// and the id becomes rId0.
 				int relationshipId = 1 + this.hyperlinkTargets[this.currentPartName].IndexOf(link);
-				float pictureWidth = shape.IsInline;
+				float pictureWidth = shape.Width;
 				float pictureHeight = shape.Height;
 				writer.WriteStartElement("pic", "pic", "http://schemas.openxmlformats.org/drawingml/2006/picture");
 				writer.WriteAttributeString("xmlns", "pic", null, "http://schemas.openxmlformats.org/drawingml/2006/picture");
@@ -342,20 +342,20 @@ internal partial class DocxPackageWriter
 					writer.WriteAttributeString("l", ToTwips(cropScaleX * shape.Picture.CropLeft));
 					pictureWidth -= shape.Picture.CropLeft;
 				}
-				if (shape.Picture.LeftColor != 0f)
+				if (shape.Picture.CropRight != 0f)
 				{
-					writer.WriteAttributeString("r", ToTwips(cropScaleX * shape.Picture.LeftColor));
-					pictureWidth -= shape.Picture.LeftColor;
+					writer.WriteAttributeString("r", ToTwips(cropScaleX * shape.Picture.CropRight));
+					pictureWidth -= shape.Picture.CropRight;
 				}
 				if (shape.Picture.CropTop != 0f)
 				{
 					writer.WriteAttributeString("t", ToTwips(cropScaleY * shape.Picture.CropTop));
 					pictureHeight -= shape.Picture.CropTop;
 				}
-				if (shape.Picture.RightColor != 0f)
+				if (shape.Picture.CropBottom != 0f)
 				{
-					writer.WriteAttributeString("b", ToTwips(cropScaleY * shape.Picture.RightColor));
-					pictureHeight -= shape.Picture.RightColor;
+					writer.WriteAttributeString("b", ToTwips(cropScaleY * shape.Picture.CropBottom));
+					pictureHeight -= shape.Picture.CropBottom;
 				}
 				writer.WriteEndElement(); // srcRect
 				writer.WriteStartElement("stretch", "http://schemas.openxmlformats.org/drawingml/2006/main");
@@ -374,8 +374,8 @@ internal partial class DocxPackageWriter
 				writer.WriteStartElement("off", "http://schemas.openxmlformats.org/drawingml/2006/main");
 				// Unlike the shape above, picture offsets are not made relative to the group
 				// origin.
-				writer.WriteAttributeString("x", ToTwips(635f * shape.ContainingRow));
-				writer.WriteAttributeString("y", ToTwips(635f * shape.ContainingSection));
+				writer.WriteAttributeString("x", ToTwips(635f * shape.Left));
+				writer.WriteAttributeString("y", ToTwips(635f * shape.Top));
 				writer.WriteEndElement();
 				writer.WriteStartElement("ext", "http://schemas.openxmlformats.org/drawingml/2006/main");
 				writer.WriteAttributeString("cx", ToTwips(635f * pictureWidth));
@@ -471,11 +471,11 @@ internal partial class DocxPackageWriter
 			}
 			// Legacy coordinates are written as the float value times 20, rounded, so 12.3 becomes
 			// 246.
-			int left = (int)System.Math.Round((double)shape.ContainingRow * 20);
-			int top = (int)System.Math.Round((double)shape.ContainingSection * 20);
+			int left = (int)System.Math.Round((double)shape.Left * 20);
+			int top = (int)System.Math.Round((double)shape.Top * 20);
 			// Width alone is padded by 5 units. The freeform coordsize below subtracts 1 from this
 			// padded width.
-			int shapeWidth = 5 + (int)System.Math.Round((double)shape.IsInline * 20);
+			int shapeWidth = 5 + (int)System.Math.Round((double)shape.Width * 20);
 			int shapeHeight = (int)System.Math.Round((double)shape.Height * 20);
 
 			List<string[]> attributeParts;
@@ -648,16 +648,16 @@ internal partial class DocxPackageWriter
 					// Clearing the name makes the picture frame's id the generated "_x0000_s" form
 					// below.
 					shapeName = string.Empty;
-					if (shape.Picture != null && shape.Picture.Parent != null)
+					if (shape.Picture != null && shape.Picture.Image != null)
 					{
-						string link = this.RegisterImage(shape.Picture.Parent, shape.Picture.VerticalColor);
+						string link = this.RegisterImage(shape.Picture.Image, shape.Picture.ImageFormat);
 						// Backslashes are normalised before the lookup, so the registered link
 						// must already use forward slashes to be found.
 						link = link.Replace('\\', '/');
 						int relationshipId = 1 + this.hyperlinkTargets[this.currentPartName].IndexOf(link);
 						attributeParts = new List<string[]>();
 						attributeParts.Add(new string[] { "r", "id", string.Format("rId{0}", relationshipId) });
-						attributeParts.Add(new string[] { "o", "title", shape.Picture.IsBlockContainer });
+						attributeParts.Add(new string[] { "o", "title", shape.Picture.Description });
 						elements.Add("imagedata", attributeParts);
 					}
 					else
@@ -691,7 +691,7 @@ internal partial class DocxPackageWriter
 					textContent = ((RtfShape)element).Content;
 					if (textContent == null || textContent.Count == 0)
 					{
-						textContent = shape.ContainingParagraph;
+						textContent = shape.TextContent;
 					}
 					#endregion
 					break;
@@ -727,7 +727,7 @@ internal partial class DocxPackageWriter
 				}
 				// Stroke attributes are written for a visible line colour when the line is stroked
 				// with weight 0 or has any positive weight.
-				if (!ThemeColor.IsTransparent(shape.LineColor) && ((shape.HasLine && shape.Document == 0) || shape.Document > 0))
+				if (!ThemeColor.IsTransparent(shape.LineColor) && ((shape.HasLine && shape.LineWidth == 0) || shape.LineWidth > 0))
 				{
 					if (!shape.HasLine && !ThemeColor.IsBlack(shape.LineColor) && !attributes.ContainsKey("stroked"))
 					{
@@ -739,13 +739,13 @@ internal partial class DocxPackageWriter
 					}
 					// Weight 9525 EMU (0.75pt) is omitted as the default. Other weights become
 					// points at 12700 EMU per point, so 25400 gives 2pt.
-					if (shape.Document == 0)
+					if (shape.LineWidth == 0)
 					{
 						attributes.Add("strokeweight", "0");
 					}
-					else if (shape.Document != 9525)
+					else if (shape.LineWidth != 9525)
 					{
-						attributes.Add("strokeweight", string.Format("{0}pt", FormatFloatNoLeadingZero(shape.Document / 12700f)));
+						attributes.Add("strokeweight", string.Format("{0}pt", FormatFloatNoLeadingZero(shape.LineWidth / 12700f)));
 					}
 					string dashStyle = DashStyleToPattern((DashStyle2)shape.LineDashing);
 					if (!string.IsNullOrEmpty(dashStyle))

@@ -50,7 +50,7 @@ internal class StyleSheet : RtfObjectCollection {
         get { return this.nextParagraphStyleId; }
     }
 
-    internal int IsBlockContainer {
+    internal int NextStyleId {
         get { return this.nextStyleId; }
     }
 
@@ -67,7 +67,7 @@ internal class StyleSheet : RtfObjectCollection {
                     found = style;
                 // A negative id means any style of the kind will do, so the first one found is
                 // returned.
-                if (id < 0 || id == style.ContainingRow)
+                if (id < 0 || id == style.Id)
                     return style;
             }
         }
@@ -80,24 +80,24 @@ internal class StyleSheet : RtfObjectCollection {
     /// skipped as unknown.
     /// </summary>
     internal override void ReadRtf(RtfReader reader) {
-        int startDepth = ((RtfReaderBase)(reader)).Depth;
+        int startDepth = reader.Depth;
         // The control word "\s" is carrying style number (IS) value.
         // The control word "\cs" is carrying character style number (ISCS) value.
         while (reader.Read(true, false)) {
-            switch (((RtfReaderBase)(reader)).CurrentKind) {
+            switch (reader.CurrentKind) {
                 case (TokenKind.GroupOpen):
                 case (TokenKind.GroupClose): {
-                        RtfGroup group = (RtfGroup)(((RtfReaderBase)(reader)).Current);
+                        RtfGroup group = (RtfGroup)(reader.Current);
                         // Depth falling below the starting depth on a closing group means the
                         // style sheet group itself has ended.
-                        if (startDepth > ((RtfReaderBase)(reader)).Depth && group.IsClosing)
+                        if (startDepth > reader.Depth && group.IsClosing)
                             return;
                         // Peeks one token ahead and then steps back, so the style reader starts at
                         // the group's first control word.
                         if (!reader.Read())
                             continue;
                         reader.Unread();
-                        switch (((RtfReaderBase)(reader)).CurrentText) {
+                        switch (reader.CurrentText) {
                             case "s":
                                 var paragraphStyle = new ParagraphStyle((RtfNode)(this));
                                 paragraphStyle.ReadRtf(reader);
@@ -184,7 +184,7 @@ internal class StyleSheet : RtfObjectCollection {
     public override RtfObjectCollection Clone(RtfNode owner) {
         if (!(owner is WordDocument))
             throw new FormatException("The owner is RTF document main section only.");
-        var styles = ((WordDocument)(owner)).ContainingSection;
+        var styles = ((WordDocument)(owner)).Styles;
         styles.Clear();
         for(int index = 0; index < Count; index++) {
             var style = ((Style2)(this[index].Clone()));
@@ -201,13 +201,13 @@ internal class StyleSheet : RtfObjectCollection {
     internal override bool ValidateItem(RtfNode item) {
         if (!(item is Style2))
             throw new ArgumentException("Collection for only RTF style objects.");
-        if (((Style2)(item)).ContainingRow < 0) {
+        if (((Style2)(item)).Id < 0) {
             if (item is ParagraphStyle) {
-                ((Style2)(item)).ContainingRow = nextParagraphStyleId;
+                ((Style2)(item)).Id = nextParagraphStyleId;
                 nextParagraphStyleId++;
             }
             else {
-                ((Style2)(item)).ContainingRow = nextStyleId;
+                ((Style2)(item)).Id = nextStyleId;
                 nextStyleId++;
             }
         }
@@ -253,21 +253,21 @@ internal abstract class Style2 : RtfNode {
     }
 
     // The style display name
-    public string IsBlockContainer {
+    public string DisplayName {
         // Falls back to Name when no display name is set.
         get { return (displayName == null) ? this.Name : displayName; }
         set { displayName = value; }
     }
 
     // The style reference name
-    public string ContainingCell {
+    public string ReferenceName {
         // Shares its backing field with Name, so setting either one changes both.
         get { return (name == null) ? "" : name; }
         set { name = value; }
     }
 
     // Style language
-    public System.Globalization.CultureInfo ContainingParagraph {
+    public System.Globalization.CultureInfo Culture {
         // Initialize always sets a culture, so the document culture is used only after the field
         // has been set to null.
         get { return (culture == null) ? this.Document.Culture : culture; }
@@ -275,23 +275,23 @@ internal abstract class Style2 : RtfNode {
     }
 
     // An id
-    internal int ContainingRow {
+    internal int Id {
         get { return id; }
         set { id = value; }
     }
 
-    internal int ContainingSection {
+    internal int UiPriority {
         get { return auxiliaryA; }
         set { auxiliaryA = value; }
     }
 
-    internal int ContainingBlock {
+    internal int NextStyleId {
         get { return auxiliaryB; }
         set { auxiliaryB = value; }
     }
 
     // Parent STYLE
-    internal Style2 ContainingSpan {
+    internal Style2 ParentStyle {
         get { return parentStyle; }
         set { parentStyle = value; }
     }
@@ -322,7 +322,7 @@ internal abstract class AlignedItem : BorderedFrame {
     private void Initialize() {
     }
 
-    public System.Drawing.ContentAlignment Parent {
+    public System.Drawing.ContentAlignment Alignment {
         get { return alignment; }
         set { alignment = value; }
     }
@@ -359,7 +359,7 @@ internal class Table2 : BorderedFrame, GroupNode, IRtfWritable {
         Initialize();
         rows = new TableRowCollection(this);
         for(int iter = 0; iter < rowCount; iter++)
-            rows.Add(new RtfRow(this.ContainingRow, cellCount));
+            rows.Add(new RtfRow(this.Rows, cellCount));
         columnCount = cellCount;
     }
 
@@ -374,7 +374,7 @@ internal class Table2 : BorderedFrame, GroupNode, IRtfWritable {
         headerIndex = -1;
     }
 
-    public bool Parent {
+    public bool IsHeaderRepeated {
         get {
             return isHeaderRepeated;
         }
@@ -383,7 +383,7 @@ internal class Table2 : BorderedFrame, GroupNode, IRtfWritable {
         }
     }
 
-    public bool LeftWidth {
+    public bool IsHeaderRow {
         get {
             return isHeaderRow;
         }
@@ -392,7 +392,7 @@ internal class Table2 : BorderedFrame, GroupNode, IRtfWritable {
         }
     }
 
-    public int IsBlockContainer {
+    public int HeaderIndex {
         get {
             return headerIndex;
         }
@@ -402,7 +402,7 @@ internal class Table2 : BorderedFrame, GroupNode, IRtfWritable {
     }
 
     // How many columns, maximum
-    public int ContainingParagraph {
+    public int ColumnCount {
         get {
             return columnCount;
         }
@@ -413,7 +413,7 @@ internal class Table2 : BorderedFrame, GroupNode, IRtfWritable {
     }
 
     // Get table rows
-    public TableRowCollection ContainingRow {
+    public TableRowCollection Rows {
         get { return this.rows; }
     }
 
@@ -421,10 +421,10 @@ internal class Table2 : BorderedFrame, GroupNode, IRtfWritable {
     public RtfCell this[int row, int col] {
         // Returns null rather than throwing when the row or column is past the end. Negative
         // indexes are not checked here.
-        get { return ((row < this.rows.Count && col < this.rows[row].ContainingSection.Count) ? rows[row].ContainingSection[col] : null); }
+        get { return ((row < this.rows.Count && col < this.rows[row].Cells.Count) ? rows[row].Cells[col] : null); }
     }
 
-    public TableStyle ContainingBlock {
+    public TableStyle Style {
         get {
             return tableStyle;
         }
@@ -434,27 +434,27 @@ internal class Table2 : BorderedFrame, GroupNode, IRtfWritable {
         }
     }
 
-    public System.Drawing.ContentAlignment ContainingSpan {
+    public System.Drawing.ContentAlignment Alignment {
         get { return this.alignment; }
         set { this.alignment = value; }
     }
 
-    internal float IsInline {
+    internal float PreferredWidth {
         get { return secondMeasure; }
         set { secondMeasure = value; }
     }
 
-    internal List<float> LeftColor {
+    internal List<float> ColumnValues {
         get { return this.columnValues; }
     }
 
-    internal float RightColor {
+    internal float Indent {
         get { return this.firstMeasure; }
         set { this.firstMeasure = value; }
     }
 
     // The nesting level of the current table.
-    internal int BottomColor {
+    internal int NestingLevel {
         get {
             // A top-level table gives 1, and each enclosing Table2 adds one.
             return (1 + this.CountAncestors(typeof(Table2)));
@@ -508,9 +508,9 @@ internal class Table2 : BorderedFrame, GroupNode, IRtfWritable {
     internal override void RegisterColors(DocumentContext context) {
         // A named table style is registered in the document's style collection only once, even
         // when several tables share it.
-        if(this.tableStyle != null && !string.IsNullOrEmpty(this.tableStyle.Name) && !context.Content.ContainingSection.Contains(this.tableStyle)) {
+        if(this.tableStyle != null && !string.IsNullOrEmpty(this.tableStyle.Name) && !context.Content.Styles.Contains(this.tableStyle)) {
             this.tableStyle.RegisterColors(context);
-            context.Content.ContainingSection.Add(this.tableStyle);
+            context.Content.Styles.Add(this.tableStyle);
         }
         rows.RegisterColors(context);
         base.RegisterColors(context);
@@ -537,10 +537,10 @@ internal class Table2 : BorderedFrame, GroupNode, IRtfWritable {
 
         // Collect the columns positions. These are our columns boudaries.
         for(int rowIndx = 0; rowIndx < rowQty; rowIndx++) {
-            int cellQty = this.rows[rowIndx].ContainingSection.Count;
+            int cellQty = this.rows[rowIndx].Cells.Count;
             maxColQty = Math.Max(maxColQty, cellQty);
             for(int cellIndx = 0; cellIndx < cellQty; cellIndx++) {
-                RtfCell m = this.rows[rowIndx].ContainingSection[cellIndx];
+                RtfCell m = this.rows[rowIndx].Cells[cellIndx];
                 // Horizontally merged cells add no boundary of their own, because they continue
                 // the cell to their left.
                 if(m.RawMergeKind == CellMergeType.HorizontallyMerged)
@@ -558,7 +558,7 @@ internal class Table2 : BorderedFrame, GroupNode, IRtfWritable {
         }
         // The column count is the larger of the widest row and the number of distinct boundaries.
         // The value is stored on the table and also used as the loop limit below.
-        ContainingParagraph = maxColQty = Math.Max(maxColQty, colsXPos.Count); // Assign table columns count
+        ColumnCount = maxColQty = Math.Max(maxColQty, colsXPos.Count); // Assign table columns count
 
         // Repeats the last boundary until there is one per column, so the padding loop below can
         // index colsXPos by column.
@@ -570,16 +570,16 @@ internal class Table2 : BorderedFrame, GroupNode, IRtfWritable {
             var r = rows[rowIndx];
             // Pads short rows. Each new cell ends at the next boundary, and its width is the gap
             // from the previous boundary.
-            for(int colIndx = rows[rowIndx].ContainingSection.Count; colIndx < maxColQty; colIndx++) {
-                var c = new RtfCell(r.ContainingSection);
+            for(int colIndx = rows[rowIndx].Cells.Count; colIndx < maxColQty; colIndx++) {
+                var c = new RtfCell(r.Cells);
                 c.CellX = colsXPos[colIndx];
                 c.StoredWidth = c.CellX - colsXPos[colIndx - 1];
-                r.ContainingSection.Add(c);
+                r.Cells.Add(c);
             }
 
             //<  recognize contructed columns from verticaly merged cells >//
             for(int colIndx = 0; colIndx < maxColQty; colIndx++) {
-                var c = r.ContainingSection[colIndx];
+                var c = r.Cells[colIndx];
                 CellMergeType mergeKind = c.RawMergeKind;
                 if(c.IsMainMerged) {
                     int j2 = colIndx;
@@ -591,7 +591,7 @@ internal class Table2 : BorderedFrame, GroupNode, IRtfWritable {
                     }
                     // Create the new cells which construct the width of the current collomn.
                     for(int j3 = colIndx; j3 < j2; j3++)
-                        r.ContainingSection.InsertItem((colIndx + 1), new RtfCell(r.ContainingSection));
+                        r.Cells.InsertItem((colIndx + 1), new RtfCell(r.Cells));
                     // Span width counts the cell itself plus every boundary it covers. For
                     // example, j2 = colIndx + 2 gives w = 3.
                     int w = (j2 - colIndx + 1); // Constructed collumns
@@ -599,13 +599,13 @@ internal class Table2 : BorderedFrame, GroupNode, IRtfWritable {
 
                     // Reculculate constructed collumns width
                     if(w > 1) {
-                        float cellSpace = r.ContainingSpan + r.TopColor;
+                        float cellSpace = r.SpacingLeft + r.SpacingRight;
                         // The cell's width, less the spacing between the constructed cells, is
                         // shared equally. For example, width 3.0, spacing 0.1 and w = 3 give (3.0
                         // - 0.2) / 3 ≈ 0.933 each.
                         float width = (c.StoredWidth - (cellSpace * (w - 1))) / w;
                         for(int j = 0; j < w; j++)
-                            r.ContainingSection[colIndx + j].StoredWidth = width;
+                            r.Cells[colIndx + j].StoredWidth = width;
                     }
                 }
                 // A vertically merged cell searches upward for the nearest cell in the same column
@@ -613,11 +613,11 @@ internal class Table2 : BorderedFrame, GroupNode, IRtfWritable {
                 // found.
                 if(mergeKind == CellMergeType.VerticallyMerged) {
                     int k2 = 1;
-                    while(!this.rows[(rowIndx - k2)].ContainingSection[colIndx].IsMainMerged) {
+                    while(!this.rows[(rowIndx - k2)].Cells[colIndx].IsMainMerged) {
                         DocumentContext.ThrowIfNotRtf(k2 < rowIndx);
                         k2++;
                     }
-                    RtfCell u = this.rows[(rowIndx - k2)].ContainingSection[colIndx];
+                    RtfCell u = this.rows[(rowIndx - k2)].Cells[colIndx];
                     DocumentContext.ThrowIfNotRtf(c.ColSpan == u.ColSpan);
                     u.SpanCells((k2 + 1), u.ColSpan);
                 }
@@ -628,10 +628,10 @@ internal class Table2 : BorderedFrame, GroupNode, IRtfWritable {
             for(int colIndx = 0; colIndx < maxColQty; colIndx++) {
                 // Recognize the leftmost cell in the row
                 // The leftmost cell width should be different of other cells width
-                float w = r.ContainingSection[colIndx].StoredWidth;
+                float w = r.Cells[colIndx].StoredWidth;
                 int k2 = 0;
                 for(int cellIndx = 0; cellIndx < maxColQty; cellIndx++) {
-                    if(cellIndx != colIndx && Math.Abs(w - r.ContainingSection[cellIndx].StoredWidth) < minDistBWCols)
+                    if(cellIndx != colIndx && Math.Abs(w - r.Cells[cellIndx].StoredWidth) < minDistBWCols)
                         k2++;
                 }
                 num3 = Math.Max(k2, num3);
@@ -639,16 +639,16 @@ internal class Table2 : BorderedFrame, GroupNode, IRtfWritable {
             for(int colIndx = 0; colIndx < maxColQty; colIndx++) {
                 // Recognize the leftmost cell in the row
                 // The leftmost cell width should be different of other cells width
-                var c = r.ContainingSection[colIndx];
+                var c = r.Cells[colIndx];
                 float w = c.StoredWidth;
                 int k2 = 0;
                 int l2 = 0;
                 for(int cellIndx = 0; cellIndx < maxColQty; cellIndx++) {
                     if(cellIndx == colIndx)
                         continue;
-                    if(r.ContainingSection[cellIndx].IsWidthSet)
+                    if(r.Cells[cellIndx].IsWidthSet)
                         l2++;
-                    else if(Math.Abs(w - r.ContainingSection[cellIndx].StoredWidth) < minDistBWCols)
+                    else if(Math.Abs(w - r.Cells[cellIndx].StoredWidth) < minDistBWCols)
                         k2++;
                 }
                 // Keeps a cell's own width only when at most half the other cells share it, and
@@ -664,7 +664,7 @@ internal class Table2 : BorderedFrame, GroupNode, IRtfWritable {
 
     // Recursive creation of tables, read block inside table row settings
     internal void ReadRow(RtfReader reader) {
-        int startDepth = ((RtfReaderBase)(reader)).Depth;
+        int startDepth = reader.Depth;
         do {
             RtfRow row = new RtfRow(this.rows);
             bool flag = true;
@@ -672,16 +672,16 @@ internal class Table2 : BorderedFrame, GroupNode, IRtfWritable {
             while(flag) {
                 // Skips "nestrow" words, ignorable destinations and anything inside a
                 // "nonesttables" group. Running out of input ends the read.
-                if(((RtfReaderBase)(reader)).CurrentText == "nestrow" || ((RtfReaderBase)(reader)).Depth >= skipDepth || reader.IsIgnorable) {
+                if(reader.CurrentText == "nestrow" || reader.Depth >= skipDepth || reader.IsIgnorable) {
                     if(reader.Read())
                         continue;
                     return;
                 }
-                if(((RtfReaderBase)(reader)).CurrentText == "nonesttables") {
+                if(reader.CurrentText == "nonesttables") {
                     // Remembers the depth of the "nonesttables" group so that everything inside it
                     // is skipped, because that group holds the fallback text for readers without
                     // nested-table support.
-                    skipDepth = ((RtfReaderBase)(reader)).Depth;
+                    skipDepth = reader.Depth;
                     if(reader.Read())
                         continue;
                     return;
@@ -690,11 +690,11 @@ internal class Table2 : BorderedFrame, GroupNode, IRtfWritable {
                 // reader.
                 int position = reader.Position;
                 skipDepth = int.MaxValue;
-                RtfCell cell = new RtfCell(row.ContainingSection);
+                RtfCell cell = new RtfCell(row.Cells);
                 cell.ReadCellContent(reader);
-                if(((RtfReaderBase)(reader)).CurrentKind == TokenKind.ControlWord) {
+                if(reader.CurrentKind == TokenKind.ControlWord) {
                     string word;
-                    switch (word = ((RtfReaderBase)(reader)).CurrentText) {
+                    switch (word = reader.CurrentText) {
                         case "row":
                         case "trowd":
                             flag = false;
@@ -702,14 +702,14 @@ internal class Table2 : BorderedFrame, GroupNode, IRtfWritable {
                         case "nesttableprops":
                             // Consumes the run of property words, then steps back one token so
                             // that row.ReadRtf starts at the row definition.
-                            while (((((RtfReaderBase)(reader)).CurrentText == "nesttableprops") || (((RtfReaderBase)(reader)).CurrentText == "trowd"))) {
+                            while (((reader.CurrentText == "nesttableprops") || (reader.CurrentText == "trowd"))) {
                                 reader.Read();
                             }
                             reader.Unread();
                             flag = false;
                             break;
                         case "nestcell":
-                            row.ContainingSection.Add(cell);
+                            row.Cells.Add(cell);
                             reader.Read();
                             continue;
                         case "cell":
@@ -718,13 +718,13 @@ internal class Table2 : BorderedFrame, GroupNode, IRtfWritable {
                             reader.Seek(position);
                             return;
                         default:
-                            if(((RtfReaderBase)(reader)).Depth >= startDepth)
+                            if(reader.Depth >= startDepth)
                                 continue;
                             return;
                     }
                 }
             }
-            int count = row.TopStyle;
+            int count = row.CellsRead;
             row.ReadRtf(reader);
             // Rows with no cells are not added to the table.
             if(count > 0)
@@ -732,9 +732,9 @@ internal class Table2 : BorderedFrame, GroupNode, IRtfWritable {
 
             // Stops when the reader is still inside a deeper group than the one the read started
             // at.
-            if(startDepth < ((RtfReaderBase)(reader)).Depth) return;
+            if(startDepth < reader.Depth) return;
             if(!reader.Read()) return;
-        } while(reader.IsGroupStart || reader.IsGroupOpen || ((RtfReaderBase)(reader)).CurrentText == "trowd" || (((RtfReaderBase)(reader)).CurrentText == "nestrow"));
+        } while(reader.IsGroupStart || reader.IsGroupOpen || reader.CurrentText == "trowd" || (reader.CurrentText == "nestrow"));
         reader.Unread();
     }
 
@@ -743,8 +743,8 @@ internal class Table2 : BorderedFrame, GroupNode, IRtfWritable {
         for(int rowIndx = 0; rowIndx < this.rows.Count; rowIndx++) {
             RtfRow row = rows[rowIndx];
             int cellIndx = 0;
-            while(cellIndx < row.ContainingSection.Count) {
-                RtfCell cell = row.ContainingSection[cellIndx];
+            while(cellIndx < row.Cells.Count) {
+                RtfCell cell = row.Cells[cellIndx];
                 cell.WriteCellEnd(writer);
                 if(!cell.IsMainMerged)
                     cell = cell.Merged;
