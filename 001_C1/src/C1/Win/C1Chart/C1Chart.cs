@@ -1200,10 +1200,10 @@ namespace C1.Win.C1Chart
 		/// <summary>
 		/// Raises the <see cref="PaintPlotArea"/> event.  For internal use only.
 		/// </summary>
-		internal void OnPaintPlotArea(object a, PaintEventArgs b)
+		internal void OnPaintPlotArea(object sender, PaintEventArgs e)
 		{
 			if (PaintPlotArea != null)
-				PaintPlotArea(a, b);
+				PaintPlotArea(sender, e);
 		}
 
 		internal bool isHandlePaintPlotArea
@@ -1426,9 +1426,9 @@ namespace C1.Win.C1Chart
 		internal void ClearMemberPath()
 		{
 			#region ClearMemberPath()
-			for (int g = 0; g < ChartGroups.Count; g++)
+			for (int groupIndex = 0; groupIndex < ChartGroups.Count; groupIndex++)
 			{
-				foreach (ChartDataSeries ps in ChartGroups[g].ChartData.SeriesList)
+				foreach (ChartDataSeries ps in ChartGroups[groupIndex].ChartData.SeriesList)
 				{
 					ps.X.UnSetData();
 					ps.Y.UnSetData();
@@ -1443,9 +1443,9 @@ namespace C1.Win.C1Chart
 		internal void ReSetMemberPath()
 		{
 			#region ReSetMemberPath()
-			for (int g = 0; g < ChartGroups.Count; g++)
+			for (int groupIndex = 0; groupIndex < ChartGroups.Count; groupIndex++)
 			{
-				foreach (ChartDataSeries ps in ChartGroups[g].ChartData.SeriesList)
+				foreach (ChartDataSeries ps in ChartGroups[groupIndex].ChartData.SeriesList)
 				{
 					ps.X.ReSetData();
 					ps.Y.ReSetData();
@@ -1460,9 +1460,9 @@ namespace C1.Win.C1Chart
 		internal void ResetMemberPath()
 		{
 			#region ResetMemberPath()
-			for (int g = 0; g < ChartGroups.Count; g++)
+			for (int groupIndex = 0; groupIndex < ChartGroups.Count; groupIndex++)
 			{
-				foreach (ChartDataSeries ps in ChartGroups[g].ChartData.SeriesList)
+				foreach (ChartDataSeries ps in ChartGroups[groupIndex].ChartData.SeriesList)
 				{
 					ps.X.DataField = "";
 					ps.Y.DataField = "";

@@ -243,11 +243,11 @@ namespace C1.Win.C1ChartBase
 
 				if (m_owner != null)
 				{
-					baseChart B = m_owner as baseChart;
+					baseChart ownerChart = m_owner as baseChart;
 					// This flag is set only when the direct owner is the chart itself, not a
 					// nested element.
-					if (B != null)
-						B.IsLayoutChanged = true;
+					if (ownerChart != null)
+						ownerChart.IsLayoutChanged = true;
 					m_owner.Invalidate();
 				}
 			}
@@ -295,9 +295,9 @@ namespace C1.Win.C1ChartBase
 			{
 				// Moving the left edge keeps the right edge in place. For example, with X=10 and
 				// Width=50, setting 20 gives X=20 and Width=40.
-				int d = value - m_location.X;
-				m_location.X += d;
-				m_size.Width -= d;
+				int delta = value - m_location.X;
+				m_location.X += delta;
+				m_size.Width -= delta;
 			}
 		}
 
@@ -310,8 +310,8 @@ namespace C1.Win.C1ChartBase
 			set
 			{
 				// Only Width changes, so the left edge stays where it is.
-				int d = value - (m_location.X + m_size.Width);
-				m_size.Width += d;
+				int delta = value - (m_location.X + m_size.Width);
+				m_size.Width += delta;
 			}
 		}
 
@@ -325,9 +325,9 @@ namespace C1.Win.C1ChartBase
 			{
 				// Moving the top edge keeps the bottom edge in place by shrinking or growing
 				// Height by the same amount.
-				int d = value - m_location.Y;
-				m_location.Y += d;
-				m_size.Height -= d;
+				int delta = value - m_location.Y;
+				m_location.Y += delta;
+				m_size.Height -= delta;
 			}
 		}
 
@@ -339,8 +339,8 @@ namespace C1.Win.C1ChartBase
 			}
 			set
 			{
-				int d = value - (m_location.Y + m_size.Height);
-				m_size.Height += d;
+				int delta = value - (m_location.Y + m_size.Height);
+				m_size.Height += delta;
 			}
 		}
 
@@ -432,24 +432,24 @@ namespace C1.Win.C1ChartBase
 		/// </summary>
 		internal virtual int ComputeMargin(int width, int height)
 		{
-			int v = m_rectMarginPercent;
+			int margin = m_rectMarginPercent;
 			if (width > height)
 			{
-				v = v * height;
+				margin = margin * height;
 			}
 			else
 			{
-				v = v * width;
+				margin = margin * width;
 			}
 			// The integer division is done after the multiply, so small sides keep their
 			// precision. For example, a side of 30 gives 150/100 = 1.
-			v /= 100;
+			margin /= 100;
 
-			if (v > m_rectMargin)
+			if (margin > m_rectMargin)
 			{
-				v = m_rectMargin;
+				margin = m_rectMargin;
 			}
-			return v;
+			return margin;
 		}
 
 		/// <summary>
@@ -1068,9 +1068,9 @@ namespace C1.Win.C1ChartBase
 		{
 			if (m_owner != null)
 			{
-				baseChart B = this.m_owner as baseChart;
-				if (B != null)
-					B.IsLayoutChanged = true;
+				baseChart ownerChart = this.m_owner as baseChart;
+				if (ownerChart != null)
+					ownerChart.IsLayoutChanged = true;
 				m_owner.Invalidate(r);
 			}
 		}
