@@ -16,14 +16,14 @@ internal class LocalizedString : IComparable
 	/// <summary>
 	/// Gets or sets the name acting as the key in the table.
 	/// </summary>
-	public string Key { get { return k; } set { k = value; } }
-	private string k;
+	public string Key { get { return key; } set { key = value; } }
+	private string key;
 
 	/// <summary>
 	/// Gets or sets a string which acts as the value in the table.
 	/// </summary>
-	public string Text { get { return v; } set { v = value; } }
-	private string v;
+	public string Text { get { return text; } set { text = value; } }
+	private string text;
 
 	/// <summary>
 	/// Converts a Hashtable to a array of LocalizedString object.
@@ -31,33 +31,33 @@ internal class LocalizedString : IComparable
 	public static LocalizedString[] ParseStrings(Hashtable hash)
 	{
 		// Every key must be a string, or the foreach cast throws.
-		LocalizedString[] aa = new LocalizedString[hash.Count];
+		LocalizedString[] strings = new LocalizedString[hash.Count];
 		int index = 0;
-		foreach (string s in hash.Keys)
+		foreach (string key in hash.Keys)
 		{
-			string v = hash[s] as string;
+			string text = hash[key] as string;
 			// Values that are null or not strings, such as those set to null by ClearHash, are
 			// saved as empty text.
-			if (v == null) v = "";
-			LocalizedString item = new LocalizedString(s, v);
-			aa[index++] = item;
+			if (text == null) text = "";
+			LocalizedString item = new LocalizedString(key, text);
+			strings[index++] = item;
 		}
 		// Sorted by Key so the saved file is stable regardless of Hashtable order.
-		Array.Sort(aa);
-		return aa;
+		Array.Sort(strings);
+		return strings;
 	}
 	/// <summary>
 	/// Converts a array of LocalizedString to a Hashtable object.
 	/// </summary>
-	public static Hashtable ToHashtable(LocalizedString[] aa)
+	public static Hashtable ToHashtable(LocalizedString[] strings)
 	{
 		Hashtable hash = null;
 		// Returns null, not an empty table, for a null or empty array; callers must allow for
 		// that.
-		if (aa != null && aa.Length > 0)
+		if (strings != null && strings.Length > 0)
 		{
 			hash = new Hashtable();
-			foreach (LocalizedString item in aa)
+			foreach (LocalizedString item in strings)
 			{
 				// The first entry wins for duplicate keys instead of Add throwing.
 				if (!hash.ContainsKey(item.Key))

@@ -8,13 +8,13 @@ namespace C1.Win.C1Chart
   /// </summary>
   public class CalculateFunctionEventArgs : EventArgs
   {
-    double t, r;
+    double parameter, result;
 
-    internal CalculateFunctionEventArgs(double _t, double _r)
-    { t = _t; r = _r; }
+    internal CalculateFunctionEventArgs(double _parameter, double _result)
+    { parameter = _parameter; result = _result; }
 
-    public double Parameter { get { return t; } }
-    public double Result { get { return r; } set { r = value; } }
+    public double Parameter { get { return parameter; } }
+    public double Result { get { return result; } set { result = value; } }
   }
 	#endregion
 }
