@@ -8,9 +8,9 @@ internal class AxisList : CollectionBase {
   /// <summary>
   /// Copies the axes in the order the source enumerates them.
   /// </summary>
-  public AxisList(AxesCollection a) {
-    foreach (Axis b in a) {
-      base.InnerList.Add(b);
+  public AxisList(AxesCollection axes) {
+    foreach (Axis axis in axes) {
+      base.InnerList.Add(axis);
     }
   }
 

@@ -111,23 +111,23 @@ internal class ChartLabelCore : baseChartRect, IDisposable, iNotifyChanges
 	}
 
 	// copies the values of the given label into this one
-	internal void CopyFrom(ChartLabelCore a)
+	internal void CopyFrom(ChartLabelCore source)
 	{
 		// baseChartRect values
-		base.CopyFrom(a);
+		base.CopyFrom(source);
 
 		// local values
-		ChartGeometry = a.ChartGeometry;
-		m_attachMethodData.CopyFrom(a.m_attachMethodData);
-		m_connected = a.m_connected;
-		offset = a.offset;
+		ChartGeometry = source.ChartGeometry;
+		m_attachMethodData.CopyFrom(source.m_attachMethodData);
+		m_connected = source.m_connected;
+		offset = source.offset;
 		// The array is shared, not copied, so both labels then write to the same anchor points.
-		anchorPoints = a.anchorPoints;
-		isPositioned = a.isPositioned;
-		compass = a.compass;
-		customName = a.customName;
-		m_styleName = a.m_styleName;
-		m_textInterval = a.m_textInterval;
+		anchorPoints = source.anchorPoints;
+		isPositioned = source.isPositioned;
+		compass = source.compass;
+		customName = source.customName;
+		m_styleName = source.m_styleName;
+		m_textInterval = source.m_textInterval;
 	}
 
 	internal string StyleName

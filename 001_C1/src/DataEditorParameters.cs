@@ -102,5 +102,5 @@ internal class DataEditorParameters
 	}
 	
 	// delegate declaration for IsHole indicator
-	internal delegate bool HoleCheck(object a);
+	internal delegate bool HoleCheck(object value);
 }

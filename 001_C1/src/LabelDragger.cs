@@ -9,26 +9,26 @@ internal partial class LabelDragger : System.IDisposable {
 
   [DllImport("gdi32.dll", EntryPoint = "MoveToEx",
     CallingConvention = CallingConvention.StdCall)]
-  static extern bool MoveToEx(IntPtr a, int b, int c, IntPtr d);
+  static extern bool MoveToEx(IntPtr hdc, int x, int y, IntPtr lppt);
 
   [DllImport("gdi32.dll", EntryPoint = "LineTo",
     CallingConvention = CallingConvention.StdCall)]
-  static extern bool LineTo(IntPtr a, int b, int c);
+  static extern bool LineTo(IntPtr hdc, int x, int y);
 
   [DllImport("gdi32.dll", EntryPoint = "CreateCompatibleDC", SetLastError = true)]
-  static extern IntPtr CreateCompatibleDC(IntPtr a);
+  static extern IntPtr CreateCompatibleDC(IntPtr hdc);
 
   [DllImport("gdi32.dll", EntryPoint = "SelectObject")]
-  public static extern IntPtr SelectObject([In] IntPtr a, [In] IntPtr b);
+  public static extern IntPtr SelectObject([In] IntPtr hdc, [In] IntPtr h);
 
   [DllImport("gdi32.dll", EntryPoint = "DeleteObject")]
-  static extern bool DeleteObject(IntPtr a);
+  static extern bool DeleteObject(IntPtr ho);
 
   [DllImport("gdi32.dll", EntryPoint = "SetGraphicsMode")]
-  public static extern int SetGraphicsMode(IntPtr a, int b);
+  public static extern int SetGraphicsMode(IntPtr hdc, int iMode);
 
   [DllImport("gdi32.dll", EntryPoint = "SetROP2")]
-  static extern int SetROP2(IntPtr a, int b);
+  static extern int SetROP2(IntPtr hdc, int rop2);
   #endregion
 
   /// <summary>
@@ -88,10 +88,10 @@ internal partial class LabelDragger : System.IDisposable {
     }
   }
 
-  Point[] RoundPoints(PointF[] a) {
-    Point[] pts = new Point[a.Length];
-    for (int alfa = 0; alfa < pts.Length; alfa++) {
-      pts[alfa] = Point.Round(a[alfa]);
+  Point[] RoundPoints(PointF[] points) {
+    Point[] pts = new Point[points.Length];
+    for (int i = 0; i < pts.Length; i++) {
+      pts[i] = Point.Round(points[i]);
     }
     return pts;
   }
@@ -100,18 +100,18 @@ internal partial class LabelDragger : System.IDisposable {
   /// Strokes are only accepted while no outline is shown. Calls made while one is on screen are
   /// dropped.
   /// </summary>
-  public void AddStroke(Point[] a) {
+  public void AddStroke(Point[] stroke) {
     if (this.bounds.IsEmpty) {
       if (this.strokes == null) {
         this.strokes = new List<Point[]>();
       }
-      this.strokes.Add(a);
+      this.strokes.Add(stroke);
     }
   }
 
-  public void AddFloatStroke(PointF[] a) {
+  public void AddFloatStroke(PointF[] stroke) {
     if (this.bounds.IsEmpty) {
-      this.AddStroke(RoundPoints(a));
+      this.AddStroke(RoundPoints(stroke));
     }
   }
 
@@ -182,7 +182,7 @@ internal partial class LabelDragger : System.IDisposable {
   /// gr's content with the result. Every path must hold at least one point, because path[0] is
   /// read.
   /// </summary>
-  public static void RenderStrokes(Graphics gr, Bitmap bmp, List<Point[]> pActive, Point A) {
+  public static void RenderStrokes(Graphics gr, Bitmap bmp, List<Point[]> pActive, Point offset) {
     IntPtr dc;
     // start
     dc = CreateCompatibleDC(gr.GetHdc());
@@ -195,11 +195,11 @@ internal partial class LabelDragger : System.IDisposable {
     // draw
     foreach (Point[] path in pActive) {
       Point p = path[0];
-      p.Offset(A);
+      p.Offset(offset);
       MoveToEx(dc, p.X, p.Y, System.IntPtr.Zero);
       for (int i = 1; i < path.Length; i++) {
         p = path[i];
-        p.Offset(A);
+        p.Offset(offset);
         LineTo(dc, p.X, p.Y);
       }
     }

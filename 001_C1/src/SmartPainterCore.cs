@@ -65,12 +65,12 @@ internal class SmartPainterCore
 		{
 			foreach (DictionaryEntry de in _values)
 			{
-				ChartItem a = de.Value as ChartItem;
-				if (a != null)
+				ChartItem item = de.Value as ChartItem;
+				if (item != null)
 				{
 					// Any fixed preset or preset with values makes the painter non-default,
 					// whatever the base parameters are.
-					if (a.IsFixed || a.Params != null)
+					if (item.IsFixed || item.Params != null)
 					{
 						return false;
 					}

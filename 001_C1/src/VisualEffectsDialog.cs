@@ -31,12 +31,12 @@ class VisualEffectsDialog : Form, IDisposable
 		if (!rect.IsEmpty)
 			this.Location = rect.Location;
 	}
-    protected override void OnPaint(PaintEventArgs a)
+    protected override void OnPaint(PaintEventArgs e)
     {
-        base.OnPaint(a);
+        base.OnPaint(e);
         // A rounded separator line sits just above the button strip, which is 37 pixels high.
         GraphicsPath gp = PathFactory.GetRoundedPath(new RectangleF(1, ClientSize.Height - 36, ClientSize.Width-4, 2), 2);
-        a.Graphics.DrawPath(SystemPens.ControlDark, gp);
+        e.Graphics.DrawPath(SystemPens.ControlDark, gp);
         gp.Dispose();
     }
 	public VisualEffectsDialog(SmartPainterCore res, ITypeDescriptorContext ctx, C1Chart chart)
@@ -86,37 +86,37 @@ class VisualEffectsDialog : Form, IDisposable
 		if (_chart != null && !_chart.m_isWeb)
 			_chart.EditDialogCount++;
 
-		Button b = new Button();
+		Button okButton = new Button();
 		// The buttons are placed at fixed x positions 10 pixels apart, which assumes the grid is
 		// wide enough to hold all three.
-		b.Location = new Point(191, ClientSize.Height - 27);
-		b.Size = new Size(70, 22);
-		b.Text = "OK";
-		b.DialogResult = DialogResult.OK;
-		Controls.Add(b);
-		Button c = new Button();
-		c.Location = new Point(271, ClientSize.Height - 27);
-		c.Size = new Size(70, 22);
-		c.Text = LocalizationManager.GetString("Cancel");
-		c.DialogResult = DialogResult.Cancel;
-		Controls.Add(c);
-		Button r = new Button();
-		r.Location = new Point(351, ClientSize.Height - 27);
-		r.Size = new Size(70, 22);
-		r.Text = LocalizationManager.GetString("Reset");
-		r.Click += new EventHandler(this.r_Click);
-		Controls.Add(r);
+		okButton.Location = new Point(191, ClientSize.Height - 27);
+		okButton.Size = new Size(70, 22);
+		okButton.Text = "OK";
+		okButton.DialogResult = DialogResult.OK;
+		Controls.Add(okButton);
+		Button cancelButton = new Button();
+		cancelButton.Location = new Point(271, ClientSize.Height - 27);
+		cancelButton.Size = new Size(70, 22);
+		cancelButton.Text = LocalizationManager.GetString("Cancel");
+		cancelButton.DialogResult = DialogResult.Cancel;
+		Controls.Add(cancelButton);
+		Button resetButton = new Button();
+		resetButton.Location = new Point(351, ClientSize.Height - 27);
+		resetButton.Size = new Size(70, 22);
+		resetButton.Text = LocalizationManager.GetString("Reset");
+		resetButton.Click += new EventHandler(this.resetButton_Click);
+		Controls.Add(resetButton);
 
-		AcceptButton = b;
+		AcceptButton = okButton;
 		ShowInTaskbar = false;
 
 		// serialize
 		_svgXML = sm.SaveToString();
 	}
 
-    protected override void OnClosed(EventArgs a)
+    protected override void OnClosed(EventArgs e)
     {
-        base.OnClosed(a);
+        base.OnClosed(e);
         // This decrement mirrors the increment in the constructor and uses the same m_isWeb guard.
         if (_chart != null && !_chart.m_isWeb)
             _chart.EditDialogCount--;
@@ -197,7 +197,7 @@ class VisualEffectsDialog : Form, IDisposable
 		foreach(ChartGroup gr in chart.ChartGroups.ChartGroupsCollection)
 			count += gr.ChartData.SeriesList.Count;
 		Color[] colors = new Color[count];
-		int c = 0;
+		int colorIndex = 0;
 		foreach (ChartGroup gr in  chart.ChartGroups.ChartGroupsCollection)
 		{
 			ChartDataSeriesCollection seriesList = gr.ChartData.SeriesList;
@@ -209,19 +209,19 @@ class VisualEffectsDialog : Form, IDisposable
 				// Color1.
 				if (gt == Chart2DTypeEnum.XYPlot || gt == Chart2DTypeEnum.Polar || 
 					gt == Chart2DTypeEnum.Radar || gt == Chart2DTypeEnum.Bubble ||  gt == Chart2DTypeEnum.Step)	
-					colors[c++] = ds.SymbolStyle.Color;
+					colors[colorIndex++] = ds.SymbolStyle.Color;
 				else
-					colors[c++] = ds.FillStyle.Color1;
+					colors[colorIndex++] = ds.FillStyle.Color1;
 			}
 		}
 		return colors;
 	}
 
-	protected override void OnKeyDown(KeyEventArgs a)
+	protected override void OnKeyDown(KeyEventArgs e)
 	{
-		base.OnKeyDown (a);
+		base.OnKeyDown (e);
 
-		if (a.KeyCode == Keys.Escape)
+		if (e.KeyCode == Keys.Escape)
 			this.Close ();
 	}
 
@@ -262,7 +262,7 @@ class VisualEffectsDialog : Form, IDisposable
 		}
 	}
 
-	void r_Click(object sender, EventArgs e)
+	void resetButton_Click(object sender, EventArgs e)
 	{
 		// Reset discards every setting, so it asks for confirmation first; it does not close the
 		// dialog.

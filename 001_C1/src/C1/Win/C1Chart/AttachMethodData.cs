@@ -173,10 +173,10 @@ namespace C1.Win.C1Chart
 		/// <summary>
 		/// Exact comparison of all five fields including the doubles; a null argument throws.
 		/// </summary>
-		internal bool IsSameAs(AttachMethodData a)
+		internal bool IsSameAs(AttachMethodData other)
 		{
-			return (a.m_x == m_x && a.m_y == m_y && a.m_pointIndex == m_pointIndex
-				&& a.m_seriesIndex == m_seriesIndex && a.m_groupIndex == m_groupIndex);
+			return (other.m_x == m_x && other.m_y == m_y && other.m_pointIndex == m_pointIndex
+				&& other.m_seriesIndex == m_seriesIndex && other.m_groupIndex == m_groupIndex);
 		}
 
 		[System.ComponentModel.EditorBrowsable(System.ComponentModel.EditorBrowsableState.Never)]

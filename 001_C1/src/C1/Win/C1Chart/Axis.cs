@@ -13,9 +13,9 @@ namespace C1.Win.C1Chart {
     internal AxesCollection(ChartAreaCore parentArea) {
       this.chart = parentArea;
 
-      Area a = Area.FromCore(this.chart);
+      Area area = Area.FromCore(this.chart);
       // The fixed order X, Y, Y2 gives indices 0, 1 and 2, which the name indexer relies on.
-      InnerList.AddRange(new Axis[] { a.AxisX, a.AxisY, a.AxisY2 });
+      InnerList.AddRange(new Axis[] { area.AxisX, area.AxisY, area.AxisY2 });
       InnerList.TrimToSize();
     }
     /// <summary>

@@ -79,12 +79,12 @@ namespace C1.Win.C1Chart
 		{
 			m_chart = chart;
 		}
-		internal void ApplyStyle(Style2 a)
+		internal void ApplyStyle(Style2 style)
 		{
 			// The handler is detached while copying so that the copy does not raise a burst of
 			// notifications.
 			m_chartStyle.StyleChanged -= new ChartStyleChangedHandler(ChartLabels_StyleChanged);
-			m_chartStyle.CopyFrom(a);
+			m_chartStyle.CopyFrom(style);
 			m_chartStyle.StyleChanged += new ChartStyleChangedHandler(ChartLabels_StyleChanged);
 		}
 

@@ -549,9 +549,9 @@ namespace C1.Win.C1Chart
 		public delegate bool IsHole(double x);
 		IsHole fmIsHole;
 		
-		bool isHole(double a)
+		bool isHole(double value)
 		{
-			return double.IsInfinity(a) || double.IsNaN(a);
+			return double.IsInfinity(value) || double.IsNaN(value);
 		}
 		
 		void initIsHole()

@@ -63,17 +63,17 @@ namespace C1.Win.C1Chart
 		/// This is the mirror of ShowsBackFace. It tests the other offset, and a's Reversed flag
 		/// flips the sign.
 		/// </summary>
-		internal bool IsAxisVisible(ChartAxis a)
+		internal bool IsAxisVisible(ChartAxis axis)
 		{
 			if (!Has3DDepth)
 				return false;
 			if (Context.Layout.IsInverted)
 			{
-				if (a.Reversed)
+				if (axis.Reversed)
 					return offsetX > 0;
 				return offsetX < 0;
 			}
-			if (a.Reversed)
+			if (axis.Reversed)
 				return offsetY < 0;
 			return offsetY > 0;
 		}
@@ -118,9 +118,9 @@ namespace C1.Win.C1Chart
 			}
 		}
 
-		internal View3D(ChartPanel a) 
+		internal View3D(ChartPanel panel) 
 		{
-			Context = a;
+			Context = panel;
 		}
 
 		/// <summary>
