@@ -126,8 +126,8 @@ internal class ChartAreaCore : baseChartArea
 	{
 		if (!AxisX.IsCartesian)
 			return plot;
-		int o = (int)PlotArea.view3D.OffsetX, n = (int)PlotArea.view3D.OffsetY;
-		return new Rectangle(plot.X + Math.Max(0, -o), plot.Y + Math.Max(0, -n), plot.Width - Math.Abs(o), plot.Height - Math.Abs(n));
+		int offsetX = (int)PlotArea.view3D.OffsetX, offsetY = (int)PlotArea.view3D.OffsetY;
+		return new Rectangle(plot.X + Math.Max(0, -offsetX), plot.Y + Math.Max(0, -offsetY), plot.Width - Math.Abs(offsetX), plot.Height - Math.Abs(offsetY));
 	}
 
 	#region data ranges

@@ -536,15 +536,15 @@ internal class ChartLabelCore : baseChartRect, IDisposable, iNotifyChanges
 		m_size = m_sizeDefault;
 		if (m_size.Height <= 0 || m_size.Width <= 0)
 		{
-			System.Drawing.Size b;
-			b = GetContentSize(graphics, m_size);
+			System.Drawing.Size contentSize;
+			contentSize = GetContentSize(graphics, m_size);
 			if (m_size.Width <= 0)
 			{
-				m_size.Width = b.Width;
+				m_size.Width = contentSize.Width;
 			}
 			if (m_size.Height <= 0)
 			{
-				m_size.Height = b.Height;
+				m_size.Height = contentSize.Height;
 			}
 		}
 
@@ -580,10 +580,10 @@ internal class ChartLabelCore : baseChartRect, IDisposable, iNotifyChanges
 				}
 				else
 				{
-					ChartPanel o = OwnerChart.ChartArea.PlotArea.core;
+					ChartPanel plotPanel = OwnerChart.ChartArea.PlotArea.core;
 					autoPosRadii = GroupRenderer.GetUnitDirection(AttachData.X, AttachData.Y,
-						(o.LeftEdge + o.RightEdge) / 2,
-						(o.TopEdge + o.BottomEdge) / 2);
+						(plotPanel.LeftEdge + plotPanel.RightEdge) / 2,
+						(plotPanel.TopEdge + plotPanel.BottomEdge) / 2);
 				}
 				// check for validity
 				if (!Double.IsNaN(autoPosRadii.X) && !Double.IsNaN(autoPosRadii.Y))
@@ -599,10 +599,10 @@ internal class ChartLabelCore : baseChartRect, IDisposable, iNotifyChanges
 				}
 				else
 				{
-					ChartPanel o = OwnerChart.ChartArea.PlotArea.core;
+					ChartPanel plotPanel = OwnerChart.ChartArea.PlotArea.core;
 					autoPosRadii = GroupRenderer.GetUnitDirection(AttachData.X, AttachData.Y,
-						(o.LeftEdge + o.RightEdge) / 2,
-						(o.TopEdge + o.BottomEdge) / 2);
+						(plotPanel.LeftEdge + plotPanel.RightEdge) / 2,
+						(plotPanel.TopEdge + plotPanel.BottomEdge) / 2);
 				}
 				// check for validity
 				if (!Double.IsNaN(autoPosRadii.X) && !Double.IsNaN(autoPosRadii.Y))
@@ -797,18 +797,18 @@ internal class ChartLabelCore : baseChartRect, IDisposable, iNotifyChanges
 
 	public override void NotifyChanges()
 	{
-		C1Chart c = OwnerChart;
-		if (c != null)
+		C1Chart chart = OwnerChart;
+		if (chart != null)
 		{
 			// Notifications are dropped while this counter is non-zero, so changes made in that
 			// state cause no redraw and no label list update.
-			if (c.m_suspend == 0)
+			if (chart.m_suspend == 0)
 			{
 				base.NotifyChanges();
 
-				if (c.ChartLabels != null)
+				if (chart.ChartLabels != null)
 				{
-					c.ChartLabels.InvalidateArrangement();
+					chart.ChartLabels.InvalidateArrangement();
 				}
 			}
 		}

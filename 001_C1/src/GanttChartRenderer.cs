@@ -69,8 +69,8 @@ internal class GanttChartRenderer : ChartRendererBase
 				// Depth is used only when the 3D view has depth and 3D is enabled. In that case,
 				// extruded shapes are collected for hit-testing.
 				bool Depth = ChartPlotArea.view3D.Has3DDepth && ChartCore.Use3D;
-				bool f1 = xa.LogScale;
-				bool f2 = ya.LogScale;
+				bool xLog = xa.LogScale;
+				bool yLog = ya.LogScale;
 
 				bool order = false;
 				bool reverse = false;
@@ -159,7 +159,7 @@ internal class GanttChartRenderer : ChartRendererBase
 								ss[0].Y = ChartMath.ClampDouble(ss[0].Y, ya.Minimum, ya.Maximum);
 								ss[1].X = ChartMath.ClampDouble(ss[1].X, xa.Minimum, xa.Maximum);
 								ss[1].Y = ChartMath.ClampDouble(ss[1].Y, ya.Minimum, ya.Maximum);
-								if (f1 | f2)
+								if (xLog | yLog)
 									ss = ApplyLogScale(ss, cd.Hole, xa, ya);
 								// Convert points from model to screen coordinates
 								ss = mdCS.TransformToDoublePoints(ss);
@@ -197,14 +197,14 @@ internal class GanttChartRenderer : ChartRendererBase
 									fill = cds.FillStyle;
 
 								#region processing events
-								DrawDataSeriesEventArgs d =
+								DrawDataSeriesEventArgs drawArgs =
 									new DrawDataSeriesEventArgs(ChartSender, ii, a_rectf);
 
-								ChartDrawer.OnDrawDataSeries(cds, d);
+								ChartDrawer.OnDrawDataSeries(cds, drawArgs);
 
-								if (d.Brush != null)
+								if (drawArgs.Brush != null)
 								{
-									brush = d.Brush;
+									brush = drawArgs.Brush;
 								}
 								else
 								{
@@ -284,7 +284,7 @@ internal class GanttChartRenderer : ChartRendererBase
 								hi.ShapeLayout.Add(new HitTestEntry(ii, dataIndex, Rectangle.Round(a_rectf)));
 
 								#region processing events DrawDataSeriesEventArgs
-								d.DisposeOwnedObjects();
+								drawArgs.DisposeOwnedObjects();
 								#endregion
 
 								// Draw symbols
@@ -298,7 +298,7 @@ internal class GanttChartRenderer : ChartRendererBase
 										if (dd.Values[1] >= ya.Minimum && dd.Values[1] <= ya.Maximum)
 										{
 											DataPoint pt = new DataPoint(jj, dd.Values[1]);
-											if (f1 | f2)
+											if (xLog | yLog)
 												pt = ApplyLogScale(pt, cd.Hole, xa, ya);
 											PointF pts = mdCS.TransformToPointF(pt);
 											if (gp != null)
@@ -317,7 +317,7 @@ internal class GanttChartRenderer : ChartRendererBase
 										if (dd.Values[2] >= ya.Minimum && dd.Values[2] <= ya.Maximum)
 										{
 											DataPoint pt = new DataPoint(jj, dd.Values[2]);
-											if (f1 | f2)
+											if (xLog | yLog)
 												pt = ApplyLogScale(pt, cd.Hole, xa, ya);
 											PointF pts = mdCS.TransformToPointF(pt);
 											if (gp != null)

@@ -867,14 +867,14 @@ namespace C1.Win.C1Chart
 		/// </summary>
 		internal int MaxOffset()
 		{
-			int o = 0;
+			int maxOffset = 0;
 			for (int i = 0; i < this.Count; i++)
 			{
 				PointStyle ps = this[i];
-				if (ps.Offset > o)
-					o = ps.Offset;
+				if (ps.Offset > maxOffset)
+					maxOffset = ps.Offset;
 			}
-			return o;
+			return maxOffset;
 		}
 
 		/// <summary>

@@ -273,17 +273,17 @@ namespace C1.Win.C1Chart
 				return 1E-3 * (d2 - d1);
 		}
 
-		private void PrepareMinAxis(ChartAxis a, ref double d1, ref double d2)
+		private void PrepareMinAxis(ChartAxis axis, ref double d1, ref double d2)
 		{
-			PrepareMinAxis(a, ref d1, ref d2, double.NaN);
+			PrepareMinAxis(axis, ref d1, ref d2, double.NaN);
 		}
 		/// <summary>
 		/// On log axes values become natural logs, so spans and minimum sizes are compared in log
 		/// space. PrepareAxis turns them back with e^x.
 		/// </summary>
-		private double PrepareMinAxis(ChartAxis a, ref double d1, ref double d2, double val)
+		private double PrepareMinAxis(ChartAxis axis, ref double d1, ref double d2, double val)
 		{
-			if (a.LogScale)
+			if (axis.LogScale)
 			{
 				d1 = Math.Log(d1);
 				d2 = Math.Log(d2);
@@ -293,9 +293,9 @@ namespace C1.Win.C1Chart
 			return val;
 		}
 
-		private void PrepareAxis(ChartAxis a, ref double d1, ref double d2)
+		private void PrepareAxis(ChartAxis axis, ref double d1, ref double d2)
 		{
-			if (a.LogScale)
+			if (axis.LogScale)
 			{
 				d1 = Math.Pow(Math.E, d1);
 				d2 = Math.Pow(Math.E, d2);

@@ -75,29 +75,29 @@ namespace C1.Win.C1ChartBase
             {
                 nHeigth = (int)(nHeigth * DrawFactor.Height);
             }
-            // Automatic sizes leave margin S on both sides, so a 400-wide rectangle with S = 10
+            // Automatic sizes leave the margin on both sides, so a 400-wide rectangle with margin 10
             // gives width 380 at X = r.Left + 10.
-            int S = ComputeMargin(r.Width, r.Height);
+            int margin = ComputeMargin(r.Width, r.Height);
             if (nWidth < 0 || nHeigth < 0)
             {
                 if (nWidth < 0)
                 {
-                    nWidth = r.Width - (2 * S);
+                    nWidth = r.Width - (2 * margin);
                 }
                 if (nHeigth < 0)
                 {
-                    nHeigth = r.Height - (2 * S);
+                    nHeigth = r.Height - (2 * margin);
                 }
             }
             if (nX < 0 || nY < 0)
             {
                 if (nX < 0)
                 {
-                    nX = r.Left + S;
+                    nX = r.Left + margin;
                 }
                 if (nY < 0)
                 {
-                    nY = r.Top + S;
+                    nY = r.Top + margin;
                 }
             }
             m_location.X = nX;
