@@ -47,12 +47,12 @@ internal class C1ChartDataConverter
 	{
 		get
 		{
-			Array a = m_value as Array;
-			if (a == null)
+			Array array = m_value as Array;
+			if (array == null)
 				return m_value == null ? null : new double[] { DoubleVal };
-			double[] result = new double[a.Length];
+			double[] result = new double[array.Length];
 			int i = 0;
-			foreach (object o in a)
+			foreach (object o in array)
 				result[i++] = ConvertToDouble(o, true, false);
 			return result;
 		}
@@ -72,13 +72,13 @@ internal class C1ChartDataConverter
 	/// </summary>
 	internal object ToNewDataType(Type t)
 	{
-		Array a = m_value as Array;
-		if (a != null)
+		Array array = m_value as Array;
+		if (array != null)
 		{
 			Type element = t.IsArray ? t.GetElementType() : t;
-			Array result = Array.CreateInstance(element, a.Length);
+			Array result = Array.CreateInstance(element, array.Length);
 			int i = 0;
-			foreach (object o in a)
+			foreach (object o in array)
 				result.SetValue(FromDouble(ConvertToDouble(o, true, false), element), i++);
 			return result;
 		}

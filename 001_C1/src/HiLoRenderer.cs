@@ -89,9 +89,9 @@ internal class HiLoRenderer : ChartRendererBase
 		// the wicks above and below the body
 		DrawLine(g, pen, ToPixel(v[0], v[1]), ToPixel(v[0], top));
 		DrawLine(g, pen, ToPixel(v[0], bottom), ToPixel(v[0], v[2]));
-		PointF a = Across(ToPixel(v[0], top), -size / 2f);
-		PointF b = Across(ToPixel(v[0], bottom), size / 2f);
-		RectangleF body = RectangleF.FromLTRB(Math.Min(a.X, b.X), Math.Min(a.Y, b.Y), Math.Max(a.X, b.X), Math.Max(a.Y, b.Y));
+		PointF topCorner = Across(ToPixel(v[0], top), -size / 2f);
+		PointF bottomCorner = Across(ToPixel(v[0], bottom), size / 2f);
+		RectangleF body = RectangleF.FromLTRB(Math.Min(topCorner.X, bottomCorner.X), Math.Min(topCorner.Y, bottomCorner.Y), Math.Max(topCorner.X, bottomCorner.X), Math.Max(topCorner.Y, bottomCorner.Y));
 		Color rising = settings.FillTransparent ? ChartPlotArea.ChartStyle.BackColor : series.SymbolStyle.Color;
 		Color falling = series.LineStyle.Color;
 		if (!settings.FillFalling)

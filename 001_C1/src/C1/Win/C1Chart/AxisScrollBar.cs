@@ -862,10 +862,10 @@ namespace C1.Win.C1Chart
             {
                 Point p = System.Windows.Forms.Control.MousePosition;
                 p = _scrollBar.PointToClient(p);
-                ScrollHitPart b = HitTest(p.X, p.Y);
-                if (b == _timerButtonClicked)
+                ScrollHitPart hitPart = HitTest(p.X, p.Y);
+                if (hitPart == _timerButtonClicked)
                 {
-                    ScrollChart(b);
+                    ScrollChart(hitPart);
                     return;
                 }
             }
@@ -1294,13 +1294,13 @@ namespace C1.Win.C1Chart
             // A bar of 1 pixel or less is not painted.
             if (_r.Width <= 1 || _r.Height <= 1) return;
             MouseButtons mbt = MouseButtons.None;
-            ScrollHitPart b = ScrollHitPart.None;
+            ScrollHitPart hitPart = ScrollHitPart.None;
             if (!_scrollBar.m_isWeb)
             {
                 Point p = System.Windows.Forms.Control.MousePosition;
                 p = _scrollBar.PointToClient(p);
                 mbt = System.Windows.Forms.Control.MouseButtons;
-                b = HitTest(p.X, p.Y);
+                hitPart = HitTest(p.X, p.Y);
             }
 
             UsefulStyle();
@@ -1320,9 +1320,9 @@ namespace C1.Win.C1Chart
                     PaintWinButton(g, _r2, SystemColors.ControlDark, ButtonBorderStyle.Solid);
                 }
 
-            DrawScaleButton(g, b, mbt);
-            DrawDecreaseButton(g, b, mbt);
-            DrawIncreaseButton(g, b, mbt);
+            DrawScaleButton(g, hitPart, mbt);
+            DrawDecreaseButton(g, hitPart, mbt);
+            DrawIncreaseButton(g, hitPart, mbt);
 
             // Minimum thumb length in pixels.
             const double j = 10;
@@ -1370,7 +1370,7 @@ namespace C1.Win.C1Chart
                 _r3.Height = _r2.Height;
             }
 
-            DrawThumb(g, b, mbt);
+            DrawThumb(g, hitPart, mbt);
         }
 
         /// <summary>
@@ -1415,21 +1415,21 @@ namespace C1.Win.C1Chart
                 // mouse over the scroll bar
                 if (FlatAppearance || _usefulStyle)
                 {
-                    ScrollHitPart b = HitTest(e.X, e.Y);
+                    ScrollHitPart hitPart = HitTest(e.X, e.Y);
                     ScrollPart vl = ScrollPart.None;
                     // This cast relies on ScrollHitPart values matching ScrollPart numerically up
                     // to Thumb; DrawButton compares them as integers for the same reason.
-                    if ((int)b <= (int)ScrollPart.Thumb)
-                        vl = (ScrollPart)b;
+                    if ((int)hitPart <= (int)ScrollPart.Thumb)
+                        vl = (ScrollPart)hitPart;
                     if (vl != _l)
                     {
                         // The newly hovered part and the previously hovered part are both redrawn,
                         // so the hover look moves rather than piling up.
                         Graphics g = _scrollBar.CreateGraphics();
                         // button being moused over
-                        DrawButton(g, vl, b, e.Button);
+                        DrawButton(g, vl, hitPart, e.Button);
                         // button being moused out
-                        DrawButton(g, _l, b, e.Button);
+                        DrawButton(g, _l, hitPart, e.Button);
                         g.Dispose();
                         _l = vl;
                     }
@@ -1536,9 +1536,9 @@ namespace C1.Win.C1Chart
         {
             System.Drawing.Point p = System.Windows.Forms.Control.MousePosition;
             p = _scrollBar.PointToClient(p);
-            ScrollHitPart b = HitTest(p.X, p.Y);
+            ScrollHitPart hitPart = HitTest(p.X, p.Y);
             // user click on the scrollbar - UI hit tester
-            if (b == ScrollHitPart.ScaleButton)
+            if (hitPart == ScrollHitPart.ScaleButton)
             {
                 ContextMenuStrip cm = GetScaleMenu();
                 if (cm != null) // invoke ContextMenu
