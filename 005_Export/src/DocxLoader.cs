@@ -5260,59 +5260,59 @@ internal class DocxLoader
         switch (value)
         {
             case "none":
-                return BorderStyle.aa;
+                return BorderStyle.None;
             case "single":
-                return BorderStyle.b;
+                return BorderStyle.Single;
             case "doubleThick":
-                return BorderStyle.c;
+                return BorderStyle.DoubleThick;
             case "shadowed":
-                return BorderStyle.d;
+                return BorderStyle.Shadowed;
             case "dotted":
-                return BorderStyle.e;
+                return BorderStyle.Dotted;
             case "dashed":
-                return BorderStyle.f;
+                return BorderStyle.Dashed;
             case "dashSmallGap":
-                return BorderStyle.g;
+                return BorderStyle.DashSmallGap;
             case "hairline":
-                return BorderStyle.h;
+                return BorderStyle.Hairline;
             case "triple":
-                return BorderStyle.l;
+                return BorderStyle.Triple;
             case "double":
-                return BorderStyle.i;
+                return BorderStyle.Double;
             case "dotDash":
-                return BorderStyle.j;
+                return BorderStyle.DotDash;
             case "dotDotDash":
-                return BorderStyle.k;
+                return BorderStyle.DotDotDash;
             case "thickThinSmallGap":
-                return BorderStyle.m;
+                return BorderStyle.ThickThinSmallGap;
             case "thinThickSmallGap":
-                return BorderStyle.n;
+                return BorderStyle.ThinThickSmallGap;
             case "thinThickThinSmallGap":
-                return BorderStyle.o;
+                return BorderStyle.ThinThickThinSmallGap;
             case "thickThinMediumGap":
-                return BorderStyle.p;
+                return BorderStyle.ThickThinMediumGap;
             case "thinThickMediumGap":
-                return BorderStyle.q;
+                return BorderStyle.ThinThickMediumGap;
             case "thinThickThinMediumGap":
-                return BorderStyle.r;
+                return BorderStyle.ThinThickThinMediumGap;
             case "thickThinLargeGap":
-                return BorderStyle.s;
+                return BorderStyle.ThickThinLargeGap;
             case "thinThickLargeGap":
-                return BorderStyle.t;
+                return BorderStyle.ThinThickLargeGap;
             case "thinThickThinLargeGap":
-                return BorderStyle.u;
+                return BorderStyle.ThinThickThinLargeGap;
             case "wavy":
-                return BorderStyle.v;
+                return BorderStyle.Wavy;
             case "doubleWave":
-                return BorderStyle.w;
+                return BorderStyle.DoubleWavy;
             case "dashDotStroked":
-                return BorderStyle.x;
+                return BorderStyle.DashDotStroked;
             case "threeDEmboss":
-                return BorderStyle.y;
+                return BorderStyle.Emboss;
             case "threeDEngrave":
-                return BorderStyle.z;
+                return BorderStyle.Engrave;
             default:
-                return BorderStyle.a;
+                return BorderStyle.Nil;
         }
     }
 

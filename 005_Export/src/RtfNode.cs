@@ -268,7 +268,7 @@ internal abstract class RtfBorders : RtfNode
 	{
 		this.topWidth = this.leftWidth = this.rightWidth = this.bottomWidth = this.horizontalWidth = this.verticalWidth = 0;
 		this.topColor = this.leftColor = this.rightColor = this.bottomColor = this.horizontalColor = this.verticalColor = System.Drawing.Color.FromArgb(255, 0, 0, 0);
-		this.topStyle = this.leftStyle = this.rightStyle = this.bottomStyle = this.horizontalStyle = this.verticalStyle = BorderStyle.a;
+		this.topStyle = this.leftStyle = this.rightStyle = this.bottomStyle = this.horizontalStyle = this.verticalStyle = BorderStyle.Nil;
 	}
 
 	public float TopWidth
@@ -391,32 +391,32 @@ internal abstract class RtfBorders : RtfNode
 
 	internal bool HasTopBorder
 	{
-		get { return (this.TopWidth > 0 || this.TopStyle != BorderStyle.a); }
+		get { return (this.TopWidth > 0 || this.TopStyle != BorderStyle.Nil); }
 	}
 
 	internal bool HasLeftBorder
 	{
-		get { return (this.LeftWidth > 0 || this.LeftStyle != BorderStyle.a); }
+		get { return (this.LeftWidth > 0 || this.LeftStyle != BorderStyle.Nil); }
 	}
 
 	internal bool HasRightBorder
 	{
-		get { return (this.RightWidth > 0 || this.RightStyle != BorderStyle.a); }
+		get { return (this.RightWidth > 0 || this.RightStyle != BorderStyle.Nil); }
 	}
 
 	internal bool HasBottomBorder
 	{
-		get { return (this.BottomWidth > 0 || this.BottomStyle != BorderStyle.a); }
+		get { return (this.BottomWidth > 0 || this.BottomStyle != BorderStyle.Nil); }
 	}
 
 	internal bool HasHorizontalBorder
 	{
-		get { return (this.HorizontalWidth > 0 || this.HorizontalStyle != BorderStyle.a); }
+		get { return (this.HorizontalWidth > 0 || this.HorizontalStyle != BorderStyle.Nil); }
 	}
 
 	internal bool HasVerticalBorder
 	{
-		get { return (this.VerticalWidth > 0 || this.VerticalStyle != BorderStyle.a); }
+		get { return (this.VerticalWidth > 0 || this.VerticalStyle != BorderStyle.Nil); }
 	}
 
 	internal virtual bool HasAnyBorder
@@ -424,7 +424,7 @@ internal abstract class RtfBorders : RtfNode
 		get
 		{
 			if (this.TopWidth > 0 || this.LeftWidth > 0 || this.RightWidth > 0 || this.BottomWidth > 0 || this.HorizontalWidth > 0 || this.VerticalWidth > 0 ||
-				this.TopStyle != BorderStyle.a || this.LeftStyle != BorderStyle.a || this.RightStyle != BorderStyle.a || this.BottomStyle != BorderStyle.a || this.HorizontalStyle != BorderStyle.a || this.VerticalStyle != BorderStyle.a)
+				this.TopStyle != BorderStyle.Nil || this.LeftStyle != BorderStyle.Nil || this.RightStyle != BorderStyle.Nil || this.BottomStyle != BorderStyle.Nil || this.HorizontalStyle != BorderStyle.Nil || this.VerticalStyle != BorderStyle.Nil)
 				return true;
 			else return false;
 		}
@@ -434,10 +434,10 @@ internal abstract class RtfBorders : RtfNode
 	{
 		get
 		{
-			if (this.TopWidth == 0 && this.TopStyle == BorderStyle.a &&
-				this.LeftWidth == 0 && this.LeftStyle == BorderStyle.a &&
-				this.RightWidth == 0 && this.RightStyle == BorderStyle.a &&
-				this.BottomWidth == 0 && this.BottomStyle == BorderStyle.a)
+			if (this.TopWidth == 0 && this.TopStyle == BorderStyle.Nil &&
+				this.LeftWidth == 0 && this.LeftStyle == BorderStyle.Nil &&
+				this.RightWidth == 0 && this.RightStyle == BorderStyle.Nil &&
+				this.BottomWidth == 0 && this.BottomStyle == BorderStyle.Nil)
 				return true;
 			else
 				return false;
@@ -448,13 +448,13 @@ internal abstract class RtfBorders : RtfNode
 	{
 		width = 0;
 		color = System.Drawing.Color.FromArgb(255, 0, 0, 0);
-		style = BorderStyle.b;
+		style = BorderStyle.Single;
 		while (reader.Read(false, false))
 		{
 			if (reader.CurrentText == "brdrnone")
 			{
 				width = -1; color = System.Drawing.Color.FromArgb(0, 0, 0, 0);
-				style = BorderStyle.a;
+				style = BorderStyle.Nil;
 				break;
 			}
 			else if (reader.CurrentText == "brdrw")
@@ -471,7 +471,7 @@ internal abstract class RtfBorders : RtfNode
 			{
 				DocumentContext.ThrowIfNotRtf(reader.CurrentKind == TokenKind.ControlWord);
 				BorderStyle bz = DocumentContext.ParseBorderStyle(reader.CurrentText);
-				if (bz != BorderStyle.a)
+				if (bz != BorderStyle.Nil)
 				{
 					style = bz; continue;
 				}
@@ -500,7 +500,7 @@ internal abstract class RtfBorders : RtfNode
 
 	internal void WriteBorder(RtfWriter writer, float width, System.Drawing.Color color, BorderStyle style)
 	{
-		if (style == BorderStyle.aa) return;
+		if (style == BorderStyle.None) return;
 		writer.WriteControlWord(DocumentContext.FormatBorderStyle(style));
 		writer.WriteTwips("", width);
 		if (!ThemeColor.IsBlack(color)) writer.WriteControlWord("brdrcf", 1 + this.Document.AddColor(color));
@@ -510,7 +510,7 @@ internal abstract class RtfBorders : RtfNode
 	{
 		float f = 0;
 		System.Drawing.Color vc = System.Drawing.Color.FromArgb(255, 0, 0, 0);
-		BorderStyle style = BorderStyle.a;
+		BorderStyle style = BorderStyle.Nil;
 		switch (keyword.Substring(keyword.Length - 2))
 		{
 			case "rt": vc = this.topColor; f = this.topWidth; style = this.topStyle; break;

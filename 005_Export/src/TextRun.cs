@@ -66,7 +66,7 @@ internal class TextRun : RtfNode, ILayoutable, IRtfWritable
 
 	private void SetDefaults()
 	{
-		this.borderStyle = BorderStyle.b;
+		this.borderStyle = BorderStyle.Single;
 		this.underline = UnderlineStyle.a;
 		this.fontStyle = FontStyle.Regular;
 		this.highlightColor = System.Drawing.Color.FromArgb(0, 0xff, 0xff, 0xff);
@@ -746,7 +746,7 @@ internal class TextRun : RtfNode, ILayoutable, IRtfWritable
 				this.WriteExtraFormat(dsw, false);
 			}
 		}
-		if (this.borderWidth > 0f && this.borderStyle != BorderStyle.aa)
+		if (this.borderWidth > 0f && this.borderStyle != BorderStyle.None)
 		{
 			dsw.WriteControlWord("");
 			dsw.WriteControlWord(DocumentContext.FormatBorderStyle(this.borderStyle));
