@@ -5213,45 +5213,45 @@ internal class DocxLoader
         switch (value.ToLower())
         {
             case "none":
-                return UnderlineStyle.a;
+                return UnderlineStyle.None;
             case "single":
-                return UnderlineStyle.b;
+                return UnderlineStyle.Single;
             case "words":
-                return UnderlineStyle.c;
+                return UnderlineStyle.Word;
             case "double":
-                return UnderlineStyle.d;
+                return UnderlineStyle.Double;
             case "dotted":
-                return UnderlineStyle.e;
+                return UnderlineStyle.Dotted;
             case "hidden":
-                return UnderlineStyle.g;
+                return UnderlineStyle.Hidden;
             case "thick":
-                return UnderlineStyle.h;
+                return UnderlineStyle.ThickSingle;
             case "dash":
-                return UnderlineStyle.i;
+                return UnderlineStyle.Dash;
             case "dashedheavy":
-                return UnderlineStyle.j;
+                return UnderlineStyle.DashHeavy;
             case "dashlong":
-                return UnderlineStyle.s;
+                return UnderlineStyle.DashLong;
             case "dashlongheavy":
-                return UnderlineStyle.t;
+                return UnderlineStyle.DashLongHeavy;
             case "dot":
-                return UnderlineStyle.e;
+                return UnderlineStyle.Dotted;
             case "dotdash":
-                return UnderlineStyle.l;
+                return UnderlineStyle.DotDash;
             case "dashdotheavy":
-                return UnderlineStyle.m;
+                return UnderlineStyle.DotDashHeavy;
             case "dotdotdash":
-                return UnderlineStyle.n;
+                return UnderlineStyle.DotDotDash;
             case "dashdotdotheavy":
-                return UnderlineStyle.o;
+                return UnderlineStyle.DotDotDashHeavy;
             case "wave":
-                return UnderlineStyle.p;
+                return UnderlineStyle.Wave;
             case "wavydouble":
-                return UnderlineStyle.r;
+                return UnderlineStyle.WaveDouble;
             case "wavyheavy":
-                return UnderlineStyle.q;
+                return UnderlineStyle.WaveHeavy;
             default:
-                return UnderlineStyle.a;
+                return UnderlineStyle.None;
         }
     }
 

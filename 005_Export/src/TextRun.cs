@@ -29,11 +29,11 @@ internal class TextRun : RtfNode, ILayoutable, IRtfWritable
 	#endregion
 
 	#region ctor
-	public TextRun(string text) : this(null, text, null, UnderlineStyle.a)
+	public TextRun(string text) : this(null, text, null, UnderlineStyle.None)
 	{
 	}
 
-	public TextRun(string text, Font font) : this(null, text, font, UnderlineStyle.a)
+	public TextRun(string text, Font font) : this(null, text, font, UnderlineStyle.None)
 	{
 	}
 
@@ -41,7 +41,7 @@ internal class TextRun : RtfNode, ILayoutable, IRtfWritable
 	{
 	}
 
-	internal TextRun(RtfNode owner) : this(owner, "", null, UnderlineStyle.a)
+	internal TextRun(RtfNode owner) : this(owner, "", null, UnderlineStyle.None)
 	{
 	}
 
@@ -58,16 +58,16 @@ internal class TextRun : RtfNode, ILayoutable, IRtfWritable
 		this.text = text;
 		this.RunFont = font;
 		this.underline = underline;
-		if (this.RunFont != null && this.underline == UnderlineStyle.a && this.RunFont.Underline)
+		if (this.RunFont != null && this.underline == UnderlineStyle.None && this.RunFont.Underline)
 		{
-			this.underline = UnderlineStyle.b;
+			this.underline = UnderlineStyle.Single;
 		}
 	}
 
 	private void SetDefaults()
 	{
 		this.borderStyle = BorderStyle.Single;
-		this.underline = UnderlineStyle.a;
+		this.underline = UnderlineStyle.None;
 		this.fontStyle = FontStyle.Regular;
 		this.highlightColor = System.Drawing.Color.FromArgb(0, 0xff, 0xff, 0xff);
 		this.borderColor = System.Drawing.Color.FromArgb(0xff, 0, 0, 0);
@@ -160,16 +160,16 @@ internal class TextRun : RtfNode, ILayoutable, IRtfWritable
 	{
 		get
 		{
-			return this.underline == UnderlineStyle.g;
+			return this.underline == UnderlineStyle.Hidden;
 		}
 		set
 		{
 			if (value)
 			{
-				this.underline = UnderlineStyle.g;
+				this.underline = UnderlineStyle.Hidden;
 				return;
 			}
-			this.underline = UnderlineStyle.a;
+			this.underline = UnderlineStyle.None;
 		}
 	}
 
@@ -464,79 +464,79 @@ internal class TextRun : RtfNode, ILayoutable, IRtfWritable
 					this.fontStyle |= FontStyle.Strikeout;
 					return true;
 				case "ul":
-					this.underline = UnderlineStyle.b;
+					this.underline = UnderlineStyle.Single;
 					this.fontStyle |= FontStyle.Underline;
 					return true;
 				case "ulw":
-					this.underline = UnderlineStyle.c;
+					this.underline = UnderlineStyle.Word;
 					this.fontStyle |= FontStyle.Underline;
 					return true;
 				case "v":
-					this.underline = UnderlineStyle.g;
+					this.underline = UnderlineStyle.Hidden;
 					this.fontStyle |= FontStyle.Underline;
 					return true;
 				case "ulth":
-					this.underline = UnderlineStyle.h;
+					this.underline = UnderlineStyle.ThickSingle;
 					this.fontStyle |= FontStyle.Underline;
 					return true;
 				case "uld":
-					this.underline = UnderlineStyle.e;
+					this.underline = UnderlineStyle.Dotted;
 					this.fontStyle |= FontStyle.Underline;
 					return true;
 				case "ulthd":
-					this.underline = UnderlineStyle.f;
+					this.underline = UnderlineStyle.DotHeavy;
 					this.fontStyle |= FontStyle.Underline;
 					return true;
 				case "uldb":
-					this.underline = UnderlineStyle.d;
+					this.underline = UnderlineStyle.Double;
 					this.fontStyle |= FontStyle.Underline;
 					return true;
 				case "uldash":
-					this.underline = UnderlineStyle.i;
+					this.underline = UnderlineStyle.Dash;
 					this.fontStyle |= FontStyle.Underline;
 					return true;
 				case "ulthdash":
-					this.underline = UnderlineStyle.j;
+					this.underline = UnderlineStyle.DashHeavy;
 					this.fontStyle |= FontStyle.Underline;
 					return true;
 				case "ulldash":
-					this.underline = UnderlineStyle.s;
+					this.underline = UnderlineStyle.DashLong;
 					this.fontStyle |= FontStyle.Underline;
 					return true;
 				case "ulthldash":
-					this.underline = UnderlineStyle.t;
+					this.underline = UnderlineStyle.DashLongHeavy;
 					this.fontStyle |= FontStyle.Underline;
 					return true;
 				case "uldashd":
-					this.underline = UnderlineStyle.l;
+					this.underline = UnderlineStyle.DotDash;
 					this.fontStyle |= FontStyle.Underline;
 					return true;
 				case "ulthdashd":
-					this.underline = UnderlineStyle.m;
+					this.underline = UnderlineStyle.DotDashHeavy;
 					this.fontStyle |= FontStyle.Underline;
 					return true;
 				case "uldashdd":
-					this.underline = UnderlineStyle.n;
+					this.underline = UnderlineStyle.DotDotDash;
 					this.fontStyle |= FontStyle.Underline;
 					return true;
 				case "ulthdashdd":
-					this.underline = UnderlineStyle.o;
+					this.underline = UnderlineStyle.DotDotDashHeavy;
 					this.fontStyle |= FontStyle.Underline;
 					return true;
 				case "ulwave":
-					this.underline = UnderlineStyle.p;
+					this.underline = UnderlineStyle.Wave;
 					this.fontStyle |= FontStyle.Underline;
 					return true;
 				case "ulhwave":
-					this.underline = UnderlineStyle.q;
+					this.underline = UnderlineStyle.WaveHeavy;
 					this.fontStyle |= FontStyle.Underline;
 					return true;
 				case "ululdbwave":
-					this.underline = UnderlineStyle.r;
+					this.underline = UnderlineStyle.WaveDouble;
 					this.fontStyle |= FontStyle.Underline;
 					return true;
 				case "ulnone":
-					this.underline = UnderlineStyle.a;
+					this.underline = UnderlineStyle.None;
 					this.fontStyle &= ~FontStyle.Underline;
 					return true;
 				case "outl":
@@ -772,7 +772,7 @@ internal class TextRun : RtfNode, ILayoutable, IRtfWritable
 	{
 		WriteFontFormat(dsw, this.Document, this.Font, this.Underline);
 	}
-	internal static void WriteFontFormat(RtfWriter sw, DocumentContext doc, Font font, UnderlineStyle underlineType = UnderlineStyle.a)
+	internal static void WriteFontFormat(RtfWriter sw, DocumentContext doc, Font font, UnderlineStyle underlineType = UnderlineStyle.None)
 	{
 		if (font.Bold)
 		{
@@ -788,58 +788,58 @@ internal class TextRun : RtfNode, ILayoutable, IRtfWritable
 		}
 		switch (underlineType)
 		{
-			case UnderlineStyle.b:
+			case UnderlineStyle.Single:
 				sw.WriteControlWord("ul");
 				break;
-			case UnderlineStyle.c:
+			case UnderlineStyle.Word:
 				sw.WriteControlWord("ulw");
 				break;
-			case UnderlineStyle.g:
+			case UnderlineStyle.Hidden:
 				sw.WriteControlWord("v");
 				break;
-			case UnderlineStyle.h:
+			case UnderlineStyle.ThickSingle:
 				sw.WriteControlWord("ulth");
 				break;
-			case UnderlineStyle.e:
+			case UnderlineStyle.Dotted:
 				sw.WriteControlWord("uld");
 				break;
-			case UnderlineStyle.f:
+			case UnderlineStyle.DotHeavy:
 				sw.WriteControlWord("ulthd");
 				break;
-			case UnderlineStyle.d:
+			case UnderlineStyle.Double:
 				sw.WriteControlWord("uldb");
 				break;
-			case UnderlineStyle.i:
+			case UnderlineStyle.Dash:
 				sw.WriteControlWord("uldash");
 				break;
-			case UnderlineStyle.j:
+			case UnderlineStyle.DashHeavy:
 				sw.WriteControlWord("ulthdash");
 				break;
-			case UnderlineStyle.s:
+			case UnderlineStyle.DashLong:
 				sw.WriteControlWord("ulldash");
 				break;
-			case UnderlineStyle.t:
+			case UnderlineStyle.DashLongHeavy:
 				sw.WriteControlWord("");
 				break;
-			case UnderlineStyle.l:
+			case UnderlineStyle.DotDash:
 				sw.WriteControlWord("uldashd");
 				break;
-			case UnderlineStyle.m:
+			case UnderlineStyle.DotDashHeavy:
 				sw.WriteControlWord("ulthdashd");
 				break;
-			case UnderlineStyle.n:
+			case UnderlineStyle.DotDotDash:
 				sw.WriteControlWord("uldashdd");
 				break;
-			case UnderlineStyle.o:
+			case UnderlineStyle.DotDotDashHeavy:
 				sw.WriteControlWord("ulthdashdd");
 				break;
-			case UnderlineStyle.p:
+			case UnderlineStyle.Wave:
 				sw.WriteControlWord("ulwave");
 				break;
-			case UnderlineStyle.q:
+			case UnderlineStyle.WaveHeavy:
 				sw.WriteControlWord("ulhwave");
 				break;
-			case UnderlineStyle.r:
+			case UnderlineStyle.WaveDouble:
 				sw.WriteControlWord("ululdbwave");
 				break;
 		}
@@ -976,29 +976,29 @@ internal class TextRun : RtfNode, ILayoutable, IRtfWritable
 		{
 			if (!pr.Font.Underline || pr.Underline != underlineType)
 			{
-				underlineType = UnderlineStyle.a;
+				underlineType = UnderlineStyle.None;
 				break;
 			}
 		}
 		switch (underlineType)
 		{
-			case UnderlineStyle.b:
+			case UnderlineStyle.Single:
 				xdw.WriteStartElement("w", "sibgle", xmlns);
 				xdw.WriteEndElement();
 				break;
-			case UnderlineStyle.c:
+			case UnderlineStyle.Word:
 				xdw.WriteStartElement("w", "byword", xmlns);
 				xdw.WriteEndElement();
 				break;
-			case UnderlineStyle.g:
+			case UnderlineStyle.Hidden:
 				xdw.WriteStartElement("w", "hidden", xmlns);
 				xdw.WriteEndElement();
 				break;
-			case UnderlineStyle.e:
+			case UnderlineStyle.Dotted:
 				xdw.WriteStartElement("w", "dotted", xmlns);
 				xdw.WriteEndElement();
 				break;
-			case UnderlineStyle.d:
+			case UnderlineStyle.Double:
 				xdw.WriteStartElement("w", "double", xmlns);
 				xdw.WriteEndElement();
 				break;
