@@ -5049,33 +5049,33 @@ internal class DocxLoader
         switch (value.Trim().ToLower())
         {
             case "decimal":
-                return NumberFormat2.a;
+                return NumberFormat2.Decimal;
             case "bullet":
-                return NumberFormat2.l;
+                return NumberFormat2.Bullet;
             case "lowerroman":
-                return NumberFormat2.c;
+                return NumberFormat2.LowerRoman;
             case "lowerletter":
-                return NumberFormat2.e;
+                return NumberFormat2.LowerLetter;
             case "upperroman":
-                return NumberFormat2.b;
+                return NumberFormat2.UpperRoman;
             case "upperletter":
-                return NumberFormat2.d;
+                return NumberFormat2.UpperLetter;
             case "none":
-                return NumberFormat2.p;
+                return NumberFormat2.None;
             case "aiueofullwidth":
-                return NumberFormat2.j;
+                return NumberFormat2.AiueoFullWidth;
             case "decimalenclosedcircle":
-                return NumberFormat2.i;
+                return NumberFormat2.EncloseCircle;
             case "ordinal":
-                return NumberFormat2.f;
+                return NumberFormat2.Ordinal;
             case "ordinaltext":
-                return NumberFormat2.h;
+                return NumberFormat2.OrdinalText;
             case "cardinaltext":
-                return NumberFormat2.g;
+                return NumberFormat2.CardinalText;
             case "decimalzero":
-                return NumberFormat2.k;
+                return NumberFormat2.DecimalZero;
             default:
-                return NumberFormat2.p;
+                return NumberFormat2.None;
         }
     }
 
