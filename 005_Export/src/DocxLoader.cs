@@ -3633,11 +3633,11 @@ internal class DocxLoader
                                 {
                                     if (pair[1].Equals("vertical-ideographic"))
                                     {
-                                        shape.TextFlow = RtfTextDirection.b;
+                                        shape.TextFlow = RtfTextDirection.Vertical;
                                     }
                                     else if (pair[1].Contains("vertical"))
                                     {
-                                        shape.TextFlow = RtfTextDirection.c;
+                                        shape.TextFlow = RtfTextDirection.Vertical270;
                                     }
                                 }
                             }
@@ -3645,7 +3645,7 @@ internal class DocxLoader
                             {
                                 if (pair.Length > 1 && pair[1].Equals("bottom-to-top"))
                                 {
-                                    shape.TextFlow = RtfTextDirection.c;
+                                    shape.TextFlow = RtfTextDirection.Vertical270;
                                 }
                             }
                         }
@@ -4274,15 +4274,15 @@ internal class DocxLoader
                             string direction = reader.Value;
                             if (direction == "horz")
                             {
-                                shape.TextFlow = RtfTextDirection.a;
+                                shape.TextFlow = RtfTextDirection.Horizontal;
                             }
                             else if (direction == "eaVert")
                             {
-                                shape.TextFlow = RtfTextDirection.b;
+                                shape.TextFlow = RtfTextDirection.Vertical;
                             }
                             else if (direction == "vert270")
                             {
-                                shape.TextFlow = RtfTextDirection.c;
+                                shape.TextFlow = RtfTextDirection.Vertical270;
                             }
                         }
                         else if (attribute == "wrap")

@@ -62,7 +62,7 @@ internal class TextElement : RtfShape
         _RightIndent = 4500;
         _BottomIndent = 2340;
 
-        _style = RtfTextDirection.a;
+        _style = RtfTextDirection.Horizontal;
     }
     /// <summary>
     /// Leaves the insets at zero and the direction at its default value, unlike the full
@@ -78,7 +78,7 @@ internal class TextElement : RtfShape
         // Sets the base class's Content, which this class's Content property hides.
         base.Content = style;
     }
-    [DefaultValue(RtfTextDirection.a)]
+    [DefaultValue(RtfTextDirection.Horizontal)]
     public RtfTextDirection Content
     {
         get

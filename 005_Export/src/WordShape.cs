@@ -1036,7 +1036,7 @@ internal class WordShape : RtfNode, Canvas2{
         {
             if (!(this.element is TextElement))
             {
-                return RtfTextDirection.a;
+                return RtfTextDirection.Horizontal;
             }
 
             return ((TextElement)this.element).Content;
