@@ -5134,13 +5134,13 @@ internal class DocxLoader
         switch (value)
         {
             case "around":
-                return WrapType2.b;
+                return WrapType2.Square;
             case "through":
-                return WrapType2.d;
+                return WrapType2.Through;
             case "tight":
-                return WrapType2.c;
+                return WrapType2.Tight;
             default:
-                return WrapType2.a;
+                return WrapType2.Inline;
         }
     }
 

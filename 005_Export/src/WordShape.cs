@@ -1256,7 +1256,7 @@ internal class WordShape : RtfNode, Canvas2{
         {
             if (this.element == null)
             {
-                return WrapType2.a;
+                return WrapType2.Inline;
             }
 
             return this.element.Fill;
@@ -1586,7 +1586,7 @@ internal class WordShape : RtfNode, Canvas2{
 
                 if (!this.Reversed)
                 {
-                    properties["WrapText"] = (int)(this.FitShapeToText ? WrapType2.c : this.WrapType);
+                    properties["WrapText"] = (int)(this.FitShapeToText ? WrapType2.Tight : this.WrapType);
                 }
 
                 if (this.Reversed || this.FitShapeToText)
