@@ -3215,19 +3215,19 @@ internal class DocxLoader
                                 string relative = pair[1].Trim().ToLower();
                                 if (relative == "margin")
                                 {
-                                    drawing.PositionRelH = RelativePosition.a;
+                                    drawing.PositionRelH = RelativePosition.Margin;
                                 }
                                 else if (relative == "page")
                                 {
-                                    drawing.PositionRelH = RelativePosition.b;
+                                    drawing.PositionRelH = RelativePosition.Page;
                                 }
                                 else if (relative == "paragraph")
                                 {
-                                    drawing.PositionRelH = RelativePosition.c;
+                                    drawing.PositionRelH = RelativePosition.Paragraph;
                                 }
                                 else
                                 {
-                                    drawing.PositionRelH = RelativePosition.d;
+                                    drawing.PositionRelH = RelativePosition.Column;
                                 }
                             }
                             else if (property == "mso-position-vertical-relative")
@@ -3235,19 +3235,19 @@ internal class DocxLoader
                                 string relative = pair[1].Trim().ToLower();
                                 if (relative == "column")
                                 {
-                                    drawing.PositionRelV = RelativePosition.d;
+                                    drawing.PositionRelV = RelativePosition.Column;
                                 }
                                 else if (relative == "margin")
                                 {
-                                    drawing.PositionRelV = RelativePosition.a;
+                                    drawing.PositionRelV = RelativePosition.Margin;
                                 }
                                 else if (relative == "page")
                                 {
-                                    drawing.PositionRelV = RelativePosition.b;
+                                    drawing.PositionRelV = RelativePosition.Page;
                                 }
                                 else
                                 {
-                                    drawing.PositionRelV = RelativePosition.c;
+                                    drawing.PositionRelV = RelativePosition.Paragraph;
                                 }
                             }
                         }
@@ -3800,19 +3800,19 @@ internal class DocxLoader
                         string relative = reader.Value.ToLower();
                         if (relative == "margin")
                         {
-                            drawing.PositionRelH = RelativePosition.a;
+                            drawing.PositionRelH = RelativePosition.Margin;
                         }
                         else if (relative == "page")
                         {
-                            drawing.PositionRelH = RelativePosition.b;
+                            drawing.PositionRelH = RelativePosition.Page;
                         }
                         else if (relative == "character")
                         {
-                            drawing.PositionRelH = RelativePosition.c;
+                            drawing.PositionRelH = RelativePosition.Paragraph;
                         }
                         else if (relative == "column")
                         {
-                            drawing.PositionRelH = RelativePosition.d;
+                            drawing.PositionRelH = RelativePosition.Column;
                         }
                     }
                 }
@@ -3828,15 +3828,15 @@ internal class DocxLoader
                         string relative = reader.Value.ToLower();
                         if (relative == "margin")
                         {
-                            drawing.PositionRelV = RelativePosition.a;
+                            drawing.PositionRelV = RelativePosition.Margin;
                         }
                         else if (relative == "page")
                         {
-                            drawing.PositionRelV = RelativePosition.b;
+                            drawing.PositionRelV = RelativePosition.Page;
                         }
                         else if (relative == "paragraph" || relative == "line")
                         {
-                            drawing.PositionRelV = RelativePosition.c;
+                            drawing.PositionRelV = RelativePosition.Paragraph;
                         }
                     }
                 }
