@@ -5103,29 +5103,29 @@ internal class DocxLoader
         switch (value)
         {
             case "solid":
-                return DashStyle2.a;
+                return DashStyle2.Solid;
             case "sysDash":
-                return DashStyle2.b;
+                return DashStyle2.Dash;
             case "sysDot":
-                return DashStyle2.c;
+                return DashStyle2.Dot;
             case "sysDashDot":
-                return DashStyle2.d;
+                return DashStyle2.DashDot;
             case "sysDashDotDot":
-                return DashStyle2.e;
+                return DashStyle2.DashDotDot;
             case "dot":
-                return DashStyle2.f;
+                return DashStyle2.Dot_Thin;
             case "dash":
-                return DashStyle2.g;
+                return DashStyle2.Dash_Med;
             case "lgDash":
-                return DashStyle2.h;
+                return DashStyle2.LongDash_Bold;
             case "dashDot":
-                return DashStyle2.i;
+                return DashStyle2.DashDot_Thin;
             case "lgDashDot":
-                return DashStyle2.j;
+                return DashStyle2.LongDashDot_Bold;
             case "lgDashDotDot":
-                return DashStyle2.k;
+                return DashStyle2.LongDashDotDot_Bold;
             default:
-                return DashStyle2.a;
+                return DashStyle2.Solid;
         }
     }
 
