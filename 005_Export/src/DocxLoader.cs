@@ -5084,17 +5084,17 @@ internal class DocxLoader
         switch (value)
         {
             case "sng":
-                return CompoundBorderType.a;
+                return CompoundBorderType.Single;
             case "dbl":
-                return CompoundBorderType.b;
+                return CompoundBorderType.Double;
             case "thickThin":
-                return CompoundBorderType.c;
+                return CompoundBorderType.ThickThin;
             case "thinThick":
-                return CompoundBorderType.d;
+                return CompoundBorderType.ThinThick;
             case "tri":
-                return CompoundBorderType.e;
+                return CompoundBorderType.Triple;
             default:
-                return CompoundBorderType.a;
+                return CompoundBorderType.Single;
         }
     }
 
