@@ -1854,7 +1854,7 @@ internal class DocxLoader
                                     {
                                         // separate ends the instruction part, so later text is
                                         // read as the field's result.
-                                        field.Owner = FieldCharKind.c;
+                                        field.Owner = FieldCharKind.Separate;
                                     }
                                     fieldBegun = false;
                                 }
@@ -1862,7 +1862,7 @@ internal class DocxLoader
                                 {
                                     if (field != null)
                                     {
-                                        field.Owner = FieldCharKind.d;
+                                        field.Owner = FieldCharKind.End;
                                     }
                                     inFieldCode = false;
                                 }
@@ -1977,7 +1977,7 @@ internal class DocxLoader
                                 {
                                     argumentedField.Read(parts);
                                 }
-                                field.Owner = FieldCharKind.b;
+                                field.Owner = FieldCharKind.Instruction;
                                 fieldContent = new ContentCollection(parent);
                                 // Text gathered before the instruction becomes a separate run
                                 // ahead of the field, and a fresh run takes its place.
@@ -2967,7 +2967,7 @@ internal class DocxLoader
                     RtfNode node = this.ReadElement(reader, tag);
                     // Nodes outside sdtContent are dropped, as are nodes that follow a completed
                     // table of contents.
-                    if (node == null || !inContent || tag.Toc != null && ((FieldBase)tag.Toc).Owner == FieldCharKind.d)
+                    if (node == null || !inContent || tag.Toc != null && ((FieldBase)tag.Toc).Owner == FieldCharKind.End)
                     {
                         continue;
                     }
