@@ -2781,15 +2781,15 @@ internal class DocxLoader
                         string sectionType = reader.Value;
                         if (sectionType == "evenPage")
                         {
-                            section.BreakType = RtfBorderSide.c;
+                            section.BreakType = RtfBorderSide.EvenPage;
                         }
                         else if (sectionType == "continuous")
                         {
-                            section.BreakType = RtfBorderSide.d;
+                            section.BreakType = RtfBorderSide.Continuous;
                         }
                         else if (sectionType == "oddPage")
                         {
-                            section.BreakType = RtfBorderSide.b;
+                            section.BreakType = RtfBorderSide.OddPage;
                         }
                     }
                 }
