@@ -3097,7 +3097,7 @@ internal class DocxLoader
         bool inFormulas = false;
         bool inHandles = false;
         bool inTextBoxContent = false;
-        ShapeKind kind = ShapeKind.a;
+        ShapeKind kind = ShapeKind.NotPrimitive;
         bool filled = false;
         bool stroked = true;
         WordShape shape = null;
@@ -3290,13 +3290,13 @@ internal class DocxLoader
                 {
                     kind = ShapeKind.Kind12;
                 }
-                else if (name.Equals("rect") && kind != ShapeKind.b)
+                else if (name.Equals("rect") && kind != ShapeKind.Rectangle)
                 {
-                    kind = ShapeKind.b;
+                    kind = ShapeKind.Rectangle;
                 }
-                else if (name.Equals("oval") && kind != ShapeKind.d)
+                else if (name.Equals("oval") && kind != ShapeKind.Ellipse)
                 {
-                    kind = ShapeKind.d;
+                    kind = ShapeKind.Ellipse;
                 }
                 shape = new WordShape((RtfNode)drawing, kind);
                 shape.Filled = filled;
@@ -3434,7 +3434,7 @@ internal class DocxLoader
                     {
                         // A path attribute replaces whatever shape kind the type attribute gave,
                         // so it is read as a free-form path.
-                        shape.ShapeType = ShapeKind.a;
+                        shape.ShapeType = ShapeKind.Freeform;
                         int pointsPerCommand = 0;
                         int lineCount = -1;
                         int curveCount = -1;
@@ -4027,11 +4027,11 @@ internal class DocxLoader
                 }
                 else if (shapeName.StartsWith("Rectangle "))
                 {
-                    shape.ShapeType = ShapeKind.b;
+                    shape.ShapeType = ShapeKind.Rectangle;
                 }
                 else if (shapeName.StartsWith("Oval "))
                 {
-                    shape.ShapeType = ShapeKind.d;
+                    shape.ShapeType = ShapeKind.Ellipse;
                 }
                 else if (shapeName.StartsWith("Arc "))
                 {
@@ -4039,7 +4039,7 @@ internal class DocxLoader
                 }
                 else if (shapeName.StartsWith("Text Box "))
                 {
-                    shape.ShapeType = ShapeKind.gv;
+                    shape.ShapeType = ShapeKind.TextBox;
                 }
                 continue;
             }
@@ -4064,7 +4064,7 @@ internal class DocxLoader
                 // from the name takes priority.
                 if (isTextBox && shape.ShapeType == default(ShapeKind))
                 {
-                    shape.ShapeType = ShapeKind.gv;
+                    shape.ShapeType = ShapeKind.TextBox;
                 }
                 continue;
             }
@@ -4559,7 +4559,7 @@ internal class DocxLoader
                 picture.Height = (float)height;
                 picture.Description = pictureName;
                 // A shape that received a picture takes the picture kind.
-                shape.ShapeType = ShapeKind.bx;
+                shape.ShapeType = ShapeKind.PictureFrame;
                 return picture;
             }
         }

@@ -298,7 +298,7 @@ internal class ImageElement : RtfShape
     {
         get
         {
-            return ShapeKind.bx;
+            return ShapeKind.PictureFrame;
         }
     }
     internal override ElementCategory Category

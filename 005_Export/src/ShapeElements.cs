@@ -6,21 +6,21 @@ using System.Drawing;
 internal class SegmentAnnotation42 : RtfShape
 {
 	public SegmentAnnotation42() : base((Canvas2)null) { StartPoint = new Point(0, 0); EndPoint = new Point(-1, -1); }
-	internal override ShapeKind Kind { get { return ShapeKind.b; } }
+	internal override ShapeKind Kind { get { return ShapeKind.Rectangle; } }
 	internal override ElementCategory Category { get { return ElementCategory.Default2; } }
 }
 
 internal class SegmentAnnotation43 : RtfShape
 {
 	public SegmentAnnotation43() : base((Canvas2)null) { StartPoint = new Point(0, 0); EndPoint = new Point(-1, -1); }
-	internal override ShapeKind Kind { get { return ShapeKind.c; } }
+	internal override ShapeKind Kind { get { return ShapeKind.RoundRectangle; } }
 	internal override ElementCategory Category { get { return ElementCategory.Default2; } }
 }
 
 internal class SegmentAnnotation44 : RtfShape
 {
 	public SegmentAnnotation44() : base((Canvas2)null) { StartPoint = new Point(0, 0); EndPoint = new Point(-1, -1); }
-	internal override ShapeKind Kind { get { return ShapeKind.d; } }
+	internal override ShapeKind Kind { get { return ShapeKind.Ellipse; } }
 	internal override ElementCategory Category { get { return ElementCategory.Default2; } }
 }
 
@@ -34,14 +34,14 @@ internal class SegmentAnnotation45 : RtfShape
 internal class SegmentAnnotation46 : RtfShape
 {
 	public SegmentAnnotation46() : base((Canvas2)null) { StartPoint = new Point(0, 0); EndPoint = new Point(-1, -1); }
-	internal override ShapeKind Kind { get { return ShapeKind.f; } }
+	internal override ShapeKind Kind { get { return ShapeKind.IsoscelesTriangle; } }
 	internal override ElementCategory Category { get { return ElementCategory.Default2; } }
 }
 
 internal class SegmentAnnotation47 : RtfShape
 {
 	public SegmentAnnotation47() : base((Canvas2)null) { StartPoint = new Point(0, 0); EndPoint = new Point(-1, -1); }
-	internal override ShapeKind Kind { get { return ShapeKind.g; } }
+	internal override ShapeKind Kind { get { return ShapeKind.RightTriangle; } }
 	internal override ElementCategory Category { get { return ElementCategory.Default2; } }
 }
 

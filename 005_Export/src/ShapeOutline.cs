@@ -11,7 +11,7 @@ internal class ShapeOutline : WordShape
 	#endregion
 
 	#region ctor
-	internal ShapeOutline(RtfNode owner) : base(owner, ShapeKind.a)
+	internal ShapeOutline(RtfNode owner) : base(owner, ShapeKind.Freeform)
 	{
 		this.points = new System.Collections.Generic.List<CurvePoint>();
 	}

@@ -64,7 +64,7 @@ internal class TableShape : RtfShape
   {
     get
     {
-      return ShapeKind.a;
+      return ShapeKind.NotPrimitive;
     }
   }
 

@@ -153,7 +153,7 @@ internal class TextElement : RtfShape
     {
         get
         {
-            return ShapeKind.gv;
+            return ShapeKind.TextBox;
         }
     }
     internal override ElementCategory Category

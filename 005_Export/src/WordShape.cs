@@ -37,7 +37,7 @@ internal class WordShape : RtfNode, Canvas2{
     private int[] segmentInfo;
     private string hyperlink;
 
-    internal WordShape(RtfNode parent) : this(parent, ShapeKind.a)
+    internal WordShape(RtfNode parent) : this(parent, ShapeKind.NotPrimitive)
     {
     }
 
@@ -86,25 +86,25 @@ internal class WordShape : RtfNode, Canvas2{
             Element2 created = null;
             switch (value)
             {
-                case ShapeKind.a:
+                case ShapeKind.NotPrimitive:
                     created = new TableShape();
                     break;
-                case ShapeKind.b:
+                case ShapeKind.Rectangle:
                     created = new SegmentAnnotation42();
                     break;
-                case ShapeKind.c:
+                case ShapeKind.RoundRectangle:
                     created = new SegmentAnnotation43();
                     break;
-                case ShapeKind.d:
+                case ShapeKind.Ellipse:
                     created = new SegmentAnnotation44();
                     break;
                 case ShapeKind.e:
                     created = new SegmentAnnotation45();
                     break;
-                case ShapeKind.f:
+                case ShapeKind.IsoscelesTriangle:
                     created = new SegmentAnnotation46();
                     break;
-                case ShapeKind.g:
+                case ShapeKind.RightTriangle:
                     created = new SegmentAnnotation47();
                     break;
                 case ShapeKind.h:
@@ -311,7 +311,7 @@ internal class WordShape : RtfNode, Canvas2{
                 case ShapeKind.Kind27:
                     created = new PointPairShape27();
                     break;
-                case ShapeKind.bx:
+                case ShapeKind.PictureFrame:
                     created = new ImageElement();
                     break;
                 case ShapeKind.by:
@@ -688,7 +688,7 @@ internal class WordShape : RtfNode, Canvas2{
                     break;
                 case ShapeKind.gu:
                     throw new NotSupportedException();
-                case ShapeKind.gv:
+                case ShapeKind.TextBox:
                     created = new TextElement();
                     break;
             }
@@ -1485,7 +1485,7 @@ internal class WordShape : RtfNode, Canvas2{
     internal override void Reset()
     {
         base.Reset();
-        this.ShapeType = ShapeKind.a;
+        this.ShapeType = ShapeKind.NotPrimitive;
         this.Initialize();
     }
 
@@ -1547,7 +1547,7 @@ internal class WordShape : RtfNode, Canvas2{
                 properties["rotation"] = this.Rotation;
             }
 
-            if (this.TextId > 0xffff || this.ShapeType == ShapeKind.gv)
+            if (this.TextId > 0xffff || this.ShapeType == ShapeKind.TextBox)
             {
                 if (this.TextId > 0xffff)
                 {
@@ -1595,12 +1595,12 @@ internal class WordShape : RtfNode, Canvas2{
                 }
             }
 
-            if (this.ShapeType == ShapeKind.c && this.AdjustValue != 200f)
+            if (this.ShapeType == ShapeKind.RoundRectangle && this.AdjustValue != 200f)
             {
                 properties["adjustValue"] = this.AdjustValue;
             }
 
-            if (this.ShapeType == ShapeKind.bx)
+            if (this.ShapeType == ShapeKind.PictureFrame)
             {
                 properties["cxk"] = 0;
             }
@@ -1654,12 +1654,12 @@ internal class WordShape : RtfNode, Canvas2{
                 properties["fillOpacity"] = this.FillOpacity;
             }
 
-            if (this.FillOpacity != 0x10000 || this.ShapeType == ShapeKind.gv)
+            if (this.FillOpacity != 0x10000 || this.ShapeType == ShapeKind.TextBox)
             {
                 properties["fRecolorFillAsPicture"] = this.RecolorFillAsPicture;
             }
 
-            if (this.UseShapeAnchor || (this.ShapeType == ShapeKind.gv && this.Reversed))
+            if (this.UseShapeAnchor || (this.ShapeType == ShapeKind.TextBox && this.Reversed))
             {
                 properties["fUseShapeAnchor"] = this.UseShapeAnchor;
             }
@@ -1833,7 +1833,7 @@ internal class WordShape : RtfNode, Canvas2{
                 this.Rotation = Convert.ToInt32(value["rotation"]) / 20f;
             }
 
-            if (value.Contains2("lTxid") || this.ShapeType == ShapeKind.gv)
+            if (value.Contains2("lTxid") || this.ShapeType == ShapeKind.TextBox)
             {
                 if (value.Contains2("lTxid"))
                 {
