@@ -3286,9 +3286,9 @@ internal class DocxLoader
             {
                 // line, rect and oval elements force their own kind, overriding any earlier
                 // shapetype.
-                if (name.Equals("line") && kind != ShapeKind.Kind12)
+                if (name.Equals("line") && kind != ShapeKind.Line)
                 {
-                    kind = ShapeKind.Kind12;
+                    kind = ShapeKind.Line;
                 }
                 else if (name.Equals("rect") && kind != ShapeKind.Rectangle)
                 {
@@ -4023,7 +4023,7 @@ internal class DocxLoader
             {
                 if (shapeName.StartsWith("Line "))
                 {
-                    shape.ShapeType = ShapeKind.Kind12;
+                    shape.ShapeType = ShapeKind.Line;
                 }
                 else if (shapeName.StartsWith("Rectangle "))
                 {
@@ -4035,7 +4035,7 @@ internal class DocxLoader
                 }
                 else if (shapeName.StartsWith("Arc "))
                 {
-                    shape.ShapeType = ShapeKind.Kind11;
+                    shape.ShapeType = ShapeKind.Arc;
                 }
                 else if (shapeName.StartsWith("Text Box "))
                 {

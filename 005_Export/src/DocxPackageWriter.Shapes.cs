@@ -44,7 +44,7 @@ internal partial class DocxPackageWriter
 		}
 		switch (shape.ShapeType)
 		{
-			case ShapeKind.Kind11:
+			case ShapeKind.Arc:
 			case ShapeKind.Kind34:
 				if (!this.colorFormatter.Wrapped)
 				{
@@ -52,7 +52,7 @@ internal partial class DocxPackageWriter
 				}
 				roundJoin = true;
 				break;
-			case ShapeKind.Kind12:
+			case ShapeKind.Line:
 				if (!this.colorFormatter.Wrapped)
 				{
 					shapeName = string.Format("Line {0}", shapeIndex);
@@ -284,7 +284,7 @@ internal partial class DocxPackageWriter
 			writer.WriteStartElement("bodyPr", "http://schemas.microsoft.com/office/word/2010/wordprocessingShape");
 			// Lines write an empty bodyPr. Every other kind gets the full text-body settings even
 			// when it carries no text.
-			if (shape.ShapeType != ShapeKind.Kind12)
+			if (shape.ShapeType != ShapeKind.Line)
 			{
 				writer.WriteAttributeString("rot", "0");
 				writer.WriteAttributeString("vert", shape.TextFlow == RtfTextDirection.Horizontal ? "horz" : shape.TextFlow == RtfTextDirection.Vertical ? "eaVert" : "vert270");
@@ -406,7 +406,7 @@ internal partial class DocxPackageWriter
 			{
 				// Only text boxes and arcs emit a shape-type definition. Other kinds still
 				// reference "#_x0000_t{type}" below without one being written here.
-				if (shape.ShapeType == ShapeKind.TextBox || shape.ShapeType == ShapeKind.Kind11)
+				if (shape.ShapeType == ShapeKind.TextBox || shape.ShapeType == ShapeKind.Arc)
 				{
 					#region vml: shapetype
 					writer.WriteStartElement("shapetype", "urn:schemas-microsoft-com:vml");
@@ -427,7 +427,7 @@ internal partial class DocxPackageWriter
 						writer.WriteAttributeString("joinstyle", "miter");
 						writer.WriteEndElement();
 					}
-					else if (shape.ShapeType == ShapeKind.Kind11)
+					else if (shape.ShapeType == ShapeKind.Arc)
 					{
 						// arc
 						writer.WriteAttributeString("adj", string.Format("{0},,,{1},{1}", -5898240, 21600));
@@ -614,7 +614,7 @@ internal partial class DocxPackageWriter
 					elements.Add("path", attributeParts);
 					#endregion
 					break;
-				case ShapeKind.Kind12: // line
+				case ShapeKind.Line: // line
 					#region VML: line
 					elementName = "line";
 					// Line endpoints are written as stored, not in the ×20 units used for other

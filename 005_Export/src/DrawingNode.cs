@@ -310,7 +310,7 @@ internal class DrawingNode : FieldBase, GroupNode, IRtfWritable
 				{
 					switch (d.ShapeType)
 					{
-						case ShapeKind.Kind12:
+						case ShapeKind.Line:
 							using (Pen p = new Pen(d.LineColor, (float)d.LineWidth))
 								g.DrawLine(p, d.Left, d.Top, d.Right, d.Bottom);
 							break;
@@ -748,10 +748,10 @@ internal class DrawingNode : FieldBase, GroupNode, IRtfWritable
 		for (int i = 0; i < txbxContainer.Count; i++)
 		{
 			d = txbxContainer[i];
-			if (d.ShapeType == ShapeKind.Kind12 && d.MatchesBounds(bounds) && d.FlipH == flipX && d.FlipV == flipY)
+			if (d.ShapeType == ShapeKind.Line && d.MatchesBounds(bounds) && d.FlipH == flipX && d.FlipV == flipY)
 				return d;
 		}
-		d = CreateElement(ShapeKind.Kind12);
+		d = CreateElement(ShapeKind.Line);
 		d.FlipH = flipX;
 		d.FlipV = flipY;
 		d.Bounds = bounds;

@@ -134,14 +134,14 @@ internal class PointPairShape11 : RtfShape
 	public PointPairShape11() : base((Canvas2)null) { StartPoint = new Point(0, 0); EndPoint = new Point(-1, -1); }
 	// Angle of the arc in degrees as RtfFilter gives it (start minus sweep); no writer reads it yet.
 	internal float Angle { get; set; }
-	internal override ShapeKind Kind { get { return ShapeKind.Kind11; } }
+	internal override ShapeKind Kind { get { return ShapeKind.Arc; } }
 	internal override ElementCategory Category { get { return ElementCategory.Default2; } }
 }
 
 internal class PointPairShape12 : RtfShape
 {
 	public PointPairShape12() : base((Canvas2)null) { StartPoint = new Point(0, 0); EndPoint = new Point(-1, -1); }
-	internal override ShapeKind Kind { get { return ShapeKind.Kind12; } }
+	internal override ShapeKind Kind { get { return ShapeKind.Line; } }
 	internal override ElementCategory Category { get { return ElementCategory.Default2; } }
 }
 

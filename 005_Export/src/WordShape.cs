@@ -143,10 +143,10 @@ internal class WordShape : RtfNode, Canvas2{
                 case ShapeKind.Kind10:
                     created = new PointPairShape10();
                     break;
-                case ShapeKind.Kind11:
+                case ShapeKind.Arc:
                     created = new PointPairShape11();
                     break;
-                case ShapeKind.Kind12:
+                case ShapeKind.Line:
                     created = new PointPairShape12();
                     break;
                 case ShapeKind.Kind13:
@@ -1507,7 +1507,7 @@ internal class WordShape : RtfNode, Canvas2{
             {
                 float offsetX = drawing.Left;
                 float offsetY = drawing.Top;
-                if (this.ShapeType == ShapeKind.Kind12)
+                if (this.ShapeType == ShapeKind.Line)
                 {
                     Point start = this.Element.StartPoint;
                     Point end = this.Element.EndPoint;
