@@ -1,7 +1,7 @@
 // Value types of the document model. Where a type is written as a number, its values are the
 // numbers of that format: RTF control word parameters, shape properties of the Office drawing
-// format. The letter names are the names the readers use; the other names stand for the same
-// values, as the writers use them.
+// format. The letter names stay declared beside the readable names of the same values; the code
+// uses the readable name wherever a value has one.
 
 internal enum TokenKind
 {
@@ -19,7 +19,7 @@ internal enum Alignment
 	Default2 = -1, None2 = 0, Center2 = 1, Right2 = 2, Justified = 3
 }
 
-/// <summary>Border line style; a is unset, aa is an explicit "none".</summary>
+/// <summary>Border line style; Nil (a) is unset, None (aa) is an explicit "none".</summary>
 internal enum BorderStyle
 {
 	a, b, c, d, e, f, g, h, i, j, k, l, m, n, o, p, q, r, s, t, u, v, w, x, y, z, aa,
