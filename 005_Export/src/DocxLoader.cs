@@ -1854,7 +1854,7 @@ internal class DocxLoader
                                     {
                                         // separate ends the instruction part, so later text is
                                         // read as the field's result.
-                                        field.Owner = FieldCharKind.c;
+                                        field.Owner = FieldCharKind.Separate;
                                     }
                                     fieldBegun = false;
                                 }
@@ -1862,7 +1862,7 @@ internal class DocxLoader
                                 {
                                     if (field != null)
                                     {
-                                        field.Owner = FieldCharKind.d;
+                                        field.Owner = FieldCharKind.End;
                                     }
                                     inFieldCode = false;
                                 }
@@ -1977,7 +1977,7 @@ internal class DocxLoader
                                 {
                                     argumentedField.Read(parts);
                                 }
-                                field.Owner = FieldCharKind.b;
+                                field.Owner = FieldCharKind.Instruction;
                                 fieldContent = new ContentCollection(parent);
                                 // Text gathered before the instruction becomes a separate run
                                 // ahead of the field, and a fresh run takes its place.
@@ -2781,15 +2781,15 @@ internal class DocxLoader
                         string sectionType = reader.Value;
                         if (sectionType == "evenPage")
                         {
-                            section.BreakType = RtfBorderSide.c;
+                            section.BreakType = RtfBorderSide.EvenPage;
                         }
                         else if (sectionType == "continuous")
                         {
-                            section.BreakType = RtfBorderSide.d;
+                            section.BreakType = RtfBorderSide.Continuous;
                         }
                         else if (sectionType == "oddPage")
                         {
-                            section.BreakType = RtfBorderSide.b;
+                            section.BreakType = RtfBorderSide.OddPage;
                         }
                     }
                 }
@@ -2967,7 +2967,7 @@ internal class DocxLoader
                     RtfNode node = this.ReadElement(reader, tag);
                     // Nodes outside sdtContent are dropped, as are nodes that follow a completed
                     // table of contents.
-                    if (node == null || !inContent || tag.Toc != null && ((FieldBase)tag.Toc).Owner == FieldCharKind.d)
+                    if (node == null || !inContent || tag.Toc != null && ((FieldBase)tag.Toc).Owner == FieldCharKind.End)
                     {
                         continue;
                     }
@@ -3097,7 +3097,7 @@ internal class DocxLoader
         bool inFormulas = false;
         bool inHandles = false;
         bool inTextBoxContent = false;
-        ShapeKind kind = ShapeKind.a;
+        ShapeKind kind = ShapeKind.NotPrimitive;
         bool filled = false;
         bool stroked = true;
         WordShape shape = null;
@@ -3215,19 +3215,19 @@ internal class DocxLoader
                                 string relative = pair[1].Trim().ToLower();
                                 if (relative == "margin")
                                 {
-                                    drawing.PositionRelH = RelativePosition.a;
+                                    drawing.PositionRelH = RelativePosition.Margin;
                                 }
                                 else if (relative == "page")
                                 {
-                                    drawing.PositionRelH = RelativePosition.b;
+                                    drawing.PositionRelH = RelativePosition.Page;
                                 }
                                 else if (relative == "paragraph")
                                 {
-                                    drawing.PositionRelH = RelativePosition.c;
+                                    drawing.PositionRelH = RelativePosition.Paragraph;
                                 }
                                 else
                                 {
-                                    drawing.PositionRelH = RelativePosition.d;
+                                    drawing.PositionRelH = RelativePosition.Column;
                                 }
                             }
                             else if (property == "mso-position-vertical-relative")
@@ -3235,19 +3235,19 @@ internal class DocxLoader
                                 string relative = pair[1].Trim().ToLower();
                                 if (relative == "column")
                                 {
-                                    drawing.PositionRelV = RelativePosition.d;
+                                    drawing.PositionRelV = RelativePosition.Column;
                                 }
                                 else if (relative == "margin")
                                 {
-                                    drawing.PositionRelV = RelativePosition.a;
+                                    drawing.PositionRelV = RelativePosition.Margin;
                                 }
                                 else if (relative == "page")
                                 {
-                                    drawing.PositionRelV = RelativePosition.b;
+                                    drawing.PositionRelV = RelativePosition.Page;
                                 }
                                 else
                                 {
-                                    drawing.PositionRelV = RelativePosition.c;
+                                    drawing.PositionRelV = RelativePosition.Paragraph;
                                 }
                             }
                         }
@@ -3286,17 +3286,17 @@ internal class DocxLoader
             {
                 // line, rect and oval elements force their own kind, overriding any earlier
                 // shapetype.
-                if (name.Equals("line") && kind != ShapeKind.Kind12)
+                if (name.Equals("line") && kind != ShapeKind.Line)
                 {
-                    kind = ShapeKind.Kind12;
+                    kind = ShapeKind.Line;
                 }
-                else if (name.Equals("rect") && kind != ShapeKind.b)
+                else if (name.Equals("rect") && kind != ShapeKind.Rectangle)
                 {
-                    kind = ShapeKind.b;
+                    kind = ShapeKind.Rectangle;
                 }
-                else if (name.Equals("oval") && kind != ShapeKind.d)
+                else if (name.Equals("oval") && kind != ShapeKind.Ellipse)
                 {
-                    kind = ShapeKind.d;
+                    kind = ShapeKind.Ellipse;
                 }
                 shape = new WordShape((RtfNode)drawing, kind);
                 shape.Filled = filled;
@@ -3434,7 +3434,7 @@ internal class DocxLoader
                     {
                         // A path attribute replaces whatever shape kind the type attribute gave,
                         // so it is read as a free-form path.
-                        shape.ShapeType = ShapeKind.a;
+                        shape.ShapeType = ShapeKind.Freeform;
                         int pointsPerCommand = 0;
                         int lineCount = -1;
                         int curveCount = -1;
@@ -3633,11 +3633,11 @@ internal class DocxLoader
                                 {
                                     if (pair[1].Equals("vertical-ideographic"))
                                     {
-                                        shape.TextFlow = RtfTextDirection.b;
+                                        shape.TextFlow = RtfTextDirection.Vertical;
                                     }
                                     else if (pair[1].Contains("vertical"))
                                     {
-                                        shape.TextFlow = RtfTextDirection.c;
+                                        shape.TextFlow = RtfTextDirection.Vertical270;
                                     }
                                 }
                             }
@@ -3645,7 +3645,7 @@ internal class DocxLoader
                             {
                                 if (pair.Length > 1 && pair[1].Equals("bottom-to-top"))
                                 {
-                                    shape.TextFlow = RtfTextDirection.c;
+                                    shape.TextFlow = RtfTextDirection.Vertical270;
                                 }
                             }
                         }
@@ -3800,19 +3800,19 @@ internal class DocxLoader
                         string relative = reader.Value.ToLower();
                         if (relative == "margin")
                         {
-                            drawing.PositionRelH = RelativePosition.a;
+                            drawing.PositionRelH = RelativePosition.Margin;
                         }
                         else if (relative == "page")
                         {
-                            drawing.PositionRelH = RelativePosition.b;
+                            drawing.PositionRelH = RelativePosition.Page;
                         }
                         else if (relative == "character")
                         {
-                            drawing.PositionRelH = RelativePosition.c;
+                            drawing.PositionRelH = RelativePosition.Paragraph;
                         }
                         else if (relative == "column")
                         {
-                            drawing.PositionRelH = RelativePosition.d;
+                            drawing.PositionRelH = RelativePosition.Column;
                         }
                     }
                 }
@@ -3828,15 +3828,15 @@ internal class DocxLoader
                         string relative = reader.Value.ToLower();
                         if (relative == "margin")
                         {
-                            drawing.PositionRelV = RelativePosition.a;
+                            drawing.PositionRelV = RelativePosition.Margin;
                         }
                         else if (relative == "page")
                         {
-                            drawing.PositionRelV = RelativePosition.b;
+                            drawing.PositionRelV = RelativePosition.Page;
                         }
                         else if (relative == "paragraph" || relative == "line")
                         {
-                            drawing.PositionRelV = RelativePosition.c;
+                            drawing.PositionRelV = RelativePosition.Paragraph;
                         }
                     }
                 }
@@ -4023,23 +4023,23 @@ internal class DocxLoader
             {
                 if (shapeName.StartsWith("Line "))
                 {
-                    shape.ShapeType = ShapeKind.Kind12;
+                    shape.ShapeType = ShapeKind.Line;
                 }
                 else if (shapeName.StartsWith("Rectangle "))
                 {
-                    shape.ShapeType = ShapeKind.b;
+                    shape.ShapeType = ShapeKind.Rectangle;
                 }
                 else if (shapeName.StartsWith("Oval "))
                 {
-                    shape.ShapeType = ShapeKind.d;
+                    shape.ShapeType = ShapeKind.Ellipse;
                 }
                 else if (shapeName.StartsWith("Arc "))
                 {
-                    shape.ShapeType = ShapeKind.Kind11;
+                    shape.ShapeType = ShapeKind.Arc;
                 }
                 else if (shapeName.StartsWith("Text Box "))
                 {
-                    shape.ShapeType = ShapeKind.gv;
+                    shape.ShapeType = ShapeKind.TextBox;
                 }
                 continue;
             }
@@ -4064,7 +4064,7 @@ internal class DocxLoader
                 // from the name takes priority.
                 if (isTextBox && shape.ShapeType == default(ShapeKind))
                 {
-                    shape.ShapeType = ShapeKind.gv;
+                    shape.ShapeType = ShapeKind.TextBox;
                 }
                 continue;
             }
@@ -4274,15 +4274,15 @@ internal class DocxLoader
                             string direction = reader.Value;
                             if (direction == "horz")
                             {
-                                shape.TextFlow = RtfTextDirection.a;
+                                shape.TextFlow = RtfTextDirection.Horizontal;
                             }
                             else if (direction == "eaVert")
                             {
-                                shape.TextFlow = RtfTextDirection.b;
+                                shape.TextFlow = RtfTextDirection.Vertical;
                             }
                             else if (direction == "vert270")
                             {
-                                shape.TextFlow = RtfTextDirection.c;
+                                shape.TextFlow = RtfTextDirection.Vertical270;
                             }
                         }
                         else if (attribute == "wrap")
@@ -4559,7 +4559,7 @@ internal class DocxLoader
                 picture.Height = (float)height;
                 picture.Description = pictureName;
                 // A shape that received a picture takes the picture kind.
-                shape.ShapeType = ShapeKind.bx;
+                shape.ShapeType = ShapeKind.PictureFrame;
                 return picture;
             }
         }
@@ -5049,33 +5049,33 @@ internal class DocxLoader
         switch (value.Trim().ToLower())
         {
             case "decimal":
-                return NumberFormat2.a;
+                return NumberFormat2.Decimal;
             case "bullet":
-                return NumberFormat2.l;
+                return NumberFormat2.Bullet;
             case "lowerroman":
-                return NumberFormat2.c;
+                return NumberFormat2.LowerRoman;
             case "lowerletter":
-                return NumberFormat2.e;
+                return NumberFormat2.LowerLetter;
             case "upperroman":
-                return NumberFormat2.b;
+                return NumberFormat2.UpperRoman;
             case "upperletter":
-                return NumberFormat2.d;
+                return NumberFormat2.UpperLetter;
             case "none":
-                return NumberFormat2.p;
+                return NumberFormat2.None;
             case "aiueofullwidth":
-                return NumberFormat2.j;
+                return NumberFormat2.AiueoFullWidth;
             case "decimalenclosedcircle":
-                return NumberFormat2.i;
+                return NumberFormat2.EncloseCircle;
             case "ordinal":
-                return NumberFormat2.f;
+                return NumberFormat2.Ordinal;
             case "ordinaltext":
-                return NumberFormat2.h;
+                return NumberFormat2.OrdinalText;
             case "cardinaltext":
-                return NumberFormat2.g;
+                return NumberFormat2.CardinalText;
             case "decimalzero":
-                return NumberFormat2.k;
+                return NumberFormat2.DecimalZero;
             default:
-                return NumberFormat2.p;
+                return NumberFormat2.None;
         }
     }
 
@@ -5084,17 +5084,17 @@ internal class DocxLoader
         switch (value)
         {
             case "sng":
-                return CompoundBorderType.a;
+                return CompoundBorderType.Single;
             case "dbl":
-                return CompoundBorderType.b;
+                return CompoundBorderType.Double;
             case "thickThin":
-                return CompoundBorderType.c;
+                return CompoundBorderType.ThickThin;
             case "thinThick":
-                return CompoundBorderType.d;
+                return CompoundBorderType.ThinThick;
             case "tri":
-                return CompoundBorderType.e;
+                return CompoundBorderType.Triple;
             default:
-                return CompoundBorderType.a;
+                return CompoundBorderType.Single;
         }
     }
 
@@ -5103,29 +5103,29 @@ internal class DocxLoader
         switch (value)
         {
             case "solid":
-                return DashStyle2.a;
+                return DashStyle2.Solid;
             case "sysDash":
-                return DashStyle2.b;
+                return DashStyle2.Dash;
             case "sysDot":
-                return DashStyle2.c;
+                return DashStyle2.Dot;
             case "sysDashDot":
-                return DashStyle2.d;
+                return DashStyle2.DashDot;
             case "sysDashDotDot":
-                return DashStyle2.e;
+                return DashStyle2.DashDotDot;
             case "dot":
-                return DashStyle2.f;
+                return DashStyle2.Dot_Thin;
             case "dash":
-                return DashStyle2.g;
+                return DashStyle2.Dash_Med;
             case "lgDash":
-                return DashStyle2.h;
+                return DashStyle2.LongDash_Bold;
             case "dashDot":
-                return DashStyle2.i;
+                return DashStyle2.DashDot_Thin;
             case "lgDashDot":
-                return DashStyle2.j;
+                return DashStyle2.LongDashDot_Bold;
             case "lgDashDotDot":
-                return DashStyle2.k;
+                return DashStyle2.LongDashDotDot_Bold;
             default:
-                return DashStyle2.a;
+                return DashStyle2.Solid;
         }
     }
 
@@ -5134,13 +5134,13 @@ internal class DocxLoader
         switch (value)
         {
             case "around":
-                return WrapType2.b;
+                return WrapType2.Square;
             case "through":
-                return WrapType2.d;
+                return WrapType2.Through;
             case "tight":
-                return WrapType2.c;
+                return WrapType2.Tight;
             default:
-                return WrapType2.a;
+                return WrapType2.Inline;
         }
     }
 
@@ -5213,45 +5213,45 @@ internal class DocxLoader
         switch (value.ToLower())
         {
             case "none":
-                return UnderlineStyle.a;
+                return UnderlineStyle.None;
             case "single":
-                return UnderlineStyle.b;
+                return UnderlineStyle.Single;
             case "words":
-                return UnderlineStyle.c;
+                return UnderlineStyle.Word;
             case "double":
-                return UnderlineStyle.d;
+                return UnderlineStyle.Double;
             case "dotted":
-                return UnderlineStyle.e;
+                return UnderlineStyle.Dotted;
             case "hidden":
-                return UnderlineStyle.g;
+                return UnderlineStyle.Hidden;
             case "thick":
-                return UnderlineStyle.h;
+                return UnderlineStyle.ThickSingle;
             case "dash":
-                return UnderlineStyle.i;
+                return UnderlineStyle.Dash;
             case "dashedheavy":
-                return UnderlineStyle.j;
+                return UnderlineStyle.DashHeavy;
             case "dashlong":
-                return UnderlineStyle.s;
+                return UnderlineStyle.DashLong;
             case "dashlongheavy":
-                return UnderlineStyle.t;
+                return UnderlineStyle.DashLongHeavy;
             case "dot":
-                return UnderlineStyle.e;
+                return UnderlineStyle.Dotted;
             case "dotdash":
-                return UnderlineStyle.l;
+                return UnderlineStyle.DotDash;
             case "dashdotheavy":
-                return UnderlineStyle.m;
+                return UnderlineStyle.DotDashHeavy;
             case "dotdotdash":
-                return UnderlineStyle.n;
+                return UnderlineStyle.DotDotDash;
             case "dashdotdotheavy":
-                return UnderlineStyle.o;
+                return UnderlineStyle.DotDotDashHeavy;
             case "wave":
-                return UnderlineStyle.p;
+                return UnderlineStyle.Wave;
             case "wavydouble":
-                return UnderlineStyle.r;
+                return UnderlineStyle.WaveDouble;
             case "wavyheavy":
-                return UnderlineStyle.q;
+                return UnderlineStyle.WaveHeavy;
             default:
-                return UnderlineStyle.a;
+                return UnderlineStyle.None;
         }
     }
 
@@ -5260,59 +5260,59 @@ internal class DocxLoader
         switch (value)
         {
             case "none":
-                return BorderStyle.aa;
+                return BorderStyle.None;
             case "single":
-                return BorderStyle.b;
+                return BorderStyle.Single;
             case "doubleThick":
-                return BorderStyle.c;
+                return BorderStyle.DoubleThick;
             case "shadowed":
-                return BorderStyle.d;
+                return BorderStyle.Shadowed;
             case "dotted":
-                return BorderStyle.e;
+                return BorderStyle.Dotted;
             case "dashed":
-                return BorderStyle.f;
+                return BorderStyle.Dashed;
             case "dashSmallGap":
-                return BorderStyle.g;
+                return BorderStyle.DashSmallGap;
             case "hairline":
-                return BorderStyle.h;
+                return BorderStyle.Hairline;
             case "triple":
-                return BorderStyle.l;
+                return BorderStyle.Triple;
             case "double":
-                return BorderStyle.i;
+                return BorderStyle.Double;
             case "dotDash":
-                return BorderStyle.j;
+                return BorderStyle.DotDash;
             case "dotDotDash":
-                return BorderStyle.k;
+                return BorderStyle.DotDotDash;
             case "thickThinSmallGap":
-                return BorderStyle.m;
+                return BorderStyle.ThickThinSmallGap;
             case "thinThickSmallGap":
-                return BorderStyle.n;
+                return BorderStyle.ThinThickSmallGap;
             case "thinThickThinSmallGap":
-                return BorderStyle.o;
+                return BorderStyle.ThinThickThinSmallGap;
             case "thickThinMediumGap":
-                return BorderStyle.p;
+                return BorderStyle.ThickThinMediumGap;
             case "thinThickMediumGap":
-                return BorderStyle.q;
+                return BorderStyle.ThinThickMediumGap;
             case "thinThickThinMediumGap":
-                return BorderStyle.r;
+                return BorderStyle.ThinThickThinMediumGap;
             case "thickThinLargeGap":
-                return BorderStyle.s;
+                return BorderStyle.ThickThinLargeGap;
             case "thinThickLargeGap":
-                return BorderStyle.t;
+                return BorderStyle.ThinThickLargeGap;
             case "thinThickThinLargeGap":
-                return BorderStyle.u;
+                return BorderStyle.ThinThickThinLargeGap;
             case "wavy":
-                return BorderStyle.v;
+                return BorderStyle.Wavy;
             case "doubleWave":
-                return BorderStyle.w;
+                return BorderStyle.DoubleWavy;
             case "dashDotStroked":
-                return BorderStyle.x;
+                return BorderStyle.DashDotStroked;
             case "threeDEmboss":
-                return BorderStyle.y;
+                return BorderStyle.Emboss;
             case "threeDEngrave":
-                return BorderStyle.z;
+                return BorderStyle.Engrave;
             default:
-                return BorderStyle.a;
+                return BorderStyle.Nil;
         }
     }
 
