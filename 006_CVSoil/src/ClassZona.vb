@@ -237,7 +237,7 @@
 
         Dim Node As Xml.XmlElement
 
-        Node = CType(doc.DocumentElement, Xml.XmlElement)
+        Node = doc.DocumentElement
 
         '
         'Controllo il nome dell'elemento radice

@@ -390,7 +390,7 @@ Public Class ControlSondaggioDatiGen
                                 For Each nodeZ As TreeNode In CType(Me.ParentForm, MDIParent1).TreeView1.Nodes
                                     If Not nodeZ.Tag Is Nothing Then
                                         If CType(nodeZ.Tag, ClassNodeTag).NodeType = EnumNodeType.Zona Then
-                                            For Each nodeTemp As TreeNode In DirectCast(nodeZ, TreeNode).Nodes
+                                            For Each nodeTemp As TreeNode In nodeZ.Nodes
                                                 If Not nodeTemp.Tag Is Nothing Then
                                                     If CType(nodeTemp.Tag, ClassNodeTag).NodeType = EnumNodeType.Sondaggio Or CType(nodeTemp.Tag, ClassNodeTag).NodeType = EnumNodeType.SondaggioRiepilogo Then
                                                         If CType(CType(nodeTemp.Tag, ClassNodeTag).Obj, ClassSondaggio).Id = .Zone(I).Sondaggi(J).Id Then
@@ -398,7 +398,7 @@ Public Class ControlSondaggioDatiGen
                                                             ' The node tag is replaced with a new copy of type
                                                             ' Sondaggio. For a summary survey, the tag and icon
                                                             ' are overwritten just below.
-                                                            DirectCast(nodeTemp, TreeNode).Tag = _
+                                                            nodeTemp.Tag = _
                                                                New ClassNodeTag(.Zone(I).Sondaggi(J).Copy(), EnumNodeType.Sondaggio)
                                                             ' The flags are updated only when a matching tree
                                                             ' node is found. Otherwise the control stays
@@ -410,9 +410,9 @@ Public Class ControlSondaggioDatiGen
                                                                 ' matching node.
                                                                 Exit Sub
                                                             End If
-                                                            DirectCast(nodeTemp, TreeNode).ImageIndex = 4
-                                                            DirectCast(nodeTemp, TreeNode).SelectedImageIndex = 4
-                                                            DirectCast(nodeTemp, TreeNode).Tag = _
+                                                            nodeTemp.ImageIndex = 4
+                                                            nodeTemp.SelectedImageIndex = 4
+                                                            nodeTemp.Tag = _
                                                                 New ClassNodeTag(.Zone(I).Sondaggi(J).Copy(), EnumNodeType.SondaggioRiepilogo)
                                                             Exit Sub
                                                         End If

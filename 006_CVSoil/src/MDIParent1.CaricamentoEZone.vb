@@ -45,7 +45,7 @@ Partial Public Class MDIParent1
         m_subTreeNode = New System.Windows.Forms.TreeNode(m_ClassZona.Nome)
         m_subTreeNode.ImageIndex = 0
         m_subTreeNode.SelectedImageIndex = 0
-        m_subTreeNode.Tag = New ClassNodeTag(CType(m_ClassZona.Copy, ClassZona), EnumNodeType.Zona)
+        m_subTreeNode.Tag = New ClassNodeTag(m_ClassZona.Copy, EnumNodeType.Zona)
         TreeView1.Nodes.Add(m_subTreeNode)
 
         TreeView1.SelectedNode = m_subTreeNode

@@ -99,7 +99,7 @@ Module Module_PreClickOnce
         If Not RecentFile Is Nothing Then
             Dim i As Integer
             For i = 0 To RecentFile.Count - 1
-                SaveSetting(ClassPub.Aggiornamenti.KeyReg, ClassPub.Aggiornamenti.KeySectionSettings, "RecentDoc_" & i, RecentFile(CInt(i)))
+                SaveSetting(ClassPub.Aggiornamenti.KeyReg, ClassPub.Aggiornamenti.KeySectionSettings, "RecentDoc_" & i, RecentFile(i))
             Next
         End If
 
