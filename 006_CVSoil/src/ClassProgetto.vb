@@ -256,8 +256,7 @@ Imports Geostru.Translation
             End If
             Dim ms As New System.IO.MemoryStream(_immagineCopertina)
             Dim binaryFormatter As New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
-            Dim img As Image = DirectCast(binaryFormatter.Deserialize(ms), Image)
-            Return img
+            Return DirectCast(binaryFormatter.Deserialize(ms), Image)
         End Get
         Set(ByVal value As Image)
             Dim binaryFormatter As New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter

@@ -28,13 +28,11 @@ Public NotInheritable Class ClassPub
 
     Private Shared Function GetUseStartValue() As String
         ' Returns Nothing when the setting has never been saved.
-        Dim Result As String = GetSetting(KEY_APP, KEY_SEC, KEY_USE_SW_START, vbNullString)
-        Return Result
+        Return GetSetting(KEY_APP, KEY_SEC, KEY_USE_SW_START, vbNullString)
     End Function
 
     Private Shared Function GetUseEndValue() As String
-        Dim Result As String = GetSetting(KEY_APP, KEY_SEC, KEY_USE_SW_END, vbNullString)
-        Return Result
+        Return GetSetting(KEY_APP, KEY_SEC, KEY_USE_SW_END, vbNullString)
     End Function
 
     Shared Sub RegisterUseEnd()

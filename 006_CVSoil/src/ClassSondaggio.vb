@@ -392,7 +392,6 @@ Public Class ClassSondaggio
         Me.Id = Progetto.NextID()
     End Sub
     Function XMLImport() As Boolean
-        Dim ret As Boolean
         Dim tmp As New OpenFileDialog
 
         tmp.FileName = ""
@@ -400,8 +399,7 @@ Public Class ClassSondaggio
         If tmp.ShowDialog <> DialogResult.OK Then Return False
 
         Application.DoEvents()
-        ret = XMLImportFile(tmp.FileName)
-        Return ret
+        Return XMLImportFile(tmp.FileName)
 
 
 

@@ -65,7 +65,7 @@ Public Class ClassStudent
     End Function
 
     Public Function Gamma(ByVal x As Double) As Double
-        Dim gam, g, z, r As Double
+        Dim gam, g, z As Double
         Dim m As Double
         Dim p, q As Double
 
@@ -99,8 +99,7 @@ Public Class ClassStudent
                 z = StirlingFormula(x)
             End If
 
-            r = gam * z
-            Return r
+            Return gam * z
         End If
 
         z = 1.0
@@ -114,8 +113,7 @@ Public Class ClassStudent
         Do While x < 0.0
             ' Near zero Gamma(x) is about 1/(x(1 + Euler's constant * x)).
             If (x > -0.000000001) Then
-                r = z / ((1.0 + 0.577215664901533 * x) * x)
-                Return r
+                Return z / ((1.0 + 0.577215664901533 * x) * x)
             End If
             z = z / x
             x = x + 1
@@ -123,16 +121,14 @@ Public Class ClassStudent
 
         Do While x < 2.0
             If (x < 0.000000001) Then
-                r = z / ((1.0 + 0.577215664901533 * x) * x)
-                Return r
+                Return z / ((1.0 + 0.577215664901533 * x) * x)
             End If
             z = z / x
             x = x + 1
         Loop
 
         If (x = 2.0) Then
-            r = z
-            Return r
+            Return z
         End If
 
         x = x - 2
@@ -151,9 +147,7 @@ Public Class ClassStudent
         q = -0.234591795718243 + x * q
         q = 0.0714304917030273 + x * q
         q = 1.0 + x * q
-        r = z * p / q
-
-        Return r
+        Return z * p / q
     End Function
 
     Private Function StirlingFormula(ByVal A As Double) As Double

@@ -51,17 +51,13 @@ Public Class DialogSelezionaStampa
     ''' </summary>
     Private Function FindNode(ByVal obj As Object) As TreeNode
 
-        Dim foundNode As TreeNode
-
         For Each node As TreeNode In TreeView1.Nodes
 
             If obj.GetType Is GetType(ClassZona) Then
 
                 If CType(node.Tag, ClassZona).ID = CType(obj, ClassZona).ID Then
 
-                    foundNode = node
-
-                    Return foundNode
+                    Return node
 
                 End If
 
@@ -73,9 +69,7 @@ Public Class DialogSelezionaStampa
 
                     If CType(node1.Tag, ClassSondaggio).Id = CType(obj, ClassSondaggio).Id Then
 
-                        foundNode = node1
-
-                        Return foundNode
+                        Return node1
 
                     End If
 
@@ -87,9 +81,7 @@ Public Class DialogSelezionaStampa
 
                         If CType(node2.Tag, ClassParametroGeotecnico).ID = CType(obj, ClassParametroGeotecnico).ID Then
 
-                            foundNode = node2
-
-                            Return foundNode
+                            Return node2
 
                         End If
 
@@ -101,7 +93,7 @@ Public Class DialogSelezionaStampa
 
         Next
 
-        Return foundNode
+        Return Nothing
 
     End Function
 

@@ -237,11 +237,7 @@ OK:
         Progetto.AddZona(lZona)
 
 LabelGG:        '------Visualizzo progetto in TreeView
-        ' The tree is passed through a local variable and then assigned back. TreeView1 therefore
-        ' refers to whatever instance tmpTreeView holds after the call.
-        Dim tmpTreeView As TreeView = TreeView1
-        Progetto.ToTreeView(tmpTreeView)
-        TreeView1 = tmpTreeView
+        Progetto.ToTreeView(TreeView1)
 LabelA:
         Me.Text = System.Windows.Forms.Application.ProductName 'Impostazioni form
 
@@ -274,9 +270,7 @@ OK:
         Progetto.AddZona(lZona)
 
 LabelGG:        '------Visualizzo progetto in TreeView
-        Dim tmpTreeView As TreeView = TreeView1
-        Progetto.ToTreeView(tmpTreeView)
-        TreeView1 = tmpTreeView
+        Progetto.ToTreeView(TreeView1)
 LabelA:
         Me.Text = System.Windows.Forms.Application.ProductName 'Impostazioni form
 

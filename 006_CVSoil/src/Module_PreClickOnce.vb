@@ -235,8 +235,6 @@ Module Module_PreClickOnce
     ''' </returns>
     ''' <remarks></remarks>
     Function CaptureBitmap(ByVal ctl As System.Windows.Forms.WebBrowser, ByRef X As Integer, ByRef Y As Integer, ByRef ReturnedBitmap As System.Drawing.Bitmap) As Boolean
-        Dim Final As Boolean
-
         Dim rect As Rectangle = ctl.ClientRectangle
 
         Dim Stampato As Bitmap
@@ -251,9 +249,7 @@ Module Module_PreClickOnce
         ReturnedBitmap = CType(Stampato.Clone(), Bitmap)
         g.Dispose()
         Stampato.Dispose()
-        Final = True
-
-        Return Final
+        Return True
     End Function
 
     ''' <summary>
