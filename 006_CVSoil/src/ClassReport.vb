@@ -3,7 +3,7 @@ Imports Geostru.Translation
 Imports Geostru.Report
 
 Partial Public Class ClassReport
-    Private Shared gs As ClassReport
+    Private Shared Istanza As ClassReport
     Dim CStampa As ClassPrintReport
     Dim ColoreIntestazioneTabelle As Color = Color.LemonChiffon
     Dim ColoreCorpoTabelle As Color = Color.White
@@ -38,9 +38,9 @@ Partial Public Class ClassReport
     ''' Each call builds a new instance and replaces the shared one.
     ''' </summary>
     Public Shared Function getInstance(ByVal Ddemo As Boolean, Optional ByVal language As String = "IT") As ClassReport
-        gs = New ClassReport(language)
+        Istanza = New ClassReport(language)
 
-        Return gs
+        Return Istanza
     End Function
     Public Sub showForm()
         CStampa.showForm(True)
