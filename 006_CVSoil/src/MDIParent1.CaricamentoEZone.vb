@@ -360,7 +360,7 @@ Partial Public Class MDIParent1
         RibbonLabelVersione.Text &= suffissoVersione
     End Sub
 
-    Private Sub MDIParent1_MouseEnter(ByVal sender As Object, ByVal e As System.EventArgs) Handles RibbonButtonAggiornamento.MouseEnter
+    Private Sub RibbonButtonAggiornamento_MouseEnter(ByVal sender As Object, ByVal e As System.EventArgs) Handles RibbonButtonAggiornamento.MouseEnter
         ' The tooltip appears only when the update check left warning text.
         If Not String.IsNullOrEmpty(ClassPub.Aggiornamenti.WarningText) Then
             ToolTipStatus.ToolTipIcon = System.Windows.Forms.ToolTipIcon.Info

@@ -290,7 +290,7 @@ Partial Public Class MDIParent1
         RoutineAggiungiSondaggioriepiolo(Nothing, Nothing)
     End Sub
 
-    Private Sub RibbonButton11_Click(sender As Object, e As EventArgs) Handles RibbonButtonInfo.Click
+    Private Sub RibbonButtonInfo_Click(sender As Object, e As EventArgs) Handles RibbonButtonInfo.Click
         ClassRegistrazione.LicenzaGPA_WP.ShowAbout(ClassRegistrazione.LicenzaGPA_WP, 1)
     End Sub
 
@@ -310,7 +310,7 @@ Partial Public Class MDIParent1
         Process.Start(New ProcessStartInfo("https://www.software-vendor.example/category/news/feed/?lang=" & ClassTranslate.Translate().CurrentLanguage & "&rss=1") With {.UseShellExecute = True})
     End Sub
 
-    Private Sub RibbonFAQ_Inserisci1_Click(sender As Object, e As EventArgs) Handles RibbonButtonFAQ.Click
+    Private Sub RibbonButtonFAQ_Click(sender As Object, e As EventArgs) Handles RibbonButtonFAQ.Click
         Process.Start(New ProcessStartInfo("https://www.software-vendor.example/faq/?lang=" & ClassTranslate.Translate().CurrentLanguage & "&p=1") With {.UseShellExecute = True})
     End Sub
 

@@ -317,7 +317,7 @@ Partial Public Class MDIParent1
         End If
     End Sub
 
-    Private Sub MDIParent1_DragEnter(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles TreeView1.DragEnter
+    Private Sub TreeView1_DragEnter(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles TreeView1.DragEnter
         ' The default effect of None refuses the drop. Only a file list whose first entry is a
         ' project file (CVSOIL_EXT) is accepted, in any letter case.
         e.Effect = DragDropEffects.None
@@ -346,7 +346,7 @@ Partial Public Class MDIParent1
         '/***********************************************************************************************/
     End Sub
 
-    Private Sub MDIParent1_DragDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles TreeView1.DragDrop
+    Private Sub TreeView1_DragDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles TreeView1.DragDrop
         Try
             ' The data is checked again here rather than relying on the effect set in DragEnter.
             ' Only the first dropped file is used and any others are ignored.
