@@ -45,7 +45,7 @@ Partial Public Class MDIParent1
         m_subTreeNode = New System.Windows.Forms.TreeNode(m_ClassZona.Nome)
         m_subTreeNode.ImageIndex = 0
         m_subTreeNode.SelectedImageIndex = 0
-        m_subTreeNode.Tag = New ClassNodeTag(CType(m_ClassZona.Copy, ClassZona), EnumNodeType.Zona)
+        m_subTreeNode.Tag = New ClassNodeTag(m_ClassZona.Copy, EnumNodeType.Zona)
         TreeView1.Nodes.Add(m_subTreeNode)
 
         TreeView1.SelectedNode = m_subTreeNode
@@ -360,7 +360,7 @@ Partial Public Class MDIParent1
         RibbonLabelVersione.Text &= suffissoVersione
     End Sub
 
-    Private Sub MDIParent1_MouseEnter(ByVal sender As Object, ByVal e As System.EventArgs) Handles RibbonButtonAggiornamento.MouseEnter
+    Private Sub RibbonButtonAggiornamento_MouseEnter(ByVal sender As Object, ByVal e As System.EventArgs) Handles RibbonButtonAggiornamento.MouseEnter
         ' The tooltip appears only when the update check left warning text.
         If Not String.IsNullOrEmpty(ClassPub.Aggiornamenti.WarningText) Then
             ToolTipStatus.ToolTipIcon = System.Windows.Forms.ToolTipIcon.Info
