@@ -369,6 +369,7 @@ internal class Statistics
 		double dVal = 0;
 
 
+		int nValid = 0;
 		for ( int i=0; i<nCount; i++)
 		{
 			dVal = aValues[i];
@@ -381,10 +382,11 @@ internal class Statistics
 				}
 				dDiff = dMean - dVal;
 				dResult += dDiff * dDiff;
+				nValid++;
 			}
 		}
 
-		dResult /= (nCount - 1);
+		dResult /= (nValid - 1);
 
 		return dResult;
 	}
