@@ -206,6 +206,21 @@ namespace C1.Win.C1Chart.Tests
 		}
 
 		[Fact]
+		public void ZoomingALogAxisWithAScrollBarShowsTheRangeAskedFor()
+		{
+			C1Chart chart = TestCharts.New();
+			TestCharts.AddSeries(chart, 0, new double[] { 1, 10, 100, 1000 }, new double[] { 1, 2, 3, 4 });
+			chart.ChartArea.AxisX.IsLogarithmic = true;
+			chart.ChartArea.AxisX.ScrollBar.Visible = true;
+			chart.GetImage().Dispose();
+			Axis y = chart.ChartArea.AxisY, y2 = chart.ChartArea.AxisY2;
+			chart.OnTransform(chart, new TransformEventArgs(10, y.Min, y2.Min, 100, y.Max, y2.Max));
+			chart.GetImage().Dispose();
+			Assert.Equal(10.0, chart.ChartArea.AxisX.Min, 6);
+			Assert.Equal(100.0, chart.ChartArea.AxisX.Max, 6);
+		}
+
+		[Fact]
 		public void BoundSeriesTakeTheirValuesFromTheDataSource()
 		{
 			DataTable table = new DataTable();

@@ -803,12 +803,14 @@ namespace C1.Win.C1Chart
             if (max > Max) max = Max;
             // This inverts ApplyRange's linear mapping. For example, Min 0, Max 100 and a
             // transform of 40..60 give Scale 0.2 and Value 40 / (100 * 0.8) = 0.5.
-            double range = Max - Min;
-            Scale = (max - min) / range;
+            // A log axis with positive bounds is inverted in log space, as ApplyRange maps it.
+            bool log = _list.LogScale && min > 0 && max > 0 && Min > 0 && Max > 0;
+            double range = log ? Math.Log(Max) - Math.Log(Min) : Max - Min;
+            Scale = (log ? Math.Log(max) - Math.Log(min) : max - min) / range;
             // At Scale 1 the denominator is zero and every Value shows the same window, so Value
             // is left as it is.
             if (Scale < 1)
-                Value = (min - Min) / (range * (1 - Scale));
+                Value = (log ? Math.Log(min) - Math.Log(Min) : min - Min) / (range * (1 - Scale));
         }
 
         protected void UpdateHandlers()
@@ -1635,6 +1637,7 @@ namespace C1.Win.C1Chart
         internal void ResetToDefaults()
         {
             _visible = false;
+            UpdateHandlers();
             _alignment = StringAlignment.Far;
             _buttons = AxisScrollBarButtonFlags.ScaleAndScrollButtons;
             _value = 0;
