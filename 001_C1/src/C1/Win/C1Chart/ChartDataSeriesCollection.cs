@@ -245,6 +245,7 @@ namespace C1.Win.C1Chart
 			// InnerList skips the CollectionBase OnInsert hook, so Initialize runs only once.
 			// Inserts made through the IList interface go through OnInsert instead.
 			InnerList.Insert(index, Series);
+			NotifyChanges();
 		}
 		/// <summary>
 		/// Create a new ChartDataSeries, add it to the collection, and return the new instance
