@@ -133,6 +133,14 @@ namespace C1.Win.C1Chart.Tests
 		}
 
 		[Fact]
+		public void LabelsMadeWithoutAChartTakeTheirArrangement()
+		{
+			ChartLabels labels = new ChartLabels();
+			labels.AutoArrangement.Method = AutoLabelArrangementMethodEnum.Annealing;
+			Assert.Equal(AutoLabelArrangementMethodEnum.Annealing, labels.AutoArrangement.Method);
+		}
+
+		[Fact]
 		public void APrintedPageShowsTheChartScaledToFit()
 		{
 			C1Chart chart = TestCharts.New();

@@ -228,9 +228,10 @@ namespace C1.Win.C1Chart
 		internal void NotifyChanges()
 		{
 			InvalidateArrangement();
-			// Throws if the chart has not been set, for example when the object was made with the
-			// parameterless constructor.
-			m_chart.Invalidate();
+			// No repaint is requested when the chart has not been set, for example when the
+			// object was made with the parameterless constructor.
+			if (m_chart != null)
+				m_chart.Invalidate();
 		}
 
 
