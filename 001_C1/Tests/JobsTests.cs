@@ -39,6 +39,18 @@ namespace C1.Win.C1Chart.Tests
 		}
 
 		[Fact]
+		public void AFillStyleDisposedLeavesTheCallersImage()
+		{
+			using (Bitmap texture = new Bitmap(8, 8))
+			{
+				FillStyle fill = new FillStyle();
+				fill.Image = texture;
+				fill.Dispose();
+				Assert.Equal(8, texture.Width);
+			}
+		}
+
+		[Fact]
 		public void AChartSavedAsXmlLoadsBackWithItsSeriesAndSettings()
 		{
 			C1Chart chart = TestCharts.New();

@@ -79,7 +79,6 @@ namespace C1.Win.C1Chart
 			}
 			if(_img != null)
 			{
-				_img.Dispose();
 				_img = null;
 			}
 		}
@@ -118,8 +117,8 @@ namespace C1.Win.C1Chart
 
 
 		/// <summary>
-		/// Copies the image reference, not the image, so both styles then hold and dispose the same
-		/// Image. Brushes are not copied or reset here.
+		/// Copies the image reference, not the image, so both styles then hold the same
+		/// Image. Brushes are not copied; cached ones are reset here.
 		/// </summary>
 		internal void CopyFrom(FillStyle source)
 		{
@@ -132,6 +131,7 @@ namespace C1.Win.C1Chart
 			_img = source._img;
 			_outlineColor = source._outlineColor;
 			_outlineThickness = source._outlineThickness;
+			ResetBrushes();
 		}
 
 		/// <summary>
