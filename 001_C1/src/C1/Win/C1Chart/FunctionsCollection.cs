@@ -53,6 +53,8 @@ namespace C1.Win.C1Chart
 			// Compiles both formulas again after all fields are set. This leaves the compiled
 			// objects matching the copied language and code type.
 			x.Recompile();
+			if (x.m_lstyle != null)
+				x.m_lstyle.LockUpdate = false;
 			
 			return x;
 		}
