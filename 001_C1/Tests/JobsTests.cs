@@ -112,6 +112,27 @@ namespace C1.Win.C1Chart.Tests
 		}
 
 		[Fact]
+		public void AMaximumTrendLineOfTheY1ArrayStandsAtItsLargestValue()
+		{
+			C1Chart chart = TestCharts.OfType(Chart2DTypeEnum.XYPlot);
+			chart.ChartGroups[0].ChartData.SeriesList[0].Y1.CopyDataIn(new double[] { 8, 12, 10, 12, 21 });
+			TrendLine line = chart.ChartGroups[0].ChartData.TrendsList.AddNewTrendLine();
+			line.SeriesIndex = 0;
+			line.TrendLineType = TrendLineTypeEnum.Maximum;
+			line.DataArray = DataArrayEnum.Y1;
+			chart.GetImage().Dispose();
+			bool clip = false;
+			int x = 0, y = 0;
+			chart.ChartGroups[0].DataCoordToCoord(1, 21, ref x, ref y);
+			Assert.Equal(y, line.CalculatePoints(chart.ChartGroups[0], ref clip)[0].Y, 0);
+			// the line follows the data when it changes
+			chart.ChartGroups[0].ChartData.SeriesList[0].Y1.CopyDataIn(new double[] { 8, 12, 10, 12, 23 });
+			chart.GetImage().Dispose();
+			chart.ChartGroups[0].DataCoordToCoord(1, 23, ref x, ref y);
+			Assert.Equal(y, line.CalculatePoints(chart.ChartGroups[0], ref clip)[0].Y, 0);
+		}
+
+		[Fact]
 		public void AlarmZonesLabelsAndValueLabelsAreDrawn()
 		{
 			C1Chart chart = TestCharts.New();

@@ -395,7 +395,7 @@ namespace C1.Win.C1Chart
 				case TrendLineTypeEnum.Maximum:
 					// A horizontal line across the forecast range.
 					double y = (trendLineType == TrendLineTypeEnum.Minimum) ? 
-						dataSeries.MinY : dataSeries.MaxY;
+						CalculateMinimum() : CalculateMaximum();
 
 					PointF[] points = new PointF[2];
                     MapPoint(group, ref points[0], ForecastDown(group), y);
@@ -819,6 +819,7 @@ namespace C1.Win.C1Chart
         internal void ResetRegression()
         {
             regressionCalculator.Invalidate();
+            ClearCache();
         }
 
         #region Public properties
