@@ -518,11 +518,13 @@ namespace C1.Win.C1Chart
 			// This first pass only counts labels to drop. When the count is zero, the sorted
 			// arrays are used unchanged and no copy is made.
 			int filtered = 0;
+			double lastTextVal = double.NaN;
 			if (vals.Length > 0) {
 				if (vals[0] < min || vals[0] > max || texts[0].Length == 0) filtered++;
 			}
 			for (i = 1; i < count; i++) {
-				if ((texts[i - 1].Length > 0 && vals[i] == vals[i - 1]) || (vals[i] < min || vals[i] > max || texts[i].Length == 0)) filtered++;
+				if (texts[i - 1].Length > 0) lastTextVal = vals[i - 1];
+				if ((vals[i] == lastTextVal) || (vals[i] < min || vals[i] > max || texts[i].Length == 0)) filtered++;
 			}
 			if (filtered > 0) {
 				// From here on, filtered is first the number of survivors, which sizes the new
@@ -694,6 +696,7 @@ namespace C1.Win.C1Chart
 				// inserted into another collection.
 				label.owner = null;
 			}
+			NotifyChanges();
 		}
 
 		/// <summary>
