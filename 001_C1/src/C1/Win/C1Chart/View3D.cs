@@ -513,7 +513,7 @@ namespace C1.Win.C1Chart
 					cubeFace = EnsureMinimumSize(new RectangleF(rect.X, rect.Y, rect.Width, Math.Abs(cubeDy)));
 					/*converts original rect in the affine 2D cross-section*/
 					transformSourceCoords = new Matrix(cubeFace,new PointF[]{new PointF(cubeFace.X,cubeFace.Y), new PointF(cubeFace.Right,cubeFace.Y),
-						new PointF(cubeFace.Left+offsetX,cubeFace.Bottom)});
+						new PointF(cubeFace.Left+cubeDx,cubeFace.Bottom)});
 					transformTargetCoords.Translate(0,rect.Height);
 					beginAngle = +90;
 					break;
