@@ -366,7 +366,7 @@ namespace C1.Win.C1ChartBase
 			else 
 			{
 				rf.X -= (rrw - trh * 0.5f);
-				rf.Y += th  * 0.5f;
+				rf.Y -= th  * 0.5f;
 			}
 			return rf;
 		}
