@@ -87,9 +87,9 @@ internal class ChartHitTest
         }
         if (chartGroup.Is3DView && cr.pointList != null)
         {
-            // An empty point list returns false even if a polygon above already matched.
+            // An empty point list keeps whatever result the polygons above produced.
             if (cr.pointList.Count == 0)
-                return false;
+                return found;
 
             for (int i = 0; i < cr.pointList.Count; i++)
             {
