@@ -62,6 +62,7 @@ internal partial class ChartMath
 				if (array2[j - 1].Equals(array2[j]))
 				{
 					arrayList.Add(array2[j + 1]);
+					continue;
 				}
 				else
 				{
