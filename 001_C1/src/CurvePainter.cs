@@ -34,7 +34,7 @@ class CurvePainter : ColoredPath
 	static GraphicsPath Path(PointF[] points, float diameter, FitTypeEnum fitType)
 	{
 		GraphicsPath path = new GraphicsPath();
-		// A fit type not listed here, such as NurbShape, leaves the path empty before widening.
+		// A fit type not listed here leaves the path empty before widening.
 		switch (fitType)
 		{
 			case FitTypeEnum.Line:
@@ -45,6 +45,9 @@ class CurvePainter : ColoredPath
 				break;
 			case FitTypeEnum.Beziers:
 				path.AddBeziers(points);
+				break;
+			case FitTypeEnum.NurbShape:
+				path.AddClosedCurve(points);
 				break;
 		}
 		// Stroke
