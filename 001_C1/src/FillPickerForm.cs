@@ -367,9 +367,9 @@ internal class FillPickerForm : EditorFormBase
 	}
 
 	/// <summary>
-	/// Opaque state is applied first so controls start enabled or disabled correctly. Gradient wins
-	/// if both styles are set. The explicit rebuild covers a radio that was already checked and so
-	/// raised no CheckedChanged.
+	/// Opaque state is applied before and after the rebuild so controls end enabled, disabled or
+	/// hidden correctly. Gradient wins if both styles are set. The explicit rebuild covers a radio
+	/// that was already checked and so raised no CheckedChanged.
 	/// </summary>
 	private void FillPickerForm_Load(object sender, EventArgs e)
 	{
@@ -379,6 +379,7 @@ internal class FillPickerForm : EditorFormBase
 		else simpleRadio.Checked = true;
 
 		UpdateFillStyles();
+		cbOpaque_CheckedChanged(this, new EventArgs());
 	}
 
 	/// <summary>
@@ -411,8 +412,8 @@ internal class FillPickerForm : EditorFormBase
 	}
 
 	/// <summary>
-	/// Without opaque every fill control is disabled and the list hidden. With opaque, the list,
-	/// second color and Swap return only outside simple mode.
+	/// Without opaque every fill control is disabled and the list hidden. With opaque every control
+	/// is enabled again, and the list returns only outside simple mode.
 	/// </summary>
 	private void cbOpaque_CheckedChanged(object sender, System.EventArgs e)
 	{
@@ -422,12 +423,12 @@ internal class FillPickerForm : EditorFormBase
 			gradientRadio.Enabled = true;
 			patternRadio.Enabled = true;
 			btnColor1.Enabled = true;
+			btnColor2.Enabled = true;
+			btnSwap.Enabled = true;
 
 			if (!simpleRadio.Checked)
 			{
 				lbFills.Visible = true;
-				btnColor2.Enabled = true;
-				btnSwap.Enabled = true;
 			}
 		}
 		else

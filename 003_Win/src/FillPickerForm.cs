@@ -414,7 +414,7 @@ internal class FillPickerForm : PopupForm
 
 	private void OnLoad(object sender, EventArgs e)
 	{
-		// Applies the enabled state for the initial Opaque value before a fill kind is checked.
+		// Applies the enabled state for the initial Opaque value before and after the list is built.
 		OnCbOpaqueCheckedChanged(this, new EventArgs());
 
 		// Picks the fill kind from the incoming styles; a gradient wins when both are set.
@@ -425,6 +425,7 @@ internal class FillPickerForm : PopupForm
 		else simpleRadio.Checked = true;
 
 		UpdateList();
+		OnCbOpaqueCheckedChanged(this, new EventArgs());
 	}
 
 	private void OnCheckedChanged(object sender, EventArgs e)
@@ -464,14 +465,12 @@ internal class FillPickerForm : PopupForm
 			gradientRadio.Enabled = true;
 			patternRadio.Enabled = true;
 			_btnFrom.Enabled = true;
+			_btnTo.Enabled = true;
+			_btnSwap.Enabled = true;
 
 			// only if gradient or pattern are checked
 			if(!simpleRadio.Checked)
-			{
 				_lbFills.Visible = true;
-				_btnTo.Enabled = true;
-				_btnSwap.Enabled = true;
-			}
 		}
 		else
 		{
