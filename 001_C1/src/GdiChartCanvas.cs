@@ -76,6 +76,7 @@ internal class GdiChartCanvas : IDisposable
 	Matrix m_matrix;
 	IntPtr m_hDC = IntPtr.Zero;
 	IntPtr m_hBmp = IntPtr.Zero;
+	IntPtr m_hOldBmp = IntPtr.Zero;
 
 	public GdiChartCanvas(C1Chart chart)
 	{
@@ -96,7 +97,7 @@ internal class GdiChartCanvas : IDisposable
 
 			// The bitmap must be selected into the memory DC before a Graphics is made from it, or
 			// drawing and blitting have no pixels to use.
-			SelectObject(m_hDC, m_hBmp);
+			m_hOldBmp = SelectObject(m_hDC, m_hBmp);
 
 			// Create graphics from this hDC
 			m_graphics = Graphics.FromHdc(m_hDC);
@@ -124,6 +125,11 @@ internal class GdiChartCanvas : IDisposable
 			// The bitmap handle is deleted only when a DC exists.
 			if (m_hBmp != IntPtr.Zero)
 			{
+				if (m_hOldBmp != IntPtr.Zero)
+				{
+					SelectObject(m_hDC, m_hOldBmp);
+					m_hOldBmp = IntPtr.Zero;
+				}
 				DeleteObject(m_hBmp);
 				m_hBmp = IntPtr.Zero;
 			}

@@ -189,7 +189,7 @@ internal partial class LabelDragger : System.IDisposable {
     gr.ReleaseHdc(dc);
     IntPtr hBitmap;
     hBitmap = bmp.GetHbitmap();
-    SelectObject(dc, hBitmap);
+    IntPtr hOldBitmap = SelectObject(dc, hBitmap);
     int nOldRop = SetROP2(dc, 10); // xor pen
     SetGraphicsMode(dc, 2);
     // draw
@@ -213,6 +213,7 @@ internal partial class LabelDragger : System.IDisposable {
     gr.Clear(Color.Transparent);
     gr.DrawImage(newBmp, 0, 0);
     // cleanup
+    SelectObject(dc, hOldBitmap);
     DeleteObject(hBitmap);
     DeleteObject(dc);
   }
