@@ -253,6 +253,7 @@ internal class HistogramBins
 		{ // if it is < than 0, flip it
 			base_ +=  mWidth*d;
 			d=-d;
+			this.mDelta = d;
 		}
 		mOutOfRange = new double[2];
 		mRanges_ = new double[mWidth + 1];
