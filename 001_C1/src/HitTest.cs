@@ -437,7 +437,9 @@ internal class PieSlice
             if (colors.Length == brush.SurroundColors.Length + 1)
             {
                 brush.CenterColor = colors[0];
-                Array.Copy(colors, 1, brush.SurroundColors, 0, colors.Length - 1);
+                Color[] surround = brush.SurroundColors;
+                Array.Copy(colors, 1, surround, 0, colors.Length - 1);
+                brush.SurroundColors = surround;
             }
         }
     }
@@ -488,7 +490,9 @@ internal class PieSlice
             if (brush.SurroundColors.Length + 1 == colors.Length)
             {
                 brush.CenterColor = colors[0];
-                Array.Copy(colors, 1, brush.SurroundColors, 0, colors.Length - 1);
+                Color[] surround = brush.SurroundColors;
+                Array.Copy(colors, 1, surround, 0, colors.Length - 1);
+                brush.SurroundColors = surround;
             }
         }
     }
