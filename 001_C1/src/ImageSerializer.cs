@@ -153,9 +153,9 @@ internal class ImageSerializer
 
         int moreImagesCount = (backgroundImage != null) ? 1 : 0;
 
-        // When bulletImages is null but a background is given, only the background entry is
-        // written.
-        string[] images = new string[(bulletImages == null ? 0 : bulletImages.Length) + moreImagesCount];
+        // When bulletImages or imageNames is null, or their lengths differ, but a background is
+        // given, only the background entry is written.
+        string[] images = new string[(bulletImages == null || imageNames == null || imageNames.Length != bulletImages.Length ? 0 : bulletImages.Length) + moreImagesCount];
         for (int i = 0; i < images.Length; i++)
         {
             // Index 0 holds the background image when one is given; the bullet images follow,
@@ -325,7 +325,7 @@ internal class ImageSerializer
                 {
                     // The tag is supposed to follow right after the declaration
                     endDeclarationIndex = Data.IndexOf("<", endDeclarationIndex);
-                    if (endDeclarationIndex >= 0)
+                    if (endDeclarationIndex >= 0 && endDeclarationIndex + 1 + TagName.Length < Data.Length)
                     {
                         // Compare the element we're looking for with this one
                         if (string.Compare(Data.Substring(endDeclarationIndex + 1, TagName.Length), TagName, true) == 0)
