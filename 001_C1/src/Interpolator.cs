@@ -178,7 +178,7 @@ internal class Interpolator
 			// calculate function
 			if (m_lastIndex >= 0)
 			{
-				while (m_lastIndex < NumPoints - 2)
+				while (m_lastIndex < NumPoints - 1)
 				{
 					if (points[m_lastIndex + 1].X <= x)
 					{
