@@ -268,6 +268,7 @@ internal partial class LocalizationManager
 			{
 				// The whole translation is replaced at once; nothing from an earlier load
 				// survives.
+				Hashtable forms = FormEntry.BuildTable(dic.Forms);
 				_hashGlobal = new Dictionary<string, Hashtable>();
 				_hashGlobal.Add(DescriptionsBlock,
 					LocalizedString.ToHashtable(dic.Descriptions));
@@ -278,7 +279,7 @@ internal partial class LocalizationManager
 				// BuildTable throws when the file has no Forms element; the catch below then
 				// returns false and keeps the earlier translation.
 				_hashGlobal.Add(FormsBlock,
-					FormEntry.BuildTable(dic.Forms));
+					forms);
 
 				retV = true;
 			}
