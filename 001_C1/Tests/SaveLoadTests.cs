@@ -87,6 +87,20 @@ namespace C1.Win.C1Chart.Tests
 		}
 
 		[Fact]
+		public void AnUnknownEmptyElementInTheChartXmlIsSkippedAlone()
+		{
+			C1Chart chart = TestCharts.New();
+			TestCharts.AddSeries(chart, 0, new double[] { 1, 2, 3 }, new double[] { 4, 5, 6 }).Label = "Sand";
+			chart.Header.Text = "Saved";
+			C1Chart loaded = TestCharts.New();
+			loaded.LoadChartFromString(chart.SaveChartToString().Replace("<Label>", "<Unknown /><Label>"));
+			ChartDataSeries s = loaded.ChartGroups[0].ChartData.SeriesList[0];
+			Assert.Equal("Sand", s.Label);
+			Assert.Equal(new double[] { 4, 5, 6 }, (double[])s.Y.CopyDataOut(typeof(double[])));
+			Assert.Equal("Saved", loaded.Header.Text);
+		}
+
+		[Fact]
 		public void ATemplateAppliedKeepsTheChartsDataAndTakesTheTemplatesSettings()
 		{
 			C1Chart look = ChartWithTrendFunctionAndLabel();

@@ -55,7 +55,7 @@ internal class ImageSerializer
             {
                 // not metafile, save to memory, then convert to bytes
                 MemoryStream stream = new MemoryStream();
-                image.Save(stream, image.RawFormat);
+                image.Save(stream, image.RawFormat.Equals(ImageFormat.MemoryBmp) ? ImageFormat.Png : image.RawFormat);
                 rawData = new byte[stream.Length];
                 stream.Seek(0, SeekOrigin.Begin);
                 stream.Read(rawData, 0, (int)stream.Length);

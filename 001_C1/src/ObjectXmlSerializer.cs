@@ -2,6 +2,7 @@ using System;
 using System.Collections;
 using System.ComponentModel;
 using System.Drawing;
+using System.Drawing.Imaging;
 using System.IO;
 using System.Reflection;
 using System.Xml;
@@ -141,7 +142,8 @@ internal class ObjectXmlSerializer
         try
         {
             MemoryStream memoryStream = new MemoryStream();
-            image.Save(memoryStream, image.RawFormat);
+            ImageFormat format = image.RawFormat.Equals(ImageFormat.MemoryBmp) ? ImageFormat.Png : image.RawFormat;
+            image.Save(memoryStream, format);
             int length = (int)memoryStream.Length;
             if (length == 0)
             {
@@ -164,8 +166,8 @@ internal class ObjectXmlSerializer
         memoryStream.Write(bytes, 0, bytes.Length);
         memoryStream.Flush();
         memoryStream.Seek(0L, SeekOrigin.Begin);
+        // The stream stays open: GDI+ reads from it for as long as the image lives.
         Image result = Image.FromStream(memoryStream);
-        memoryStream.Close();
         return result;
     }
 
@@ -603,6 +605,13 @@ internal class ObjectXmlSerializer
                 writer.WriteEndElement();
             }
         }
+        else if (designerSerializationVisibility == DesignerSerializationVisibility.Content && !(value is ICollection))
+        {
+            writer.WriteStartElement(name, ns);
+            WriteNamespaces(writer, namespaces);
+            WriteMembers(writer, value);
+            writer.WriteEndElement();
+        }
         else if (designerSerializationVisibility == DesignerSerializationVisibility.Content && ((ICollection)value).Count > 0)
         {
             writer.WriteStartElement(name, ns);
@@ -792,10 +801,10 @@ internal class ObjectXmlSerializer
                         {
                             // Unknown elements are skipped by counting depth until their end tag,
                             // so content that no longer matches a member does not break the load.
-                            int depth = 1;
-                            while (reader.Read())
+                            int depth = reader.IsEmptyElement ? 0 : 1;
+                            while (depth > 0 && reader.Read())
                             {
-                                if (reader.NodeType == XmlNodeType.Element)
+                                if (reader.NodeType == XmlNodeType.Element && !reader.IsEmptyElement)
                                 {
                                     depth++;
                                 }
