@@ -541,7 +541,7 @@ internal class PieSeries:GroupRenderer
 			int labelSeries;
 			int labelPoint;
 			double labelDistance;
-			if (this.sliceLabels[pie].FindNearest(x, y, distance, out labelSeries, out labelPoint, out labelDistance))
+			if (this.sliceLabels[pie] != null && this.sliceLabels[pie].FindNearest(x, y, distance, out labelSeries, out labelPoint, out labelDistance))
 			{
 				result = this.GetSliceIndex(labelSeries, labelPoint);
 				distance = labelDistance;
@@ -672,6 +672,11 @@ internal class PieSeries:GroupRenderer
 			}
 			double start = this.ApplyDirection((double)(-(double)slice.Width));
 			double end = this.ApplyDirection((double)(-(double)(slice.Width + slice.Height)));
+			if (start < 0.0)
+			{
+				start += 360.0;
+				end += 360.0;
+			}
 			if ((angle >= start && angle <= end) || (end >= 360.0 && angle + 360.0 <= end))
 			{
 				if (distanceSquared <= radiusSquared)
