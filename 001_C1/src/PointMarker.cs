@@ -93,12 +93,15 @@ class PointMarker
 	{
 		get { return this.outlineColor; }
 
-		// The outline pen is updated in place instead of being recreated, so its cached instance
-		// stays valid.
+		// The outline pen is updated in place instead of being recreated, or released when the
+		// color becomes empty.
 		set
 		{
-			if (!this.outlineColor.Equals(value))
-				if (this.outlinePen != null) this.outlinePen.Color = value;
+			if (!this.outlineColor.Equals(value) && this.outlinePen != null)
+			{
+				if (value.IsEmpty) { this.outlinePen.Dispose(); this.outlinePen = null; }
+				else this.outlinePen.Color = value;
+			}
 			this.outlineColor = value;
 		}
 	}
