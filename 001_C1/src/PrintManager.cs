@@ -109,6 +109,7 @@ internal class PrintManager
         {
             isMetric = RegionInfo.CurrentRegion.IsMetric;
         }
+        Margins savedMargins = (Margins)this.Page.Margins.Clone();
         if (isMetric)
         {
             // Margins are scaled by 2.54 before the dialog opens, so a 100 margin becomes 254.
@@ -118,7 +119,8 @@ internal class PrintManager
             this.Page.Margins.Top = (int)Math.Round(this.Page.Margins.Top * 2.54);
         }
         dlg.PageSettings = this.Page;
-        dlg.ShowDialog();
+        if (dlg.ShowDialog() != DialogResult.OK && isMetric)
+            this.Page.Margins = savedMargins;
         dlg.Dispose();
     }
 
