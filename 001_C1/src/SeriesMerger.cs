@@ -119,11 +119,10 @@ internal class SeriesMerger
 
     /// <summary>
     /// Swaps in place from both ends; a middle element of an odd-length array stays where it is.
-    /// Throws if Points has not yet been read, since the cache may still be null.
     /// </summary>
     public void Reverse()
     {
-        int length = points.Length;
+        int length = Points.Length;
         for (int i = 0, j = length - 1; j > i; i++, j--)
         {
             DataPoint swap = points[i];
@@ -137,7 +136,7 @@ internal class SeriesMerger
     {
         // A shallow clone: the array is new, but the flags are copied alongside so a later merge
         // cannot change what the snapshot reports.
-        snapshot = (DataPoint[])points.Clone();
+        snapshot = (DataPoint[])Points.Clone();
         snapshotOrdered = ordered;
         snapshotModified = modified;
     }
