@@ -508,6 +508,8 @@ internal class StyleRenderer
     // The border object comes from the style and is shared, so the borrowed color must be reset
     // once the border has been used, or it would stick to the style.
     bool changed = applyParentColor(style,border);
+    // paint the border
+    border.Draw(graph, bounds);
     // indent for the border
     if (border.BorderStyle != BorderStyleEnum.None)
       bounds = border.GetInnerRectangle(bounds);
