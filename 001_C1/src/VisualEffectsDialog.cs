@@ -70,8 +70,8 @@ class VisualEffectsDialog : Form, IDisposable
 
 	        propGrid.Colors = GetColors(_chart);
 	    }
-	    // sm is used for serialization further down, so a null SelectedPainter would make the
-	    // constructor throw.
+	    // sm is used for serialization further down, which is skipped when SelectedPainter is
+	    // null.
 	    SmartPainter sm = propGrid.SelectedPainter;
 		if (sm != null)
 			sm.NotifyStylesChanged +=
@@ -111,7 +111,8 @@ class VisualEffectsDialog : Form, IDisposable
 		ShowInTaskbar = false;
 
 		// serialize
-		_svgXML = sm.SaveToString();
+		if (sm != null)
+			_svgXML = sm.SaveToString();
 	}
 
     protected override void OnClosed(EventArgs e)
