@@ -476,22 +476,29 @@ namespace C1.Win.C1Chart3D
 		}
 
 
+		private static DragEventMap RightDragMap(Keys modifiers, ActionEnum action)
+		{
+			DragEventMap map = new DragEventMap(modifiers, action);
+			map.m_button = MouseButtons.Right;
+			return map;
+		}
+
 		internal void InitBindings()
 		{
-			// Order matters to Resolve: the first matching map wins. The drag maps use
-			// MouseButtons.None from their constructor, so the Move case compares it with the
+			// Order matters to Resolve: the first matching map wins. The drag maps are given
+			// MouseButtons.Right, so the Move case compares it with the
 			// button of each move event.
 			Bindings.Register(new MouseDownEventMap(MouseButtons.Right, ActionEnum.ModifyStart ) );
 
 			Bindings.Register(new MouseUpEventMap(MouseButtons.Right, ActionEnum.ModifyEnd ) );
 
-			Bindings.Register(new DragEventMap(Keys.None, ActionEnum.Rotate ) );
+			Bindings.Register(RightDragMap(Keys.None, ActionEnum.Rotate ) );
 
-			Bindings.Register(new DragEventMap(Keys.Shift, ActionEnum.Translate ) );
+			Bindings.Register(RightDragMap(Keys.Shift, ActionEnum.Translate ) );
 
-			Bindings.Register(new DragEventMap(Keys.Control, ActionEnum.Scale ) );
+			Bindings.Register(RightDragMap(Keys.Control, ActionEnum.Scale ) );
 
-			Bindings.Register(new DragEventMap(Keys.Alt, ActionEnum.ZoomUpdate ) );
+			Bindings.Register(RightDragMap(Keys.Alt, ActionEnum.ZoomUpdate ) );
 
 			Bindings.Register(new KeyEventMap('r', ActionEnum.Reset ));
 
