@@ -135,8 +135,9 @@ namespace C1.Win.C1Chart3D
 			}
 			set
 			{
-				// Choosing the current mode again does not reload its colours, even if the list
+				// Choosing the current mode again does not reload its colours, unless the list
 				// has been edited since.
+				CheckMode();
 				if (value != m_mode)
 				{
 					m_mode = value;
