@@ -125,6 +125,16 @@ namespace C1.Win.C1Chart3D.Tests
 			Assert.Equal("2.0 ... 8.2", GetLegendText(contour, 0, LegendTypeEnum.Stepped, "-0.0", " ... "));
 		}
 
+		[Fact]
+		public void ManualDistributionReplacesTheLevels()
+		{
+			Chart3DContour contour = NewChart().ChartGroups[0].Contour;
+			contour.AutoDistribution = false;
+			contour.Distribution = new double[] { 3, 5 };
+			contour.Distribution = new double[] { 4, 6, 8 };
+			Assert.Equal(new double[] { 4, 6, 8 }, LevelValues(contour));
+		}
+
 		private static double[] LevelValues(Chart3DContour contour)
 		{
 			double[] v = new double[contour.Levels.Count];

@@ -155,6 +155,7 @@ namespace C1.Win.C1Chart3D
                 // and the getter returns an empty array.
                 if (!autoDistributionFlag)
                 {
+                    while (_levels.Count > 0) _levels.RemoveAt(_levels.Count - 1);
                     _levels.AddRange(value);
                     NotifyChanges();
                 }
@@ -766,7 +767,7 @@ namespace C1.Win.C1Chart3D
                 if (tri.reverseBarrelColorDir)
                 {
                     if (brushZoneColor != null)
-                        g.FillPolygon(brush, new PointF[] { point1,
+                        g.FillPolygon(brushZoneColor, new PointF[] { point1,
                                                             point4, 
                                                             point3
                                                             });
