@@ -135,6 +135,16 @@ namespace C1.Win.C1Chart3D.Tests
 			Assert.Equal(new double[] { 4, 6, 8 }, LevelValues(contour));
 		}
 
+		[Fact]
+		public void ASingleContourColorIsACustomColorSet()
+		{
+			Chart3DContourStyles styles = NewChart().ContourStyles;
+			styles.ColorSet = ColorSetEnum.BlueWhiteRed;
+			styles.Colors.Clear();
+			styles.Colors.Add(Color.Red);
+			Assert.Equal(ColorSetEnum.Custom, styles.ColorSet);
+		}
+
 		private static double[] LevelValues(Chart3DContour contour)
 		{
 			double[] v = new double[contour.Levels.Count];

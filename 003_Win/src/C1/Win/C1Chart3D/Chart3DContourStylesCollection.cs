@@ -46,15 +46,14 @@ namespace C1.Win.C1Chart3D
 			get
 			{
 				// count cannot be changed in auto mode
-				if (Count != m_colCount || Colors.Count == 0)
+				if (Count != m_colCount || Colors.Count < 2)
 				{
-					// A size mismatch or an empty palette can never match the generated fills.
+					// A size mismatch or a palette of fewer than two colors can never match the generated fills.
 					return false;
 				}
 				int prevCol = -1;
 				int count = 0;
-				// d is how many styles share one pair of neighbouring colors. A single color gives
-				// a divisor of zero, so d becomes infinity and every position becomes 0.
+				// d is how many styles share one pair of neighbouring colors.
 				double d = m_colCount / (Colors.Count - 1f);
 
 				for (int i = 0; i < m_colCount; i++)
