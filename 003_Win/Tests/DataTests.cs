@@ -1,5 +1,7 @@
 using System;
+using System.Globalization;
 using System.IO;
+using System.Threading;
 using C1.Win.C1Chart3D;
 using Xunit;
 
@@ -52,6 +54,38 @@ namespace C1.Win.C1Chart3D.Tests
 			Assert.Equal(2, points.SeriesCollection.Count);
 			Assert.Equal(new Chart3DPoint(5, 5, 9), points[1, 0]);
 			Assert.Equal(9.0, data.GetMax(AxisTypeEnum.AxisZ));
+		}
+
+		[Fact]
+		public void DataFileNumbersKeepTheirDotUnderACommaCulture()
+		{
+			CultureInfo culture = CultureInfo.CurrentCulture;
+			try
+			{
+				Thread.CurrentThread.CurrentCulture = new CultureInfo("it-IT");
+				Chart3DData data = new C1Chart3D().ChartGroups[0].ChartData;
+				data.LoadDataFromFile(Write("points.dat", "POINT 1\n-999\n1\n0.5 1.25 2.5\n"));
+				Assert.Equal(new Chart3DPoint(0.5, 1.25, 2.5), data.SetPoint[0, 0]);
+			}
+			finally
+			{
+				Thread.CurrentThread.CurrentCulture = culture;
+			}
+		}
+
+		[Fact]
+		public void PointDataFileKeepsItsHole()
+		{
+			Chart3DData data = new C1Chart3D().ChartGroups[0].ChartData;
+			Chart3DDataSetPoint set = new Chart3DDataSetPoint();
+			set.AddSeries(new Chart3DPoint[] { new Chart3DPoint(1, 2, 3), new Chart3DPoint(4, 5, -1) });
+			set.Hole = -1;
+			data.Set = set;
+			string path = Path.Combine(_dir, "points.dat");
+			data.SaveDataToFile(path);
+			Chart3DData loaded = new C1Chart3D().ChartGroups[0].ChartData;
+			loaded.LoadDataFromFile(path);
+			Assert.Equal(-1.0, loaded.SetPoint.Hole);
 		}
 
 		[Fact]

@@ -1178,7 +1178,7 @@ namespace C1.Win.C1Chart3D
 					foreach (string s in tokens)
 					{
 						if (s.Length > 0)
-							c_tokens.Add(s.Replace(".", System.Globalization.NumberFormatInfo.CurrentInfo.NumberDecimalSeparator));
+							c_tokens.Add(s);
 					}
 				}
 				sr.Close();
@@ -1193,7 +1193,7 @@ namespace C1.Win.C1Chart3D
 				Chart3DDataSetPoint set = new Chart3DDataSetPoint();
 
 				int vectors = int.Parse(c_tokens[1].ToString(), CultureInfo.InvariantCulture);
-				double.Parse(c_tokens[2].ToString(), CultureInfo.InvariantCulture);
+				set.Hole = double.Parse(c_tokens[2].ToString(), CultureInfo.InvariantCulture);
 				int idx = 3;
 
 				for (int i = 0; i < vectors; i++)
