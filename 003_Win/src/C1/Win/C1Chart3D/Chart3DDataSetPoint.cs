@@ -146,8 +146,8 @@ namespace C1.Win.C1Chart3D
 						registr++;
 					}
 			}
-			// The loop runs to the series' current PointCount, not to points.Length.
-			for (i=0; i<pdcs.PointCount; i++)
+			// The loop runs over every one of the new points.
+			for (i=0; i<points.Length; i++)
 			{
 				tmp[i+registr] = new GridPoint(points[i]);
 				tmp[i+registr].HashValue = serIndex;
