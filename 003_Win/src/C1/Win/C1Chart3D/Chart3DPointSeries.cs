@@ -132,7 +132,7 @@ namespace C1.Win.C1Chart3D
 			{
 				// A detached series returns a private style, so settings made before attaching are
 				// kept and moved into the chart's list later.
-				if(owner != null && owner.fParent != null)
+				if(owner != null && owner.fParent != null && owner.fParent.Chart != null)
 				{
 					EnsureStyleIndex();
 					return owner.fParent.Chart.ChartGroups.ChartStyles.GetStyle(styleSlot);
