@@ -394,6 +394,15 @@ namespace C1.Win.C1Chart3D.Tests
 			surface.Dispose();
 		}
 
+		[Fact]
+		public void RuntimeDesignerUITakesAClick()
+		{
+			C1Chart3D chart = NewChart();
+			C1.Win.C1Chart3D.Designer.DesignerUI ui = new C1.Win.C1Chart3D.Designer.DesignerUI(chart);
+			Raise(chart, "OnClick", EventArgs.Empty);
+			ui.Dispose();
+		}
+
 		private static string EditorName(object owner, string property)
 		{
 			object editor = TypeDescriptor.GetProperties(owner)[property].GetEditor(typeof(UITypeEditor));

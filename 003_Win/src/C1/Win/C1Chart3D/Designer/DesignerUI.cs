@@ -108,7 +108,7 @@ namespace C1.Win.C1Chart3D.Designer
 		/// </summary>
 		protected void Chart_Click(object sender, EventArgs e)
 		{
-			if (!m_isweb && !m_designer.IsCommonDesigner())
+			if (!m_isweb && m_designer != null && !m_designer.IsCommonDesigner())
 				return;
 			ToolTip.ToolTipText = "";
 			// A click that ends a dialog or menu interaction only clears the flag and is
@@ -575,8 +575,8 @@ namespace C1.Win.C1Chart3D.Designer
 		
 		private ContextMenuStrip has_menu;
 		/// <summary>
-		/// Built on first use from the bar images but labelled by the current type row. Later type
-		/// changes refill it in ChangeToolImageIndex.
+		/// Built on first use from the current type's images and labels. Later type changes refill
+		/// it in ChangeToolImageIndex.
 		/// </summary>
 		private ContextMenuStrip get_gallery
 		{
@@ -585,7 +585,7 @@ namespace C1.Win.C1Chart3D.Designer
 				if(has_menu == null)
 				{
 					has_menu = new ContextMenuStrip();
-					Image[] def_imgs = ChartImages.Bar64x64Images;
+					Image[] def_imgs = getMenuResource(MainToolbar.Items[1].ImageIndex, false);
 					for (int i = 0; i < def_imgs.Length; i++)
 						has_menu.Items.Add(Barobj.GetString(chartTab[MainToolbar.Items[1].ImageIndex][i]), def_imgs[i], new EventHandler(get_gallery_handler));
 					has_menu.ImageScalingSize = new Size(64, 64);
@@ -712,6 +712,7 @@ namespace C1.Win.C1Chart3D.Designer
 						m_btn_visible = false;
 					}
 				}
+				NotifyChanges();
 			}
 			m_inUI = false;
 		}
