@@ -33,7 +33,7 @@ internal class ChartImages
 				Stream stream = assembly.GetManifestResourceStream(sPath + n.ToString() + ".png");
 				// A missing resource gives a null stream, so the Bitmap constructor throws and the
 				// catch returns null for the whole set.
-				imgs[n] = new Bitmap(stream);
+				using (Bitmap source = new Bitmap(stream)) imgs[n] = new Bitmap(source);
 				stream.Close();
 			}
 			return imgs;
