@@ -442,7 +442,7 @@ internal partial class ChartMath
                         }
                     }
 
-                    double[] temp = new double[maxsize];
+                    double[] temp = new double[(imax - imin + 1) * (DoubleToInt(logBase / step) + 1)];
                     int k = 0;
                     // Clamping step to at most the base keeps the inner loop from emitting fewer
                     // than one tick per decade.
