@@ -145,6 +145,24 @@ namespace C1.Win.C1Chart3D.Tests
 			Assert.Equal(ColorSetEnum.Custom, styles.ColorSet);
 		}
 
+		// A cell with A and C below the band 2..4, B above it and D inside: its band region is
+		// bounded by three level lines, given as pairs of vertex indices.
+		[Fact]
+		public void BandCellJoinsEachOfItsLevelLines()
+		{
+			Assembly lib = typeof(C1Chart3D).Assembly;
+			Type point = lib.GetType("GridPoint");
+			object[] args = new object[10];
+			for (int i = 0; i < 4; i++)
+				args[i] = Activator.CreateInstance(point, new object[] { new Chart3DPoint(i % 3 == 0 ? 0 : 1, i < 2 ? 0 : 1, 0) });
+			new object[] { 0.0, 10.0, 0.0, 3.0, 2.0, 4.0 }.CopyTo(args, 4);
+			object cell = lib.GetType("ContourTracer").GetMethod("ClassifyCell").Invoke(null, args);
+			System.Collections.IList polygons = (System.Collections.IList)cell.GetType().GetProperty("Polygons").GetValue(cell, null);
+			Assert.Equal(1, polygons.Count);
+			int[] indices = (int[])polygons[0].GetType().GetProperty("Indices").GetValue(polygons[0], null);
+			Assert.Equal(6, indices.Length);
+		}
+
 		private static double[] LevelValues(Chart3DContour contour)
 		{
 			double[] v = new double[contour.Levels.Count];

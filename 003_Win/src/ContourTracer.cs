@@ -313,7 +313,7 @@ internal class ContourTracer {
                 Point3D p3 = ContourTracer.Interpolate(cornerC, cornerD, valueC, valueD, upper);
                 Point3D p4 = ContourTracer.Interpolate(cornerA, cornerD, valueA, valueD, upper);
                 if (centerCode == '1') {
-                    polygons.Polygons.Add(new ContourPolygon(new Point3D[] { cornerA, p1, p2, cornerC, p3, p4 }, new int[] { 1, 2, 3, 4 }));
+                    polygons.Polygons.Add(new ContourPolygon(new Point3D[] { cornerA, p1, p2, cornerC, p3, p4 }, new int[] { 1, 2, 4, 5 }));
                 }
                 else {
                     polygons.Polygons.Add(new ContourPolygon(new Point3D[] { cornerA, p1, p4 }, new int[] { 1, 2 }));
@@ -458,7 +458,7 @@ internal class ContourTracer {
                 Point3D p5 = ContourTracer.Interpolate(cornerC, cornerD, valueC, valueD, lower);
                 Point3D p6 = ContourTracer.Interpolate(cornerA, cornerD, valueA, valueD, lower);
                 if (centerCode == '1' || centerCode == '2') {
-                    polygons.Polygons.Add(new ContourPolygon(new Point3D[] { p1, p2, p3, p4, p5, cornerD, p6 }, new int[] { 0, 6, 1, 2, 3 }));
+                    polygons.Polygons.Add(new ContourPolygon(new Point3D[] { p1, p2, p3, p4, p5, cornerD, p6 }, new int[] { 0, 6, 1, 2, 3, 4 }));
                 }
                 else {
                     polygons.Polygons.Add(new ContourPolygon(new Point3D[] { p1, p2, p3, p4 }, new int[] { 0, 3, 1, 2 }));
@@ -864,14 +864,13 @@ internal class ContourTracer {
                 polygons.Polygons.Add(new ContourPolygon(new Point3D[] { cornerA, cornerB, p1, p2, cornerD }, new int[] { 2, 3 }));
                 return polygons;
             }
-            // Five-sided band region around A. The index list here is empty, unlike the other
-            // five-vertex cases.
+            // Five-sided band region around A, bounded by one upper line and one lower line.
             if (text == "1200") {
                 Point3D p1 = ContourTracer.Interpolate(cornerA, cornerB, valueA, valueB, upper);
                 Point3D p2 = ContourTracer.Interpolate(cornerB, cornerC, valueB, valueC, upper);
                 Point3D p3 = ContourTracer.Interpolate(cornerB, cornerC, valueB, valueC, lower);
                 Point3D p4 = ContourTracer.Interpolate(cornerA, cornerD, valueA, valueD, lower);
-                polygons.Polygons.Add(new ContourPolygon(new Point3D[] { cornerA, p1, p2, p3, p4 }, new int[0]));
+                polygons.Polygons.Add(new ContourPolygon(new Point3D[] { cornerA, p1, p2, p3, p4 }, new int[] { 1, 2, 3, 4 }));
                 return polygons;
             }
             if (text == "0120") {
