@@ -17,6 +17,7 @@ internal class ControlResizer
 	private bool fixedLeft;
 	private bool fixedTop;
 	private bool keepButtonSize;
+	private FormWindowState lastWindowState;
 
 	public ControlResizer()
 	{
@@ -207,6 +208,16 @@ internal class ControlResizer
 		}
 	}
 
+	private void OnFormResize(object sender, EventArgs e)
+	{
+		Form form = sender as Form;
+		if (form != null && form.WindowState != lastWindowState)
+		{
+			lastWindowState = form.WindowState;
+			OnResize(sender, e);
+		}
+	}
+
 	/// <summary>
 	/// PropertyGrid and excluded controls are skipped. Only controls with children get their own
 	/// resizer, because leaf controls are already scaled by their parent's resizer.
@@ -246,11 +257,13 @@ internal class ControlResizer
 		}
 		if (control != null)
 		{
-			// A non-recursive Form rescales only once the user finishes resizing (ResizeEnd), not
-			// on every Resize step.
+			// A non-recursive Form rescales once the user finishes resizing (ResizeEnd), not
+			// on every Resize step, and also when its window state changes (maximize/restore).
 			if (control is Form && !recursive)
 			{
 				(control as Form).ResizeEnd += OnResize;
+				lastWindowState = (control as Form).WindowState;
+				control.Resize += OnFormResize;
 			}
 			else
 			{
@@ -295,6 +308,7 @@ internal class ControlResizer
 			if (released is Form && !recursive)
 			{
 				(released as Form).ResizeEnd -= OnResize;
+				released.Resize -= OnFormResize;
 			}
 			else
 			{
@@ -359,7 +373,7 @@ internal class ControlResizer
 						// Fixed-height controls keep their original height and are centred
 						// vertically in the scaled slot. A vertical TrackBar instead keeps its
 						// width and is centred horizontally.
-						if (child is TrackBar || child is NumericUpDown || child is CheckBox || (child is Button && !keepButtonSize) || (child is TextBox && !((child as TextBox).Multiline)) || child is ComboBox)
+						if (child is TrackBar || child is NumericUpDown || child is CheckBox || (child is Button && keepButtonSize) || (child is TextBox && !((child as TextBox).Multiline)) || child is ComboBox)
 						{
 							TrackBar trackBar = child as TrackBar;
 							if (trackBar != null && trackBar.Orientation == Orientation.Vertical)
@@ -371,8 +385,8 @@ internal class ControlResizer
 							{
 								target.Location = new Point(x, y + (height - original.Height) / 2);
 								target.Height = original.Height;
-								// Buttons reach this branch only when keepButtonSize is false, yet
-								// they still keep their original width here.
+								// Buttons reach this branch only when keepButtonSize is true, and
+								// they also keep their original width here.
 								if (child is Button)
 								{
 									target.Width = original.Width;
