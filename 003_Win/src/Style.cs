@@ -545,18 +545,21 @@ internal class Border2 : IDisposable
 		get { return this.CurrentScale; }
 		set
 		{
-			// Zero and negative scales become 1, which also keeps the divisor in Divide from ever
-			// being zero.
+			// Zero and negative scales become 1. Margins are rescaled only from a nonzero current
+			// scale.
 			if (value <= 0)
 				value = 1;
 			
 			if (value != CurrentScale)
 			{
 				// Recalculate Margins according to border thickness				
-				Padding.Left = Divide(Padding.Left * value, CurrentScale);
-				Padding.Right = Divide(Padding.Right * value, CurrentScale);
-				Padding.Top = Divide(Padding.Top * value, CurrentScale);
-				Padding.Bottom = Divide(Padding.Bottom * value, CurrentScale);
+				if (CurrentScale != 0)
+				{
+					Padding.Left = Divide(Padding.Left * value, CurrentScale);
+					Padding.Right = Divide(Padding.Right * value, CurrentScale);
+					Padding.Top = Divide(Padding.Top * value, CurrentScale);
+					Padding.Bottom = Divide(Padding.Bottom * value, CurrentScale);
+				}
 				
 				CurrentScale = value;
 			}
@@ -924,9 +927,9 @@ internal class Border2 : IDisposable
 				innerHeight = diameter - 2 * height;
 
 				if (innerWidth > 0 && innerHeight > 0)
-					inner.AddArc(bounds.Right - diameter + height, bounds.Top + width, innerWidth, innerHeight, start, angle);
+					inner.AddArc(bounds.Right - diameter + width, bounds.Top + height, innerWidth, innerHeight, start, angle);
 				else
-					inner.AddLine(bounds.Right - height, bounds.Top + width, bounds.Right - height, bounds.Top + width);
+					inner.AddLine(bounds.Right - width, bounds.Top + height, bounds.Right - width, bounds.Top + height);
 			}
 
 
