@@ -85,7 +85,7 @@ internal class HtmlTextRenderer
     Size sizePixel = new Size((int)((part.Width * 96 / 72) + 0.5), (int)((part.Height * 96 / 72) + 0.5));
     // create image to draw in
     Metafile image = null;
-    // This frame keeps the uncut height. Only the render rectangle below shrinks to the break.
+    // This frame starts at the uncut height and shrinks to the break together with the render rectangle.
     Rectangle rectImage = new Rectangle(0, 0, sizePixel.Width, sizePixel.Height);
     using (Bitmap tempBitmap = new Bitmap(5, 5))
     {
@@ -100,6 +100,7 @@ internal class HtmlTextRenderer
         {
           nextStart = cut;
           sizePixel.Height = nextStart - start;
+          rectImage.Height = sizePixel.Height;
         }
 
         IntPtr hdc = tempGraphics.GetHdc();
