@@ -86,6 +86,42 @@ public class ReaderTests
         Assert.Equal(-3, recorder.GraphicsState.TextState.LineMatrix.OffsetY);
     }
 
+    // a page with a Separation space /Red and a DeviceN space /Blue of two components, each tinting from black
+    private static PdfPage PageWithSpaces(string content)
+    {
+        PdfPage page = PageOf(content);
+        var spaces = new PdfDictionary();
+        spaces.Entries["/Red"] = new List<object> { "/Separation", "/R", "/DeviceRGB", Tint(1, 0, 0) };
+        spaces.Entries["/Blue"] = new List<object> { "/DeviceN", new List<object> { "/A", "/B" }, "/DeviceRGB", Tint(0, 0, 1) };
+        page.ObjectDictionary.Entries["/ColorSpace"] = spaces;
+        return page;
+    }
+
+    private static PdfDictionary Tint(double r, double g, double b)
+    {
+        var function = new PdfDictionary();
+        function.Entries["/FunctionType"] = 2.0;
+        function.Entries["/C1"] = new List<object> { r, g, b };
+        function.Entries["/N"] = 1.0;
+        return function;
+    }
+
+    [Fact]
+    public void StrokeColourTakesTheStrokeSpace()
+    {
+        var recorder = new Recorder(PageWithSpaces("/Red CS /Blue cs 1 SCN"));
+        recorder.Run();
+        Assert.Equal(Color.Red.ToArgb(), recorder.GraphicsState.StrokeColor.Color.ToArgb());
+    }
+
+    [Fact]
+    public void DeviceNComponentsKeepTheirOrder()
+    {
+        var recorder = new Recorder(PageWithSpaces("/Blue cs 1 0 scn"));
+        recorder.Run();
+        Assert.Equal(Color.Blue.ToArgb(), recorder.GraphicsState.FillColor.Color.ToArgb());
+    }
+
     [Fact]
     public void PageMatrixFollowsRotation()
     {

@@ -32,6 +32,10 @@ internal abstract class PageContentInterpreter
 
 	private ColorSpace currentColorSpace;
 
+	private ColorSpace strokeColorSpace;
+
+	private ColorSpace fillColorSpace;
+
 	private Stack<string> patternNames = new Stack<string>();
 
 	private HashSet<PdfDictionary> activeForms = new HashSet<PdfDictionary>();
@@ -312,18 +316,22 @@ internal abstract class PageContentInterpreter
 		});
 		Operators.Add("SC", delegate(PageContentInterpreter p)
 		{
+			p.currentColorSpace = p.strokeColorSpace;
 			p.SetColor(ref p.GraphicsState.StrokeColor);
 		});
 		Operators.Add("SCN", delegate(PageContentInterpreter p)
 		{
+			p.currentColorSpace = p.strokeColorSpace;
 			p.SetColor(ref p.GraphicsState.StrokeColor);
 		});
 		Operators.Add("sc", delegate(PageContentInterpreter p)
 		{
+			p.currentColorSpace = p.fillColorSpace;
 			p.SetColor(ref p.GraphicsState.FillColor);
 		});
 		Operators.Add("scn", delegate(PageContentInterpreter p)
 		{
+			p.currentColorSpace = p.fillColorSpace;
 			p.SetColor(ref p.GraphicsState.FillColor);
 		});
 		Operators.Add("G", delegate(PageContentInterpreter p)
@@ -604,8 +612,8 @@ internal abstract class PageContentInterpreter
 		case ColorSpaceKind.Separation:
 		case ColorSpaceKind.DeviceN:
 		{
-			// currentColorSpace is the one last resolved by ResolveColorSpace, so this relies on
-			// cs or CS having run for this space most recently.
+			// currentColorSpace is the space last chosen by cs or CS for the colour being set, so
+			// this relies on that operator having named this space.
 			int count = currentColorSpace.ComponentCount;
 			double[] components = new double[count];
 			bool complete = true;
@@ -613,7 +621,7 @@ internal abstract class PageContentInterpreter
 			{
 				if (TryPopNumber(out var component))
 				{
-					components[i] = component;
+					components[count - 1 - i] = component;
 					continue;
 				}
 				complete = false;
@@ -826,7 +834,7 @@ internal abstract class PageContentInterpreter
 
 	protected virtual void CurveToEndControl(double x1, double y1, double x3, double y3)
 	{
-		Path.CurveToShort(x1, y1, x3, y3);
+		Path.CurveTo(x1, y1, x3, y3, x3, y3);
 	}
 
 	protected virtual void ClosePath()
@@ -1041,6 +1049,14 @@ internal abstract class PageContentInterpreter
 	protected virtual void SetColorSpace(string name, bool stroke, ref ColorState colorState)
 	{
 		colorState.Kind = ResolveColorSpace(name);
+		if (stroke)
+		{
+			strokeColorSpace = currentColorSpace;
+		}
+		else
+		{
+			fillColorSpace = currentColorSpace;
+		}
 		switch (colorState.Kind)
 		{
 		case ColorSpaceKind.Gray:

@@ -157,11 +157,12 @@ namespace C1.Pdf.Reader
 		}
 
 		/// <summary>
-		/// A curve with one given control point, used for both control points.
+		/// A curve whose first control point is the current point, as the v operator gives it.
 		/// </summary>
 		public void CurveToShort(double x, double y, double x3, double y3)
 		{
-			CurveTo(x, y, x, y, x3, y3);
+			Begin();
+			CurveTo(lastX, lastY, x, y, x3, y3);
 		}
 
 		public void Close()
