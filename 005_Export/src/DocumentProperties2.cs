@@ -37,6 +37,12 @@ internal class DocumentProperties2 : RtfNode, DocumentProperties
 		_title = "Unknown";
 		_author = _operator = "C1Word";
 		_createTime = _revisionTime = DateTime.Now;
+		_subject = null;
+		_keywords = null;
+		_company = null;
+		_manager = null;
+		_comment = null;
+		_version = 0;
 	}
 
 	/// <summary>
@@ -428,10 +434,10 @@ internal class DocumentProperties2 : RtfNode, DocumentProperties
 				switch(reader.Name)
 				{
 					case "Title":
-						_title = reader.ReadContentAsString();
+						_title = reader.ReadString();
 						break;
 					case "Author":
-						_author = reader.ReadContentAsString();
+						_author = reader.ReadString();
 						break;
 					case "LastAuthor":
 						break;
@@ -446,7 +452,7 @@ internal class DocumentProperties2 : RtfNode, DocumentProperties
 						_revisionTime = dt2.Value;
 						break;
 					case "Company":
-						_company = reader.ReadContentAsString();
+						_company = reader.ReadString();
 						break;
 				}
 			}
