@@ -4077,7 +4077,8 @@ internal class DocxLoader
             {
                 // The style block is skipped whole, so its colours do not overwrite the fill or
                 // line set in spPr.
-                reader.Skip();
+                this.SkipElement(reader);
+                continue;
             }
             else if (groupName == "ln")
             {
