@@ -5237,6 +5237,8 @@ internal class DocxLoader
                 return UnderlineStyle.DashLongHeavy;
             case "dot":
                 return UnderlineStyle.Dotted;
+            case "dottedheavy":
+                return UnderlineStyle.DotHeavy;
             case "dotdash":
                 return UnderlineStyle.DotDash;
             case "dashdotheavy":

@@ -532,7 +532,7 @@ internal partial class DocxPackageWriter
 			case UnderlineStyle.DashLongHeavy:
 				return "dashLongHeavy";
 			case UnderlineStyle.DotHeavy:
-				return "dot";
+				return "dottedHeavy";
 			case UnderlineStyle.DotDash:
 				return "dotDash";
 			case UnderlineStyle.DotDashHeavy:
