@@ -55,7 +55,7 @@ internal partial class DocxPackageWriter
         a.WriteEndElement();
         a.WriteEndElement();
         a.WriteStartElement("pPrDefault", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
-        a.WriteStartElement("rPr", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
+        a.WriteStartElement("pPr", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
         a.WriteStartElement("spacing", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
         a.WriteAttributeString("w", "lineRule", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", "auto");
         // With lineRule "auto", line is in 240ths of a line, so 240 means single spacing. after is
@@ -1042,7 +1042,7 @@ internal partial class DocxPackageWriter
             // "Normal".
             if ((int)array[i, 2] >= 0)
             {
-                a.WriteAttributeString("w", "defUIPriority", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ((int)array[i, 2]).ToString());
+                a.WriteAttributeString("w", "uiPriority", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ((int)array[i, 2]).ToString());
             }
             if (!(bool)array[i, 3])
             {
@@ -1050,7 +1050,7 @@ internal partial class DocxPackageWriter
             }
             if ((bool)array[i, 4])
             {
-                a.WriteAttributeString("w", "qformat", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", "on");
+                a.WriteAttributeString("w", "qFormat", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", "on");
             }
             a.WriteEndElement();
         }
