@@ -28,9 +28,9 @@ internal partial class DocxPackageWriter
 		writer.WriteAttributeString("w", "val", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", "720");
 		writer.WriteEndElement();
 		writer.WriteStartElement("characterSpacingControl", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
-		// The value depends on the Wrapped flag, and the compat block below branches on the same
-		// flag, so the two stay consistent.
-		writer.WriteAttributeString("w", "val", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", colorFormatter.Wrapped ? "dontCompress" : "doNotCompress");
+		// The value is the same whatever the Wrapped flag, while the compat block below branches
+		// on that flag.
+		writer.WriteAttributeString("w", "val", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", "doNotCompress");
 		writer.WriteEndElement();
 		writer.WriteStartElement("compat", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
 		writer.WriteStartElement("spaceForUL", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
