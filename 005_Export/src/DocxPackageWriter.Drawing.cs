@@ -103,7 +103,7 @@ internal partial class DocxPackageWriter {
             writer.WriteAttributeString("name", "Canvas 2");
             writer.WriteEndElement();
             writer.WriteStartElement("cNvGraphicFramePr", "http://schemas.openxmlformats.org/drawingml/2006/wordprocessingDrawing");
-            writer.WriteStartElement("graphicFrameLocks", "http://schemas.openxmlformats.org/drawingml/2006/wordprocessingDrawing");
+            writer.WriteStartElement("graphicFrameLocks", "http://schemas.openxmlformats.org/drawingml/2006/main");
             writer.WriteAttributeString("xmlns", "a", null, "http://schemas.openxmlformats.org/drawingml/2006/main");
             writer.WriteAttributeString("noChangeAspect", "1");
             writer.WriteAttributeString("noMove", "1");
