@@ -249,7 +249,7 @@ internal partial class DocxPackageWriter {
     private void WriteParagraphProperties(XmlWriter writer, Paragraph2 paragraph, Paragraph2 baseParagraph = null, bool writeRunProperties = true, bool force = false)
     {
         writer.WriteStartElement("pPr", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
-        this.WriteBorders(writer, "bBdr", paragraph);
+        this.WriteBorders(writer, "pBdr", paragraph);
         ParagraphStyle style = paragraph.Style;
         // A named paragraph style turns off the direct run properties. List paragraphs still write
         // them further down.

@@ -596,7 +596,7 @@ internal partial class DocxPackageWriter
         {
             writer.WriteStartElement("p", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
             writer.WriteStartElement("pPr", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
-            this.WriteBorders(writer, "bBdr", section);
+            this.WriteBorders(writer, "pBdr", section);
         }
         this.WriteSectionProperties(writer, section, isLast);
         if (!isLast)
