@@ -60,12 +60,11 @@ internal class ImageElement : RtfShape
                 break;
 
             case ImageSizeMode.Zoom:
-                // Integer division gives a whole-number scale, so an image larger than the box on
-                // either side gives k = 0 and an empty size, and an image of zero width or height
-                // throws.
-                int k = Math.Min(size.Width / size0.Width, size.Height / size0.Height);
-                size0.Width *= k;
-                size0.Height *= k;
+                // A fractional scale fits the image inside the box keeping its aspect ratio; an
+                // image of zero width or height is not handled.
+                float k = Math.Min((float)size.Width / size0.Width, (float)size.Height / size0.Height);
+                size0.Width = (int)(size0.Width * k);
+                size0.Height = (int)(size0.Height * k);
                 break;
 
             case ImageSizeMode.Crop:
@@ -82,15 +81,15 @@ internal class ImageElement : RtfShape
             case ContentAlignment.BottomCenter:
             case ContentAlignment.BottomLeft:
             case ContentAlignment.BottomRight:
-                // Alignment grows the rectangle's height and width rather than moving its origin,
-                // so X and Y stay zero after this step.
-                rect.Height += size.Height - size0.Height;
+                // Alignment moves the rectangle's origin and keeps its size, so X and Y may be
+                // negative after this step when the image is larger than the box.
+                rect.Y += size.Height - size0.Height;
                 break;
 
             case ContentAlignment.MiddleCenter:
             case ContentAlignment.MiddleLeft:
             case ContentAlignment.MiddleRight:
-                rect.Height += (size.Height - size0.Height) / 2;
+                rect.Y += (size.Height - size0.Height) / 2;
                 break;
         }
 
@@ -100,22 +99,21 @@ internal class ImageElement : RtfShape
             case ContentAlignment.BottomRight:
             case ContentAlignment.MiddleRight:
             case ContentAlignment.TopRight:
-                rect.Width += size.Width - size0.Width;
+                rect.X += size.Width - size0.Width;
                 break;
 
             case ContentAlignment.BottomCenter:
             case ContentAlignment.MiddleCenter:
             case ContentAlignment.TopCenter:
                 // Integer halving drops an odd twip; for example a slack of 301 adds 150.
-                rect.Width += (size.Width - size0.Width) / 2;
+                rect.X += (size.Width - size0.Width) / 2;
                 break;
         }
 
         // Crop
         if (sizeMode == ImageSizeMode.Crop)
         {
-            // Crop amounts are only set when the rectangle overflows; since X and Y stay zero
-            // here, only the right and bottom checks can fire from this constructor.
+            // Crop amounts are only set when the rectangle overflows the box on that side.
             if (rect.Y < 0)
             {
                 CropTop = (float)-rect.Y;
