@@ -293,10 +293,13 @@ internal class ListDefinition: RtfObjectCollection, IRtfListItem
 	/// <returns>cloned object of this object</returns>
 	public override RtfObjectCollection Clone(RtfNode newOwner)
 	{
-		// Only the levels are copied. The ids and Style of the copy are left at their defaults.
+		// The levels, the list id, the template id and Style are copied.
 		if(!(newOwner is ListTable))
 			throw new FormatException("The owner is Word/RTF list table only.");
 		ListDefinition list = new ListDefinition((ListTable)newOwner);
+		list._listid = this._listid;
+		list._tableid = this._tableid;
+		list._simple = this._simple;
 		for(int n = 0; n < this.Count; n++)
 		{
 			ListLevel el = (ListLevel)this[n].Clone();
