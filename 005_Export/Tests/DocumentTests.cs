@@ -120,6 +120,15 @@ public class DocumentTests
 		Assert.Contains(@"\b", Encoding.ASCII.GetString(TestDocs.Save(doc, DocumentFileType.Rtf)));
 	}
 
+	// A default language the platform does not know leaves the culture unset; the text is still read.
+	[Fact]
+	public void LoadFromString_ReadsRtfWithAnUnknownDefaultLanguage()
+	{
+		var doc = new DocumentContext();
+		doc.LoadFromString(@"{\rtf1\ansi\deflang12345{\fonttbl{\f0 Arial;}}\pard\f0 Hello\par}");
+		Assert.Contains("Hello", TestDocs.Text(doc));
+	}
+
 	// A paragraph holding a list label ({\listtext}) ends at its \par: each list item and each plain
 	// paragraph after the list reads back as its own paragraph. The label takes the list its paragraph
 	// names (\ls after it, \ls before it, or the label before the paragraph's \pard).

@@ -582,9 +582,14 @@ internal class DocxLoader
                     {
                         if (DocxLoader.GetLocalName(reader) == "val")
                         {
-                            // An unknown language tag makes the CultureInfo constructor throw and
-                            // fails the load.
-                            this.docLang = new CultureInfo(reader.Value);
+                            // An unknown language tag keeps the earlier language.
+                            try
+                            {
+                                this.docLang = new CultureInfo(reader.Value);
+                            }
+                            catch (ArgumentException)
+                            {
+                            }
                         }
                     }
                 }
@@ -1440,7 +1445,13 @@ internal class DocxLoader
                     {
                         if (DocxLoader.GetLocalName(reader) == "val")
                         {
-                            culture = CultureInfo.GetCultureInfo(reader.Value);
+                            try
+                            {
+                                culture = CultureInfo.GetCultureInfo(reader.Value);
+                            }
+                            catch (ArgumentException)
+                            {
+                            }
                         }
                     }
                 }

@@ -398,7 +398,16 @@ internal class WordDocument : SectionProperties
 						// An LCID of 0 or below leaves the culture unset, and TopColor then falls
 						// back to the UI culture.
 						if(_default1033 > 0)
-							_cultureInfo = new CultureInfo(_default1033);
+						{
+							try
+							{
+								_cultureInfo = new CultureInfo(_default1033);
+							}
+							catch(ArgumentException)
+							{
+								_cultureInfo = null;
+							}
+						}
 						break;
 					}
 					case "rsidroot":
