@@ -362,6 +362,11 @@ Public Class OtherRulesTests
     End Sub
 
     <Fact>
+    Public Sub CalculatorWorksOutParenthesesFirst()
+        Assert.Equal(20, Valuta("(2+3)*4"))
+    End Sub
+
+    <Fact>
     Public Sub UnitHintsTakeTheFirstMatch()
         Dim b As New ClassBarraNavigazione()
         Assert.Equal("Specific gravity", b.BarraStato_TxtInfo_Change("1.8 T/M3"))

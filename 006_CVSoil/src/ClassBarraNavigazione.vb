@@ -75,7 +75,7 @@ Public Class ClassBarraNavigazione
         ' Each KEY_REG entry is the application name. The section and key are both "New Project",
         ' and a missing setting yields "". File.Exists("") is False, so a missing setting adds
         ' nothing.
-        For C = 0 To 29
+        For C = 0 To 36
             Dim P As String = GetSetting(KEY_REG(C), "New Project", "New Project", "")
             If IO.File.Exists(P) Then
                 ' A path ending in "muro.prj" gives Nome "muro".
@@ -181,7 +181,7 @@ Public Class ClassBarraNavigazione
             ElseIf ch = "(" Then
                 level += 1
                 new_level = True
-            ElseIf ch = "" Then
+            ElseIf ch = ")" Then
                 level -= 1
                 new_level = False
                 If level < 0 Then Throw New FormatException("Unbalanced close paraenthesis in (" & formula & ")")
