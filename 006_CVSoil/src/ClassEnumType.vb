@@ -94,7 +94,7 @@ Public Class ClassEnumType
             Case EnumNomeParametro.ZPersonalizzato
                 Return ""
             Case EnumNomeParametro.PoissonRatio
-                Return "%"
+                Return ""
             Case Else
                 Return ""
         End Select
