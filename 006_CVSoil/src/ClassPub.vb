@@ -104,6 +104,7 @@ Public NotInheritable Class ClassPub
         g.Dispose()
         bmpSource.Dispose()
         bmpSource = CType(bmpDest.Clone, Bitmap)
+        bmpDest.Dispose()
     End Sub
 
 
@@ -115,7 +116,10 @@ Public NotInheritable Class ClassPub
         Dim orig_bmp As New Bitmap(img, dst_w, dst_h)
         Dim gr As Graphics = Graphics.FromImage(orig_bmp)
         gr.InterpolationMode = InterpolationMode.HighQualityBicubic
-        Return CType(orig_bmp.Clone(), Bitmap)
+        Dim result As Bitmap = CType(orig_bmp.Clone(), Bitmap)
+        gr.Dispose()
+        orig_bmp.Dispose()
+        Return result
     End Function
 
     Public Shared Sub showSplash(Optional Application_ProductName As String = "")
@@ -170,7 +174,7 @@ Public NotInheritable Class ClassPub
         zipStream.Dispose()
 
         outStream.Position = 0
-        ReDim byteArray(CInt(outStream.Length))
+        ReDim byteArray(CInt(outStream.Length) - 1)
         outStream.Read(byteArray, 0, byteArray.Length)
         outStream.Dispose()
         Return byteArray
@@ -261,9 +265,11 @@ Public NotInheritable Class ClassPub
         If String.IsNullOrEmpty(userName) OrElse String.IsNullOrEmpty(passWord) Then
             Return False
         Else
+            Dim client As SmtpClient = Nothing
+            Dim message As MailMessage = Nothing
             Try
-                Dim client As New SmtpClient()
-                Dim message As New MailMessage()
+                client = New SmtpClient()
+                message = New MailMessage()
                 client.Credentials = New Net.NetworkCredential(userName, passWord)
                 ' A non-numeric port variable throws here and ends in the catch, returning False.
                 client.Port = CInt(port)
@@ -294,6 +300,9 @@ Public NotInheritable Class ClassPub
                 Return True
             Catch ex As Exception
                 Return False
+            Finally
+                If message IsNot Nothing Then message.Dispose()
+                If client IsNot Nothing Then client.Dispose()
             End Try
         End If
 
