@@ -136,14 +136,14 @@ Public Class ReportTests
 
     ''' <summary>
     ''' The progress step divides by the units to print: with none (no zone ticked, no borehole)
-    ''' the report cannot be made.
+    ''' the report is still made.
     ''' </summary>
     <Fact>
-    Public Sub ReportNeedsSomethingToCount()
+    Public Sub ReportIsMadeWithNothingToCount()
         ClassRegistrazione.LicenzaGPA_WP = New GeostruLicenseWP.Class_WPActivation()
         Progetto = New ClassProgetto
         Progetto.AddZona(New ClassZona("Zone") With {.Stampa = False})
-        Assert.Throws(Of OverflowException)(Sub() ClassReport.getInstance(True).Stampa())
+        ClassReport.getInstance(True).Stampa()
     End Sub
 
     ''' <summary>

@@ -109,6 +109,7 @@ Partial Public Class ClassReport
                     img = New Bitmap(1, 1)
                     Dim grafico As Graphics = Graphics.FromImage(img)
                     grafico.Clear(Color.White)
+                    grafico.Dispose()
                     CStampa.FindAndReplaceImage("IMMLOGO", img, scal)
                 End If
             Catch ex As Exception
@@ -246,7 +247,9 @@ Partial Public Class ClassReport
         ' share. For example, starting at 0 with 7 units gives 100 / 7 = 14.29, so 14. The
         ' count must be non-zero, because CInt cannot convert the resulting infinite or NaN
         ' value.
-        _stepPercentuale = CInt((100 - _percentualeAttuale) / numerozone)
+        If numerozone > 0 Then
+            _stepPercentuale = CInt((100 - _percentualeAttuale) / numerozone)
+        End If
 
         CStampa.InsertBookMark(ClassTranslate.Translate().Lr(5171, "OS-Zones"), 0, True)
         CStampa.Write(ClassTranslate.Translate().Lr(5171, "OS-Zones"), ClassPrintReport.EnumAlign.CENTER, True)
