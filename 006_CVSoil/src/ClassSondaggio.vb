@@ -154,6 +154,7 @@ Public Class ClassSondaggio
         scopy.Falda = Falda
 
         scopy.Stampa = Stampa
+        scopy.StampaMinimale = StampaMinimale
 
         scopy.TipoProva = TipoProva
         scopy.CategoriaSuolo = CategoriaSuolo
@@ -274,6 +275,8 @@ Public Class ClassSondaggio
                     cp.Disegna()
                     Dim im As Image = cp.C1Chart1.GetImage(Imaging.ImageFormat.Png)
                     Stratigrafia(i).Parametri(j).Imm = im.Clone
+                    im.Dispose()
+                    cp.Dispose()
 
                 End If
             Next
@@ -451,6 +454,8 @@ Public Class ClassSondaggio
 
         ' The root name is compared without regard to case.
         If Stl.Name.ToLower <> Node_Sondaggio.ToLower Then
+            MDIParent1.StopProgress()
+            MDIParent1.RibbonStatusDescription.Text = ""
             MessageBox.Show(Mlg("Il documento importato non è un progetto CVSoil"), Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
             Return False
         End If
