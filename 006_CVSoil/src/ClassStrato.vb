@@ -212,6 +212,7 @@ Public Class ClassStrato
                                             ' The layer keeps a clone, so its image stays
                                             ' independent of the chart control disposed below.
                                             Parametri.Item(j).Imm = immagine.Clone
+                                            immagine.Dispose()
                                         End If
                                         trovato = True
                                         Exit For
@@ -230,6 +231,7 @@ Public Class ClassStrato
                                         f.Disegna()
                                         im = f.C1Chart1.GetImage(System.Drawing.Imaging.ImageFormat.Png)
                                         ZParametro.Imm = im.Clone
+                                        im.Dispose()
                                     End If
                                     Parametri.Add(ZParametro)
 
