@@ -174,7 +174,6 @@ Partial Public Class ControlParametro
         ' parameter and the array size stays as it was.
         If nummisure = 0 Then
             _ParametroSel.ToGrid(C1FlexGridMisure)
-            _ParametroSel.Max = 0
             Exit Sub
         End If
 
@@ -187,6 +186,7 @@ Partial Public Class ControlParametro
         ' until the next calculation.
         _ParametroSel.Media = 0
         _ParametroSel.Min = 0
+        _ParametroSel.Max = 0
         _ParametroSel.Devstandard = 0
         _ParametroSel.Varianza = 0
         _ParametroSel.PercentileMedia = 0
@@ -269,6 +269,7 @@ Partial Public Class ControlParametro
         Disegna()
         I = Me.C1Chart1.GetImage(Imaging.ImageFormat.Png)
         _ParametroSel.Imm = I.Clone
+        I.Dispose()
         _ParametroSel.ReportToGrid(C1FlexGridRisultati)
 
         ' The row numbers follow the layout written by ReportToGrid, and they highlight the row of

@@ -38,7 +38,9 @@ Partial Public Class MDIParent1
                 If UBound(Parametro.Misure) > 1 Then
                     Using cp As New ControlParametro(Parametro, Sondaggio)
                         cp.Disegna()
-                        Parametro.Imm = cp.C1Chart1.GetImage(Imaging.ImageFormat.Png).Clone
+                        Using im As Image = cp.C1Chart1.GetImage(Imaging.ImageFormat.Png)
+                            Parametro.Imm = im.Clone
+                        End Using
                     End Using
                 End If
             Next
