@@ -161,6 +161,26 @@ Public Class TreeEditorsTests
     End Sub
 
     ''' <summary>
+    ''' A borehole south and west of Greenwich keeps its coordinates when its general data are saved.
+    ''' </summary>
+    <Fact>
+    Public Sub NegativeCoordinatesSurviveTheSave()
+        AggiungiSondaggio(f, "S1")
+        Progetto.Zone(0).Sondaggi(0).Latitudine = -33.5
+        Progetto.Zone(0).Sondaggi(0).Longitudine = -70.25
+        Using r As New Risposte("No", "No")
+            f.TreeView1.SelectedNode = Nodo(f, "New Area")
+            f.TreeView1.SelectedNode = Nodo(f, "New Area", "S1")
+        End Using
+        Dim Dati = CType(Module_PreClickOnce.OpenedControl, ControlSondaggioDatiGen)
+        Dati.TextBoxNome.Text = "S1b"
+        Using r As New Risposte("Yes")
+            Dati.ChiediSalvataggio()
+        End Using
+        Assert.Equal({-33.5F, -70.25F}, {Progetto.Zone(0).Sondaggi(0).Latitudine, Progetto.Zone(0).Sondaggi(0).Longitudine})
+    End Sub
+
+    ''' <summary>
     ''' The custom parameter dialog adds the parameter to every layer; it refuses an empty field.
     ''' </summary>
     <Fact>

@@ -24,6 +24,7 @@ Partial Public Class ControlParametro
       Dim D As New DialogConfirm
 
       Risposta = D.ShowDialog()
+      D.Dispose()
     End If
 
     Dim ColPar As Integer = 1

@@ -83,7 +83,9 @@ Public Class ControlSondaggio
                     If Module_PreClickOnce.AccettaModificheAutomatiche Then
                         Risposta = DialogResult.Yes
                     Else
-                        Risposta = New DialogConfirm().ShowDialog()
+                        Using D As New DialogConfirm
+                            Risposta = D.ShowDialog()
+                        End Using
                     End If
                 End If
 

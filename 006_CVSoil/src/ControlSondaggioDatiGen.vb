@@ -78,12 +78,12 @@ Public Class ControlSondaggioDatiGen
 
             Me.C1DateEdit1.Value = _SondaggioSel.Data
 
-            ' A value of zero or below leaves the box empty.
-            If _SondaggioSel.Latitudine > 0 Then
+            ' A value of zero leaves the box empty.
+            If _SondaggioSel.Latitudine <> 0 Then
                 Me.TextBoxLat.Value = _SondaggioSel.Latitudine
             End If
 
-            If _SondaggioSel.Longitudine > 0 Then
+            If _SondaggioSel.Longitudine <> 0 Then
                 Me.TextBoxLng.Value = _SondaggioSel.Longitudine
             End If
 
@@ -309,6 +309,7 @@ Public Class ControlSondaggioDatiGen
             If Not Module_PreClickOnce.AccettaModificheAutomatiche Then
                 mRet = mDialog.ShowDialog
             End If
+            mDialog.Dispose()
 
 
             ' Any answer other than Yes or No leaves the flag set and writes nothing.
@@ -349,6 +350,7 @@ Public Class ControlSondaggioDatiGen
                 Me._SondaggioSel.CategoriaSuolo = GetEnumCatSuoloByName(Me.ComboBoxCategoriaSuolo.Text)
                 Me._SondaggioSel.TipoProva = GetEnumTipoProvaByName(Me.ComboBoxTipoProva.Text)
                 With CheckedListBoxPamateri
+                    .SetItemChecked(.Items.Count - 1, False)
                     For v As Integer = 0 To _SondaggioSel.Stratigrafia(0).Parametri.Count - 1
                         _SondaggioSel.Stratigrafia(0).Parametri(v).Selected = False
                         For n As Integer = 0 To .CheckedItems.Count - 1
@@ -456,6 +458,7 @@ Public Class ControlSondaggioDatiGen
 
     Private Sub CheckedListBoxPamateri_SelectedValueChanged(ByVal sender As Object, ByVal e As EventArgs) Handles CheckedListBoxPamateri.SelectedValueChanged
         ' Selecting the last entry of the list opens the dialog for a custom parameter.
+        If DirectCast(sender, CheckedListBox).SelectedItem Is Nothing Then Exit Sub
         If DirectCast(DirectCast(sender, CheckedListBox).SelectedItem, CheckParametro).Tag = EnumNomeParametro.ZPersonalizzato Then   'se l'utente ha schc+licato su crea un parametro personalizzato
             ' Disposed here: on Mono the message boxes it showed stay windows it owns, and a
             ' finalizer that lets them go lays the dialog out with its fonts gone (the process ends).
@@ -517,7 +520,7 @@ Public Class ControlSondaggioDatiGen
         _FileModificato = True
     End Sub
 
-    Private Sub C1Combo5_SelectedIndexChanged(a As Object, b As EventArgs)
+    Private Sub C1Combo5_SelectedIndexChanged(a As Object, b As EventArgs) Handles ComboBoxCategoriaSuolo.Click
         _FileModificato = True
     End Sub
 

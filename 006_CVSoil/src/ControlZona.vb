@@ -89,7 +89,9 @@ Public Class ControlZona
             ElseIf AccettaModificheAutomatiche = False Then
                 Risp = DialogResult.Yes
             Else
-                Risp = New DialogConfirm().ShowDialog()
+                Using D As New DialogConfirm
+                    Risp = D.ShowDialog()
+                End Using
             End If
 
             If Risp = DialogResult.Yes Then
