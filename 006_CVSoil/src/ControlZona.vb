@@ -233,6 +233,10 @@ Public Class ControlZona
         _FileModificato = True
     End Sub
 
+    Private Sub TextBoxemail_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TextBoxemail.TextChanged
+        _FileModificato = True
+    End Sub
+
     Private Sub cmdcopia_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles CmdCopia.Click
         Module_PreClickOnce.AppuntiBitmap(ControlWebBrowser1.getImage())
     End Sub
