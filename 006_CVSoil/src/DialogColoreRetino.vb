@@ -52,6 +52,7 @@ Public Class DialogColoreRetino
 
         ' Chiamata richiesta da Progettazione Windows Form.
         InitializeComponent()
+        Me.ColScelto = ColoreSelezionato
         ' File.Exists is False for an empty or missing path, so that case opens in colour mode and
         ' an existing file opens in texture mode.
         If Not File.Exists(FileName) Then
@@ -98,7 +99,6 @@ Public Class DialogColoreRetino
         ' The same button opens a colour picker or a file picker, depending on which radio button
         ' is checked.
         If Me.RadioButtonColore.Checked Then
-            Scelta = EnumScelta.Ecol
             Dim colorDialog As New ColorDialog()
 
             If colorDialog.ShowDialog() = DialogResult.OK Then
@@ -107,19 +107,26 @@ Public Class DialogColoreRetino
                 Dim g As Graphics = Graphics.FromImage(MyOldBmp)
                 Dim MyBrush As New SolidBrush(colorDialog.Color)
                 g.FillRectangle(MyBrush, 0, 0, Me.PictureBox1.Width, Me.PictureBox1.Height)
+                MyBrush.Dispose()
+                g.Dispose()
+                Dim OldImage As Image = PictureBox1.Image
                 PictureBox1.Image = MyOldBmp
+                If OldImage IsNot Nothing Then OldImage.Dispose()
                 ColoreSelezionato = colorDialog.Color.ToArgb()
 
             End If
+            colorDialog.Dispose()
         Else
-            Scelta = EnumScelta.Texture
             Dim FileDlg As New OpenFileDialog
             FileDlg.Filter = "Images (*.bmp;*.jpg;*.gif;*.png)|*.bmp;*.jpg;*.gif;*.png"
             FileDlg.FileName = ""
             If FileDlg.ShowDialog = DialogResult.OK Then
+                Scelta = EnumScelta.Texture
                 Me.FileName = FileDlg.FileName
                 Dim MyOldBmp As New Bitmap(Me.FileName)
+                Dim OldImage As Image = PictureBox1.Image
                 PictureBox1.Image = MyOldBmp
+                If OldImage IsNot Nothing Then OldImage.Dispose()
                 Me.PictureBox1.SizeMode = PictureBoxSizeMode.StretchImage
             End If
         End If
