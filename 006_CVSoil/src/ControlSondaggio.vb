@@ -474,6 +474,7 @@ Public Class ControlSondaggio
                     Dim CellFor = .GetCellRange(NumeroRiga, .Cols.Count - 1, NumeroRiga, .Cols.Count - 1)
                     Dim b As New Bitmap(_SondaggioSel.Stratigrafia(NumeroRiga).Retino.FileName)
                     CellFor.Image = CType(b.Clone(), Image)
+                    b.Dispose()
                 Else
                     Dim CellFor = .GetCellRange(NumeroRiga, .Cols.Count - 1, NumeroRiga, .Cols.Count - 1)
                     CellFor.Style = StyleColore

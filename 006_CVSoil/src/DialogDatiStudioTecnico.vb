@@ -37,6 +37,7 @@ Public Class DialogDatiStudioTecnico
                 Case ".BMP", ".JPG", ".PNG"
                     Myimage = New Bitmap(FileDialog.FileName)
                     PictureBox1.Image = CType(Myimage.Clone, Bitmap)
+                    Myimage.Dispose()
                 ' Any other extension is ignored and the current logo stays as it was.
                 Case Else
             End Select
