@@ -47,10 +47,18 @@ Public Class DialogImmagineCopertina
         dialog.Filter = "Immage Files|*.jpg;*.ecw;*.tiff"
         dialog.FileName = ""
         If dialog.ShowDialog = Windows.Forms.DialogResult.OK Then
-            FileName = dialog.FileName
             ' The bitmap keeps the file open while it is in use.
-            Dim img As New Bitmap(FileName)
+            Dim img As Bitmap = Nothing
+            Try
+                img = New Bitmap(dialog.FileName)
+            Catch ex As ArgumentException
+                MessageBox.Show(ex.Message)
+                Return
+            End Try
+            Dim previous As Image = If(FileName IsNot Nothing, PictureBox1.Image, Nothing)
+            FileName = dialog.FileName
             PictureBox1.Image = img
+            If previous IsNot Nothing Then previous.Dispose()
             PictureBox1.SizeMode = PictureBoxSizeMode.Zoom
         End If
 
