@@ -13,22 +13,27 @@ Public Class FileListBox
     End Sub
 
     Private Sub LoadItems()
-        ' When the folder is missing the current items are kept, whereas Refresh clears the list.
+        ' When the folder is missing the list is cleared, as Refresh does.
         If Directory.Exists(m_path) Then
             Dim fname As String
             Dim results As String()
             Dim cnt As Integer
             BeginUpdate()
+            Try
+                Items.Clear()
+                cnt = 0
+                results = Directory.GetFiles(m_path, m_filter)
+                While cnt < results.Length
+                    fname = results(cnt)
+                    ' Only the file name is listed; callers combine it with Path to reach the file.
+                    Items.Add(System.IO.Path.GetFileName(fname))
+                    cnt += 1
+                End While
+            Finally
+                Me.EndUpdate()
+            End Try
+        Else
             Items.Clear()
-            cnt = 0
-            results = Directory.GetFiles(m_path, m_filter)
-            While cnt < results.Length
-                fname = results(cnt)
-                ' Only the file name is listed; callers combine it with Path to reach the file.
-                Items.Add(System.IO.Path.GetFileName(fname))
-                cnt += 1
-            End While
-            Me.EndUpdate()
         End If
     End Sub
 
@@ -74,17 +79,20 @@ Public Class FileListBox
         Dim results As String()
         Dim cnt As Integer
         BeginUpdate()
-        Items.Clear()
-        cnt = 0
-        If Directory.Exists(m_path) Then
-            results = Directory.GetFiles(m_path, m_filter)
-            While cnt < results.Length
-                fname = results(cnt)
-                Items.Add(System.IO.Path.GetFileName(fname))
-                cnt += 1
-            End While
-        End If
-        EndUpdate()
+        Try
+            Items.Clear()
+            cnt = 0
+            If Directory.Exists(m_path) Then
+                results = Directory.GetFiles(m_path, m_filter)
+                While cnt < results.Length
+                    fname = results(cnt)
+                    Items.Add(System.IO.Path.GetFileName(fname))
+                    cnt += 1
+                End While
+            End If
+        Finally
+            EndUpdate()
+        End Try
     End Sub
 
 End Class
