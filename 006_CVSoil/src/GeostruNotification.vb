@@ -114,7 +114,7 @@ Public Class GeostruNotification
                     While currentWidth < originalWidth
 
                         Threading.Thread.Sleep(5)
-                        notificationForm.Width = currentWidth
+                        notificationForm.Width = currentWidth + slideSpeed
                         If notificationForm.Width > originalWidth Then
                             notificationForm.Width = originalWidth
                         End If
