@@ -155,8 +155,17 @@ Partial Public Class MDIParent1
             Progetto.ToTreeView(TreeView1)
             ' FindNode matches zone IDs and borehole Ids with the same number, and it returns the
             ' first match in depth-first order. A zone is tested before its children.
-            TreeView1.SelectedNode = FindNode(TreeView1.Nodes, CInt(NewSondaggio.Id))
-            TreeView1.SelectedNode.Parent.ExpandAll()
+            Dim nuovoNodo As System.Windows.Forms.TreeNode = Nothing
+            For Each zonaNode As System.Windows.Forms.TreeNode In TreeView1.Nodes
+                If zonaNode.Tag IsNot Nothing AndAlso CType(zonaNode.Tag, ClassNodeTag).NodeType = EnumNodeType.Zona AndAlso CType(CType(zonaNode.Tag, ClassNodeTag).Obj, ClassZona).ID = m_ClassZona.ID Then
+                    nuovoNodo = FindNode(zonaNode.Nodes, CInt(NewSondaggio.Id))
+                    Exit For
+                End If
+            Next
+            If nuovoNodo IsNot Nothing Then
+                TreeView1.SelectedNode = nuovoNodo
+                nuovoNodo.Parent.ExpandAll()
+            End If
         End If
 
     End Sub
@@ -432,6 +441,7 @@ Partial Public Class MDIParent1
             m_dialogEmail.C1TextBoxCorpo.Value = vbCrLf & bodyText
             m_dialogEmail.C1TextBoxCorpo.Focus()
             m_dialogEmail.ShowDialog()
+            m_dialogEmail.Dispose()
 
         End If
 

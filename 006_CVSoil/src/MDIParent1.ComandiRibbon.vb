@@ -101,7 +101,7 @@ Partial Public Class MDIParent1
             zonaSelezionata.Sondaggi.Add(sondaggioSelezionato)
 
             Progetto.ToTreeView(TreeView1)
-            TreeView1.SelectedNode = FindNode(TreeView1.Nodes, CInt(sondaggioSelezionato.Id))
+            TreeView1.SelectedNode = FindNode(TreeView1.Nodes(Progetto.Zone.IndexOf(zonaSelezionata)).Nodes, CInt(sondaggioSelezionato.Id))
             ' The borehole node sits under its zone, so expanding the parent opens the whole zone
             ' branch.
             TreeView1.SelectedNode.Parent.ExpandAll()

@@ -86,7 +86,7 @@ Partial Public Class MDIParent1
 
                     ' The tree is rebuilt from the project, so the new node is found again by its
                     ' Id before it is selected.
-                    TreeView1.SelectedNode = FindNode(TreeView1.Nodes, S.Id)
+                    TreeView1.SelectedNode = FindNode(TreeView1.Nodes(Progetto.Zone.IndexOf(Zn)).Nodes, S.Id)
 
                     ' Expands the zone node that contains the new sounding.
                     TreeView1.SelectedNode.Parent.ExpandAll()
