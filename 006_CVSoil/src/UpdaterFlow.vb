@@ -291,9 +291,9 @@ Public Module UpdaterFlow
             dbOk = "ERROR"
         End Try
 
-        ' Only a null or empty result counts as a failed check here. Any other value, including
-        ' "ERROR", goes on to the version comparison.
-        If String.IsNullOrEmpty(dbOk) Then
+        ' A null, empty or "ERROR" result counts as a failed check here. Any other value goes on
+        ' to the version comparison.
+        If String.IsNullOrEmpty(dbOk) OrElse String.Equals(dbOk, "ERROR", StringComparison.OrdinalIgnoreCase) Then
             MessageBox.Show(GetMessageVerificaNonRiuscita(lang), title, MessageBoxButtons.OK, MessageBoxIcon.Warning)
             Exit Function
         End If
@@ -331,7 +331,7 @@ Public Module UpdaterFlow
             If IsLinkAggiornabile(clientLink) Then
                 Application.UseWaitCursor = True
                 Try
-                    legacyLink = Await GetLinkAggiornamentoCliente(lic, pfVer)
+                    legacyLink = Await GetLinkAggiornamentoCliente(lic, CVSoilUpdater.ThreeSegmentOf(pfVer))
                 Finally
                     Application.UseWaitCursor = False
                 End Try
@@ -374,7 +374,7 @@ Public Module UpdaterFlow
             End If
 
         ElseIf hasNew Then
-            MessageBox.Show(GetMessageNewVersionExistMajorQuestion(lang, rawVer, pfVer, lic), title, MessageBoxButtons.OK, MessageBoxIcon.Information)
+            MessageBox.Show(GetMessageNewVersionExistMajorQuestion(lang, rawVer, targetUpdater.CurrentVersion, lic), title, MessageBoxButtons.OK, MessageBoxIcon.Information)
         Else
             ' installato gia alla versione piu nuova disponibile
             MessageBox.Show(GetMessageAggiornamentoEseguito(lang, targetUpdater.CurrentVersion), title, MessageBoxButtons.OK, MessageBoxIcon.Information)
