@@ -104,6 +104,27 @@ namespace C1.Win.FlexReport.Tests
         }
 
         [Fact]
+        public void NextColumnKeepsRoomForEveryRepeatingGroupFooter()
+        {
+            BraneLia rep = TestReports.Simple(TestReports.Numbers(100));
+            rep.Sections.Detail.Fields.Clear();
+            rep.Sections.Detail.Fields.Add(TestReports.Text("N", "N", 0, 0, 2000, 300));
+            rep.Layout.Columns = 2;
+            rep.Layout.Width = 4000;
+            foreach (string name in new[] { "Outer", "Inner" })
+            {
+                Group g = rep.Groups.Add(name, "N > 0", SortEnum.NoSort);
+                g.SectionFooter.Visible = true;
+                g.SectionFooter.Repeat = true;
+                g.SectionFooter.Height = 600;
+            }
+            rep.Render();
+            // Both 600-twip footers are kept free at the bottom of each column: 36 rows a column.
+            Assert.Equal("72", TestReports.PageTexts(rep, 0).Last(t => t != "Page 1 of 2"));
+            Assert.Equal("73", TestReports.PageTexts(rep, 1)[1]);
+        }
+
+        [Fact]
         public void SubreportFieldRendersTheNestedReport()
         {
             BraneLia rep = TestReports.Simple(TestReports.Products());

@@ -40,14 +40,15 @@ namespace C1.Win.FlexReport
 						columnLeft += pageLayout.Width;
 						currentY = bottomSpaceLeft;
 						RenderRepeatingHeaders(false);
+						pageLayout.CursorY = pageLayout.BodyBottom;
 						for(int i = 0; i < scopeCollection.Count; ++i)
 						{
 							GroupEntry gEntry = scopeCollection[i];
 							// Footer-kind entries reserve space at the column bottom, so the
-							// cursor limit is taken again from BodyBottom minus their offset for
+							// cursor limit is taken again from BodyBottom minus their offsets for
 							// the new column.
 							if (gEntry.Kind == GroupKind.Footer)
-								pageLayout.CursorY = pageLayout.BodyBottom - gEntry.Offset;
+								pageLayout.CursorY -= gEntry.Offset;
 						}
 						isRendering = true;
 						return;
