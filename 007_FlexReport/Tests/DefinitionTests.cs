@@ -71,5 +71,17 @@ namespace C1.Win.FlexReport.Tests
             Assert.Equal(5, rep.Sections.Count);
             Assert.Equal(fields - 1, rep.Fields.Count);
         }
+
+        [Fact]
+        public void CopiedDefinitionKeepsTheScriptSettings()
+        {
+            BraneLia rep = TestReports.Simple(TestReports.Products());
+            rep.IgnoreScriptErrors = false;
+            rep.ExposeScriptObjects = true;
+            var copy = new BraneLia();
+            copy.CopyDefinitionFrom(rep);
+            Assert.False(copy.IgnoreScriptErrors);
+            Assert.True(copy.ExposeScriptObjects);
+        }
     }
 }

@@ -755,6 +755,8 @@ namespace C1.Win.FlexReport
 			this.keywordsText = source.keywordsText;
 			this.onErrorScript = source.onErrorScript;
 			this.globalScripts = source.globalScripts;
+			this.allowEvents = source.allowEvents;
+			this.exposeScriptObjects = source.exposeScriptObjects;
 			this.dataFilePath = source.dataFilePath;
 			// Clear does not reset tag, credential or culture, so they change here only by being
 			// copied.
