@@ -1000,7 +1000,7 @@ namespace C1.Win.FlexReport
                                 currentPage.MarginLeft,
                                 pageLayout.PageHeight - pageLayout.MarginBottom - sectionCollection.PageFooter.RenderHeight,
                                 currentPage.Width - currentPage.MarginRight,
-                                bottom);
+                                pageLayout.PageHeight - pageLayout.MarginBottom);
 
                             bottom -= sectionCollection.PageFooter.RenderHeight;
                         }
