@@ -171,10 +171,10 @@ namespace C1.Win.FlexReport.Chart
             }
             set
             {
-                // The comparison is against the local field rather than the getter. If a series
-                // line colour was changed directly, assigning that same colour here still passes
+                // The value is compared against both the local field and the getter. If a series
+                // line colour was changed directly, assigning a different colour here still passes
                 // this check and gets written back.
-                if (C1Colors.AreColorsEqual(_color1, value))
+                if (C1Colors.AreColorsEqual(_color1, value) && C1Colors.AreColorsEqual(Color1, value))
                 {
                     return;
                 }
@@ -209,13 +209,13 @@ namespace C1.Win.FlexReport.Chart
         /// </summary>
         private void ResetColor1()
         {
-            // The line colour is reset first. After that, the Color1 getter reports the line's
-            // default, while the local field is reset through the setter below.
+            // The local field is reset through the setter first. The line colour is reset after
+            // that, so the Color1 getter reports the line's default.
+            Color1 = DefaultColor1;
             if (_owner is ChartDataSeries ds)
             {
                 ds.LineStyle.ResetColor();
             }
-            Color1 = DefaultColor1;
         }
 
         /// <summary>
