@@ -112,7 +112,7 @@ namespace C1.Win.FlexReport.Chart
         }
 
         this._connected = value;
-        OnPropertyChanged(ConnectedPropertyName);
+        OnPropertyChanged("Connected");
       }
     }
 
@@ -145,7 +145,7 @@ namespace C1.Win.FlexReport.Chart
         }
 
         this._name = value;
-        OnPropertyChanged(NamePropertyName);
+        OnPropertyChanged("Name");
       }
     }
 
@@ -628,8 +628,8 @@ namespace C1.Win.FlexReport.Chart
     }
 
     /// <summary>
-    /// These strings are the keys in saved report definitions and are also the names raised in
-    /// PropertyChanged. Changing any of them stops existing files from loading that setting, so
+    /// These strings are the keys in saved report definitions and, where they spell the property's
+    /// name, also the names raised in PropertyChanged. Changing any of them stops existing files from loading that setting, so
     /// keep the exact spelling.
     /// </summary>
     internal const string ConnectedPropertyName = "Connnected";
