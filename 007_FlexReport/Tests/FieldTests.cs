@@ -97,6 +97,20 @@ namespace C1.Win.FlexReport.Tests
             Assert.Equal(13 * 15, fragment.Bounds.Width, 0);
         }
 
+        [Fact]
+        public void CenteredCheckMarkLeavesTheTextTheWholeField()
+        {
+            BraneLia rep = TestReports.Simple(TestReports.Products());
+            var check = new CheckBoxField { Name = "Cheap", Left = 5000, Top = 0, Width = 1500, Height = 300, CheckAlign = PictureAlignEnum.CenterMiddle };
+            check.Text.Value = "cheap";
+            rep.Sections.Detail.Fields.Add(check);
+            rep.Render();
+            RenderTextBase text = TestReports.RenderObjects<RenderTextBase>(rep).First(t => t.Text == "cheap");
+            RenderFragment fragment = FindFragment(rep.GetLoadedPage(0).Fragments[0], text);
+            Assert.Equal(1500, fragment.Bounds.Width, 0);
+            Assert.Equal(300, fragment.Bounds.Height, 0);
+        }
+
         private static RenderFragment FindFragment(RenderFragment f, RenderObject ro)
         {
             if (f.RenderObject == ro)

@@ -968,6 +968,8 @@ namespace C1.Win.FlexReport {
 					// Mark and text share the whole area and are drawn on top of each other, with
 					// no spacing.
 					checkMarkBounds = textBounds = bounds;
+					textWidth = bounds.Width;
+					textHeight = bounds.Height;
 					break;
 
 				case PictureAlignEnum.CenterBottom:
