@@ -111,6 +111,19 @@ namespace C1.Win.FlexReport.Tests
             Assert.Equal(300, fragment.Bounds.Height, 0);
         }
 
+        [Fact]
+        public void HiddenDuplicateKeepsTheFieldStyle()
+        {
+            BraneLia rep = TestReports.Simple(TestReports.Products());
+            var field = new Field { Name = "Same", Calculated = true, Text = "\"same\"", HideDuplicates = true, BorderStyle = BorderStyleEnum.Solid };
+            field.Left = 6000;
+            field.Width = 2000;
+            field.Height = 300;
+            rep.Sections.Detail.Fields.Add(field);
+            rep.Render();
+            Assert.All(TestReports.RenderObjects<RenderValue>(rep), v => Assert.NotNull(v.Style.Parents));
+        }
+
         private static RenderFragment FindFragment(RenderFragment f, RenderObject ro)
         {
             if (f.RenderObject == ro)

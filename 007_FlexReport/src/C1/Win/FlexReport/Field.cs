@@ -240,6 +240,7 @@ namespace C1.Win.FlexReport
             item.VerticalSplit = SplitHorzBehavior;
             item.HorizontalSplit = SplitVertBehavior;
             CreateValueStyle(item);
+            item.Value.Style.Parents = StyleCache.Style;
             return item;
         }
 
@@ -630,9 +631,9 @@ namespace C1.Win.FlexReport
 
         private void MeasureBarCode(string displayText, double? width, double? height, out double resultWidth, out double resultHeight)
         {
-            // Barcodes are measured from Text, not the formatted display text, so a calculated
-            // barcode is sized by its expression source.
-            MeasureBarCodeSize(Text, BarCode, GetTextFormat(Font), BarcodeOptions, width, height, out resultWidth, out resultHeight);
+            // Barcodes are measured from the formatted display text, so a calculated barcode is
+            // sized by its evaluated value.
+            MeasureBarCodeSize(displayText, BarCode, GetTextFormat(Font), BarcodeOptions, width, height, out resultWidth, out resultHeight);
         }
 
         private double MeasureRtf(string rtfText, double width)
@@ -1891,7 +1892,7 @@ namespace C1.Win.FlexReport
             var barcodeNode = xmlNode.SelectSingleNode(nameof(BarcodeOptions));
             // Reading through the BarcodeOptions property returns null when no barcode type was
             // loaded, so options are only read for barcode fields.
-            if (barcodeNode != null)
+            if (barcodeNode != null && BarcodeOptions != null)
                 ReadBarcodeOptions(barcodeNode, BarcodeOptions);
         }
 
