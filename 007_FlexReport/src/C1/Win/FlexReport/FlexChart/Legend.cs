@@ -35,13 +35,13 @@ namespace C1.Win.FlexReport.FlexChart
 
         #region ctor
         /// <summary>
-        /// The axis must be non-null, since its font seeds both styles.
+        /// The axis font seeds both styles; a null axis gives them no font.
         /// </summary>
         internal Legend(FlexChartFieldBase axis)
         {
             Owner = axis;
-            _style = new ChartStyle(this, axis.Font);
-            _titleStyle = new ChartStyle(this, axis.Font);
+            _style = new ChartStyle(this, axis != null ? axis.Font : null);
+            _titleStyle = new ChartStyle(this, axis != null ? axis.Font : null);
         }
         #endregion ctor
 
@@ -111,7 +111,7 @@ namespace C1.Win.FlexReport.FlexChart
             _titleStyle.AssignFrom(c._titleStyle);
         }
         /// <summary>
-        /// Passing null to the constructor dereferences it for the font and throws.
+        /// Creates a legend with a null owner, whose styles then have no font.
         /// </summary>
         public override object CreateSame()
         {
