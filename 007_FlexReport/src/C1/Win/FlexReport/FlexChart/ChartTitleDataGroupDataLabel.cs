@@ -30,8 +30,8 @@ namespace C1.Win.FlexReport.FlexChart
         internal ChartTitle(C1.Win.FlexReport.FlexChart.FlexChartFieldBase field)
         {
             this.Owner = field;
-            this.style = new ChartStyle(this, field.Font);
-            this.borderStyle = new ChartStyle(this, field.Font);
+            this.style = new ChartStyle(this, field != null ? field.Font : null);
+            this.borderStyle = new ChartStyle(this, field != null ? field.Font : null);
         }
 
         internal bool ShouldSerializeContent()
@@ -112,8 +112,8 @@ namespace C1.Win.FlexReport.FlexChart
         }
 
         /// <summary>
-        /// Creates a title with a null owner. This only works if the ChartStyle constructor accepts
-        /// the null field.Font access, since field is dereferenced in the constructor.
+        /// Creates a title with a null owner. The constructor then gives the styles no font, since
+        /// there is no field to take it from.
         /// </summary>
         public override object CreateSame()
         {

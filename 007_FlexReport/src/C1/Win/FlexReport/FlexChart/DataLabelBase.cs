@@ -39,14 +39,14 @@ namespace C1.Win.FlexReport.FlexChart
 
         #region ctor
         /// <summary>
-        /// The axis must be non-null, since its font seeds both styles; both styles take this label
-        /// as their owner.
+        /// The axis font seeds both styles (none with a null axis); both styles take this label as
+        /// their owner.
         /// </summary>
         internal DataLabelBase(FlexChartFieldBase axis)
         {
             Owner = axis;
-            _style = new ChartStyle(this, axis.Font);
-            _borderStyle = new ChartStyle(this, axis.Font);
+            _style = new ChartStyle(this, axis != null ? axis.Font : null);
+            _borderStyle = new ChartStyle(this, axis != null ? axis.Font : null);
         }
         #endregion ctor
 
