@@ -205,7 +205,7 @@ namespace C1.Win.FlexReport
         // order. A group at index 1 has its header at 5 + 2 * 1 = 7 and its footer at 8.
         int i = 5 + 2 * m_report.Groups.IndexOf(this);
         // Returns null when Sections is shorter, as when the group was not added through Groups.
-        return i < m_report.Sections.Count ? m_report.Sections[i] : null;
+        return i >= 5 && i < m_report.Sections.Count ? m_report.Sections[i] : null;
       }
     }
 
@@ -224,7 +224,7 @@ namespace C1.Win.FlexReport
         if (m_report == null)
           return null;
         int i = 5 + 2 * m_report.Groups.IndexOf(this) + 1;
-        return i < m_report.Sections.Count ? m_report.Sections[i] : null;
+        return i >= 5 && i < m_report.Sections.Count ? m_report.Sections[i] : null;
       }
     }
 
