@@ -95,7 +95,7 @@ namespace C1.Win.FlexReport
             }
 
             // Unsorted lists need a linear scan; on a miss index ends equal to Count.
-            if (sort == SortEnum.None)
+            if (sort == SortEnum.NoSort)
             {
                 // Sequential search for matching index.
                 for (index = 0; index < Count; index++)
