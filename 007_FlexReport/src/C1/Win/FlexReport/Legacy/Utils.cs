@@ -34,9 +34,8 @@ namespace C1.Win.FlexReport.Legacy
         /// <summary>Reading picture content from node</summary>
         public static PictureHolder ReadPictureHolder(XmlNodeWrapperBase node, string name, BraneLia report, PictureHolder defValue)
         {
-            // The lookup always uses the fixed node name "Picture"; the name argument plays no
-            // part in it.
-            XmlNodeWrapperBase childNode = node.SelectSingleNode("Picture");
+            // The lookup uses the node name given by the name argument.
+            XmlNodeWrapperBase childNode = node.SelectSingleNode(name);
             if (childNode == null)
             {
                 return defValue;
