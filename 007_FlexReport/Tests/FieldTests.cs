@@ -153,5 +153,19 @@ namespace C1.Win.FlexReport.Tests
             rep.Render();
             Assert.Contains("Item: Cherry", TestReports.AllTexts(rep));
         }
+
+        [Fact]
+        public void ClearingAParagraphTellsTheReportItChanged()
+        {
+            BraneLia rep = TestReports.Simple(TestReports.Products());
+            var para = new ParagraphField { Name = "Para", Left = 5000, Top = 0, Width = 3000, Height = 300 };
+            para.Content.Add("Item");
+            rep.Sections.Detail.Fields.Add(para);
+            int changes = 0;
+            rep.ReportDefinitionChanged += (s, e) => changes++;
+            para.Content.Clear();
+            Assert.Equal(0, para.Content.Count);
+            Assert.True(changes > 0);
+        }
     }
 }

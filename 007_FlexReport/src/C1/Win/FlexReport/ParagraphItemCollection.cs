@@ -105,8 +105,8 @@ namespace C1.Win.FlexReport
 		/// </summary>
 		public void Clear()
 		{
-			// Calls ClearItems directly, so no removal notice is raised as it is by RemoveAt.
-			ClearItems();
+			// Clears and then raises the change notice, as RemoveAt does.
+			ClearAll();
 		}
 
 		/// <summary>
