@@ -25,7 +25,7 @@ namespace C1.Win.FlexReport
                 RegisterProp(PropParameterValues,
                              (w, o) =>
                              w.WriteDictionary(PropParameterValues, o._parameterValues, false,
-                             C1TypeNameEncodingMode.Shortened, false, C1TypeNameEncodingMode.None),
+                             C1TypeNameEncodingMode.None, true, C1TypeNameEncodingMode.Shortened),
                              (r, o) => o._parameterValues = (Dictionary<string, object>)r.ReadDictionary(o._parameterValues, typeof(Dictionary<string, object>)));
             }
         }
