@@ -24,9 +24,9 @@ namespace C1.Win.FlexReport
         public ReportLinkTargetUrl(string target)
             : this()
         {
-            // This replaces the field created by this(), so the new value does not have Owner set
-            // to this target, and changes inside it are not reported here.
-            _url = (ScriptStringValue)target;
+            // This assigns into the field created by this(), so the value keeps Host set
+            // to this target, and changes inside it are reported here.
+            _url.AssignFrom((ScriptStringValue)target);
         }
 
         #endregion ReportLinkTargetUrl ctor
