@@ -93,11 +93,12 @@ namespace C1.Win.FlexReport
         /// </summary>
         public override void AssignFrom(OwnedCollection<TItem> source)
         {
-            // Batching keeps each copied item from raising its own event, and no event follows the
+            // Batching keeps each copied item from raising its own event, and one event follows the
             // copy.
             BeginBatch();
             base.AssignFrom(source);
             EndBatch();
+            NotifyReportChanged();
         }
     }
 }

@@ -76,10 +76,11 @@ namespace C1.Win.FlexReport
 
 		public override void AssignFrom(OwnedCollection<TItem> source)
 		{
-			// Suppresses per-item events during the copy, and none is raised after it.
+			// Suppresses per-item events during the copy, and raises one after it.
 			this.BeginBatch();
 			base.AssignFrom(source);
 			this.EndBatch();
+			this.NotifyReportChanged();
 		}
 	}
 }
