@@ -34,6 +34,17 @@ namespace C1.Win.FlexReport.Tests
         }
 
         [Fact]
+        public void SettingTheSameExpressionAfterAConstantMakesItAnExpressionAgain()
+        {
+            BraneLia rep = TestReports.Simple(TestReports.Products());
+            var name = (TextField)rep.Sections.Detail.Fields["NameField"];
+            name.Text.Value = "fixed";
+            name.Text.Expression = "Name";
+            rep.Render();
+            Assert.Contains("Cherry", TestReports.AllTexts(rep));
+        }
+
+        [Fact]
         public void SectionScriptHidesFieldsForSomeRecords()
         {
             BraneLia rep = TestReports.Simple(TestReports.Products());

@@ -277,7 +277,7 @@ namespace C1.Win.FlexReport
 			// cleared so a corrected expression is tried again.
 			set
 			{
-				if (this.expression == value)
+				if (this.isExpression && this.expression == value)
 				{
 					return;
 				}
