@@ -79,7 +79,7 @@ namespace C1.Win.FlexReport
 			{
 				// Odd indexes are headers and even ones are footers. Example: groupCount 2 adds
 				// indexes 5 to 8: Group0Header, Group0Footer, Group1Header, Group1Footer.
-				string text = (i < 5) ? array[i] : string.Format(CultureInfo.CurrentCulture, "Group{0}{1}", new object[]
+				string text = (i < 5) ? array[i] : string.Format(CultureInfo.CurrentCulture, "Group{1}{0}", new object[]
 				{
 					(i % 2 == 0) ? "Footer" : "Header",
 					(i - 5) / 2
