@@ -92,7 +92,7 @@ internal class ChartFillStyle : ChartObject
     /// </summary>
     private bool ShouldSerializeLineStyle()
     {
-        return lineStyle.Pattern != ChartLinePattern.None
+        return lineStyle.Pattern != ChartLinePattern.Solid
             || lineStyle.Thickness != 1
             || !C1Colors.AreColorsEqual(lineStyle.Color, C1Colors.Black);
     }
