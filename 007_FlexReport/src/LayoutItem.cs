@@ -92,6 +92,10 @@ internal abstract class LayoutItem
             // A cut past the content end is pulled back by DefaultGap (15) so the lower part keeps
             // some content, e.g. size 200 and trailingSpacing 10 give 175.
             splitAt = size - trailingSpacing - 15;
+            if (DoubleExtensions.IsLessOrEqual(splitAt, leadingSpacing))
+            {
+                return false;
+            }
         }
         // With repeated borders, an exact split needs room for the trailing border within
         // request.W.
