@@ -74,9 +74,9 @@ internal class LayoutItemList<T0> : List<T0>, IList<LayoutItem> where T0 : Layou
 
     void System.Collections.Generic.ICollection<LayoutItem>.CopyTo(LayoutItem[] array, int arrayIndex)
     {
-        // The array cast holds only if the caller's array really is a T0[]; a plain LayoutItem[]
-        // throws.
-        this.CopyTo((T0[])(object)array, arrayIndex);
+        // The non-generic copy accepts any array whose element type T0 is assignable to,
+        // so a plain LayoutItem[] works.
+        ((System.Collections.ICollection)this).CopyTo(array, arrayIndex);
     }
 
     int System.Collections.Generic.ICollection<LayoutItem>.Count {
