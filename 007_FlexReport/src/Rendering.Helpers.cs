@@ -183,7 +183,7 @@ internal class AreaContainer : FieldLayoutItem
 		if (fr != null)
 		{
 			// This deep-copies the body, so the copy does not share children with the source.
-			Body = fr.Body == null ? null : ((AreaBody)fr.Clone());
+			Body = fr.Body == null ? null : ((AreaBody)fr.Body.Clone());
 		}
 	}
 	#endregion
