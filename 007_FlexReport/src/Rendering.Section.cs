@@ -90,7 +90,7 @@ internal class SectionBand : LayoutElement, ILayoutRow
 		// opened.
 		if (Area.BordersSplitHorzMode != default(BordersSplitMode))
 		{
-			this.Width = this.Width + LeftSpacing;
+			new_width = new_width + LeftSpacing;
 			newbounds.Width = newbounds.Width + RightSpacing;
 		}
 
