@@ -272,6 +272,7 @@ internal abstract class SplitContainerItem : ContainerItem
 						else
 						{
 							moved += (position - item.Top);
+							available = item.Top;
 							index--;
 							splitInside = false;
 						}
