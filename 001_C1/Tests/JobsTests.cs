@@ -39,6 +39,18 @@ namespace C1.Win.C1Chart.Tests
 		}
 
 		[Fact]
+		public void AFillStyleDisposedLeavesTheCallersImage()
+		{
+			using (Bitmap texture = new Bitmap(8, 8))
+			{
+				FillStyle fill = new FillStyle();
+				fill.Image = texture;
+				fill.Dispose();
+				Assert.Equal(8, texture.Width);
+			}
+		}
+
+		[Fact]
 		public void AChartSavedAsXmlLoadsBackWithItsSeriesAndSettings()
 		{
 			C1Chart chart = TestCharts.New();
@@ -100,6 +112,27 @@ namespace C1.Win.C1Chart.Tests
 		}
 
 		[Fact]
+		public void AMaximumTrendLineOfTheY1ArrayStandsAtItsLargestValue()
+		{
+			C1Chart chart = TestCharts.OfType(Chart2DTypeEnum.XYPlot);
+			chart.ChartGroups[0].ChartData.SeriesList[0].Y1.CopyDataIn(new double[] { 8, 12, 10, 12, 21 });
+			TrendLine line = chart.ChartGroups[0].ChartData.TrendsList.AddNewTrendLine();
+			line.SeriesIndex = 0;
+			line.TrendLineType = TrendLineTypeEnum.Maximum;
+			line.DataArray = DataArrayEnum.Y1;
+			chart.GetImage().Dispose();
+			bool clip = false;
+			int x = 0, y = 0;
+			chart.ChartGroups[0].DataCoordToCoord(1, 21, ref x, ref y);
+			Assert.Equal(y, line.CalculatePoints(chart.ChartGroups[0], ref clip)[0].Y, 0);
+			// the line follows the data when it changes
+			chart.ChartGroups[0].ChartData.SeriesList[0].Y1.CopyDataIn(new double[] { 8, 12, 10, 12, 23 });
+			chart.GetImage().Dispose();
+			chart.ChartGroups[0].DataCoordToCoord(1, 23, ref x, ref y);
+			Assert.Equal(y, line.CalculatePoints(chart.ChartGroups[0], ref clip)[0].Y, 0);
+		}
+
+		[Fact]
 		public void AlarmZonesLabelsAndValueLabelsAreDrawn()
 		{
 			C1Chart chart = TestCharts.New();
@@ -130,6 +163,14 @@ namespace C1.Win.C1Chart.Tests
 			Assert.Equal("middle", y.m_axis.GetAnnotation(5.0));
 			// the label's text stands beside the point it is attached to
 			Assert.True(TestCharts.Count(picture, new Rectangle(270, 80, 90, 40), c => c.GetBrightness() < 0.5f) > 10, "label text");
+		}
+
+		[Fact]
+		public void LabelsMadeWithoutAChartTakeTheirArrangement()
+		{
+			ChartLabels labels = new ChartLabels();
+			labels.AutoArrangement.Method = AutoLabelArrangementMethodEnum.Annealing;
+			Assert.Equal(AutoLabelArrangementMethodEnum.Annealing, labels.AutoArrangement.Method);
 		}
 
 		[Fact]
@@ -203,6 +244,21 @@ namespace C1.Win.C1Chart.Tests
 			bar.Scroll(System.Windows.Forms.ScrollEventType.LargeIncrement);
 			Assert.True(chart.ChartArea.AxisX.Min > 0);
 			Assert.Equal(5.0, chart.ChartArea.AxisX.Max - chart.ChartArea.AxisX.Min, 6);
+		}
+
+		[Fact]
+		public void ZoomingALogAxisWithAScrollBarShowsTheRangeAskedFor()
+		{
+			C1Chart chart = TestCharts.New();
+			TestCharts.AddSeries(chart, 0, new double[] { 1, 10, 100, 1000 }, new double[] { 1, 2, 3, 4 });
+			chart.ChartArea.AxisX.IsLogarithmic = true;
+			chart.ChartArea.AxisX.ScrollBar.Visible = true;
+			chart.GetImage().Dispose();
+			Axis y = chart.ChartArea.AxisY, y2 = chart.ChartArea.AxisY2;
+			chart.OnTransform(chart, new TransformEventArgs(10, y.Min, y2.Min, 100, y.Max, y2.Max));
+			chart.GetImage().Dispose();
+			Assert.Equal(10.0, chart.ChartArea.AxisX.Min, 6);
+			Assert.Equal(100.0, chart.ChartArea.AxisX.Max, 6);
 		}
 
 		[Fact]

@@ -125,6 +125,44 @@ namespace C1.Win.C1Chart3D.Tests
 			Assert.Equal("2.0 ... 8.2", GetLegendText(contour, 0, LegendTypeEnum.Stepped, "-0.0", " ... "));
 		}
 
+		[Fact]
+		public void ManualDistributionReplacesTheLevels()
+		{
+			Chart3DContour contour = NewChart().ChartGroups[0].Contour;
+			contour.AutoDistribution = false;
+			contour.Distribution = new double[] { 3, 5 };
+			contour.Distribution = new double[] { 4, 6, 8 };
+			Assert.Equal(new double[] { 4, 6, 8 }, LevelValues(contour));
+		}
+
+		[Fact]
+		public void ASingleContourColorIsACustomColorSet()
+		{
+			Chart3DContourStyles styles = NewChart().ContourStyles;
+			styles.ColorSet = ColorSetEnum.BlueWhiteRed;
+			styles.Colors.Clear();
+			styles.Colors.Add(Color.Red);
+			Assert.Equal(ColorSetEnum.Custom, styles.ColorSet);
+		}
+
+		// A cell with A and C below the band 2..4, B above it and D inside: its band region is
+		// bounded by three level lines, given as pairs of vertex indices.
+		[Fact]
+		public void BandCellJoinsEachOfItsLevelLines()
+		{
+			Assembly lib = typeof(C1Chart3D).Assembly;
+			Type point = lib.GetType("GridPoint");
+			object[] args = new object[10];
+			for (int i = 0; i < 4; i++)
+				args[i] = Activator.CreateInstance(point, new object[] { new Chart3DPoint(i % 3 == 0 ? 0 : 1, i < 2 ? 0 : 1, 0) });
+			new object[] { 0.0, 10.0, 0.0, 3.0, 2.0, 4.0 }.CopyTo(args, 4);
+			object cell = lib.GetType("ContourTracer").GetMethod("ClassifyCell").Invoke(null, args);
+			System.Collections.IList polygons = (System.Collections.IList)cell.GetType().GetProperty("Polygons").GetValue(cell, null);
+			Assert.Equal(1, polygons.Count);
+			int[] indices = (int[])polygons[0].GetType().GetProperty("Indices").GetValue(polygons[0], null);
+			Assert.Equal(6, indices.Length);
+		}
+
 		private static double[] LevelValues(Chart3DContour contour)
 		{
 			double[] v = new double[contour.Levels.Count];
@@ -372,6 +410,15 @@ namespace C1.Win.C1Chart3D.Tests
 				Assert.Equal(new[] { "Background", "Border" }, ShownButtons(Call(ui, "SecondaryToolbar"), g));
 			}
 			surface.Dispose();
+		}
+
+		[Fact]
+		public void RuntimeDesignerUITakesAClick()
+		{
+			C1Chart3D chart = NewChart();
+			C1.Win.C1Chart3D.Designer.DesignerUI ui = new C1.Win.C1Chart3D.Designer.DesignerUI(chart);
+			Raise(chart, "OnClick", EventArgs.Empty);
+			ui.Dispose();
 		}
 
 		private static string EditorName(object owner, string property)

@@ -582,9 +582,14 @@ internal class DocxLoader
                     {
                         if (DocxLoader.GetLocalName(reader) == "val")
                         {
-                            // An unknown language tag makes the CultureInfo constructor throw and
-                            // fails the load.
-                            this.docLang = new CultureInfo(reader.Value);
+                            // An unknown language tag keeps the earlier language.
+                            try
+                            {
+                                this.docLang = new CultureInfo(reader.Value);
+                            }
+                            catch (ArgumentException)
+                            {
+                            }
                         }
                     }
                 }
@@ -1440,7 +1445,13 @@ internal class DocxLoader
                     {
                         if (DocxLoader.GetLocalName(reader) == "val")
                         {
-                            culture = CultureInfo.GetCultureInfo(reader.Value);
+                            try
+                            {
+                                culture = CultureInfo.GetCultureInfo(reader.Value);
+                            }
+                            catch (ArgumentException)
+                            {
+                            }
                         }
                     }
                 }
@@ -4077,7 +4088,8 @@ internal class DocxLoader
             {
                 // The style block is skipped whole, so its colours do not overwrite the fill or
                 // line set in spPr.
-                reader.Skip();
+                this.SkipElement(reader);
+                continue;
             }
             else if (groupName == "ln")
             {
@@ -5236,6 +5248,8 @@ internal class DocxLoader
                 return UnderlineStyle.DashLongHeavy;
             case "dot":
                 return UnderlineStyle.Dotted;
+            case "dottedheavy":
+                return UnderlineStyle.DotHeavy;
             case "dotdash":
                 return UnderlineStyle.DotDash;
             case "dashdotheavy":

@@ -89,7 +89,9 @@ Public Class ControlZona
             ElseIf AccettaModificheAutomatiche = False Then
                 Risp = DialogResult.Yes
             Else
-                Risp = New DialogConfirm().ShowDialog()
+                Using D As New DialogConfirm
+                    Risp = D.ShowDialog()
+                End Using
             End If
 
             If Risp = DialogResult.Yes Then
@@ -228,6 +230,10 @@ Public Class ControlZona
     End Sub
 
     Private Sub TextBoxNote_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TextBoxNote.TextChanged
+        _FileModificato = True
+    End Sub
+
+    Private Sub TextBoxemail_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TextBoxemail.TextChanged
         _FileModificato = True
     End Sub
 

@@ -97,6 +97,33 @@ namespace C1.Win.FlexReport.Tests
             Assert.Equal(13 * 15, fragment.Bounds.Width, 0);
         }
 
+        [Fact]
+        public void CenteredCheckMarkLeavesTheTextTheWholeField()
+        {
+            BraneLia rep = TestReports.Simple(TestReports.Products());
+            var check = new CheckBoxField { Name = "Cheap", Left = 5000, Top = 0, Width = 1500, Height = 300, CheckAlign = PictureAlignEnum.CenterMiddle };
+            check.Text.Value = "cheap";
+            rep.Sections.Detail.Fields.Add(check);
+            rep.Render();
+            RenderTextBase text = TestReports.RenderObjects<RenderTextBase>(rep).First(t => t.Text == "cheap");
+            RenderFragment fragment = FindFragment(rep.GetLoadedPage(0).Fragments[0], text);
+            Assert.Equal(1500, fragment.Bounds.Width, 0);
+            Assert.Equal(300, fragment.Bounds.Height, 0);
+        }
+
+        [Fact]
+        public void HiddenDuplicateKeepsTheFieldStyle()
+        {
+            BraneLia rep = TestReports.Simple(TestReports.Products());
+            var field = new Field { Name = "Same", Calculated = true, Text = "\"same\"", HideDuplicates = true, BorderStyle = BorderStyleEnum.Solid };
+            field.Left = 6000;
+            field.Width = 2000;
+            field.Height = 300;
+            rep.Sections.Detail.Fields.Add(field);
+            rep.Render();
+            Assert.All(TestReports.RenderObjects<RenderValue>(rep), v => Assert.NotNull(v.Style.Parents));
+        }
+
         private static RenderFragment FindFragment(RenderFragment f, RenderObject ro)
         {
             if (f.RenderObject == ro)
@@ -125,6 +152,20 @@ namespace C1.Win.FlexReport.Tests
             rep.Sections.Detail.Fields.Add(para);
             rep.Render();
             Assert.Contains("Item: Cherry", TestReports.AllTexts(rep));
+        }
+
+        [Fact]
+        public void ClearingAParagraphTellsTheReportItChanged()
+        {
+            BraneLia rep = TestReports.Simple(TestReports.Products());
+            var para = new ParagraphField { Name = "Para", Left = 5000, Top = 0, Width = 3000, Height = 300 };
+            para.Content.Add("Item");
+            rep.Sections.Detail.Fields.Add(para);
+            int changes = 0;
+            rep.ReportDefinitionChanged += (s, e) => changes++;
+            para.Content.Clear();
+            Assert.Equal(0, para.Content.Count);
+            Assert.True(changes > 0);
         }
     }
 }
