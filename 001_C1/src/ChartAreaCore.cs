@@ -307,9 +307,9 @@ internal class ChartAreaCore : baseChartArea
 
 	private static bool LinkScrollBar(ChartAxis axis)
 	{
-		if (axis.ScrollBar.PlotArea != null)
+		if (axis.ScrollBar.Axis != null)
 			return false;
-		axis.ScrollBar.PlotArea = axis;
+		axis.ScrollBar.Axis = axis;
 		if (!axis.ScrollBar.IsScrollActive)
 			return false;
 		axis.ScrollBar.ApplyRange(false);

@@ -627,7 +627,7 @@ internal class ChartAxis : baseChartRect, iNotifyChanges
 	/// <summary>The room of the scroll bar, which lies along the plot area inside the axis.</summary>
 	private int ScrollBarExtent
 	{
-		get { return ScrollBar.PlotArea != null && ScrollBar.IsScrollActive ? ScrollBar.Size : 0; }
+		get { return ScrollBar.Axis != null && ScrollBar.IsScrollActive ? ScrollBar.Size : 0; }
 	}
 
 	/// <summary>

@@ -77,7 +77,7 @@ namespace C1.Win.C1Chart
         /// </summary>
         private ScrollHitPart FlipVert(ScrollHitPart bp)
         {
-            if (_list.Reversed)
+            if (_axis.Reversed)
                 switch (bp)
                 {
                     case ScrollHitPart.DecreaseButton: bp = ScrollHitPart.IncreaseButton; break;
@@ -134,7 +134,7 @@ namespace C1.Win.C1Chart
         private double PerformScroll(double newValue, ScrollHitPart buttonClicked, bool allowChange)
         {
             double oldValue = Value;
-            if (AxisScroll != null || (_list != null && _list.ChartControl != null && _list.ChartControl.isHandleAxisScroll))
+            if (AxisScroll != null || (_axis != null && _axis.ChartControl != null && _axis.ChartControl.isHandleAxisScroll))
             {
                 // A zero delta never raises the event.
                 if (!double.IsNaN(newValue) && newValue == 0) return oldValue;  // keep the value
@@ -164,12 +164,12 @@ namespace C1.Win.C1Chart
                     {
                         ScrollOrientation o = IsVertical ? ScrollOrientation.VerticalScroll : ScrollOrientation.HorizontalScroll;
                         // The event arguments are built before the handlers run, and they read
-                        // _list.
-                        AxisScrollEventArgs e = new AxisScrollEventArgs(_list.AxisIdValue, t, oldValue, value, o);
+                        // _axis.
+                        AxisScrollEventArgs e = new AxisScrollEventArgs(_axis.AxisIdValue, t, oldValue, value, o);
                         if (AxisScroll != null)
                             AxisScroll(this, e);
-                        if (_list != null && _list.ChartControl != null && _list.ChartControl.isHandleAxisScroll)
-                            _list.ChartControl.OnAxisScroll(e);
+                        if (_axis != null && _axis.ChartControl != null && _axis.ChartControl.isHandleAxisScroll)
+                            _axis.ChartControl.OnAxisScroll(e);
                         // Handlers may replace NewValue for every type except ThumbPosition, and
                         // the result is clamped again.
                         if (t != ScrollEventType.ThumbPosition)
@@ -194,16 +194,16 @@ namespace C1.Win.C1Chart
         {
             get
             {
-                if (_list != null)
+                if (_axis != null)
                 {
-                    if (!_list.ChartControl.ChartObject.Visible)
+                    if (!_axis.ChartControl.ChartObject.Visible)
                         return false;
                     // Pie groups have no cartesian value axis to scroll.
-                    if (_list.IsYAxis && _list.ChartControl.ChartGroups[0].ChartType == Chart2DTypeEnum.Pie)
+                    if (_axis.IsYAxis && _axis.ChartControl.ChartGroups[0].ChartType == Chart2DTypeEnum.Pie)
                         return false;
-                    if (_list.IsY2Axis && _list.ChartControl.ChartGroups[1].ChartType == Chart2DTypeEnum.Pie)
+                    if (_axis.IsY2Axis && _axis.ChartControl.ChartGroups[1].ChartType == Chart2DTypeEnum.Pie)
                         return false;
-                    return _visible && _list.IsCartesian;
+                    return _visible && _axis.IsCartesian;
                 }
                 return _visible;
             }
@@ -313,28 +313,28 @@ namespace C1.Win.C1Chart
                     // consistently.
                     if (FlatAppearance)
                     {
-                        _nRbtn |= ButtonState.Flat;
-                        _nRbtn1 |= ButtonState.Flat;
-                        _nRbtn2 |= ButtonState.Flat;
+                        _normalState |= ButtonState.Flat;
+                        _hotState |= ButtonState.Flat;
+                        _pressedState |= ButtonState.Flat;
                     }
                     else
                     {
-                        _nRbtn &= ~ButtonState.Flat;
-                        _nRbtn1 &= ~ButtonState.Flat;
-                        _nRbtn2 &= ~ButtonState.Flat;
+                        _normalState &= ~ButtonState.Flat;
+                        _hotState &= ~ButtonState.Flat;
+                        _pressedState &= ~ButtonState.Flat;
                     }
-                    UsefulStyle();
+                    UpdateUseVisualStyles();
                     NotifyChanges();
                 }
             }
         }
 
-        private void UsefulStyle()
+        private void UpdateUseVisualStyles()
         {
-            if (Appearance == ScrollBarAppearanceEnum.XP && _scrollBar != null && _scrollBar.ScrollBarPainter != null && ScrollBarRenderer.IsSupported)
-                _usefulStyle = true;
+            if (Appearance == ScrollBarAppearanceEnum.XP && _chart != null && _chart.ScrollBarPainter != null && ScrollBarRenderer.IsSupported)
+                _useVisualStyles = true;
             else
-                _usefulStyle = false;
+                _useVisualStyles = false;
         }
 
         /// <summary>
@@ -482,7 +482,7 @@ namespace C1.Win.C1Chart
                 {
                     try
                     {
-                        System.Type t = _scrollBar.ParentForm.GetType();
+                        System.Type t = _chart.ParentForm.GetType();
                         // The form field is looked up first with a leading underscore, then by the
                         // bare name; if neither exists, the site container's components are
                         // searched by name.
@@ -492,13 +492,13 @@ namespace C1.Win.C1Chart
 
                         if (fi != null)
                         {
-                            ContextMenuStrip cm = fi.GetValue(_scrollBar.ParentForm) as ContextMenuStrip;
+                            ContextMenuStrip cm = fi.GetValue(_chart.ParentForm) as ContextMenuStrip;
                             if (cm != null)
                                 _scaleMenu = cm;
                         }
                         else
                         {
-                            ContextMenuStrip cm = _scrollBar.Site.Container.Components[_menuName] as ContextMenuStrip;
+                            ContextMenuStrip cm = _chart.Site.Container.Components[_menuName] as ContextMenuStrip;
                             if (cm != null)
                                 _scaleMenu = cm;
                         }
@@ -535,7 +535,7 @@ namespace C1.Win.C1Chart
                     _smis = new ScaleMenuItemCollection();
                     // The four default scales are added only when the bar belongs to an axis and
                     // was not marked as having an empty scale list.
-                    if (_list != null && !_isEmptyScales)
+                    if (_axis != null && !_isEmptyScales)
                         _smis.AddDefaultScales();
                 }
                 return _smis;
@@ -643,7 +643,7 @@ namespace C1.Win.C1Chart
 
         private ScrollBarAppearanceEnum _appearance = ScrollBarAppearanceEnum.Normal;
 
-        private bool _usefulStyle;
+        private bool _useVisualStyles;
 
         private ScaleMenuItemCollection _smis;
         private bool _isEmptyScales = false;
@@ -659,7 +659,7 @@ namespace C1.Win.C1Chart
         private Rectangle _r2 = Rectangle.Empty;            // Rectangle of background without scroll button
         private Rectangle _r3 = Rectangle.Empty;            // Rectangle of the scroll button
         private Rectangle _rbtn = Rectangle.Empty;          // Rectangle of the menu button
-        private Point _mdp = Point.Empty;                   // Mouse position
+        private Point _dragPoint = Point.Empty;             // Mouse position
 
         private enum ScrollPart
         {
@@ -669,52 +669,52 @@ namespace C1.Win.C1Chart
             ScaleButton = 3,
             Thumb = 4
         }
-        private ScrollPart _l = ScrollPart.None;
+        private ScrollPart _hotPart = ScrollPart.None;
 
-        private C1Chart _scrollBar;
+        private C1Chart _chart;
         internal C1Chart Parent
         {
-            get { return _scrollBar; }
+            get { return _chart; }
             set
             {
-                if (value != _scrollBar)
+                if (value != _chart)
                 {
-                    _scrollBar = value;
+                    _chart = value;
                     UpdateHandlers();
-                    UsefulStyle();
+                    UpdateUseVisualStyles();
                 }
             }
         }
 
-        private ChartAxis _list;
-        internal ChartAxis PlotArea
+        private ChartAxis _axis;
+        internal ChartAxis Axis
         {
-            get { return _list; }
+            get { return _axis; }
             set
             {
-                _list = value;
+                _axis = value;
                 // The range is seeded from the axis only when it has not been set.
-                if (_list != null && _min == _max)
+                if (_axis != null && _min == _max)
                 {
-                    _min = _list.Minimum;
-                    _max = _list.Maximum;
+                    _min = _axis.Minimum;
+                    _max = _axis.Maximum;
                 }
             }
         }
 
-        private ButtonState _nRbtn = ButtonState.Normal;
-        private ButtonState _nRbtn1 = ButtonState.Checked;
-        private ButtonState _nRbtn2 = ButtonState.Pushed;
+        private ButtonState _normalState = ButtonState.Normal;
+        private ButtonState _hotState = ButtonState.Checked;
+        private ButtonState _pressedState = ButtonState.Pushed;
 
-        private bool _visible2 = true;
+        private bool _xpStyleSupported = true;
         internal bool IsVertical;
 
         internal void NotifyChanges()
         {
-            if (_scrollBar != null)
+            if (_chart != null)
             {
-                _scrollBar.IsLayoutChanged = true;
-                _scrollBar.Invalidate();
+                _chart.IsLayoutChanged = true;
+                _chart.Invalidate();
             }
         }
 
@@ -725,17 +725,17 @@ namespace C1.Win.C1Chart
 
         internal void ApplyRange(bool notify)
         {
-            if (_list != null && IsScrollActive)
+            if (_axis != null && IsScrollActive)
             {
                 // An empty stored range, or a log axis with a bound at or below zero where
                 // Math.Log is undefined, falls back to the axis's own bounds.
-                if (_min == _max || _list.LogScale && (_min <= 0 || _max <= 0))
+                if (_min == _max || _axis.LogScale && (_min <= 0 || _max <= 0))
                 {
-                    _min = _list.Minimum;
-                    _max = _list.Maximum;
+                    _min = _axis.Minimum;
+                    _max = _axis.Maximum;
                 }
                 double min, max;
-                if (_list.LogScale)
+                if (_axis.LogScale)
                 {
                     if (_max > 0 && _min > 0)
                     {
@@ -768,31 +768,31 @@ namespace C1.Win.C1Chart
                 // window.
                 if (notify)
                 {
-                    _list.SetRange(min, max);
+                    _axis.SetRange(min, max);
                     return;
                 }
-                _list.SetRangeSilent(min, max);
+                _axis.SetRangeSilent(min, max);
             }
         }
 
         internal void SyncWithTransform(TransformEventArgs e)
         {
             // An empty range gives no ratio to compute, so nothing is synced.
-            if (_list == null || _min == _max)
+            if (_axis == null || _min == _max)
                 return;
             double min = 0;
             double max = 0;
-            if (_list.IsXAxis)
+            if (_axis.IsXAxis)
             {
                 min = e.MinX;
                 max = e.MaxX;
             }
-            else if (_list.IsYAxis)
+            else if (_axis.IsYAxis)
             {
                 min = e.MinY;
                 max = e.MaxY;
             }
-            else if (_list.IsY2Axis)
+            else if (_axis.IsY2Axis)
             {
                 min = e.MinY2;
                 max = e.MaxY2;
@@ -804,7 +804,7 @@ namespace C1.Win.C1Chart
             // This inverts ApplyRange's linear mapping. For example, Min 0, Max 100 and a
             // transform of 40..60 give Scale 0.2 and Value 40 / (100 * 0.8) = 0.5.
             // A log axis with positive bounds is inverted in log space, as ApplyRange maps it.
-            bool log = _list.LogScale && min > 0 && max > 0 && Min > 0 && Max > 0;
+            bool log = _axis.LogScale && min > 0 && max > 0 && Min > 0 && Max > 0;
             double range = log ? Math.Log(Max) - Math.Log(Min) : Max - Min;
             Scale = (log ? Math.Log(max) - Math.Log(min) : max - min) / range;
             // At Scale 1 the denominator is zero and every Value shows the same window, so Value
@@ -815,25 +815,25 @@ namespace C1.Win.C1Chart
 
         protected void UpdateHandlers()
         {
-            if (_scrollBar != null && !_scrollBar.m_isWeb && !_scrollBar.LooksLikeInDesigner)
+            if (_chart != null && !_chart.m_isWeb && !_chart.LooksLikeInDesigner)
             {
                 // Visible and Parent call this only on a change, so handlers are not added twice.
                 // Removal with new delegate instances works because delegates compare by target
                 // and method.
                 if (_visible)
                 {
-                    _scrollBar.MouseDown += new MouseEventHandler(OnMouseDown);
-                    _scrollBar.MouseUp += new MouseEventHandler(OnMouseUp);
-                    _scrollBar.MouseMove += new MouseEventHandler(OnMouseMove);
-                    _scrollBar.Click += new EventHandler(OnClick);
-                    _scrollBar.KeyDown += new KeyEventHandler(OnKeyDown);
+                    _chart.MouseDown += new MouseEventHandler(OnMouseDown);
+                    _chart.MouseUp += new MouseEventHandler(OnMouseUp);
+                    _chart.MouseMove += new MouseEventHandler(OnMouseMove);
+                    _chart.Click += new EventHandler(OnClick);
+                    _chart.KeyDown += new KeyEventHandler(OnKeyDown);
                     return;
                 }
-                _scrollBar.MouseDown -= new MouseEventHandler(OnMouseDown);
-                _scrollBar.MouseUp -= new MouseEventHandler(OnMouseUp);
-                _scrollBar.MouseMove -= new MouseEventHandler(OnMouseMove);
-                _scrollBar.Click -= new EventHandler(OnClick);
-                _scrollBar.KeyDown -= new KeyEventHandler(OnKeyDown);
+                _chart.MouseDown -= new MouseEventHandler(OnMouseDown);
+                _chart.MouseUp -= new MouseEventHandler(OnMouseUp);
+                _chart.MouseMove -= new MouseEventHandler(OnMouseMove);
+                _chart.Click -= new EventHandler(OnClick);
+                _chart.KeyDown -= new KeyEventHandler(OnKeyDown);
             }
         }
 
@@ -863,7 +863,7 @@ namespace C1.Win.C1Chart
             if (System.Windows.Forms.Control.MouseButtons == MouseButtons.Left && _timerButtonClicked != ScrollHitPart.None)
             {
                 Point p = System.Windows.Forms.Control.MousePosition;
-                p = _scrollBar.PointToClient(p);
+                p = _chart.PointToClient(p);
                 ScrollHitPart hitPart = HitTest(p.X, p.Y);
                 if (hitPart == _timerButtonClicked)
                 {
@@ -892,9 +892,9 @@ namespace C1.Win.C1Chart
                 case ScrollHitPart.DecreaseButton:
                     // On a reversed axis the arrow steps move the other way, so the screen
                     // direction stays the same.
-                    d = _list.Reversed ? _step : -_step; break;
+                    d = _axis.Reversed ? _step : -_step; break;
                 case ScrollHitPart.IncreaseButton:
-                    d = _list.Reversed ? -_step : _step; break;
+                    d = _axis.Reversed ? -_step : _step; break;
                 case ScrollHitPart.TrackBeforeThumb:
                 case ScrollHitPart.TrackAfterThumb:
                     {
@@ -906,9 +906,9 @@ namespace C1.Win.C1Chart
                         // through Scroll pass allowChange as true and keep it.
                         if (IsVertical && !allowChange) ft = -ft;
                         if (pressed == ScrollHitPart.TrackBeforeThumb)
-                            d = _list.Reversed ? ft : -ft;
+                            d = _axis.Reversed ? ft : -ft;
                         else
-                            d = _list.Reversed ? -ft : ft;
+                            d = _axis.Reversed ? -ft : ft;
                     }
                     break;
                 default:
@@ -966,43 +966,43 @@ namespace C1.Win.C1Chart
             }
             // Parts switched off by Buttons have empty rectangles and are not drawn.
             if (r2.Width == 0 || r2.Height == 0) return;
-            ButtonState bs = _nRbtn;
+            ButtonState bs = _normalState;
             if ((int)hit == (int)part)
             {
                 if ((mbt == MouseButtons.None || part == ScrollPart.Thumb) && FlatAppearance)
-                    bs = _nRbtn1;
+                    bs = _hotState;
                 else if (mbt == MouseButtons.Left)
-                    bs = _nRbtn2;
+                    bs = _pressedState;
             }
 
-            if (_usefulStyle)
+            if (_useVisualStyles)
             {
                 if ((int)hit == (int)part && mbt == MouseButtons.None)
-                    bs = _nRbtn1; // under mouse flat
+                    bs = _hotState; // under mouse flat
                 ButtonVisualStyle bb2 = ButtonVisualStyle.Normal;
-                if (bs == _nRbtn2)
+                if (bs == _pressedState)
                     bb2 = ButtonVisualStyle.Pressed;
-                else if (bs == _nRbtn1)
+                else if (bs == _hotState)
                     bb2 = ButtonVisualStyle.Hot;
                 if (part == ScrollPart.Thumb)
                 {
-                    _scrollBar.ScrollBarPainter.DrawThumb(g, r2, IsVertical ? Orientation.Vertical : Orientation.Horizontal, bb2);
-                    _scrollBar.ScrollBarPainter.DrawThumbGrip(g, r2, IsVertical ? Orientation.Vertical : Orientation.Horizontal, bb2);
+                    _chart.ScrollBarPainter.DrawThumb(g, r2, IsVertical ? Orientation.Vertical : Orientation.Horizontal, bb2);
+                    _chart.ScrollBarPainter.DrawThumbGrip(g, r2, IsVertical ? Orientation.Vertical : Orientation.Horizontal, bb2);
                     return;
                 }
                 switch (sb)
                 {
                     case ScrollButton.Right:
-                        _scrollBar.ScrollBarPainter.DrawArrowButton(g, r2, Orientation.Horizontal, bb2, true);
+                        _chart.ScrollBarPainter.DrawArrowButton(g, r2, Orientation.Horizontal, bb2, true);
                         break;
                     case ScrollButton.Left:
-                        _scrollBar.ScrollBarPainter.DrawArrowButton(g, r2, Orientation.Horizontal, bb2, false);
+                        _chart.ScrollBarPainter.DrawArrowButton(g, r2, Orientation.Horizontal, bb2, false);
                         break;
                     case ScrollButton.Up:
-                        _scrollBar.ScrollBarPainter.DrawArrowButton(g, r2, Orientation.Vertical, bb2, false);
+                        _chart.ScrollBarPainter.DrawArrowButton(g, r2, Orientation.Vertical, bb2, false);
                         break;
                     case ScrollButton.Down:
-                        _scrollBar.ScrollBarPainter.DrawArrowButton(g, r2, Orientation.Vertical, bb2, true);
+                        _chart.ScrollBarPainter.DrawArrowButton(g, r2, Orientation.Vertical, bb2, true);
                         break;
                 }
             }
@@ -1031,7 +1031,7 @@ namespace C1.Win.C1Chart
         // draws 3D border
         private void Border3DPaint(Graphics g, Rectangle rc, Border3DStyle bs)
         {
-            if (_visible2)
+            if (_xpStyleSupported)
             {
                 ControlPaint.DrawBorder3D(g, rc, bs);
             }
@@ -1059,7 +1059,7 @@ namespace C1.Win.C1Chart
 
         private void PaintStdButton(Graphics g, Rectangle rc, ButtonState bs)
         {
-            if (_visible2)
+            if (_xpStyleSupported)
             {
                 ControlPaint.DrawButton(g, rc, bs);
             }
@@ -1085,7 +1085,7 @@ namespace C1.Win.C1Chart
 
         private void PaintWinButton(Graphics g, Rectangle rc, Color c, ButtonBorderStyle bs)
         {
-            if (_visible2)
+            if (_xpStyleSupported)
             {
                 ControlPaint.DrawBorder(g, rc, c, bs);
             }
@@ -1112,7 +1112,7 @@ namespace C1.Win.C1Chart
         // draws the arrow button
         private void PaintWinButton(Graphics g, Rectangle rc, ScrollButton type, ButtonState bs)
         {
-            if (_visible2)
+            if (_xpStyleSupported)
             {
                 ControlPaint.DrawScrollButton(g, rc, type, bs);
             }
@@ -1297,22 +1297,22 @@ namespace C1.Win.C1Chart
             if (_r.Width <= 1 || _r.Height <= 1) return;
             MouseButtons mbt = MouseButtons.None;
             ScrollHitPart hitPart = ScrollHitPart.None;
-            if (!_scrollBar.m_isWeb)
+            if (!_chart.m_isWeb)
             {
                 Point p = System.Windows.Forms.Control.MousePosition;
-                p = _scrollBar.PointToClient(p);
+                p = _chart.PointToClient(p);
                 mbt = System.Windows.Forms.Control.MouseButtons;
                 hitPart = HitTest(p.X, p.Y);
             }
 
-            UsefulStyle();
+            UpdateUseVisualStyles();
             // When the target DPI differs from the screen DPI, themed drawing is dropped and the
             // classic parts are drawn through a pixel bitmap.
-            _visible2 = XPStyleSupported(g);
-            if (!_visible2)
-                _usefulStyle = false;
-            if (_usefulStyle)
-                _scrollBar.ScrollBarPainter.DrawTrack(g, _r2, IsVertical ? Orientation.Vertical : Orientation.Horizontal, ButtonVisualStyle.Normal, true);
+            _xpStyleSupported = XPStyleSupported(g);
+            if (!_xpStyleSupported)
+                _useVisualStyles = false;
+            if (_useVisualStyles)
+                _chart.ScrollBarPainter.DrawTrack(g, _r2, IsVertical ? Orientation.Vertical : Orientation.Horizontal, ButtonVisualStyle.Normal, true);
             else
                 if (FlatAppearance)
                     g.FillRectangle(SystemBrushes.ControlDark, _r2); // Bk color for Flat appearance
@@ -1346,7 +1346,7 @@ namespace C1.Win.C1Chart
                 _r3.Height = (int)Math.Round(vRBH);
                 // On a non-reversed vertical axis Value 0 puts the thumb at the bottom of the
                 // track; a reversed axis measures from the top.
-                if (_list.Reversed)
+                if (_axis.Reversed)
                     _r3.Y = _r2.Top + (int)Math.Round((1 - nsc) * _value * _r2.Height);
                 else
                     _r3.Y = _r2.Bottom - _r3.Height - (int)Math.Round((1 - nsc) * _value * _r2.Height);
@@ -1364,7 +1364,7 @@ namespace C1.Win.C1Chart
 
                 // On a reversed horizontal axis the thumb is placed from the right end of the
                 // track.
-                if (_list.Reversed)
+                if (_axis.Reversed)
                     _r3.X = _r2.Right - (int)Math.Round((1 - nsc) * _value * _r2.Width) - _r3.Width;
                 else
                     _r3.X = _r2.X + (int)Math.Round((1 - nsc) * _value * _r2.Width);
@@ -1415,25 +1415,25 @@ namespace C1.Win.C1Chart
             if (e.Button == MouseButtons.None)
             {
                 // mouse over the scroll bar
-                if (FlatAppearance || _usefulStyle)
+                if (FlatAppearance || _useVisualStyles)
                 {
                     ScrollHitPart hitPart = HitTest(e.X, e.Y);
-                    ScrollPart vl = ScrollPart.None;
+                    ScrollPart hovered = ScrollPart.None;
                     // This cast relies on ScrollHitPart values matching ScrollPart numerically up
                     // to Thumb; DrawButton compares them as integers for the same reason.
                     if ((int)hitPart <= (int)ScrollPart.Thumb)
-                        vl = (ScrollPart)hitPart;
-                    if (vl != _l)
+                        hovered = (ScrollPart)hitPart;
+                    if (hovered != _hotPart)
                     {
                         // The newly hovered part and the previously hovered part are both redrawn,
                         // so the hover look moves rather than piling up.
-                        Graphics g = _scrollBar.CreateGraphics();
+                        Graphics g = _chart.CreateGraphics();
                         // button being moused over
-                        DrawButton(g, vl, hitPart, e.Button);
+                        DrawButton(g, hovered, hitPart, e.Button);
                         // button being moused out
-                        DrawButton(g, _l, hitPart, e.Button);
+                        DrawButton(g, _hotPart, hitPart, e.Button);
                         g.Dispose();
-                        _l = vl;
+                        _hotPart = hovered;
                     }
                     // With a zero delta this returns early without raising an event.
                     PerformScroll(0, ScrollHitPart.None, false);
@@ -1441,13 +1441,13 @@ namespace C1.Win.C1Chart
             }
 
             // user is dragging of the scroll bar around
-            else if (!_mdp.IsEmpty && e.Button == MouseButtons.Left)
+            else if (!_dragPoint.IsEmpty && e.Button == MouseButtons.Left)
             {
                 double d;
                 if (IsVertical)
-                    d = (_mdp.Y - e.Y) / (double)_r2.Height;
+                    d = (_dragPoint.Y - e.Y) / (double)_r2.Height;
                 else
-                    d = (e.X - _mdp.X) / (double)_r2.Width;  // better precision
+                    d = (e.X - _dragPoint.X) / (double)_r2.Width;  // better precision
                 // A zero delta skips the scroll, so no event is raised.
                 if (d != 0)
                 {
@@ -1456,7 +1456,7 @@ namespace C1.Win.C1Chart
                     // 20 px drag give 0.1 / 0.5 = 0.2.
                     d = d * 1.0 / (1.0 - _scale);
                     double v;
-                    if (_list.Reversed)
+                    if (_axis.Reversed)
                         v = -d;
                     else
                         v = d;
@@ -1464,14 +1464,14 @@ namespace C1.Win.C1Chart
                     Value = PerformScroll(v, ScrollHitPart.Thumb, false);
                     // The anchor moves to the current point so the next move event adds only its
                     // own increment.
-                    _mdp.X = e.X;
-                    _mdp.Y = e.Y;
+                    _dragPoint.X = e.X;
+                    _dragPoint.Y = e.Y;
                 }
             }
         }
         private bool NoData()
         {
-            if (_scrollBar != null && (_scrollBar.ChartGroups.Group0.ChartData.SeriesList.Count > 0 || _scrollBar.ChartGroups.Group1.ChartData.SeriesList.Count > 0))
+            if (_chart != null && (_chart.ChartGroups.Group0.ChartData.SeriesList.Count > 0 || _chart.ChartGroups.Group1.ChartData.SeriesList.Count > 0))
                 return false;
             return true;
         }
@@ -1486,10 +1486,10 @@ namespace C1.Win.C1Chart
             // The drag anchor is set only when the press lands on the thumb; any other press or
             // any release clears it and stops MouseOver dragging.
             if (!up && i == ScrollHitPart.Thumb)
-                _mdp = new Point(e.X, e.Y);
+                _dragPoint = new Point(e.X, e.Y);
             else
-                _mdp = Point.Empty;
-            Graphics g = _scrollBar.CreateGraphics();
+                _dragPoint = Point.Empty;
+            Graphics g = _chart.CreateGraphics();
             if (up)
             {
                 DrawScaleButton(g, i, MouseButtons.None);
@@ -1537,7 +1537,7 @@ namespace C1.Win.C1Chart
         private void OnClick(object sender, System.EventArgs e)
         {
             System.Drawing.Point p = System.Windows.Forms.Control.MousePosition;
-            p = _scrollBar.PointToClient(p);
+            p = _chart.PointToClient(p);
             ScrollHitPart hitPart = HitTest(p.X, p.Y);
             // user click on the scrollbar - UI hit tester
             if (hitPart == ScrollHitPart.ScaleButton)
@@ -1546,7 +1546,7 @@ namespace C1.Win.C1Chart
                 if (cm != null) // invoke ContextMenu
                 {
                     p = IsVertical ? new Point(_rbtn.Right, _rbtn.Top) : new Point(_rbtn.Left, _rbtn.Bottom);
-                    cm.Show(_scrollBar, p);
+                    cm.Show(_chart, p);
                 }
             }
         }
@@ -1562,22 +1562,22 @@ namespace C1.Win.C1Chart
                         if (!IsVertical) return;
                         // Keys set Value directly; the setter clamps it and AxisScroll is not
                         // raised.
-                        Value = Value + (_list.Reversed ? -_step : _step);
+                        Value = Value + (_axis.Reversed ? -_step : _step);
                         e.Handled = true;
                         break;
                     case System.Windows.Forms.Keys.Down:
                         if (!IsVertical) return;
-                        Value = Value - (_list.Reversed ? -_step : _step);
+                        Value = Value - (_axis.Reversed ? -_step : _step);
                         e.Handled = true;
                         break;
                     case System.Windows.Forms.Keys.Left:
                         if (IsVertical) return;
-                        Value = Value - (_list.Reversed ? -_step : _step);
+                        Value = Value - (_axis.Reversed ? -_step : _step);
                         e.Handled = true;
                         break;
                     case System.Windows.Forms.Keys.Right:
                         if (IsVertical) return;
-                        Value = Value + (_list.Reversed ? -_step : _step);
+                        Value = Value + (_axis.Reversed ? -_step : _step);
                         e.Handled = true;
                         break;
                     default:
