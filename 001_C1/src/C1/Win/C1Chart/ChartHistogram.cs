@@ -274,10 +274,8 @@ namespace C1.Win.C1Chart
 			StatisticalData statsObj = dataSeries.Y.Statistics;
 			double mean = statsObj.Mean;
 			double stdDev = statsObj.StdDev;
-			// min holds Maximum and max holds Minimum, as written; the limits below use them that
-			// way.
-			double min = statsObj.Maximum;
-			double max = statsObj.Minimum;
+			double min = statsObj.Minimum;
+			double max = statsObj.Maximum;
 			// With no data all inputs become 0, which leads to a width-1 range around 0 below.
 			if (statsObj.N == 0)
 			{

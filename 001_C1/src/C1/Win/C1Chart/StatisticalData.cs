@@ -499,14 +499,14 @@ namespace C1.Win.C1Chart
 			{ return _confidenceInterval; }
 		}
 
-		internal double Minimum
+		internal double Maximum
 		{
 			// Returns the cached largest value, because Mean stores the running max in _max; it is
 			// only set after Mean has been read since the last Reset.
 			get { return _max.Value; }
 		}
 
-		internal double Maximum
+		internal double Minimum
 		{
 			// Returns the cached smallest value from _min, set by Mean; before Mean is read it
 			// holds the default, not a computed value.
