@@ -43,11 +43,11 @@ internal class CompassEditorButton : FillSwatchBase
 		
 		// The value is read back after the form closes. If the form closes by Escape or
 		// deactivation, Direction keeps its old value.
-		compassForm.WaitForClose = Direction;
-		compassForm.MouseInside = _showStyle;
+		compassForm.Direction = Direction;
+		compassForm.ShowDirectionButtons = _showStyle;
 		compassForm.ShowCustomTitleBar();
 
-		Direction = compassForm.WaitForClose;
+		Direction = compassForm.Direction;
 
 		base.OnClick(e);
 	}

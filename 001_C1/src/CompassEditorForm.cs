@@ -13,7 +13,7 @@ internal class CompassEditorForm : EditorFormBase
 	private Button btnSouth;
 	private Container components = null;
 
-	public new CompassEnum WaitForClose
+	public CompassEnum Direction
 	{
 		get
 		{
@@ -26,7 +26,7 @@ internal class CompassEditorForm : EditorFormBase
 	}
 	private CompassEnum _value = CompassEnum.East;
 
-	public new bool MouseInside
+	public bool ShowDirectionButtons
 	{
 		get
 		{
@@ -76,11 +76,11 @@ internal class CompassEditorForm : EditorFormBase
 		// East/West.
 		if (_showStyle)
 		{
-			bool style = _value == CompassEnum.North || _value == CompassEnum.South;
-			btnEast.Visible = !style;
-			btnWest.Visible = !style;
-			btnNorth.Visible = style;
-			btnSouth.Visible = style;
+			bool vertical = _value == CompassEnum.North || _value == CompassEnum.South;
+			btnEast.Visible = !vertical;
+			btnWest.Visible = !vertical;
+			btnNorth.Visible = vertical;
+			btnSouth.Visible = vertical;
 		}
 
 		return base.ShowCustomTitleBar();
@@ -99,28 +99,28 @@ internal class CompassEditorForm : EditorFormBase
 		this.btnNorth.Size = new System.Drawing.Size(48, 23);
 		this.btnNorth.TabIndex = 0;
 		this.btnNorth.Text = "North";
-		this.btnNorth.Click += new System.EventHandler(this.EventHandler);
+		this.btnNorth.Click += new System.EventHandler(this.DirectionButton_Click);
 		// btnWest
 		this.btnWest.Location = new System.Drawing.Point(0, 24);
 		this.btnWest.Name = "btnWest";
 		this.btnWest.Size = new System.Drawing.Size(48, 23);
 		this.btnWest.TabIndex = 1;
 		this.btnWest.Text = "West";
-		this.btnWest.Click += new System.EventHandler(this.EventHandler);
+		this.btnWest.Click += new System.EventHandler(this.DirectionButton_Click);
 		// btnEast
 		this.btnEast.Location = new System.Drawing.Point(96, 24);
 		this.btnEast.Name = "btnEast";
 		this.btnEast.Size = new System.Drawing.Size(48, 23);
 		this.btnEast.TabIndex = 2;
 		this.btnEast.Text = "East";
-		this.btnEast.Click += new System.EventHandler(this.EventHandler);
+		this.btnEast.Click += new System.EventHandler(this.DirectionButton_Click);
 		// btnSouth
 		this.btnSouth.Location = new System.Drawing.Point(48, 48);
 		this.btnSouth.Name = "btnSouth";
 		this.btnSouth.Size = new System.Drawing.Size(48, 23);
 		this.btnSouth.TabIndex = 3;
 		this.btnSouth.Text = "South";
-		this.btnSouth.Click += new System.EventHandler(this.EventHandler);
+		this.btnSouth.Click += new System.EventHandler(this.DirectionButton_Click);
 		// CompassEditorForm
 		this.AutoScaleBaseSize = new System.Drawing.Size(5, 13);
 		this.ClientSize = new System.Drawing.Size(144, 72);
@@ -169,7 +169,7 @@ internal class CompassEditorForm : EditorFormBase
 	/// All four buttons share this handler. Any click stores its direction and closes the form,
 	/// which ends the wait in the base ShowCustomTitleBar.
 	/// </summary>
-	private void EventHandler(object sender, System.EventArgs e)
+	private void DirectionButton_Click(object sender, System.EventArgs e)
 	{
 		if (sender == btnWest)
 			_value = CompassEnum.West;
