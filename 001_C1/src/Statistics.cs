@@ -30,7 +30,7 @@ internal class Statistics
 		
 		int nCount = aValues.Length;
 		
-		int nCountHole = 0;
+		int nValid = 0;
 
 		for ( int i=0; i<nCount; i++)
 		{
@@ -39,16 +39,16 @@ internal class Statistics
 			if ( dVal != dHole)
 			{
 				dMean += dVal;
-				nCountHole++;
+				nValid++;
 			}
 		}
 
-		if ( nCountHole == 0)
+		if ( nValid == 0)
 		{
 			throw new System.ArgumentException();
 		}
 
-		return  dMean / nCountHole;
+		return  dMean / nValid;
 	}
 
 
