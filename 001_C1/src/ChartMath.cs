@@ -32,56 +32,54 @@ internal partial class ChartMath
 		{
 			return null;
 		}
-		ArrayList arrayList = new ArrayList();
+		ArrayList run = new ArrayList();
 		for (int i = 0; i < points.Length - 1; i++)
 		{
 			PointF p = points[i];
 			if (ChartMath.IsValidPointF(p))
 			{
 				PointF p2 = points[i + 1];
-				PointF[] array = ChartMath.ClipLineSegment(rect, new PointF[]
+				PointF[] segment = ChartMath.ClipLineSegment(rect, new PointF[]
 				{
 					p,
 					p2
 				});
-				if (array != null)
+				if (segment != null)
 				{
-					arrayList.AddRange(array);
+					run.AddRange(segment);
 				}
 			}
 		}
-		PointF[] array2 = (PointF[])arrayList.ToArray(typeof(PointF));
-		arrayList.Clear();
-		ArrayList arrayList2 = new ArrayList();
+		PointF[] clipped = (PointF[])run.ToArray(typeof(PointF));
+		run.Clear();
+		ArrayList runs = new ArrayList();
 		// The clipped points come in start/end pairs. A pair starting where the previous one ended
 		// extends the current run. Any other pair closes the run and starts a new one.
-		for (int j = 0; j < array2.Length; j += 2)
+		for (int j = 0; j < clipped.Length; j += 2)
 		{
-			if (arrayList.Count > 0)
+			if (run.Count > 0)
 			{
-				if (array2[j - 1].Equals(array2[j]))
+				if (clipped[j - 1].Equals(clipped[j]))
 				{
-					arrayList.Add(array2[j + 1]);
+					run.Add(clipped[j + 1]);
 					continue;
 				}
 				else
 				{
-					PointF[] value = (PointF[])arrayList.ToArray(typeof(PointF));
-					arrayList2.Add(value);
-					arrayList.Clear();
+					runs.Add(run.ToArray(typeof(PointF)));
+					run.Clear();
 				}
 			}
-			arrayList.Add(array2[j]);
-			arrayList.Add(array2[j + 1]);
+			run.Add(clipped[j]);
+			run.Add(clipped[j + 1]);
 		}
-		if (arrayList.Count > 0)
+		if (run.Count > 0)
 		{
-			PointF[] value = (PointF[])arrayList.ToArray(typeof(PointF));
-			arrayList2.Add(value);
+			runs.Add(run.ToArray(typeof(PointF)));
 		}
-		if (arrayList2.Count > 0)
+		if (runs.Count > 0)
 		{
-			return (PointF[][])arrayList2.ToArray(typeof(PointF[]));
+			return (PointF[][])runs.ToArray(typeof(PointF[]));
 		}
 		return null;
 	}
