@@ -125,7 +125,7 @@ namespace C1.Win.C1Chart
             }
         }
 
-        private ChartDataArray seriestDataArray
+        private ChartDataArray seriesDataArray
         {
             get
             {
@@ -377,7 +377,7 @@ namespace C1.Win.C1Chart
 		internal PointF[] CalculatePoints(ChartGroup group, ref bool clipNeeded)
 		{
 			double[] xs = (double[])dataSeries.X.CopyDataOut(typeof(double));
-			double[] ys = (double[])seriestDataArray.CopyDataOut(typeof(double));
+			double[] ys = (double[])seriesDataArray.CopyDataOut(typeof(double));
 			if (xs == null || ys == null || xs.Length == 0 || ys.Length == 0)
 				return null;
 
@@ -1295,7 +1295,7 @@ namespace C1.Win.C1Chart
         private void GetDataArrays(out double[] x, out double[] y)
         {
             x = dataSeries.X.CopyDataOut(typeof(double)) as double[];
-            y = seriestDataArray.CopyDataOut(typeof(double)) as double[];
+            y = seriesDataArray.CopyDataOut(typeof(double)) as double[];
             RemoveHoles(ref x, ref y);
         }
 
@@ -1441,7 +1441,7 @@ namespace C1.Win.C1Chart
         internal bool ComputeRegression(bool recalcAlways)
         {
             double[] x = (double[])dataSeries.X.CopyDataOut(typeof(double));
-            double[] y = (double[])seriestDataArray.CopyDataOut(typeof(double));
+            double[] y = (double[])seriesDataArray.CopyDataOut(typeof(double));
             if (x == null || y == null || x.Length == 0 || y.Length == 0)
                 return false;
 
