@@ -24,7 +24,7 @@ class CurvePainter : ColoredPath
 	public CurvePainter(Color color, GraphicsPath path, float diameter, System.Drawing.Region region)
 		: base(color)
 	{
-		CurvePainter.BorderRender(path, diameter);
+		CurvePainter.WidenForStroke(path, diameter);
 		// This overload widens the given path in place and keeps it as the outline rather than as
 		// the fill path.
 		gpath = path;
@@ -51,11 +51,11 @@ class CurvePainter : ColoredPath
 				break;
 		}
 		// Stroke
-		CurvePainter.BorderRender(path, diameter);
+		CurvePainter.WidenForStroke(path, diameter);
 		return path;
 	}
 
-	static void BorderRender(GraphicsPath path, float diameter)
+	static void WidenForStroke(GraphicsPath path, float diameter)
 	{
 		// The colour does not matter: the pen only sets width, joins and caps for Widen.
 		Pen pen = new Pen(Color.Black, diameter);
