@@ -90,7 +90,7 @@ internal class Interpolator
 	}
 
 	#region public methods
-	internal double[] GetYValues()
+	internal double[] GetXValues()
 	{
 		int num = points.Length;
 		double[] values = new double[num];

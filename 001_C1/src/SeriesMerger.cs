@@ -177,8 +177,8 @@ internal class SeriesMerger
             points = null;
             visibility = null;
             Interpolator added = new Interpolator(data, spline);
-            double[] newX = added.GetYValues();
-            double[] oldX = interpolator.GetYValues();
+            double[] newX = added.GetXValues();
+            double[] oldX = interpolator.GetXValues();
             int i = 0, j = 0, k = 0, newCount = newX.Length, oldCount = oldX.Length;
             if (oldCount > 0 && newCount > 0)
             {
