@@ -14,13 +14,13 @@ internal class HistogramBins
 	/// have not been computed yet.
 	/// </summary>
 	private readonly double[] mData;
-	private double[] mRanges_;
-	private double base_;
-	private double mDelta;
-	private int mWidth;
-	private double[] mPercents;
+	private double[] mBounds;
+	private double mStart;
+	private double mBinWidth;
+	private int mBinCount;
+	private double[] mCounts;
 	private double[] mOutOfRange;
-	private BinMode btype = BinMode.None;
+	private BinMode mMode = BinMode.None;
 	private double mStepSize=1.0;
 
 	private double mMin = Double.MaxValue;
@@ -36,16 +36,16 @@ internal class HistogramBins
 		// left untouched.
 		setRanges(ranges);
 		this.mStepSize=stepsize;
-		this.btype = BinMode.ExplicitBounds;
+		this.mMode = BinMode.ExplicitBounds;
 	}
 
 	internal HistogramBins(double[] data, double start, double delta, int width, double stepsize)
 	{
 		mData = data;
-		base_ = start;
-		this.mDelta=delta;
-		this.mWidth=width;
-		this.btype = BinMode.EqualWidth;
+		mStart = start;
+		this.mBinWidth=delta;
+		this.mBinCount=width;
+		this.mMode = BinMode.EqualWidth;
 		this.mStepSize=stepsize;
 	}
 
@@ -67,7 +67,7 @@ internal class HistogramBins
 	// when calculating percentages and such, make sure everything is reset
 	internal void ResetCache()
 	{
-		this.mPercents = null;
+		this.mCounts = null;
 		this.mMin=Double.MaxValue;
 		this.mMax=Double.MinValue;
 	}
@@ -75,7 +75,7 @@ internal class HistogramBins
 	private void setRanges(double[] ranges)
 	{
 		if(ranges == null)
-			this.mRanges_ =null;
+			this.mBounds =null;
 		else
 		{
 			// For example, {3, 1, 3, 2} becomes {1, 2, 3}. Each time a value is larger than the
@@ -88,12 +88,12 @@ internal class HistogramBins
 			for(; j < sd.Length; j++)
 				if(sd[j] > sd[k])if(++k != j)sd[k] = sd[j];
 			if(k == sd.Length - 1)
-				this.mRanges_ = sd;
+				this.mBounds = sd;
 			else
 			{
 				double[] sd1 = new double[k+1];
 				Array.Copy(sd,0,sd1,0,k+1);
-				this.mRanges_ = sd1;
+				this.mBounds = sd1;
 			}
 		}
 	}
@@ -103,22 +103,22 @@ internal class HistogramBins
 	{
 		// In equal-width mode the bounds are built by the counting pass, so the counts are
 		// computed first.
-		if(btype == BinMode.EqualWidth && this.mPercents == null)
-			this.mPercents = this.calc_autoval();
-		return this.mRanges_;
+		if(mMode == BinMode.EqualWidth && this.mCounts == null)
+			this.mCounts = this.calc_autoval();
+		return this.mBounds;
 	}
 
 	// gets the counts per bin
 	internal double[] GetCounts()
 	{
-		if(btype == BinMode.EqualWidth)
+		if(mMode == BinMode.EqualWidth)
 		{
-			if(this.mPercents == null)
-				this.mPercents = this.calc_autoval();
+			if(this.mCounts == null)
+				this.mCounts = this.calc_autoval();
 		}
-		else if(btype == BinMode.ExplicitBounds && this.mPercents == null)
-			this.mPercents = this.calc_val();
-		return this.mPercents;
+		else if(mMode == BinMode.ExplicitBounds && this.mCounts == null)
+			this.mCounts = this.calc_val();
+		return this.mCounts;
 	}
 
 	// if ranges exist, this returns the lowest one
@@ -183,43 +183,43 @@ internal class HistogramBins
 	private double[] calc_val()
 	{
 		// At least two boundaries and one data value are needed, otherwise the result is null.
-		if(mRanges_ == null || mData == null || mData.Length < 1)return null;
-		mWidth = mRanges_.Length - 1;
-		double[] dOut = new double[mWidth];
+		if(mBounds == null || mData == null || mData.Length < 1)return null;
+		mBinCount = mBounds.Length - 1;
+		double[] counts = new double[mBinCount];
 		mOutOfRange = new double[2];
 
 		int i = 0;
-		for(; i < mWidth; i++)
-			dOut[i] = 0; // fill it with zeros
+		for(; i < mBinCount; i++)
+			counts[i] = 0; // fill it with zeros
 		
 		for(int n = 0, count = mData.Length; n < count; ++n)
 		{
 			double d = mData[n];
 			// Bins are half-open [r[i], r[i+1]), so a value equal to the last boundary counts as
 			// above the range.
-			if(d < mRanges_[0])
+			if(d < mBounds[0])
 				mOutOfRange[0]++;
-			else if(d >= mRanges_[mWidth])
+			else if(d >= mBounds[mBinCount])
 				mOutOfRange[1]++;
 			else
 			{
 				int j = 0;
-				int jmax = mWidth, j2 = mWidth / 2;
+				int jmax = mBinCount, j2 = mBinCount / 2;
 				
 				// Binary search narrows [j, jmax) to a single bin.
 				while(jmax - j > 1)
 				{
-					if(d < mRanges_[j2])
+					if(d < mBounds[j2])
 						jmax = j2;
 					else
 						j = j2;
 					j2 = (j + jmax) / 2;
 				}
-				if(d >= mRanges_[j])
+				if(d >= mBounds[j])
 					i = j;
 				else
 					i = jmax;
-				dOut[i]++;
+				counts[i]++;
 			}
 		}
 
@@ -228,56 +228,56 @@ internal class HistogramBins
 		if(mStepSize > 0)
 		{
 			double step_size = this.mStepSize;
-			for(i = 0; i < mWidth; i++)
+			for(i = 0; i < mBinCount; i++)
 			{
-				double v = mRanges_[i+1] - mRanges_[i];
+				double v = mBounds[i+1] - mBounds[i];
 				if(step_size != v)
-					dOut[i] *= step_size/v;
+					counts[i] *= step_size/v;
 			}
 		}
 
-		return dOut;
+		return counts;
 	}
 
 	// counts the values within ranges of equal width
 	private double[] calc_autoval()
 	{
-		if(this.mWidth < 0 || mData == null || mData.Length < 1)return null;
+		if(this.mBinCount < 0 || mData == null || mData.Length < 1)return null;
 
-		double[] dOut = new double[mWidth];
-		double d = this.mDelta;
+		double[] counts = new double[mBinCount];
+		double d = this.mBinWidth;
 
 		// A negative delta makes the start the upper edge. For example, start 10, delta -2 and 3
 		// bins become start 4 with bounds 4, 6, 8, 10.
 		if(d < 0)
 		{ // if it is < than 0, flip it
-			base_ +=  mWidth*d;
+			mStart +=  mBinCount*d;
 			d=-d;
-			this.mDelta = d;
+			this.mBinWidth = d;
 		}
 		mOutOfRange = new double[2];
-		mRanges_ = new double[mWidth + 1];
-		mRanges_[0] = base_;
+		mBounds = new double[mBinCount + 1];
+		mBounds[0] = mStart;
 		int i =1;
-		for(; i <= mWidth; i++)
+		for(; i <= mBinCount; i++)
 		{
-			dOut[i-1]=0;
-			mRanges_[i] = mRanges_[i-1] + d;
+			counts[i-1]=0;
+			mBounds[i] = mBounds[i-1] + d;
 		}
 		
 		for(int k = 0, n = mData.Length; k < n; ++k)
 		{
 			// The bin index comes from division, and the comparisons below correct a value that
 			// floating-point rounding placed one bin off.
-			double d1 =  (mData[k]- base_)/d;
+			double d1 =  (mData[k]- mStart)/d;
 
 			// too low
 			if(d1 < 0)
 			{
-				if(mData[k] >= mRanges_[0])
+				if(mData[k] >= mBounds[0])
 				{ 
 					// in the array
-					dOut[0]++; // add to first one
+					counts[0]++; // add to first one
 				} 
 				else
 				{
@@ -285,12 +285,12 @@ internal class HistogramBins
 				}
 			}
 			// too high
-			else if(d1 >= mWidth)
+			else if(d1 >= mBinCount)
 			{
-				if(mData[k] < mRanges_[mWidth])
+				if(mData[k] < mBounds[mBinCount])
 				{
 					// in the array
-					dOut[mWidth-1]++; // add it to the last
+					counts[mBinCount-1]++; // add it to the last
 				} 
 				else
 				{
@@ -301,28 +301,28 @@ internal class HistogramBins
 			else
 			{
 				i=(int)d1;
-				if(mData[k] < mRanges_[i])
+				if(mData[k] < mBounds[i])
 				{
 					if(i == 0) // too low
 						mOutOfRange[0]+=1;
 					else
 					{
-						dOut[i-1]++;
+						counts[i-1]++;
 					}
 				} 
-				else if(mData[k] >= mRanges_[i+1]) 
+				else if(mData[k] >= mBounds[i+1]) 
 				{
-					if(i == mWidth ||
-						mData[k] >= mRanges_[mWidth]) // too high
+					if(i == mBinCount ||
+						mData[k] >= mBounds[mBinCount]) // too high
 						mOutOfRange[1]+=1;
 					else
 					{
-						dOut[i+1]++;
+						counts[i+1]++;
 					}
 				} 
 				else
 				{
-					dOut[i]++;
+					counts[i]++;
 				}
 			}
 		}
@@ -330,14 +330,14 @@ internal class HistogramBins
 		if(mStepSize > 0)
 		{
 			double step_size = this.mStepSize;
-			for(i = 0; i < mWidth; i++)
+			for(i = 0; i < mBinCount; i++)
 			{
-				double v = mRanges_[i+1] - mRanges_[i];
+				double v = mBounds[i+1] - mBounds[i];
 				if(step_size != v)
-					dOut[i] *= step_size/v;
+					counts[i] *= step_size/v;
 			}
 		}
-		return dOut;
+		return counts;
 	}
 
 	/// <summary>
