@@ -307,7 +307,7 @@ internal class PieSeries:GroupRenderer
 			return false;
 		}
 		double nearest = double.MaxValue;
-		int index = this.FindNearestSlice((double)x, (double)y, out nearest);
+		int index = this.FindNearestSlice(x, y, out nearest);
 		if (index >= 0)
 		{
 			distance = (int)System.Math.Round(nearest);
@@ -461,19 +461,19 @@ internal class PieSeries:GroupRenderer
 				System.Drawing.RectangleF slice = this.sliceRects[index];
 				if (!this.ChartDataSource.IsHole((double)slice.X) && !this.ChartDataSource.IsHole((double)slice.Y))
 				{
-					double dx = x - (double)slice.X;
-					double dy = y - (double)slice.Y;
+					double dx = x - slice.X;
+					double dy = y - slice.Y;
 					double distanceSquared = dx * dx + dy * dy;
 					// Mouse angle around the center in degrees, in [0,360). Screen Y grows
 					// downward, so dy is negated, and ApplyDirection negates again for clockwise
 					// pies.
-					double angle = System.Math.Atan2(this.ApplyDirection(-dy), dx) * 180.0 / 3.141592653589793 % 360.0;
+					double angle = System.Math.Atan2(this.ApplyDirection(-dy), dx) * 180.0 / System.Math.PI % 360.0;
 					if (angle < 0.0)
 					{
 						angle += 360.0;
 					}
-					double start = this.ApplyDirection((double)(-(double)slice.Width));
-					double end = this.ApplyDirection((double)(-(double)(slice.Width + slice.Height)));
+					double start = this.ApplyDirection(-slice.Width);
+					double end = this.ApplyDirection(-(slice.Width + slice.Height));
 					// Shift both bounds together so the range test stays valid. The second clause
 					// lets a span such as 300..420 match a mouse at 30 degrees, because 30+360
 					// lies in range.
@@ -513,17 +513,17 @@ internal class PieSeries:GroupRenderer
 						// the start and end edges.
 						start *= 0.017453292519943295;
 						end *= 0.017453292519943295;
-						double startX = (double)slice.X + radius * System.Math.Cos(start);
-						double startY = (double)slice.Y + this.ApplyDirection(-1.0) * radius * System.Math.Sin(start);
-						double endX = (double)slice.X + radius * System.Math.Cos(end);
-						double endY = (double)slice.Y + this.ApplyDirection(-1.0) * radius * System.Math.Sin(end);
-						double segment = this.ComputeSegment((double)slice.X, (double)slice.Y, startX, startY, x, y);
+						double startX = slice.X + radius * System.Math.Cos(start);
+						double startY = slice.Y + this.ApplyDirection(-1.0) * radius * System.Math.Sin(start);
+						double endX = slice.X + radius * System.Math.Cos(end);
+						double endY = slice.Y + this.ApplyDirection(-1.0) * radius * System.Math.Sin(end);
+						double segment = this.ComputeSegment(slice.X, slice.Y, startX, startY, x, y);
 						if (segment < distance)
 						{
 							distance = segment;
 							result = index;
 						}
-						segment = this.ComputeSegment((double)slice.X, (double)slice.Y, endX, endY, x, y);
+						segment = this.ComputeSegment(slice.X, slice.Y, endX, endY, x, y);
 						if (segment < distance)
 						{
 							distance = segment;
@@ -616,7 +616,7 @@ internal class PieSeries:GroupRenderer
 		// π added back. With ratio 1, 3π/4 maps to -π/4 + π = 3π/4.
 		if (angle > 1.5707963267948966 && angle <= 4.71238898038469)
 		{
-			projected += 3.141592653589793;
+			projected += System.Math.PI;
 		}
 		if (projected < 0.0)
 		{
@@ -639,7 +639,7 @@ internal class PieSeries:GroupRenderer
 	{
 		// Validates the indices (throws) before measuring. The result is truncated, not rounded.
 		this.GetSliceIndex(series, point);
-		return (int)this.GetSliceDistance(series, point, (double)x, (double)y, enlarged);
+		return (int)this.GetSliceDistance(series, point, x, y, enlarged);
 	}
 
 	private double GetSliceDistance(int series, int point, double x, double y, bool enlarged)
@@ -658,20 +658,20 @@ internal class PieSeries:GroupRenderer
 			slice.Y = (float)this.centers[point].Y;
 			radius *= 1.1;
 		}
-		double result = 1.7976931348623157E+308;
+		double result = double.MaxValue;
 		double radiusSquared = radius * radius;
 		if (!this.ChartDataSource.IsHole((double)slice.X) && !this.ChartDataSource.IsHole((double)slice.Y))
 		{
-			double dx = x - (double)slice.X;
-			double dy = y - (double)slice.Y;
+			double dx = x - slice.X;
+			double dy = y - slice.Y;
 			double distanceSquared = dx * dx + dy * dy;
-			double angle = System.Math.Atan2(this.ApplyDirection(-dy), dx) * 180.0 / 3.141592653589793 % 360.0;
+			double angle = System.Math.Atan2(this.ApplyDirection(-dy), dx) * 180.0 / System.Math.PI % 360.0;
 			if (angle < 0.0)
 			{
 				angle += 360.0;
 			}
-			double start = this.ApplyDirection((double)(-(double)slice.Width));
-			double end = this.ApplyDirection((double)(-(double)(slice.Width + slice.Height)));
+			double start = this.ApplyDirection(-slice.Width);
+			double end = this.ApplyDirection(-(slice.Width + slice.Height));
 			if (start < 0.0)
 			{
 				start += 360.0;
@@ -694,16 +694,16 @@ internal class PieSeries:GroupRenderer
 			{
 				start *= 0.017453292519943295;
 				end *= 0.017453292519943295;
-				double startX = (double)slice.X + radius * System.Math.Cos(start);
-				double startY = (double)slice.Y + this.ApplyDirection(-1.0) * radius * System.Math.Sin(start);
-				double endX = (double)slice.X + radius * System.Math.Cos(end);
-				double endY = (double)slice.Y + this.ApplyDirection(-1.0) * radius * System.Math.Sin(end);
-				double segment = this.ComputeSegment((double)slice.X, (double)slice.Y, startX, startY, x, y);
+				double startX = slice.X + radius * System.Math.Cos(start);
+				double startY = slice.Y + this.ApplyDirection(-1.0) * radius * System.Math.Sin(start);
+				double endX = slice.X + radius * System.Math.Cos(end);
+				double endY = slice.Y + this.ApplyDirection(-1.0) * radius * System.Math.Sin(end);
+				double segment = this.ComputeSegment(slice.X, slice.Y, startX, startY, x, y);
 				if (segment < result)
 				{
 					result = segment;
 				}
-				segment = this.ComputeSegment((double)slice.X, (double)slice.Y, endX, endY, x, y);
+				segment = this.ComputeSegment(slice.X, slice.Y, endX, endY, x, y);
 				if (segment < result)
 				{
 					result = segment;
@@ -719,7 +719,7 @@ internal class PieSeries:GroupRenderer
 	/// </summary>
 	private double GetEllipticalSliceDistance(int series, int point, double x, double y, bool enlarged)
 	{
-		double result = 1.7976931348623157E+308;
+		double result = double.MaxValue;
 		int index = this.GetSliceIndex(series, point);
 		System.Drawing.RectangleF slice = this.sliceRects[index];
 		double radiusX = this.GetPointRadius(point);
@@ -734,17 +734,17 @@ internal class PieSeries:GroupRenderer
 		}
 		if (!this.ChartDataSource.IsHole((double)slice.X) && !this.ChartDataSource.IsHole((double)slice.Y))
 		{
-			double dx = x - (double)slice.X;
-			double dy = y - (double)slice.Y;
+			double dx = x - slice.X;
+			double dy = y - slice.Y;
 			double distanceSquared = dx * dx + dy * dy;
-			double angle = System.Math.Atan2(dy, dx) * 180.0 / 3.141592653589793;
+			double angle = System.Math.Atan2(dy, dx) * 180.0 / System.Math.PI;
 			if (angle < 0.0)
 			{
 				angle += 360.0;
 			}
-			double start = (double)slice.Width;
-			double end = (double)(slice.Width + slice.Height);
-			double adjusted = this.GetAdjustedAngle(point, angle * 3.141592653589793 / 180.0);
+			double start = slice.Width;
+			double end = slice.Width + slice.Height;
+			double adjusted = this.GetAdjustedAngle(point, angle * System.Math.PI / 180.0);
 			if ((angle >= start && angle <= end) || (end >= 360.0 && angle + 360.0 <= end))
 			{
 				// Point on the rim in the mouse's direction. edgeSquared is its squared distance
@@ -783,16 +783,16 @@ internal class PieSeries:GroupRenderer
 				end *= 0.017453292519943295;
 				start = this.GetAdjustedAngle(point, start);
 				end = this.GetAdjustedAngle(point, end);
-				double startX = (double)slice.X + radiusX * System.Math.Cos(start);
-				double startY = (double)slice.Y + radiusY * System.Math.Sin(start);
-				double endX = (double)slice.X + radiusX * System.Math.Cos(end);
-				double endY = (double)slice.Y + radiusY * System.Math.Sin(end);
-				double segment = this.ComputeSegment((double)slice.X, (double)slice.Y, startX, startY, x, y);
+				double startX = slice.X + radiusX * System.Math.Cos(start);
+				double startY = slice.Y + radiusY * System.Math.Sin(start);
+				double endX = slice.X + radiusX * System.Math.Cos(end);
+				double endY = slice.Y + radiusY * System.Math.Sin(end);
+				double segment = this.ComputeSegment(slice.X, slice.Y, startX, startY, x, y);
 				if (segment < result)
 				{
 					result = segment;
 				}
-				segment = this.ComputeSegment((double)slice.X, (double)slice.Y, endX, endY, x, y);
+				segment = this.ComputeSegment(slice.X, slice.Y, endX, endY, x, y);
 				if (segment < result)
 				{
 					result = segment;
@@ -808,23 +808,23 @@ internal class PieSeries:GroupRenderer
 	/// </summary>
 	private double GetSliceDistanceAt(int index, double x, double y)
 	{
-		double result = 1.7976931348623157E+308;
+		double result = double.MaxValue;
 		System.Drawing.RectangleF slice = this.sliceRects[index];
 		if (!this.ChartDataSource.IsHole((double)slice.X) && !this.ChartDataSource.IsHole((double)slice.Y))
 		{
-			double dx = x - (double)slice.X;
-			double dy = y - (double)slice.Y;
+			double dx = x - slice.X;
+			double dy = y - slice.Y;
 			double distanceSquared = dx * dx + dy * dy;
-			double angle = System.Math.Atan2(dy, dx) * 180.0 / 3.141592653589793;
+			double angle = System.Math.Atan2(dy, dx) * 180.0 / System.Math.PI;
 			if (angle < 0.0)
 			{
 				angle += 360.0;
 			}
-			double start = (double)slice.Width;
-			double end = (double)(slice.Width + slice.Height);
+			double start = slice.Width;
+			double end = slice.Width + slice.Height;
 			int series = 0;
 			int point = this.GetSeriesAndPoint(index, out series);
-			double adjusted = this.GetAdjustedAngle(point, angle * 3.141592653589793 / 180.0);
+			double adjusted = this.GetAdjustedAngle(point, angle * System.Math.PI / 180.0);
 			double radiusX = this.GetPointRadius(point);
 			double radiusY = this.GetPointAngle(point);
 			if ((angle >= start && angle <= end) || (end >= 360.0 && angle + 360.0 <= end))
@@ -861,16 +861,16 @@ internal class PieSeries:GroupRenderer
 				end *= 0.017453292519943295;
 				start = this.GetAdjustedAngle(point, start);
 				end = this.GetAdjustedAngle(point, end);
-				double startX = (double)slice.X + radiusX * System.Math.Cos(start);
-				double startY = (double)slice.Y + radiusY * System.Math.Sin(start);
-				double endX = (double)slice.X + radiusX * System.Math.Cos(end);
-				double endY = (double)slice.Y + radiusY * System.Math.Sin(end);
-				double segment = this.ComputeSegment((double)slice.X, (double)slice.Y, startX, startY, x, y);
+				double startX = slice.X + radiusX * System.Math.Cos(start);
+				double startY = slice.Y + radiusY * System.Math.Sin(start);
+				double endX = slice.X + radiusX * System.Math.Cos(end);
+				double endY = slice.Y + radiusY * System.Math.Sin(end);
+				double segment = this.ComputeSegment(slice.X, slice.Y, startX, startY, x, y);
 				if (segment < result)
 				{
 					result = segment;
 				}
-				segment = this.ComputeSegment((double)slice.X, (double)slice.Y, endX, endY, x, y);
+				segment = this.ComputeSegment(slice.X, slice.Y, endX, endY, x, y);
 				if (segment < result)
 				{
 					result = segment;
