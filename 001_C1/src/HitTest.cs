@@ -344,7 +344,7 @@ internal class ArcSurface : HitShape
         // The result has 2n-2 slots. The first arc point is skipped; points 1..n-1 fill the front
         // half in order, and the same points moved down by the depth fill the back half in
         // reverse, so the outline goes round the band. This needs n ≥ 1.
-        PointF[] ptArr = (PointF[])Array.CreateInstance(typeof(PointF), 2 * ptTest.Length - 2);
+        PointF[] ptArr = new PointF[2 * ptTest.Length - 2];
 
         for (int i = 1; i < ptTest.Length; i++)
         {
@@ -622,7 +622,7 @@ internal class PieSlice
     public HitShape[] CreateSegments(RectangleF boundingRect,
         float startAngle, float sweepAngle, float zOffsetRatio)
     {
-        HitShape[] ht = (HitShape[])Array.CreateInstance(typeof(HitShape), 8);
+        HitShape[] ht = new HitShape[8];
         int j = 0;
 
         if (sweepAngle < 0)
@@ -676,14 +676,14 @@ internal class PieSlice
 
         // Each side wall runs from the inner point down by zOffsetRatio, over to the rim, up to
         // the rim point, and back, closing the figure.
-        p1Arr = (PointF[])Array.CreateInstance(typeof(PointF), 5);
+        p1Arr = new PointF[5];
         p1Arr[0] = pStartOffset;
         p1Arr[1] = new PointF(pStartOffset.X, pStartOffset.Y + zOffsetRatio);
         p1Arr[2] = new PointF(p1.X, p1.Y + zOffsetRatio);
         p1Arr[3] = p1;
         p1Arr[4] = pStartOffset;
 
-        p2Arr = (PointF[])Array.CreateInstance(typeof(PointF), 5);
+        p2Arr = new PointF[5];
         p2Arr[0] = pEndOffset;
         p2Arr[1] = new PointF(pEndOffset.X, pEndOffset.Y + zOffsetRatio);
         p2Arr[2] = new PointF(p2.X, p2.Y + zOffsetRatio);

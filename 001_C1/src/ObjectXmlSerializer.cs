@@ -393,7 +393,7 @@ internal class ObjectXmlSerializer
                     // Compacts the array by dropping the nulled entries; for example 10 properties
                     // with 3 removed leaves an array of 7.
                     nonPublicProperties = (PropertyInfo[])properties.Clone();
-                    properties = (PropertyInfo[])Array.CreateInstance(typeof(PropertyInfo), nonPublicProperties.Length - removedCount);
+                    properties = new PropertyInfo[nonPublicProperties.Length - removedCount];
                     index = 0;
                     nonPublicIndex = 0;
                     for (; nonPublicIndex < nonPublicProperties.Length; nonPublicIndex++)

@@ -45,7 +45,7 @@ internal class PieSeries:GroupRenderer
 		int count = this.seriesCount * this.pointCount;
 		// One slot per series/point pair. A slot left Empty means the slice was never set, and
 		// GetSliceAnchor throws for it.
-		this.sliceRects = (System.Drawing.RectangleF[])System.Array.CreateInstance(typeof(System.Drawing.RectangleF), count);
+		this.sliceRects = new System.Drawing.RectangleF[count];
 		for (int i = 0; i < count; i++)
 		{
 			this.sliceRects[i] = System.Drawing.RectangleF.Empty;
@@ -885,7 +885,7 @@ internal class PieSeries:GroupRenderer
 		if (this.sliceLabels == null)
 		{
 			// Sized to pointCount on first use. Points at or above pointCount are dropped.
-			this.sliceLabels = (HitShapeList[])System.Array.CreateInstance(typeof(HitShapeList), this.pointCount);
+			this.sliceLabels = new HitShapeList[this.pointCount];
 		}
 		if (point < this.pointCount)
 		{

@@ -85,7 +85,7 @@ internal class SeriesMerger
             if (merged != null)
             {
                 int length = merged.Length;
-                visibility = (bool[])Array.CreateInstance(typeof(bool), length);
+                visibility = new bool[length];
                 for (int i = 0; i < length; i++)
                 {
                     visibility[i] = true;
@@ -234,8 +234,8 @@ internal class SeriesMerger
             }
             // Visibility starts all false; only points taken from the new series are later
             // switched on.
-            data = (DataPoint[])Array.CreateInstance(typeof(DataPoint), k);
-            visibility = (bool[])Array.CreateInstance(typeof(bool), data.Length);
+            data = new DataPoint[k];
+            visibility = new bool[data.Length];
             visibility.Initialize();
             j = 0;
             i = 0;
