@@ -236,9 +236,9 @@ internal class PieSeries:GroupRenderer
 		if (this.hasRadii)
 		{
 			double start = slice.Width;
-			start *= 0.017453292519943295;
+			start *= ChartMath.DegreesToRadians;
 			double end = slice.Width + slice.Height;
-			end *= 0.017453292519943295;
+			end *= ChartMath.DegreesToRadians;
 			start = this.GetAdjustedAngle(point, start);
 			end = this.GetAdjustedAngle(point, end);
 			// Slices crossing 0 must be unwrapped so the midpoint lies inside them. For start 5.9
@@ -263,7 +263,7 @@ internal class PieSeries:GroupRenderer
 		{
 			// Midpoint in degrees: start 30 with sweep 60 gives 60.
 			double middle = slice.Width + slice.Height / 2f;
-			middle *= 0.017453292519943295;
+			middle *= ChartMath.DegreesToRadians;
 			anchor.X += value * System.Math.Cos(middle);
 			anchor.Y += value * System.Math.Sin(middle);
 		}
@@ -511,8 +511,8 @@ internal class PieSeries:GroupRenderer
 					{
 						// Outside the angle, the distance is the smaller ComputeSegment result for
 						// the start and end edges.
-						start *= 0.017453292519943295;
-						end *= 0.017453292519943295;
+						start *= ChartMath.DegreesToRadians;
+						end *= ChartMath.DegreesToRadians;
 						double startX = slice.X + radius * System.Math.Cos(start);
 						double startY = slice.Y + this.ApplyDirection(-1.0) * radius * System.Math.Sin(start);
 						double endX = slice.X + radius * System.Math.Cos(end);
@@ -692,8 +692,8 @@ internal class PieSeries:GroupRenderer
 			}
 			else
 			{
-				start *= 0.017453292519943295;
-				end *= 0.017453292519943295;
+				start *= ChartMath.DegreesToRadians;
+				end *= ChartMath.DegreesToRadians;
 				double startX = slice.X + radius * System.Math.Cos(start);
 				double startY = slice.Y + this.ApplyDirection(-1.0) * radius * System.Math.Sin(start);
 				double endX = slice.X + radius * System.Math.Cos(end);
@@ -779,8 +779,8 @@ internal class PieSeries:GroupRenderer
 			}
 			else
 			{
-				start *= 0.017453292519943295;
-				end *= 0.017453292519943295;
+				start *= ChartMath.DegreesToRadians;
+				end *= ChartMath.DegreesToRadians;
 				start = this.GetAdjustedAngle(point, start);
 				end = this.GetAdjustedAngle(point, end);
 				double startX = slice.X + radiusX * System.Math.Cos(start);
@@ -857,8 +857,8 @@ internal class PieSeries:GroupRenderer
 			}
 			else
 			{
-				start *= 0.017453292519943295;
-				end *= 0.017453292519943295;
+				start *= ChartMath.DegreesToRadians;
+				end *= ChartMath.DegreesToRadians;
 				start = this.GetAdjustedAngle(point, start);
 				end = this.GetAdjustedAngle(point, end);
 				double startX = slice.X + radiusX * System.Math.Cos(start);
