@@ -810,7 +810,7 @@ internal class PieSlice
             if (startAngle < 180 && startAngle + sweepAngle > 180)
             {
                 ArcSurface pla = new ArcSurface(CenterX, CenterY, boundingRect, startAngle, 180 - startAngle, zOffsetRatio);
-                if (startAngle > (float)(90))
+                if (startAngle > 90)
                     pla.SortDepth = (float)Math.Sin((startAngle + (180 - startAngle) * 0.5f) * ChartMath.DegreesToRadians);
                 else
                     pla.SortDepth = midSine;
