@@ -124,7 +124,7 @@ internal class PathShape : PolygonShape
         if (ChartMath.IsPointInPolygon(Points.Length, Points, X, Y))
             return 0.0;
 
-        double num = double.MaxValue;
+        double nearest = double.MaxValue;
         int length = Points.Length;
 
         for (int i = 0; i < length; ++i)
@@ -134,12 +134,12 @@ internal class PathShape : PolygonShape
             // closed.
             PointF pf2 = (i == 0 ? Points[length - 1] : Points[i - 1]);
 
-            double num2 = ChartMath.DistanceToSegment(pf2.X, pf2.Y, pf1.X, pf1.Y, X, Y);
+            double edgeDistance = ChartMath.DistanceToSegment(pf2.X, pf2.Y, pf1.X, pf1.Y, X, Y);
 
-            if (num2 < num)
-                num = num2;
+            if (edgeDistance < nearest)
+                nearest = edgeDistance;
         }
-        return (num);
+        return (nearest);
     }
 }
 /// <summary>
@@ -658,7 +658,7 @@ internal class PieSlice
         PointF p2 = new PointF(rc.X + rayX * (float)Math.Cos(v2), rc.Y + rayY * (float)Math.Sin(v2));
 
         PointF pStartOffset = rc, pEndOffset = rc;
-        RectangleF boundingRect1 = boundingRect;
+        RectangleF innerRect = boundingRect;
         // Depth is a percent of the radius. At Depth 30, t = 0.3, so the inner edges start 30% of
         // the way out and the inner ellipse shrinks to 30% of its size: Inflate by (0.3 - 1)·r on
         // each side.
@@ -668,7 +668,7 @@ internal class PieSlice
             pStartOffset = new PointF((p1.X - rc.X) * t + rc.X, (p1.Y - rc.Y) * t + rc.Y);
             pEndOffset = new PointF((p2.X - rc.X) * t + rc.X, (p2.Y - rc.Y) * t + rc.Y);
             t--;
-            boundingRect1.Inflate(t * rayX, t * rayY);
+            innerRect.Inflate(t * rayX, t * rayY);
         }
 
         PointF[] p1Arr;
@@ -731,7 +731,7 @@ internal class PieSlice
             if (b > 360) b = 360;
             if (b > a)
             {
-                ArcSurface pla = new ArcSurface(CenterX, CenterY, boundingRect1, a, b - a, zOffsetRatio);
+                ArcSurface pla = new ArcSurface(CenterX, CenterY, innerRect, a, b - a, zOffsetRatio);
                 pla.SortDepth = (float)Math.Sin((a + (b - a) * 0.5f) * ChartMath.DegreesToRadians) * Depth * 0.01;
                 pla.OutlinePen = this.OutlinePen;
                 pla.FillBrush = this.FillBrush;
@@ -748,7 +748,7 @@ internal class PieSlice
                 a = 180;
                 b = (startAngle + sweepAngle - 360);
                 {
-                    ArcSurface pla = new ArcSurface(CenterX, CenterY, boundingRect1, a, b - a, zOffsetRatio);
+                    ArcSurface pla = new ArcSurface(CenterX, CenterY, innerRect, a, b - a, zOffsetRatio);
                     pla.SortDepth = (float)Math.Sin((a + (b - a) * 0.5f) * ChartMath.DegreesToRadians) * Depth * 0.01;
                     pla.OutlinePen = this.OutlinePen;
                     pla.FillBrush = this.FillBrush;
@@ -773,7 +773,7 @@ internal class PieSlice
 
             if (Depth > 0)
             {
-                ArcSurface pla1 = new ArcSurface(CenterX, CenterY, boundingRect1, startAngle, sweepAngle, zOffsetRatio);
+                ArcSurface pla1 = new ArcSurface(CenterX, CenterY, innerRect, startAngle, sweepAngle, zOffsetRatio);
                 pla1.SortDepth = midSine * Depth * 0.01;
                 pla1.OutlinePen = this.OutlinePen;
                 pla1.FillBrush = this.FillBrush;
@@ -795,7 +795,7 @@ internal class PieSlice
 
             if (Depth > 0)
             {
-                ArcSurface pla1 = new ArcSurface(CenterX, CenterY, boundingRect1, 0, 180, zOffsetRatio);
+                ArcSurface pla1 = new ArcSurface(CenterX, CenterY, innerRect, 0, 180, zOffsetRatio);
                 pla1.SortDepth = midSine * Depth * 0.01;
                 pla1.OutlinePen = this.OutlinePen;
                 pla1.FillBrush = this.FillBrush;
@@ -822,7 +822,7 @@ internal class PieSlice
 
                 if (Depth > 0)
                 {
-                    ArcSurface pla1 = new ArcSurface(CenterX, CenterY, boundingRect1, startAngle, 180 - startAngle, zOffsetRatio);
+                    ArcSurface pla1 = new ArcSurface(CenterX, CenterY, innerRect, startAngle, 180 - startAngle, zOffsetRatio);
                     pla1.SortDepth = (pla.SortDepth * Depth * 0.01);
                     pla1.OutlinePen = this.OutlinePen;
                     pla1.FillBrush = this.FillBrush;
@@ -850,7 +850,7 @@ internal class PieSlice
 
                 if (Depth > 0)
                 {
-                    ArcSurface pla1 = new ArcSurface(CenterX, CenterY, boundingRect1, 0, startAngle + sweepAngle - 360, zOffsetRatio);
+                    ArcSurface pla1 = new ArcSurface(CenterX, CenterY, innerRect, 0, startAngle + sweepAngle - 360, zOffsetRatio);
                     pla1.SortDepth = (pla.SortDepth * Depth * 0.01);
                     pla1.OutlinePen = this.OutlinePen;
                     pla1.FillBrush = this.FillBrush;
