@@ -315,11 +315,11 @@ internal partial class LocalizationManager
 					if (obj is Hashtable)
 					{
 						Hashtable ihash = obj as Hashtable;
-						string[] keys2 = new string[ihash.Count];
-						ihash.Keys.CopyTo(keys2, 0);
-						foreach (string k2 in keys2)
+						string[] innerKeys = new string[ihash.Count];
+						ihash.Keys.CopyTo(innerKeys, 0);
+						foreach (string innerKey in innerKeys)
 						{
-							ihash[k2] = null;
+							ihash[innerKey] = null;
 						}
 					}
 				}
@@ -569,10 +569,10 @@ internal partial class LocalizationManager
 				// one, otherwise by the original text.
 				string defStr = localizedStr == null ? key : localizedStr;
 
-				string localizedStr2 = hashForm[defStr] as string;
-				if (localizedStr2 != null)
+				string formText = hashForm[defStr] as string;
+				if (formText != null)
 				{
-					localizedStr = localizedStr2;
+					localizedStr = formText;
 				}
 			}
 		}
