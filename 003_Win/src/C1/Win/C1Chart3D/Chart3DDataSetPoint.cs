@@ -44,28 +44,28 @@ namespace C1.Win.C1Chart3D
 		internal void ReindexPoints()
 		{
 			int count = 0;
-			foreach (Chart3DPointSeries pdcs in SeriesCollection)
+			foreach (Chart3DPointSeries series in SeriesCollection)
 			{
-				pdcs.owner = this;
-				if (pdcs.pointValues != null)
-					count += pdcs.pointValues.Length;
+				series.owner = this;
+				if (series.pointValues != null)
+					count += series.pointValues.Length;
 			}
 			arrPoints = (GridPoint[])Array.CreateInstance(typeof(GridPoint), count);
-			int registr = 0;
+			int filled = 0;
 			for (int i=0; i<SeriesCollection.Count; i++)
 			{
-				Chart3DPointSeries pdcs = SeriesCollection[i];
-				pdcs.pointOffset = registr;
-				if (pdcs.pointValues != null)
+				Chart3DPointSeries series = SeriesCollection[i];
+				series.pointOffset = filled;
+				if (series.pointValues != null)
 				{
-					for (int j=0; j<pdcs.pointValues.Length; j++)
+					for (int j=0; j<series.pointValues.Length; j++)
 					{
-						arrPoints[registr] = new GridPoint(pdcs.pointValues[j]);
+						arrPoints[filled] = new GridPoint(series.pointValues[j]);
 						// For point data, HashValue holds the series index, which is used as the
 						// row, and ColumnIndex holds the point's position within its series.
-						arrPoints[registr].HashValue = i;
-						arrPoints[registr].ColumnIndex = j;
-						registr++;
+						arrPoints[filled].HashValue = i;
+						arrPoints[filled].ColumnIndex = j;
+						filled++;
 					}
 				}
 			}
@@ -76,28 +76,28 @@ namespace C1.Win.C1Chart3D
 		{
 			int count = 0;
 
-			foreach (Chart3DPointSeries pdcs in SeriesCollection)
-				if (pdcs.pointValues != null)
-					count += pdcs.pointValues.Length;
+			foreach (Chart3DPointSeries series in SeriesCollection)
+				if (series.pointValues != null)
+					count += series.pointValues.Length;
 			
 			arrPoints = (GridPoint[])Array.CreateInstance(typeof(GridPoint), count);
-			int registr = 0;
+			int filled = 0;
 			for (int i=0; i<SeriesCollection.Count; i++)
 			{
-				Chart3DPointSeries pdcs = SeriesCollection[i];
-				pdcs.pointOffset = registr;
-				if (pdcs.pointValues != null)
+				Chart3DPointSeries series = SeriesCollection[i];
+				series.pointOffset = filled;
+				if (series.pointValues != null)
 				{
-					for (int j=0; j<pdcs.pointValues.Length; j++)
+					for (int j=0; j<series.pointValues.Length; j++)
 					{
-						arrPoints[registr] = new GridPoint(pdcs.pointValues[j]);
-						arrPoints[registr].HashValue = i;
-						arrPoints[registr].ColumnIndex = j;
-						registr++;
+						arrPoints[filled] = new GridPoint(series.pointValues[j]);
+						arrPoints[filled].HashValue = i;
+						arrPoints[filled].ColumnIndex = j;
+						filled++;
 					}
 				}
 				// Once the collection's order is final, every cached series index is refreshed.
-				pdcs.cachedIndex = i;
+				series.cachedIndex = i;
 			}
 
 			_fExtremaIsCorrect = false;
@@ -126,13 +126,13 @@ namespace C1.Win.C1Chart3D
 
 		internal void ReplaceSeriesPoints(int serIndex, Chart3DPoint[] points)
 		{
-			int i, registr = 0, countPoints = 0;
+			int i, filled = 0, countPoints = 0;
 			if (arrPoints != null) 
 				countPoints = arrPoints.Length;
-			Chart3DPointSeries pdcs = SeriesCollection[serIndex];
+			Chart3DPointSeries series = SeriesCollection[serIndex];
 			// New length equals the old total minus this series' old count plus the count of the
 			// new points.
-			int n = countPoints - pdcs.PointCount + points.Length;
+			int n = countPoints - series.PointCount + points.Length;
 			GridPoint[]  tmp = (GridPoint[])Array.CreateInstance(typeof(GridPoint), n);
 			if (arrPoints != null)
 			{
@@ -142,16 +142,16 @@ namespace C1.Win.C1Chart3D
 				for (i=0; i<countPoints; i++)
 					if (arrPoints[i].HashValue != serIndex)
 					{
-						tmp[registr] = arrPoints[i];
-						registr++;
+						tmp[filled] = arrPoints[i];
+						filled++;
 					}
 			}
 			// The loop runs over every one of the new points.
 			for (i=0; i<points.Length; i++)
 			{
-				tmp[i+registr] = new GridPoint(points[i]);
-				tmp[i+registr].HashValue = serIndex;
-				tmp[i+registr].ColumnIndex = i;
+				tmp[i+filled] = new GridPoint(points[i]);
+				tmp[i+filled].HashValue = serIndex;
+				tmp[i+filled].ColumnIndex = i;
 			}
 			arrPoints = tmp;
 			_fExtremaIsCorrect = false;
@@ -159,29 +159,29 @@ namespace C1.Win.C1Chart3D
 		internal void InsertSeries(int index, Chart3DPoint[] points)
 		{
 			int i;
-			Chart3DPointSeries pdcs = new Chart3DPointSeries(this);
-			pdcs.pointOffset = 0;
-			pdcs.pointValues = points;
+			Chart3DPointSeries series = new Chart3DPointSeries(this);
+			series.pointOffset = 0;
+			series.pointValues = points;
 			if (arrPoints != null) 
-				pdcs.pointOffset = arrPoints.Length;
-			GridPoint[]  tmp = (GridPoint[])Array.CreateInstance(typeof(GridPoint), pdcs.pointOffset + pdcs.PointCount);
+				series.pointOffset = arrPoints.Length;
+			GridPoint[]  tmp = (GridPoint[])Array.CreateInstance(typeof(GridPoint), series.pointOffset + series.PointCount);
 			if (arrPoints != null)
-				for (i=0; i<pdcs.pointOffset; i++)
+				for (i=0; i<series.pointOffset; i++)
 					tmp[i] = arrPoints[i];
 			arrPoints = tmp;
 			suppressRebuild = true;
-			seriesCollection.Insert(index, pdcs);
+			seriesCollection.Insert(index, series);
 			suppressRebuild = false;
 			// Earlier points belonging to series at or after the insert index have their series
 			// index shifted up by one.
-			for (i=0; i<pdcs.pointOffset; i++)
+			for (i=0; i<series.pointOffset; i++)
 				if (arrPoints[i].HashValue >= index)
 					arrPoints[i].HashValue++;
-			for (i=0; i<pdcs.PointCount; i++)
+			for (i=0; i<series.PointCount; i++)
 			{
-				arrPoints[i + pdcs.pointOffset] = new GridPoint(points[i]);
-				arrPoints[i + pdcs.pointOffset].HashValue = index;
-				arrPoints[i + pdcs.pointOffset].ColumnIndex = i;
+				arrPoints[i + series.pointOffset] = new GridPoint(points[i]);
+				arrPoints[i + series.pointOffset].HashValue = index;
+				arrPoints[i + series.pointOffset].ColumnIndex = i;
 			}
 			_fExtremaIsCorrect = false;
 		}
