@@ -245,16 +245,16 @@ namespace C1.Win.C1Chart3D
 				{
 					for (int i=0; i<cs.Count; i++)
 					{
-						bool fBing = false;
+						bool taken = false;
 						foreach(object o in owner.SeriesCollection)
 						{
 							if (((Chart3DPointSeries)o).styleSlot == i)
 							{
-								fBing = true;
+								taken = true;
 								break;
 							}
 						}
-						if (!fBing)
+						if (!taken)
 						{
 							styleSlot = i;
 							break;
