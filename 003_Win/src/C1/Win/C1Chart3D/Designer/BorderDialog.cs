@@ -99,25 +99,25 @@ namespace C1.Win.C1Chart3D.Designer
 		}
 
 		// The corner radii: top left, top right, bottom right and bottom left.
-		internal int Nopop
+		internal int TopLeftRadius
 		{
 			get { return (int)_radii[0].Value; }
 			set { _radii[0].Value = Clamp(_radii[0], value); }
 		}
 
-		internal int NumVal
+		internal int TopRightRadius
 		{
 			get { return (int)_radii[1].Value; }
 			set { _radii[1].Value = Clamp(_radii[1], value); }
 		}
 
-		internal int CornOut
+		internal int BottomRightRadius
 		{
 			get { return (int)_radii[2].Value; }
 			set { _radii[2].Value = Clamp(_radii[2], value); }
 		}
 
-		internal int CornIn
+		internal int BottomLeftRadius
 		{
 			get { return (int)_radii[3].Value; }
 			set { _radii[3].Value = Clamp(_radii[3], value); }

@@ -449,10 +449,10 @@ namespace C1.Win.C1Chart3D.Designer
 							dlg3.BorderStyle = (BorderStyleEnum)rect.ChartStyle.Border.BorderStyle;
 							dlg3.LineColor = rect.ChartStyle.Border.Color;
 							dlg3.Thickness = rect.ChartStyle.Border.Thickness;
-							dlg3.Nopop = rect.ChartStyle.Border.TopLeftRadius;
-							dlg3.NumVal = rect.ChartStyle.Border.TopRightRadius;
-							dlg3.CornOut = rect.ChartStyle.Border.BottomRightRadius;
-							dlg3.CornIn = rect.ChartStyle.Border.BottomLeftRadius;
+							dlg3.TopLeftRadius = rect.ChartStyle.Border.TopLeftRadius;
+							dlg3.TopRightRadius = rect.ChartStyle.Border.TopRightRadius;
+							dlg3.BottomRightRadius = rect.ChartStyle.Border.BottomRightRadius;
+							dlg3.BottomLeftRadius = rect.ChartStyle.Border.BottomLeftRadius;
 							m_crect = rect;
 
 							Rectangle r1 = button.ButtonBounds;
@@ -497,10 +497,10 @@ namespace C1.Win.C1Chart3D.Designer
 				m_crect.ChartStyle.Border.BorderStyle  = (C1.Win.C1ChartBase.BorderStyleEnum)dlg.BorderStyle;
 				m_crect.ChartStyle.Border.Color = dlg.LineColor;
 				m_crect.ChartStyle.Border.Thickness = dlg.Thickness;
-				m_crect.ChartStyle.Border.TopLeftRadius = dlg.Nopop;
-				m_crect.ChartStyle.Border.TopRightRadius = dlg.NumVal;
-				m_crect.ChartStyle.Border.BottomRightRadius = dlg.CornOut;
-				m_crect.ChartStyle.Border.BottomLeftRadius = dlg.CornIn;
+				m_crect.ChartStyle.Border.TopLeftRadius = dlg.TopLeftRadius;
+				m_crect.ChartStyle.Border.TopRightRadius = dlg.TopRightRadius;
+				m_crect.ChartStyle.Border.BottomRightRadius = dlg.BottomRightRadius;
+				m_crect.ChartStyle.Border.BottomLeftRadius = dlg.BottomLeftRadius;
 				control.ForceInvalidate();
 				m_inUI = false;
 				NotifyChanges();
