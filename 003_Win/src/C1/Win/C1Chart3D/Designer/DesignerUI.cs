@@ -397,17 +397,17 @@ namespace C1.Win.C1Chart3D.Designer
 						// dialog are ignored; it is cleared on every path after the dialog
 						// returns.
 						m_inUI = true;
-						FontDialog dlg1 = new FontDialog();
-						dlg1.Font = rect.ChartStyle.Font;
-						dlg1.Color = rect.ChartStyle.ForeColor;
-						dlg1.ShowColor = true;
-						if(dlg1.ShowDialog() == DialogResult.OK)
+						FontDialog fontDialog = new FontDialog();
+						fontDialog.Font = rect.ChartStyle.Font;
+						fontDialog.Color = rect.ChartStyle.ForeColor;
+						fontDialog.ShowColor = true;
+						if(fontDialog.ShowDialog() == DialogResult.OK)
 						{
 							// m_dispChanges is called before the style is changed, as in every
 							// edit path here.
 							control.m_dispChanges();
-							rect.ChartStyle.Font = dlg1.Font;
-							rect.ChartStyle.ForeColor = dlg1.Color;
+							rect.ChartStyle.Font = fontDialog.Font;
+							rect.ChartStyle.ForeColor = fontDialog.Color;
 							control.ForceInvalidate();
 							NotifyChanges();
 						}
@@ -418,50 +418,50 @@ namespace C1.Win.C1Chart3D.Designer
 						if(rect == null)
 							return;
 						m_inUI = true;
-						FillPickerForm dlg2 = new FillPickerForm(null);
-						dlg2.FirstColor = rect.ChartStyle.BackColor;
-						dlg2.SecondColor = rect.ChartStyle.BackColor2;
-						dlg2.GradientStyle = (C1.Win.C1Chart.GradientStyleEnum)rect.ChartStyle.GradientStyle;
-						dlg2.HatchStyle = (C1.Win.C1Chart.HatchStyleEnum)rect.ChartStyle.HatchStyle;
-						dlg2.Opaque = rect.ChartStyle.Opaque;
+						FillPickerForm fillPicker = new FillPickerForm(null);
+						fillPicker.FirstColor = rect.ChartStyle.BackColor;
+						fillPicker.SecondColor = rect.ChartStyle.BackColor2;
+						fillPicker.GradientStyle = (C1.Win.C1Chart.GradientStyleEnum)rect.ChartStyle.GradientStyle;
+						fillPicker.HatchStyle = (C1.Win.C1Chart.HatchStyleEnum)rect.ChartStyle.HatchStyle;
+						fillPicker.Opaque = rect.ChartStyle.Opaque;
 						// The fill dialog does not block, so the target part is kept in m_crect
 						// for BackColorDlgClose.
 						m_crect = rect;
 
 						Rectangle r = button.ButtonBounds;
 						r = RectangleToScreen(r);
-						dlg2.Location = new Point(r.Left, r.Bottom);
+						fillPicker.Location = new Point(r.Left, r.Bottom);
 						// m_inUI stays true until the close handler runs.
-						dlg2.WaitForClose = false;
-						dlg2.Closing += new System.ComponentModel.CancelEventHandler(this.BackColorDlgClose);
-						PlaceDialog(dlg2);
-						dlg2.ShowPicker();
+						fillPicker.WaitForClose = false;
+						fillPicker.Closing += new System.ComponentModel.CancelEventHandler(this.BackColorDlgClose);
+						PlaceDialog(fillPicker);
+						fillPicker.ShowPicker();
 						break;
 					case 2:
 						rect = Selection;
 						if(rect != null)
 						{
 							m_inUI = true;
-							BorderDialog dlg3 = new BorderDialog(null);
-							dlg3.SetBorderThicknesses(rect.ChartStyle.Border.ThicknessLimit, rect.ChartStyle.Border.RadiusLimit);
+							BorderDialog borderDialog = new BorderDialog(null);
+							borderDialog.SetBorderThicknesses(rect.ChartStyle.Border.ThicknessLimit, rect.ChartStyle.Border.RadiusLimit);
 							// Extra height added to the border dialog before it is placed.
-							dlg3.Height += 8;
-							dlg3.BorderStyle = (BorderStyleEnum)rect.ChartStyle.Border.BorderStyle;
-							dlg3.LineColor = rect.ChartStyle.Border.Color;
-							dlg3.Thickness = rect.ChartStyle.Border.Thickness;
-							dlg3.TopLeftRadius = rect.ChartStyle.Border.TopLeftRadius;
-							dlg3.TopRightRadius = rect.ChartStyle.Border.TopRightRadius;
-							dlg3.BottomRightRadius = rect.ChartStyle.Border.BottomRightRadius;
-							dlg3.BottomLeftRadius = rect.ChartStyle.Border.BottomLeftRadius;
+							borderDialog.Height += 8;
+							borderDialog.BorderStyle = (BorderStyleEnum)rect.ChartStyle.Border.BorderStyle;
+							borderDialog.LineColor = rect.ChartStyle.Border.Color;
+							borderDialog.Thickness = rect.ChartStyle.Border.Thickness;
+							borderDialog.TopLeftRadius = rect.ChartStyle.Border.TopLeftRadius;
+							borderDialog.TopRightRadius = rect.ChartStyle.Border.TopRightRadius;
+							borderDialog.BottomRightRadius = rect.ChartStyle.Border.BottomRightRadius;
+							borderDialog.BottomLeftRadius = rect.ChartStyle.Border.BottomLeftRadius;
 							m_crect = rect;
 
 							Rectangle r1 = button.ButtonBounds;
 							r1 = RectangleToScreen(r1);
-							dlg3.Location = new Point(r1.Left, r1.Bottom);
-							dlg3.WaitForClose = false;
-							dlg3.Closing += new System.ComponentModel.CancelEventHandler(this.BorderDlgClose);
-							PlaceDialog(dlg3);
-							dlg3.ShowBorderDialog();
+							borderDialog.Location = new Point(r1.Left, r1.Bottom);
+							borderDialog.WaitForClose = false;
+							borderDialog.Closing += new System.ComponentModel.CancelEventHandler(this.BorderDlgClose);
+							PlaceDialog(borderDialog);
+							borderDialog.ShowBorderDialog();
 						}
 						break;
 					default:
