@@ -236,7 +236,7 @@ namespace C1.Win.C1Chart3D.Designer
 
 			wnd = new ToolbarButton(ChartImages.ChartType32x32Images, true);
 			wnd.ToolTip = LocalizationManager.GetString("Chart type");
-			wnd.DropDownMenu = shape; 
+			wnd.DropDownMenu = TypeMenu; 
 			wnd.ImageSize = new Size(32, 32);
 			// Hidden until the open button runs ShowToolbar(true).
 			wnd.Visible = false;
@@ -244,7 +244,7 @@ namespace C1.Win.C1Chart3D.Designer
 			MainToolbar.Items.Add(wnd);
 			wnd = new ToolbarButton(ChartImages.Bar32x32Images, true);
 			wnd.ToolTip = LocalizationManager.GetString("Chart sub-type");
-			wnd.DropDownMenu = get_gallery; 
+			wnd.DropDownMenu = SubTypeMenu; 
 			wnd.ImageSize = new Size(32, 32);
 			wnd.Visible = false;
 			MainToolbar.Items.Add(wnd);
@@ -253,7 +253,7 @@ namespace C1.Win.C1Chart3D.Designer
 			wnd.ImageSize = new Size(24, 24);
 			wnd.ToolTip = LocalizationManager.GetString("Layout");
 			wnd.Visible = false;
-			wnd.DropDownMenu = tip;
+			wnd.DropDownMenu = LayoutMenu;
 			MainToolbar.Items.Add(wnd);
 			MainToolbar.BeforePaint2 += new EventHandler(ChangeToolImageIndex);
 
@@ -276,7 +276,7 @@ namespace C1.Win.C1Chart3D.Designer
 			wnd.Clicked += new EventHandler(update);
 			SecondaryToolbar.Items.Add(wnd);
 			wnd = new ToolbarButton("", true);
-			wnd.DropDownMenu = get_internal_menu;
+			wnd.DropDownMenu = DockingMenu;
 			SecondaryToolbar.Items.Add(wnd);
 
 			foreach(ToolbarButton dk in MainToolbar.Items)
@@ -340,16 +340,16 @@ namespace C1.Win.C1Chart3D.Designer
 					Image[] imgs = getMenuResource(first_btn_idx, false);
 					MainToolbar.Items[2].Images = imgs;
 					MainToolbar.Items[2].ImageIndex = second_btn_idx;
-					// Rebuilds the sub-type menu only once it exists; before that the get_gallery
+					// Rebuilds the sub-type menu only once it exists; before that the SubTypeMenu
 					// getter builds it from the current type.
-					if (has_menu != null)
+					if (subTypeMenu != null)
 					{
-						has_menu.Items.Clear();
+						subTypeMenu.Items.Clear();
 						for (int i = 0; i < imgs.Length; i++)
 						{
 							// Uses imgs.Length as the count, so imgs and chartTab's row for this
 							// type must have equal length.
-							has_menu.Items.Add(Barobj.GetString(chartTab[MainToolbar.Items[1].ImageIndex][i]), imgs[i], new EventHandler(get_gallery_handler));
+							subTypeMenu.Items.Add(TypeApplier.GetString(chartTab[MainToolbar.Items[1].ImageIndex][i]), imgs[i], new EventHandler(ChangeSubType));
 						}
 					}
 				}
@@ -506,50 +506,50 @@ namespace C1.Win.C1Chart3D.Designer
 				NotifyChanges();
 			}
 		}
-		private ChartTypeApplier bar_dlg;
-		private ChartTypeApplier Barobj
+		private ChartTypeApplier typeApplier;
+		private ChartTypeApplier TypeApplier
 		{
 			get
 			{
-				if(bar_dlg == null)
-					bar_dlg = new ChartTypeApplier(control);
-				return bar_dlg;
+				if(typeApplier == null)
+					typeApplier = new ChartTypeApplier(control);
+				return typeApplier;
 			}
 		}
-		private ContextMenuStrip has_shape;
+		private ContextMenuStrip typeMenu;
 		/// <summary>
 		/// Menu items follow types and ChartTypeImages, so their index is the chart-type index used
 		/// in chartTab.
 		/// </summary>
-		private ContextMenuStrip shape
+		private ContextMenuStrip TypeMenu
 		{
 			get
 			{
-				if(has_shape == null)
+				if(typeMenu == null)
 				{
-					has_shape = new ContextMenuStrip();
+					typeMenu = new ContextMenuStrip();
 					for(int i = 0; i < ChartImages.ChartTypeImages.Length; i++)
-				        has_shape.Items.Add(types[i], ChartImages.ChartTypeImages[i], new EventHandler(change_shape));
-					has_shape.ImageScalingSize = new Size(64, 64);
+				        typeMenu.Items.Add(types[i], ChartImages.ChartTypeImages[i], new EventHandler(ChangeType));
+					typeMenu.ImageScalingSize = new Size(64, 64);
 				}
-				return has_shape;
+				return typeMenu;
 			}
 		}
-		private void change_shape(object sender, EventArgs e)
+		private void ChangeType(object sender, EventArgs e)
 		{
 			ToolStripMenuItem item = sender as ToolStripMenuItem;
 			if(item != null)
 			{
-				int change_shape_index = shape.Items.IndexOf(item);
-				if(change_shape_index >= 0)
+				int typeIndex = TypeMenu.Items.IndexOf(item);
+				if(typeIndex >= 0)
 				{
-					Image[] imgs = getMenuResource(change_shape_index, true);
+					Image[] imgs = getMenuResource(typeIndex, true);
 					// Changing the type selects its first sub-type, chartTab[type][0].
-					MainToolbar.Items[1].ImageIndex = change_shape_index;
+					MainToolbar.Items[1].ImageIndex = typeIndex;
 					MainToolbar.Items[2].Images = imgs;
 					MainToolbar.Items[2].ImageIndex = 0;
-					ChartTypeApplier o = Barobj;
-					o.SelectType(chartTab[change_shape_index][0]);
+					ChartTypeApplier o = TypeApplier;
+					o.SelectType(chartTab[typeIndex][0]);
 					o.Update(control);
 					NotifyChanges();
 				}
@@ -573,36 +573,36 @@ namespace C1.Win.C1Chart3D.Designer
 			sf.Dispose();
 		}
 		
-		private ContextMenuStrip has_menu;
+		private ContextMenuStrip subTypeMenu;
 		/// <summary>
 		/// Built on first use from the current type's images and labels. Later type changes refill
 		/// it in ChangeToolImageIndex.
 		/// </summary>
-		private ContextMenuStrip get_gallery
+		private ContextMenuStrip SubTypeMenu
 		{
 			get
 			{
-				if(has_menu == null)
+				if(subTypeMenu == null)
 				{
-					has_menu = new ContextMenuStrip();
+					subTypeMenu = new ContextMenuStrip();
 					Image[] def_imgs = getMenuResource(MainToolbar.Items[1].ImageIndex, false);
 					for (int i = 0; i < def_imgs.Length; i++)
-						has_menu.Items.Add(Barobj.GetString(chartTab[MainToolbar.Items[1].ImageIndex][i]), def_imgs[i], new EventHandler(get_gallery_handler));
-					has_menu.ImageScalingSize = new Size(64, 64);
+						subTypeMenu.Items.Add(TypeApplier.GetString(chartTab[MainToolbar.Items[1].ImageIndex][i]), def_imgs[i], new EventHandler(ChangeSubType));
+					subTypeMenu.ImageScalingSize = new Size(64, 64);
 				}
-				return has_menu;
+				return subTypeMenu;
 			}
 		}
-		private void get_gallery_handler(object sender, EventArgs e)
+		private void ChangeSubType(object sender, EventArgs e)
 		{
 			ToolStripMenuItem item = sender as ToolStripMenuItem;
 			if(item != null)
 			{
-				int index = get_gallery.Items.IndexOf(item);
+				int index = SubTypeMenu.Items.IndexOf(item);
 				if(index >= 0)
 				{
 					MainToolbar.Items[2].ImageIndex = index;
-					ChartTypeApplier o = Barobj;
+					ChartTypeApplier o = TypeApplier;
 					o.SelectType(chartTab[MainToolbar.Items[1].ImageIndex][index]);
 					o.Update(control);
 					NotifyChanges();
@@ -610,34 +610,34 @@ namespace C1.Win.C1Chart3D.Designer
 			}
 		}
 		#region ** Create Context Menu
-		private ContextMenuStrip has_tip;
-		private ContextMenuStrip tip
+		private ContextMenuStrip layoutMenu;
+		private ContextMenuStrip LayoutMenu
 		{
 			get
 			{
-				if(has_tip == null)
+				if(layoutMenu == null)
 				{
-					has_tip = new ContextMenuStrip();
+					layoutMenu = new ContextMenuStrip();
 					
-					has_tip.Items.Add(LocalizationManager.GetString("Header"), null, new EventHandler(ChangeChartTip));
-					has_tip.Items.Add(LocalizationManager.GetString("Footer"), null, new EventHandler(ChangeChartTip));
-					has_tip.Items.Add(LocalizationManager.GetString("Legend"), null, new EventHandler(ChangeChartTip));
-					has_tip.Opening += new CancelEventHandler(adjust_settem_tip);
+					layoutMenu.Items.Add(LocalizationManager.GetString("Header"), null, new EventHandler(ChangeChartTip));
+					layoutMenu.Items.Add(LocalizationManager.GetString("Footer"), null, new EventHandler(ChangeChartTip));
+					layoutMenu.Items.Add(LocalizationManager.GetString("Legend"), null, new EventHandler(ChangeChartTip));
+					layoutMenu.Opening += new CancelEventHandler(LayoutMenu_Opening);
 				}
-				return has_tip;
+				return layoutMenu;
 			}
 		}
 		/// <summary>
 		/// Header and footer show as checked only when visible and their text is not empty,
 		/// matching how ChangeChartTip turns them on.
 		/// </summary>
-		private void adjust_settem_tip(object sender, CancelEventArgs e)
+		private void LayoutMenu_Opening(object sender, CancelEventArgs e)
 		{
 			if(control != null)
 			{
-				((ToolStripMenuItem)has_tip.Items[0]).Checked = (control.Header.Visible && control.Header.Text.Length > 0);
-				((ToolStripMenuItem)has_tip.Items[1]).Checked = (control.Footer.Visible && control.Footer.Text.Length > 0);
-				((ToolStripMenuItem)has_tip.Items[2]).Checked = control.Legend.Visible;
+				((ToolStripMenuItem)layoutMenu.Items[0]).Checked = (control.Header.Visible && control.Header.Text.Length > 0);
+				((ToolStripMenuItem)layoutMenu.Items[1]).Checked = (control.Footer.Visible && control.Footer.Text.Length > 0);
+				((ToolStripMenuItem)layoutMenu.Items[2]).Checked = control.Legend.Visible;
 				// Set while the menu is open; ChangeChartTip clears it.
 				m_inUI = true;
 			}
@@ -717,34 +717,34 @@ namespace C1.Win.C1Chart3D.Designer
 			m_inUI = false;
 		}
 		
-		private ContextMenuStrip has_internal_menu;
-		private ContextMenuStrip get_internal_menu
+		private ContextMenuStrip dockingMenu;
+		private ContextMenuStrip DockingMenu
 		{
 			get
 			{
-				if(has_internal_menu == null)
+				if(dockingMenu == null)
 				{
-					has_internal_menu = new ContextMenuStrip();
-					has_internal_menu.Items.Add(LocalizationManager.GetString("North"), null, new EventHandler(ChangeChartTip));
-					has_internal_menu.Items.Add(LocalizationManager.GetString("South"), null, new EventHandler(ChangeChartTip));
-					has_internal_menu.Items.Add(LocalizationManager.GetString("West"), null, new EventHandler(ChangeChartTip));
-					has_internal_menu.Items.Add(LocalizationManager.GetString("East"), null, new EventHandler(ChangeChartTip));
-					foreach(ToolStripMenuItem item in has_internal_menu.Items)
+					dockingMenu = new ContextMenuStrip();
+					dockingMenu.Items.Add(LocalizationManager.GetString("North"), null, new EventHandler(ChangeChartTip));
+					dockingMenu.Items.Add(LocalizationManager.GetString("South"), null, new EventHandler(ChangeChartTip));
+					dockingMenu.Items.Add(LocalizationManager.GetString("West"), null, new EventHandler(ChangeChartTip));
+					dockingMenu.Items.Add(LocalizationManager.GetString("East"), null, new EventHandler(ChangeChartTip));
+					foreach(ToolStripMenuItem item in dockingMenu.Items)
 						item.CheckOnClick = true;
-					has_internal_menu.Opening += new CancelEventHandler(adjust_settem_internal_menu);
+					dockingMenu.Opening += new CancelEventHandler(DockingMenu_Opening);
 				}
-				return has_internal_menu;
+				return dockingMenu;
 			}
 		}
 		#endregion
-		private void adjust_settem_internal_menu(object sender, CancelEventArgs e)
+		private void DockingMenu_Opening(object sender, CancelEventArgs e)
 		{
 			// Stores the selection for ChangeChartTip; the docking choices apply to this part
 			// only.
 			m_rect = Selection;
 			if(m_rect != null)
 			{
-				foreach(ToolStripMenuItem item in has_internal_menu.Items)
+				foreach(ToolStripMenuItem item in dockingMenu.Items)
 				{
 					item.Checked = false;
 					item.Enabled = true;
@@ -753,16 +753,16 @@ namespace C1.Win.C1Chart3D.Designer
 				switch(m_rect.Compass)
 				{
 					case CompassEnum.North:
-						((ToolStripMenuItem)get_internal_menu.Items[0]).Checked = true;
+						((ToolStripMenuItem)DockingMenu.Items[0]).Checked = true;
 						break;
 					case CompassEnum.South:
-						((ToolStripMenuItem)get_internal_menu.Items[1]).Checked = true;
+						((ToolStripMenuItem)DockingMenu.Items[1]).Checked = true;
 						break;
 					case CompassEnum.West:
-						((ToolStripMenuItem)get_internal_menu.Items[2]).Checked = true;
+						((ToolStripMenuItem)DockingMenu.Items[2]).Checked = true;
 						break;
 					case CompassEnum.East:
-						((ToolStripMenuItem)get_internal_menu.Items[3]).Checked = true;
+						((ToolStripMenuItem)DockingMenu.Items[3]).Checked = true;
 						break;
 				}
 				m_inUI = true;
