@@ -154,16 +154,14 @@ internal class ChartImages
 			if (toolbarImages == null)
 			{
 				ImageList imageList = new ImageList();
-				string sPath = null;
-				sPath = "C1.Win";
-				Stream stream = Assembly.GetManifestResourceStream(sPath + ".C1Chart3D.Designer.Images.toolbar.png");
+				Stream stream = Assembly.GetManifestResourceStream("C1.Win.C1Chart3D.Designer.Images.toolbar.png");
 				// Copies the bitmap so the copy no longer depends on the stream, which is closed
 				// on the next line.
-				Image imgStrip = new Bitmap(new Bitmap(stream));
+				Bitmap imgStrip = new Bitmap(new Bitmap(stream));
 				stream.Close();
 				imageList.ColorDepth = ColorDepth.Depth32Bit;
 				// The top-left pixel of the strip sets the transparent color for every image.
-				imageList.TransparentColor = ((Bitmap)imgStrip).GetPixel(0, 0);
+				imageList.TransparentColor = imgStrip.GetPixel(0, 0);
 				if (imgStrip != null)
 				{
 					// AddStrip splits the strip into images as wide as ImageList.ImageSize, which
