@@ -74,8 +74,8 @@ namespace C1.Win.C1Chart3D
 					// count / d is the fraction of the way from Colors[r] to Colors[r + 1]; with
 					// 100 styles and 3 colors, d is 50, so style 49 is at 49/50 = 0.98 of the way
 					// to its next color.
-					Color tclr = GetTransitionColor(count / d, Colors[r], Colors[r + 1]);
-					if (this[i].FillColor != tclr)
+					Color expected = GetTransitionColor(count / d, Colors[r], Colors[r + 1]);
+					if (this[i].FillColor != expected)
 					{
 						return false;
 					}
@@ -252,10 +252,10 @@ namespace C1.Win.C1Chart3D
 			NotifyEnabled = true;
 		}
 
-		internal void AddRange(Chart3DContourStyle[] cses)
+		internal void AddRange(Chart3DContourStyle[] styles)
 		{
 			// this case is used most likely while serialization
-			InnerList.AddRange(cses);
+			InnerList.AddRange(styles);
 		}
 
 		/// <summary>
