@@ -44,7 +44,7 @@ public class RtfRulesTests
 		{
 			var group = r.Current as RtfGroup;
 			string token = group != null ? (group.IsClosing ? "}" : group is RtfIgnorableGroup ? "{*" : "{")
-				: r.CurrentKind == TokenKind.Text2 ? r.CurrentValue : "\\" + r.CurrentText;
+				: r.CurrentKind == TokenKind.Text ? r.CurrentValue : "\\" + r.CurrentText;
 			seen.Add(token + r.Depth);
 		}
 		Assert.Equal(new[] { "{0", "\\rtf1", "{*1", "\\x2", "y2", "}1", "{1", "\\b2", "x2", "}1", "\\par1", "}0" }, seen);
@@ -66,7 +66,7 @@ public class RtfRulesTests
 		var r = Reader(@"{\rtf1\ansi\ansicpg1252 caf\'e9 \uc1\u8364?}");
 		var text = new StringBuilder();
 		while (r.Read(false, false))
-			if (r.CurrentKind == TokenKind.Text2)
+			if (r.CurrentKind == TokenKind.Text)
 				text.Append(r.CurrentValue);
 		Assert.Equal("caf\u00e9 \u20ac", text.ToString());
 	}

@@ -38,23 +38,23 @@ internal class CharacterStyle : Style2 {
 					this.Id = word.Value;
 				}
 				break;
-			case TokenKind.GroupOpen:
-			case TokenKind.GroupClose:
+			case TokenKind.Group:
+			case TokenKind.IgnorableGroup:
 				if (((RtfGroup)reader.Current).IsClosing) {
 					return;
 				}
 
 				DocumentContext.ThrowIfNotRtf(false);
 				break;
-			case TokenKind.Text2:
+			case TokenKind.Text:
 				name = reader.CurrentValue;
 				break;
-			case TokenKind.End:
+			case TokenKind.Separator:
 				if (name.Length > 0) {
 					this.Name = name;
 				}
 				break;
-			case TokenKind.GroupStart:
+			case TokenKind.LineBreak:
 				break;
 			default:
 				WordDocument.SkipUnknown(reader);

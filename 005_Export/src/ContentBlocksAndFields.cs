@@ -67,14 +67,14 @@ internal class ThemeColor : RtfNode
                         case "ctint": tint = token.Value; break;
                     }
                     break;
-                case TokenKind.End:
+                case TokenKind.Separator:
                     this._color = System.Drawing.Color.FromArgb(alpha, red, green, blue);
                     if (tint != 0)
                     {
                         this._color = ApplyTint(this._color, tint / 255d);
                     }
                     return;
-                case TokenKind.GroupOpen:
+                case TokenKind.Group:
                     RtfGroup group = (RtfGroup)r.Current;
                     if ((depth == r.Depth) && group.IsClosing == true)
                     {
@@ -82,9 +82,9 @@ internal class ThemeColor : RtfNode
                         return;
                     }
                     break;
-                case TokenKind.GroupStart:
+                case TokenKind.LineBreak:
                     break;
-                case TokenKind.Text2:
+                case TokenKind.Text:
                     break;
             }
         }
@@ -341,8 +341,8 @@ internal abstract class RtfContentBlock : RtfObjectCollection, C1.C1Word.Objects
                     }
                     break;
 
-                case TokenKind.GroupOpen:
-                case TokenKind.GroupClose:
+                case TokenKind.Group:
+                case TokenKind.IgnorableGroup:
                     RtfGroup group = (RtfGroup)reader.Current;
 
                     if (depth > reader.Depth && group.IsClosing == true)
@@ -352,8 +352,8 @@ internal abstract class RtfContentBlock : RtfObjectCollection, C1.C1Word.Objects
                     DocumentContext.ThrowIfNotRtf(depth <= reader.Depth);
                     break;
 
-                case TokenKind.GroupStart:
-                case TokenKind.Text2:
+                case TokenKind.LineBreak:
+                case TokenKind.Text:
                     break;
                 default:
                     WordDocument.SkipUnknown(reader);
@@ -577,7 +577,7 @@ internal abstract class RtfContentBlock : RtfObjectCollection, C1.C1Word.Objects
         int depth = r.Depth;
         while (r.Read(false, false))
         {
-            if (r.CurrentKind == TokenKind.GroupOpen || r.CurrentKind == TokenKind.GroupClose)
+            if (r.CurrentKind == TokenKind.Group || r.CurrentKind == TokenKind.IgnorableGroup)
             {
                 RtfGroup group = (RtfGroup)r.Current;
 
@@ -959,7 +959,7 @@ internal class DateValue : RtfNode
                         case "sec": second = token.Value; break;
                     }
                     break;
-                case TokenKind.GroupOpen:
+                case TokenKind.Group:
                     DocumentContext.ThrowIfNotRtf(((RtfGroup)r.Current).IsClosing && year > 0 && month > 0 && day > 0);
                     v = new DateTime(year, month, day, hour, minute, second);
                     return;
@@ -1163,15 +1163,15 @@ internal abstract class FieldBase : RtfNode
                         break;
                     }
 
-                case TokenKind.GroupOpen:
-                case TokenKind.GroupClose:
+                case TokenKind.Group:
+                case TokenKind.IgnorableGroup:
                     if (depth > r.Depth && ((RtfGroup)r.Current).IsClosing == true)
                     {
                         return field;
                     }
                     break;
 
-                case TokenKind.Text2:
+                case TokenKind.Text:
                     {
                         String text = r.CurrentValue.Trim();
                         if (text.Length > 0)
@@ -1265,7 +1265,7 @@ internal abstract class FieldBase : RtfNode
                         break;
                     }
 
-                case TokenKind.GroupStart:
+                case TokenKind.LineBreak:
                     break;
 
                 default:
@@ -1357,7 +1357,7 @@ internal abstract class FieldWithCode : FieldBase, GroupNode, IRtfWritable, ILay
         {
             switch (r.CurrentKind)
             {
-                case TokenKind.Text2:
+                case TokenKind.Text:
                     if (r.CurrentValue != "")
                     {
                         this.Argument = r.CurrentValue.Trim();
@@ -1394,7 +1394,7 @@ internal abstract class FieldWithCode : FieldBase, GroupNode, IRtfWritable, ILay
                             break;
                     }
                     break;
-                case TokenKind.GroupOpen:
+                case TokenKind.Group:
                     RtfGroup group = (RtfGroup)r.Current;
 
                     if (depth > r.Depth && group.IsClosing == true)
@@ -1402,8 +1402,8 @@ internal abstract class FieldWithCode : FieldBase, GroupNode, IRtfWritable, ILay
                         return;
                     }
                     break;
-                case TokenKind.GroupStart:
-                case TokenKind.GroupClose:
+                case TokenKind.LineBreak:
+                case TokenKind.IgnorableGroup:
                     break;
                 default:
                     WordDocument.SkipUnknown(r);

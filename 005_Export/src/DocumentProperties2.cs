@@ -250,7 +250,7 @@ internal class DocumentProperties2 : RtfNode, DocumentProperties
 					}
 					break;
 				}
-				case TokenKind.Text2:
+				case TokenKind.Text:
 				{
 					RtfTextNode text = (RtfTextNode)reader.Current;
 					switch(name)
@@ -296,7 +296,7 @@ internal class DocumentProperties2 : RtfNode, DocumentProperties
 					}
 					break;
 				}
-				case TokenKind.GroupOpen:
+				case TokenKind.Group:
 				{
 					RtfGroup group = (RtfGroup)reader.Current;
 					// The first closing group below the starting depth ends the info group, and
@@ -308,16 +308,16 @@ internal class DocumentProperties2 : RtfNode, DocumentProperties
 					DocumentContext.ThrowIfNotRtf(deep <= reader.Depth);
 					break;
 				}
-				case TokenKind.GroupClose:
+				case TokenKind.IgnorableGroup:
 				{
 					RtfGroup group = (RtfGroup)reader.Current;
 					break;
 				}
-				case TokenKind.GroupStart:
+				case TokenKind.LineBreak:
 				{
 					break;
 				}
-				case TokenKind.End:
+				case TokenKind.Separator:
 				{
 					break;
 				}

@@ -898,7 +898,7 @@ internal class DrawingNode : FieldBase, GroupNode, IRtfWritable
 			TokenKind t = r.CurrentKind;
 			switch (t)
 			{
-				case TokenKind.Text2:
+				case TokenKind.Text:
 					continue;
 				case TokenKind.ControlWord:
 					switch (r.CurrentText)
@@ -957,7 +957,7 @@ internal class DrawingNode : FieldBase, GroupNode, IRtfWritable
 							break;
 					}
 					break;
-				case TokenKind.GroupOpen:
+				case TokenKind.Group:
 					RtfGroup group = (RtfGroup)r.Current;
 					if (level > r.Depth && group.IsClosing)
 					{
@@ -965,8 +965,8 @@ internal class DrawingNode : FieldBase, GroupNode, IRtfWritable
 						return;
 					}
 					break;
-				case TokenKind.GroupStart: continue;
-				case TokenKind.GroupClose:
+				case TokenKind.LineBreak: continue;
+				case TokenKind.IgnorableGroup:
 					continue;
 				default:
 					WordDocument.SkipUnknown(r);

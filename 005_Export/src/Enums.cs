@@ -5,7 +5,7 @@
 
 internal enum TokenKind
 {
-	None, ControlWord, Integer, Text2, GroupOpen, GroupClose, GroupStart, End
+	None, ControlWord, Integer, Text, Group, IgnorableGroup, LineBreak, Separator
 }
 
 internal enum ElementCategory

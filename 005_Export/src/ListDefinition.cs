@@ -195,8 +195,8 @@ internal class ListDefinition: RtfObjectCollection, IRtfListItem
 							continue;
 					}
 				}
-				case TokenKind.GroupOpen:
-				case TokenKind.GroupClose:
+				case TokenKind.Group:
+				case TokenKind.IgnorableGroup:
 				{
 					RtfGroup group = (RtfGroup)reader.Current;
 					if( deep > reader.Depth && group.IsClosing)
@@ -204,11 +204,11 @@ internal class ListDefinition: RtfObjectCollection, IRtfListItem
 					DocumentContext.ThrowIfNotRtf(deep <= reader.Depth);
 					continue;
 				}
-				case TokenKind.GroupStart:
+				case TokenKind.LineBreak:
 				{
 					continue;
 				}
-				case TokenKind.Text2:
+				case TokenKind.Text:
 				{
 					continue;
 				}

@@ -233,8 +233,8 @@ internal class ListLevel : RtfNode
 					}
 					#endregion Control
 					break;
-				case TokenKind.GroupOpen:
-				case TokenKind.GroupClose:
+				case TokenKind.Group:
+				case TokenKind.IgnorableGroup:
 					#region ObenBrace/Closebrace
 					RtfGroup bb = reader.Current as RtfGroup;
 					// Leaving the group that encloses the text ends the read. The trailing ';'
@@ -251,15 +251,15 @@ internal class ListLevel : RtfNode
 
 					#endregion
 					break;
-				case TokenKind.Text2:
+				case TokenKind.Text:
 					#region Text
 					if (!unicode || reader.CurrentValue != "?")
 						sb.Append(reader.CurrentValue);
 					unicode = false;
 					#endregion
 					break;
-				case TokenKind.GroupStart:
-				case TokenKind.End:
+				case TokenKind.LineBreak:
+				case TokenKind.Separator:
 					break;
 
 				default:
@@ -376,8 +376,8 @@ internal class ListLevel : RtfNode
 					}
 					#endregion
 					break;
-				case TokenKind.GroupOpen:
-				case TokenKind.GroupClose:
+				case TokenKind.Group:
+				case TokenKind.IgnorableGroup:
 					#region OpenBrace/CloseBrace
 					RtfGroup bb = reader.Current as RtfGroup;
 					if (level > reader.Depth && bb.IsClosing)
@@ -385,9 +385,9 @@ internal class ListLevel : RtfNode
 					DocumentContext.ThrowIfNotRtf(level <= reader.Depth);
 					#endregion
 					break;
-				case TokenKind.GroupStart:
+				case TokenKind.LineBreak:
 					break;
-				case TokenKind.Text2:
+				case TokenKind.Text:
 					break;
 				default:
 					WordDocument.SkipUnknown(reader);
@@ -676,8 +676,8 @@ internal class ListOverride : RtfNode
 					}
 					#endregion
 					break;
-				case TokenKind.GroupOpen:
-				case TokenKind.GroupClose:
+				case TokenKind.Group:
+				case TokenKind.IgnorableGroup:
 					#region OpenBrace/CloseBrace
 					RtfGroup bb = reader.Current as RtfGroup;
 					if (level > reader.Depth && bb.IsClosing)
@@ -686,9 +686,9 @@ internal class ListOverride : RtfNode
 					DocumentContext.ThrowIfNotRtf(level <= reader.Depth);
 					#endregion
 					break;
-				case TokenKind.GroupStart:
+				case TokenKind.LineBreak:
 					break;
-				case TokenKind.Text2:
+				case TokenKind.Text:
 					break;
 				default:
 					WordDocument.SkipUnknown(reader);

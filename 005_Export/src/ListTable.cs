@@ -86,8 +86,8 @@ internal class ListTable: RtfObjectCollection
 					WordDocument.SkipUnknown(reader);
 					continue;
 				}
-				case TokenKind.GroupOpen:
-				case TokenKind.GroupClose:
+				case TokenKind.Group:
+				case TokenKind.IgnorableGroup:
 				{
 					RtfGroup group = (RtfGroup)reader.Current;
 					if(deep > reader.Depth && group.IsClosing)
@@ -95,11 +95,11 @@ internal class ListTable: RtfObjectCollection
 					DocumentContext.ThrowIfNotRtf(deep <= reader.Depth);
 					continue;
 				}
-				case TokenKind.GroupStart:
+				case TokenKind.LineBreak:
 				{
 					continue;
 				}
-				case TokenKind.Text2:
+				case TokenKind.Text:
 				{
 					continue;
 				}

@@ -54,7 +54,7 @@ internal abstract class BookmarkMarker : RtfNode, ILayoutable, IRtfWritable
 		int depth = reader.Depth;
 		while (reader.Read())
 		{
-			if (reader.CurrentKind == TokenKind.Text2)
+			if (reader.CurrentKind == TokenKind.Text)
 				name = (name ?? string.Empty) + reader.CurrentValue;
 			else if (reader.Current is RtfGroup && ((RtfGroup)reader.Current).IsClosing && reader.Depth < depth)
 				break;

@@ -596,9 +596,9 @@ class Paragraph2: RtfShading, C1.C1Word.Objects.IRtfContent, System.Collections.
                 {
                     switch (reader.CurrentKind)
                     {
-                        case TokenKind.GroupStart:
+                        case TokenKind.LineBreak:
                             continue;
-                        case TokenKind.Text2:
+                        case TokenKind.Text:
                             continue;
                         case TokenKind.ControlWord:
                             switch (reader.CurrentText)
@@ -651,8 +651,8 @@ class Paragraph2: RtfShading, C1.C1Word.Objects.IRtfContent, System.Collections.
 
                             WordDocument.SkipUnknown(reader);
                             continue;
-                        case TokenKind.GroupOpen:
-                        case TokenKind.GroupClose:
+                        case TokenKind.Group:
+                        case TokenKind.IgnorableGroup:
                             RtfGroup group = reader.Current as RtfGroup;
                             if (depth > reader.Depth && group.IsClosing)
                             {

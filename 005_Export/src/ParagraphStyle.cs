@@ -65,23 +65,23 @@ internal class ParagraphStyle : Style2 {
 					break;
 				}
 				break;
-			case TokenKind.GroupOpen:
-			case TokenKind.GroupClose:
+			case TokenKind.Group:
+			case TokenKind.IgnorableGroup:
 				if (((RtfGroup)reader.Current).IsClosing) {
 					return;
 				}
 
 				DocumentContext.ThrowIfNotRtf(depth >= reader.Depth);
 				break;
-			case TokenKind.Text2:
+			case TokenKind.Text:
 				name = reader.CurrentValue;
 				break;
-			case TokenKind.End:
+			case TokenKind.Separator:
 				if (name.Length > 0) {
 					base.Name = name;
 				}
 				break;
-			case TokenKind.GroupStart:
+			case TokenKind.LineBreak:
 				break;
 			default:
 				WordDocument.SkipUnknown(reader);

@@ -111,7 +111,7 @@ class PropertyBag: RtfNode, System.Collections.IEnumerable
         {
             switch (reader.CurrentKind)
             {
-                case TokenKind.Text2:
+                case TokenKind.Text:
                     if (reader.CurrentValue != string.Empty)
                     {
                         if (readingName)
@@ -154,7 +154,7 @@ class PropertyBag: RtfNode, System.Collections.IEnumerable
                 case TokenKind.Integer:
                     WordDocument.SkipUnknown(reader);
                     continue;
-                case TokenKind.GroupOpen:
+                case TokenKind.Group:
                     RtfGroup group = (RtfGroup)reader.Current;
                     if (depth > reader.Depth && group.IsClosing)
                     {
@@ -164,7 +164,7 @@ class PropertyBag: RtfNode, System.Collections.IEnumerable
                     {
                         continue;
                     }
-                case TokenKind.GroupStart:
+                case TokenKind.LineBreak:
                     continue;
             }
             WordDocument.SkipUnknown(reader);

@@ -473,7 +473,7 @@ internal class RtfCell : AlignedItem
 		{
 			switch (r.CurrentKind)
 			{
-				case TokenKind.Text2:
+				case TokenKind.Text:
 					if (r.CurrentValue != "")
 					{
 						r.ReadToken();
@@ -541,12 +541,12 @@ internal class RtfCell : AlignedItem
 					r.ReadToken();
 					b = true;
 					break;
-				case TokenKind.GroupOpen:
-				case TokenKind.GroupClose:
+				case TokenKind.Group:
+				case TokenKind.IgnorableGroup:
 					if (nArB < r.Depth)
 						return;
 					break;
-				case TokenKind.GroupStart:
+				case TokenKind.LineBreak:
 					break;
 
 				default:
@@ -802,10 +802,10 @@ internal class RtfCell : AlignedItem
 					if (!this.ReadCellProperty(r))
 						WordDocument.SkipUnknown(r);
 					break;
-				case TokenKind.GroupStart:
-				case TokenKind.GroupOpen:
-				case TokenKind.GroupClose:
-				case TokenKind.Text2:
+				case TokenKind.LineBreak:
+				case TokenKind.Group:
+				case TokenKind.IgnorableGroup:
+				case TokenKind.Text:
 					break;
 				default:
 					WordDocument.SkipUnknown(r);

@@ -24,18 +24,18 @@ internal class RtfColorTable : RtfObjectCollection
 					bFirst = false;
 					break;
 
-				case TokenKind.GroupOpen:
+				case TokenKind.Group:
 					if (((RtfGroup)r.Current).IsClosing)
 						return;
 					DocumentContext.ThrowIfNotRtf(false);
 					break;
 
-				case TokenKind.End:
+				case TokenKind.Separator:
 					bFirst = false;
 					break;
 
-				case TokenKind.GroupStart:
-				case TokenKind.Text2:
+				case TokenKind.LineBreak:
+				case TokenKind.Text:
 					break;
 
 				default:

@@ -73,12 +73,12 @@ class RtfColumns : RtfObjectCollection
                             return;
                     }
                     break;
-                case TokenKind.Text2:
+                case TokenKind.Text:
                     if (reader.CurrentValue == "")
                         break;
                     reader.PushBack();
                     return;
-                case TokenKind.GroupStart:
+                case TokenKind.LineBreak:
                     break;
                 default:
                     reader.PushBack();

@@ -19,7 +19,7 @@ internal class FontTable : RtfObjectCollection
     {
       switch(reader.CurrentKind)
       {
-        case TokenKind.GroupOpen:
+        case TokenKind.Group:
           if(((RtfGroup)reader.Current).IsClosing) return;
           RtfFont font = new RtfFont();
           font.ReadRtf(reader);
@@ -300,7 +300,7 @@ internal class RtfFont : RtfNode
               break;
           }
           continue;
-        case TokenKind.Text2:
+        case TokenKind.Text:
           RtfTextNode text = (RtfTextNode)reader.Current;
           if(depth != reader.Depth || _name != "") continue;
           _name = text.Value.Trim(new char[] { ' ', ';' });
@@ -317,7 +317,7 @@ internal class RtfFont : RtfNode
               break;
           }
           continue;
-        case TokenKind.GroupOpen:
+        case TokenKind.Group:
           RtfGroup group = (RtfGroup)reader.Current;
           if(depth - 1 >= reader.Depth && group.IsClosing)
           {
@@ -328,9 +328,9 @@ internal class RtfFont : RtfNode
           }
           DocumentContext.ThrowIfNotRtf(depth >= reader.Depth);
           continue;
-        case TokenKind.GroupClose:
-        case TokenKind.GroupStart:
-        case TokenKind.End:
+        case TokenKind.IgnorableGroup:
+        case TokenKind.LineBreak:
+        case TokenKind.Separator:
           continue;
       }
       WordDocument.SkipUnknown(reader);

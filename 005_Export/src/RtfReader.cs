@@ -77,7 +77,7 @@ internal class RtfReader : RtfReaderBase
 			}
 			stateStack.Clear();
 			stateStack.Push(token);
-			if (skipLineBreaks && token.Kind == TokenKind.GroupStart)
+			if (skipLineBreaks && token.Kind == TokenKind.LineBreak)
 				continue;
 			return true;
 		}
@@ -166,7 +166,7 @@ internal class RtfReader : RtfReaderBase
 			return group != null && !group.IsClosing && !(group is RtfIgnorableGroup);
 		}
 	}
-	public bool IsGroupOpen
+	public bool IsIgnorableGroupStart
 	{
 		get
 		{
@@ -180,9 +180,9 @@ internal class RtfReader : RtfReaderBase
 		get { return cursor >= 0 && cursor < ignorable.Count && ignorable[cursor]; }
 	}
 
-	public bool IsEnd
+	public bool IsAtSeparator
 	{
-		get { return CurrentKind == TokenKind.End; }
+		get { return CurrentKind == TokenKind.Separator; }
 	}
 	#endregion
 

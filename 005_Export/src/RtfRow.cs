@@ -439,14 +439,14 @@ class RtfRow : AlignedItem
                             break;
                     }
                     break;
-                case TokenKind.GroupOpen:
-                case TokenKind.GroupClose:
+                case TokenKind.Group:
+                case TokenKind.IgnorableGroup:
                     if (scopeLevel <= reader.Depth)
                         continue;
                     return;
-                case TokenKind.GroupStart:
+                case TokenKind.LineBreak:
                     continue;
-                case TokenKind.Text2:
+                case TokenKind.Text:
                     continue;
                 default:
                     WordDocument.SkipUnknown(reader);

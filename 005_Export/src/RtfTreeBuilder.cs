@@ -30,7 +30,7 @@ internal class RtfLineBreak : RtfNode2
 
 	public override TokenKind Kind
 	{
-		get { return TokenKind.GroupStart; }
+		get { return TokenKind.LineBreak; }
 	}
 
 	public override string ToString()
@@ -47,7 +47,7 @@ internal class RtfSeparator : RtfNode2
 
 	public override TokenKind Kind
 	{
-		get { return TokenKind.End; }
+		get { return TokenKind.Separator; }
 	}
 
 	public override string ToString()
@@ -80,7 +80,7 @@ internal class RtfGroup : RtfNode2
 
 	public override TokenKind Kind
 	{
-		get { return TokenKind.GroupOpen; }
+		get { return TokenKind.Group; }
 	}
 	
 	public override string ToString()
@@ -101,7 +101,7 @@ internal class RtfIgnorableGroup : RtfGroup
 
 	public override TokenKind Kind
 	{
-		get { return TokenKind.GroupClose; }
+		get { return TokenKind.IgnorableGroup; }
 	}
 
 	public override string ToString()
@@ -156,7 +156,7 @@ internal class RtfTextNode : RtfValueNode
 
 	public override TokenKind Kind
 	{
-		get { return TokenKind.Text2; }
+		get { return TokenKind.Text; }
 	}
 
 	public override string ToString()

@@ -85,8 +85,8 @@ internal class StyleSheet : RtfObjectCollection {
         // The control word "\cs" is carrying character style number (ISCS) value.
         while (reader.Read(true, false)) {
             switch (reader.CurrentKind) {
-                case (TokenKind.GroupOpen):
-                case (TokenKind.GroupClose): {
+                case (TokenKind.Group):
+                case (TokenKind.IgnorableGroup): {
                         RtfGroup group = (RtfGroup)(reader.Current);
                         // Depth falling below the starting depth on a closing group means the
                         // style sheet group itself has ended.
@@ -130,8 +130,8 @@ internal class StyleSheet : RtfObjectCollection {
                                 continue;
                         }
                     }
-                case (TokenKind.GroupStart):
-                case (TokenKind.Text2):
+                case (TokenKind.LineBreak):
+                case (TokenKind.Text):
                     continue;
             }
             WordDocument.SkipUnknown(reader);
@@ -734,7 +734,7 @@ internal class Table2 : BorderedFrame, GroupNode, IRtfWritable {
             // at.
             if(startDepth < reader.Depth) return;
             if(!reader.Read()) return;
-        } while(reader.IsGroupStart || reader.IsGroupOpen || reader.CurrentText == "trowd" || (reader.CurrentText == "nestrow"));
+        } while(reader.IsGroupStart || reader.IsIgnorableGroupStart || reader.CurrentText == "trowd" || (reader.CurrentText == "nestrow"));
         reader.Unread();
     }
 

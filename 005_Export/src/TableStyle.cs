@@ -95,24 +95,24 @@ internal class TableStyle : ParagraphStyle {
 					break;
 				}
 				break;
-			case TokenKind.GroupOpen:
-			case TokenKind.GroupClose:
+			case TokenKind.Group:
+			case TokenKind.IgnorableGroup:
 				if (((RtfGroup)reader.Current).IsClosing) {
 					return;
 				}
 
 				WordDocument.SkipUnknown(reader);
 				break;
-			case TokenKind.Text2:
+			case TokenKind.Text:
 				name = reader.CurrentValue;
 				inRow = false;
 				break;
-			case TokenKind.End:
+			case TokenKind.Separator:
 				if (name.Length > 0) {
 					this.Name = name;
 				}
 				break;
-			case TokenKind.GroupStart:
+			case TokenKind.LineBreak:
 				break;
 			default:
 				WordDocument.SkipUnknown(reader);

@@ -575,7 +575,7 @@ internal class TextRun : RtfNode, ILayoutable, IRtfWritable
 		{
 			switch (dsc.CurrentKind)
 			{
-				case TokenKind.Text2:
+				case TokenKind.Text:
 					string chunk = dsc.CurrentValue;
 					if (chunk.Length > 0)
 					{
@@ -588,11 +588,11 @@ internal class TextRun : RtfNode, ILayoutable, IRtfWritable
 						}
 						if (dsc.Read(false, false))
 						{
-							if (dsc.CurrentKind == TokenKind.Text2)
+							if (dsc.CurrentKind == TokenKind.Text)
 							{
 								continue;
 							}
-							if (dsc.CurrentKind == TokenKind.End)
+							if (dsc.CurrentKind == TokenKind.Separator)
 							{
 								this.text += ";";
 								return;
@@ -651,8 +651,8 @@ internal class TextRun : RtfNode, ILayoutable, IRtfWritable
 							break;
 					}
 					break;
-				case TokenKind.GroupOpen:
-				case TokenKind.GroupClose:
+				case TokenKind.Group:
+				case TokenKind.IgnorableGroup:
 					RtfGroup group = (RtfGroup)dsc.Current;
 					if (ownerGroupStartPos > dsc.Depth && group.IsClosing)
 					{
@@ -679,8 +679,8 @@ internal class TextRun : RtfNode, ILayoutable, IRtfWritable
 							break;
 					}
 					break;
-				case TokenKind.GroupStart:
-				case TokenKind.End:
+				case TokenKind.LineBreak:
+				case TokenKind.Separator:
 					WordDocument.SkipUnknown(dsc);
 					break;
 				default:

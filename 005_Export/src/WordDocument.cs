@@ -321,7 +321,7 @@ internal class WordDocument : SectionProperties
 							{
 								_lockdef =  ((RtfNumberedControlWord)reader.Current).Value != 0;
 							}
-							else if(!reader.IsEnd)
+							else if(!reader.IsAtSeparator)
 								break;
 						}
 						break;
@@ -337,7 +337,7 @@ internal class WordDocument : SectionProperties
 							{
 								_revisions.Add(((RtfNumberedControlWord)reader.Current).Value);
 							}
-							else if(!reader.IsEnd)
+							else if(!reader.IsAtSeparator)
 								break;
 						}
 						break;
@@ -355,7 +355,7 @@ internal class WordDocument : SectionProperties
 						DocumentContext.ThrowIfNotRtf(reader.Read(false, false));		// text
 						_produce = reader.CurrentValue.Trim(new char[] {' ', ';'});
 						DocumentContext.ThrowIfNotRtf(reader.Read(false, false));		// }
-						if(reader.CurrentKind != TokenKind.End)
+						if(reader.CurrentKind != TokenKind.Separator)
 							reader.Skip();
 						break;
 					}

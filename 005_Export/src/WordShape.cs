@@ -1353,7 +1353,7 @@ internal class WordShape : RtfNode, Canvas2{
         {
             switch (reader.CurrentKind)
             {
-                case TokenKind.Text2:
+                case TokenKind.Text:
                     continue;
 
                 case TokenKind.ControlWord:
@@ -1413,7 +1413,7 @@ internal class WordShape : RtfNode, Canvas2{
                         continue;
                     }
 
-                case TokenKind.GroupOpen:
+                case TokenKind.Group:
                     {
                         RtfGroup group = (RtfGroup)reader.Current;
                         if (depth <= reader.Depth || !group.IsClosing)
@@ -1424,10 +1424,10 @@ internal class WordShape : RtfNode, Canvas2{
                         return;
                     }
 
-                case TokenKind.GroupStart:
+                case TokenKind.LineBreak:
                     continue;
 
-                case TokenKind.GroupClose:
+                case TokenKind.IgnorableGroup:
                     continue;
 
                 default:
@@ -1995,7 +1995,7 @@ internal class WordShape : RtfNode, Canvas2{
                         {
                             switch (reader.CurrentKind)
                             {
-                                case TokenKind.Text2:
+                                case TokenKind.Text:
                                     this.Hyperlink = reader.CurrentValue;
                                     break;
 
@@ -2017,13 +2017,13 @@ internal class WordShape : RtfNode, Canvas2{
                                         break;
                                     }
 
-                                case TokenKind.GroupStart:
+                                case TokenKind.LineBreak:
                                     break;
 
-                                case TokenKind.GroupOpen:
+                                case TokenKind.Group:
                                     break;
 
-                                case TokenKind.GroupClose:
+                                case TokenKind.IgnorableGroup:
                                     break;
 
                                 default:
