@@ -3682,19 +3682,19 @@ internal class DocxLoader
                             {
                                 // Insets are scaled by 635 and rounded, so 0.1 gives 64 (63.5
                                 // rounded to even).
-                                textElement.HasFill = (int)Math.Round(inset * 635d);
+                                textElement.LeftIndent = (int)Math.Round(inset * 635d);
                             }
                             else if (position == 2)
                             {
-                                textElement.Fill2 = (int)Math.Round(inset * 635d);
+                                textElement.TopIndent = (int)Math.Round(inset * 635d);
                             }
                             else if (position == 3)
                             {
-                                textElement.Hidden = (int)Math.Round(inset * 635d);
+                                textElement.RightIndent = (int)Math.Round(inset * 635d);
                             }
                             else if (position == 4)
                             {
-                                textElement.Disabled = (int)Math.Round(inset * 635d);
+                                textElement.BottomIndent = (int)Math.Round(inset * 635d);
                             }
                         }
                     }

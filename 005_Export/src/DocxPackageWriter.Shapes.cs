@@ -875,7 +875,7 @@ internal partial class DocxPackageWriter
 					{
 						// Insets are converted from EMU to points at 635 per unit before
 						// formatting.
-						writer.WriteAttributeString("inset", string.Format("{0},{1},{2},{3}", FormatPoints(textElement.HasFill / 635f), FormatPoints(textElement.Fill2 / 635f), FormatPoints(textElement.Hidden / 635f), FormatPoints(textElement.Disabled / 635f)));
+						writer.WriteAttributeString("inset", string.Format("{0},{1},{2},{3}", FormatPoints(textElement.LeftIndent / 635f), FormatPoints(textElement.TopIndent / 635f), FormatPoints(textElement.RightIndent / 635f), FormatPoints(textElement.BottomIndent / 635f)));
 					}
 					else
 					{

@@ -75,11 +75,11 @@ internal class TextElement : RtfShape
     internal TextElement(Canvas2 owner, ContentCollection style)
         : base(owner)
     {
-        // Sets the base class's Content, which this class's Content property hides.
+        // Sets the base class's Content.
         base.Content = style;
     }
     [DefaultValue(RtfTextDirection.Horizontal)]
-    public RtfTextDirection Content
+    public RtfTextDirection TextDirection
     {
         get
         {
@@ -91,7 +91,7 @@ internal class TextElement : RtfShape
         }
     }
     [DefaultValue(4500)]
-    public int HasFill
+    public int LeftIndent
     {
         get
         {
@@ -103,7 +103,7 @@ internal class TextElement : RtfShape
         }
     }
     [DefaultValue(2340)]
-    public int Fill2
+    public int TopIndent
     {
         get
         {
@@ -115,7 +115,7 @@ internal class TextElement : RtfShape
         }
     }
     [DefaultValue(4500)]
-    public int Hidden
+    public int RightIndent
     {
         get
         {
@@ -127,7 +127,7 @@ internal class TextElement : RtfShape
         }
     }
     [DefaultValue(2340)]
-    public int Disabled
+    public int BottomIndent
     {
         get
         {

@@ -1039,13 +1039,13 @@ internal class WordShape : RtfNode, Canvas2{
                 return RtfTextDirection.Horizontal;
             }
 
-            return ((TextElement)this.element).Content;
+            return ((TextElement)this.element).TextDirection;
         }
         set
         {
             if ((this.element is TextElement) && this.TextFlow != value)
             {
-                ((TextElement)this.element).Content = value;
+                ((TextElement)this.element).TextDirection = value;
             }
         }
     }
@@ -1059,13 +1059,13 @@ internal class WordShape : RtfNode, Canvas2{
                 return 4500;
             }
 
-            return ((TextElement)this.element).HasFill;
+            return ((TextElement)this.element).LeftIndent;
         }
         set
         {
             if ((this.element is TextElement) && this.TextLeft != value)
             {
-                ((TextElement)this.element).HasFill = value;
+                ((TextElement)this.element).LeftIndent = value;
             }
         }
     }
@@ -1079,13 +1079,13 @@ internal class WordShape : RtfNode, Canvas2{
                 return 2340;
             }
 
-            return ((TextElement)this.element).Fill2;
+            return ((TextElement)this.element).TopIndent;
         }
         set
         {
             if ((this.element is TextElement) && this.TextTop != value)
             {
-                ((TextElement)this.element).Fill2 = value;
+                ((TextElement)this.element).TopIndent = value;
             }
         }
     }
@@ -1099,13 +1099,13 @@ internal class WordShape : RtfNode, Canvas2{
                 return 4500;
             }
 
-            return ((TextElement)this.element).Hidden;
+            return ((TextElement)this.element).RightIndent;
         }
         set
         {
             if ((this.element is TextElement) && this.TextRight != value)
             {
-                ((TextElement)this.element).Hidden = value;
+                ((TextElement)this.element).RightIndent = value;
             }
         }
     }
@@ -1119,13 +1119,13 @@ internal class WordShape : RtfNode, Canvas2{
                 return 2340;
             }
 
-            return ((TextElement)this.element).Disabled;
+            return ((TextElement)this.element).BottomIndent;
         }
         set
         {
             if ((this.element is TextElement) && this.TextBottom != value)
             {
-                ((TextElement)this.element).Disabled = value;
+                ((TextElement)this.element).BottomIndent = value;
             }
         }
     }

@@ -1185,10 +1185,10 @@ namespace C1.Win.Document.Export
             if (element is TextElement)
             {
                 var textElement = (TextElement)element;
-                textElement.HasFill = (int)Math.Round(renderObject.Style.Padding.Left);
-                textElement.Fill2 = (int)Math.Round(renderObject.Style.Padding.Top);
-                textElement.Hidden = (int)Math.Round(renderObject.Style.Padding.Right);
-                textElement.Disabled = (int)Math.Round(renderObject.Style.Padding.Bottom);
+                textElement.LeftIndent = (int)Math.Round(renderObject.Style.Padding.Left);
+                textElement.TopIndent = (int)Math.Round(renderObject.Style.Padding.Top);
+                textElement.RightIndent = (int)Math.Round(renderObject.Style.Padding.Right);
+                textElement.BottomIndent = (int)Math.Round(renderObject.Style.Padding.Bottom);
                 if (renderObject is RenderValue)
                 {
                     string text = ((RenderValue)renderObject).Text;
@@ -1198,22 +1198,22 @@ namespace C1.Win.Document.Export
                     // the same inner scale as the padding fields. For example, a 100-twentieth box
                     // is 3250.
                     int boxHeight = (int)Math.Round(32.5 * element.Bounds.Height);
-                    int freeHeight = Math.Max(0, boxHeight - (int)Math.Round((double)(650f * textSize.Height)) - textElement.Fill2 - textElement.Disabled);
+                    int freeHeight = Math.Max(0, boxHeight - (int)Math.Round((double)(650f * textSize.Height)) - textElement.TopIndent - textElement.BottomIndent);
                     // Right-to-left text is pushed to the right by adding all free width to the
                     // left inset.
                     if (renderObject.Style.RightToLeft)
                     {
                         int boxWidth = (int)Math.Round(32.5 * element.Bounds.Width);
-                        int freeWidth = Math.Max(0, boxWidth - (int)Math.Round((double)(650f * textSize.Width * 96f / 72f)) - textElement.HasFill - textElement.Hidden);
-                        textElement.HasFill += freeWidth;
+                        int freeWidth = Math.Max(0, boxWidth - (int)Math.Round((double)(650f * textSize.Width * 96f / 72f)) - textElement.LeftIndent - textElement.RightIndent);
+                        textElement.LeftIndent += freeWidth;
                     }
                     switch (renderObject.Style.TextAlignVert)
                     {
                         case AlignVertEnum.Center:
-                            textElement.Fill2 += freeHeight / 2;
+                            textElement.TopIndent += freeHeight / 2;
                             break;
                         case AlignVertEnum.Bottom:
-                            textElement.Fill2 += freeHeight;
+                            textElement.TopIndent += freeHeight;
                             break;
                     }
                     if (renderObject.Style.TextAngle != 0f)
@@ -1223,12 +1223,12 @@ namespace C1.Win.Document.Export
                         float angle = renderObject.Style.TextAngle % 360f;
                         if (Math.Abs(angle - 90f) < 10f || Math.Abs(angle + 270f) < 10f)
                         {
-                            textElement.Content = RtfTextDirection.BottomToTop;
+                            textElement.TextDirection = RtfTextDirection.BottomToTop;
                             return;
                         }
                         if (Math.Abs(angle - 270f) < 10f || Math.Abs(angle + 90f) < 10f)
                         {
-                            textElement.Content = RtfTextDirection.BottomToTop;
+                            textElement.TextDirection = RtfTextDirection.BottomToTop;
                         }
                     }
                 }
@@ -1688,7 +1688,7 @@ namespace C1.Win.Document.Export
                         curPara.Alignment = Alignment.Right2;
                     }
 
-                    container.Content = curPara.TextDirection;
+                    container.TextDirection = curPara.TextDirection;
                 }
 
                 if (renderObject.Style.RightToLeft && curPara.Alignment == Alignment.Default2)
@@ -2245,7 +2245,7 @@ namespace C1.Win.Document.Export
             var para = this.CreateNodePara(node, docFilter.Current);
             if (this.isInDrawing && para.TextDirection != RtfTextDirection.Horizontal)
             {
-                shape.Content = para.TextDirection;
+                shape.TextDirection = para.TextDirection;
             }
 
             if (this.headerFooterContent != null)
@@ -2286,7 +2286,7 @@ namespace C1.Win.Document.Export
             var para = this.CreateNodePara(node, null);
             if (this.isInDrawing && para.TextDirection != RtfTextDirection.Horizontal)
             {
-                shape.Content = para.TextDirection;
+                shape.TextDirection = para.TextDirection;
             }
 
             if (lastPara.Style.RightToLeft && para.Alignment == Alignment.Default2)
