@@ -123,7 +123,7 @@ internal class ImageElement : RtfShape
 
             if (rect.X < 0)
             {
-                Reversed = (float)-rect.X;
+                CropLeft = (float)-rect.X;
                 rect.Width += rect.X;
                 rect.X = 0f;
             }
@@ -237,7 +237,7 @@ internal class ImageElement : RtfShape
     /// <summary>
     /// Crop values are stored as given, with no clamping or sign check.
     /// </summary>
-    public float Reversed
+    public float CropLeft
     {
         get
         {

@@ -2389,7 +2389,7 @@ namespace C1.Win.Document.Export
                     var element = new ImageElement(StructureFilter.ToImage(renderImage.Image));
                     element.DashStyle = DashStyle3.Fixed;
                     element.Fill = WrapType2.Behind;
-                    ((RtfShape)element).Reversed = true;
+                    element.Reversed = true;
                     _RtfDocument.CurrentFrame.CreateFromSource(element);
                     return;
                 }
