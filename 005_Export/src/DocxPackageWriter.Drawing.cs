@@ -14,7 +14,7 @@ internal partial class DocxPackageWriter {
         bool hasContainer = ((RtfNode)drawing).ContainingRow != null;
         // One branch writes a canvas anchor inside markup-compatibility AlternateContent requiring
         // wpc. The other writes a VML pict group.
-        if (!this.colorFormatter.Wrapped) {
+        if (!this.context.Wrapped) {
             if (!hasContainer) {
                 writer.WriteStartElement("p", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
                 this.WriteParagraphProperties(writer, new Paragraph2(((RtfNode)drawing).Parent), null, true, false);

@@ -55,13 +55,13 @@ internal partial class DocxPackageWriter
   {
     writer.WriteStartElement("r", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
     writer.WriteStartElement("rPr", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
-    Font font = this.colorFormatter.CurrentFontValue;
+    Font font = this.context.CurrentFontValue;
     if (field.ContainingRow != null)
       font = field.ContainingRow.Font;
     this.WriteFontProperties(writer, font, null, false, false, false);
     // A language element is written only when the field's culture differs from the current one and
     // has a name. The invariant culture, whose name is empty, never produces one.
-    if (!object.ReferenceEquals((object) field.Culture, (object) this.colorFormatter.Culture) && !string.IsNullOrWhiteSpace(field.Culture.Name))
+    if (!object.ReferenceEquals((object) field.Culture, (object) this.context.Culture) && !string.IsNullOrWhiteSpace(field.Culture.Name))
     {
       writer.WriteStartElement("lang", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
       writer.WriteAttributeString("w", "val", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", field.Culture.Name);

@@ -10,7 +10,7 @@ internal partial class DocxPackageWriter {
     /// </summary>
     private void WriteNamespaceDeclarations(XmlWriter writer, BorderFlags flags)
     {
-        if (!colorFormatter.Wrapped)
+        if (!context.Wrapped)
         {
             if ((flags & BorderFlags.Canvas2) != 0)
             {
@@ -222,7 +222,7 @@ internal partial class DocxPackageWriter {
             // written directly.
             if (hasChanges && node.ContainingRow == null)
             {
-                Paragraph2 paragraph = new Paragraph2((RtfNode)colorFormatter.Section);
+                Paragraph2 paragraph = new Paragraph2((RtfNode)context.Section);
                 paragraph.Add(node);
                 this.WriteParagraph(writer, paragraph);
                 hasChanges = false;
@@ -294,7 +294,7 @@ internal partial class DocxPackageWriter {
             // indentBase is the hanging amount if one is set, otherwise the formatter's
             // LineSpacing. It is added to every tab stop and to the left indent, so both are
             // measured from the same origin.
-            indentBase = ((paragraph.Spacing != 0f) ? (paragraph.Spacing) : (this.colorFormatter.LineSpacing));
+            indentBase = ((paragraph.Spacing != 0f) ? (paragraph.Spacing) : (this.context.LineSpacing));
             writer.WriteStartElement("tabs", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
             for (int i = 0; i < tabs.Length; i++)
             {
@@ -362,15 +362,15 @@ internal partial class DocxPackageWriter {
             {
                 writer.WriteAttributeString("w", "hanging", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ToTwips(paragraph.Spacing));
             }
-            else if ((this.colorFormatter.LineSpacing != 0f) && ((RtfNode)paragraph).Parent is ListLevel)
+            else if ((this.context.LineSpacing != 0f) && ((RtfNode)paragraph).Parent is ListLevel)
             {
-                writer.WriteAttributeString("w", "hanging", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ToTwips(this.colorFormatter.LineSpacing));
+                writer.WriteAttributeString("w", "hanging", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ToTwips(this.context.LineSpacing));
             }
             writer.WriteEndElement();
         }
         if (writeRunProperties | isListItem)
         {
-            new TextRun((RtfNode)paragraph) { Font = colorFormatter.DefaultFont };
+            new TextRun((RtfNode)paragraph) { Font = context.DefaultFont };
             TextRun run = new TextRun((RtfNode)paragraph);
             run.Text = paragraph.Text;
             run.Font = paragraph.GetFont();
@@ -470,7 +470,7 @@ internal partial class DocxPackageWriter {
 
     private void WriteFontProperties(XmlWriter writer, Font font, Font baseFont = null, bool eastAsian = false, bool skipSize = false, bool defaultHint = false)
     {
-        Font defaultFont = colorFormatter.DefaultFont;
+        Font defaultFont = context.DefaultFont;
         // rFonts is written only when the font name differs from the base font.
         if (((baseFont == null) || !font.Name.Equals(baseFont.Name)))
         {
@@ -572,9 +572,9 @@ internal partial class DocxPackageWriter {
         }
         // Font properties are skipped for a run that matches the default font unless force is set.
         // The comparison base is the base run's font, or the default font when there is none.
-        if ((!this.IsSameFont(font, colorFormatter.DefaultFont)) | (force))
+        if ((!this.IsSameFont(font, context.DefaultFont)) | (force))
         {
-            Font baseFont = ((baseRun != null) ? (baseRun.Font) : (colorFormatter.DefaultFont));
+            Font baseFont = ((baseRun != null) ? (baseRun.Font) : (context.DefaultFont));
             this.WriteFontProperties(writer, font, baseFont, eastAsian, omitDefaults, defaultHint);
         }
         if (((run.Underline != UnderlineStyle.None) && ((baseRun == null) || (baseRun.Underline != run.Underline))))
@@ -609,7 +609,7 @@ internal partial class DocxPackageWriter {
                 writer.WriteEndElement();
             }
         }
-        if (((run.ForeColor != colorFormatter.ShapeLineColor) && (((baseRun == null) || (baseRun.ForeColor != run.ForeColor)) | (force))))
+        if (((run.ForeColor != context.ShapeLineColor) && (((baseRun == null) || (baseRun.ForeColor != run.ForeColor)) | (force))))
         {
             // A transparent but non-zero color marks the run as hidden, and no w:color is written
             // for it.
@@ -653,7 +653,7 @@ internal partial class DocxPackageWriter {
                 }
             }
         }
-        if ((((run.Culture != colorFormatter.Culture)) && ((baseRun == null) || !(baseRun.Culture == run.Culture))))
+        if ((((run.Culture != context.Culture)) && ((baseRun == null) || !(baseRun.Culture == run.Culture))))
         {
             string language = run.Culture.Name;
             // lang is omitted for "en-" cultures unless the run is East Asian. It is also omitted
@@ -733,7 +733,7 @@ internal partial class DocxPackageWriter {
             writer.WriteStartElement("p", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
             writer.WriteStartElement("pPr", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
             writer.WriteStartElement("lang", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
-            writer.WriteAttributeString("w", "val", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", colorFormatter.Culture.Name);
+            writer.WriteAttributeString("w", "val", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", context.Culture.Name);
             writer.WriteEndElement();
             writer.WriteEndElement();
         }
@@ -751,7 +751,7 @@ internal partial class DocxPackageWriter {
         }
         else
         {
-            if ((colorFormatter.Content.Bookmarks.Contains(target)))
+            if ((context.Content.Bookmarks.Contains(target)))
             {
                 // Targets that name a known bookmark get a leading '#'. The same bookmark
                 // therefore shares one relationship entry, kept apart from a plain target of the
@@ -803,7 +803,7 @@ internal partial class DocxPackageWriter {
         // empty paragraph. The flag is then cleared, so this happens once per break.
         if (hasChanges && bookmark.ContainingRow == null)
         {
-            this.WriteParagraph(writer, new Paragraph2((RtfNode)colorFormatter.Section));
+            this.WriteParagraph(writer, new Paragraph2((RtfNode)context.Section));
             hasChanges = false;
         }
         string name = bookmark.Name;

@@ -51,7 +51,7 @@ internal partial class DocxPackageWriter
 		writer.WriteEndElement();
 		// When Wrapped is set, the Word 97 line-break rule is written. Otherwise,
 		// compatibility-mode settings are written inside compat.
-		if (colorFormatter.Wrapped)
+		if (context.Wrapped)
 		{
 			writer.WriteStartElement("useWord97LineBreakRules", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
 			writer.WriteEndElement();
@@ -182,7 +182,7 @@ internal partial class DocxPackageWriter
 		WriteNamespaceDeclarations(writer, BorderFlags.Option14);
 		// One font element is written per entry in the content's font list. Duplicates in that
 		// list are written again as they are.
-		foreach (RtfFont item in colorFormatter.Content.Fonts)
+		foreach (RtfFont item in context.Content.Fonts)
 		{
 			Font font = item.SourceFont;
 			string name = item.StoredName;
@@ -652,7 +652,7 @@ internal partial class DocxPackageWriter
 		writer.WriteStartElement("body", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
 		// The whole body comes from the current section body. The trailing true is passed to
 		// WriteSection as it is.
-		WriteSection(writer, colorFormatter.CurrentSectionBody, true);
+		WriteSection(writer, context.CurrentSectionBody, true);
 		writer.WriteEndElement();
 		writer.WriteEndElement();
 		writer.WriteEndDocument();

@@ -46,14 +46,14 @@ internal partial class DocxPackageWriter
 		{
 			case ShapeKind.Arc:
 			case ShapeKind.Kind34:
-				if (!this.colorFormatter.Wrapped)
+				if (!this.context.Wrapped)
 				{
 					shapeName = string.Format("Arc {0}", shapeIndex);
 				}
 				roundJoin = true;
 				break;
 			case ShapeKind.Line:
-				if (!this.colorFormatter.Wrapped)
+				if (!this.context.Wrapped)
 				{
 					shapeName = string.Format("Line {0}", shapeIndex);
 				}
@@ -63,7 +63,7 @@ internal partial class DocxPackageWriter
 				presetGeometry = "triangle";
 				break;
 			case ShapeKind.RightTriangle:
-				if (!this.colorFormatter.Wrapped)
+				if (!this.context.Wrapped)
 				{
 					shapeName = string.Format("Triangle {0}", shapeIndex);
 				}
@@ -71,14 +71,14 @@ internal partial class DocxPackageWriter
 				break;
 			case ShapeKind.Rectangle:
 			case ShapeKind.RoundRectangle:
-				if (!this.colorFormatter.Wrapped)
+				if (!this.context.Wrapped)
 				{
 					shapeName = string.Format("Rectangle {0}", shapeIndex);
 				}
 				presetGeometry = "rect";
 				break;
 			case ShapeKind.Ellipse:
-				if (!this.colorFormatter.Wrapped)
+				if (!this.context.Wrapped)
 				{
 					shapeName = string.Format("Oval {0}", shapeIndex);
 				}
@@ -97,7 +97,7 @@ internal partial class DocxPackageWriter
 						return;
 					}
 				}
-				if (!this.colorFormatter.Wrapped)
+				if (!this.context.Wrapped)
 				{
 					shapeName = string.Format("Text Box {0}", shapeIndex);
 				}
@@ -115,7 +115,7 @@ internal partial class DocxPackageWriter
 				break;
 			case ShapeKind.Freeform:
 			case ShapeKind.PictureFrame:
-				if (!this.colorFormatter.Wrapped)
+				if (!this.context.Wrapped)
 				{
 					shapeName = string.Format("Freeform {0}", shapeIndex);
 				}
@@ -125,7 +125,7 @@ internal partial class DocxPackageWriter
 		// Stores the index even when no name was built (legacy mode, or a kind without a name
 		// case), so numbering still advances for every shape of a kind.
 		this.partIndexByKey[kindKey] = shapeIndex;
-		if (!this.colorFormatter.Wrapped)
+		if (!this.context.Wrapped)
 		{
 			// 18.31055 is the scale from the stored rotation unit to the value written as xfrm
 			// "rot"; a zero result omits the attribute, which reads as no rotation.

@@ -25,7 +25,7 @@ internal partial class DocxPackageWriter
         a.WriteStartElement("rPr", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
         // The same font supplies the Latin and complex-script faces here and the default size at
         // the sz element below.
-        Font font2 = this.colorFormatter.DefaultFont;
+        Font font2 = this.context.DefaultFont;
         a.WriteStartElement("rFonts", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
         a.WriteAttributeString("w", "ascii", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", font2.Name);
         // The East Asian face is fixed and does not follow the default font.
@@ -1058,7 +1058,7 @@ internal partial class DocxPackageWriter
         // Counter for generated style ids. Starting at -1 gives the first unnamed style "a", and
         // later ones "a0", "a1", and so on. For example, three unnamed styles get "a", "a0", "a1".
         int num = -1;
-        foreach (Style2 style in this.colorFormatter.Content.Styles)
+        foreach (Style2 style in this.context.Content.Styles)
         {
             string text = string.Empty;
             // The type string chosen here also selects the formatting block in the switch below. A

@@ -13,7 +13,7 @@ internal partial class DocxPackageWriter
     {
         writer.WriteStartElement("tbl", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
         writer.WriteStartElement("tblPr", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
-        if (table.Style != null && colorFormatter.Content.Styles.Contains(table.Style))
+        if (table.Style != null && context.Content.Styles.Contains(table.Style))
         {
             writer.WriteStartElement("tblStyle", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
             writer.WriteAttributeString("w", "val", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ((Style2)table.Style).Name);
@@ -144,7 +144,7 @@ internal partial class DocxPackageWriter
         writer.WriteAttributeString("w", "rsidR", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", "00000000");
         writer.WriteAttributeString("w", "rsidRPr", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", "00C871B3");
         writer.WriteStartElement("tblPrEx", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
-        if (row.Table.Style != null && colorFormatter.Content.Styles.Contains(row.Table.Style))
+        if (row.Table.Style != null && context.Content.Styles.Contains(row.Table.Style))
         {
             writer.WriteStartElement("tblStyle", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
             writer.WriteAttributeString("w", "val", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ((Style2)row.Table.Style).Name);
@@ -406,7 +406,7 @@ internal partial class DocxPackageWriter
             // An empty cell still gets a paragraph carrying the current font and the cell's
             // colour.
             Paragraph2 paragraph = new Paragraph2(cell);
-            paragraph.Font = colorFormatter.CurrentFontValue;
+            paragraph.Font = context.CurrentFontValue;
             paragraph.ForegroundColor = cell.ForegroundColor;
             this.WriteItem(writer, paragraph);
         }

@@ -15,7 +15,7 @@ internal partial class DocxPackageWriter {
         // Start: themeElements
         writer.WriteStartElement("themeElements", "http://schemas.openxmlformats.org/drawingml/2006/main");
         // Start: clrScheme
-        System.Drawing.Color[] colors = this.colorFormatter.GetPaletteColors("Office");
+        System.Drawing.Color[] colors = this.context.GetPaletteColors("Office");
         // The palette must hold at least 12 colours. Entries 0 to 3 go to the light and dark
         // slots, 4 to 9 to the accents, and 10 and 11 to the hyperlink colours. A shorter array
         // throws IndexOutOfRangeException partway through, with elements still open on the writer.

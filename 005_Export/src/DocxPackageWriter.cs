@@ -49,7 +49,7 @@ internal partial class DocxPackageWriter
 	private Dictionary<String, String> contentTypesByExtension;
 	private Dictionary<String, List<String>> hyperlinkTargets;
 	private List<String> pendingParts;
-	private DocumentContext colorFormatter;
+	private DocumentContext context;
 	private ZipArchive archive;
 	private String runStyleName;
 	private String currentPartName;
@@ -67,7 +67,7 @@ internal partial class DocxPackageWriter
 		pendingParts = new List<String>();
 		contentTypesByExtension.Add("rels", "application/vnd.openxmlformats-package.relationships+xml");
 		contentTypesByExtension.Add("xml", "application/xml");
-		colorFormatter = context;
+		this.context = context;
 		currentPartName = "document";
 		// The document part is the initial owner, so parts and images registered before any other
 		// owner is set get relationships from word/document.xml.
@@ -197,7 +197,7 @@ internal partial class DocxPackageWriter
 
 			// The numbering part and its relationship exist only when the content has a list
 			// table.
-			var listTable = colorFormatter.Content.Lists;
+			var listTable = context.Content.Lists;
 			if (listTable != null)
 			{
 				using (MemoryStream stream = new MemoryStream())
@@ -334,7 +334,7 @@ internal partial class DocxPackageWriter
 		Int32 pages, words, characters, spaces, lines, paragraphs;
 		// All six counts come from one call; CharactersWithSpaces below is characters plus spaces,
 		// for example 120 characters and 20 spaces give 140.
-		colorFormatter.CountElementsWithOffset(out pages, out words, out characters, out spaces, out lines, out paragraphs);
+		context.CountElementsWithOffset(out pages, out words, out characters, out spaces, out lines, out paragraphs);
 		writer.WriteStartElement("Pages");
 		writer.WriteValue(pages.ToString());
 		writer.WriteEndElement();
@@ -345,7 +345,7 @@ internal partial class DocxPackageWriter
 		writer.WriteValue(characters.ToString());
 		writer.WriteEndElement();
 		writer.WriteStartElement("Application");
-		writer.WriteValue(colorFormatter.Creator);
+		writer.WriteValue(context.Creator);
 		writer.WriteEndElement();
 		writer.WriteStartElement("DocSecurity");
 		writer.WriteValue("0");
@@ -359,7 +359,7 @@ internal partial class DocxPackageWriter
 		writer.WriteStartElement("ScaleCrop");
 		writer.WriteValue(false.ToString().ToLower());
 		writer.WriteEndElement();
-		String manager = colorFormatter.ColorPalette.Manager;
+		String manager = context.ColorPalette.Manager;
 		// The Manager element is left out entirely when the manager name is empty.
 		if (manager != String.Empty)
 		{
@@ -367,7 +367,7 @@ internal partial class DocxPackageWriter
 			writer.WriteValue(manager);
 			writer.WriteEndElement();
 		}
-		String company = colorFormatter.ColorPalette.Company;
+		String company = context.ColorPalette.Company;
 		// An empty company name falls back to the Windows user domain name of the current process.
 		if (company == String.Empty)
 		{
@@ -433,21 +433,21 @@ internal partial class DocxPackageWriter
 		writer.WriteAttributeString("xmlns", "dcmitype", null, DocxPackageWriter.DublinCoreTypeNamespace);
 		writer.WriteAttributeString("xmlns", "xsi", null, DocxPackageWriter.XmlSchemaInstanceNamespace);
 		writer.WriteStartElement("title", DocxPackageWriter.DublinCoreElementsNamespace);
-		writer.WriteValue(colorFormatter.ColorPalette.Title);
+		writer.WriteValue(context.ColorPalette.Title);
 		writer.WriteEndElement();
 		writer.WriteStartElement("subject", DocxPackageWriter.DublinCoreElementsNamespace);
-		writer.WriteValue(colorFormatter.ColorPalette.Subject);
+		writer.WriteValue(context.ColorPalette.Subject);
 		writer.WriteEndElement();
 		writer.WriteStartElement("creator", DocxPackageWriter.DublinCoreElementsNamespace);
-		writer.WriteValue(colorFormatter.ColorPalette.Author);
+		writer.WriteValue(context.ColorPalette.Author);
 		writer.WriteEndElement();
 		// The keywords element appears only when at least one keyword exists; keywords are joined
 		// with commas and no spaces.
-		if (colorFormatter.ColorPalette.Keywords.Length != 0)
+		if (context.ColorPalette.Keywords.Length != 0)
 		{
 			writer.WriteStartElement("keywords", DocxPackageWriter.CorePropertiesNamespace);
 			StringBuilder keywords = new StringBuilder();
-			foreach (String keyword in colorFormatter.ColorPalette.Keywords)
+			foreach (String keyword in context.ColorPalette.Keywords)
 			{
 				if (keywords.Length > 0)
 				{
@@ -459,15 +459,15 @@ internal partial class DocxPackageWriter
 			writer.WriteEndElement();
 		}
 		writer.WriteStartElement("description", DocxPackageWriter.DublinCoreElementsNamespace);
-		writer.WriteValue(colorFormatter.ColorPalette.Comments);
+		writer.WriteValue(context.ColorPalette.Comments);
 		writer.WriteEndElement();
 		writer.WriteStartElement("lastModifiedBy", DocxPackageWriter.CorePropertiesNamespace);
-		writer.WriteValue(colorFormatter.ColorPalette.LastModifiedBy);
+		writer.WriteValue(context.ColorPalette.LastModifiedBy);
 		writer.WriteEndElement();
 		writer.WriteStartElement("revision", DocxPackageWriter.CorePropertiesNamespace);
 		writer.WriteValue("2");
 		writer.WriteEndElement();
-		DateTime date = colorFormatter.ColorPalette.CreationTime;
+		DateTime date = context.ColorPalette.CreationTime;
 		// An unset creation time, DateTime.MinValue, is replaced by the local time of saving; the
 		// same rule applies to the revision time below.
 		if (date == DateTime.MinValue)
@@ -478,7 +478,7 @@ internal partial class DocxPackageWriter
 		writer.WriteAttributeString("xsi", "type", DocxPackageWriter.XmlSchemaInstanceNamespace, "dcterms:W3CDTF");
 		writer.WriteValue(FormatIsoDateTime(date));
 		writer.WriteEndElement();
-		date = colorFormatter.ColorPalette.RevisionTime;
+		date = context.ColorPalette.RevisionTime;
 		if (date == DateTime.MinValue)
 		{
 			date = DateTime.Now;
