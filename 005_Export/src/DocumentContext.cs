@@ -607,7 +607,7 @@ internal partial class DocumentContext : C1.C1Word.Objects.IRtfContent, IEnumera
 			case ".xml":
 				using (var stream = new FileStream(fileName, FileMode.Open, FileAccess.Read, FileShare.ReadWrite))
 				{
-					SaveXmlStream(stream);	// load XML
+					LoadXmlStream(stream);	// load XML
 				}
 				break;
 			case ".rtf":
@@ -634,7 +634,7 @@ internal partial class DocumentContext : C1.C1Word.Objects.IRtfContent, IEnumera
 		docx.Load(fileName);
 	}
 
-	internal void SaveXmlStream(Stream stream)
+	internal void LoadXmlStream(Stream stream)
 	{
 		content.Clear();
 
