@@ -23,7 +23,7 @@ internal class WordDocument : SectionProperties
 	private List<int> _revisions;
 	private int _rootRevision;
 	internal RtfDocumentVariableTable documentVariables;
-	private int _default1033;
+	private int _defaultLanguage;
 	private int _ansiEncoding;
 	private CultureInfo _cultureInfo;
 	private int _version;
@@ -48,7 +48,7 @@ internal class WordDocument : SectionProperties
 	private void InitJustCreated()
 	{
 		// Default language id. The "deflang" control word replaces it when a file is read.
-		_default1033 = 1033;		// default local id
+		_defaultLanguage = 1033;		// default local id
 		_version = 1;
 		_produce = DefaultProduction;
 	}
@@ -394,14 +394,14 @@ internal class WordDocument : SectionProperties
 					}
 					case "deflang":
 					{
-						_default1033 = ri.Value;
+						_defaultLanguage = ri.Value;
 						// An LCID of 0 or below leaves the culture unset, and TopColor then falls
 						// back to the UI culture.
-						if(_default1033 > 0)
+						if(_defaultLanguage > 0)
 						{
 							try
 							{
-								_cultureInfo = new CultureInfo(_default1033);
+								_cultureInfo = new CultureInfo(_defaultLanguage);
 							}
 							catch(ArgumentException)
 							{
