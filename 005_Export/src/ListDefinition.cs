@@ -10,7 +10,7 @@ internal class ListDefinition: RtfObjectCollection, IRtfListItem
 	private int _simple;
 	private int _overrideFormatID;
 	private int _overrideID;
-	private int _tableid;
+	private int _templateid;
 	private int _mapid;
 	private int _listid;
 	private bool _overwriteLevels;
@@ -41,11 +41,11 @@ internal class ListDefinition: RtfObjectCollection, IRtfListItem
 	{
 		get
 		{
-			return _tableid;
+			return _templateid;
 		}
 		internal set
 		{
-			_tableid = value;
+			_templateid = value;
 		}
 	}
 
@@ -298,7 +298,7 @@ internal class ListDefinition: RtfObjectCollection, IRtfListItem
 			throw new FormatException("The owner is Word/RTF list table only.");
 		ListDefinition list = new ListDefinition((ListTable)newOwner);
 		list._listid = this._listid;
-		list._tableid = this._tableid;
+		list._templateid = this._templateid;
 		list._simple = this._simple;
 		for(int n = 0; n < this.Count; n++)
 		{
