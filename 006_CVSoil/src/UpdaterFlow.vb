@@ -327,7 +327,7 @@ Public Module UpdaterFlow
             Dim legacyLink As String = Nothing
 
             ' Only direct .exe, .msi or .zip links go through the internal updater. Any other link
-            ' is opened with the system handler at 324.
+            ' is opened with the system handler by ApriLink.
             If IsLinkAggiornabile(clientLink) Then
                 Application.UseWaitCursor = True
                 Try
@@ -388,7 +388,7 @@ Public Module UpdaterFlow
     Private Async Function GetLinkAggiornamentoCliente(lic As Object, targetVersionThreeSeg As String) As Task(Of String)
         Dim candidati As New List(Of String) From {GetManifestUrl(lic)}
         ' The first dot-separated segment picks the fallback base, e.g. "12.3.1" -> "12" ->
-        ' "cloud/12/". 284 guarantees a non-blank value before this is reached.
+        ' "cloud/12/". The caller passes a non-blank version.
         Dim tagLungo As String = targetVersionThreeSeg.Split("."c)(0)
         Dim baseLungo As String = "cloud/" & tagLungo & "/"
         ' This avoids probing the same base twice when the licence already points there. The
