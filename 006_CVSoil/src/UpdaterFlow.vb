@@ -352,7 +352,7 @@ Public Module UpdaterFlow
 
             ' This result selects the "intermediate updates" text and is passed on as isMajor to
             ' the progress form.
-            Dim nuIterativeHr As Boolean = targetUpdater.IsMajorUpdate(pfVer)
+            Dim isMajorUpdate As Boolean = targetUpdater.IsMajorUpdate(pfVer)
             Dim msg As String = ""
             If isMajor Then
                 msg = GetMessageNuovaVersioneMajor(lang, rawVer, pfVer, lic) & Environment.NewLine & Environment.NewLine
@@ -360,14 +360,14 @@ Public Module UpdaterFlow
             ' {0} is the version allowed by the licence and {1} is the installed one, so a
             ' translated text must keep both placeholders.
             msg += String.Format(UpdaterStrings.Tr("Nuova versione {0} disponibile. Versione attuale: {1}", lang), pfVer, targetUpdater.CurrentVersion) & Environment.NewLine & Environment.NewLine
-            If nuIterativeHr Then
+            If isMajorUpdate Then
                 msg += UpdaterStrings.Tr("Saranno installati tutti gli aggiornamenti intermedi.", lang) & Environment.NewLine & Environment.NewLine
             End If
             msg += UpdaterStrings.Tr("Eseguire l'aggiornamento ora?", lang)
             ' Yes is the default button, so Enter starts the update.
             If MessageBox.Show(msg, title, MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button1) = DialogResult.Yes Then
                 If IsLinkAggiornabile(clientLink) Then
-                    Await RunUpdateAsync(targetUpdater, CVSoilUpdater.ThreeSegmentOf(pfVer), lic, nuIterativeHr)
+                    Await RunUpdateAsync(targetUpdater, CVSoilUpdater.ThreeSegmentOf(pfVer), lic, isMajorUpdate)
                 Else
                     ApriLink(clientLink)
                 End If
