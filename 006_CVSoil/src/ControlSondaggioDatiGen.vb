@@ -442,7 +442,7 @@ Public Class ControlSondaggioDatiGen
     ''' This handles a change of selection, not a check. With CheckOnClick, one click both selects
     ''' and toggles an item.
     ''' </summary>
-    Private Sub CheckedListBoxParametri_ItemCheck(ByVal a As Object, ByVal b As EventArgs) Handles CheckedListBoxPamateri.SelectedIndexChanged
+    Private Sub CheckedListBoxPamateri_SelectedIndexChanged(ByVal a As Object, ByVal b As EventArgs) Handles CheckedListBoxPamateri.SelectedIndexChanged
         _FileModificato = True
 
 
@@ -516,11 +516,11 @@ Public Class ControlSondaggioDatiGen
         _FileModificato = True
     End Sub
 
-    Private Sub C1Combo4_SelectedIndexChanged(ByVal a As Object, ByVal b As EventArgs) Handles ComboBoxTipoProva.Click
+    Private Sub ComboBoxTipoProva_Click(ByVal a As Object, ByVal b As EventArgs) Handles ComboBoxTipoProva.Click
         _FileModificato = True
     End Sub
 
-    Private Sub C1Combo5_SelectedIndexChanged(a As Object, b As EventArgs) Handles ComboBoxCategoriaSuolo.Click
+    Private Sub ComboBoxCategoriaSuolo_Click(a As Object, b As EventArgs) Handles ComboBoxCategoriaSuolo.Click
         _FileModificato = True
     End Sub
 
