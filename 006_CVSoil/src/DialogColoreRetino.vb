@@ -85,17 +85,17 @@ Public Class DialogColoreRetino
 
 
     End Sub
-    Private Sub Cancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles C1Button2.Click
+    Private Sub Ok_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles C1Button2.Click
         Me.DialogResult = Windows.Forms.DialogResult.OK
         Me.Close()
     End Sub
 
-    Private Sub Cancel_Click1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles C1Button3.Click
+    Private Sub Cancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles C1Button3.Click
         Me.DialogResult = Windows.Forms.DialogResult.Cancel
         Me.Close()
     End Sub
 
-    Private Sub ColorPickerDropDown_ColorPicked(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles C1Button1.Click
+    Private Sub C1Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles C1Button1.Click
         ' The same button opens a colour picker or a file picker, depending on which radio button
         ' is checked.
         If Me.RadioButtonColore.Checked Then
