@@ -87,7 +87,7 @@ Public Class GeostruNotification
 
         Dim notificationForm As New CustomNotification(testo)
 
-        Dim Thread As New Threading.Thread(
+        Dim slideThread As New Threading.Thread(
                 Sub()
 
                     notificationForm.Visible = False
@@ -131,9 +131,9 @@ Public Class GeostruNotification
 
                     ' A second thread only sleeps for durataNotifica ms (2500 by default), while
                     ' this loop keeps pumping messages so clicks still reach the form.
-                    Dim timer As New Threading.Thread(Sub() Threading.Thread.Sleep(durataNotifica))
-                    timer.Start()
-                    While timer.IsAlive
+                    Dim waitThread As New Threading.Thread(Sub() Threading.Thread.Sleep(durataNotifica))
+                    waitThread.Start()
+                    While waitThread.IsAlive
                         Application.DoEvents()
                         Continue While
                     End While
@@ -141,7 +141,7 @@ Public Class GeostruNotification
                     notificationForm.Close()
                 End Sub)
 
-        Thread.Start()
+        slideThread.Start()
 
     End Sub
 
