@@ -113,12 +113,12 @@ Public NotInheritable Class ClassPub
         ' size, which the Bitmap constructor rejects.
         Dim dst_w As Integer = CInt((img.Width * ZoomValue / 100))
         Dim dst_h As Integer = CInt((img.Height * ZoomValue / 100))
-        Dim orig_bmp As New Bitmap(img, dst_w, dst_h)
-        Dim gr As Graphics = Graphics.FromImage(orig_bmp)
+        Dim scaled_bmp As New Bitmap(img, dst_w, dst_h)
+        Dim gr As Graphics = Graphics.FromImage(scaled_bmp)
         gr.InterpolationMode = InterpolationMode.HighQualityBicubic
-        Dim result As Bitmap = CType(orig_bmp.Clone(), Bitmap)
+        Dim result As Bitmap = CType(scaled_bmp.Clone(), Bitmap)
         gr.Dispose()
-        orig_bmp.Dispose()
+        scaled_bmp.Dispose()
         Return result
     End Function
 
