@@ -61,8 +61,8 @@ namespace C1.Win.FlexReport
 			this.scopeCollection.Add(groupEntry);
 			// Remembers whether keep-together was already active before this header, so a
 			// repeating header only switches it on inside an active run.
-			bool f_KeepTogetherActive = this.isRendering;
-			if (this.DeferSectionRendering(group.SectionHeader, ri, ri.Handler) && group.SectionHeader.Repeat && f_KeepTogetherActive)
+			bool keepTogetherActive = this.isRendering;
+			if (this.DeferSectionRendering(group.SectionHeader, ri, ri.Handler) && group.SectionHeader.Repeat && keepTogetherActive)
 			{
 				this.isRendering = true;
 			}
@@ -70,18 +70,18 @@ namespace C1.Win.FlexReport
 			bool result;
 			if (groupIndex < groups.Count - 1)
 			{
-				bool flag = false;
+				bool breakAsked = false;
 				GroupNodeList nodes = (GroupNodeList)nextNode.List;
 				// Every child but the last is rendered as not-last. Only the last child inherits
 				// nextNodeLast, so a page break is never forced after the report's final group.
 				for (int i = 0; i < nodes.Count - 1; i++)
 				{
-					flag |= this.RenderGroupNodes(context, groups, groupIndex + 1, nodes[i], false, ri);
+					breakAsked |= this.RenderGroupNodes(context, groups, groupIndex + 1, nodes[i], false, ri);
 				}
 				// Assumes a non-innermost node holds at least one child node; an empty list would
 				// index -1.
-				flag |= this.RenderGroupNodes(context, groups, groupIndex + 1, nodes[nodes.Count - 1], nextNodeLast, ri);
-				result = flag;
+				breakAsked |= this.RenderGroupNodes(context, groups, groupIndex + 1, nodes[nodes.Count - 1], nextNodeLast, ri);
+				result = breakAsked;
 			}
 			else
 			{
@@ -90,10 +90,10 @@ namespace C1.Win.FlexReport
 			// Section types are numbered by group level, so fields of this group's sections and
 			// deeper are cleared, along with detail fields. Group 0 clears types 6 and up; group 1
 			// clears types 8 and up.
-			int num = groupIndex * 2 + 6;
+			int firstClearedType = groupIndex * 2 + 6;
 			foreach (FieldBase item in this.fields)
 			{
-				if ((int)item.Section >= num || item.Section == SectionTypeEnum.Detail)
+				if ((int)item.Section >= firstClearedType || item.Section == SectionTypeEnum.Detail)
 				{
 					item.ResetRunningSum();
 				}
@@ -143,7 +143,7 @@ namespace C1.Win.FlexReport
 		/// </summary>
 		private bool RenderDetailRecords(IExecutionContext context, DataHandler dataHandler, RenderContext ri)
 		{
-			int num = 0;
+			int recordsOnPage = 0;
 			int recordsPerPage = this.RecordsPerPage;
 			Section detail = this.sectionCollection.Detail;
 			dataHandler.MoveFirst();
@@ -151,18 +151,18 @@ namespace C1.Win.FlexReport
 			{
 				// The page break is taken before the next record, so a page never ends with a
 				// break when records run out exactly.
-				if (recordsPerPage > 0 && num == recordsPerPage)
+				if (recordsPerPage > 0 && recordsOnPage == recordsPerPage)
 				{
 					// The scope keeps the handler's position across page-start work that may move
 					// it.
 					using (new DataHandlerScope(dataHandler))
 					{
 						this.StartNewPage(true);
-						num = 0;
+						recordsOnPage = 0;
 					}
 				}
 				this.DeferSectionRendering(detail, ri, dataHandler);
-				num++;
+				recordsOnPage++;
 				ri.StartIndex++;
 				// Progress runs from 0.1 to 0.9 across the records. With 50 of 200 records done it
 				// reports 0.1 + 0.8 * 0.25 = 0.3. Assumes EndIndex is non-zero.
@@ -180,10 +180,10 @@ namespace C1.Win.FlexReport
 			}
 			// Fills the rest of the page with empty detail sections. With 10 per page and 23
 			// records, 3 remain on the last page, so 7 are added. Zero records with a positive
-			// RecordsPerPage adds nothing, because num is reset only after a full page.
-			if (recordsPerPage > 0 && num < recordsPerPage)
+			// RecordsPerPage adds nothing, because recordsOnPage is reset only after a full page.
+			if (recordsPerPage > 0 && recordsOnPage < recordsPerPage)
 			{
-				for (int i = num; i < recordsPerPage; i++)
+				for (int i = recordsOnPage; i < recordsPerPage; i++)
 				{
 					this.DeferSectionRendering(detail, ri, dataHandler);
 				}
@@ -204,12 +204,12 @@ namespace C1.Win.FlexReport
 			}
 			// With 3 columns and an offset of 7, 2 full rows are skipped and printing starts at
 			// label 2 of the third row, one column width in from the left.
-			int num = this.LabelOffset / this.Layout.Columns;
+			int skippedRows = this.LabelOffset / this.Layout.Columns;
 			this.labelIndex = this.LabelOffset % this.Layout.Columns + 1;
-			this.currentY += this.Sections.Detail.Height * num;
+			this.currentY += this.Sections.Detail.Height * skippedRows;
 			this.columnLeft += this.Layout.Width * (this.labelIndex - 1);
 			// Keep-together state is left on only when no whole row was skipped.
-			this.isRendering = (num <= 0);
+			this.isRendering = (skippedRows <= 0);
 			this.columnLayoutMode = ColumnLayoutMode.Across;
 		}
 
@@ -236,7 +236,7 @@ namespace C1.Win.FlexReport
 				this.columnLayoutMode = ColumnLayoutMode.None;
 				// The result decides below whether the page header still has to be placed on this
 				// first page.
-				bool flag = this.ProcessSectionLayout(this.sectionCollection.Header);
+				bool reportHeaderDone = this.ProcessSectionLayout(this.sectionCollection.Header);
 				if (this.reportPhase != DrawMode.None)
 				{
 					this.StartNewPage(this.reportPhase == DrawMode.Page);
@@ -246,7 +246,7 @@ namespace C1.Win.FlexReport
 				bool headerFits = true;
 				// If the page header does not fit above the cursor on the first column set,
 				// nothing is placed and the body is not shifted down.
-				if (!flag || this.layout.PageHeader == HdrFtrEnum.AllPages || this.layout.PageHeader == HdrFtrEnum.NotWithReportFtr)
+				if (!reportHeaderDone || this.layout.PageHeader == HdrFtrEnum.AllPages || this.layout.PageHeader == HdrFtrEnum.NotWithReportFtr)
 				{
 					double headerHeight = 0d;
 					for (int i = 0; i < this.pageLayout.ColumnSets.Count; i++)
@@ -500,10 +500,10 @@ namespace C1.Win.FlexReport
 			}
 			// Same clearing rule as in RenderGroupNodes: group 0 clears section types 6 and up
 			// plus detail.
-			int num = groupIndex * 2 + 6;
+			int firstClearedType = groupIndex * 2 + 6;
 			foreach (FieldBase item in this.fields)
 			{
-				if ((int)item.Section >= num || item.Section == SectionTypeEnum.Detail)
+				if ((int)item.Section >= firstClearedType || item.Section == SectionTypeEnum.Detail)
 				{
 					item.ResetRunningSum();
 				}
@@ -538,28 +538,28 @@ namespace C1.Win.FlexReport
 		/// </summary>
 		private bool CollectRecords(IExecutionContext context, DataHandler dataHandler, ColumnState state)
 		{
-			int num = 0;
+			int recordsOnPage = 0;
 			int recordsPerPage = this.RecordsPerPage;
 			Section detail = this.sectionCollection.Detail;
 			dataHandler.MoveFirst();
 			SectionBand lastSection = null;
 			while (!dataHandler.EOF())
 			{
-				if (recordsPerPage > 0 && num == recordsPerPage)
+				if (recordsPerPage > 0 && recordsOnPage == recordsPerPage)
 				{
 					if (lastSection != null)
 					{
 						lastSection.PageBreak |= ForcePageBreakEnum.After;
 					}
-					num = 0;
+					recordsOnPage = 0;
 				}
 				lastSection = this.CollectSection(detail, state);
-				num++;
+				recordsOnPage++;
 				dataHandler.MoveNext();
 			}
-			if (recordsPerPage > 0 && num < recordsPerPage)
+			if (recordsPerPage > 0 && recordsOnPage < recordsPerPage)
 			{
-				for (int i = num; i < recordsPerPage; i++)
+				for (int i = recordsOnPage; i < recordsPerPage; i++)
 				{
 					this.CollectSection(detail, state);
 				}
