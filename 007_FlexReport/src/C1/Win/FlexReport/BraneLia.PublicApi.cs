@@ -519,8 +519,7 @@ namespace C1.Win.FlexReport
 
 		public void Load(Stream stream, string reportName)
 		{
-			bool flag;
-			this.Load(stream, reportName, out flag);
+			this.Load(stream, reportName, out _);
 		}
 
 		/// <summary>
@@ -542,8 +541,7 @@ namespace C1.Win.FlexReport
 
 		public void Load(string fileName, string reportName)
 		{
-			bool flag;
-			this.Load(fileName, reportName, out flag);
+			this.Load(fileName, reportName, out _);
 		}
 
 		/// <summary>
@@ -606,8 +604,7 @@ namespace C1.Win.FlexReport
 
 		public void Load(XmlDocument doc, string reportName)
 		{
-			bool flag;
-			this.Load(doc, reportName, out flag);
+			this.Load(doc, reportName, out _);
 		}
 
 		/// <summary>
@@ -631,8 +628,7 @@ namespace C1.Win.FlexReport
 
 		public void Load(XDocument doc, string reportName)
 		{
-			bool flag;
-			this.Load(doc, reportName, out flag);
+			this.Load(doc, reportName, out _);
 		}
 
 		/// <summary>
@@ -1317,16 +1313,16 @@ namespace C1.Win.FlexReport
 		{
 			// This never throws. Any parse, conversion or setter failure returns false and leaves
 			// the property unchanged.
-			object value2;
+			object propertyValue;
 			if (prop.PropertyType == typeof(bool))
 			{
-				int num;
-				if (!int.TryParse(value, out num))
+				int number;
+				if (!int.TryParse(value, out number))
 				{
 					return false;
 				}
 				// Any non-zero integer means true, so both "-1" and "1" read as true.
-				value2 = (num != 0);
+				propertyValue = (number != 0);
 			}
 			else if (prop.PropertyType == typeof(Color))
 			{
@@ -1335,7 +1331,7 @@ namespace C1.Win.FlexReport
 				{
 					return false;
 				}
-				value2 = color;
+				propertyValue = color;
 			}
 			else
 			{
@@ -1351,7 +1347,7 @@ namespace C1.Win.FlexReport
 						return false;
 					}
 					// The invariant culture matches how WritePropertiesToXml wrote the value.
-					value2 = converter.ConvertFromInvariantString(value);
+					propertyValue = converter.ConvertFromInvariantString(value);
 				}
 				catch
 				{
@@ -1361,7 +1357,7 @@ namespace C1.Win.FlexReport
 			try
 			{
 				// An exception from the setter is also turned into a false result.
-				prop.SetValue(obj, value2, null);
+				prop.SetValue(obj, propertyValue, null);
 				return true;
 			}
 			catch
