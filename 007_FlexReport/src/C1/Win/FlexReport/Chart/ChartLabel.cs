@@ -220,7 +220,7 @@ namespace C1.Win.FlexReport.Chart
         }
 
         this._text = value;
-        OnPropertyChanged(TextProperyName);
+        OnPropertyChanged(TextPropertyName);
       }
     }
 
@@ -543,9 +543,9 @@ namespace C1.Win.FlexReport.Chart
                                               {
                                                 o._name = r.ReadString();
                                               });
-        RegisterProp(TextProperyName, delegate(C1WriterBase w, ChartLabel o)
+        RegisterProp(TextPropertyName, delegate(C1WriterBase w, ChartLabel o)
                                         {
-                                          w.WriteIfNotNullOrEmpty(TextProperyName, o._text);
+                                          w.WriteIfNotNullOrEmpty(TextPropertyName, o._text);
                                         }, delegate(C1ReaderBase r, ChartLabel o)
                                              {
                                                o._text = r.ReadString();
@@ -636,7 +636,7 @@ namespace C1.Win.FlexReport.Chart
     internal const string NamePropertyName = "Nname";
     internal const string OffsetPropName = "Offset";
     internal const string StylePropName = "Style";
-    internal const string TextProperyName = "Text";
+    internal const string TextPropertyName = "Text";
     internal const string AttachMethodPropName = "AttachMethod";
     internal const string AttachMethodDataPropName = "AttachMethodData";
     internal const string CompassPropName = "Compass";
