@@ -91,7 +91,7 @@ internal abstract class LayoutItem
             }
             // A cut past the content end is pulled back by DefaultGap (15) so the lower part keeps
             // some content, e.g. size 200 and trailingSpacing 10 give 175.
-            splitAt = size - trailingSpacing - 15;
+            splitAt = size - trailingSpacing - DefaultGap;
             if (DoubleExtensions.IsLessOrEqual(splitAt, leadingSpacing))
             {
                 return false;

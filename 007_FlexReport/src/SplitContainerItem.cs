@@ -306,7 +306,7 @@ internal abstract class SplitContainerItem : ContainerItem
 					}
 					splitInside = true;
 					// Try to cut inside the row, leaving the DefaultGap of 15 below the cut.
-					available = list[index].Bottom - 15;
+					available = list[index].Bottom - DefaultGap;
 				}
 			}
 		}
