@@ -71,8 +71,9 @@ internal abstract class LayoutItem
         {
             return false;
         }
-        // KeepTogether is honoured once: the render is marked through context.d and the split
-        // refused. Once context.c reports it, the item may be split on a later try.
+        // KeepTogether is honoured once: the render is marked through MarkNotMergedPortion and the
+        // split refused. Once ClearMergedPortions has run, NotMergedPortion reports it and the item
+        // may be split on a later try.
         if (request.portion == null && behavior == C1.Win.FlexReport.SplitBehavior.KeepTogether && (!context.NotMergedPortion(Render)))
         {
             context.MarkNotMergedPortion(Render);

@@ -283,7 +283,7 @@ internal abstract class SplitContainerItem : ContainerItem
 					if (DoubleExtensions.IsGreaterOrEqual(moved, pendingHeight))
 					{
 						// Nothing would stay on this page, so the KeepTogether rows are released
-						// through context.d before giving up.
+						// through MarkNotMergedPortion before giving up.
 						if (DoubleExtensions.IsLessOrEqual(available, 0))
 						{
 							foreach (LayoutItem item in keptTogether)
