@@ -61,7 +61,7 @@ namespace C1.Win.FlexReport
 
 		internal void AddGroupSections(int groupCount)
 		{
-			string[] array = new string[]
+			string[] fixedNames = new string[]
 			{
 				"Detail",
 				"Header",
@@ -72,20 +72,19 @@ namespace C1.Win.FlexReport
 			int count = this.Items.Count;
 			// Five fixed sections, then a header and footer for each group. Each index equals its
 			// SectionTypeEnum value, which FindSection and the indexer rely on.
-			int num = 5 + 2 * groupCount;
+			int sectionCount = 5 + 2 * groupCount;
 			// Starts at the current count, so only missing sections are added. Nothing is removed
 			// when groupCount shrinks.
-			for (int i = count; i < num; i++)
+			for (int i = count; i < sectionCount; i++)
 			{
 				// Odd indexes are headers and even ones are footers. Example: groupCount 2 adds
 				// indexes 5 to 8: Group0Header, Group0Footer, Group1Header, Group1Footer.
-				string text = (i < 5) ? array[i] : string.Format(CultureInfo.CurrentCulture, "Group{1}{0}", new object[]
+				string name = (i < 5) ? fixedNames[i] : string.Format(CultureInfo.CurrentCulture, "Group{1}{0}", new object[]
 				{
 					(i % 2 == 0) ? "Footer" : "Header",
 					(i - 5) / 2
 				});
-				Section value = new Section(this.report, (SectionTypeEnum)i, text, false);
-				this.Items.Add(value);
+				this.Items.Add(new Section(this.report, (SectionTypeEnum)i, name, false));
 			}
 		}
 
