@@ -48,7 +48,7 @@ internal abstract class SplitContainerItem : ContainerItem
 
 		double offset = 0;
 		IList<LayoutItem> list = this.Children;
-		IList<LayoutItem> list2 = part.Children;
+		IList<LayoutItem> partRows = part.Children;
 		int sourceIndex = 0;
 		var spanned = new List<ILayoutRow>();
 		int movedCount = 0;
@@ -80,7 +80,7 @@ internal abstract class SplitContainerItem : ContainerItem
 				taken.Fragment.ParentFragment.ChildFragments.Remove(taken.Fragment);
 				moved = taken;
 			}
-			list2.Add(moved);
+			partRows.Add(moved);
 			moved.Parent = part;
 			part.AreaFragment.ChildFragments.Add(moved.Fragment);
 			moved.Top = offset;
@@ -97,7 +97,7 @@ internal abstract class SplitContainerItem : ContainerItem
 			{
 				LayoutItem item = list[sourceIndex];
 				LayoutItem inserted = item.InsertPart(result.Outcome);
-				list2.Add(inserted);
+				partRows.Add(inserted);
 				inserted.Parent = part;
 				part.AreaFragment.ChildFragments.Add(inserted.Fragment);
 				inserted.Top = offset;
@@ -110,7 +110,7 @@ internal abstract class SplitContainerItem : ContainerItem
 			{
 				_ = (ILayoutRow)pendingItem;
 				LayoutItem copy = pendingItem.Clone();
-				list2.Add(copy);
+				partRows.Add(copy);
 				copy.Parent = part;
 				part.AreaFragment.ChildFragments.Add(copy.Fragment);
 				copy.Top = offset;
