@@ -629,8 +629,8 @@ namespace C1.Win.FlexReport.Chart
 
     /// <summary>
     /// These strings are the keys in saved report definitions and, where they spell the property's
-    /// name, also the names raised in PropertyChanged. Changing any of them stops existing files from loading that setting, so
-    /// keep the exact spelling.
+    /// name, also the names raised in PropertyChanged. Changing any of them stops existing files
+    /// from loading that setting, so keep the exact spelling.
     /// </summary>
     internal const string ConnectedPropertyName = "Connnected";
     internal const string NamePropertyName = "Nname";
