@@ -476,13 +476,6 @@ namespace C1.Win.C1Chart3D
 		}
 
 
-		private static DragEventMap RightDragMap(Keys modifiers, ActionEnum action)
-		{
-			DragEventMap map = new DragEventMap(modifiers, action);
-			map.m_button = MouseButtons.Right;
-			return map;
-		}
-
 		internal void InitBindings()
 		{
 			// Order matters to Resolve: the first matching map wins. The drag maps are given
@@ -492,13 +485,13 @@ namespace C1.Win.C1Chart3D
 
 			Bindings.Register(new MouseUpEventMap(MouseButtons.Right, ActionEnum.ModifyEnd ) );
 
-			Bindings.Register(RightDragMap(Keys.None, ActionEnum.Rotate ) );
+			Bindings.Register(new DragEventMap(MouseButtons.Right, Keys.None, ActionEnum.Rotate ) );
 
-			Bindings.Register(RightDragMap(Keys.Shift, ActionEnum.Translate ) );
+			Bindings.Register(new DragEventMap(MouseButtons.Right, Keys.Shift, ActionEnum.Translate ) );
 
-			Bindings.Register(RightDragMap(Keys.Control, ActionEnum.Scale ) );
+			Bindings.Register(new DragEventMap(MouseButtons.Right, Keys.Control, ActionEnum.Scale ) );
 
-			Bindings.Register(RightDragMap(Keys.Alt, ActionEnum.ZoomUpdate ) );
+			Bindings.Register(new DragEventMap(MouseButtons.Right, Keys.Alt, ActionEnum.ZoomUpdate ) );
 
 			Bindings.Register(new KeyEventMap('r', ActionEnum.Reset ));
 
@@ -889,6 +882,14 @@ internal class DragEventMap : EventMap
         : base(InputEventKind.Move, Keys.None, action)
     {
     }
+
+	/// <summary>
+	/// Respond to mouse move with a button and modifier keys
+	/// </summary>
+    public DragEventMap(MouseButtons button, Keys modifiers, ActionEnum action)
+        : base(InputEventKind.Move, button, modifiers, action)
+	{
+	}
 
 }
 
