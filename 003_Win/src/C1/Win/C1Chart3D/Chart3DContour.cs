@@ -155,7 +155,7 @@ namespace C1.Win.C1Chart3D
                 // and the getter returns an empty array.
                 if (!autoDistributionFlag)
                 {
-                    while (_levels.Count > 0) _levels.RemoveAt(_levels.Count - 1);
+                    _levels.Clear();
                     _levels.AddRange(value);
                     NotifyChanges();
                 }
