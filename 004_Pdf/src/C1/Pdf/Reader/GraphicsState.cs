@@ -161,7 +161,6 @@ namespace C1.Pdf.Reader
 		/// </summary>
 		public void CurveToShort(double x, double y, double x3, double y3)
 		{
-			Begin();
 			CurveTo(lastX, lastY, x, y, x3, y3);
 		}
 
