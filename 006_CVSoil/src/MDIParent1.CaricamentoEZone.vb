@@ -154,18 +154,9 @@ Partial Public Class MDIParent1
             ' point into it. The new node has to be found again by Id.
             Progetto.ToTreeView(TreeView1)
             ' FindNode matches zone IDs and borehole Ids with the same number, and it returns the
-            ' first match in depth-first order. A zone is tested before its children.
-            Dim nuovoNodo As System.Windows.Forms.TreeNode = Nothing
-            For Each zonaNode As System.Windows.Forms.TreeNode In TreeView1.Nodes
-                If zonaNode.Tag IsNot Nothing AndAlso CType(zonaNode.Tag, ClassNodeTag).NodeType = EnumNodeType.Zona AndAlso CType(CType(zonaNode.Tag, ClassNodeTag).Obj, ClassZona).ID = m_ClassZona.ID Then
-                    nuovoNodo = FindNode(zonaNode.Nodes, CInt(NewSondaggio.Id))
-                    Exit For
-                End If
-            Next
-            If nuovoNodo IsNot Nothing Then
-                TreeView1.SelectedNode = nuovoNodo
-                nuovoNodo.Parent.ExpandAll()
-            End If
+            ' first match in depth-first order, so the search starts under the zone's own node.
+            TreeView1.SelectedNode = FindNode(TreeView1.Nodes(Progetto.Zone.IndexOf(m_ClassZona)).Nodes, CInt(NewSondaggio.Id))
+            TreeView1.SelectedNode.Parent.ExpandAll()
         End If
 
     End Sub
