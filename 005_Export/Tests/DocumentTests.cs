@@ -181,4 +181,17 @@ public class DocumentTests
 		doc.LoadTextStream(new MemoryStream(Encoding.UTF8.GetBytes("line one\r\n")));
 		Assert.Equal("", TestDocs.Text(doc).Trim('\uFEFF', '\r', '\n'));
 	}
+
+	// A palette shorter than the default one, or with empty colors, takes the default colors there.
+	[Fact]
+	public void SetPalette_FillsMissingAndEmptyColorsFromTheDefault()
+	{
+		var doc = new DocumentContext();
+		doc.SetPalette("Office", new[] { System.Drawing.Color.FromArgb(0, 0, 0, 0), System.Drawing.Color.Red });
+		System.Drawing.Color[] colors = doc.GetPaletteColors("Office");
+		Assert.Equal(DocumentContext.officePalette.Length, colors.Length);
+		Assert.Equal(DocumentContext.officePalette[0], colors[0]);
+		Assert.Equal(System.Drawing.Color.Red, colors[1]);
+		Assert.Equal(DocumentContext.officePalette[2], colors[2]);
+	}
 }

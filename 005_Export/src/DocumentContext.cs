@@ -3268,7 +3268,7 @@ internal partial class DocumentContext : C1.C1Word.Objects.IRtfContent, IEnumera
 			var c = new List<Color>();
 			for (int i = 0; i < defColors.Length; i++)
 			{
-				if (i < colors.Length || ThemeColor.IsZero(colors[i]))
+				if (i < colors.Length && !ThemeColor.IsZero(colors[i]))
 				{
 					c.Add(colors[i]);
 				}
