@@ -834,7 +834,7 @@ namespace C1.Win.Document.Export
                     if (result.Height > docSize.Height)
                     {
                         result.Height = (float)docSize.Height;
-                        result.Width = result.Height / korr;
+                        result.Width = result.Height * korr;
                     }
                 }
                 else
