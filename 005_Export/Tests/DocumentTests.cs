@@ -194,4 +194,26 @@ public class DocumentTests
 		Assert.Equal(System.Drawing.Color.Red, colors[1]);
 		Assert.Equal(DocumentContext.officePalette[2], colors[2]);
 	}
+
+	// A TIME field read from a DOCX stays a TIME field.
+	[Fact]
+	public void LoadDocxStream_ReadsATimeField()
+	{
+		byte[] saved = TestDocs.Save(new DocumentContext(), DocumentFileType.Docx);
+		var docx = new MemoryStream();
+		docx.Write(saved, 0, saved.Length);
+		using (var zip = new System.IO.Compression.ZipArchive(docx, System.IO.Compression.ZipArchiveMode.Update, true))
+		{
+			zip.GetEntry("word/document.xml").Delete();
+			using (var w = new StreamWriter(zip.CreateEntry("word/document.xml").Open()))
+				w.Write("<w:document xmlns:w=\"http://schemas.openxmlformats.org/wordprocessingml/2006/main\"><w:body><w:p><w:r><w:fldChar w:fldCharType=\"begin\"/></w:r>"
+					+ "<w:r><w:instrText>TIME \\@ \"HH:mm\"</w:instrText></w:r><w:r><w:fldChar w:fldCharType=\"separate\"/></w:r><w:r><w:t>10:00</w:t></w:r>"
+					+ "<w:r><w:fldChar w:fldCharType=\"end\"/></w:r></w:p></w:body></w:document>");
+		}
+		var doc = new DocumentContext();
+		docx.Position = 0;
+		doc.LoadDocxStream(docx);
+		Assert.Equal(1, TestDocs.Count<TimeField>(doc));
+		Assert.Equal(0, TestDocs.Count<PageField>(doc));
+	}
 }

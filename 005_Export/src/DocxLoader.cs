@@ -1957,7 +1957,7 @@ internal class DocxLoader
                             }
                             else if (fieldName == "TIME")
                             {
-                                field = new PageField(parent);
+                                field = new TimeField(parent);
                             }
                             else if (fieldName == "FILENAME")
                             {
