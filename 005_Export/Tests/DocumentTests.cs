@@ -216,4 +216,13 @@ public class DocumentTests
 		Assert.Equal(1, TestDocs.Count<TimeField>(doc));
 		Assert.Equal(0, TestDocs.Count<PageField>(doc));
 	}
+
+	// Setting a theme color of one document leaves the default palette of the others as it was.
+	[Fact]
+	public void SetPaletteColor_LeavesTheDefaultPalette()
+	{
+		System.Drawing.Color accent = DocumentContext.officePalette[4];
+		new DocumentContext().SetPaletteColor("accent1", "Office", System.Drawing.Color.Red);
+		Assert.Equal(accent, new DocumentContext().GetPaletteColors("Office")[4]);
+	}
 }

@@ -3297,7 +3297,7 @@ internal partial class DocumentContext : C1.C1Word.Objects.IRtfContent, IEnumera
 	internal void SetPaletteColor(string colorName, string theme, Color color)
 	{
 		int index = GetThemeColorIndex(colorName);
-		Color[] colors = GetPaletteColors(theme);
+		Color[] colors = (Color[])GetPaletteColors(theme).Clone();
 		if (colors[index] != color)
 		{
 			colors[index] = color;
