@@ -225,4 +225,22 @@ public class DocumentTests
 		new DocumentContext().SetPaletteColor("accent1", "Office", System.Drawing.Color.Red);
 		Assert.Equal(accent, new DocumentContext().GetPaletteColors("Office")[4]);
 	}
+
+	// A break in a coloured paragraph: its run holds one w:rPr, and the colour is a w:color in it.
+	[Fact]
+	public void SaveToStream_Docx_WritesTheColourOfABreakInItsRunProperties()
+	{
+		var doc = new DocumentContext();
+		var para = doc.AddText("before");
+		para.Add(new TextWrapBreak());
+		para.Add(new TextRun("after"));
+		para.ForeColor = System.Drawing.Color.Red;
+		var xml = new System.Xml.XmlDocument();
+		xml.LoadXml(TestDocs.Entry(TestDocs.Save(doc, DocumentFileType.Docx), "word/document.xml"));
+		var ns = new System.Xml.XmlNamespaceManager(xml.NameTable);
+		ns.AddNamespace("w", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
+		var run = xml.SelectSingleNode("//w:r[w:br]", ns);
+		Assert.Equal(1, run.SelectNodes("w:rPr", ns).Count);
+		Assert.Equal("FF0000", run.SelectSingleNode("w:rPr/w:color/@w:val", ns).Value);
+	}
 }

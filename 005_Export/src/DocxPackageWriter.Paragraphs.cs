@@ -848,13 +848,13 @@ internal partial class DocxPackageWriter {
             writer.WriteStartElement("r", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
             writer.WriteStartElement("rPr", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
             this.WriteFontProperties(writer, paragraph.Font, null, false, false, false);
-            writer.WriteEndElement();
             if (!ThemeColor.IsBlack(paragraph.ForeColor))
             {
-                writer.WriteStartElement("rPr", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
-                writer.WriteAttributeString("w", "color", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ColorToXml(paragraph.ForeColor, Color.FromArgb(255, 0, 0, 0)));
+                writer.WriteStartElement("color", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
+                writer.WriteAttributeString("w", "val", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", ColorToXml(paragraph.ForeColor, Color.FromArgb(255, 0, 0, 0)));
                 writer.WriteEndElement();
             }
+            writer.WriteEndElement();
         }
         else if (breakNode is TextWrapBreak && breakNode.Parent is ParagraphCollection && breakNode.Parent.Parent is SectionProperties)
         {
