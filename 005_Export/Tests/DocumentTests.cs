@@ -243,4 +243,24 @@ public class DocumentTests
 		Assert.Equal(1, run.SelectNodes("w:rPr", ns).Count);
 		Assert.Equal("FF0000", run.SelectSingleNode("w:rPr/w:color/@w:val", ns).Value);
 	}
+
+
+	// A content control (Add would merge its paragraphs into the section, so it is inserted) is
+	// written with its id and gallery inside w:sdtPr.
+	[Fact]
+	public void SaveToStream_Docx_WritesAContentControlsIdAndGalleryInItsProperties()
+	{
+		var doc = new DocumentContext();
+		var block = new SectionBreak(doc.Section) { Id = 42, DocPartGallery = "Table of Contents" };
+		block.Add(new Paragraph2 { new TextRun("inside") });
+		doc.Section.Paragraphs.InsertItem(0, block);
+		var xml = new System.Xml.XmlDocument();
+		xml.LoadXml(TestDocs.Entry(TestDocs.Save(doc, DocumentFileType.Docx), "word/document.xml"));
+		var ns = new System.Xml.XmlNamespaceManager(xml.NameTable);
+		ns.AddNamespace("w", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
+		Assert.Equal("42", xml.SelectSingleNode("//w:sdt/w:sdtPr/w:id/@w:val", ns).Value);
+		Assert.Equal("Table of Contents", xml.SelectSingleNode("//w:sdt/w:sdtPr/w:docPartObj/w:docPartGallery/@w:val", ns).Value);
+		Assert.Null(xml.SelectSingleNode("//w:sdt/w:id | //w:sdt/w:docPartObj", ns));
+		Assert.Contains("inside", xml.SelectSingleNode("//w:sdt/w:sdtContent", ns).InnerText);
+	}
 }

@@ -12,7 +12,6 @@ internal partial class DocxPackageWriter
     writer.WriteStartElement("sdt", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
     writer.WriteStartElement("sdtPr", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
     this.WriteRunProperties(writer, block.RunProperties, null, false, false, true);
-    writer.WriteEndElement();
     // An id of zero means none is assigned, and no id element is written.
     if (block.Id != 0)
     {
@@ -30,6 +29,7 @@ internal partial class DocxPackageWriter
     writer.WriteStartElement("docPartUnique", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
     if (!string.IsNullOrEmpty(block.DocPartUnique))
       writer.WriteAttributeString("w", "val", "http://schemas.openxmlformats.org/wordprocessingml/2006/main", block.DocPartUnique);
+    writer.WriteEndElement();
     writer.WriteEndElement();
     writer.WriteEndElement();
     writer.WriteStartElement("sdtEndPr", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
