@@ -729,7 +729,7 @@ internal partial class DocxPackageWriter
 				// with weight 0 or has any positive weight.
 				if (!ThemeColor.IsTransparent(shape.LineColor) && ((shape.HasLine && shape.LineWidth == 0) || shape.LineWidth > 0))
 				{
-					if (!shape.HasLine && !ThemeColor.IsBlack(shape.LineColor) && !attributes.ContainsKey("stroked"))
+					if (!shape.HasLine && !attributes.ContainsKey("stroked"))
 					{
 						attributes.Add("stroked", "f");
 					}
