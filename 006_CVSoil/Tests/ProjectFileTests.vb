@@ -149,6 +149,27 @@ Public Class ProjectFileTests
     End Sub
 
     ''' <summary>
+    ''' A project file that holds a type no project holds (here a Version among a zone's drawing
+    ''' objects) is refused and the project in memory stays; so are cover picture bytes that are
+    ''' not a picture.
+    ''' </summary>
+    <Fact>
+    Public Sub ProjectFileWithOtherTypesIsRefused()
+        Dim file = Temp(".CVSoil")
+        SampleProject().Zone(0).OggettiDisegno.Add(New Version(1, 2))
+        Progetto.FileName = file
+        Module_PreClickOnce.SalvaProgetto()
+        Dim p = SampleProject()
+        Assert.Throws(Of Runtime.Serialization.SerializationException)(Sub() Module_PreClickOnce.CaricaProgetto(file))
+        Assert.Same(p, Progetto)
+        Dim ms As New IO.MemoryStream
+        Dim bf As New Runtime.Serialization.Formatters.Binary.BinaryFormatter
+        bf.Serialize(ms, New Version(1, 2))
+        GetType(ClassProgetto).GetField("_immagineCopertina", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(p, ms.ToArray())
+        Assert.Throws(Of Runtime.Serialization.SerializationException)(Function() p.ImmagineCoperina)
+    End Sub
+
+    ''' <summary>
     ''' Closing with changes: Cancel keeps the window open, No closes it.
     ''' </summary>
     <Fact>

@@ -256,6 +256,7 @@ Imports Geostru.Translation
             End If
             Dim ms As New System.IO.MemoryStream(_immagineCopertina)
             Dim binaryFormatter As New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
+            binaryFormatter.Binder = New BinderProgetto
             Return DirectCast(binaryFormatter.Deserialize(ms), Image)
         End Get
         Set(ByVal value As Image)

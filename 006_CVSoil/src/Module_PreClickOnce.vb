@@ -155,6 +155,29 @@ Module Module_PreClickOnce
         End Try
 
     End Sub
+    ''' <summary>
+    ''' Lets a project file build only what a project holds: the program's own classes, the drawing
+    ''' objects of the map library, the lists and arrays they are kept in, strings, primitives,
+    ''' pictures and colours; any other type name in the stream throws SerializationException.
+    ''' </summary>
+    Friend NotInheritable Class BinderProgetto : Inherits Runtime.Serialization.SerializationBinder
+        Private Shared ReadOnly Consentiti As Type() = {GetType(String), GetType(Date), GetType(Decimal),
+            GetType(Hashtable), GetType(ArrayList), GetType(List(Of)), GetType(ObjectModel.Collection(Of)),
+            GetType(Bitmap), GetType(Imaging.Metafile), GetType(Color)}
+        Public Overrides Function BindToType(ByVal assemblyName As String, ByVal typeName As String) As Type
+            Dim t As Type = Type.GetType(typeName & ", " & assemblyName)
+            If t IsNot Nothing AndAlso Consentito(t) Then Return t
+            Throw New Runtime.Serialization.SerializationException(typeName)
+        End Function
+        Private Shared Function Consentito(ByVal t As Type) As Boolean
+            If t.IsArray Then Return Consentito(t.GetElementType)
+            If t.IsConstructedGenericType Then Return Consentito(t.GetGenericTypeDefinition) AndAlso t.GetGenericArguments.All(AddressOf Consentito)
+            Return t.IsPrimitive OrElse Array.IndexOf(Consentiti, t) >= 0 OrElse
+                t.Assembly Is GetType(ClassProgetto).Assembly OrElse
+                t.Assembly Is GetType(Geostru.WebBrowser.GSControlWebBrowser).Assembly
+        End Function
+    End Class
+
     Public Sub CaricaProgetto(Optional ByVal Nome As String = "", Optional path As String = "")
 
         If Nome.Length = 0 Then
@@ -177,6 +200,7 @@ Module Module_PreClickOnce
         Try
 
             Dim oBinarySerialize As BinaryFormatter = New BinaryFormatter()
+            oBinarySerialize.Binder = New BinderProgetto
             Dim oHashTableSerialize As Hashtable = CType(oBinarySerialize.Deserialize(objStreamReader), Hashtable)
             Progetto = New ClassProgetto()
             Progetto = CType(oHashTableSerialize("6852"), ClassProgetto)
