@@ -280,5 +280,33 @@ namespace C1.Win.C1Chart.Tests
 			table.Rows[1]["Value"] = 25.0;
 			Assert.Equal(25.0, Convert.ToDouble(s.Y[1]));
 		}
+
+		[Fact]
+		public void ScalingWithADragKeepsTheAnchorAndScalesTheSpan()
+		{
+			MouseChart chart = new MouseChart();
+			chart.Size = new Size(600, 400);
+			TestCharts.AddSeries(chart, 0, new double[] { 0, 10 }, new double[] { 0, 10 });
+			chart.Interaction.Enabled = true;
+			foreach (C1.Win.C1Chart.Action action in chart.Interaction.Actions)
+				action.Modifier = action.Name == "Scale" ? Keys.None : Keys.Control | Keys.Alt | Keys.Shift;
+			chart.GetImage().Dispose();
+			Axis x = chart.ChartArea.AxisX, y = chart.ChartArea.AxisY;
+			double spanX = x.Max - x.Min, spanY = y.Max - y.Min;
+			int x0 = 0, y0 = 0;
+			chart.ChartGroups[0].DataCoordToCoord(x.Min + spanX / 4, y.Min + spanY / 4, ref x0, ref y0);
+			double ax = 0, ay = 0;
+			chart.ChartGroups[0].CoordToDataCoord(x0, y0, ref ax, ref ay);
+			double fx = (ax - x.Min) / spanX, fy = (ay - y.Min) / spanY;
+			chart.Mouse("down", x0, y0);
+			chart.Mouse("move", x0, y0 + 40);
+			chart.Mouse("up", x0, y0 + 40);
+			double k = Math.Pow(10, 40.0 / chart.ChartArea.Size.Height);
+			Assert.Equal(spanX * k, x.Max - x.Min, 6);
+			Assert.Equal(spanY * k, y.Max - y.Min, 6);
+			// the point under the mouse stays where it was in the range
+			Assert.Equal(fx, (ax - x.Min) / (x.Max - x.Min), 6);
+			Assert.Equal(fy, (ay - y.Min) / (y.Max - y.Min), 6);
+		}
 	}
 }

@@ -643,8 +643,8 @@ namespace C1.Win.C1Chart
 									if (siz < minSizeX)
 										siz = minSizeX;
 
-									max = min + siz;
 									min = xc - val * siz;
+									max = min + siz;
 
 									PrepareAxis(owner.AxisX, ref min, ref max);
 
@@ -666,8 +666,8 @@ namespace C1.Win.C1Chart
 									if (siz < minSizeY)
 										siz = minSizeY;
 
-									max = min + siz;
 									min = yc - val * siz;
+									max = min + siz;
 
 									PrepareAxis(owner.AxisY, ref min, ref max);
 
@@ -695,8 +695,8 @@ namespace C1.Win.C1Chart
 										if (siz < minSizeX)
 											siz = minSizeX;
 
-										max = min + siz;
 										min = xc - val * siz;
+										max = min + siz;
 
 										PrepareAxis(owner.AxisX, ref min, ref max);
 
@@ -715,8 +715,8 @@ namespace C1.Win.C1Chart
 									if (siz < minSizeY2)
 										siz = minSizeY2;
 
-									max = min + siz;
 									min = yc - val * siz;
+									max = min + siz;
 
 									PrepareAxis(owner.AxisY2, ref min, ref max);
 
