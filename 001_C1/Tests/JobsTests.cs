@@ -308,5 +308,22 @@ namespace C1.Win.C1Chart.Tests
 			Assert.Equal(fx, (ax - x.Min) / (x.Max - x.Min), 6);
 			Assert.Equal(fy, (ay - y.Min) / (y.Max - y.Min), 6);
 		}
+
+		[Fact]
+		public void ALabelCopiedFromAnotherKeepsItsOwnAnchorPoints()
+		{
+			C1Chart chart = TestCharts.New();
+			C1.Win.C1Chart.Label a = chart.ChartLabels.LabelsCollection.AddNewLabel();
+			a.Text = "a";
+			a.AttachMethod = AttachMethodEnum.Coordinate;
+			a.AttachMethodData.X = 100;
+			a.AttachMethodData.Y = 100;
+			a.Visible = true;
+			C1.Win.C1Chart.Label b = chart.ChartLabels.LabelsCollection.AddNewLabel();
+			b.LabelState.CopyFrom(a.LabelState);
+			b.AttachMethodData.X = 300;
+			chart.GetImage().Dispose();
+			Assert.Equal(200, b.LabelState.anchorPoints[0].X - a.LabelState.anchorPoints[0].X);
+		}
 	}
 }

@@ -121,8 +121,8 @@ internal class ChartLabelCore : baseChartRect, IDisposable, iNotifyChanges
 		m_attachMethodData.CopyFrom(source.m_attachMethodData);
 		m_connected = source.m_connected;
 		offset = source.offset;
-		// The array is shared, not copied, so both labels then write to the same anchor points.
-		anchorPoints = source.anchorPoints;
+		// The array is copied, so each label keeps its own anchor points.
+		anchorPoints = (System.Drawing.Point[])source.anchorPoints.Clone();
 		isPositioned = source.isPositioned;
 		compass = source.compass;
 		customName = source.customName;
