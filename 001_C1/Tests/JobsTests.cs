@@ -325,5 +325,22 @@ namespace C1.Win.C1Chart.Tests
 			chart.GetImage().Dispose();
 			Assert.Equal(200, b.LabelState.anchorPoints[0].X - a.LabelState.anchorPoints[0].X);
 		}
+
+		[Fact]
+		public void AForegroundNormalCurveIsFilledOnceOverTheData()
+		{
+			C1Chart chart = TestCharts.OfType(Chart2DTypeEnum.Histogram);
+			NormalCurve curve = chart.ChartGroups[0].Histogram.NormalDisplay;
+			curve.Visible = true;
+			curve.ForegroundDisplay = true;
+			curve.FillStyle.Color1 = Color.FromArgb(128, 0, 0, 255);
+			Bitmap picture = TestCharts.Picture(chart);
+			// half blue once over white, not twice
+			Func<Color, bool> once = c => c.B > 240 && c.R > 110 && c.R < 145 && c.G > 110 && c.G < 145;
+			Func<Color, bool> twice = c => c.B > 240 && c.R > 50 && c.R < 80 && c.G > 50 && c.G < 80;
+			Rectangle plot = TestCharts.Plot(chart);
+			Assert.True(TestCharts.Count(picture, plot, once) > 1000, "filled once");
+			Assert.Equal(0, TestCharts.Count(picture, plot, twice));
+		}
 	}
 }

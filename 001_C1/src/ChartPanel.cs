@@ -542,9 +542,6 @@ internal class ChartPanel : baseChartRect
                     {
                         renderer.Render(g, bounds);
                     }
-                    // Background normal curves draw once for each group pass, not once for all
-                    // groups.
-                    DrawNormalCurves(g, bounds, true);
                     if (groups[index].Is3DView)
                     {
                         drawnGroupCount++;
@@ -559,6 +556,8 @@ internal class ChartPanel : baseChartRect
                 }
                 index += step;
             }
+            // Foreground normal curves draw once, over the data of all groups.
+            DrawNormalCurves(g, bounds, true);
             if (g.SmoothingMode != smoothing)
             {
                 g.SmoothingMode = smoothing;
