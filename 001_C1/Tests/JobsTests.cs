@@ -342,5 +342,20 @@ namespace C1.Win.C1Chart.Tests
 			Assert.True(TestCharts.Count(picture, plot, once) > 1000, "filled once");
 			Assert.Equal(0, TestCharts.Count(picture, plot, twice));
 		}
+
+		[Fact]
+		public void TheCountOfValuesWithoutXCutsTheY()
+		{
+			C1Chart chart = TestCharts.New();
+			ChartDataSeries s = chart.ChartGroups[0].ChartData.SeriesList.AddNewSeries();
+			s.Y.CopyDataIn(new double[] { 1, 2, 3, 4, 5 });
+			s.DataStore.Count = 3;
+			Assert.Equal(new double[] { 1, 2, 3 }, (double[])s.Y.CopyDataOut(typeof(double[])));
+			// the coordinates of labels and zones alike
+			ChartCoordHolder coords = new ChartCoordHolder();
+			coords.Y.CopyDataIn(new double[] { 1, 2, 3, 4, 5 });
+			((CoordStore)coords.CoordData).Count = 3;
+			Assert.Equal(3, coords.Y.Length);
+		}
 	}
 }

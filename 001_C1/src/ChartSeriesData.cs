@@ -177,8 +177,8 @@ internal class ChartSeriesData
 
 			double[] newA = null;
 			// Growing only extends X, filled with the hole value; the Y arrays stay short and read
-			// as holes past their end. The compare needs xValues to be non-null.
-			if (value > xValues.Length)
+			// as holes past their end. A null X stays null.
+			if (xValues != null && value > xValues.Length)
 			{
 				newA = ExtendArrayOrNull(xValues, value, FillValue);
 				xValues = newA;

@@ -68,8 +68,8 @@ internal class CoordStore
                 value = 0;
 
             // Growing extends X only and returns early, so Y stays shorter and reads past its end
-            // yield the hole. XValues must be non-null here.
-            if (value > XValues.Length)
+            // yield the hole. A null X stays null.
+            if (XValues != null && value > XValues.Length)
             {
                 XValues = ExtendArrayOrNull(XValues, value, HoleValue);
                 return;
