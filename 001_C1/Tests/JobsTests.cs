@@ -357,5 +357,22 @@ namespace C1.Win.C1Chart.Tests
 			((CoordStore)coords.CoordData).Count = 3;
 			Assert.Equal(3, coords.Y.Length);
 		}
+
+		[Fact]
+		public void AMissingValueSetAsAPointPastTheEndOfTheShorterValuesIsTakenAsAHole()
+		{
+			C1Chart chart = TestCharts.New();
+			ChartDataSeries s = TestCharts.AddSeries(chart, 0, new double[] { 1, 2, 3 }, new double[] { 4 });
+			s.PointData[2] = new PointF(5, float.NaN);
+			Assert.Equal(5.0, Convert.ToDouble(s.X[2]));
+			Assert.Equal(1, s.Y.Length);
+			// the coordinates of labels and zones alike
+			ChartCoordHolder coords = new ChartCoordHolder();
+			coords.X.CopyDataIn(new double[] { 1, 2, 3 });
+			coords.Y.CopyDataIn(new double[] { 4 });
+			coords.PointData[2] = new PointF(5, float.NaN);
+			Assert.Equal(5.0, Convert.ToDouble(coords.X[2]));
+			Assert.Equal(1, coords.Y.Length);
+		}
 	}
 }

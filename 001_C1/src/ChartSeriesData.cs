@@ -281,15 +281,17 @@ internal class ChartSeriesData
 		double holeVal = FillValue;
 		if (xValues == null && _series.AutoEnumerateValue)
 			xValues = CreateIndexed(count);
-		// The array is extended only for a non-hole value; a hole past the end is still written at
-		// that index.
+		// The array is extended only for a non-hole value; a hole past the end is not written, as
+		// it already reads as the hole there.
 		if (ndx >= xValues.Length && !_series.IsHole(val.X))
 			xValues = ExtendArrayOrNull(xValues, count, holeVal);
-		xValues[ndx] = val.X;
+		if (ndx < xValues.Length)
+			xValues[ndx] = val.X;
 
 		if (ndx >= yValues.Length && !_series.IsHole(val.Y))
 			yValues = ExtendArrayOrNull(yValues, count, holeVal);
-		yValues[ndx] = val.Y;
+		if (ndx < yValues.Length)
+			yValues[ndx] = val.Y;
 	}		
 	#endregion GetPoint, SetPoint
 

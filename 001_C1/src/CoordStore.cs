@@ -153,15 +153,17 @@ internal class CoordStore
         if (XValues == null)
             XValues = CreateSequence(count);
 
-        // The array is extended only for a non-hole value; writing a hole past the end then
-        // indexes out of range.
+        // The array is extended only for a non-hole value; a hole past the end is not written, as
+        // it already reads as the hole there.
         if (index >= XValues.Length && !m_holder.IsHole(point.X))
             XValues = ExtendArrayOrNull(XValues, count, hole);
-        XValues[index] = point.X;
+        if (index < XValues.Length)
+            XValues[index] = point.X;
 
         if (index >= YValues.Length && !m_holder.IsHole(point.Y))
             YValues = ExtendArrayOrNull(YValues, count, hole);
-        YValues[index] = point.Y;
+        if (index < YValues.Length)
+            YValues[index] = point.Y;
     }
 
     internal Type GetDataType(CoordKind kind)
