@@ -374,5 +374,19 @@ namespace C1.Win.C1Chart.Tests
 			Assert.Equal(5.0, Convert.ToDouble(coords.X[2]));
 			Assert.Equal(1, coords.Y.Length);
 		}
+
+		[Fact]
+		public void APointSetWhereOnlyOneOfXAndYHasValuesStoresBoth()
+		{
+			C1Chart chart = TestCharts.New();
+			ChartDataSeries s = chart.ChartGroups[0].ChartData.SeriesList.AddNewSeries();
+			s.Y.CopyDataIn(new double[] { 1, 2, 3 });
+			s.PointData[1] = new PointF(5, 6);
+			Assert.Equal(new PointF(5, 6), (PointF)s.PointData[1]);
+			ChartCoordHolder coords = new ChartCoordHolder();
+			coords.X.CopyDataIn(new double[] { 1, 2, 3 });
+			coords.PointData[1] = new PointF(5, 6);
+			Assert.Equal(new PointF(5, 6), (PointF)coords.PointData[1]);
+		}
 	}
 }

@@ -283,14 +283,14 @@ internal class ChartSeriesData
 			xValues = CreateIndexed(count);
 		// The array is extended only for a non-hole value; a hole past the end is not written, as
 		// it already reads as the hole there.
-		if (ndx >= xValues.Length && !_series.IsHole(val.X))
-			xValues = ExtendArrayOrNull(xValues, count, holeVal);
-		if (ndx < xValues.Length)
+		if ((xValues == null || ndx >= xValues.Length) && !_series.IsHole(val.X))
+			xValues = ExtendArray(xValues, count, holeVal);
+		if (xValues != null && ndx < xValues.Length)
 			xValues[ndx] = val.X;
 
-		if (ndx >= yValues.Length && !_series.IsHole(val.Y))
-			yValues = ExtendArrayOrNull(yValues, count, holeVal);
-		if (ndx < yValues.Length)
+		if ((yValues == null || ndx >= yValues.Length) && !_series.IsHole(val.Y))
+			yValues = ExtendArray(yValues, count, holeVal);
+		if (yValues != null && ndx < yValues.Length)
 			yValues[ndx] = val.Y;
 	}		
 	#endregion GetPoint, SetPoint

@@ -160,9 +160,9 @@ internal class CoordStore
         if (index < XValues.Length)
             XValues[index] = point.X;
 
-        if (index >= YValues.Length && !m_holder.IsHole(point.Y))
-            YValues = ExtendArrayOrNull(YValues, count, hole);
-        if (index < YValues.Length)
+        if ((YValues == null || index >= YValues.Length) && !m_holder.IsHole(point.Y))
+            YValues = ExtendArray(YValues, count, hole);
+        if (YValues != null && index < YValues.Length)
             YValues[index] = point.Y;
     }
 
