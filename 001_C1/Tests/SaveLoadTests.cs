@@ -136,5 +136,15 @@ namespace C1.Win.C1Chart.Tests
 			Assert.True(f.CodeValid);
 			Assert.Null(f.CodeErrors);
 		}
+
+		[Fact]
+		public void ATypeNamedInTheXmlIsTakenForTheChartsOwnTypesAndPlainValuesOnly()
+		{
+			ObjectPair pair = (ObjectPair)new ObjectXmlSerializer().DeserializeFromString("<ObjectPair>"
+				+ "<First type=\"System.Int32\">5</First><Second type=\"ObjectPair,C1.Win.C1Chart\">"
+				+ "<First type=\"System.Text.StringBuilder\"><Capacity>32</Capacity></First></Second></ObjectPair>", typeof(ObjectPair));
+			Assert.Equal(5, pair.First);
+			Assert.Null(((ObjectPair)pair.Second).First);
+		}
 	}
 }

@@ -896,9 +896,9 @@ internal class ObjectXmlSerializer
     }
 
     /// <summary>
-    /// An explicit type attribute is accepted only when it is assignable to the declared type;
-    /// otherwise the function collection may map the element name, and failing both the declared
-    /// type is used.
+    /// An explicit type attribute is accepted only when it is assignable to the declared type and
+    /// is a type this serializer writes (see IsWrittenType); otherwise the function collection may
+    /// map the element name, and failing both the declared type is used.
     /// </summary>
     private Type ResolveType(XmlTextReader reader, Type defaultType, IFunctionCollection functions)
     {
@@ -915,7 +915,7 @@ internal class ObjectXmlSerializer
                 if (type == null)
                 {
                     Type namedType = Type.GetType(reader.Value);
-                    if (namedType != null && defaultType != null && defaultType.IsAssignableFrom(namedType))
+                    if (namedType != null && defaultType != null && defaultType.IsAssignableFrom(namedType) && IsWrittenType(namedType, defaultType))
                     {
                         type = namedType;
                     }
@@ -932,6 +932,22 @@ internal class ObjectXmlSerializer
             return defaultType;
         }
         return type;
+    }
+
+    /// <summary>
+    /// The types a type attribute may name, as the serializer writes no others: strings and the
+    /// framework's values (numbers, dates, colours, points, ...), this assembly's types, and the
+    /// types of an assembly built on it (the 3D chart's) where its member declares one of them.
+    /// A file naming any other type does not get it created.
+    /// </summary>
+    private static bool IsWrittenType(Type type, Type declaredType)
+    {
+        if (type == typeof(string) || type.IsValueType && (type.Assembly == typeof(object).Assembly || type.Assembly == typeof(Color).Assembly))
+        {
+            return true;
+        }
+        Assembly own = typeof(ObjectXmlSerializer).Assembly;
+        return type.Assembly == own || type.Assembly == declaredType.Assembly && Array.Exists(declaredType.Assembly.GetReferencedAssemblies(), name => name.Name == own.GetName().Name);
     }
 
     private void ReadItems(XmlTextReader reader, Type itemType, IList items)
