@@ -67,7 +67,7 @@ namespace C1.Win.C1Chart
 		}
 
 		/// <summary>
-		/// Writes "Border=&lt;left&gt;,&lt;right&gt;,&lt;thickness&gt;;". The colour part may
+		/// Writes "Border=&lt;style&gt;,&lt;colour&gt;,&lt;thickness&gt;;". The colour part may
 		/// itself contain commas, which is why createBorder rejoins the middle pieces.
 		/// </summary>
 		internal void buildBorder(StringBuilder sb, object val)
