@@ -388,5 +388,13 @@ namespace C1.Win.C1Chart.Tests
 			coords.PointData[1] = new PointF(5, 6);
 			Assert.Equal(new PointF(5, 6), (PointF)coords.PointData[1]);
 		}
+
+		[Fact]
+		public void ASegmentClippedToTheRectangleKeepsItsTwoEnds()
+		{
+			RectangleF r = new RectangleF(0, 0, 10, 10);
+			Assert.Equal(new PointF[] { new PointF(10, 5), new PointF(5, 5) },
+				PolygonClipper.ClipPointsF(new PointF[] { new PointF(5, 5), new PointF(15, 5) }, r));
+		}
 	}
 }

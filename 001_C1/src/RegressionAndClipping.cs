@@ -738,7 +738,7 @@ internal class PolygonClipper
         // Clips against each side in turn: left, bottom, right, top. After each pass the output
         // becomes the next input, and an empty result ends the clipping with null.
         clippedCount = this.ClipAgainstEdge(count, edge);
-        this.SwapBuffers(count, clippedCount);
+        this.SwapBuffers(count, ref clippedCount);
 
         edge[0] = new PointF(rect.Left, rect.Bottom);
         edge[1] = new PointF(rect.Right, rect.Bottom);
@@ -748,7 +748,7 @@ internal class PolygonClipper
             return null;
         }
         clippedCount = this.ClipAgainstEdge(count, edge);
-        this.SwapBuffers(count, clippedCount);
+        this.SwapBuffers(count, ref clippedCount);
 
         edge[0] = new PointF(rect.Right, rect.Bottom);
         edge[1] = new PointF(rect.Right, rect.Top);
@@ -758,7 +758,7 @@ internal class PolygonClipper
             return null;
         }
         clippedCount = this.ClipAgainstEdge(count, edge);
-        this.SwapBuffers(count, clippedCount);
+        this.SwapBuffers(count, ref clippedCount);
 
         edge[0] = new PointF(rect.Right, rect.Top);
         edge[1] = new PointF(rect.Left, rect.Top);
@@ -815,12 +815,13 @@ internal class PolygonClipper
         return outCount;
     }
 
-    private void SwapBuffers(int count, int clippedCount)
+    private void SwapBuffers(int count, ref int clippedCount)
     {
         // A two-point line clipped to three points is reduced back to two, so that a segment stays
         // a segment. This copy only works when input has at least two slots.
         if (count == 2 && clippedCount == 3)
         {
+            clippedCount = 2;
             input[0].X = output[0].X;
             input[0].Y = output[0].Y;
             if (output[0].X == output[1].X)
