@@ -395,6 +395,8 @@ namespace C1.Win.C1Chart.Tests
 			RectangleF r = new RectangleF(0, 0, 10, 10);
 			Assert.Equal(new PointF[] { new PointF(10, 5), new PointF(5, 5) },
 				PolygonClipper.ClipPointsF(new PointF[] { new PointF(5, 5), new PointF(15, 5) }, r));
+			Assert.Equal(new PointF[] { new PointF(5, 10), new PointF(5, 5) },
+				PolygonClipper.ClipPointsF(new PointF[] { new PointF(5, 5), new PointF(5, 15) }, r));
 		}
 	}
 }

@@ -822,9 +822,11 @@ internal class PolygonClipper
         if (count == 2 && clippedCount == 3)
         {
             clippedCount = 2;
+            // The first point stayed inside when it is the second point out; else the second is.
+            bool firstKept = output[1] == input[0];
             input[0].X = output[0].X;
             input[0].Y = output[0].Y;
-            if (output[0].X == output[1].X)
+            if (!firstKept)
             {
                 input[1].X = output[2].X;
                 input[1].Y = output[2].Y;
