@@ -398,5 +398,20 @@ namespace C1.Win.C1Chart.Tests
 			Assert.Equal(new PointF[] { new PointF(5, 10), new PointF(5, 5) },
 				PolygonClipper.ClipPointsF(new PointF[] { new PointF(5, 5), new PointF(5, 15) }, r));
 		}
+
+		[Fact]
+		public void GreedyArrangementLeavesALabelWithoutAFreePlaceAtItsLeastConflict()
+		{
+			C1.Win.C1ChartBase.AutoLabelArrangement settings = new C1.Win.C1ChartBase.AutoLabelArrangement();
+			settings.m_options = ArrangeFlags.Sides;
+			settings.m_method = ArrangeMode.Greedy;
+			LabelArranger arranger = new LabelArranger(new ArrangeItem[] { new ArrangeItem(new Point(5, 50), new Size(30, 10), 2) });
+			// left of its point the label leaves the boundary once, right of it it hits two obstacles
+			arranger.Boundary = new Rectangle(0, 0, 100, 100);
+			arranger.Obstacles = new Rectangle[] { new Rectangle(10, 40, 20, 20), new Rectangle(20, 40, 20, 20) };
+			arranger.ApplySettings(settings);
+			arranger.Run();
+			Assert.Equal(LabelPosition.MiddleLeft, arranger.Labels[0].Position);
+		}
 	}
 }

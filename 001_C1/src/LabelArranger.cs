@@ -551,14 +551,10 @@ internal class LabelArranger {
                     bestpos = j;
                 }
             }
-            if (best == 0)
+            labels[i].Position = locations[bestpos];
+            if (best != 0)
             {
-                labels[i].Position = locations[bestpos];
-            }
-            else
-            {
-                // A fixed label keeps whatever candidate was tried last, which is the final one in
-                // the list.
+                // A fixed label keeps its candidate with the fewest conflicts.
                 labels[i].Fixed = true;
             }
         }
