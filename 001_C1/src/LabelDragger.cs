@@ -24,6 +24,9 @@ internal partial class LabelDragger : System.IDisposable {
   [DllImport("gdi32.dll", EntryPoint = "DeleteObject")]
   static extern bool DeleteObject(IntPtr ho);
 
+  [DllImport("gdi32.dll", EntryPoint = "DeleteDC")]
+  static extern bool DeleteDC(IntPtr hdc);
+
   [DllImport("gdi32.dll", EntryPoint = "SetGraphicsMode")]
   public static extern int SetGraphicsMode(IntPtr hdc, int iMode);
 
@@ -185,8 +188,9 @@ internal partial class LabelDragger : System.IDisposable {
   public static void RenderStrokes(Graphics gr, Bitmap bmp, List<Point[]> pActive, Point offset) {
     IntPtr dc;
     // start
-    dc = CreateCompatibleDC(gr.GetHdc());
-    gr.ReleaseHdc(dc);
+    IntPtr hdc = gr.GetHdc();
+    dc = CreateCompatibleDC(hdc);
+    gr.ReleaseHdc(hdc);
     IntPtr hBitmap;
     hBitmap = bmp.GetHbitmap();
     IntPtr hOldBitmap = SelectObject(dc, hBitmap);
@@ -215,6 +219,6 @@ internal partial class LabelDragger : System.IDisposable {
     // cleanup
     SelectObject(dc, hOldBitmap);
     DeleteObject(hBitmap);
-    DeleteObject(dc);
+    DeleteDC(dc);
   }
 }
