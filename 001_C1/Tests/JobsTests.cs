@@ -413,5 +413,40 @@ namespace C1.Win.C1Chart.Tests
 			arranger.Run();
 			Assert.Equal(LabelPosition.MiddleLeft, arranger.Labels[0].Position);
 		}
+
+		[Fact]
+		public void APointStyleStylesTheClippedLineOfAFilteredSeriesFromItsOwnPoint()
+		{
+			C1Chart chart = TestCharts.New();
+			ChartDataSeries s = TestCharts.AddSeries(chart, 0, new double[] { 0, 1, 2, 3, 4, 5, 6, 7, 8, 9, 100000 },
+				new double[] { 5, 5, 5, 5, 5, 5, 5, 5, 5, 5, 5 });
+			s.PlotFilterMethod = PlotFilterMethodEnum.Alternative;
+			s.SymbolStyle.Shape = SymbolShapeEnum.Box;
+			// the X axis shows 3..9, so the drawn points start at the fourth; the far last point has the lines clipped
+			chart.ChartArea.AxisX.Min = 3;
+			chart.ChartArea.AxisX.Max = 9;
+			chart.ChartArea.AxisY.Min = 0;
+			chart.ChartArea.AxisY.Max = 10;
+			PointStyle point = chart.ChartGroups[0].ChartData.PointStylesList.AddNewPointStyle();
+			point.SeriesIndex = 0;
+			point.PointIndex = 5;
+			point.LineStyle.Color = Color.Lime;
+			point.LineStyle.Thickness = 3;
+			// the series is highlighted, so its line is drawn with the highlight's pen up to the styled point
+			DataHighlight highlight = chart.ChartGroups[0].ChartData.HighLight;
+			highlight.Activation = HighlightActivationEnum.Click;
+			highlight.PlotElement = PlotElementEnum.Series;
+			highlight.LineStyle.Color = Color.Blue;
+			highlight.SeriesIndex = 0;
+			Bitmap picture = TestCharts.Picture(chart);
+			Func<double, double, int> green = (from, to) =>
+			{
+				int x1 = (int)chart.ChartArea.AxisX.m_axis.ValueToPixel(from), x2 = (int)chart.ChartArea.AxisX.m_axis.ValueToPixel(to);
+				int y = (int)chart.ChartArea.AxisY.m_axis.ValueToPixel(5);
+				return TestCharts.Count(picture, new Rectangle(x1, y - 3, x2 - x1, 7), TestCharts.Green);
+			};
+			Assert.Equal(0, green(4.2, 4.8));
+			Assert.True(green(6.2, 6.8) > 10);
+		}
 	}
 }

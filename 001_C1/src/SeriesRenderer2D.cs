@@ -1124,8 +1124,8 @@ internal class SeriesRenderer2D : ChartRendererBase
 			}
 			else
 			{
-				MapFilteredIndex(seriesIndex, rows[i], segment, ref sortedX, ref filterIndex);
-				styleIndex = FindLineStyleIndex(seriesIndex, rows[i], styles);
+				int row = MapFilteredIndex(seriesIndex, rows[i], segment, ref sortedX, ref filterIndex);
+				styleIndex = FindLineStyleIndex(seriesIndex, row, styles);
 			}
 
 			if (styleIndex != -1)
