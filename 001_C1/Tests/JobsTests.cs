@@ -448,5 +448,25 @@ namespace C1.Win.C1Chart.Tests
 			Assert.Equal(0, green(4.2, 4.8));
 			Assert.True(green(6.2, 6.8) > 10);
 		}
+
+		[Theory]
+		[InlineData(Chart2DTypeEnum.Gantt)]
+		[InlineData(Chart2DTypeEnum.XYPlot)]
+		[InlineData(Chart2DTypeEnum.Area)]
+		[InlineData(Chart2DTypeEnum.Bar)]
+		public void AGroupMovedInTheDrawingOrderStaysOnItsOwnYAxis(Chart2DTypeEnum type)
+		{
+			C1Chart chart = TestCharts.OfType(type);
+			// the second group's values, far above the first's, set the Y2 axis
+			TestCharts.AddSeries(chart, 1, new double[] { 1, 5 }, new double[] { 1000, 2000 });
+			chart.ChartGroups[1].ChartType = Chart2DTypeEnum.XYPlot;
+			chart.ChartArea.AxisY2.Visible = true;
+			// as the groups editor's Down button does
+			chart.ChartGroups[0].DrawingOrder = 1;
+			Bitmap picture = TestCharts.Picture(chart);
+			Assert.True(TestCharts.Count(picture, TestCharts.Plot(chart), TestCharts.Red) > 200);
+			int x = 0, y = 0;
+			Assert.True(chart.ChartGroups[0].DataCoordToCoord(3, 20, ref x, ref y) && TestCharts.Plot(chart).Contains(x, y));
+		}
 	}
 }

@@ -106,7 +106,7 @@ internal abstract class ChartRendererBase : IDisposable
 	/// <summary>The Y axis the group is drawn against: Y for the first group, Y2 for the second.</summary>
 	internal ChartAxis ValueAxis
 	{
-		get { return m_group.DrawingOrder == 0 ? ChartLayout.AxisY : ChartLayout.AxisY2; }
+		get { return m_group != m_group.Chart.ChartGroups.Group1 ? ChartLayout.AxisY : ChartLayout.AxisY2; }
 	}
 
 	internal bool IsXReversed

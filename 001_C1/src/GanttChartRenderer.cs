@@ -39,7 +39,7 @@ internal class GanttChartRenderer : ChartRendererBase
 
 			ChartAxis xa = ChartLayout.AxisX;
 			ChartAxis ya;
-			if (ChartCore.DrawingOrder == 0)
+			if (ChartCore != ChartCore.Chart.ChartGroups.Group1)
 				ya = ChartLayout.AxisY;
 			else
 				ya = ChartLayout.AxisY2;

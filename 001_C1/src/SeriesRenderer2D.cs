@@ -203,7 +203,7 @@ internal class SeriesRenderer2D : ChartRendererBase
 			ChartData data = ChartCore.ChartData;
 			ChartAxis axisX = ChartLayout.AxisX;
 			ChartAxis axisY;
-			if (ChartCore.DrawingOrder == 0)
+			if (ChartCore != ChartCore.Chart.ChartGroups.Group1)
 				axisY = ChartLayout.AxisY;
 			else axisY = ChartLayout.AxisY2;
 			bool logX = axisX.LogScale;

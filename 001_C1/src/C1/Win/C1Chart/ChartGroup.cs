@@ -354,8 +354,8 @@ namespace C1.Win.C1Chart
 		}
 
 		/// <summary>
-		/// Gets or sets the place of the group in the drawing order; the group at 0 is drawn
-		/// against the Y axis and the other against the Y2 axis.
+		/// Gets or sets the place of the group in the drawing order; the first group is drawn
+		/// against the Y axis and the second against the Y2 axis whatever their place.
 		/// </summary>
 		[Browsable(false)]
 		[XmlAttribute]
@@ -419,7 +419,7 @@ namespace C1.Win.C1Chart
 			get
 			{
 				ChartAreaCore area = Chart.ChartObject;
-				return m_drawingOrder == 0 ? area.AxisY : area.AxisY2;
+				return this != Chart.ChartGroups.Group1 ? area.AxisY : area.AxisY2;
 			}
 		}
 

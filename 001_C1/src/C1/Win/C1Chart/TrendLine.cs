@@ -152,7 +152,7 @@ namespace C1.Win.C1Chart
         }
 
         /// <summary>
-        /// The Y axis is chosen by the owner group's DrawingOrder.
+        /// The Y axis is the owner group's: Y2 for the second group, else Y.
         /// </summary>
         private ChartAxis axisY
         {
@@ -160,7 +160,7 @@ namespace C1.Win.C1Chart
             {
                 if (dataSeries != null)
                 {
-                    if (dataSeries.OwnerGroup.DrawingOrder == 0)
+                    if (dataSeries.OwnerGroup != dataSeries.OwnerGroup.Chart.ChartGroups.Group1)
                         return dataSeries.OwnerGroup.Chart.ChartObject.AxisY;
                     else
                         return dataSeries.OwnerGroup.Chart.ChartObject.AxisY2;
