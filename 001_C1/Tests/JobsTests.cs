@@ -197,6 +197,19 @@ namespace C1.Win.C1Chart.Tests
 
 		class MouseChart : C1Chart
 		{
+			/// <summary>A drawn 600x400 chart of one series from (0, 0) to (10, 10) where a plain drag does the named action.</summary>
+			internal static MouseChart WithAction(string name)
+			{
+				MouseChart chart = new MouseChart();
+				chart.Size = new Size(600, 400);
+				TestCharts.AddSeries(chart, 0, new double[] { 0, 10 }, new double[] { 0, 10 });
+				chart.Interaction.Enabled = true;
+				foreach (C1.Win.C1Chart.Action action in chart.Interaction.Actions)
+					action.Modifier = action.Name == name ? Keys.None : Keys.Control | Keys.Alt | Keys.Shift;
+				chart.GetImage().Dispose();
+				return chart;
+			}
+
 			internal void Mouse(string what, int x, int y)
 			{
 				MouseEventArgs e = new MouseEventArgs(what == "move" ? MouseButtons.None : MouseButtons.Left, 1, x, y, 0);
@@ -209,13 +222,7 @@ namespace C1.Win.C1Chart.Tests
 		[Fact]
 		public void DraggingWithTheTranslateActionMovesTheAxes()
 		{
-			MouseChart chart = new MouseChart();
-			chart.Size = new Size(600, 400);
-			TestCharts.AddSeries(chart, 0, new double[] { 0, 10 }, new double[] { 0, 10 });
-			chart.Interaction.Enabled = true;
-			foreach (C1.Win.C1Chart.Action action in chart.Interaction.Actions)
-				action.Modifier = action.Name == "Translate" ? Keys.None : Keys.Control | Keys.Alt | Keys.Shift;
-			chart.GetImage().Dispose();
+			MouseChart chart = MouseChart.WithAction("Translate");
 			double minX = chart.ChartArea.AxisX.Min;
 			int x0 = 0, y0 = 0, x1 = 0, y1 = 0;
 			chart.ChartGroups[0].DataCoordToCoord(5, 5, ref x0, ref y0);
@@ -284,13 +291,7 @@ namespace C1.Win.C1Chart.Tests
 		[Fact]
 		public void ScalingWithADragKeepsTheAnchorAndScalesTheSpan()
 		{
-			MouseChart chart = new MouseChart();
-			chart.Size = new Size(600, 400);
-			TestCharts.AddSeries(chart, 0, new double[] { 0, 10 }, new double[] { 0, 10 });
-			chart.Interaction.Enabled = true;
-			foreach (C1.Win.C1Chart.Action action in chart.Interaction.Actions)
-				action.Modifier = action.Name == "Scale" ? Keys.None : Keys.Control | Keys.Alt | Keys.Shift;
-			chart.GetImage().Dispose();
+			MouseChart chart = MouseChart.WithAction("Scale");
 			Axis x = chart.ChartArea.AxisX, y = chart.ChartArea.AxisY;
 			double spanX = x.Max - x.Min, spanY = y.Max - y.Min;
 			int x0 = 0, y0 = 0;

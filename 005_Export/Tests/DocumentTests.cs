@@ -65,22 +65,11 @@ public class DocumentTests
 	[Fact]
 	public void LoadDocxStream_ReadsTheTextBoxAfterAShapeStyle()
 	{
-		byte[] saved = TestDocs.Save(new DocumentContext(), DocumentFileType.Docx);
-		var docx = new MemoryStream();
-		docx.Write(saved, 0, saved.Length);
-		using (var zip = new System.IO.Compression.ZipArchive(docx, System.IO.Compression.ZipArchiveMode.Update, true))
-		{
-			zip.GetEntry("word/document.xml").Delete();
-			using (var w = new StreamWriter(zip.CreateEntry("word/document.xml").Open()))
-				w.Write("<w:document xmlns:w=\"http://schemas.openxmlformats.org/wordprocessingml/2006/main\" xmlns:wp=\"http://schemas.openxmlformats.org/drawingml/2006/wordprocessingDrawing\""
-					+ " xmlns:a=\"http://schemas.openxmlformats.org/drawingml/2006/main\" xmlns:wps=\"http://schemas.microsoft.com/office/word/2010/wordprocessingShape\"><w:body><w:p><w:r><w:drawing>"
-					+ "<wp:anchor><wp:extent cx=\"914400\" cy=\"457200\"/><wp:docPr id=\"1\" name=\"Text Box 1\"/><a:graphic><a:graphicData><wps:wsp><wps:cNvSpPr txBox=\"1\"/><wps:spPr/>"
-					+ "<wps:style><a:lnRef idx=\"0\"/></wps:style><wps:txbx><w:txbxContent><w:p><w:r><w:t>boxed</w:t></w:r></w:p></w:txbxContent></wps:txbx><wps:bodyPr/></wps:wsp>"
-					+ "</a:graphicData></a:graphic></wp:anchor></w:drawing></w:r></w:p></w:body></w:document>");
-		}
-		var doc = new DocumentContext();
-		docx.Position = 0;
-		doc.LoadDocxStream(docx);
+		var doc = TestDocs.LoadDocx("<w:document xmlns:w=\"http://schemas.openxmlformats.org/wordprocessingml/2006/main\" xmlns:wp=\"http://schemas.openxmlformats.org/drawingml/2006/wordprocessingDrawing\""
+			+ " xmlns:a=\"http://schemas.openxmlformats.org/drawingml/2006/main\" xmlns:wps=\"http://schemas.microsoft.com/office/word/2010/wordprocessingShape\"><w:body><w:p><w:r><w:drawing>"
+			+ "<wp:anchor><wp:extent cx=\"914400\" cy=\"457200\"/><wp:docPr id=\"1\" name=\"Text Box 1\"/><a:graphic><a:graphicData><wps:wsp><wps:cNvSpPr txBox=\"1\"/><wps:spPr/>"
+			+ "<wps:style><a:lnRef idx=\"0\"/></wps:style><wps:txbx><w:txbxContent><w:p><w:r><w:t>boxed</w:t></w:r></w:p></w:txbxContent></wps:txbx><wps:bodyPr/></wps:wsp>"
+			+ "</a:graphicData></a:graphic></wp:anchor></w:drawing></w:r></w:p></w:body></w:document>");
 		Assert.Contains("boxed", Encoding.ASCII.GetString(TestDocs.Save(doc, DocumentFileType.Rtf)));
 	}
 
@@ -199,20 +188,9 @@ public class DocumentTests
 	[Fact]
 	public void LoadDocxStream_ReadsATimeField()
 	{
-		byte[] saved = TestDocs.Save(new DocumentContext(), DocumentFileType.Docx);
-		var docx = new MemoryStream();
-		docx.Write(saved, 0, saved.Length);
-		using (var zip = new System.IO.Compression.ZipArchive(docx, System.IO.Compression.ZipArchiveMode.Update, true))
-		{
-			zip.GetEntry("word/document.xml").Delete();
-			using (var w = new StreamWriter(zip.CreateEntry("word/document.xml").Open()))
-				w.Write("<w:document xmlns:w=\"http://schemas.openxmlformats.org/wordprocessingml/2006/main\"><w:body><w:p><w:r><w:fldChar w:fldCharType=\"begin\"/></w:r>"
-					+ "<w:r><w:instrText>TIME \\@ \"HH:mm\"</w:instrText></w:r><w:r><w:fldChar w:fldCharType=\"separate\"/></w:r><w:r><w:t>10:00</w:t></w:r>"
-					+ "<w:r><w:fldChar w:fldCharType=\"end\"/></w:r></w:p></w:body></w:document>");
-		}
-		var doc = new DocumentContext();
-		docx.Position = 0;
-		doc.LoadDocxStream(docx);
+		var doc = TestDocs.LoadDocx("<w:document xmlns:w=\"http://schemas.openxmlformats.org/wordprocessingml/2006/main\"><w:body><w:p><w:r><w:fldChar w:fldCharType=\"begin\"/></w:r>"
+			+ "<w:r><w:instrText>TIME \\@ \"HH:mm\"</w:instrText></w:r><w:r><w:fldChar w:fldCharType=\"separate\"/></w:r><w:r><w:t>10:00</w:t></w:r>"
+			+ "<w:r><w:fldChar w:fldCharType=\"end\"/></w:r></w:p></w:body></w:document>");
 		Assert.Equal(1, TestDocs.Count<TimeField>(doc));
 		Assert.Equal(0, TestDocs.Count<PageField>(doc));
 	}

@@ -61,6 +61,24 @@ internal static class TestDocs
 		return Encoding.UTF8.GetString(ms.ToArray());
 	}
 
+	/// <summary>An empty document saved as DOCX with its document.xml replaced, loaded back.</summary>
+	public static DocumentContext LoadDocx(string documentXml)
+	{
+		byte[] saved = Save(new DocumentContext(), DocumentFileType.Docx);
+		var docx = new MemoryStream();
+		docx.Write(saved, 0, saved.Length);
+		using (var zip = new ZipArchive(docx, ZipArchiveMode.Update, true))
+		{
+			zip.GetEntry("word/document.xml").Delete();
+			using (var w = new StreamWriter(zip.CreateEntry("word/document.xml").Open()))
+				w.Write(documentXml);
+		}
+		var doc = new DocumentContext();
+		docx.Position = 0;
+		doc.LoadDocxStream(docx);
+		return doc;
+	}
+
 	public static string Entry(byte[] docx, string name)
 	{
 		using (var zip = new ZipArchive(new MemoryStream(docx), ZipArchiveMode.Read))
