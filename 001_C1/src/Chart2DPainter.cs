@@ -270,7 +270,7 @@ internal class Chart2DPainter : ChartRendererBase
 			g.SetClip( plotRect );
 			ChartData data = ChartCore.ChartData;
 			ChartAxis xa = ChartLayout.AxisX;
-			ChartAxis ya = (ChartCore != ChartCore.Chart.ChartGroups.Group1 ? ChartLayout.AxisY : ChartLayout.AxisY2);
+			ChartAxis ya = ValueAxis;
 			double ox = 0.0;
 			// When both axis limits share a sign, zero is not in range and the filled area starts
 			// from the axis minimum instead.

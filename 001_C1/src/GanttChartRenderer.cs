@@ -38,11 +38,7 @@ internal class GanttChartRenderer : ChartRendererBase
 			ChartData cd = ChartCore.ChartData;
 
 			ChartAxis xa = ChartLayout.AxisX;
-			ChartAxis ya;
-			if (ChartCore != ChartCore.Chart.ChartGroups.Group1)
-				ya = ChartLayout.AxisY;
-			else
-				ya = ChartLayout.AxisY2;
+			ChartAxis ya = ValueAxis;
 			ShapeBarGroup hi = new ShapeBarGroup(ChartPlotArea, ChartCore);
 			hi.ShapeLayout = new HitTestRegistry();
 			ChartCore.Mapper = hi;

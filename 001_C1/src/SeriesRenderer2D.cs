@@ -202,10 +202,7 @@ internal class SeriesRenderer2D : ChartRendererBase
 			gr.SetClip(plotRect);
 			ChartData data = ChartCore.ChartData;
 			ChartAxis axisX = ChartLayout.AxisX;
-			ChartAxis axisY;
-			if (ChartCore != ChartCore.Chart.ChartGroups.Group1)
-				axisY = ChartLayout.AxisY;
-			else axisY = ChartLayout.AxisY2;
+			ChartAxis axisY = ValueAxis;
 			bool logX = axisX.LogScale;
 			bool logY = axisY.LogScale;
 			double minX, maxX;
