@@ -137,6 +137,20 @@ public class RtfRulesTests
 			Assert.Contains("w:numFmt w:val=\"" + docxFormat + "\"", TestDocs.Entry(TestDocs.Save(doc, DocumentFileType.Docx), "word/numbering.xml"));
 	}
 
+	// Two different lists read with the same \listid are written with a list id each.
+	[Fact]
+	public void Numbering_GivesListsReadWithTheSameIdAnIdEach()
+	{
+		var doc = new DocumentContext();
+		doc.LoadFromString(@"{\rtf1\ansi{\*\listtable{\list\listtemplateid1{\listlevel\levelnfc0{\leveltext\'02\'00.;}{\levelnumbers\'01;}}\listid5}"
+			+ @"{\list\listtemplateid2{\listlevel\levelnfc4{\leveltext\'02\'00.;}{\levelnumbers\'01;}}\listid5}}\pard text\par}");
+		string numbering = TestDocs.Entry(TestDocs.Save(doc, DocumentFileType.Docx), "word/numbering.xml");
+		var ids = new HashSet<string>();
+		foreach (System.Text.RegularExpressions.Match m in System.Text.RegularExpressions.Regex.Matches(numbering, "w:numId=\"(\\d+)\""))
+			Assert.True(ids.Add(m.Groups[1].Value), numbering);
+		Assert.Equal(2, ids.Count);
+	}
+
 	[Fact]
 	public void ShapeKind_HasTheOfficeShapeTypeNumbers()
 	{

@@ -167,7 +167,7 @@ internal class ListTable: RtfObjectCollection
 					reverseList.Add(rl.AbstractNumId, order);
 				}
 				// Positive list ids are recorded first. When two definitions have the same id,
-				// both keep it, because only the first is recorded in reverseOverrideList.
+				// only the first is recorded in reverseOverrideList and keeps it.
 				if(rl.ListIdValue > 0 && !reverseOverrideList.ContainsKey(rl.ListIdValue))
 				{
 					reverseOverrideList.Add(rl.ListIdValue, order);
@@ -176,8 +176,9 @@ internal class ListTable: RtfObjectCollection
 			}
 		}
 
-		// A second pass fills in the ids that are still unset. Map ids start from the lowest free
-		// value at or above 0, and list ids from the lowest free value at or above 1.
+		// A second pass fills in the ids that are still unset, and the list ids that an earlier
+		// definition holds. Map ids start from the lowest free value at or above 0, and list ids
+		// from the lowest free value at or above 1.
 		foreach(KeyValuePair<int, ListDefinition> ele in mapping)
 		{
 			int key = ele.Value.AbstractNumId;
@@ -190,7 +191,7 @@ internal class ListTable: RtfObjectCollection
 				ele.Value.AbstractNumId = key;
 			}
 			int override_key = ele.Value.ListIdValue;
-			if(override_key <= 0)
+			if(override_key <= 0 || reverseOverrideList[override_key] != ele.Key)
 			{
 				override_key = 1;
 				while(reverseOverrideList.ContainsKey(override_key))
