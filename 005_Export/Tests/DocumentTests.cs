@@ -158,6 +158,26 @@ public class DocumentTests
 		}
 	}
 
+	// Word 2003 XML styles: each default style is written with its kind, number and name.
+	[Fact]
+	public void Word2003Xml_WritesEachStyleWithItsKindAndName()
+	{
+		var doc = new DocumentContext();
+		var text = new StringWriter();
+		using (var w = System.Xml.XmlWriter.Create(text))
+			doc.Content.Styles.WriteXml(w);
+		var xml = new System.Xml.XmlDocument();
+		xml.LoadXml(text.ToString());
+		var ns = new System.Xml.XmlNamespaceManager(xml.NameTable);
+		ns.AddNamespace("w", DocumentContext.WordmlNamespace);
+		var styles = new StringBuilder();
+		foreach (System.Xml.XmlNode style in xml.SelectNodes("//w:style", ns))
+			styles.Append(style.SelectSingleNode("@w:type", ns).Value + " " + style.SelectSingleNode("w:name/@w:val", ns).Value + ";");
+		Assert.Equal("paragraph Normal;character DefaultParagraphFont;table TableNormal;list NoList;", styles.ToString());
+		Assert.Null(xml.SelectSingleNode("//w:style/w:pitch", ns));
+		Assert.NotNull(xml.SelectSingleNode("//w:style[@w:type='paragraph']/w:rPr/w:rFonts", ns));
+	}
+
 	// Plain text: paragraphs and cells are written one a line; reading (ReadText) stores nothing.
 	[Fact]
 	public void TextStream_WritesLinesAndReadsNothing()

@@ -80,9 +80,12 @@ internal class CharacterStyle : Style2 {
 	internal override void WriteXml(XmlWriter writer) {
 		string ns = "http://schemas.microsoft.com/office/word/2003/wordml";
 		writer.WriteStartElement("w", "style", ns);
-		writer.WriteStartElement("w", "pitch", ns);
-		writer.WriteAttributeString("w", "val", ns, "variable");
+		writer.WriteAttributeString("w", "type", ns, "character");
+		writer.WriteAttributeString("w", "styleId", ns, this.Id.ToString());
+		writer.WriteStartElement("w", "name", ns);
+		writer.WriteAttributeString("w", "val", ns, this.Name);
 		writer.WriteEndElement();
+		TextRun.WriteRunProperties(writer, this.Document, new TextRun[] { this.Formatting });
 		writer.WriteEndElement();
 	}
 
