@@ -25,6 +25,21 @@ namespace C1.Win.FlexReport.Tests
         }
 
         [Fact]
+        public void ExportAfterAnEditCarriesTheNewTextAlsoWhenTheOtherModeWasRenderedLast()
+        {
+            BraneLia rep = TestReports.Simple(TestReports.Products());
+            rep.Render();
+            rep.Paginated = false;
+            rep.Render();
+            ((TextField)rep.Fields.FindByName("Title")).Text.Value = "Price list";
+            var stream = new MemoryStream();
+            rep.Export(new RtfFilter { OutputStream = stream });
+            string rtf = Encoding.ASCII.GetString(stream.ToArray());
+            Assert.Contains("Price list", rtf);
+            Assert.DoesNotContain("Product list", rtf);
+        }
+
+        [Fact]
         public void DocxExportIsAWordPackage()
         {
             BraneLia rep = TestReports.Simple(TestReports.Products());

@@ -1136,7 +1136,9 @@ namespace C1.Win.FlexReport
 			{
 				if (this.currentState != null)
 				{
-					this.currentState.IsFresh = true;
+					// Export takes the pages of its own mode, so both modes' pages are stale.
+					this.paginatedBuffer.IsFresh = true;
+					this.continuousBuffer.IsFresh = true;
 				}
 			}
 			base.Dirty = true;
