@@ -223,6 +223,9 @@ Public Class TreeEditorsTests
         Assert.Equal(2.5F, Strati(1).Spessore)
         Assert.Equal("Sabbia", Strati(1).Nome)
         Assert.Equal("", G(3, 1))
+        ' A name typed in the first empty row appends a layer as well.
+        G.EditCell(2, G.Cols.Count - 2, "Limo")
+        Assert.Equal("Limo", Ed._SondaggioSel.Stratigrafia(2).Nome)
 
         ' Confirming the colour dialog unchanged keeps the layer's colour.
         Using r As New Risposte("OK")

@@ -155,11 +155,11 @@ Public Class ControlSondaggio
     Private Sub C1FlexGridStratigrafia_AfterEdit(ByVal sender As Object, ByVal e As RowColEventArgs) Handles C1FlexGridStratigrafia.AfterEdit
         With C1FlexGridStratigrafia
             Dim NumeroStrato As Integer = e.Row
-            ' Only edits in the thickness column or the colour column can append a layer. A row at
+            ' Only edits in the thickness, name or colour column can append a layer. A row at
             ' most one past the last layer adds one layer, and rows further down are blanked.
             ' Example: with layers 1 to 3, an edit in row 4 creates layer 4 and an edit in row 5
             ' is cleared.
-            If e.Col = 1 Or e.Col = .Cols.Count - 1 Then
+            If e.Col = 1 Or e.Col = .Cols.Count - 2 Or e.Col = .Cols.Count - 1 Then
                 If e.Row > UBound(_SondaggioSel.Stratigrafia) + 1 Then
                     .Item(e.Row, e.Col) = ""
                     Exit Sub
