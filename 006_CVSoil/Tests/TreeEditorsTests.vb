@@ -181,7 +181,8 @@ Public Class TreeEditorsTests
     End Sub
 
     ''' <summary>
-    ''' The custom parameter dialog adds the parameter to every layer; it refuses an empty field.
+    ''' The custom parameter dialog opens without an error (its Tag holds no entry number), adds the
+    ''' parameter to every layer and refuses an empty field.
     ''' </summary>
     <Fact>
     Public Sub CustomParameterNeedsEveryField()
@@ -205,6 +206,7 @@ Public Class TreeEditorsTests
         Dim Nuovo = CType(Module_PreClickOnce.OpenedControl, ControlSondaggioDatiGen).CheckedListBoxPamateri
         Assert.Equal(19, Nuovo.Items.Count)
         Assert.True(Nuovo.GetItemChecked(17))
+        Assert.Empty(ClassPub.ElencoErrori)
     End Sub
 
     ''' <summary>

@@ -46,7 +46,7 @@ Public Class DialogParametroPersonalizzato
         NomeParametro = ""
         UnitaMisuraParametro = ""
         SimboloParametro = ""
-        Me.Text = ClassTranslate.Translate.Lr(CInt(Me.Tag), "")
+        If IsNumeric(Me.Tag) Then Me.Text = ClassTranslate.Translate.Lr(CInt(Me.Tag), "")
     End Sub
 
 #End Region
