@@ -210,6 +210,25 @@ Public Class TreeEditorsTests
     End Sub
 
     ''' <summary>
+    ''' The parameter choice of a layer adds one parameter of each kind ticked, unit weight too.
+    ''' </summary>
+    <Fact>
+    Public Sub LayerParameterChoiceAddsEachTickedKind()
+        Dim Strato As New ClassStrato("Sabbia")
+        Using r As New Risposte(Sub(D As DialogSelezionaParametro)
+                                    D.CheckBoxNSPT.Checked = True
+                                    D.CheckBoxPesoVolume.Checked = True
+                                    D.C1ButtonOk.PerformClick()
+                                End Sub)
+            Using D As New DialogSelezionaParametro(Strato)
+                D.ShowDialog()
+            End Using
+        End Using
+        Assert.Equal({EnumNomeParametro.NSPT, EnumNomeParametro.PesoVolumeNaturale},
+                     Strato.Parametri.Select(Function(p) p.Type).ToArray())
+    End Sub
+
+    ''' <summary>
     ''' Layer edits in the grid (thickness, name, colour); in DEMO they stay in the editor's copy
     ''' and are not written back to the project.
     ''' </summary>

@@ -63,6 +63,7 @@ Public Class DialogSelezionaParametro
             StratoSel.Parametri.Add(Par)
         End If
         If CheckBoxPesoVolume.Checked = True Then
+            Par = New ClassParametroGeotecnico(ClassEnumType.EnumNomeParametro.PesoVolumeNaturale)
             StratoSel.Parametri.Add(Par)
         End If
 
