@@ -178,5 +178,10 @@ public class RtfRulesTests
 		back.LoadRtfStream(new MemoryStream(saved));
 		Assert.Equal(1, TestDocs.Count<DrawingNode>(back));
 		Assert.Contains(@"{\sn shapeType}{\sv 3}", Encoding.ASCII.GetString(TestDocs.Save(back, DocumentFileType.Rtf)));
+		// a shape type with no element class of its own (119) is read as a not-primitive shape
+		back = new DocumentContext();
+		back.LoadRtfStream(new MemoryStream(Encoding.ASCII.GetBytes(rtf.Replace(@"{\sv 3}", @"{\sv 119}"))));
+		Assert.Equal(1, TestDocs.Count<DrawingNode>(back));
+		Assert.Contains(@"{\sn shapeType}{\sv 0}", Encoding.ASCII.GetString(TestDocs.Save(back, DocumentFileType.Rtf)));
 	}
 }

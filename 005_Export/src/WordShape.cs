@@ -87,6 +87,7 @@ internal class WordShape : RtfNode, Canvas2{
             switch (value)
             {
                 case ShapeKind.NotPrimitive:
+                default: // a shape type with no element class of its own, e.g. 119, is not primitive
                     created = new TableShape();
                     break;
                 case ShapeKind.Rectangle:
