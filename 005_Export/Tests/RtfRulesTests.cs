@@ -106,6 +106,17 @@ public class RtfRulesTests
 		Assert.Equal("C", TextOf(items[2]).Trim());
 	}
 
+	// A theme colour's \ctint is the share of the colour kept: 255 keeps it, 191 mixes a quarter of white in.
+	[Fact]
+	public void Reader_TintsThemeColoursByTheShareKept()
+	{
+		var doc = new DocumentContext();
+		doc.LoadFromString(@"{\rtf1\ansi{\colortbl;\ctint255\red255\green0\blue0;\ctint191\red0\green0\blue255;}\pard\cf1 red\cf2  blue\par}");
+		string rtf = Encoding.ASCII.GetString(TestDocs.Save(doc, DocumentFileType.Rtf));
+		Assert.Contains(@"\red255\green0\blue0", rtf);
+		Assert.Contains(@"\red64\green64\blue255", rtf);
+	}
+
 	private static List<object> TopLevel(DocumentContext doc)
 	{
 		var items = new List<object>();

@@ -64,7 +64,7 @@ internal class ThemeColor : RtfNode
                         case "green": green = (byte)token.Value; break;
                         case "blue": blue = (byte)token.Value; break;
                         case "cshade": break;
-                        case "ctint": tint = token.Value; break;
+                        case "ctint": tint = 255 - token.Value; break; // \ctint is the share of the colour kept, 255 for no tint
                     }
                     break;
                 case TokenKind.Separator:
