@@ -224,6 +224,17 @@ public class DocumentTests
 		Assert.Equal(accent, new DocumentContext().GetPaletteColors("Office")[4]);
 	}
 
+	// A scaled picture with no shading gets a shape type that is not filled.
+	[Fact]
+	public void SaveToStream_Docx_WritesAPictureWithoutShadingUnfilled()
+	{
+		var doc = new DocumentContext();
+		doc.AddImage(TestDocs.Jpeg(System.Drawing.Color.Red)).ScaleX = 50;
+		string body = TestDocs.Entry(TestDocs.Save(doc, DocumentFileType.Docx), "word/document.xml");
+		Assert.Contains("filled=\"f\"", body);
+		Assert.DoesNotContain("filled=\"t\"", body);
+	}
+
 	// A break in a coloured paragraph: its run holds one w:rPr, and the colour is a w:color in it.
 	[Fact]
 	public void SaveToStream_Docx_WritesTheColourOfABreakInItsRunProperties()

@@ -600,7 +600,7 @@ internal abstract class RtfShading : RtfBorders
 	{
 		get
 		{
-			if (ThemeColor.IsTransparent(this.backgroundColor) || ThemeColor.IsTransparent(this.foregroundColor)) return true;
+			if (!ThemeColor.IsTransparent(this.backgroundColor) || !ThemeColor.IsTransparent(this.foregroundColor)) return true;
 			if (this.patternType != RtfPatternType.Automatic) return true;
 			else return false;
 		}
