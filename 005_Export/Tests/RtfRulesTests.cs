@@ -163,6 +163,17 @@ public class RtfRulesTests
 	}
 
 	[Fact]
+	public void TextRun_PunctuationOnlyRunsJoinRightToLeftRuns()
+	{
+		Assert.True(TextRun.IsPunctuationOnly(", .!"));
+		Assert.False(TextRun.IsPunctuationOnly("a."));
+		// a right-to-left run takes a run of the same style that is right-to-left too or only punctuation
+		Assert.True(new TextRun("\u05e9\u05dc\u05d5\u05dd").HasSameStyle(new TextRun(", ")));
+		Assert.True(new TextRun("\u05e9\u05dc\u05d5\u05dd").HasSameStyle(new TextRun("\u05e2\u05d5\u05dc\u05dd")));
+		Assert.False(new TextRun("\u05e9\u05dc\u05d5\u05dd").HasSameStyle(new TextRun("word")));
+	}
+
+	[Fact]
 	public void ShapeKind_HasTheOfficeShapeTypeNumbers()
 	{
 		Assert.Equal(1, (int)ShapeKind.Rectangle);

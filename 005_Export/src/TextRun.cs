@@ -328,14 +328,14 @@ internal class TextRun : RtfNode, ILayoutable, IRtfWritable
 		bool containsArabicChars_prOld = TextRun.IsPunctuationOnly(prOld.text);
 		if (containsHebrewChars_this)
 		{
-			if (!containsHebrewChars_prOld || !containsArabicChars_prOld)
+			if (!containsHebrewChars_prOld && !containsArabicChars_prOld)
 			{
 				return false;
 			}
 		}
 		if (containsHebrewChars_prOld)
 		{
-			if (!containsHebrewChars_this || !containsArabicChars_this)
+			if (!containsHebrewChars_this && !containsArabicChars_this)
 			{
 				return false;
 			}
@@ -1178,7 +1178,7 @@ internal class TextRun : RtfNode, ILayoutable, IRtfWritable
 
 			}
 		}
-		return false;
+		return true;
 	}
 	public static implicit operator string(TextRun str)
 	{
