@@ -407,7 +407,7 @@ internal class ListLevel : RtfNode
 		writer.WriteProperty("levelfollow", (int)this._follow);
 		writer.WriteProperty("levelstartat", this._start);
 
-		// Writes the stored point values with no conversion back to twips.
+		// The stored point values go back out in twips (WriteProperty of a float is WriteTwips).
 		writer.WriteProperty("levelspace", this._space);
 		writer.WriteProperty("levelindent", this._indent);
 
