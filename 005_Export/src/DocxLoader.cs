@@ -4994,7 +4994,7 @@ internal class DocxLoader
                     {
                         if (reader.Name == "val")
                         {
-                            tint = DocxLoader.ParseDouble(reader.Value) / 100000d;
+                            tint = 1d - DocxLoader.ParseDouble(reader.Value) / 100000d; // the share of the colour kept, 100000 for no tint
                         }
                     }
                 }
