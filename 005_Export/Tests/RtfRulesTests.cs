@@ -117,6 +117,23 @@ public class RtfRulesTests
 		Assert.Contains(@"\red64\green64\blue255", rtf);
 	}
 
+	// A cell writes its text direction, which reads back as it was.
+	[Fact]
+	public void TableCell_KeepsItsTextDirectionInRtf()
+	{
+		var doc = new DocumentContext();
+		var table = new Table2(1, 2);
+		doc.Add(table);
+		table[0, 1].TextDirection = RtfTextDirection.BottomToTop;
+		byte[] saved = TestDocs.Save(doc, DocumentFileType.Rtf);
+		Assert.Contains(@"\cltxbtlr", Encoding.ASCII.GetString(saved));
+		var back = new DocumentContext();
+		back.LoadRtfStream(new MemoryStream(saved));
+		var read = (Table2)TopLevel(back).Find(item => item is Table2);
+		Assert.Equal(RtfTextDirection.LeftToRight, read[0, 0].TextDirection);
+		Assert.Equal(RtfTextDirection.BottomToTop, read[0, 1].TextDirection);
+	}
+
 	private static List<object> TopLevel(DocumentContext doc)
 	{
 		var items = new List<object>();

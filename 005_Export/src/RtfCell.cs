@@ -1050,13 +1050,13 @@ internal class RtfCell : AlignedItem
 		switch (TextDirection)
 		{
 			case RtfTextDirection.LeftToRightTopToBottom:
-				w.WriteKeyword(U.clpadfl);
+				w.WriteKeyword("cltxlrtb");
 				break;
 			case RtfTextDirection.BottomToTopLeftToRight:
-				w.WriteKeyword(U.clpadfl);
+				w.WriteKeyword("cltxbtlr");
 				break;
 			case RtfTextDirection.TopToBottomRightToLeft:
-				w.WriteKeyword(U.clpadfl);
+				w.WriteKeyword("cltxtbrl");
 				break;
 		}
 
