@@ -134,6 +134,19 @@ public class RtfRulesTests
 		Assert.Equal(RtfTextDirection.BottomToTop, read[0, 1].TextDirection);
 	}
 
+	// A color table cloned into another document gives that document the same colors.
+	[Fact]
+	public void ColorTable_ClonesIntoAnotherDocument()
+	{
+		var source = new DocumentContext();
+		source.Content.Colors.Add(new ThemeColor(System.Drawing.Color.Red));
+		var target = new DocumentContext();
+		var copy = (RtfColorTable)source.Content.Colors.Clone(target.Content);
+		Assert.Same(target.Content.Colors, copy);
+		Assert.Equal(source.Content.Colors.Count, copy.Count);
+		Assert.Equal(System.Drawing.Color.Red, copy[copy.Count - 1].Color);
+	}
+
 	private static List<object> TopLevel(DocumentContext doc)
 	{
 		var items = new List<object>();

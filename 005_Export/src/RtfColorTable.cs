@@ -102,7 +102,7 @@ internal class RtfColorTable : RtfObjectCollection
 		colors.Clear();
 		for (int nC = 0; nC < this.Count; ++nC)
 		{
-			Style2 clr = (Style2)this[nC].Clone();
+			ThemeColor clr = (ThemeColor)this[nC].Clone();
 			colors.Add(clr);
 		}
 
