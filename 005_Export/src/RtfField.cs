@@ -231,7 +231,7 @@ internal class TimeField : FieldWithCode
     }
   }
 
-  public override object Data => _dateTime.Date;
+  public override object Data => _dateTime;
 
   internal override string Result
   {
