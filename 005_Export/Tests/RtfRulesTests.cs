@@ -134,6 +134,21 @@ public class RtfRulesTests
 		Assert.Equal(RtfTextDirection.BottomToTop, read[0, 1].TextDirection);
 	}
 
+	// A row's stored width reaches to its right edge: the left offset is taken off it once.
+	[Fact]
+	public void TableRow_WithALeftOffsetSharesTheRestOfItsWidth()
+	{
+		var doc = new DocumentContext();
+		var table = new Table2(1, 2);
+		doc.Add(table);
+		table.Rows[0].Left = 50f;
+		table.Rows[0].MaxWidth = 450f;
+		TestDocs.Save(doc, DocumentFileType.Rtf); // lays the row out
+		float padding = table.Rows[0].HorizontalPadding;
+		Assert.Equal((400f - padding) / 2, table[0, 0].Width);
+		Assert.Equal((400f - padding) / 2, table[0, 1].Width);
+	}
+
 	// A color table cloned into another document gives that document the same colors.
 	[Fact]
 	public void ColorTable_ClonesIntoAnotherDocument()

@@ -705,7 +705,7 @@ class RtfRow : AlignedItem
     /// </summary>
     internal void ApplyAutoWidth(DocumentContext layout)
     {
-        float width = _maxWidth > 0 ? _maxWidth - _left : 0;
+        float width = _maxWidth > 0 ? _maxWidth : 0;
         if (width == 0)
         {
             for (int i = 0; i < _cellCollection.Count; i++)
