@@ -149,6 +149,15 @@ public class RtfRulesTests
 		Assert.Equal((400f - padding) / 2, table[0, 1].Width);
 	}
 
+	// A fixed-pitch font is written in the font table's modern family.
+	[Fact]
+	public void FontTable_WritesAFixedPitchFontAsModern()
+	{
+		var doc = new DocumentContext();
+		doc.AddTextWithFont("fixed", new System.Drawing.Font(System.Drawing.FontFamily.GenericMonospace, 10f));
+		Assert.Contains(@"\fmodern", Encoding.ASCII.GetString(TestDocs.Save(doc, DocumentFileType.Rtf)));
+	}
+
 	// A color table cloned into another document gives that document the same colors.
 	[Fact]
 	public void ColorTable_ClonesIntoAnotherDocument()

@@ -464,7 +464,7 @@ internal class RtfFont : RtfNode
         {
           _family = "modern";
         }
-        if(familyClass == 0)
+        else if(familyClass == 0)
         {
           _family = isSymbol ? "tech" : "roman";
         }
