@@ -414,7 +414,7 @@ namespace C1.Win.C1Chart
 
 		#region coordinates
 
-		private ChartAxis ValueAxis
+		internal ChartAxis ValueAxis
 		{
 			get
 			{

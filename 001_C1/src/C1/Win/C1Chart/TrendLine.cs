@@ -159,12 +159,7 @@ namespace C1.Win.C1Chart
             get
             {
                 if (dataSeries != null)
-                {
-                    if (dataSeries.OwnerGroup != dataSeries.OwnerGroup.Chart.ChartGroups.Group1)
-                        return dataSeries.OwnerGroup.Chart.ChartObject.AxisY;
-                    else
-                        return dataSeries.OwnerGroup.Chart.ChartObject.AxisY2;
-                }
+                    return dataSeries.OwnerGroup.ValueAxis;
                 return null;
             }
         }
