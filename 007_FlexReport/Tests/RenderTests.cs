@@ -101,6 +101,13 @@ namespace C1.Win.FlexReport.Tests
             RenderFragment first = Fragment(rep, "1"), next = Fragment(rep, "41");
             Assert.Equal(4000, Left(next) - Left(first), 0);
             Assert.Equal(Top(first), Top(next), 0);
+            // Three columns set after the render, with the margins, are wider than the portrait page:
+            // Auto turns it, and the 300-twip page footer ends at the bottom margin of the turned page.
+            rep.Layout.Columns = 3;
+            rep.Render();
+            C1Page page = rep.GetLoadedPage(0);
+            Assert.True(page.FullWidth > page.FullHeight);
+            Assert.Equal(page.FullHeight - 1440 - 300, Top(Fragment(rep, "Page 1 of " + rep.PageCount)), 0);
         }
 
         [Fact]

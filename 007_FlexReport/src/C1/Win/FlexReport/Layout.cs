@@ -513,6 +513,7 @@ namespace C1.Win.FlexReport
                 if (_columns == value)
                     return;
                 _columns = value;
+                ResetPageSize();
                 OnPageSettingsChanged();
             }
         }
