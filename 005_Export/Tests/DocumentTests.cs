@@ -272,4 +272,30 @@ public class DocumentTests
 		Assert.Null(xml.SelectSingleNode("//w:sdt/w:id | //w:sdt/w:docPartObj", ns));
 		Assert.Contains("inside", xml.SelectSingleNode("//w:sdt/w:sdtContent", ns).InnerText);
 	}
+
+	// A Bezier curve's DrawingML freeform geometry has a guide pair and a connection site for each of its
+	// points, with names of their own, in the order of the path's points.
+	[Fact]
+	public void SaveToStream_Docx_WritesAGuidePairForEachPointOfABezier()
+	{
+		var doc = new DocumentContext { Wrapped = false }; // a DrawingML canvas, not a VML group
+		doc.DrawBeziers(System.Drawing.Pens.Black, new[] { new System.Drawing.PointF(10, 10), new System.Drawing.PointF(20, 60), new System.Drawing.PointF(60, 70), new System.Drawing.PointF(90, 20) });
+		var xml = new System.Xml.XmlDocument();
+		xml.LoadXml(TestDocs.Entry(TestDocs.Save(doc, DocumentFileType.Docx), "word/document.xml"));
+		var ns = new System.Xml.XmlNamespaceManager(xml.NameTable);
+		ns.AddNamespace("a", "http://schemas.openxmlformats.org/drawingml/2006/main");
+		var geometry = xml.SelectSingleNode("//a:custGeom[a:pathLst/a:path/a:cubicBezTo]", ns);
+		var guides = geometry.SelectNodes("a:gdLst/a:gd", ns);
+		var points = geometry.SelectNodes("a:pathLst/a:path/*/a:pt", ns);
+		Assert.Equal(2 * points.Count, guides.Count);
+		for (int i = 0; i < points.Count; i++)
+		{
+			Assert.Equal("T" + 2 * i, guides[2 * i].Attributes["name"].Value);
+			Assert.Equal("T" + (2 * i + 1), guides[2 * i + 1].Attributes["name"].Value);
+			Assert.StartsWith("*/ " + points[i].Attributes["x"].Value + " w ", guides[2 * i].Attributes["fmla"].Value);
+			Assert.StartsWith("*/ " + points[i].Attributes["y"].Value + " h ", guides[2 * i + 1].Attributes["fmla"].Value);
+		}
+		Assert.Equal(points.Count, geometry.SelectNodes("a:cxnLst/a:cxn", ns).Count);
+		Assert.Equal("T" + (2 * points.Count - 2), geometry.SelectNodes("a:cxnLst/a:cxn/a:pos", ns)[points.Count - 1].Attributes["x"].Value);
+	}
 }

@@ -505,14 +505,14 @@ internal partial class DocxPackageWriter
         {
           writer.WriteStartElement("gd", "http://schemas.openxmlformats.org/drawingml/2006/main");
           writer.WriteAttributeString("name", string.Format("T{0}", (object) guideIndex));
-          writer.WriteAttributeString("fmla", string.Format("*/ {0} w {1}", (object) itemPoints[itemPoints.Length - 1].X, (object) width));
+          writer.WriteAttributeString("fmla", string.Format("*/ {0} w {1}", (object) itemPoints[p].X, (object) width));
           writer.WriteEndElement();
           writer.WriteStartElement("gd", "http://schemas.openxmlformats.org/drawingml/2006/main");
           writer.WriteAttributeString("name", string.Format("T{0}", (object) (guideIndex + 1)));
-          writer.WriteAttributeString("fmla", string.Format("*/ {0} h {1}", (object) itemPoints[itemPoints.Length - 1].Y, (object) height));
+          writer.WriteAttributeString("fmla", string.Format("*/ {0} h {1}", (object) itemPoints[p].Y, (object) height));
           writer.WriteEndElement();
+          guideIndex += 2;
         }
-        guideIndex += 2;
       }
     }
     writer.WriteEndElement();
@@ -536,8 +536,8 @@ internal partial class DocxPackageWriter
           writer.WriteAttributeString("y", string.Format("T{0}", (object) (connectionIndex + 1)));
           writer.WriteEndElement();
           writer.WriteEndElement();
+          connectionIndex += 2;
         }
-        connectionIndex += 2;
       }
     }
     writer.WriteEndElement();
