@@ -298,4 +298,15 @@ public class DocumentTests
 		Assert.Equal(points.Count, geometry.SelectNodes("a:cxnLst/a:cxn", ns).Count);
 		Assert.Equal("T" + (2 * points.Count - 2), geometry.SelectNodes("a:cxnLst/a:cxn/a:pos", ns)[points.Count - 1].Attributes["x"].Value);
 	}
+
+	// The section margins set through the document are written on their own sides.
+	[Fact]
+	public void SaveToStream_Rtf_WritesTheSectionTopAndRightMarginsOnTheirSides()
+	{
+		var doc = new DocumentContext { SectionTop = 36, SectionRight = 18 };
+		doc.AddText("margins");
+		string rtf = Encoding.ASCII.GetString(TestDocs.Save(doc, DocumentFileType.Rtf));
+		Assert.Contains(@"\margt720", rtf);
+		Assert.Contains(@"\margr360", rtf);
+	}
 }

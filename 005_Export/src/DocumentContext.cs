@@ -252,14 +252,14 @@ internal partial class DocumentContext : C1.C1Word.Objects.IRtfContent, IEnumera
 	}
 
 	[DefaultValue(42.55f)]
-	public float SectionTop
+	public float SectionRight
 	{
 		get { return section.RightMargin; }
 		set { section.RightMargin = value; }
 	}
 
 	[DefaultValue(56.7f)]
-	public float SectionRight
+	public float SectionTop
 	{
 		get { return section.TopMargin; }
 		set { section.TopMargin = value; }

@@ -131,15 +131,15 @@ namespace C1.Win.Document.Export
                     if (!handlePages)
                     {
                         _RtfDocument.SectionLeft = left;
-                        _RtfDocument.SectionRight = top;
-                        _RtfDocument.SectionTop = right;
+                        _RtfDocument.SectionRight = right;
+                        _RtfDocument.SectionTop = top;
                         _RtfDocument.SectionBottom = bottom;
                     }
                     else if (this.PageSettings == null)
                     {
                         _RtfDocument.SectionLeft = left;
-                        _RtfDocument.SectionRight = top;
-                        _RtfDocument.SectionTop = right;
+                        _RtfDocument.SectionRight = right;
+                        _RtfDocument.SectionTop = top;
                         _RtfDocument.SectionBottom = bottom;
                     }
 
@@ -2034,7 +2034,7 @@ namespace C1.Win.Document.Export
                     arrValR = new RectangleF(left, top, right - left, bottom - top);
                 }
                 var _asal = Coord2Point(curUnit, rValue.X) - _RtfDocument.SectionLeft;
-                var _atop = Coord2Point(curUnit, rValue.Y) - _RtfDocument.SectionRight;
+                var _atop = Coord2Point(curUnit, rValue.Y) - _RtfDocument.SectionTop;
                 var _awid = Coord2Point(curUnit, rValue.Width);
                 var _ahei = Coord2Point(curUnit, rValue.Height);
 
