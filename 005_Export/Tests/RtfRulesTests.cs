@@ -216,6 +216,20 @@ public class RtfRulesTests
 		Assert.Equal(2, ids.Count);
 	}
 
+	// List items read without a list table (RTF \listtext with no \listtable, DOCX numPr with no numbering part) are written.
+	[Fact]
+	public void ListItems_WithoutAListTableAreWritten()
+	{
+		var doc = new DocumentContext();
+		doc.LoadFromString(@"{\rtf1\ansi\pard{\listtext 1.\tab}Item\par}");
+		Assert.Equal(1, TestDocs.Count<ListItem>(doc));
+		Assert.Contains("Item", TestDocs.Text(doc));
+
+		string p = "<w:p><w:pPr><w:numPr><w:ilvl w:val=\"0\"/><w:numId w:val=\"0\"/></w:numPr></w:pPr><w:r><w:t>Item</w:t></w:r></w:p>";
+		doc = TestDocs.LoadDocx("<w:document xmlns:w=\"http://schemas.openxmlformats.org/wordprocessingml/2006/main\"><w:body>" + p + p + "</w:body></w:document>");
+		Assert.Equal(2, TestDocs.Count<ListItem>(doc));
+	}
+
 	[Fact]
 	public void TextRun_PunctuationOnlyRunsJoinRightToLeftRuns()
 	{

@@ -871,7 +871,7 @@ internal class ListItem : Paragraph2, ILayoutable, IRtfWritable
 									first = false;
 									break;
 								}
-								ListDefinition lv = table.FindById(tag.ListDefinitionId);
+								ListDefinition lv = table != null ? table.FindById(tag.ListDefinitionId) : null;
 								if (lv != null)
 								{
 									// tag.LeftWidth is clamped below at 0 but not checked against
@@ -1052,8 +1052,7 @@ internal class ListItem : Paragraph2, ILayoutable, IRtfWritable
 	public TextRun BuildLabel()
 	{
 		ListTable table = Document.Content.Lists;
-		// FindById is called on table without a null check.
-		ListDefinition definition = table.FindById(this.ListDefinitionId);
+		ListDefinition definition = table != null ? table.FindById(this.ListDefinitionId) : null;
 		if (definition != null && this.Level >= 0 && this.Level < definition.Count)
 		{
 			System.Drawing.Font refFnt = Document.DefaultFont;
