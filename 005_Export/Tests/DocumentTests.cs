@@ -178,13 +178,13 @@ public class DocumentTests
 		Assert.NotNull(xml.SelectSingleNode("//w:style[@w:type='paragraph']/w:rPr/w:rFonts", ns));
 	}
 
-	// Plain text: paragraphs and cells are written one a line; reading (ReadText) stores nothing.
+	// Plain text: paragraphs and cells are written one a line, a row's next cell after a tab; reading (ReadText) stores nothing.
 	[Fact]
 	public void TextStream_WritesLinesAndReadsNothing()
 	{
 		string text = TestDocs.Text(TestDocs.Full());
 		Assert.Contains("Heading" + Environment.NewLine + "Plain text, bold run", text);
-		Assert.Contains("cell00", text);
+		Assert.Contains("cell00" + Environment.NewLine + "\tcell01", text);
 		var doc = new DocumentContext();
 		doc.AddText("old");
 		doc.LoadTextStream(new MemoryStream(Encoding.UTF8.GetBytes("line one\r\n")));

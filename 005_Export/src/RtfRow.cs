@@ -685,7 +685,7 @@ class RtfRow : AlignedItem
         {
             if (i > 0)
             {
-                writer.Write((char)8);
+                writer.Write('\t');
             }
             RtfCell cell = _cellCollection[i];
             cell.WriteText(writer);
