@@ -224,6 +224,9 @@ public class RtfRulesTests
 		doc.LoadFromString(@"{\rtf1\ansi\pard{\listtext 1.\tab}Item\par}");
 		Assert.Equal(1, TestDocs.Count<ListItem>(doc));
 		Assert.Contains("Item", TestDocs.Text(doc));
+		var back = new DocumentContext();
+		back.LoadRtfStream(new MemoryStream(TestDocs.Save(doc, DocumentFileType.Rtf)));
+		Assert.Contains("Item", TestDocs.Text(back));
 
 		string p = "<w:p><w:pPr><w:numPr><w:ilvl w:val=\"0\"/><w:numId w:val=\"0\"/></w:numPr></w:pPr><w:r><w:t>Item</w:t></w:r></w:p>";
 		doc = TestDocs.LoadDocx("<w:document xmlns:w=\"http://schemas.openxmlformats.org/wordprocessingml/2006/main\"><w:body>" + p + p + "</w:body></w:document>");

@@ -695,7 +695,7 @@ class Paragraph2: RtfShading, C1.C1Word.Objects.IRtfContent, System.Collections.
             {
                 ListTable lists = this.Document.Content.Lists;
                 ListDefinition definition = lists != null && lists.Count > 0 ? lists[0] as ListDefinition : null;
-                if (level >= 0 && level < definition.Count)
+                if (definition != null && level >= 0 && level < definition.Count)
                 {
                     definition[level].ParagraphProperties.WriteFormatting(writer);
                 }
