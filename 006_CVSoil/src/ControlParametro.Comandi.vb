@@ -246,7 +246,7 @@ Partial Public Class ControlParametro
 
     Dim N As Integer = UBound(Righe) + 1
 
-    Dim IndiceRigaVecchia As Integer = C1FlexGridMisure.RowSel
+    Dim IndiceRigaVecchia As Integer = Math.Max(C1FlexGridMisure.RowSel, 0)
     ' The old values are copied first because the ReDim below without Preserve clears the array.
     Dim VecchieMisure(UBound(_ParametroSel.Misure, 1)) As Single
     For w As Integer = 0 To UBound(_ParametroSel.Misure, 1)
@@ -273,12 +273,10 @@ Partial Public Class ControlParametro
     Next
 
     ' Inserimento della coda  
-    If IndiceRigaVecchia > 0 Then
-      For w As Integer = IndiceRigaVecchia + 1 To UBound(VecchieMisure)
-        _ParametroSel.Misure(ind) = VecchieMisure(w)
-        ind += 1
-      Next
-    End If
+    For w As Integer = IndiceRigaVecchia + 1 To UBound(VecchieMisure)
+      _ParametroSel.Misure(ind) = VecchieMisure(w)
+      ind += 1
+    Next
 
     TextBoxNumeroMisure.Text = UBound(_ParametroSel.Misure, 1)
     ' Row 0 is the header, so grid row i shows Misure(i).
