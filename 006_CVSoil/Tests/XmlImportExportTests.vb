@@ -50,6 +50,10 @@ Public Class XmlImportExportTests
         Assert.Equal(String.Join(";", zona.Sondaggi(1).Stratigrafia(2).Parametri(8).Misure), String.Join(";", imported.Sondaggi(1).Stratigrafia(2).Parametri(8).Misure))
     End Sub
 
+    ''' <summary>
+    ''' A borehole goes out and comes back equal; after each import the status bar's progress bar
+    ''' rests (its value stays 0 while the window's thread runs on).
+    ''' </summary>
     <Fact>
     Public Sub BoreholeComesBackEqual()
         Dim a = Temp(".xml"), b = Temp(".xml")
@@ -63,6 +67,11 @@ Public Class XmlImportExportTests
         Assert.Equal(File.ReadAllText(a), File.ReadAllText(b))
         Assert.Equal(sondaggio.Nome, imported.Nome)
         Assert.Equal(2, UBound(imported.Stratigrafia))
+
+        Assert.True(New ClassSondaggio().XMLImportFile(a))
+        Dim sw = Diagnostics.Stopwatch.StartNew()
+        Finestre.Attendi(Function() sw.ElapsedMilliseconds > 1000)
+        Assert.Equal(0, CType(Membro(f, "RibbonMDIProgressBar1"), C1.Win.Ribbon.RibbonProgressBar).Value)
     End Sub
 
     ''' <summary>

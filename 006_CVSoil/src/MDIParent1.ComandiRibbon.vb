@@ -138,17 +138,22 @@ Partial Public Class MDIParent1
         RibbonMDIProgressBar1.Value = count
     End Sub
 
+    Private TimerProgress As System.Windows.Forms.Timer
+
     Public Sub StartAutoProgress()
-        ' Setup timer MyProgress
-        Dim timer1 As System.Windows.Forms.Timer = New System.Windows.Forms.Timer With {.Interval = 200}
-        AddHandler timer1.Tick, AddressOf Me.MyProgress
-        timer1.Enabled = True
+        ' Setup timer MyProgress: one timer, made at the first start; StopProgress stops it.
+        If TimerProgress Is Nothing Then
+            TimerProgress = New System.Windows.Forms.Timer With {.Interval = 200}
+            AddHandler TimerProgress.Tick, AddressOf Me.MyProgress
+        End If
+        TimerProgress.Enabled = True
         'initialize ProgressBar
         RibbonMDIProgressBar1.Maximum = 20
         RibbonMDIProgressBar1.Visible = True
     End Sub
 
     Public Sub StopProgress()
+        If TimerProgress IsNot Nothing Then TimerProgress.Enabled = False
         RibbonMDIProgressBar1.Value = 0
         RibbonMDIProgressBar1.Visible = False
     End Sub
