@@ -377,6 +377,27 @@ namespace C1.Win.C1Chart.Tests
 		}
 
 		[Fact]
+		public void ValuesSetByIndexPastTheEndOfTheShorterValuesOrWithoutXAreStored()
+		{
+			C1Chart chart = TestCharts.New();
+			ChartDataSeries s = TestCharts.AddSeries(chart, 0, new double[] { 1, 2, 3 }, new double[] { 4 });
+			s.DataStore[2] = new double[] { 5, double.NaN };
+			Assert.Equal(5.0, Convert.ToDouble(s.X[2]));
+			Assert.Equal(1, s.Y.Length);
+			// the coordinates of labels and zones alike, also with X implicit
+			ChartCoordHolder coords = new ChartCoordHolder();
+			coords.X.CopyDataIn(new double[] { 1, 2, 3 });
+			coords.Y.CopyDataIn(new double[] { 4 });
+			((CoordStore)coords.CoordData)[2] = new double[] { 5, double.NaN };
+			Assert.Equal(5.0, Convert.ToDouble(coords.X[2]));
+			Assert.Equal(1, coords.Y.Length);
+			coords = new ChartCoordHolder();
+			coords.Y.CopyDataIn(new double[] { 1, 2, 3 });
+			((CoordStore)coords.CoordData)[1] = new double[] { 5, 6 };
+			Assert.Equal(new PointF[] { new PointF(0, 1), new PointF(5, 6), new PointF(2, 3) }, (PointF[])coords.PointData.CopyDataOut(typeof(PointF[])));
+		}
+
+		[Fact]
 		public void APointSetWhereOnlyOneOfXAndYHasValuesStoresBoth()
 		{
 			C1Chart chart = TestCharts.New();

@@ -532,29 +532,36 @@ internal class ChartSeriesData
 			double holeVal = FillValue;
 			if (xValues == null && _series.AutoEnumerateValue)
 				xValues = CreateIndexed(count);
-			if (index >= xValues.Length && !_series.IsHole(value[0]))
-				xValues = ExtendArrayOrNull(xValues, count, holeVal);
-			xValues[index] = value[0];
+			// As in SetPoint, a missing array is made for a value, and a hole past the end is not
+			// written, as it already reads as the hole there.
+			if ((xValues == null || index >= xValues.Length) && !_series.IsHole(value[0]))
+				xValues = ExtendArray(xValues, count, holeVal);
+			if (xValues != null && index < xValues.Length)
+				xValues[index] = value[0];
 
-			if (index >= yValues.Length && !_series.IsHole(value[1]))
-				yValues = ExtendArrayOrNull(yValues, count, holeVal);
-			yValues[index] = value[1];
+			if ((yValues == null || index >= yValues.Length) && !_series.IsHole(value[1]))
+				yValues = ExtendArray(yValues, count, holeVal);
+			if (yValues != null && index < yValues.Length)
+				yValues[index] = value[1];
 
 			if (dim > 1)
 			{
-				if (index >= y1Values.Length && !_series.IsHole(value[2]))
-					y1Values = ExtendArrayOrNull(y1Values, count, holeVal);
-				y1Values[index] = value[2];
+				if ((y1Values == null || index >= y1Values.Length) && !_series.IsHole(value[2]))
+					y1Values = ExtendArray(y1Values, count, holeVal);
+				if (y1Values != null && index < y1Values.Length)
+					y1Values[index] = value[2];
 				if (dim > 2)
 				{
-					if (index >= y2Values.Length && !_series.IsHole(value[3]))
-						y2Values = ExtendArrayOrNull(y2Values, count, holeVal);
-					y2Values[index] = value[3];
+					if ((y2Values == null || index >= y2Values.Length) && !_series.IsHole(value[3]))
+						y2Values = ExtendArray(y2Values, count, holeVal);
+					if (y2Values != null && index < y2Values.Length)
+						y2Values[index] = value[3];
 					if (dim > 3)
 					{
-						if (index >= y3Values.Length && !_series.IsHole(value[4]))
-							y3Values = ExtendArrayOrNull(y3Values, count, holeVal);
-						y3Values[index] = value[4];
+						if ((y3Values == null || index >= y3Values.Length) && !_series.IsHole(value[4]))
+							y3Values = ExtendArray(y3Values, count, holeVal);
+						if (y3Values != null && index < y3Values.Length)
+							y3Values[index] = value[4];
 					}
 				}
 			}

@@ -341,15 +341,20 @@ internal class CoordStore
                 throw new ArgumentOutOfRangeException();
 
             double hole = HoleValue;
-            // Both series must be non-null here; a hole value written past the end of a series is
-            // not extended.
+            // The implicit index X values are materialized before the write, as in SetPoint; a
+            // hole value past the end of a series is not written, as it already reads as the hole
+            // there.
+            if (XValues == null)
+                XValues = CreateSequence(count);
             if (index >= XValues.Length && !m_holder.IsHole(value[0]))
                 XValues = ExtendArrayOrNull(XValues, count, hole);
-            XValues[index] = value[0];
+            if (index < XValues.Length)
+                XValues[index] = value[0];
 
-            if (index >= YValues.Length && !m_holder.IsHole(value[1]))
-                YValues = ExtendArrayOrNull(YValues, count, hole);
-            YValues[index] = value[1];
+            if ((YValues == null || index >= YValues.Length) && !m_holder.IsHole(value[1]))
+                YValues = ExtendArray(YValues, count, hole);
+            if (YValues != null && index < YValues.Length)
+                YValues[index] = value[1];
         }
     }
 
