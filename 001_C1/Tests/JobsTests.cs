@@ -360,6 +360,22 @@ namespace C1.Win.C1Chart.Tests
 		}
 
 		[Fact]
+		public void ACountAboveTheXValuesCutsLongerYValues()
+		{
+			C1Chart chart = TestCharts.New();
+			ChartDataSeries s = TestCharts.AddSeries(chart, 0, new double[] { 1, 2, 3 }, new double[] { 1, 2, 3, 4, 5 });
+			s.DataStore.Count = 4;
+			Assert.Equal(4, s.Length);
+			Assert.Equal(new double[] { 1, 2, 3, 4 }, (double[])s.Y.CopyDataOut(typeof(double[])));
+			// the coordinates of labels and zones alike
+			ChartCoordHolder coords = new ChartCoordHolder();
+			coords.X.CopyDataIn(new double[] { 1, 2, 3 });
+			coords.Y.CopyDataIn(new double[] { 1, 2, 3, 4, 5 });
+			((CoordStore)coords.CoordData).Count = 4;
+			Assert.Equal(4, coords.Y.Length);
+		}
+
+		[Fact]
 		public void AMissingValueSetAsAPointPastTheEndOfTheShorterValuesIsTakenAsAHole()
 		{
 			C1Chart chart = TestCharts.New();

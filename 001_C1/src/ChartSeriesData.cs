@@ -176,16 +176,15 @@ internal class ChartSeriesData
 			if (value < 0) value = 0;
 
 			double[] newA = null;
-			// Growing only extends X, filled with the hole value; the Y arrays stay short and read
-			// as holes past their end. A null X stays null.
+			// Growing only extends X, filled with the hole value; shorter Y arrays stay short and
+			// read as holes past their end. A null X stays null.
 			if (xValues != null && value > xValues.Length)
 			{
 				newA = ExtendArrayOrNull(xValues, value, FillValue);
 				xValues = newA;
-				return;
 			}
 
-			// Shrinking cuts all five arrays, including those outside DimensionCount.
+			// Longer arrays are cut, all five, including those outside DimensionCount.
 			ResizeArray(ref xValues, value);
 			ResizeArray(ref yValues, value);
 			ResizeArray(ref y1Values, value);

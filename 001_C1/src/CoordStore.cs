@@ -67,12 +67,11 @@ internal class CoordStore
             if (value < 0)
                 value = 0;
 
-            // Growing extends X only and returns early, so Y stays shorter and reads past its end
-            // yield the hole. A null X stays null.
+            // Growing extends X only, so a shorter Y stays shorter and reads past its end yield
+            // the hole; a longer one is cut. A null X stays null.
             if (XValues != null && value > XValues.Length)
             {
                 XValues = ExtendArrayOrNull(XValues, value, HoleValue);
-                return;
             }
             Resize(ref XValues, value);
             Resize(ref YValues, value);
