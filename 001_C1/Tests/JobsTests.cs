@@ -428,6 +428,15 @@ namespace C1.Win.C1Chart.Tests
 		}
 
 		[Fact]
+		public void ALinearRegressionFitsTheLine()
+		{
+			Regression line = new Regression(new double[] { 0, 1, 2, 3 }, new double[] { 1, 3, 5, 7 }, Regression.RegressionType2.Linear, 3);
+			Assert.True(line.IsFitted);
+			Assert.Equal(2, line.Coefficients.Length);
+			Assert.Equal(21, line.Predict(10), 9);
+		}
+
+		[Fact]
 		public void ASegmentClippedToTheRectangleKeepsItsTwoEnds()
 		{
 			RectangleF r = new RectangleF(0, 0, 10, 10);

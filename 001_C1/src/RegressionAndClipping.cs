@@ -951,6 +951,21 @@ internal class Regression
     /// </summary>
     private int order;
 
+    /// <summary>
+    /// The fit the fitter computes: Linear is the polynomial of two terms, y = a + b * x.
+    /// </summary>
+    private RegressionFitter.CurveFitType FitType
+    {
+        get
+        {
+            if (this.regressionType == RegressionType2.Linear)
+            {
+                return RegressionFitter.CurveFitType.Polynomial;
+            }
+            return (RegressionFitter.CurveFitType)this.regressionType;
+        }
+    }
+
     public Regression()
     {
         this.order = 2;
@@ -1086,11 +1101,12 @@ internal class Regression
             // set fit data
             fitX = xData;
             fitY = yData;
-            if (coefficients == null || coefficients.Length != this.order)
+            int order = this.regressionType == RegressionType2.Linear ? 2 : this.order;
+            if (coefficients == null || coefficients.Length != order)
             {
-                coefficients = new double[this.order];
+                coefficients = new double[order];
             }
-            if (this.regressionType == RegressionType2.Polynomial && this.hasIntercept)
+            if (this.FitType == RegressionFitter.CurveFitType.Polynomial && this.hasIntercept)
             {
                 if (this.intercept != 0.0)
                 {
@@ -1121,14 +1137,14 @@ internal class Regression
                     terms = 2;
                 }
                 double sey = 0.0, sse = 0.0;
-                RegressionFitter.FitWithStatistics(count, fitX, fitY, this.order, coefficients, (RegressionFitter.CurveFitType)this.regressionType, fitted, residuals, ref sey, ref sse, this.hasIntercept, false);
+                RegressionFitter.FitWithStatistics(count, fitX, fitY, order, coefficients, this.FitType, fitted, residuals, ref sey, ref sse, this.hasIntercept, false);
                 statistics.coeffs = coefficients;
                 statistics.sey = sey;
                 statistics.sse = sse;
                 // A fixed intercept gives a regression through that point, so R-squared and the
                 // regression sum use uncentred sums over the shifted y rather than deviations from
                 // the mean.
-                if (this.regressionType == (Regression.RegressionType2)RegressionFitter.CurveFitType.Polynomial && this.hasIntercept)
+                if (this.FitType == RegressionFitter.CurveFitType.Polynomial && this.hasIntercept)
                 {
                     double sumY2 = 0.0;
                     statistics.ssr = 0.0;
@@ -1151,7 +1167,7 @@ internal class Regression
             }
             else
             {
-                RegressionFitter.Fit(count, fitX, fitY, this.order, coefficients, (RegressionFitter.CurveFitType)this.regressionType, this.hasIntercept);
+                RegressionFitter.Fit(count, fitX, fitY, order, coefficients, this.FitType, this.hasIntercept);
             }
             // Any exception from the fitting is swallowed, and the result is reported only as
             // false.
@@ -1173,7 +1189,7 @@ internal class Regression
         // that has never fitted throws.
         if (coefficients != null)
         {
-            return RegressionFitter.Evaluate((RegressionFitter.CurveFitType)this.regressionType, coefficients, x);
+            return RegressionFitter.Evaluate(this.FitType, coefficients, x);
         }
         throw new Exception(LocalizationManager.GetString("Regression coefficients are not calculated"));
     }
