@@ -215,5 +215,32 @@ namespace C1.Win.FlexReport.Tests
             Assert.Equal(1, rep.PageCount);
             Assert.Contains("Cherry", TestReports.PageTexts(rep, 0));
         }
+
+        [Fact]
+        public void SectionSplitDownThePagesRepeatsItsTopAndBottomBorderOnEachPiece()
+        {
+            BraneLia rep = TestReports.Simple(TestReports.Numbers(1));
+            rep.Sections.Detail.Visible = false;
+            Section header = rep.Sections.Header;
+            header.Visible = true;
+            header.Height = 30000;
+            header.SplitBehavior = SplitBehavior.SplitIfNeeded;
+            header.Border = new Border(200, Color.Black, DashStyle.Solid);
+            header.BordersSplitVertMode = BordersSplitMode.SplitSmart;
+            header.BordersSplitHorzMode = BordersSplitMode.Hide;
+            for (int i = 0; i < 60; i++)
+                header.Fields.Add(new TextField("R" + i, "R" + i, 0, i * 500, 3000, 500));
+            rep.Render();
+            // Every piece keeps room for its repeated top and bottom border, so the middle piece holds as
+            // many rows as the first (the horizontal mode, for pieces side by side, does not count).
+            int firstPage = TestReports.PageTexts(rep, 0).Count(t => t.StartsWith("R"));
+            Assert.Equal(firstPage, TestReports.PageTexts(rep, 1).Count(t => t.StartsWith("R")));
+            using (Bitmap bmp = rep.GetLoadedPage(1).ToBitmap(96))
+            {
+                // The top border of the middle piece is drawn on the one-inch margin, right of the row texts.
+                int y = 1440 * 96 / 1440, x = (1440 + 4000) * 96 / 1440;
+                Assert.True(TestReports.InkPixels(bmp, new Rectangle(x, y - 2, 100, 4)) > 300);
+            }
+        }
     }
 }

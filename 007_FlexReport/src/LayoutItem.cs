@@ -422,7 +422,8 @@ internal abstract class LayoutItem
 
     /// <summary>
     /// Spacing counts half the border width, since the border is drawn on the bounds line, plus
-    /// padding. A side not on an edge has none unless horizontal borders repeat on split.
+    /// padding. A side not on an edge has none unless borders repeat on a split across it: the
+    /// horizontal mode for the left and right sides, the vertical mode for the top and bottom.
     /// </summary>
     public double LeftSpacing
     {
@@ -440,7 +441,7 @@ internal abstract class LayoutItem
     {
         get
         {
-            if (!HasTopEdge && Render.BordersSplitHorzMode == default(C1.Win.Document.BordersSplitMode))
+            if (!HasTopEdge && Render.BordersSplitVertMode == default(C1.Win.Document.BordersSplitMode))
             {
                 return 0;
             }
@@ -464,7 +465,7 @@ internal abstract class LayoutItem
     {
         get
         {
-            if (!HasBottomEdge && Render.BordersSplitHorzMode == default(C1.Win.Document.BordersSplitMode))
+            if (!HasBottomEdge && Render.BordersSplitVertMode == default(C1.Win.Document.BordersSplitMode))
             {
                 return 0;
             }

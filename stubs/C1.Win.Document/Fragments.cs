@@ -130,11 +130,12 @@ namespace C1.Win.Document
             Border b = RenderObject.Style.GetBorder();
             Thickness p = RenderObject.Style.Padding;
             bool all = RenderObject.BordersSplitHorzMode != BordersSplitMode.None;
+            bool allVert = RenderObject.BordersSplitVertMode != BordersSplitMode.None;
             return new Thickness(
                 IsLeftEdge || all ? b.Left.ActualWidth / 2 + p.Left : 0,
-                IsTopEdge || all ? b.Top.ActualWidth / 2 + p.Top : 0,
+                IsTopEdge || allVert ? b.Top.ActualWidth / 2 + p.Top : 0,
                 IsRightEdge || all ? b.Right.ActualWidth / 2 + p.Right : 0,
-                IsBottomEdge || all ? b.Bottom.ActualWidth / 2 + p.Bottom : 0);
+                IsBottomEdge || allVert ? b.Bottom.ActualWidth / 2 + p.Bottom : 0);
         }
 
         /// <summary>Paints this fragment and its children; <paramref name="x"/>, <paramref name="y"/> is the parent's content origin.</summary>
@@ -165,10 +166,11 @@ namespace C1.Win.Document
             if (border == null || border.IsEmpty)
                 return;
             bool all = RenderObject.BordersSplitHorzMode != BordersSplitMode.None;
+            bool allVert = RenderObject.BordersSplitVertMode != BordersSplitMode.None;
             DrawLine(g, border.Left, IsLeftEdge || all, b.Left, b.Top, b.Left, b.Bottom);
-            DrawLine(g, border.Top, IsTopEdge || all, b.Left, b.Top, b.Right, b.Top);
+            DrawLine(g, border.Top, IsTopEdge || allVert, b.Left, b.Top, b.Right, b.Top);
             DrawLine(g, border.Right, IsRightEdge || all, b.Right, b.Top, b.Right, b.Bottom);
-            DrawLine(g, border.Bottom, IsBottomEdge || all, b.Left, b.Bottom, b.Right, b.Bottom);
+            DrawLine(g, border.Bottom, IsBottomEdge || allVert, b.Left, b.Bottom, b.Right, b.Bottom);
         }
 
         private static void DrawLine(Graphics g, Line line, bool show, float x1, float y1, float x2, float y2)
