@@ -529,19 +529,9 @@ internal class ChartSeriesData
 			if (dim > value.Length - 1)
 				dim = value.Length - 1;
 			double holeVal = FillValue;
-			if (xValues == null && _series.AutoEnumerateValue)
-				xValues = CreateIndexed(count);
-			// As in SetPoint, a missing array is made for a value, and a hole past the end is not
-			// written, as it already reads as the hole there.
-			if ((xValues == null || index >= xValues.Length) && !_series.IsHole(value[0]))
-				xValues = ExtendArray(xValues, count, holeVal);
-			if (xValues != null && index < xValues.Length)
-				xValues[index] = value[0];
-
-			if ((yValues == null || index >= yValues.Length) && !_series.IsHole(value[1]))
-				yValues = ExtendArray(yValues, count, holeVal);
-			if (yValues != null && index < yValues.Length)
-				yValues[index] = value[1];
+			// X and Y are stored as a point. As there, a missing array is made for a value, and a
+			// hole past the end is not written, as it already reads as the hole there.
+			SetPoint(new DataPoint(value[0], value[1]), index);
 
 			if (dim > 1)
 			{

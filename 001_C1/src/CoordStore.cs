@@ -335,25 +335,9 @@ internal class CoordStore
         }
         set
         {
-            int count = Count;
-            if (index < 0 || index >= count)
-                throw new ArgumentOutOfRangeException();
-
-            double hole = HoleValue;
-            // The implicit index X values are materialized before the write, as in SetPoint; a
-            // hole value past the end of a series is not written, as it already reads as the hole
-            // there.
-            if (XValues == null)
-                XValues = CreateSequence(count);
-            if (index >= XValues.Length && !m_holder.IsHole(value[0]))
-                XValues = ExtendArrayOrNull(XValues, count, hole);
-            if (index < XValues.Length)
-                XValues[index] = value[0];
-
-            if ((YValues == null || index >= YValues.Length) && !m_holder.IsHole(value[1]))
-                YValues = ExtendArray(YValues, count, hole);
-            if (YValues != null && index < YValues.Length)
-                YValues[index] = value[1];
+            // The pair is stored as a point: implicit index X values are materialized, and a hole
+            // value past the end of a series is not written, as it already reads as the hole there.
+            SetPoint(new DataPoint(value[0], value[1]), index);
         }
     }
 
