@@ -345,72 +345,48 @@ namespace C1.Win.C1Chart.Tests
 		}
 
 		[Fact]
-		public void TheCountOfValuesWithoutXCutsTheY()
+		public void TheCountCutsLongerYValuesWithoutXOrAboveIt()
 		{
 			C1Chart chart = TestCharts.New();
 			ChartDataSeries s = chart.ChartGroups[0].ChartData.SeriesList.AddNewSeries();
 			s.Y.CopyDataIn(new double[] { 1, 2, 3, 4, 5 });
 			s.DataStore.Count = 3;
 			Assert.Equal(new double[] { 1, 2, 3 }, (double[])s.Y.CopyDataOut(typeof(double[])));
-			// the coordinates of labels and zones alike
-			ChartCoordHolder coords = new ChartCoordHolder();
-			coords.Y.CopyDataIn(new double[] { 1, 2, 3, 4, 5 });
-			((CoordStore)coords.CoordData).Count = 3;
-			Assert.Equal(3, coords.Y.Length);
-		}
-
-		[Fact]
-		public void ACountAboveTheXValuesCutsLongerYValues()
-		{
-			C1Chart chart = TestCharts.New();
-			ChartDataSeries s = TestCharts.AddSeries(chart, 0, new double[] { 1, 2, 3 }, new double[] { 1, 2, 3, 4, 5 });
+			// a count above the X values lengthens X and still cuts the longer Y
+			s = TestCharts.AddSeries(chart, 0, new double[] { 1, 2, 3 }, new double[] { 1, 2, 3, 4, 5 });
 			s.DataStore.Count = 4;
 			Assert.Equal(4, s.Length);
 			Assert.Equal(new double[] { 1, 2, 3, 4 }, (double[])s.Y.CopyDataOut(typeof(double[])));
 			// the coordinates of labels and zones alike
 			ChartCoordHolder coords = new ChartCoordHolder();
-			coords.X.CopyDataIn(new double[] { 1, 2, 3 });
 			coords.Y.CopyDataIn(new double[] { 1, 2, 3, 4, 5 });
-			((CoordStore)coords.CoordData).Count = 4;
-			Assert.Equal(4, coords.Y.Length);
+			((CoordStore)coords.CoordData).Count = 3;
+			Assert.Equal(3, coords.Y.Length);
+			coords.X.CopyDataIn(new double[] { 1 });
+			((CoordStore)coords.CoordData).Count = 2;
+			Assert.Equal(2, coords.Y.Length);
 		}
 
 		[Fact]
-		public void AMissingValueSetAsAPointPastTheEndOfTheShorterValuesIsTakenAsAHole()
+		public void AMissingValueSetPastTheEndOfTheShorterValuesIsTakenAsAHole()
 		{
 			C1Chart chart = TestCharts.New();
 			ChartDataSeries s = TestCharts.AddSeries(chart, 0, new double[] { 1, 2, 3 }, new double[] { 4 });
 			s.PointData[2] = new PointF(5, float.NaN);
+			// and as a pair of values by index
+			s.DataStore[1] = new double[] { 6, double.NaN };
 			Assert.Equal(5.0, Convert.ToDouble(s.X[2]));
+			Assert.Equal(6.0, Convert.ToDouble(s.X[1]));
 			Assert.Equal(1, s.Y.Length);
 			// the coordinates of labels and zones alike
 			ChartCoordHolder coords = new ChartCoordHolder();
 			coords.X.CopyDataIn(new double[] { 1, 2, 3 });
 			coords.Y.CopyDataIn(new double[] { 4 });
 			coords.PointData[2] = new PointF(5, float.NaN);
+			((CoordStore)coords.CoordData)[1] = new double[] { 6, double.NaN };
 			Assert.Equal(5.0, Convert.ToDouble(coords.X[2]));
+			Assert.Equal(6.0, Convert.ToDouble(coords.X[1]));
 			Assert.Equal(1, coords.Y.Length);
-		}
-
-		[Fact]
-		public void ValuesSetByIndexPastTheEndOfTheShorterValuesOrWithoutXAreStored()
-		{
-			C1Chart chart = TestCharts.New();
-			ChartDataSeries s = TestCharts.AddSeries(chart, 0, new double[] { 1, 2, 3 }, new double[] { 4 });
-			s.DataStore[2] = new double[] { 5, double.NaN };
-			Assert.Equal(5.0, Convert.ToDouble(s.X[2]));
-			Assert.Equal(1, s.Y.Length);
-			// the coordinates of labels and zones alike, also with X implicit
-			ChartCoordHolder coords = new ChartCoordHolder();
-			coords.X.CopyDataIn(new double[] { 1, 2, 3 });
-			coords.Y.CopyDataIn(new double[] { 4 });
-			((CoordStore)coords.CoordData)[2] = new double[] { 5, double.NaN };
-			Assert.Equal(5.0, Convert.ToDouble(coords.X[2]));
-			Assert.Equal(1, coords.Y.Length);
-			coords = new ChartCoordHolder();
-			coords.Y.CopyDataIn(new double[] { 1, 2, 3 });
-			((CoordStore)coords.CoordData)[1] = new double[] { 5, 6 };
-			Assert.Equal(new PointF[] { new PointF(0, 1), new PointF(5, 6), new PointF(2, 3) }, (PointF[])coords.PointData.CopyDataOut(typeof(PointF[])));
 		}
 
 		[Fact]
@@ -425,6 +401,11 @@ namespace C1.Win.C1Chart.Tests
 			coords.X.CopyDataIn(new double[] { 1, 2, 3 });
 			coords.PointData[1] = new PointF(5, 6);
 			Assert.Equal(new PointF(5, 6), (PointF)coords.PointData[1]);
+			// a pair set by index where only Y has values: the other points keep X as their index
+			coords = new ChartCoordHolder();
+			coords.Y.CopyDataIn(new double[] { 1, 2, 3 });
+			((CoordStore)coords.CoordData)[1] = new double[] { 5, 6 };
+			Assert.Equal(new PointF[] { new PointF(0, 1), new PointF(5, 6), new PointF(2, 3) }, (PointF[])coords.PointData.CopyDataOut(typeof(PointF[])));
 		}
 
 		[Fact]
