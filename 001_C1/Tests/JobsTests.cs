@@ -415,6 +415,14 @@ namespace C1.Win.C1Chart.Tests
 			Assert.True(line.IsFitted);
 			Assert.Equal(2, line.Coefficients.Length);
 			Assert.Equal(21, line.Predict(10), 9);
+			// through a fixed intercept, fitting the same data again fits the same line and leaves the data as it was
+			double[] ys = { 1, 3, 5, 7 };
+			line.HasIntercept = true;
+			line.Intercept = 1;
+			line.Fit(new double[] { 0, 1, 2, 3 }, ys, null);
+			Assert.True(line.Fit(new double[] { 0, 1, 2, 3 }, ys, null));
+			Assert.Equal(new double[] { 1, 3, 5, 7 }, ys);
+			Assert.Equal(21, line.Predict(10), 9);
 		}
 
 		[Fact]

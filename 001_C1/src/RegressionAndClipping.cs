@@ -1100,7 +1100,7 @@ internal class Regression
         {
             // set fit data
             fitX = xData;
-            fitY = yData;
+            fitY = (double[])yData.Clone();
             int order = this.regressionType == RegressionType2.Linear ? 2 : this.order;
             if (coefficients == null || coefficients.Length != order)
             {
@@ -1112,9 +1112,8 @@ internal class Regression
                 {
                     for (int i = 0; i < fitY.Length; i++)
                     {
-                        // The intercept is subtracted from the caller's y array in place, because
-                        // fitY refers to yData itself. A repeated Fit on the same array subtracts
-                        // it again.
+                        // The intercept is subtracted from a copy, so the caller's y array stays
+                        // as it was and a repeated Fit on it gives the same result.
                         fitY[i] -= this.intercept;
                     }
                 }
