@@ -312,7 +312,7 @@ internal class DrawingNode : FieldBase, GroupNode, IRtfWritable
 					{
 						case ShapeKind.Line:
 							using (Pen p = new Pen(d.LineColor, (float)d.LineWidth))
-								g.DrawLine(p, d.Left, d.Top, d.Right, d.Bottom);
+								g.DrawLine(p, d.FlipH ? d.Right : d.Left, d.FlipV ? d.Bottom : d.Top, d.FlipH ? d.Left : d.Right, d.FlipV ? d.Top : d.Bottom);
 							break;
 
 						case ShapeKind.Rectangle:
