@@ -224,6 +224,13 @@ public class DocumentTests
 		Assert.Equal(accent, new DocumentContext().GetPaletteColors("Office")[4]);
 	}
 
+	// The theme color named window text is the first dark color (tx1), as the name is matched in any case.
+	[Fact]
+	public void GetThemeColorIndex_FindsWindowText()
+	{
+		Assert.Equal(DocumentContext.GetThemeColorIndex("tx1"), DocumentContext.GetThemeColorIndex("windowText"));
+	}
+
 	// A scaled picture with no shading gets a shape type that is not filled.
 	[Fact]
 	public void SaveToStream_Docx_WritesAPictureWithoutShadingUnfilled()

@@ -3433,7 +3433,7 @@ internal partial class DocumentContext : C1.C1Word.Objects.IRtfContent, IEnumera
 			case "bg1":
 			case "lt1":
 				return 0;
-			case "windowText":
+			case "windowtext":
 			case "dk1":
 			case "tx1":
 				return 1;
