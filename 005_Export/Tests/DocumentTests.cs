@@ -231,6 +231,26 @@ public class DocumentTests
 		Assert.Equal(DocumentContext.GetThemeColorIndex("tx1"), DocumentContext.GetThemeColorIndex("windowText"));
 	}
 
+	// A metafile wider than the printable area is fitted to its width, and its shapes take the scale of
+	// that fitted rectangle, not of the page.
+	[Fact]
+	public void DrawMetafile_ScalesToTheFittedRectangle()
+	{
+		var doc = new DocumentContext();
+		System.Drawing.Imaging.Metafile m;
+		using (var bmp = new System.Drawing.Bitmap(1, 1))
+		using (var g = System.Drawing.Graphics.FromImage(bmp))
+		{
+			IntPtr hdc = g.GetHdc();
+			m = new System.Drawing.Imaging.Metafile(hdc, new System.Drawing.Rectangle(0, 0, 4000, 100), System.Drawing.Imaging.MetafileFrameUnit.Pixel);
+			g.ReleaseHdc(hdc);
+		}
+		float scale = doc.PrintableArea.Width / Picture2.GetSizeInPoints(m).Width;
+		doc.DrawMetafile(m);
+		Assert.Equal(scale, doc.ShapeScaleX, 4);
+		Assert.Equal(scale, doc.ShapeScaleY, 4);
+	}
+
 	// A scaled picture with no shading gets a shape type that is not filled.
 	[Fact]
 	public void SaveToStream_Docx_WritesAPictureWithoutShadingUnfilled()

@@ -2517,7 +2517,7 @@ internal partial class DocumentContext : C1.C1Word.Objects.IRtfContent, IEnumera
 		}
 
 		RectangleF destRect = new RectangleF(x, y, width, height);
-		DrawMetafileShape(m, destRect, PageSize, s, true);
+		DrawMetafileShape(m, destRect, destRect.Size, s, true);
 	}
 
 	public void DrawMetafileInRect(Metafile m, RectangleF destRect)
