@@ -319,7 +319,7 @@ internal class DrawingNode : FieldBase, GroupNode, IRtfWritable
 							if (d.Filled)
 							{
 								Color c = d.FillColor;
-								byte alpha = (byte)(d.FillOpacity / 256);
+								byte alpha = (byte)Math.Min(d.FillOpacity / 256, 255);
 								c = Color.FromArgb(alpha, c.R, c.G, c.B);
 								using (Brush b = new SolidBrush(c))
 									g.FillRectangle(b, d.Left, d.Top, d.Right - d.Left, d.Bottom - d.Top);
@@ -334,7 +334,7 @@ internal class DrawingNode : FieldBase, GroupNode, IRtfWritable
 							if (d.Filled)
 							{
 								Color c = d.FillColor;
-								byte alpha = (byte)(d.FillOpacity / 256);
+								byte alpha = (byte)Math.Min(d.FillOpacity / 256, 255);
 								c = Color.FromArgb(alpha, c.R, c.G, c.B);
 								using (Brush b = new SolidBrush(c))
 									g.FillEllipse(b, d.Left, d.Top, d.Right - d.Left, d.Bottom - d.Top);
@@ -366,7 +366,7 @@ internal class DrawingNode : FieldBase, GroupNode, IRtfWritable
 								if (d.Filled)
 								{
 									Color c = d.FillColor;
-									byte alpha = (byte)(d.FillOpacity / 256);
+									byte alpha = (byte)Math.Min(d.FillOpacity / 256, 255);
 									c = Color.FromArgb(alpha, c.R, c.G, c.B);
 									using (Brush b = new SolidBrush(c))
 										g.FillPath(b, p);
