@@ -224,11 +224,13 @@ public class DocumentTests
 		Assert.Equal(accent, new DocumentContext().GetPaletteColors("Office")[4]);
 	}
 
-	// The theme color named window text is the first dark color (tx1), as the name is matched in any case.
+	// The theme colors named window text and followed hyperlink are the first dark color (tx1) and the
+	// followed link color (folHlink), as the names are matched in any case.
 	[Fact]
-	public void GetThemeColorIndex_FindsWindowText()
+	public void GetThemeColorIndex_FindsWindowTextAndFollowedHyperlink()
 	{
 		Assert.Equal(DocumentContext.GetThemeColorIndex("tx1"), DocumentContext.GetThemeColorIndex("windowText"));
+		Assert.Equal(DocumentContext.GetThemeColorIndex("folHlink"), DocumentContext.GetThemeColorIndex("followedHyperlink"));
 	}
 
 	// A metafile wider than the printable area is fitted to its width, and its shapes take the scale of

@@ -3458,7 +3458,7 @@ internal partial class DocumentContext : C1.C1Word.Objects.IRtfContent, IEnumera
 			case "hlink":
 			case "hyperlink":
 				return 10;
-			case "folowedhyperlink":
+			case "followedhyperlink":
 			case "followedhlink":
 			case "folhyperlink":
 			case "folhlink":
