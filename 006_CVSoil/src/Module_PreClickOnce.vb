@@ -229,6 +229,11 @@ Module Module_PreClickOnce
                         Exit Sub
                     End If
                     SalvaProgetto()
+                    ' Its file dialog cancelled, nothing was saved: the project stays open.
+                    If Progetto.FileModificato Then
+                        Result = 1
+                        Exit Sub
+                    End If
                     recentDocuments.Update(Progetto.FileName)
 
                 Case System.Windows.Forms.DialogResult.Cancel
