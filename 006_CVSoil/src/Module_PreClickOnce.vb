@@ -530,7 +530,7 @@ Module Module_PreClickOnce
             MailSmtp.Host = "smtp.gmail.com"
 
             MailSmtp.Send(EMail)
-            System.Diagnostics.Debugger.Break()
+            If System.Diagnostics.Debugger.IsAttached Then System.Diagnostics.Debugger.Break()
             Return True
         Catch ex As Exception
             Return False
