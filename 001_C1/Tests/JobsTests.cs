@@ -397,6 +397,9 @@ namespace C1.Win.C1Chart.Tests
 			s.Y.CopyDataIn(new double[] { 1, 2, 3 });
 			s.PointData[1] = new PointF(5, 6);
 			Assert.Equal(new PointF(5, 6), (PointF)s.PointData[1]);
+			// a value set by index in Y1, which has none yet, makes it
+			s.Y1[1] = 7.0;
+			Assert.Equal(7.0, Convert.ToDouble(s.Y1[1]));
 			ChartCoordHolder coords = new ChartCoordHolder();
 			coords.X.CopyDataIn(new double[] { 1, 2, 3 });
 			coords.PointData[1] = new PointF(5, 6);

@@ -446,9 +446,9 @@ internal class ChartSeriesData
 		double[] origArray = array;
 		if (index < 0 || index >= Count && index >= array.Length)
 			return false;
-		// Writing past the end extends with holes up to index+1 and stores the new array back,
-		// since ExtendArray returns a new array.
-		if (index >= array.Length)
+		// Writing past the end, or to a missing array, extends with holes up to index+1 and stores
+		// the new array back, since ExtendArray returns a new array.
+		if (array == null || index >= array.Length)
 			array = ExtendArray(array, index + 1, FillValue);
 		array[index] = v;
 		if (array != origArray)
