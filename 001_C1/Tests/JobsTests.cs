@@ -395,6 +395,9 @@ namespace C1.Win.C1Chart.Tests
 			C1Chart chart = TestCharts.New();
 			ChartDataSeries s = chart.ChartGroups[0].ChartData.SeriesList.AddNewSeries();
 			s.Y.CopyDataIn(new double[] { 1, 2, 3 });
+			// X, while missing, set or read at the count is no value (0), not an error
+			s.X[3] = 4.0;
+			Assert.Equal(0.0, Convert.ToDouble(s.X[3]));
 			s.PointData[1] = new PointF(5, 6);
 			Assert.Equal(new PointF(5, 6), (PointF)s.PointData[1]);
 			// a value set by index in Y1, which has none yet, makes it
@@ -407,6 +410,7 @@ namespace C1.Win.C1Chart.Tests
 			// a pair set by index where only Y has values: the other points keep X as their index
 			coords = new ChartCoordHolder();
 			coords.Y.CopyDataIn(new double[] { 1, 2, 3 });
+			Assert.Equal(0.0, Convert.ToDouble(coords.X[3]));
 			((CoordStore)coords.CoordData)[1] = new double[] { 5, 6 };
 			Assert.Equal(new PointF[] { new PointF(0, 1), new PointF(5, 6), new PointF(2, 3) }, (PointF[])coords.PointData.CopyDataOut(typeof(PointF[])));
 		}

@@ -431,7 +431,7 @@ internal class ChartSeriesData
 	{
 		double[] array = GetArray(indexEnum);
 		// The && binds first: an index past Count is still allowed while it is inside this array.
-		if (index < 0 || index >= Count && index >= array.Length)
+		if (index < 0 || index >= Count && (array == null || index >= array.Length))
 			return false;
 		v = GetValueOrDefault(array, index, FillValue);
 		return true;
@@ -444,7 +444,7 @@ internal class ChartSeriesData
 	{
 		double[] array = GetArray(indexEnum);
 		double[] origArray = array;
-		if (index < 0 || index >= Count && index >= array.Length)
+		if (index < 0 || index >= Count && (array == null || index >= array.Length))
 			return false;
 		// Writing past the end, or to a missing array, extends with holes up to index+1 and stores
 		// the new array back, since ExtendArray returns a new array.

@@ -269,7 +269,7 @@ internal class CoordStore
         {
             // Indices below Count are accepted even past the end of this series; they read as the
             // hole.
-            if (index < Count || index < values.Length)
+            if (index < Count || (values != null && index < values.Length))
             {
                 value = GetValueOrDefault(values, index, HoleValue);
                 return true;
