@@ -403,6 +403,12 @@ namespace C1.Win.C1Chart.Tests
 			// a value set by index in Y1, which has none yet, makes it
 			s.Y1[1] = 7.0;
 			Assert.Equal(7.0, Convert.ToDouble(s.Y1[1]));
+			// and one set in X while it is counted out keeps the other indices
+			s = chart.ChartGroups[0].ChartData.SeriesList.AddNewSeries();
+			s.AutoEnumerate = true;
+			s.Y.CopyDataIn(new double[] { 1, 2, 3 });
+			s.X[1] = 7.0;
+			Assert.Equal(new double[] { 0, 7, 2 }, (double[])s.X.CopyDataOut(typeof(double[])));
 			ChartCoordHolder coords = new ChartCoordHolder();
 			coords.X.CopyDataIn(new double[] { 1, 2, 3 });
 			coords.PointData[1] = new PointF(5, 6);

@@ -354,7 +354,8 @@ internal class ChartSeriesData
 		{
 			case _arrayIndexEnum.X:
 				array = xValues;
-				// Auto-enumerated X is built fresh on every call, so writes to it are not kept.
+				// Auto-enumerated X is built fresh on every call, so writes to it are kept only where it
+				// is stored back, as TrySetValue does.
 				if (array == null && _series.AutoEnumerateValue)
 					array = CreateIndexed(Count);
 				break;
@@ -443,7 +444,7 @@ internal class ChartSeriesData
 		double v)
 	{
 		double[] array = GetArray(indexEnum);
-		double[] origArray = array;
+		double[] origArray = indexEnum == _arrayIndexEnum.X ? xValues : array;
 		if (index < 0 || index >= Count && (array == null || index >= array.Length))
 			return false;
 		// Writing past the end, or to a missing array, extends with holes up to index+1 and stores
