@@ -36,12 +36,23 @@ public class RtfFilterTests
 		return page;
 	}
 
-	private static byte[] Export(bool paged, bool openXml)
+	// A page (twips) holding one fragment.
+	private static Func<C1Document, C1Page> PageOf(RenderFragment fragment)
+	{
+		return document =>
+		{
+			var page = new C1Page(document) { FullWidth = 12240, FullHeight = 15840 };
+			page.Fragments.Add(fragment);
+			return page;
+		};
+	}
+
+	private static byte[] Export(bool paged, bool openXml, Func<C1Document, C1Page> page = null)
 	{
 		var document = new C1Document();
 		var filter = new RtfFilter { Paged = paged, OpenXml = openXml };
 		filter.Document = document;
-		filter.Pages = new List<C1Page> { ReportPage(document) };
+		filter.Pages = new List<C1Page> { (page ?? ReportPage)(document) };
 		var output = new MemoryStream();
 		filter.OutputStream = output;
 		filter.Export(null);
@@ -80,6 +91,17 @@ public class RtfFilterTests
 		Assert.Contains("Report title", text);
 		Assert.Contains("second run", text);
 		Assert.Contains("Linked", text);
+	}
+
+	// A text box of paged output takes the direction of its turned text (txflTextFlow 2: bottom to top).
+	[Fact]
+	public void Export_Paged_TurnsTheTextOfARotatedBox()
+	{
+		var para = new RenderParagraph();
+		para.Content.Add(new RenderParagraphText("turned"));
+		para.Style.Rotation = 270;
+		string rtf = Encoding.ASCII.GetString(Export(true, false, PageOf(new RenderParagraphFragment(para) { Bounds = new Rect(1440, 1440, 500, 3000) })));
+		Assert.Contains(@"{\sn txflTextFlow}{\sv 2}", rtf);
 	}
 
 	[Fact]

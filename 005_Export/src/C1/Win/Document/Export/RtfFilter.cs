@@ -668,13 +668,13 @@ namespace C1.Win.Document.Export
 
             this.ApplyStyleBackgroundColor(hc, style, forceText);
 
-            // Only rotations within half a degree of 90 or 279 change the text direction. Any
+            // Only rotations within half a degree of 90 or 270 change the text direction. Any
             // other angle leaves the paragraph horizontal.
             if (style.Rotation != 0)
             {
                 if (Math.Abs(style.Rotation - 90.0f) < 0.5f)
                     hc.TextDirection = RtfTextDirection.TopToBottom;
-                if (Math.Abs(style.Rotation - 279.0f) < 0.5f)
+                if (Math.Abs(style.Rotation - 270.0f) < 0.5f)
                     hc.TextDirection = RtfTextDirection.BottomToTop;
             }
 
