@@ -93,7 +93,8 @@ public class RtfFilterTests
 		Assert.Contains("Linked", text);
 	}
 
-	// A text box of paged output takes the direction of its turned text (txflTextFlow 2: bottom to top).
+	// A text box of paged output takes the direction of its turned text (txflTextFlow 2: bottom to top,
+	// 1: top to bottom). A value's text angle turns counterclockwise, so 270 degrees reads top to bottom.
 	[Fact]
 	public void Export_Paged_TurnsTheTextOfARotatedBox()
 	{
@@ -102,6 +103,12 @@ public class RtfFilterTests
 		para.Style.Rotation = 270;
 		string rtf = Encoding.ASCII.GetString(Export(true, false, PageOf(new RenderParagraphFragment(para) { Bounds = new Rect(1440, 1440, 500, 3000) })));
 		Assert.Contains(@"{\sn txflTextFlow}{\sv 2}", rtf);
+
+		var value = new RenderValue();
+		value.SetValue("down", "down", null);
+		value.Style.TextAngle = 270;
+		rtf = Encoding.ASCII.GetString(Export(true, false, PageOf(new RenderValueFragment(value) { Bounds = new Rect(1440, 1440, 500, 3000) })));
+		Assert.Contains(@"{\sn txflTextFlow}{\sv 1}", rtf);
 	}
 
 	[Fact]

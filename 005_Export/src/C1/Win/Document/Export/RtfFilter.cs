@@ -1218,8 +1218,8 @@ namespace C1.Win.Document.Export
                     }
                     if (renderObject.Style.TextAngle != 0f)
                     {
-                        // Angles within 10 degrees of 90 (or -270) end the method early. Angles
-                        // near 270 (or -90) also get bottom-to-top and then fall through.
+                        // Angles within 10 degrees of 90 (or -270) get bottom-to-top and end the
+                        // method early. Angles near 270 (or -90) get top-to-bottom and fall through.
                         float angle = renderObject.Style.TextAngle % 360f;
                         if (Math.Abs(angle - 90f) < 10f || Math.Abs(angle + 270f) < 10f)
                         {
@@ -1228,7 +1228,7 @@ namespace C1.Win.Document.Export
                         }
                         if (Math.Abs(angle - 270f) < 10f || Math.Abs(angle + 90f) < 10f)
                         {
-                            textElement.TextDirection = RtfTextDirection.BottomToTop;
+                            textElement.TextDirection = RtfTextDirection.TopToBottom;
                         }
                     }
                 }
