@@ -277,4 +277,14 @@ public class RtfRulesTests
 		Assert.Equal(1, TestDocs.Count<DrawingNode>(back));
 		Assert.Contains(@"{\sn shapeType}{\sv 0}", Encoding.ASCII.GetString(TestDocs.Save(back, DocumentFileType.Rtf)));
 	}
+
+	// A drawing placed across from its column keeps that anchor in DOCX (its canvas anchor, not wrapped).
+	[Fact]
+	public void Drawing_KeepsItsColumnAnchorInDocx()
+	{
+		var doc = new DocumentContext { Wrapped = false };
+		doc.AddFrame(new System.Drawing.RectangleF(0, 0, 100, 100)).PositionRelH = RelativePosition.Column;
+		doc.DrawEllipse(System.Drawing.Pens.Black, 10, 10, 50, 50);
+		Assert.Contains("<wp:positionH relativeFrom=\"column\">", TestDocs.Entry(TestDocs.Save(doc, DocumentFileType.Docx), "word/document.xml"));
+	}
 }

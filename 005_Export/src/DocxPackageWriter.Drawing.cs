@@ -50,11 +50,14 @@ internal partial class DocxPackageWriter {
             case RelativePosition.Margin:
                 writer.WriteAttributeString("relativeFrom", "margin");
                 // With margin-relative positioning, drawing.ContainingRow is added to the
-                // horizontal offset. Page and character positions use the offset alone.
+                // horizontal offset. Page, column and character positions use the offset alone.
                 offsetX += drawing.Left;
                 break;
             case RelativePosition.Page:
                 writer.WriteAttributeString("relativeFrom", "page");
+                break;
+            case RelativePosition.Column:
+                writer.WriteAttributeString("relativeFrom", "column");
                 break;
             default:
                 writer.WriteAttributeString("relativeFrom", "character");
@@ -177,7 +180,7 @@ internal partial class DocxPackageWriter {
         } else {
             writer.WriteStartElement("pict", "http://schemas.openxmlformats.org/wordprocessingml/2006/main");
             string relativeH;
-            // Column is mapped only in the VML branch. Any other value leaves the string empty, so
+            // Column, margin and page are mapped. Any other value leaves the string empty, so
             // no mso-position relative property is emitted.
             switch (drawing.PositionRelH) {
             case RelativePosition.Column:
