@@ -233,6 +233,16 @@ public class RtfRulesTests
 		Assert.Equal(2, TestDocs.Count<ListItem>(doc));
 	}
 
+	// An item at a level that its list does not define (a list of one level here) gets no label and leaves the next item's number alone.
+	[Fact]
+	public void ListItems_PastTheListsLevelsAreWritten()
+	{
+		var doc = new DocumentContext();
+		doc.LoadFromString(@"{\rtf1\ansi{\*\listtable{\list\listtemplateid1{\listlevel\levelnfc0{\leveltext\'02\'00.;}{\levelnumbers\'01;}}\listid1}}"
+			+ @"{\*\listoverridetable{\listoverride\listid1\ls1}}\pard{\listtext 1.\tab}\ls1\ilvl0 first\par\pard{\listtext 1.\tab}\ls1\ilvl1 deep\par\pard{\listtext 2.\tab}\ls1\ilvl0 item\par}");
+		Assert.Contains("2.\titem", TestDocs.Text(doc));
+	}
+
 	[Fact]
 	public void TextRun_PunctuationOnlyRunsJoinRightToLeftRuns()
 	{

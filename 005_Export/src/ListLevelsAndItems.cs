@@ -872,10 +872,10 @@ internal class ListItem : Paragraph2, ILayoutable, IRtfWritable
 									break;
 								}
 								ListDefinition lv = table != null ? table.FindById(tag.ListDefinitionId) : null;
-								if (lv != null)
+								if (lv != null && Math.Max(0, tag.Level) < lv.Count)
 								{
-									// tag.LeftWidth is clamped below at 0 but not checked against
-									// lv's level count.
+									// tag.Level is clamped below at 0. An item at a level that lv
+									// does not define has no label and is passed over.
 									ListLevel lvl = lv[Math.Max(0, tag.Level)];
 									// An earlier item is considered when it sits at or above this
 									// item's level, or when its level shares this item's number
