@@ -266,6 +266,23 @@ public class RtfRulesTests
 		Assert.Equal(ShapeKind.Arc, new PointPairShape11().Kind);
 	}
 
+	// An element of a shape that is no RtfShape, as ElementBase is.
+	private sealed class PlainElement : ElementBase
+	{
+		internal override ShapeKind Kind { get { return ShapeKind.Rectangle; } }
+		internal override ElementCategory Category { get { return ElementCategory.Default2; } }
+	}
+
+	// A filled shape whose element has no fill settings gives its properties without a fill type.
+	[Fact]
+	public void Shape_FilledWithAPlainElementGivesItsProperties()
+	{
+		var shape = new WordShape(new DocumentContext().Content, new PlainElement()) { Filled = true };
+		PropertyBag properties = shape.Properties;
+		Assert.Equal(true, properties["fFilled"]);
+		Assert.False(properties.Contains2("fillType"));
+	}
+
 	[Fact]
 	public void DrawnShapes_KeepTheirShapeTypeInRtf()
 	{

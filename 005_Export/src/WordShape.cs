@@ -1671,7 +1671,7 @@ internal class WordShape : RtfNode, Canvas2{
             }
 
             properties["fFilled"] = this.Filled;
-            if (this.Filled && ((RtfShape)this.element).Fill2 != null)
+            if (this.Filled && this.element is RtfShape && ((RtfShape)this.element).Fill2 != null)
             {
                 properties["fillType"] = ((byte)((RtfShape)this.element).Fill2.FillMode).ToString();
             }
