@@ -170,6 +170,23 @@ Public Class ProjectFileTests
     End Sub
 
     ''' <summary>
+    ''' A project written as XML and read back keeps a custom parameter's name, symbol and unit.
+    ''' </summary>
+    <Fact>
+    Public Sub CustomParameterComesBackFromTheXml()
+        Dim file = Temp(".xml")
+        Dim p = SampleProject()
+        p.Zone(0).Sondaggi(0).Stratigrafia(1).Parametri.Add(New ClassParametroGeotecnico(ClassEnumType.EnumNomeParametro.ZPersonalizzato) With {.Name = "Clay index", .Symbol = "Ic", .UnitMeasure = "kPa/m", .Selected = True})
+        Dim imported As New ClassProgetto
+        Using answers As New Risposte(file)
+            Assert.True(p.XmlExport())
+        End Using
+        Assert.True(imported.XMLImport(file))
+        Dim c = imported.Zone(0).Sondaggi(0).Stratigrafia(1).Parametri.Last()
+        Assert.Equal({"Clay index", "Ic", "kPa/m"}, {c.Name, c.Symbol, c.UnitMeasure})
+    End Sub
+
+    ''' <summary>
     ''' Closing with changes: Cancel keeps the window open, No closes it.
     ''' </summary>
     <Fact>

@@ -1081,11 +1081,13 @@ Public Class ClassParametroGeotecnico
                             Type = ClassEnumType.EnumNomeParametro.VelocitaOndeTaglio
                         Case Else
                             Type = ClassEnumType.EnumNomeParametro.ZPersonalizzato
+                            SymbolPers = XN.InnerText
                     End Select
                 Case "Name"
                     Dim AttN As Xml.XmlAttribute
-                    ' Name elements are read only for their CovValue and TangentDistr attributes.
-                    ' Export writes them on the second Name element.
+                    ' The first Name element holds the name. Export writes the CovValue and
+                    ' TangentDistr attributes on the second, which has no text.
+                    If XN.InnerText.Length > 0 Then NamePers = XN.InnerText
                     For Each AttN In XN.Attributes
                         Select Case AttN.Name
                             Case "CovValue"
@@ -1095,6 +1097,8 @@ Public Class ClassParametroGeotecnico
                         End Select
                     Next
 
+                Case "UM"
+                    UnitaMisPers = XN.InnerText
                 Case "TypeElab"
                     ' TypeElab and TypeRis hold the numeric enum value written by CStr in
                     ' XMLExport.
