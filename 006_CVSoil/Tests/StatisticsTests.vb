@@ -163,6 +163,15 @@ Public Class StatisticsTests
         R.ReportToGrid(G)
         Assert.Equal(Math.Atan(M - 1.645 * S) * 180 / Math.PI, CDbl(G(6, 1)), 9)
         Assert.Equal(32.0, CDbl(G(0, 1)), 6)
+        ' The charts put each measurement at its tangent (of its logarithm for the log-normal), on
+        ' the axis of the curves.
+        Dim XC(), YC(), XM(), YM(), XP(), YP(), XMis(), YMis() As Double
+        R.GeneraDistrubuzionePopolazione(XC, YC, XMis, YMis, XP, YP)
+        Assert.Equal(T(0), XMis(0), 6)
+        R.TipoElaborazione = P.EnumTipoElaborazione.ElabLog
+        R.Calcola()
+        R.GeneraDistrubuzionePopolazione(XC, YC, XMis, YMis, XP, YP)
+        Assert.Equal(Math.Log(T(0)), XMis(0), 6)
 
         Dim C = Parametro(P.EnumTipoElaborazione.ElabStandard, 30)
         C.CovManuale = True

@@ -829,11 +829,13 @@ Public Class ClassParametroGeotecnico
             For I = 1 To UBound(Misure)
                 If TipoElaborazione = EnumTipoElaborazione.ElabLog Then
                     XMis(I - 1) = Math.Log(Misure(I))
+                    If DistrTangente Then XMis(I - 1) = Math.Log(Math.Tan(Misure(I) * Math.PI / 180))
                     Argomento = CSng((XMis(I - 1) - Media) ^ 2)
                     EsponenteExp = CSng(2 * DevStd ^ 2)
                     YMis(I - 1) = yp * Math.Exp(-(Argomento) / (EsponenteExp))
                 Else
                     XMis(I - 1) = Misure(I)
+                    If DistrTangente Then XMis(I - 1) = Math.Tan(Misure(I) * Math.PI / 180)
                     Argomento = CSng((XMis(I - 1) - Media) ^ 2)
                     EsponenteExp = CSng(2 * DevStd ^ 2)
                     YMis(I - 1) = yp * Math.Exp(-(Argomento) / (EsponenteExp))
