@@ -168,6 +168,10 @@ Public Class StatisticsTests
         Dim XC(), YC(), XM(), YM(), XP(), YP(), XMis(), YMis() As Double
         R.GeneraDistrubuzionePopolazione(XC, YC, XMis, YMis, XP, YP)
         Assert.Equal(T(0), XMis(0), 6)
+        R.TipoElaborazione = P.EnumTipoElaborazione.ElabStudent
+        R.Calcola()
+        R.GeneraVettoriStudent(XC, YC, XM, YM, XP, YP, XMis, YMis)
+        Assert.Equal(T(0), XMis(0), 5)
         R.TipoElaborazione = P.EnumTipoElaborazione.ElabLog
         R.Calcola()
         R.GeneraDistrubuzionePopolazione(XC, YC, XMis, YMis, XP, YP)

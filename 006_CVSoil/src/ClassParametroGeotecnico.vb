@@ -767,6 +767,7 @@ Public Class ClassParametroGeotecnico
         For I = 1 To UBound(Misure)
 
             Ix = CSng((Misure(I) - Media) / Devstandard)
+            If DistrTangente Then Ix = CSng((Math.Tan(Misure(I) * Math.PI / 180) - Media) / Devstandard)
             YMis(I - 1) = Term * ((1 + Ix * Ix / GradoLibTm1) ^ (-((GradoLibTm1 + 1) / 2))) * 100
             XMis(I - 1) = Media + Ix * Devstandard
         Next I
