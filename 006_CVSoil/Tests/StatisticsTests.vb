@@ -176,6 +176,8 @@ Public Class StatisticsTests
         R.Calcola()
         R.GeneraDistrubuzionePopolazione(XC, YC, XMis, YMis, XP, YP)
         Assert.Equal(Math.Log(T(0)), XMis(0), 6)
+        R.GeneraVettoriStandardizzata(XC, YC, XM, YM, XP, YP, XMis, YMis)
+        Assert.Equal(Math.Log(T(0)), XMis(0), 5)
 
         Dim C = Parametro(P.EnumTipoElaborazione.ElabStandard, 30)
         C.CovManuale = True

@@ -576,6 +576,7 @@ Public Class ClassParametroGeotecnico
         For I = 1 To UBound(Misure)
             If TipoElaborazione = EnumTipoElaborazione.ElabLog Then
                 psx = CSng(Math.Log(Misure(I)))
+                If Me.DistrTangente Then psx = CSng(Math.Log(Math.Tan(Misure(I) * Math.PI / 180)))
             Else
                 If Me.DistrTangente Then
                     psx = CSng(Math.Tan(Misure(I) * Math.PI / 180))
