@@ -1100,7 +1100,7 @@ internal class Regression
         {
             // set fit data
             fitX = xData;
-            fitY = (double[])yData.Clone();
+            fitY = yData;
             int order = this.regressionType == RegressionType2.Linear ? 2 : this.order;
             if (coefficients == null || coefficients.Length != order)
             {
@@ -1110,6 +1110,7 @@ internal class Regression
             {
                 if (this.intercept != 0.0)
                 {
+                    fitY = (double[])yData.Clone();
                     for (int i = 0; i < fitY.Length; i++)
                     {
                         // The intercept is subtracted from a copy, so the caller's y array stays
